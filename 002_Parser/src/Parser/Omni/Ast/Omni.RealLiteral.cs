@@ -1,0 +1,18 @@
+/*
+ * Parses the literal's text into a double on demand. AsDouble and Evaluate both call the same
+ * helper each time, and no parsed value is stored.
+ */
+using Parser.Base;
+using Parser.Omni.Util;
+
+namespace Parser.Omni.Ast;
+
+public class RealLiteral(string valueText, TextRange textRange) : ConstantExpression(valueText, textRange)
+{
+    public double AsDouble() => Helper.AsDoubleSafe(this.ValueText);
+    public override object? Evaluate()
+    {
+        return Helper.AsDoubleSafe(this.ValueText);
+    }
+    public override string NodeName => nameof(RealLiteral);
+}

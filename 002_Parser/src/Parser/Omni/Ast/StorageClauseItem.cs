@@ -1,0 +1,3 @@
+using System;
+using Parser.Base;
+namespace Parser.Omni.Ast;public class StorageClauseItem:AstNode{public StorageClauseItem(TextRange textRange):base(textRange){}[Child]public IntegerLiteral IntValue{get;init{field=value;value?.SetParentNode(this);}}[Child]public SizeClause SizeClause{get;init{field=value;value?.SetParentNode(this);}}public FlashCacheType CellFlashCacheType{get;init;}public StorageClauseItemType Type{get;init;}public BufferPoolType BufferPoolType{get;init;}public FlashCacheType FlashCacheType{get;init;}public override string NodeName=>nameof(StorageClauseItem);public override void AcceptChildren<TVisitor>(ref TVisitor visitor){if(IntValue!=null){visitor.Visit(IntValue);}if(SizeClause!=null){visitor.Visit(SizeClause);}base.AcceptChildren(ref visitor);}}

@@ -1,0 +1,3 @@
+using Parser.Base;
+
+namespace Parser.Omni.Ast{public sealed class StringAggFunction:PartitioningFunction{public StringAggFunction(TextRange textRange):base(textRange){}[Child]public Expression Expression{get;init{field=value;value?.SetParentNode(this);}}[Child]public Expression Separator{get;init{field=value;value?.SetParentNode(this);}}[Child]public OrderByClause OrderByClause{get;init{field=value;value?.SetParentNode(this);}}public override string NodeName=>nameof(StringAggFunction);public override void AcceptChildren<TVisitor>(ref TVisitor visitor){if(Expression!=null){visitor.Visit(Expression);}if(Separator!=null){visitor.Visit(Separator);}if(OrderByClause!=null){visitor.Visit(OrderByClause);}base.AcceptChildren(ref visitor);}}}

@@ -1,0 +1,3 @@
+using Parser.Base;
+
+namespace Parser.Omni.Ast;public class SubprogramSpec:Subclause{public SubprogramSpec(TextRange textRange):base(textRange){}[Child]public ProcedureSpec ProcedureSpec{get;init{field=value;value?.SetParentNode(this);}}[Child]public FunctionSpec FunctionSpec{get;init{field=value;value?.SetParentNode(this);}}public SubprogramType Type{get;init;}public InheritanceClauseItem[] InheritanceClauses{get;init;}public override string NodeName=>nameof(SubprogramSpec);public override void AcceptChildren<TVisitor>(ref TVisitor visitor){if(ProcedureSpec!=null){visitor.Visit(ProcedureSpec);}if(FunctionSpec!=null){visitor.Visit(FunctionSpec);}base.AcceptChildren(ref visitor);}}

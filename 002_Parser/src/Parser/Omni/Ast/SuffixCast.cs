@@ -1,0 +1,2 @@
+using Parser.Base;
+namespace Parser.Omni.Ast;public sealed class SuffixCast:Expression{public SuffixCast(TextRange textRange):base(textRange){}[Child]public required FullName Name{get;init{field=value;value?.SetParentNode(this);}}public required CastType Type{get;init;}public override string NodeName=>nameof(SuffixCast);public override void AcceptChildren<TVisitor>(ref TVisitor visitor){if(Name!=null){visitor.Visit(Name);}base.AcceptChildren(ref visitor);}}

@@ -1,0 +1,3 @@
+using Parser.Base;
+
+namespace Parser.Omni.Ast;public sealed class SupplementalLogGrpClause:AstNode{public SupplementalLogGrpClause(TextRange textRange):base(textRange){}[Child]public Identifier LogGroup{get;init{field=value;value?.SetParentNode(this);}}public bool NoLog{get;init;}public bool Always{get;init;}[Child]public Identifier[] Columns{get;init{field=value;if(value!=null){foreach(Identifier item in value){item?.SetParentNode(this);}}}}public override string NodeName=>nameof(SupplementalLogGrpClause);public override void AcceptChildren<TVisitor>(ref TVisitor visitor){if(LogGroup!=null){visitor.Visit(LogGroup);}if(Columns!=null){foreach(Identifier item in Columns){if(item!=null){visitor.Visit(item);}}}base.AcceptChildren(ref visitor);}}

@@ -1,0 +1,13 @@
+/*
+ * Lists what a created index is built on; Invalid is the zero default.
+ */
+namespace Parser.Omni
+{
+    public enum CreateIndexOnType
+    {
+        Invalid,
+        BitmapJoin,
+        Cluster,
+        Table
+    }
+}

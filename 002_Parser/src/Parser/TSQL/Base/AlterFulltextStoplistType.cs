@@ -1,0 +1,15 @@
+/*
+ * Says whether a fulltext stoplist change adds or drops; zero is Invalid.
+ */
+using Parser.Base;
+using Parser.Base.Ast;
+using Parser.Base.Interfaces.Ast;
+
+namespace Parser.TSQL.Base;
+
+internal enum AlterFulltextStoplistType
+{
+    Invalid = 0,
+    Add = 1,
+    Drop = 2
+}

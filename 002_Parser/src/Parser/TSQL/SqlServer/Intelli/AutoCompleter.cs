@@ -1,0 +1,9 @@
+/*
+ * Declares AutoCompleter as a public class with no members.
+ */
+namespace Parser.TSQL.SqlServer.Intelli
+{
+    public class AutoCompleter
+    {
+    }
+}

@@ -1,0 +1,9 @@
+/*
+ * Declares Reformat as a public class with no members.
+ */
+namespace Parser.TSQL.SqlServer.Intelli
+{
+    public class Reformat
+    {
+    }
+}

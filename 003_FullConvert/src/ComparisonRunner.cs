@@ -1,0 +1,48 @@
+/*
+ * Schedules one row-version comparison work item per table mapping on an export context, then
+ * awaits the submitted work and reports success.
+ */
+using System.Threading.Tasks;
+using Meta;
+using ReplicationEngine.WorkItems;
+using Util;
+
+internal static class ComparisonRunner
+{
+	internal static async Task<ResultTuple> RunComparisonAsync(TableReplicationConfig[] mappings, ExportContext context)
+	{
+		void Schedule(TableReplicationConfig mapping)
+		{
+			var sourceColumn = mapping.VersioningColumn.Source;
+			var targetColumn = mapping.VersioningColumn.Target;
+
+			// Both column data types must be ColumnDataTypeDef. Any other type throws
+			// InvalidCastException, which ends scheduling for the remaining mappings.
+			var table = new BoundarySpec(
+				mapping.Name,
+				sourceColumn.Name,
+				((ColumnDataTypeDef)sourceColumn.DataType).ColumnType,
+				mapping.TargetName,
+				targetColumn.Name,
+				((ColumnDataTypeDef)targetColumn.DataType).ColumnType,
+				mapping.MergedTargetWhere
+			);
+
+			var item = new WorkItem2 { Type = WorkItemType.CompareByRowVersion };
+			item.SetTargetId(mapping.GetRetryCount());
+			item.Policy = table;
+			context.SubmitWork(item);
+		}
+
+		// The pending count is raised by the full number of mappings before any item is submitted.
+		context.PendingWork.Add(mappings.Length);
+
+		foreach (var mapping in mappings) {
+			Schedule(mapping);
+		}
+
+		await context.SubmitWorkAsync();
+
+		return ResultTuple.Success;
+	}
+}

@@ -1,0 +1,11 @@
+/*
+ * Pairs an engine type with its display name, computed once at construction.
+ */
+using Meta = SpectralCore.Semantic;
+
+namespace FullConvert.ViewModels;
+
+public record EngineDescription(Meta.EngineType Type)
+{
+	public string Name { get; } = Meta.BaseEngine.NameFromType(Type);
+}

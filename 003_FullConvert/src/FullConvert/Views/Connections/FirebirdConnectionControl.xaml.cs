@@ -1,0 +1,20 @@
+/*
+ * Firebird connection settings control that sets Engine after InitializeComponent, on the view
+ * model that the base constructor already created.
+ */
+using FullConvert.Meta;
+
+namespace FullConvert.Views.Connections
+{
+    /// <summary>
+    /// Interaction logic for FirebirdConnectionControl.xaml
+    /// </summary>
+    public partial class FirebirdConnectionControl
+    {
+        public FirebirdConnectionControl()
+        {
+            InitializeComponent();
+            Model.Engine = EngineType.Firebird;
+        }
+    }
+}

@@ -1,0 +1,75 @@
+/*
+ * Queues record-count work items, one per table or one per partition, through context.pfl. It then
+ * awaits context.pfp once after every table has been visited and reports success.
+ */
+using System.Threading.Tasks;
+using Meta;
+using ReplicationEngine.WorkItems;
+using Util;
+using Util.Extensions;
+
+public static class RecordCounter
+{
+    public static async Task<ResultTuple> RunRecordCountsAsync(TableReplicationConfig[] tables, ExecutionOptions options, ExportContext context)
+    {
+        // When GetVerbose is true, returns success at once without queueing anything or touching
+        // any table's RecordsRun.
+        if (options.GetVerbose())
+        {
+            return ResultTuple.Success;
+        }
+
+        foreach (TableReplicationConfig table in tables)
+        {
+            // With no source filter, the known Records total becomes the run count.
+            if (table.MergedSourceWhere.IsNullOrWhiteSpace())
+            {
+                table.GetTableOptions().RecordsRun = table.GetTableOptions().Records;
+            }
+
+            // Skips tables that already have a positive count, no filter and one partition.
+            // Example: Records 500, no filter and 1 partition gives RecordsRun 500 and the table
+            // is skipped; Records 0 is queued instead.
+            if (table.GetTableOptions().RecordsRun > 0 && table.MergedSourceWhere.IsNullOrWhiteSpace() && table.GetPartitionCount() == 1)
+            {
+                continue;
+            }
+
+            if (table.GetPartitionCount() == 1)
+            {
+                // A single partition is counted with no extra filter and partition number 0.
+                QueueCountRecords(table, null, 0, context);
+                continue;
+            }
+
+            for (int j = 1; j <= table.GetPartitionCount(); j++)
+            {
+                // Partitions are numbered from 1 but the expression array is zero-based, so 3
+                // partitions queue items 1, 2 and 3 with expressions [0], [1] and [2].
+                QueueCountRecords(table, table.GetPartitioningWhereExpressions()[j - 1], j, context);
+            }
+        }
+
+        await context.pfp.Invoke();
+        return ResultTuple.Success;
+    }
+
+    private static void QueueCountRecords(TableReplicationConfig a, string b, int c, ExportContext d)
+    {
+        // Joins the table's own filter with the partition filter; the partition filter is null for
+        // single-partition tables.
+        string phk = Database.CombineWhere(a.MergedSourceWhere, b);
+        var a2 = new CountRequest();
+        a2.lmt(a.Name);
+        a2.phk = phk;
+        a2.lmx(c);
+        CountRequest a3 = a2;
+        var workItem = new WorkItem2();
+        workItem.Type = WorkItemType.CountRecords;
+        workItem.SetTargetId(a.GetRetryCount());
+        workItem.SetRecordCount(a3);
+        WorkItem2 workItem2 = workItem;
+        // The null-conditional call drops the item without error when pfl is unset.
+        d.pfl?.Invoke(workItem2);
+    }
+}

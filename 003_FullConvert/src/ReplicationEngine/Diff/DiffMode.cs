@@ -1,0 +1,12 @@
+/*
+ * Kind of row difference; Deleted is zero, so it is the default.
+ */
+namespace ReplicationEngine.Diff
+{
+    public enum DiffMode
+    {
+        Deleted = 0,
+        Added = 1,
+        Changed = 2
+    }
+}

@@ -1,0 +1,16 @@
+/*
+ * Per-table creation result: success at 1 and 2, failures from 3 to 6, unset at 0.
+ */
+namespace ReplicationEngine
+{
+    public enum TableCreationStatus
+    {
+        Invalid = 0,
+        Created = 1,
+        UsedExisting = 2,
+        FailedCreating = 3,
+        FailedFindingExisting = 4,
+        FailedDropping = 5,
+        FailedTruncating = 6,
+    }
+}

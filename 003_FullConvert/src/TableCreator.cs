@@ -1,0 +1,33 @@
+/*
+ * Prepares a target table before copying. Unless validation is skipped, it runs a statement built
+ * from the expanded table name with retries. If that fails, it runs a second statement that wraps
+ * the name. The last statement built is recorded on the worker, and a failure is reported and
+ * returned with a message naming the table.
+ */
+using System.Threading.Tasks;
+
+using ReplicationEngine;
+
+public static class TableCreator {
+    public static async Task<Util.ResultTuple> CreateTableAsync(DataContext itemThread, NameMapping meteTable, ExecutionOptions rule, IReportWriter reporter) {
+        string sourceTableName = itemThread.pem.Expanded(meteTable.hha());
+        string sourceTableNameN = StringResources.GetString(-1029182566) + sourceTableName;
+        // A skipped validation counts as success, so the second statement never runs in that case.
+        var result = rule.GetSkipValidation()
+            ? Util.ResultTuple.Success
+            : await itemThread.pem.ExecuteSqlSafeAsync(sourceTableNameN, rule.GetMaxRetries());
+
+        if (result.Failed) {
+            sourceTableNameN = StringResources.GetString(-1029296800) + sourceTableName + StringResources.GetString(-1029182592);
+            result = await itemThread.pem.ExecuteSqlSafeAsync(sourceTableNameN, rule.GetMaxRetries());
+        }
+
+        itemThread.hiy(sourceTableNameN, 0, 0);
+        if (result.Failed) {
+            await reporter.__n546d9bebce5e4c545d949b36(new TableCreationInfo(meteTable.hgy(), TableCreationStatus.FailedTruncating));
+            result = Util.ResultTuple.Failure($"{StringResources.GetString(-1029182541)}{meteTable.hha()}{StringResources.GetString(-1029181845)}{result.ErrorMessage}{StringResources.GetString(-1029243285)}", StringResources.GetString(-1029181857));
+        }
+
+        return result;
+    }
+}

@@ -1,0 +1,3 @@
+using Meta;
+
+public sealed record TableSizeSet(TableSizeInformation[] TableSizes);

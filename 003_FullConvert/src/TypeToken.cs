@@ -1,0 +1,4 @@
+/// <summary>
+/// A sealed record with no members, so every instance compares equal to every other.
+/// </summary>
+public sealed record TypeToken;

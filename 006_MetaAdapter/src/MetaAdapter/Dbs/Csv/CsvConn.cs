@@ -1,0 +1,18 @@
+/*
+ * A connection that only carries connection info; building a connection string or running SQL
+ * throws NotSupportedException.
+ */
+using System;
+using MetaAdapter.Meta;
+using System.Data;
+
+namespace MetaAdapter.Dbs.Csv;
+
+public class CsvConn : Conn
+{
+    public CsvConn(ConnInfo info) { this.ConnectionInfo = info; }
+    
+    protected override string BuildConnectionString() => throw new NotSupportedException();
+
+    public override IDataReader DataReader(string sql) => throw new NotSupportedException();
+}

@@ -1,0 +1,25 @@
+/*
+ * CSV server wrapper: shows the file name from the connection caption and writes #-delimited
+ * month/day/year date literals.
+ */
+using Meta.Engines;
+using Meta;
+using System.IO;
+using MetaAdapter.Dbs.Access;
+using Util;
+using Util.Extensions;
+
+namespace MetaAdapter.Dbs.Csv
+{
+    public partial class CsvServer : Server
+    {
+        /// <summary>
+        /// Every read returns _connectionLazy.Value, so all callers share one connection object.
+        /// </summary>
+        public override Conn Connection => _connectionLazy.Value;
+        public override string Name => Path.GetFileName(Connection.ConnectionInfo.Caption);
+        protected override string SqlFormatDateTime(object data) => $"#{data:MM/dd/yyyy HH:mm:ss}#";
+        protected override string SqlFormatDate(object data) => $"#{data:MM/dd/yyyy}#";
+
+    }
+}

@@ -1,0 +1,11 @@
+/*
+ * ODBC connection for FileMaker that adds nothing beyond its OdbcConn base.
+ */
+using MetaAdapter.Dbs.Odbc;
+
+namespace MetaAdapter.Dbs.FileMaker;
+
+public class FileMakerConn : OdbcConn
+{
+	public FileMakerConn(ConnInfo info) : base(info) { }
+}

@@ -1,0 +1,13 @@
+/*
+ * ODBC server for FileMaker that has its own engine and builds a FileMakerConn eagerly in its
+ * constructor.
+ */
+using MetaAdapter.Dbs.Odbc;
+
+namespace MetaAdapter.Dbs.FileMaker;
+
+public class FileMakerServer : OdbcServer
+{
+	public FileMakerServer(ConnInfo info) : base(info, new FileMakerEngine()) => 
+		Connection = new FileMakerConn(info);
+}

@@ -1,0 +1,31 @@
+/*
+ * Gives the Sybase ASA server a lazily created connection and a user@host display name taken from
+ * ServerConn.
+ */
+using Meta;
+using Meta.Interfaces;
+
+namespace MetaAdapter.Dbs.SybaseAsa;
+
+public partial class SybaseAsaServer : Server
+{
+    public override Conn Connection => _connectionLazy.Value;
+
+    /// <summary>
+    /// An empty server reads as localhost, and the SSH host replaces it when SSH is on.
+    /// </summary>
+    public override string Name
+    {
+        get
+        {
+            var dbserver
+                = string.IsNullOrEmpty(ServerConn.Server) ? @"localhost" : ServerConn.Server;
+            if (ServerConn.UseSsh)
+            {
+                dbserver = ServerConn.SshServer;
+            }
+
+            return ServerConn.Username + @"@" + dbserver;
+        }
+    }
+}

@@ -1,0 +1,123 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+
+internal sealed class Septuple<T0, T1, T2, T3, T4, T5, T6>
+{
+    [DebuggerBrowsable(global::System.Diagnostics.DebuggerBrowsableState.Never)]
+    private readonly T0 _item1;
+
+    [DebuggerBrowsable(global::System.Diagnostics.DebuggerBrowsableState.Never)]
+    private readonly T1 _item2;
+
+    [DebuggerBrowsable(global::System.Diagnostics.DebuggerBrowsableState.Never)]
+    private readonly T2 _item3;
+
+    [DebuggerBrowsable(global::System.Diagnostics.DebuggerBrowsableState.Never)]
+    private readonly T3 _item4;
+
+    [DebuggerBrowsable(global::System.Diagnostics.DebuggerBrowsableState.Never)]
+    private readonly T4 _item5;
+
+    [DebuggerBrowsable(global::System.Diagnostics.DebuggerBrowsableState.Never)]
+    private readonly T5 _item6;
+
+    [DebuggerBrowsable(global::System.Diagnostics.DebuggerBrowsableState.Never)]
+    private readonly T6 _item7;
+
+    [DebuggerHidden]
+    public Septuple(T0 item1, T1 item2, T2 item3, T3 item4, T4 item5, T5 item6, T6 item7)
+    {
+        _item1 = item1;
+        _item2 = item2;
+        _item3 = item3;
+        _item4 = item4;
+        _item5 = item5;
+        _item6 = item6;
+        _item7 = item7;
+    }
+
+    public T0 GetItem1()
+    {
+        return _item1;
+    }
+
+    public T1 GetItem2()
+    {
+        return _item2;
+    }
+
+    public T2 GetItem3()
+    {
+        return _item3;
+    }
+
+    public T3 GetItem4()
+    {
+        return _item4;
+    }
+
+    public T4 GetItem5()
+    {
+        return _item5;
+    }
+
+    public T5 GetItem6()
+    {
+        return _item6;
+    }
+
+    public T6 GetItem7()
+    {
+        return _item7;
+    }
+
+    [DebuggerHidden]
+    public override bool Equals(object obj)
+    {
+        Septuple<T0, T1, T2, T3, T4, T5, T6> other = obj as Septuple<T0, T1, T2, T3, T4, T5, T6>;
+        return this == other || (other != null && EqualityComparer<T0>.Default.Equals(_item1, other._item1) && EqualityComparer<T1>.Default.Equals(_item2, other._item2) && EqualityComparer<T2>.Default.Equals(_item3, other._item3) && EqualityComparer<T3>.Default.Equals(_item4, other._item4) && EqualityComparer<T4>.Default.Equals(_item5, other._item5) && EqualityComparer<T5>.Default.Equals(_item6, other._item6) && EqualityComparer<T6>.Default.Equals(_item7, other._item7));
+    }
+
+    [DebuggerHidden]
+    public override int GetHashCode()
+    {
+        return ((((((2143176796 + EqualityComparer<T0>.Default.GetHashCode(_item1)) * -1521134295 + EqualityComparer<T1>.Default.GetHashCode(_item2)) * -1521134295 + EqualityComparer<T2>.Default.GetHashCode(_item3)) * -1521134295 + EqualityComparer<T3>.Default.GetHashCode(_item4)) * -1521134295 + EqualityComparer<T4>.Default.GetHashCode(_item5)) * -1521134295 + EqualityComparer<T5>.Default.GetHashCode(_item6)) * -1521134295 + EqualityComparer<T6>.Default.GetHashCode(_item7);
+    }
+
+    [DebuggerHidden]
+    public override string ToString()
+    {
+        string format = StringResolver.GetString(1332341285);
+        object[] array = new object[7];
+        object[] array2 = array;
+        int num = 0;
+        T0 val = _item1;
+        array2[num] = val?.ToString();
+        object[] array3 = array;
+        int num2 = 1;
+        T1 val2 = _item2;
+        array3[num2] = val2?.ToString();
+        object[] array4 = array;
+        int num3 = 2;
+        T2 val3 = _item3;
+        array4[num3] = val3?.ToString();
+        object[] array5 = array;
+        int num4 = 3;
+        T3 val4 = _item4;
+        array5[num4] = val4?.ToString();
+        object[] array6 = array;
+        int num5 = 4;
+        T4 val5 = _item5;
+        array6[num5] = val5?.ToString();
+        object[] array7 = array;
+        int num6 = 5;
+        T5 val6 = _item6;
+        array7[num6] = val6?.ToString();
+        object[] array8 = array;
+        int num7 = 6;
+        T6 val7 = _item7;
+        array8[num7] = val7?.ToString();
+        return string.Format(null, format, array);
+    }
+}

@@ -1,0 +1,12 @@
+/*
+ * Declares byte-array encryption and decryption, plus a default UTF-8 string overload.
+ */
+using System.Text;
+
+internal interface IEncryption
+{
+    byte[] Encrypt(byte[] plainData);
+    byte[] Decrypt(byte[] encryptedData);
+
+    public byte[] Encrypt(string plainText) => Encoding.UTF8.GetBytes(plainText);
+}

@@ -1,0 +1,62 @@
+/*
+ * When a woven method throws, OnException optionally logs the exception and applies FlowBehavior.
+ * Under Continue it swaps in a fallback result, and OnExit turns faulted Task<bool> results into
+ * false.
+ */
+using MethodBoundaryAspect.Fody.Attributes;
+
+using System;
+using System.Threading.Tasks;
+
+namespace Util.MethodBoundary;
+
+public class ExceptionHandling2 : OnMethodBoundaryAspect {
+	private static readonly Type VoidType = typeof(void);
+	private static readonly Type TaskType = typeof(Task);
+
+	public bool LogException { get; set; } = true;
+
+	public FlowBehavior FlowBehavior { get; set; } = FlowBehavior.Return;
+
+	public override void OnException(MethodExecutionArgs args) {
+		args.FlowBehavior = FlowBehavior;
+		if (LogException) {
+			Helper.DebugLog(args.Exception);
+		}
+
+		if (FlowBehavior != FlowBehavior.Continue) {
+			return;
+		}
+
+		var returnType = (args.Method as System.Reflection.MethodInfo)
+		   ?.ReturnType;
+
+		// Checks the current return value first: Task<bool> gives false, Task<ResultTuple> gives a
+		// failure holding the exception, and other tasks give a faulted task. Otherwise a non-void
+		// value type gets its default instance (int gives 0), a declared plain Task gets a
+		// completed task, and anything else gets null.
+		args.ReturnValue = args.ReturnValue switch {
+			Task<bool> _ => false,
+			Task<ResultTuple> _ => ResultTuple.Failure(
+				args.Exception,
+				nameof(ResultTuple)),
+			Task _ => Task.FromException(args.Exception),
+			_ => returnType is { IsValueType: true } && returnType != VoidType
+				? Activator
+				   .CreateInstance(returnType)
+				: returnType == TaskType
+					? Task.CompletedTask
+					: null,
+		};
+	}
+
+	public override void OnExit(MethodExecutionArgs args) {
+		if (FlowBehavior != FlowBehavior.Continue) {
+			return;
+		}
+
+		args.ReturnValue = args.ReturnValue is Task<bool> foo
+			? foo.ContinueWith(a => !a.IsFaulted && a.Result)
+			: args.ReturnValue;
+	}
+}

@@ -1,0 +1,36 @@
+/*
+ * Lists the kinds of replication project, each serialized, described and displayed under its own
+ * name, except the row-version kind, which shows a spaced label.
+ */
+using System.ComponentModel;
+using System.ComponentModel.DataAnnotations;
+using System.Runtime.Serialization;
+
+using Util.Attributes;
+
+namespace Util;
+
+/// <summary>
+///     The replication project types.
+/// </summary>
+public enum ReplicationProjectType
+{
+    [EnumMember(Value = nameof(Conversion))]
+    [Description(nameof(Conversion))]
+    [Display(Name = nameof(Conversion))]
+    Conversion = 1,
+
+    [EnumMember(Value = nameof(Replication))]
+    [Description(nameof(Replication))]
+    [Display(Name = nameof(Replication))]
+    [EnumMemberFallback("DATAREPLICATION", "DataSynchronization")]
+    Replication = 2,
+
+    /// <summary>
+    /// The value jumps from 2 to 4, so a stored 3 matches no named member.
+    /// </summary>
+    [EnumMember(Value = nameof(ReplicationByRowVersion))]
+    [Description("Replication by row version")]
+    [Display(Name = "Replication by row version")]
+    ReplicationByRowVersion = 4
+}
