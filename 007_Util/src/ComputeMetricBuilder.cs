@@ -76,14 +76,14 @@ internal static class ComputeMetricBuilder
         }
     }
 
-    private static (double?, double?) GetCpuUsage(ProcIoP? current, ProcIoP? previous)
+    private static (double?, double?) GetCpuUsage(LinuxCpuSnapshot? current, LinuxCpuSnapshot? previous)
     {
         if (current == null || previous == null)
         {
             return (null, null);
         }
-        ProcIoP now = current.Value;
-        ProcIoP before = previous.Value;
+        LinuxCpuSnapshot now = current.Value;
+        LinuxCpuSnapshot before = previous.Value;
         // If either counter went backwards, or the first did not grow, no usage is reported. For
         // example, if bcq grows by 1000 and bcs by 250, busy is (1 − 0.25) × 100 = 75.
         if (now.bcq() <= before.bcq() || now.bcs() < before.bcs())

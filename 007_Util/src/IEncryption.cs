@@ -3,10 +3,10 @@
  */
 using System.Text;
 
-internal interface IEncryption
+public interface IEncryption
 {
     byte[] Encrypt(byte[] plainData);
     byte[] Decrypt(byte[] encryptedData);
 
-    public byte[] Encrypt(string plainText) => Encoding.UTF8.GetBytes(plainText);
+    public byte[] Encrypt(string plainText) => Encrypt(Encoding.UTF8.GetBytes(plainText));
 }

@@ -20,6 +20,8 @@ public static class Log
     /// Guards against adding the console listener twice, which would print every message twice.
     /// </summary>
     private static bool _loggerAdded;
+    /// <summary>Label under which failures of sending e-mail are logged (Mailer).</summary>
+    public const string EmailError = nameof(EmailError);
     public static string LogFileName { get; private set; }
     public static string Folder { get; private set; }
     /// <summary>

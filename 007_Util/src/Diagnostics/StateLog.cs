@@ -14,7 +14,7 @@ public static class StateLog
     public const string Prefix = "SYSSTATE";
 
     private static Timer? _timer;
-    private static StateSample? _previous;
+    private static ComputeSample? _previous;
     private static readonly Lock _lock = new();
     private static Dictionary<string, double> _lastValues = new();
     private static int _tick;
@@ -34,7 +34,7 @@ public static class StateLog
                 if (_runCount > 0)
                     StartClockPulse();
             }
-            _ = Task.Run(SystemInfo.LogStartup);
+            _ = Task.Run(StartupReport.Run);
         }
         catch (Exception e)
         {
@@ -142,13 +142,13 @@ public static class StateLog
 
     private static void LogCoreState(bool first)
     {
-        var next = StateSample.TakeSample(first);
+        var next = ComputeSample.TakeSample(first);
         var curr = _previous;
         _previous = next;
         if (curr == null) return;
 
         _tick++;
-        var changes = StateDiff.Difference(next, curr);
+        var changes = ComputeMetricBuilder.Compare(next, curr);
         var msg = LogChanges(changes, first);
 
         if (msg != null)
@@ -161,8 +161,8 @@ public static class StateLog
 
         try
         {
-            var first = StateSample.TakeSample(true);
-            var fullMsg = LogChanges(StateDiff.Full(first), true);
+            var first = ComputeSample.TakeSample(true);
+            var fullMsg = LogChanges(ComputeMetricBuilder.Snapshot(first), true);
             if (fullMsg != null)
                 Log($"{Prefix} Delta", fullMsg);
 
@@ -170,8 +170,8 @@ public static class StateLog
             // timer tick.
             Thread.Sleep(250);
             var msg = LogChanges(
-                StateDiff.Difference(
-                    _previous = StateSample.TakeSample(true), 
+                ComputeMetricBuilder.Compare(
+                    _previous = ComputeSample.TakeSample(true), 
                     first
                 ),
                 true
@@ -225,7 +225,7 @@ public static class StateLog
     /// and stored. The output is space-separated name=value pairs in the invariant culture, or null
     /// when nothing is left.
     /// </summary>
-    private static string? LogChanges(List<StateDelta> deltas, bool forceFull)
+    private static string? LogChanges(List<ComputeMetric> deltas, bool forceFull)
     {
         var sb = new System.Text.StringBuilder();
         foreach (var d in deltas)

@@ -14,6 +14,16 @@ public class SumTimeLimitedLongQueue : GroupedTimeLimitedQueue<long>
 {
     private bool _isAverageMode = false;
 
+    /// <summary>
+    /// Constructor
+    /// </summary>
+    /// <param name="limit"></param>
+    /// <param name="resolution"></param>
+    public SumTimeLimitedLongQueue(TimeSpan limit, TimeSpan resolution)
+        : base(limit, resolution, (current, newItem) => current.GroupedValue + newItem)
+    {
+    }
+
     public (long Value, long Percent)[] GetPoints(long scale)
     {
         var items = _isAverageMode

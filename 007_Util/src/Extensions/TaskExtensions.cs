@@ -5,7 +5,6 @@
  * RunSync blocks the caller until the task ends.
  */
 using System.Diagnostics;
-using Util.Infrastructure;
 
 namespace Util.Extensions;
 

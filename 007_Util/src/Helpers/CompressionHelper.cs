@@ -8,11 +8,9 @@ using System.Text;
 using System.Text.Json;
 using System.Threading.Tasks;
 using ICSharpCode.SharpZipLib.Zip;
-using Util.Crypto.Crypto;
+using Util.Crypto;
 using Util.Extensions;
 using Util.Json;
-using Util.Models;
-using Helper = Util.Helpers.Helper;
 
 namespace Util.Helpers;
 

@@ -15,7 +15,6 @@ using System.Text;
 using System.Threading.Tasks;
 using MethodBoundaryAspect.Fody.Attributes;
 using Util.Extensions;
-using Util.Reflection.Exceptions;
 
 namespace Util.MethodBoundary;
 #region ShowDurationInOutput

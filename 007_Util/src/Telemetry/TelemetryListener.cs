@@ -39,11 +39,11 @@ internal sealed partial class LegacyTelemetrySink : TelemetrySink
     }
 
 
-    protected override async Task ProcessEvent(TelemetryEvent item)
+    protected override async Task<bool> ProcessEvent(TelemetryEvent item)
     {
         // Events without a license code are dropped, since the code becomes the request path.
         if (item.Context.LicenseCode.IsNullOrWhiteSpace())
-            return;
+            return false;
 
         // Data is embedded as a JSON string, or as null when it has no entries.
         string? data = item.Data.Count > 0 ? item.Data.ToJson(IToReport.JsonOptions) : null;
@@ -65,6 +65,7 @@ internal sealed partial class LegacyTelemetrySink : TelemetrySink
         // The license code is resolved as a relative URI against the base address, and the
         // response is not examined.
         await _httpClient.SendAsync(request);
+        return true;
     }
 
 
@@ -110,10 +111,10 @@ internal sealed partial class ApiGeteway2TelemetrySink : TelemetrySink
     }
 
 
-    protected override async Task ProcessEvent(TelemetryEvent item)
+    protected override async Task<bool> ProcessEvent(TelemetryEvent item)
     {
         if (item.Context.LicenseCode.IsNullOrEmpty() || item.Context.Sku.IsNullOrEmpty())
-            return;
+            return false;
 
         // Relative resolution keeps the endpoint path only up to its last slash. With a base path
         // ending in /events/ and code "A B", the path becomes /events/A%20B, but without the
@@ -176,6 +177,8 @@ internal sealed partial class ApiGeteway2TelemetrySink : TelemetrySink
             await item.OnResult.Invoke(item, response.IsSuccessStatusCode);
             item.OnResult = null;
         }
+
+        return response.IsSuccessStatusCode;
     }
 
     internal static int GetStaticHashCode() => _staticHashCode;

@@ -19,7 +19,7 @@ namespace Util.Json.Attributes
         /// <summary>
         /// 初始化属性转报表特性
         /// </summary>
-        public ToReportAttribute(bool visible, bool conditional = false)
+        public ToReportAttribute(bool visible = true, bool conditional = false)
         {
             _visible = visible;
             _conditional = conditional;

@@ -8,6 +8,20 @@ public class EnumOption<T> : OptionValue<T>
 		where T : Enum {
 	private T _value;
 
+	/// <summary>An option over all members of T.</summary>
+	public EnumOption(string name,
+		string caption,
+		T defaultValue,
+		string? description = null,
+		BadgeType? badgeType = null) : base(name,
+		caption,
+		defaultValue,
+		description,
+		badgeType) {
+		_value = defaultValue;
+		_items = Enum.GetValues(typeof(T)).Cast<T>().ToArray();
+	}
+
 	protected override string ToValueString(T item) => (item ?? _value).ToEnumMember();
 
 	protected override T FromValueString(string? item) =>

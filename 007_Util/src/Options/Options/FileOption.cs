@@ -7,6 +7,16 @@ namespace Util.Options.Options;
 public class FileOption : OptionValue<string> {
 	private string _filter;
 
+	public FileOption(string name,
+		string caption,
+		string defaultValue = null,
+		string? description = null,
+		BadgeType? badgeType = null) : base(name,
+		caption,
+		defaultValue,
+		description,
+		badgeType) { }
+
 	protected override string ToValueString(string item) => item;
 
 	protected override string FromValueString(string? item) => item;

@@ -12,6 +12,11 @@ public class StringSelectOption : OptionValue<string>
 {
   private string[] items;
 
+  /// <summary>A selection among the given items.</summary>
+  public StringSelectOption(string name, string caption, string[] items, string defaultValue = null, string description = null, BadgeType? badgeType = null)
+    : base(name, caption, defaultValue, description, badgeType)
+    => this.items = items ?? [];
+
   protected override string ToValueString(string item) => item;
 
   protected override string FromValueString(string item) => item;

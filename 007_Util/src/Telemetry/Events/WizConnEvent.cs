@@ -1,5 +1,5 @@
 /*
- * Records a wizard connection; isSource true picks WizSourceConn, false picks WizTargetConn, and
+ * Records a wizard connection; isSource true picks WizSource, false picks WizTarget, and
  * OdbcDriver is added only when it has content.
  */
 using Util.Extensions;
@@ -9,7 +9,7 @@ namespace Util.Telemetry.Events;
 public record WizConnEvent : TelemetryEvent
 {
     public WizConnEvent(bool isSource, string engineType, string version, string odbcDriver) 
-        : base(isSource ? TelemetryEventType.WizSourceConn : TelemetryEventType.WizTargetConn)
+        : base(isSource ? TelemetryEventType.WizSource : TelemetryEventType.WizTarget)
     {
         Data.AddRange(("EngineType", engineType), ("Version", version));
 
