@@ -57,6 +57,12 @@ public static class Helper
             DebugLog(ex, title, additionalInfo, mode, callerName);
             return;
         }
+        if (value is string titleText && mode is null)
+        {
+            // a text first is the title, as in DebugLog(string, object, object)
+            DebugLog(titleText, (object)title, additionalInfo, callerName);
+            return;
+        }
         var text = (title is null ? string.Empty : title + " ")
                    + (mode is null ? string.Empty : "(" + mode + ") ")
                    + (value?.ToString() ?? "null")
