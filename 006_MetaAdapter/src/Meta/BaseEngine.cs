@@ -122,10 +122,10 @@ public abstract class BaseEngine : IEngine, IUnderstandsDefaultValue
     private static readonly string DefaultDateTimeValue = '\'' + DateTime.UnixEpoch.ToSqlDateTime(7, 1, 9999) + '\'';
 
     /// <summary>
-    /// Placeholder for NOT NULL binary columns: one zero byte rendered by Helper.AsBytesHexString
+    /// Placeholder for NOT NULL binary columns: one zero byte rendered by Util.Helper.AsBytesHexString
     /// inside single quotes.
     /// </summary>
-    private static readonly string DefaultBlobValue = '\'' + Helper.AsBytesHexString(new byte[1]) + '\'';
+    private static readonly string DefaultBlobValue = '\'' + Util.Helper.AsBytesHexString(new byte[1]) + '\'';
 
     /// <summary>
     /// Backing field for EscapeMode; it stays null until assigned, and nothing in this class reads
@@ -141,6 +141,14 @@ public abstract class BaseEngine : IEngine, IUnderstandsDefaultValue
     /// <summary>
     /// Creates a new instance of the <see cref="BaseEngine"/> class.
     /// </summary>
+    // Added (issue 4): the double quote that ANSI-style engines delimit identifiers with.
+    protected const char QuotationMark = '"';
+
+    // Added (issue 4): the SQL null literal and the NUL character that engines strip from defaults.
+    protected const string NullStr = "NULL";
+    protected virtual string SqlNull => NullStr;
+    protected const string DBNullCharReplacement = "\0";
+
     protected BaseEngine()
     {
     }
@@ -417,7 +425,7 @@ public abstract class BaseEngine : IEngine, IUnderstandsDefaultValue
         {
             // Wrapping brackets are trimmed before the test, so a literal that is only wrapped is
             // judged by its inner text.
-            sanitized.LiteralString = Helper.TrimWrappingBrackets(sanitized.LiteralString);
+            sanitized.LiteralString = Util.Helper.TrimWrappingBrackets(sanitized.LiteralString);
             // Text that still holds the parentheses checked by ContainsSimple is treated as an
             // expression and gives an empty string. Otherwise the caller's original literal text
             // is returned, not the trimmed copy.
@@ -825,9 +833,9 @@ public abstract class BaseEngine : IEngine, IUnderstandsDefaultValue
             case ColumnType.LONGBLOB_mysql:
             case ColumnType.TIMESTAMP_BIN: // computed
             case ColumnType.RAW_ora:
-                // Helper.AsBytes supplies the bytes to encode. SQLite gets an x-prefixed quoted
+                // Util.Helper.AsBytes supplies the bytes to encode. SQLite gets an x-prefixed quoted
                 // hex blob literal, and other engines get the quoted hex string alone.
-                var set = Helper.AsBytes(value);
+                var set = Util.Helper.AsBytes(value);
                 return Type != EngineType.SQLite ? $"'{set.AsBytesHexString()}'" : $"x'{set.AsBytesHexString()}'";
             // The value is normalized through ToGuid and written quoted.
             case ColumnType.GUID:

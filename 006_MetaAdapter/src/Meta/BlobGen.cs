@@ -19,7 +19,7 @@ public class BlobGen : DataGenerator
     {
         var data = new byte[1000];
 
-        Helper.RandomGenerator.NextBytes(data);
+        Util.Helper.RandomGenerator.NextBytes(data);
         return data;
     }
 

@@ -17,7 +17,7 @@ public class BoolGen : DataGenerator
 
     public override object GetValue()
     {
-        return Helper.RandomGenerator.Next(2) == 1;
+        return Util.Helper.RandomGenerator.Next(2) == 1;
     }
 
     public override TableColumn Column { get => _column; set => _column = value; }

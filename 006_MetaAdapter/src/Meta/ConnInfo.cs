@@ -118,9 +118,9 @@ public partial record ConnInfo : IToReport
             Port = 3050;
             Username = "sysdba";
             Password = "masterkey";
-            // The client library path is built under Helper.AssemblyFolder, so the library is
+            // The client library path is built under Util.Helper.AssemblyFolder, so the library is
             // looked up beside the running assembly and not on the system path.
-            ClientLibrary = Path.Combine(Helper.AssemblyFolder,"fbclient.dll");
+            ClientLibrary = Path.Combine(Util.Helper.AssemblyFolder,"fbclient.dll");
             FirebirdDialect = 3;
             // A Firebird source starts with CHARSET_NONE and a target with CHARSET_UTF8. Both
             // sides share FirebirdCharsets as their list.
@@ -148,7 +148,7 @@ public partial record ConnInfo : IToReport
             FirebirdDialect = 3;
             // The library is chosen by Environment.Is64BitProcess, because a native client library
             // has to match the bitness of the process that loads it.
-            ClientLibrary = Path.Combine(Helper.AssemblyFolder, Environment.Is64BitProcess ? "fbclient_2_5_64.dll" : "fbclient_2_5_32.dll");
+            ClientLibrary = Path.Combine(Util.Helper.AssemblyFolder, Environment.Is64BitProcess ? "fbclient_2_5_64.dll" : "fbclient_2_5_32.dll");
             Charset = side == ConnectionSide.Source ? CHARSET_NONE : CHARSET_UTF8;
             Charsets = InterbaseCharsets;
             break;
@@ -411,7 +411,7 @@ public partial record ConnInfo : IToReport
          // Only 0 triggers the lookup. The initializer 4125 and any other set value are returned
          // as they are, with no check that the port is free.
          if (field == 0)
-            field = Helper.FreeTcpPort();
+            field = Util.Helper.FreeTcpPort();
          return field;
       }
       // Unlike most members this has a plain setter, so it can be changed after construction and
@@ -789,9 +789,9 @@ public partial record ConnInfo : IToReport
       }
       catch (Exception e)
       {
-         // Logs through Helper.DebugLog with the method name as context and does not rethrow, so
+         // Logs through Util.Helper.DebugLog with the method name as context and does not rethrow, so
          // callers always get a copy back.
-         Helper.DebugLog(e, null, $"{nameof(ConnInfo)}.{nameof(ClearDatabaseName)}");
+         Util.Helper.DebugLog(e, null, $"{nameof(ConnInfo)}.{nameof(ClearDatabaseName)}");
          // Fallback copy: nested databases stay as they were, so GetDatabaseName can still return
          // a name for cloud engines after this path.
          return this with
@@ -1298,56 +1298,56 @@ public partial record ConnInfo : IToReport
    public bool EqualsOther(ConnInfo? other)
    {
       // Returns at the first difference, with the cheap identity fields checked first. Strings go
-      // through Helper.NullableEqual, and values such as Port and Encrypted use plain equality.
+      // through Util.Helper.NullableEqual, and values such as Port and Encrypted use plain equality.
       if (other == null)
          return false;
       if (Type != other.Type)
          return false;
-      if (!Helper.NullableEqual(Username, other.Username))
+      if (!Util.Helper.NullableEqual(Username, other.Username))
          return false;
-      if (!Helper.NullableEqual(Password, other.Password))
+      if (!Util.Helper.NullableEqual(Password, other.Password))
          return false;
-      if (!Helper.NullableEqual(Server, other.Server))
+      if (!Util.Helper.NullableEqual(Server, other.Server))
          return false;
       // Authentication type and network library count here, so two SQL Server connections to the
       // same database with different logon settings are not equal.
       if (SqlServerAuthenticationType != other.SqlServerAuthenticationType)
          return false;
-      if (!Helper.NullableEqual(Database, other.Database))
+      if (!Util.Helper.NullableEqual(Database, other.Database))
          return false;
       if (SqlLibrary != other.SqlLibrary)
          return false;
       if (Port != other.Port)
          return false;
-      if (!Helper.NullableEqual(Charset, other.Charset))
+      if (!Util.Helper.NullableEqual(Charset, other.Charset))
          return false;
       if (FirebirdDialect != other.FirebirdDialect)
          return false;
-      if (!Helper.NullableEqual(ClientLibrary, other.ClientLibrary))
+      if (!Util.Helper.NullableEqual(ClientLibrary, other.ClientLibrary))
          return false;
-      if (!Helper.NullableEqual(OracleSid, other.OracleSid))
+      if (!Util.Helper.NullableEqual(OracleSid, other.OracleSid))
          return false;
       if (OracleConnMode != other.OracleConnMode)
          return false;
       if (OracleConnectType != other.OracleConnectType)
          return false;
-      if (!Helper.NullableEqual(OdbcDsn, other.OdbcDsn))
+      if (!Util.Helper.NullableEqual(OdbcDsn, other.OdbcDsn))
          return false;
       // The SSH tunnel settings are all compared, the key-file password included, but the local
       // forwarding port and SSH port are not.
       if (UseSsh != other.UseSsh)
          return false;
-      if (!Helper.NullableEqual(SshUsername, other.SshUsername))
+      if (!Util.Helper.NullableEqual(SshUsername, other.SshUsername))
          return false;
-      if (!Helper.NullableEqual(SshPassword, other.SshPassword))
+      if (!Util.Helper.NullableEqual(SshPassword, other.SshPassword))
          return false;
-      if (!Helper.NullableEqual(SshKeyFile, other.SshKeyFile))
+      if (!Util.Helper.NullableEqual(SshKeyFile, other.SshKeyFile))
          return false;
-      if (!Helper.NullableEqual(SshKeyFilePassword, other.SshKeyFilePassword))
+      if (!Util.Helper.NullableEqual(SshKeyFilePassword, other.SshKeyFilePassword))
          return false;
-      if (!Helper.NullableEqual(SshServer, other.SshServer))
+      if (!Util.Helper.NullableEqual(SshServer, other.SshServer))
          return false;
-      if (!Helper.NullableEqual(SybaseServerName, other.SybaseServerName))
+      if (!Util.Helper.NullableEqual(SybaseServerName, other.SybaseServerName))
          return false;
       if (FirstRowColumns != other.FirstRowColumns)
          return false;
@@ -1363,11 +1363,11 @@ public partial record ConnInfo : IToReport
       // an empty string do not.
       if (Role != other.Role)
          return false;
-      if (!Helper.NullableEqual(SslCertificate, other.SslCertificate))
+      if (!Util.Helper.NullableEqual(SslCertificate, other.SslCertificate))
          return false;
-      if (!Helper.NullableEqual(SslCertificatePassword, other.SslCertificatePassword))
+      if (!Util.Helper.NullableEqual(SslCertificatePassword, other.SslCertificatePassword))
          return false;
-      if (!Helper.NullableEqual(SslKey, other.SslKey))
+      if (!Util.Helper.NullableEqual(SslKey, other.SslKey))
          return false;
       // Nested cloud infos are compared through their own database hashes, so two nested infos
       // count as equal whenever those hashes match. BigQuery, Fabric Mirrored, Postgres, SIARD and
@@ -1505,7 +1505,7 @@ public partial record ConnInfo : IToReport
       {
          eventType = TelemetryEventType.DatabaseConnectionFailed;
          // The exception text goes into the event only when the app is not the command-line app.
-         if (Helper.AppName != AppName.Cli)
+         if (Util.Helper.AppName != AppName.Cli)
             eventProperties.Add("Exception",errorMessage);
       } 
       else

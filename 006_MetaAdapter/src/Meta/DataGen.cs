@@ -44,7 +44,7 @@ public static class DataGen {
             ColumnType.FLOAT or ColumnType.DOUBLE or ColumnType.MONEY_FRAC4 or ColumnType.MONEY_FRAC2 or ColumnType.SMALLMONEY_mssql
                 => rnd.NextDouble(),
             ColumnType.DECIMAL
-                => Math.Round(rnd.NextDouble() * (Math.Pow(10, dataType.Precision!.Value) - 1) / Math.Pow(10, dataType.Scale!.Value), dataType.Scale!.Value),
+                => Math.Round(rnd.NextDouble() * (Math.Pow(10, dataType.Precision) - 1) / Math.Pow(10, dataType.Scale), dataType.Scale),
             
 
             // DateTime
@@ -57,7 +57,7 @@ public static class DataGen {
 
             // String
             ColumnType.CHAR or ColumnType.VARCHAR or ColumnType.NCHAR or
-            ColumnType.NVARCHAR => Util.Helper.RandomString(dataType.Precision!.Value),
+            ColumnType.NVARCHAR => Util.Helper.RandomString(dataType.Precision),
 
 
             // Bool

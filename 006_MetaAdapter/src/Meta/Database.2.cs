@@ -19,17 +19,12 @@ using System.Text;
 using System.Threading;
 using System.Threading.Tasks;
 using FluentValidation.Internal;
-using Meta.CommandBuilder;
 using Meta.Extensions;
-using Meta.Infrastructure;
 using Meta.Interfaces;
 using Meta.Model;
 using Util;
 using Util.Extensions;
 using CasingExtensions = Meta.Extensions.CasingExtensions;
-using IfxExtensions = Meta.Extensions.IfxExtensions;
-using IfxRecordExtensions = Meta.Extensions.IfxRecordExtensions;
-using OleDbExtensions = Meta.Extensions.OleDbExtensions;
 
 namespace Meta
 
@@ -40,7 +35,9 @@ namespace Meta
         /// Engine-specific load of the Tables collection; includeViews asks for views as well as
         /// base tables.
         /// </summary>
+#if REPEAT_OF_DATABASE_CS // repeat of the abstract Database.FetchTables(bool) in Database.cs, which is built
         public abstract void FetchTables(bool includeViews);
+#endif
 
         /// <summary>
         /// Never throws on command failure: any exception from creating or running the command
@@ -54,7 +51,7 @@ namespace Meta
                 // scripts can be walked through with no side effects on the server.
                 if (DryRun)
                     return ResultTuple.Success;
-                await using var command = Connection.CreateCommand(sqlCommand, timeout);
+                await using var command = GetCommand(sqlCommand, timeout);
                 return await command.ExecuteNonQuerySafeAsync();
             }
             catch (Exception e)
@@ -120,7 +117,7 @@ namespace Meta
             return DryRun ? null : await command.ExecuteScalarAsync();
         }
 
-        public (ResultTuple result, object scalar) ExecuteScalarSafe(string sqlCommand, int timeout = 30)
+        public (ResultTuple, object?) ExecuteScalarSafe(string sqlCommand, int timeout = 30)
         {
             try
             {
@@ -135,7 +132,7 @@ namespace Meta
             }
         }
 
-        public async Task<(ResultTuple result, object scalar)> ExecuteScalarSafeAsync(string sqlCommand, int timeout = 30)
+        public async Task<(ResultTuple, object?)> ExecuteScalarSafeAsync(string sqlCommand, int timeout = 30)
         {
             try
             {
@@ -243,13 +240,13 @@ namespace Meta
                 // The with-expression makes a modified copy, so the caller's QualifiedName keeps
                 // its original quoting flags; parent quoting is only decided when there is a
                 // parent.
-                var modified = value with { ParentQuoted = ShouldExpand(value.Parent) };
+                var modified = value.WithParentQuoted(ShouldExpand(value.Parent));
                 value = modified;
             }
 
             // The name part's quoting is always recomputed from ShouldExpand, whatever flag the
             // incoming value carried.
-            var modified2 = value with { NameQuoted = ShouldExpand(value.Name) };
+            var modified2 = value.WithNameQuoted(ShouldExpand(value.Name));
             value = modified2;
 
             return value.Expanded(Engine.OpeningDelimiter, Engine.ClosingDelimiter, ReservedWords);
@@ -288,7 +285,8 @@ namespace Meta
             // All three must hold: delimitation is on (a null Info counts as on), the name is not
             // already delimited, and it either needs quoting or is case-sensitive under the
             // current comparison mode.
-            return (Info?.IdentifierDelimitation ?? true) && !IsDelimitedIdentifier(name) && (NeedsQuoting(name) || IsCaseSensitiveIdentifier(name)) ;
+            var context = new ErrorContext { Message = name };
+            return (Info?.IdentifierDelimitation ?? true) && !IsDelimitedIdentifier(ref context) && (NeedsQuoting(ref context) || IsCaseSensitiveIdentifier(name)) ;
         }
 
         public QualifiedName Sanitized(QualifiedName name, int maxIdentifierLength = -1)
@@ -432,7 +430,7 @@ namespace Meta
 
         public IEnumerable<Model.Schema> Schemas => Metadata.Schemas;
 
-        public IEnumerable<string> SchemaNames => Schemas.Select(a => a.Name);
+        public IEnumerable<string> SchemaNames => Schemas.Select(a => a.Name.Name);
 
         /// <summary>
         /// Yields each distinct schema named by a schema-qualified table; unqualified tables
@@ -850,7 +848,7 @@ namespace Meta
                     return false;
                 // Pre-increment makes progress 1-based: three tables report 1/3, 2/3 and 3/3.
                 // callback is invoked without a null check, so it must be supplied.
-                callback(new MetadataFetchStatus(++n, tableCount, table.Name));
+                callback(new MetadataFetchStatus(this, MetadataFetchStage.Column, table.Name, (int)++n, (int)tableCount));
                 try
                 {
                     await FetchTableColumnMetadata(table);
@@ -860,8 +858,8 @@ namespace Meta
                     // The first failing table ends the loop: the error is logged and passed to the
                     // optional errorCallback, false is returned, and the remaining tables are not
                     // fetched.
-                    var error = new MetadataFetchError(table, "Error fetching column metadata", e);
-                    Helper.DebugLog(nameof(Database), "Error fetching column metadata for table: " + table.Name, e);
+                    var error = MetadataFetchError.NewError(MetadataFetchStage.Column, table, e);
+                    Util.Helper.DebugLog(nameof(Database), "Error fetching column metadata for table: " + table.Name, e);
                     errorCallback?.Invoke(error);
                     return false;
                 }
@@ -895,7 +893,7 @@ namespace Meta
                     // table is not found.
                     table = FindTable(tableName);
                     if (table == null)
-                        Helper.DebugLog(Util.Extensions.EnumExtensions.Description(Engine.Type), $"Can not find {tableName} : {message}");
+                        Util.Helper.DebugLog(Util.Extensions.EnumExtensions.Description(Engine.Type), $"Can not find {tableName} : {message}");
                     break;
             }
 
@@ -912,7 +910,7 @@ namespace Meta
         {
             table = FindTable(tableSchema, tableName);
             if (table == null)
-                Helper.DebugLog(Util.Extensions.EnumExtensions.Description(Engine.Type), $"Can not find {tableSchema}.{tableName} : {errorMessage}");
+                Util.Helper.DebugLog(Util.Extensions.EnumExtensions.Description(Engine.Type), $"Can not find {tableSchema}.{tableName} : {errorMessage}");
             return table != null;
         }
 

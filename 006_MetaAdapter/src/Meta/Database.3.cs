@@ -14,15 +14,13 @@ using Meta.Cdc;
 using Meta.Interfaces;
 using Meta.Model;
 using Renci.SshNet;
-using DravaTec.Shared.Extensions;
 using Util;
 using Util.Extensions;
 using FluentValidation;
-using DravaTec.Shared;
-using DravaTec.Data;
 using Microsoft.Extensions.Logging;
 using System.Runtime.CompilerServices;
 using Meta.Validators.DbConnInfo;
+using Constraint = Meta.Model.Constraint;
 
 namespace Meta
 {
@@ -58,7 +56,7 @@ namespace Meta
                     ? color.Red + "SQL Error: " + color.RegularNoColor + Environment.NewLine + context.Message
                     : null;
 
-            Helper.DebugLog(context.Exception, errMessage, StringResolver.GetString(1332316148));
+            Util.Helper.DebugLog(context.Exception, errMessage, StringResolver.GetString(1332316148));
 
             // With no message text, nothing reaches the SQL error logger and only the debug trace
             // remains.
@@ -542,7 +540,7 @@ namespace Meta
             var goOneLiner = $"ALTER TABLE {Expanded(tableName)} ";
             var list       = new List<string>();
 
-            if (constraint.UpdateAction != RuleAction.NoAction && constraint.DeleteAction != RuleAction.NoAction)
+            if (constraint.UpdateAction != ForeignKeyAction.NoAction && constraint.DeleteAction != ForeignKeyAction.NoAction)
             {
                 list.Add(goOneLiner + constraint.Ddl(this, true));
                 // SQL Server allows for cascade update and cascade delete independently
@@ -550,12 +548,12 @@ namespace Meta
                 list.Add(goOneLiner + constraint.Ddl(this, false, true));
                 list.Add(goOneLiner + constraint.Ddl(this));
             }
-            else if (constraint.UpdateAction != RuleAction.NoAction)
+            else if (constraint.UpdateAction != ForeignKeyAction.NoAction)
             {
                 list.Add(goOneLiner + constraint.Ddl(this, true, false));
                 list.Add(goOneLiner + constraint.Ddl(this));
             }
-            else if (constraint.DeleteAction != RuleAction.NoAction)
+            else if (constraint.DeleteAction != ForeignKeyAction.NoAction)
             {
                 list.Add(goOneLiner + constraint.Ddl(this, false, true));
                 list.Add(goOneLiner + constraint.Ddl(this));
@@ -668,7 +666,7 @@ namespace Meta
             return DropTriggerDdl(trigger.Name);
         }
 
-        public virtual (QualifiedName table, string column)[] DetectIncrementsFromTriggers()
+        public virtual (QualifiedName Table, string Column)[] DetectIncrementsFromTriggers()
         {
             // The default detects no increments and returns an empty array.
             return [];
@@ -740,8 +738,8 @@ SELECT table_name FROM information_schema.tables WHERE lower(table_schema) = 'sd
             {
                 // The returned name may be schema-qualified. It is split and rebuilt so Expanded
                 // delimits schema and table separately.
-                var name = Meta.QualifiedName.CreateNameOrQualified((string)dr[0]);
-                var qname = Expanded(new QualifiedName(name.Schema, name.Name));
+                var name = Meta.QualifiedName.CreateFromParts((string)dr[0]);
+                var qname = Expanded(new QualifiedName(name.Parent, name.Name));
                 var dt = ExecuteDataTable(@"SELECT ""level"" level, message, sql FROM " + qname + @" order by time_of");
                 await fs.WriteAsync($"----------------------------\n--  TABLE {name.Name}\n\n");
                 foreach (DataRow dr2 in dt.Rows)
@@ -762,7 +760,7 @@ SELECT table_name FROM information_schema.tables WHERE lower(table_schema) = 'sd
             }
 
             // The footer stamps local time, converted from UTC.
-            await fs.WriteAsync($"-- Written {DateTime.UtcNow.ConvertToLocal():yyyy-MM-dd HH:mm}\n");
+            await fs.WriteAsync($"-- Written {DateTime.UtcNow.ToLocalTime():yyyy-MM-dd HH:mm}\n");
 
             await fs.FlushAsync();
             await fs.DisposeAsync();
@@ -847,14 +845,14 @@ SELECT table_name FROM information_schema.tables WHERE lower(table_schema) = 'sd
             {
                 // Only an exception counts as failure; the returned value does not affect the
                 // result.
-                var isOpenIgnore = await IsOpenIndeed();
+                var isOpenIgnore = await ConnectAsync();
             }
             catch (Exception e)
             {
-                Logger?.LogCritical(e, "Could not validate database connection");
+                Logger?.LogSqlError("Could not validate database connection", e);
                 // Every failure maps to the same error code, with the exception message as its
                 // text.
-                return new ErrorResult("E_DatabaseConnection", e.Message);
+                return Result.Failure(e.Message, "E_DatabaseConnection");
             }
 
             return Result.Successful;

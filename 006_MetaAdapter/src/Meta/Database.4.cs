@@ -49,13 +49,15 @@ namespace Meta
         public async Task<Util.Result> TestConnectionAsync()
         {
             var sb = new StringBuilder();
-            var result = (Util.Result)await TryConnectAsync();
+            var connected = await TryConnectAsync();
+            var result = connected.Ok ? Util.Result.Successful : Util.Result.Failure(connected.Message);
             IConnValidation.AppendValidation(sb, result);
             // Disconnect is called whether or not the attempt succeeded.
             Disconnect();
             return IConnValidation.AsResult(sb);
         }
 
+#if REPEAT_OF_DATABASE_CS // repeat of Database.TryConnectAsync in Database.cs, the fuller copy, which is built
         /// <inheritdoc/>
         public async Task<Util.ResultTuple> TryConnectAsync()
         {
@@ -68,6 +70,7 @@ namespace Meta
             return Connected ? Util.ResultTuple.Success : Util.ResultTuple.Failure($"Unable to connect to {Engine} database {Description}.");
         }
 
+#endif
         /// <inheritdoc/>
         public async Task<Util.ResultTuple> EnsureUniqueTableRowsAsync(QualifiedName tableName, TableColumn[] primaryKeyColumns)
         {
@@ -174,7 +177,7 @@ namespace Meta
                 table.ClearColumns();
                 // The token only stops a task that has not yet started; FetchColumns itself never
                 // receives it.
-                await Task.Run(table.FetchColumns, stoppingToken);
+                await Task.Run(() => FetchSingleTableColumns(table, true), stoppingToken);
             }
             // A status with a null table name and a step equal to the table count marks the end of
             // a stage.
@@ -190,7 +193,7 @@ namespace Meta
 
                 status?.Invoke(new(this, stage, table.Name, step, tables.Length));
                 table.ClearIndexes();
-                await Task.Run(table.FetchIndexes, stoppingToken);
+                await Task.Run(() => FetchSingleTableIndexes(table), stoppingToken);
                 step++;
             }
             status?.Invoke(new(this, stage, null, step, tables.Length));
@@ -205,7 +208,7 @@ namespace Meta
                 
                 status?.Invoke(new(this, stage, table.Name, step, tables.Length));
                 table.ClearConstraints();
-                await Task.Run(table.FetchConstraints, stoppingToken);
+                await Task.Run(() => FetchSingleTableConstraints(table), stoppingToken);
                 step++;
             }
             status?.Invoke(new(this, stage, null, step, tables.Length));

@@ -6,15 +6,7 @@
  * column positions that the reader callbacks resolve once and then reuse for every row.
  */
 using FluentValidation;
-using Meta.Backup;
-using Meta.Converters;
-using Meta.Dump;
-using Meta.EventArg;
-using Meta.Indexers;
 using Meta.Interfaces;
-using Meta.Keywords;
-using Meta.Mapping;
-using Meta.Metrics;
 using Meta.Model;
 using Meta.Partitioning.Descriptors;
 using Meta.Readers;
@@ -31,9 +23,7 @@ using System.Text;
 using System.Threading;
 using System.Threading.Tasks;
 using Util;
-using Util.Data;
 using Util.Extensions;
-using Util.Loggers;
 
 namespace Meta
 {

@@ -229,7 +229,7 @@ namespace Meta
 			}
 			catch (Exception v)
 			{
-				Helper.DebugLog(v, null, "meta.cancelled_in_trydisconnect");
+				Util.Helper.DebugLog(v, null, "meta.cancelled_in_trydisconnect");
 			}
 			return false;
 		}
@@ -264,7 +264,7 @@ namespace Meta
 				// ParameterPlaceholder(0) with value ";" is attached to the report.
 				if (sql != null && sql.EndsWith(";"))
 				{
-					list.Add(new CommandParameter(ParameterPlaceholder(0), ";"));
+					list.Add(new CommandParameter(ParameterPlaceholder(0), ";", ColumnType.NVARCHAR));
 				}
 				// The last three logger entries are passed in reverse order; without SQL the DML
 				// type is null and the text "(No Sql)".
@@ -303,7 +303,8 @@ namespace Meta
 		private ResultTuple OpenSshTunnel(string dbServer, int dbPort)
 		{
 			// An existing tunnel that SshTunnelMatches accepts is reused without reconnecting.
-			if (SshTunnelMatches(Info, dbServer, dbPort))
+			var parsed = new CursorState { Name2 = dbServer, Index = dbPort };
+			if (SshTunnelMatches(Info, ref parsed))
 			{
 				return ResultTuple.Success;
 			}
@@ -404,7 +405,7 @@ namespace Meta
 
 		public virtual string Version => ParentServer.Version;
 
-		public int MajorVersion => Helper.MajorVersion(Version);
+		public int MajorVersion => Util.Helper.MajorVersion(Version);
 
 		/// <summary>
 		/// "15.4.2" gives 4, "15" gives 0, and a non-numeric part such as "15.x" leaves TryParse's
@@ -451,11 +452,11 @@ namespace Meta
 
 
 		/// <summary>
-		/// Compares the server-reported Version through Helper.VersionAtLeast.
+		/// Compares the server-reported Version through Util.Helper.VersionAtLeast.
 		/// </summary>
 		public bool VersionAtLeast(string required)
 		{
-			return Helper.VersionAtLeast(Version, required);
+			return Util.Helper.VersionAtLeast(Version, required);
 		}
 
 		#endregion
@@ -580,7 +581,7 @@ namespace Meta
 			}
 			catch (Exception ex)
 			{
-				Helper.DebugLog(ex, "meta.failed_to_select_records");
+				Util.Helper.DebugLog(ex, "meta.failed_to_select_records");
 				return false;
 			}
 		}
@@ -615,7 +616,7 @@ namespace Meta
 					{
 						// A failing row is logged and skipped, so one bad record does not stop the
 						// read.
-						Helper.DebugLog(ex, dataReader, "meta.failure_load_table_row", "meta.failure_to_process_record");
+						Util.Helper.DebugLog(ex, dataReader, "meta.failure_load_table_row", "meta.failure_to_process_record");
 					}
 				}
 				return true;
@@ -623,7 +624,7 @@ namespace Meta
 			catch (Exception ex2)
 			{
 				// Errors from getOrdinals or Read itself end the read and give false.
-				Helper.DebugLog(ex2, "meta.assume_bad_rdr_connection", "meta.failure_to_process_record");
+				Util.Helper.DebugLog(ex2, "meta.assume_bad_rdr_connection", "meta.failure_to_process_record");
 				return false;
 			}
 		}
@@ -721,7 +722,7 @@ namespace Meta
 			}
 			catch (Exception v)
 			{
-				Helper.DebugLog(v);
+				Util.Helper.DebugLog(v);
 			}
 			finally
 			{

@@ -1,3 +1,4 @@
+using System.Collections.Frozen;
 namespace Meta;
 
 /// <summary>Lists containing unsupported words based on http://developer.mimer.com/validator/sql-reserved-words.tml</summary>

@@ -64,19 +64,19 @@ namespace Meta
                 case DateTimeType.DateTime:
                     // Gives a moment 0 to 4999 whole days before now with the current time of day
                     // kept, since Next(5000) returns 0 through 4999.
-                    return DateTime.Now.AddDays(-Helper.RandomGenerator.Next(5000));
+                    return DateTime.Now.AddDays(-Util.Helper.RandomGenerator.Next(5000));
                 
                 case DateTimeType.Date:
-                    return DateTime.Now.AddDays(-Helper.RandomGenerator.Next(5000));
+                    return DateTime.Now.AddDays(-Util.Helper.RandomGenerator.Next(5000));
 
                 case DateTimeType.Time:
                     // Gives a moment up to 4999 seconds, about 83 minutes, before now, returned as
                     // a full DateTime.
-                    return DateTime.Now.AddSeconds(-Helper.RandomGenerator.Next(5000));
+                    return DateTime.Now.AddSeconds(-Util.Helper.RandomGenerator.Next(5000));
 
                 case DateTimeType.Year:
                    // Returns an int from 1900 to 1999, not a DateTime.
-                   return 1900 + Helper.RandomGenerator.Next(100);
+                   return 1900 + Util.Helper.RandomGenerator.Next(100);
                
                 default:
                     throw new System.Runtime.CompilerServices.SwitchExpressionException(Column.DataType.ColumnType);

@@ -8,7 +8,7 @@ using Util.Extensions;
 
 namespace Meta
 {
-    public class DbLogger
+    public partial class DbLogger
     {
         string dbName;
         bool enabled = true;
@@ -48,6 +48,7 @@ namespace Meta
         {
             try
             {
+                Remember(sql);
                 if (canLog(sql))
                     logSql?.Invoke(sql);
             }

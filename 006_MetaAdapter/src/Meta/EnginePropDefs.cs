@@ -105,7 +105,10 @@ public enum AdvantageConnectionType
 	[Description("Advantage client")]
 	Client,
 	[Description("Direct")]
-	Direct
+	Direct,
+	// Added (issue 4): ConnInfo reads a non-direct Advantage connection as OverIp.
+	[Description("Over IP")]
+	OverIp
 }
 
 #endregion

@@ -489,8 +489,7 @@ namespace Meta
 
 			// Renaming happens on a clone. Recursive calls pass null table rules, so RemapName
 			// leaves the name as it is and the table rules apply only once.
-			var remapped = name.Clone();
-			remapped.Name = RemapName( name.Name , tableRules );
+			var remapped = name.WithName( RemapName( name.Name , tableRules ) );
 			name = remapped;
 			// Targets without schemas get the bare table name, with both alias and schema dropped.
 			if ( !target.Engine.SupportsSchemas )

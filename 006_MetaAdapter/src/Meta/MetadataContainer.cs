@@ -412,14 +412,14 @@ namespace Meta {
 		private ulong GetObjectHash(QualifiedName? a) { return GetObjectFindKey(a, Database().NameComparisonMode); }
 
 		/// <summary>
-		/// The name's string form goes through Helper.KnuthHash, lowercased first under
+		/// The name's string form goes through Util.Helper.KnuthHash, lowercased first under
 		/// AlwaysInsensitive. Dbo.Orders and dbo.orders therefore share a key in that mode but not
 		/// otherwise. A null name gives key 0.
 		/// </summary>
 		public static ulong GetObjectFindKey(QualifiedName? name, IdentifierComparisonMode cmpMode) {
 			if (name == null)
 				return 0uL;
-			return Helper.KnuthHash(cmpMode == IdentifierComparisonMode.AlwaysInsensitive
+			return Util.Helper.KnuthHash(cmpMode == IdentifierComparisonMode.AlwaysInsensitive
 				? name.Lowercased().ToString() : name.ToString());
 		}
 	}

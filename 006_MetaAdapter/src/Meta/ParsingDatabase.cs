@@ -14,8 +14,6 @@ using System.Threading.Tasks;
 
 using Meta.Interfaces;
 using System.Diagnostics.CodeAnalysis;
-using Meta.TextParser;
-using Meta.Wrappers;
 using Meta.Model;
 
 namespace Meta

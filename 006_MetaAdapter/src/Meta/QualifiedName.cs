@@ -1055,6 +1055,14 @@ public sealed class QualifiedName : IComparable, IEquatable<QualifiedName>
     }
 
     /// <summary>
+    /// Added (issue 4): copies that replace a quoting flag, which callers written with
+    /// with-expressions ask for.
+    /// </summary>
+    public QualifiedName WithParentQuoted(bool parentQuoted) => new(this) { ParentQuoted = parentQuoted };
+
+    public QualifiedName WithNameQuoted(bool nameQuoted) => new(this) { NameQuoted = nameQuoted };
+
+    /// <summary>
     /// Replaces only Parent; ParentQuoted keeps its old value.
     /// </summary>
     public QualifiedName WithParent(string newParent)

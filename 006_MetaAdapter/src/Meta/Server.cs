@@ -16,7 +16,7 @@ namespace Meta {
     /// A Meta.Conversion server reference
     /// </summary>
     [Serializable]
-    public abstract class Server {
+    public abstract partial class Server {
         protected System.Lazy<Conn> _connectionLazy;
         private Conn mConnection;
         private string mNativeVersion;

@@ -87,7 +87,7 @@ public class CdcTargetAnsi : ICdcTarget
     /// lacks.
     /// </summary>
     static IEnumerable<(ColumnData Data, CdcTargetColumnInfo? ColInfo)> cdcDataMapping(CdcTargetTableInfo a, IReadOnlyCollection<ColumnData> b) 
-        => b.Select(d => (d, GetColumnLookup(a, d.ColumnName))).Where(a => a.ColInfo != null);
+        => b.Select(d => (Data: d, ColInfo: GetColumnLookup(a, d.ColumnName))).Where(a => a.ColInfo != null);
 
     protected virtual StringBuilder BuildInsert(StringBuilder script, CdcTargetTableInfo table, IReadOnlyCollection<ColumnData>? data, bool isStartResume)
     {

@@ -2,7 +2,6 @@
  * Immutable record describing one target column's names, data type, nullability and key flags.
  */
 #nullable disable
-using Meta.Cdc.Yaml;
 
 namespace Meta.Cdc;
 

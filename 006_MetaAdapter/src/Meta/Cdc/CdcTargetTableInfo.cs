@@ -3,7 +3,6 @@
  * reference in record equality.
  */
 #nullable disable
-using Meta.Cdc.Yaml;
 
 namespace Meta.Cdc;
 

@@ -11,7 +11,7 @@ using Util.Json.Attributes;
 namespace Meta.ConnInfos;
 
 [DebuggerDisplay("{DebuggerDisplay,nq}")]
-public record FabricSqlConnInfo : IToReport
+public partial record FabricSqlConnInfo : IToReport
 {
     /// <summary>
     /// JSON that omits Server or AuthenticationType keeps these defaults, because System.Text.Json

@@ -10,7 +10,6 @@
  */
 using Meta.FileStorage;
 using Meta.FileStorage.GoogleCloud;
-using Util.Cryptography.Aes;
 using Util.Extensions;
 using Util.Interfaces;
 using Util.Json;

@@ -55,7 +55,7 @@ public class QualifiedNameDeduplicator
 
         // Trimming comes first, so two long names that share their first lengthLimit characters
         // collide and the second one gets a number.
-        var actualName = name with {Name = name.Name.LimitLength(lengthLimit)};
+        var actualName = name.WithName(name.Name.LimitLength(lengthLimit));
         var originalName = actualName;
         var comparableName = AdjustNameForComparison(originalName);
 
@@ -67,7 +67,7 @@ public class QualifiedNameDeduplicator
         {
             index++;
             var newName = StringDeduplicator.AppendTrailingNumber(originalName.Name, index, lengthLimit);
-            actualName = actualName with {Name = newName};
+            actualName = actualName.WithName(newName);
             comparableName = AdjustNameForComparison(actualName);
         }
 
@@ -86,7 +86,7 @@ public class QualifiedNameDeduplicator
     /// </summary>
     static QualifiedName AdjustNameForComparison(QualifiedName name, IdentifierComparisonMode mode, CasingMode casing)
     {
-        return casing == CasingMode.AsIs? mode switch
+        return casing == CasingMode.Unchanged? mode switch
                                      {
                                          IdentifierComparisonMode.AlwaysInsensitive => name.Lowercased(),
                                          IdentifierComparisonMode.AlwaysSensitive => name,

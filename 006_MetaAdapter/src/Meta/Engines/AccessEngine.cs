@@ -184,7 +184,7 @@ namespace Meta.Engines
 			}
 			// Runs after every case, so a result whose Format is Unknown always reports
 			// ColumnType.Unknown, whatever the case chose.
-			if(o.Format == MetaColumnType.Unknown)
+			if(o.Format == Meta.Model.DataTypeSizeFormat.Unknown)
 				o.ColumnType = ColumnType.Unknown;
 			return o;
 		}
@@ -199,7 +199,7 @@ namespace Meta.Engines
 			switch (dataType.Type)
 			{
 				case ColumnType.GUID: expr ="'" + value.ToGuid() + "'";	break;
-				case ColumnType.IMAGE_mssql: expr = "0x" + Helper.AsBytesHexString(Helper.AsBytes(value));	break;
+				case ColumnType.IMAGE_mssql: expr = "0x" + Util.Helper.AsBytesHexString(Util.Helper.AsBytes(value));	break;
 				case ColumnType.DATETIME:	 	expr = FormatDateTime(value);	break;
 				case ColumnType.DATETIME2_mssql:expr = FormatDateTime(value);	break;
 				default:						expr = base.SqlValue(dataType, notNull, value);	break;
@@ -219,10 +219,10 @@ namespace Meta.Engines
 			// NULL.
 			if (String.IsNullOrWhiteSpace(value)) return o;
 
-			if (Helper.StrEqI(value, "NULL")) return o;
+			if (Util.Helper.StrEqI(value, "NULL")) return o;
 			value = value.TrimWrappingBrackets();
 			if (String.IsNullOrWhiteSpace(value)) return o;
-			if (Helper.StrEqI(value, "NULL")) return o;
+			if (Util.Helper.StrEqI(value, "NULL")) return o;
 
 			if (value.ToLowerInvariant().StartsWith("default") && value.EndsWith("'"))
 				value = value.Substring(1);
@@ -246,7 +246,7 @@ namespace Meta.Engines
 					// newid() is matched case-insensitively and marks a Guid default; otherwise
 					// text enclosed in double quotes is rewritten with single quotes, so "abc"
 					// becomes 'abc', and anything else is kept as is.
-					if (Helper.StrEqI(value, "newid()"))
+					if (Util.Helper.StrEqI(value, "newid()"))
 						o.Type = DefaultValueType.Guid;
 					else if (new[] { ColumnType.DATETIME, ColumnType.DATETIME2_mssql }.Contains(columnType) &&
 					         Regex.IsMatch(value, @"^#\d+[/\-]\d{1,2}[/\-]\d{1,2} "))

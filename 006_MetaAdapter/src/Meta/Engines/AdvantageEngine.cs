@@ -183,7 +183,7 @@ public class AdvantageEngine: BaseEngine
                 break;
         }
 
-        if (o.Format == MetaColumnType.Unknown)
+        if (o.Format == Meta.Model.DataTypeSizeFormat.Unknown)
             o.ColumnType = ColumnType.Unknown;
         return o;
     }

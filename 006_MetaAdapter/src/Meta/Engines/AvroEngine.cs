@@ -16,11 +16,8 @@ using Meta.Extensions;
 using Microsoft.Data.SqlClient;
 
 using Util;
-using Util.Data;
 using Util.Extensions;
-using Util.Hashers;
 using Meta.Interfaces;
-using DBConnection = Data.DBConnection;
 using Meta.Engines;
 
 #endregion

@@ -13,10 +13,7 @@ using Microsoft.Data.SqlClient;
 using Microsoft.SqlServer.Types;
 
 using Util;
-using Util.Data;
-using Util.Hashers;
 using Meta.Interfaces;
-using DBConnection = Data.DBConnection;
 using static Meta.Engines.SqlServerEngine;
 
 #endregion

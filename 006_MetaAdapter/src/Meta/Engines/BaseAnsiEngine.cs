@@ -18,10 +18,7 @@ using Microsoft.Data.SqlClient;
 using Microsoft.Data.SqlClient.Server;
 
 using Util;
-using Util.Data;
-using Util.Hashers;
 using Meta.Interfaces;
-using DBConnection = Data.DBConnection;
 
 #endregion
 

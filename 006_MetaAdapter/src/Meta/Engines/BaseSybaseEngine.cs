@@ -14,18 +14,13 @@ using System.Numerics;
 using System.Xml.Serialization;
 using FirebirdSql.Data.FirebirdClient;
 using Meta;
-using Meta.Collections;
 using Meta.Engines;
 using Meta.Extensions;
 using Microsoft.SqlServer.Types;
 using Renci.SshNet;
 using Util;
-using Util.Data;
-using Util.Data.NoSql;
 using Util.Extensions;
-using Util.Hashers;
 using Meta.Interfaces;
-using DBConnection = Data.DBConnection;
 #nullable enable
 namespace Meta.Engines;
 public abstract class BaseSybaseEngine : BaseEngine

@@ -17,11 +17,8 @@ using Meta.Extensions;
 using Microsoft.Data.SqlClient;
 
 using Util;
-using Util.Data;
 using Util.Extensions;
-using Util.Hashers;
 using Meta.Interfaces;
-using DBConnection = Data.DBConnection;
 using Meta.Engines;
 
 #endregion
@@ -314,7 +311,7 @@ namespace Meta.Engines
 			}
 			// This runs after all mapping: a result whose Format is Unknown also gets an Unknown
 			// type, whatever the switch chose.
-			if(result.Format == DataSourceFormatType.Unknown)
+			if(result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
 			{
 				result.ColumnType = ColumnType.Unknown;
 			}

@@ -7,7 +7,6 @@
  * recognised type or a literal, and DefaultValueString turns such a value back into SQL keywords
  * or sanitized literal text.
  */
-using Meta.Enums;
 using Meta.Extensions;
 using Meta.Interfaces;
 using Util;
@@ -209,7 +208,7 @@ public class Db2Engine : BaseEngine
                 
         // Whatever the switch produced, a result whose Format is Unknown is given
         // ColumnType.Unknown, so its ColumnType and Format agree.
-        if (rt.Format == ColumnTypeFormat.Unknown)
+        if (rt.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
             rt.ColumnType = ColumnType.Unknown;
         }
@@ -219,15 +218,15 @@ public class Db2Engine : BaseEngine
 
     /// <summary>
     /// All three binary types are written as a BLOB(...) literal wrapped around the hex text of the
-    /// bytes from Helper.AsBytes; every other type uses the base formatting.
+    /// bytes from Util.Helper.AsBytes; every other type uses the base formatting.
     /// </summary>
     public override string SqlValue(SimpleDataType dataType, bool notNull, object? value)
     {
         return dataType.Type switch
         {
-            ColumnType.BLOB => $"BLOB({Helper.AsBytes(value).AsBytesHexString()})",
-            ColumnType.BINARY => $"BLOB({Helper.AsBytes(value).AsBytesHexString()})",
-            ColumnType.VARBINARY => $"BLOB({Helper.AsBytes(value).AsBytesHexString()})",
+            ColumnType.BLOB => $"BLOB({Util.Helper.AsBytes(value).AsBytesHexString()})",
+            ColumnType.BINARY => $"BLOB({Util.Helper.AsBytes(value).AsBytesHexString()})",
+            ColumnType.VARBINARY => $"BLOB({Util.Helper.AsBytes(value).AsBytesHexString()})",
             _ => base.SqlValue(dataType, notNull, value)
         };
     }
@@ -255,13 +254,13 @@ public class Db2Engine : BaseEngine
         // Each check first removes every opening parenthesis and then compares the text against a
         // small set of synonyms. Text that matches none keeps the type the DefaultValue was
         // constructed with and carries only its LiteralString.
-        if (Helper.StrEqAnyI(value.Replace("(", string.Empty), "current_date", "today"))
+        if (Util.Helper.StrEqAnyI(value.Replace("(", string.Empty), "current_date", "today"))
             v.Type = DefaultValueType.CurrentDate;
-        else if (Helper.StrEqAnyI(value.Replace("(", string.Empty), "current_timestamp", "current_datetime"))
+        else if (Util.Helper.StrEqAnyI(value.Replace("(", string.Empty), "current_timestamp", "current_datetime"))
             v.Type = DefaultValueType.CurrentDateTime;
-        else if (Helper.StrEqAnyI(value.Replace("(", string.Empty), "current_time", "timeofday"))
+        else if (Util.Helper.StrEqAnyI(value.Replace("(", string.Empty), "current_time", "timeofday"))
             v.Type = DefaultValueType.CurrentTime;
-        else if (Helper.StrEqAnyI(value.Replace("(", string.Empty), "session_user", "username", "user"))
+        else if (Util.Helper.StrEqAnyI(value.Replace("(", string.Empty), "session_user", "username", "user"))
             v.Type = DefaultValueType.User;
 
         return v;

@@ -8,7 +8,6 @@
  * and in which source types they leave unchanged.
  */
 using Meta.Extensions;
-using Meta.Enums;
 
 namespace Meta.Engines;
 
@@ -180,7 +179,7 @@ public class DbfEngine : BaseEngine
         }
         // A result whose Format is Unknown gets ColumnType.Unknown. Source types that no case
         // names, such as DECIMAL, keep the carried-over type and reach this check unchanged.
-        if (dataType.Format == ColumnTypeFormat.Unknown)
+        if (dataType.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
             dataType.ColumnType = ColumnType.Unknown;
         }
@@ -286,7 +285,7 @@ public class DbfEngine : BaseEngine
         }
 
         // The same Unknown check as in Xbs, applied to the Clipper result.
-        if (dataType.Format == ColumnTypeFormat.Unknown)
+        if (dataType.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
             dataType.ColumnType = ColumnType.Unknown;
         }
@@ -414,7 +413,7 @@ public class DbfEngine : BaseEngine
                 break;
         }
         // The same Unknown check as in the other variants, applied to the CalPoly result.
-        if (dataType.Format == ColumnTypeFormat.Unknown)
+        if (dataType.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
             dataType.ColumnType = ColumnType.Unknown;
         }

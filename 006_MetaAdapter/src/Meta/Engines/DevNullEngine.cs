@@ -3,7 +3,6 @@
  * integral types, so their columns carry no length or precision.
  */
 using Meta.Extensions;
-using Meta.Enums;
 
 namespace Meta.Engines;
 

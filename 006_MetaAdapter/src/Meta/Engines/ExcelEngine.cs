@@ -6,7 +6,6 @@
  * false.
  */
 using Meta.Extensions;
-using Meta.Enums;
 
 namespace Meta.Engines;
 
@@ -90,7 +89,7 @@ public class ExcelEngine : BaseEngine
                 d.Scale = -1;
                 break;
         }
-        if (d.Format == ColumnTypeFormat.Unknown)
+        if (d.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
             d.ColumnType = ColumnType.Unknown;
         }

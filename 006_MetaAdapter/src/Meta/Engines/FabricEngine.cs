@@ -10,7 +10,6 @@
 using Meta.FileStorage;
 using Meta.Interfaces;
 using Util;
-using Util.Data.SqlServer;
 using Util.Extensions;
 
 namespace Meta.Engines;

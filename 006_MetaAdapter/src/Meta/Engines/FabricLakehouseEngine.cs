@@ -4,7 +4,6 @@
  */
 using Meta.FileStorage;
 using Util;
-using Util.Data.SqlServer;
 using Util.Extensions;
 
 namespace Meta.Engines;

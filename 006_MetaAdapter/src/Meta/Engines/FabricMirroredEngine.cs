@@ -3,7 +3,6 @@
  * storage cleanup, and narrows DECIMAL scale for Parquet storage.
  */
 using Meta.FileStorage;
-using Util.Data.SqlServer;
 using Util.Extensions;
 
 namespace Meta.Engines;

@@ -2,7 +2,6 @@
  * Warehouse target: uses the shared Fabric mapping, whose Warehouse branches allow MAX types, and
  * leaves column names untouched.
  */
-using Util.Data.SqlServer;
 
 namespace Meta.Engines;
 

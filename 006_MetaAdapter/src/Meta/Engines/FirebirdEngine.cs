@@ -8,7 +8,6 @@
  */
 using Meta.Interfaces;
 using Util;
-using Util.Data.SqlServer;
 using Util.Extensions;
 
 namespace Meta.Engines;
@@ -44,7 +43,7 @@ public class FirebirdEngine : BaseEngine
 		// unquoted and lower-cased, so "'NOW'" and "CURRENT_TIMESTAMP" both resolve to
 		// CurrentDateTime, while anything unmatched stays a literal.
 		defaultValue.LiteralString = value;
-		value = Helper.TrimWrappingSingleQuotes(value).ToLowerInvariant();
+		value = Util.Helper.TrimWrappingSingleQuotes(value).ToLowerInvariant();
 		defaultValue.Type = value switch
 		{
 			"current_date" => DefaultValueType.CurrentDateTime,

@@ -209,7 +209,7 @@ public class GuptaSqlBaseEngine : BaseEngine
 
         // Runs after every case, including recursive results and source types with no case, which
         // keep the source type.
-        if (r.Format == ColumnFormat.None)
+        if (r.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
             r.ColumnType = ColumnType.Unknown;
         }

@@ -193,7 +193,7 @@ public class InformixEngine : BaseEngine, IUnderstandsDefaultValue
         }
 
         // If the pass-through produced a ColumnFormat of None, force Unknown, otherwise ExportType may become None
-        if (r.Format == ColumnFormat.None)
+        if (r.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
             r.ColumnType = ColumnType.Unknown;
         }

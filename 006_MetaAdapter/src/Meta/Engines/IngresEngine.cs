@@ -199,7 +199,7 @@ public class IngresEngine : BaseEngine
                 break;
         }
 
-        if (r.Format == ColumnFormat.None)
+        if (r.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
             r.ColumnType = ColumnType.Unknown;
         }

@@ -234,7 +234,7 @@ public class InterbaseEngine : BaseEngine
         }
 
         // If the pass-through produced a ColumnFormat of None, force Unknown, otherwise ExportType may become None
-        if (r.Format == ColumnFormat.None)
+        if (r.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
             r.ColumnType = ColumnType.Unknown;
         }
@@ -264,7 +264,7 @@ public class InterbaseEngine : BaseEngine
         // DefaultValue starts with.
         ret.LiteralString = value;
 
-        if (Helper.StrEqAnyI(Helper.TrimWrappingSingleQuotes(value),
+        if (Util.Helper.StrEqAnyI(Util.Helper.TrimWrappingSingleQuotes(value),
                 new[] { "CURRENT_TIMESTAMP", "current_timestamp", "CURRENT_DATE" }))
         {
             ret.Type = DefaultValueType.CurrentDateTime;

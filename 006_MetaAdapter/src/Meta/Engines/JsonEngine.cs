@@ -123,7 +123,7 @@ namespace Meta.Engines
                     break;
             }
 
-            if (c.Format == DataTypeFormat.None)
+            if (c.Format == Meta.Model.DataTypeSizeFormat.Unknown)
                 c.ColumnType = ColumnType.Unknown;
 
             return c;

@@ -15,7 +15,7 @@ namespace Meta.Engines
 
         public override ColumnDataType SanitizedDataType(ColumnDataType dataType, DatabaseAttributes? attributes = null)
         {
-            ColumnDataType c = new ColumnDataType(Meta.Engines.EngineType.MariaDB).Use(dataType);
+            ColumnDataType c = new ColumnDataType(EngineType.MariaDB).Use(dataType);
 
             switch (dataType.ColumnType)
             {
@@ -213,7 +213,7 @@ namespace Meta.Engines
                     break;
             }
 
-            if (c.Format == DataTypeFormat.None)
+            if (c.Format == Meta.Model.DataTypeSizeFormat.Unknown)
                 c.ColumnType = ColumnType.Unknown;
 
             return c;

@@ -61,7 +61,7 @@ namespace Meta.Engines
 
         public override EngineType Type => EngineType.MySQL;
 
-        public override QuoteEscape EscapeMode => QuoteEscape.Backslash;
+        public override QuoteEscape? EscapeMode => QuoteEscape.Backslash;
 
         public override char ClosingDelimiter => '`';
 
@@ -275,7 +275,7 @@ namespace Meta.Engines
                     break;
             }
 
-            if (c.Format == DataTypeFormat.None)
+            if (c.Format == Meta.Model.DataTypeSizeFormat.Unknown)
                 c.ColumnType = ColumnType.Unknown;
 
             return c;
@@ -303,11 +303,11 @@ namespace Meta.Engines
             };
 
             if (value.EqualsSimple("CURRENT_TIMESTAMP"))
-                dValue.Type = Meta.Interfaces.DefaultValueType.CurrentDateTime;
+                dValue.Type = Meta.DefaultValueType.CurrentDateTime;
             else if (value.StartsWithSimple("CURRENT_TIMESTAMP"))
-                dValue.Type = Meta.Interfaces.DefaultValueType.CurrentDateTime;
+                dValue.Type = Meta.DefaultValueType.CurrentDateTime;
             else if (value.EqualsAnySimple(new[] { "0000-00-00 00:00:00", "0000-00-00", "1999-12-31 00:00:00" }))
-                dValue.Type = Meta.Interfaces.DefaultValueType.MinDate;
+                dValue.Type = Meta.DefaultValueType.MinDate;
 
             return dValue;
         }

@@ -277,7 +277,7 @@ namespace Meta.Engines
             // This final check applies to the result of every branch, including
             // ColumnDefaultMapping and the recursive call: an Unknown Format turns the column type
             // itself into Unknown.
-            if (scdt.Format == ColumnTypeFormat.Unknown)
+            if (scdt.Format == Meta.Model.DataTypeSizeFormat.Unknown)
             {
                 scdt.ColumnType = ColumnType.Unknown;
             }
@@ -322,7 +322,7 @@ namespace Meta.Engines
             // other type goes to the inherited OdbcEngine path.
             if (dataType.Type.IsBinaryOrBlob())
             {
-                return StringResolver.GetString(1332268482) + Helper.AsBytesHexString(Helper.AsBytes(value)) + StringResolver.GetString(1332342432); // https://www.ibm.com/support/knowledgecenter/SSTRGZ/ibm.ips.doc/ibm/ips_sql_hex_literals.htm
+                return StringResolver.GetString(1332268482) + Util.Helper.AsBytesHexString(Util.Helper.AsBytes(value)) + StringResolver.GetString(1332342432); // https://www.ibm.com/support/knowledgecenter/SSTRGZ/ibm.ips.doc/ibm/ips_sql_hex_literals.htm
             }
             return base.SqlValue(dataType, notNull, value);
         }

@@ -186,7 +186,7 @@ namespace Meta.Engines
 
             // This check runs after every case, including results from ColumnDefaultMapping: an
             // Unknown Format changes the column type to Unknown.
-            if (scdt.Format == ColumnTypeFormat.Unknown)
+            if (scdt.Format == Meta.Model.DataTypeSizeFormat.Unknown)
             {
                 scdt.ColumnType = ColumnType.Unknown;
             }
@@ -208,7 +208,7 @@ namespace Meta.Engines
                 case ColumnType.RAW_ora:
                     // Binary types are written as a resolved prefix followed by the hex digits of
                     // the bytes, with no closing text.
-                    return StringResolver.GetString(1332267454) + Helper.AsBytesHexString(Helper.AsBytes(value));
+                    return StringResolver.GetString(1332267454) + Util.Helper.AsBytesHexString(Util.Helper.AsBytes(value));
 
                 case ColumnType.GUID:
                     // The value goes through ToGuid and is placed between two resolved strings.
@@ -267,7 +267,7 @@ namespace Meta.Engines
             }
             else if (value.Replace(StringResolver.GetString(1332331628), string.Empty).Contains(StringResolver.GetString(1332268521)))
             {
-                defaultValue.LiteralString = Helper.ExtractSpanExclusive(value, '\'', '\'');
+                defaultValue.LiteralString = Util.Helper.ExtractSpanExclusive(value, '\'', '\'');
             }
 
             return defaultValue;

@@ -180,7 +180,7 @@ namespace Meta.Engines
             }
 
             // Runs after every case: an Unknown Format turns the column type itself into Unknown.
-            if (scdt.Format == ColumnTypeFormat.Unknown)
+            if (scdt.Format == Meta.Model.DataTypeSizeFormat.Unknown)
             {
                 scdt.ColumnType = ColumnType.Unknown;
             }

@@ -484,7 +484,7 @@ public class OracleEngine : BaseEngine
 					}
 					catch (Exception ex)
 					{
-						Helper.DebugLog("DefaultStringValue Date", ex);
+						Util.Helper.DebugLog("DefaultStringValue Date", ex);
 					}
 				}
 

@@ -332,7 +332,7 @@ namespace Meta.Engines
             // year 1, so a 90-minute TimeSpan becomes 01:30 on that day, and any other column gets
             // TimeOnly. A TimeSpan becomes a DATE by its whole days, so 3 days gives 0001-01-04. A
             // DateTime becomes a TIMESPAN as the ticks since year 1. A 16-byte array becomes a
-            // GUID through Helper.ToGuid, and a string through the Guid constructor, which throws
+            // GUID through Util.Helper.ToGuid, and a string through the Guid constructor, which throws
             // on bad text.
             return columnType switch
             {
@@ -390,12 +390,12 @@ namespace Meta.Engines
                                                 _                 => TimeSpan.TryParse(value.ToString(), out var t) ? t : null,
                                             },
                 ColumnType.NTEXT        => value is string       ? value : Convert.ToString(  value),
-                ColumnType.BLOB         => value is byte[]       ? value : Helper.AsBytes(value),
+                ColumnType.BLOB         => value is byte[]       ? value : Util.Helper.AsBytes(value),
                 ColumnType.BOOLEAN      => value is bool         ? value : Convert.ToBoolean( value),
                 ColumnType.GUID         => value switch {        // Guids are often stored as byte[] or string
                                                 Guid g           => g,
                                                 byte[] b when b.Length == 16
-                                                                 => Helper.ToGuid(b),
+                                                                 => Util.Helper.ToGuid(b),
                                                 string s         => new Guid(s),
                                                 _                => Guid.TryParse(value.ToString(), out var g) ? g : null
                                             },

@@ -165,7 +165,7 @@ namespace Meta.Engines
 
             // Runs after every case, including the ColumnDefaultMapping results, so any result
             // whose Format is Unknown leaves with ColumnType.Unknown.
-            if (newDataType.Format == FormatType.Unknown) newDataType.ColumnType = ColumnType.Unknown;
+            if (newDataType.Format == Meta.Model.DataTypeSizeFormat.Unknown) newDataType.ColumnType = ColumnType.Unknown;
 
             return newDataType;
         }

@@ -198,7 +198,7 @@ namespace Meta.Engines {
             }
             // Whatever the branches produced, a result whose Format is Unknown is normalised to
             // ColumnType.Unknown so callers can test a single value.
-            if((t.Format == ColumnTypeFormat.Unknown))
+            if((t.Format == Meta.Model.DataTypeSizeFormat.Unknown))
             	t.ColumnType = ColumnType.Unknown;
             return t;
         }

@@ -9,11 +9,9 @@
  */
 using System;
 using System.Data.Common;
-using DravaTec;
 using Meta;
 using Util;
 using System.Collections.Concurrent;
-using Data;
 using System.Security.Cryptography;
 using System.IO.Compression;
 
@@ -210,7 +208,7 @@ namespace Meta.Engines {
                     t = SanitizedDataType(t, attributes);
                     break;
             }
-            if (t.Format == ColumnTypeFormat.Unknown)
+            if (t.Format == Meta.Model.DataTypeSizeFormat.Unknown)
                 t.ColumnType = ColumnType.Unknown;
             return t;
         }

@@ -8,6 +8,7 @@
 using System;
 using Meta;
 using Meta.Interfaces;
+using Meta.Extensions;
 
 namespace Meta.Engines {
     public class SparkSqlEngine : BaseEngine {
@@ -209,7 +210,7 @@ namespace Meta.Engines {
                 // Any type without a branch becomes Unknown.
                 default: t.ColumnType = ColumnType.Unknown; break;
             }
-            if (t.Format == ColumnTypeFormat.Unknown)
+            if (t.Format == Meta.Model.DataTypeSizeFormat.Unknown)
                 t.ColumnType = ColumnType.Unknown;
             return t;
         }

@@ -4,7 +4,6 @@
  */
 using System;
 using Meta;
-using DravaTec;
 
 namespace Meta.Engines {
     public class SqlAzureEngine : SqlServerEngine {

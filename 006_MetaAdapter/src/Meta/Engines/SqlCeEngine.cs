@@ -8,7 +8,7 @@
  */
 using System;
 using Meta;
-using DravaTec;
+using Meta.Extensions;
 
 namespace Meta.Engines {
     public class SqlCeEngine : SqlServerEngine {
@@ -222,7 +222,7 @@ namespace Meta.Engines {
                     break;
             }
             // A result whose Format is Unknown is normalised to ColumnType.Unknown.
-            if (t.Format == ColumnTypeFormat.Unknown)
+            if (t.Format == Meta.Model.DataTypeSizeFormat.Unknown)
                 t.ColumnType = ColumnType.Unknown;
             return t;
         }

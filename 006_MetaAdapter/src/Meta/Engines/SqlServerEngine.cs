@@ -13,8 +13,6 @@ using System.Text;
 using Meta.Extensions;
 using Util;
 using Util.Extensions;
-using Meta.Procedures;
-using Meta.Validation;
 using Microsoft.Win32;
 using System.Diagnostics.CodeAnalysis;
 using System.Collections.Frozen;
@@ -315,9 +313,9 @@ public class SqlServerEngine : BaseEngine
         }
 
         // fallback
-        if (result.Format == NativeFormat.Default)
+        if (result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
-            // Whatever case ran, a result whose Format is still NativeFormat.Default is marked
+            // Whatever case ran, a result whose Format is still Meta.Model.DataTypeSizeFormat.Unknown is marked
             // Unknown.
             result.ColumnType = Unknown;
         }
@@ -390,7 +388,7 @@ public class SqlServerEngine : BaseEngine
             case RAW_ora:
                 // Binary values are written as an unquoted 0x hex literal, which SQL Server reads
                 // as bytes.
-                return $"0x{Helper.AsBytes(value).AsBytesHexString()}";
+                return $"0x{Util.Helper.AsBytes(value).AsBytesHexString()}";
             case BOOLEAN:
                 // The null-coalescing operator binds before the conditional, so a value that gives
                 // null becomes false and is written as "0".

@@ -153,9 +153,9 @@ public class SqliteEngine : BaseEngine
         }
 
         // fallback
-        if (result.Format == NativeFormat.Default)
+        if (result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
-            // Whatever case ran, a result whose Format is still NativeFormat.Default is marked
+            // Whatever case ran, a result whose Format is still Meta.Model.DataTypeSizeFormat.Unknown is marked
             // Unknown.
             result.ColumnType = Unknown;
         }

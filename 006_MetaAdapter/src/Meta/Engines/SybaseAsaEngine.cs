@@ -208,7 +208,7 @@ public class SybaseAsaEngine : BaseSybaseEngine
         }
 
         // fallback
-        if (result.Format == NativeFormat.Default)
+        if (result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
         {
             result.ColumnType = Unknown;
         }
@@ -277,7 +277,7 @@ public class SybaseAsaEngine : BaseSybaseEngine
             case VARBINARY:
             case BLOB:
                 // Binary values are written as an unquoted 0x hex literal.
-                result = $"0x{Helper.AsBytes(value).AsBytesHexString()}";
+                result = $"0x{Util.Helper.AsBytes(value).AsBytesHexString()}";
                 break;
             default:
                 result = base.SqlValue(dataType, notNull, value);

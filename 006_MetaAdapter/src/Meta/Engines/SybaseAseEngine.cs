@@ -183,7 +183,7 @@ public class SybaseAseEngine : BaseSybaseEngine
 
         // Any result whose Format is None is reported as ColumnType.Unknown. This check also runs
         // at the end of every recursive pass.
-        if (result.Format == ColumnTypeFormat.None)
+        if (result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
             result.ColumnType = ColumnType.Unknown;
 
         return result;

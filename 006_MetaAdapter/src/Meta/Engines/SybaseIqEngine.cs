@@ -155,7 +155,7 @@ public class SybaseIqEngine : SybaseAsaEngine
 
         // Any result whose Format is None is reported as ColumnType.Unknown. This also applies to
         // the result returned by each recursive pass.
-        if (result.Format == ColumnTypeFormat.None)
+        if (result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
             result.ColumnType = ColumnType.Unknown;
 
         return result;

@@ -281,7 +281,7 @@ public class SynapseEngine : SqlServerEngine
 
         // Any result whose Format is None is reported as ColumnType.Unknown. This also runs at the
         // end of every recursive pass.
-        if (result.Format == ColumnTypeFormat.None)
+        if (result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
             result.ColumnType = ColumnType.Unknown;
 
         return result;

@@ -177,7 +177,7 @@ public class TeradataEngine : BaseAnsiEngine
 
         // Any result whose Format is None is reported as ColumnType.Unknown. This also runs at the
         // end of the recursive pass for RAW.
-        if (result.Format == ColumnTypeFormat.None)
+        if (result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
             result.ColumnType = ColumnType.Unknown;
 
         return result;

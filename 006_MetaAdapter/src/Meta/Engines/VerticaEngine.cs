@@ -9,11 +9,8 @@
  * Vertica text, choosing by its DefaultValueType.
  */
 using System;
-using Meta.Databases.Interfaces;
 using Meta.Databases.Postgres;
-using Meta.Databases.Teradata;
 using Meta.Extensions;
-using Meta.Extensions.Time;
 using Meta.Interfaces;
 using Util;
 using Util.Extensions;
@@ -282,7 +279,7 @@ public class VerticaEngine : BaseEngine
 
 		// This runs after every case, including the recursive ones, so any result whose core
 		// format is Unknown always reports ColumnType.Unknown.
-		if (result.Format == SimpleDataType.CoreType.Unknown)
+		if (result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
 			result.ColumnType = ColumnType.Unknown;
 		return result;
 	}
@@ -303,7 +300,7 @@ public class VerticaEngine : BaseEngine
 			case ColumnType.BLOB:
 				// Binary values are written as a quoted hex string with no prefix, unlike the 0x
 				// form used for VistaDB.
-				return "'" + Helper.AsBytesHexString(Helper.AsBytes(value)) + "'";
+				return "'" + Util.Helper.AsBytesHexString(Util.Helper.AsBytes(value)) + "'";
 
 			case ColumnType.TIMESTAMP:
 				// The timestamp, date and time cases keep the base rendering and add a Vertica
@@ -317,7 +314,7 @@ public class VerticaEngine : BaseEngine
 				return base.SqlValue(dataType, notNull, value) + "::time";
 			
 			case ColumnType.GUID:
-				return $"'{Helper.ToGuid(value)}'";
+				return $"'{Util.Helper.ToGuid(value)}'";
 		}
 
 		return base.SqlValue(dataType, notNull, value);
@@ -329,10 +326,10 @@ public class VerticaEngine : BaseEngine
 
 		// Blank input or the word NULL in any case returns the DefaultValue exactly as
 		// constructed.
-		if (string.IsNullOrWhiteSpace(value) || Helper.StrEqI(value, "NULL"))
+		if (string.IsNullOrWhiteSpace(value) || Util.Helper.StrEqI(value, "NULL"))
 			return result;
 
-		value = Helper.TrimWrappingBrackets(value);
+		value = Util.Helper.TrimWrappingBrackets(value);
 
 		if (value.ToLowerInvariant().StartsWith("dbo_") && value.EndsWith("'"))
 			value = value.Substring(1);

@@ -3,7 +3,6 @@
  * both sides, supports schemas and comment creation, and limits identifiers to 63 characters.
  */
 using System;
-using Meta.Databases.MsSql;
 using Meta.Extensions;
 
 namespace Meta.Engines;

@@ -13,9 +13,6 @@ using Util;
 using Util.Extensions;
 using Meta.Extensions;
 using Meta.Interfaces;
-using Meta.Databases.Mysql;
-using Meta.Databases.Oracle;
-using Meta.Databases.Sybase;
 using Meta.Databases.Postgres;
 
 namespace Meta.Engines;
@@ -250,7 +247,7 @@ public class VistaDbEngine : BaseEngine
 
 		// This always runs last, so a result whose core format is Unknown reports
 		// ColumnType.Unknown.
-		if (result.Format == SimpleDataType.CoreType.Unknown)
+		if (result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
 			result.ColumnType = ColumnType.Unknown;
 		return result;
 	}
@@ -278,10 +275,10 @@ public class VistaDbEngine : BaseEngine
 			case ColumnType.VARBINARY:
 			case ColumnType.BLOB:
 				// Bytes are written as an unquoted hex literal with a 0x prefix.
-				return "0x" + Helper.AsBytesHexString(Helper.AsBytes(value));			
+				return "0x" + Util.Helper.AsBytesHexString(Util.Helper.AsBytes(value));			
 			
 			case ColumnType.GUID:
-				return $"'{Helper.ToGuid(value)}'";
+				return $"'{Util.Helper.ToGuid(value)}'";
 
 		}
 
@@ -293,10 +290,10 @@ public class VistaDbEngine : BaseEngine
 		var result = new DefaultValue(this);
 
 		// Blank input or NULL in any case returns the DefaultValue as constructed.
-		if (string.IsNullOrWhiteSpace(value) || Helper.StrEqI(value, "NULL"))
+		if (string.IsNullOrWhiteSpace(value) || Util.Helper.StrEqI(value, "NULL"))
 			return result;
 
-		value = Helper.TrimWrappingBrackets(value);
+		value = Util.Helper.TrimWrappingBrackets(value);
 
 		if (value.ToLowerInvariant().StartsWith("dbo_") && value.EndsWith("'"))
 			value = value.Substring(1);

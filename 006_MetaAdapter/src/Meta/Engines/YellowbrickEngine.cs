@@ -2,7 +2,6 @@
  * Reuses all PostgresEngine behaviour unchanged and only reports the Yellowbrick engine type.
  */
 using System;
-using Meta.Databases.MsSql;
 using Meta.Databases.Postgres;
 using Meta.Extensions;
 

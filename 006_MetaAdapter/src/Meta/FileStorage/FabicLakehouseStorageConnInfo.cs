@@ -8,10 +8,8 @@ using System.ComponentModel.DataAnnotations;
 using System.Diagnostics;
 using System.Diagnostics.CodeAnalysis;
 using System.Text.Json.Serialization;
-using Meta.Util.Interfaces;
-using Meta.Util.Json;
-using Meta.Util.Json.Attributes;
-using Meta.Util.Strings;
+using Util.Json;
+using Util.Interfaces;
 
 namespace Meta.FileStorage;
 

@@ -6,7 +6,6 @@
  */
 using System.Diagnostics.CodeAnalysis;
 using Meta.ConnInfos;
-using Meta.Exceptions;
 using Meta.Interfaces;
 
 namespace Meta.FileStorage;

@@ -78,11 +78,16 @@ public abstract partial class Storage : IStorage, IConnValidation, IDisposable
 
   public abstract string FileGetFullPath(string fileName);
 
-  public abstract IEnumerable<(QualifiedName path, long bytes)> FilesGet(QualifiedName? tableName = null);
+  public abstract IEnumerable<(QualifiedName Name, long Length)> FilesGet(QualifiedName? tableName = null);
 
   public abstract Stream GetReadStream(string fileName);
 
-  public abstract (Task task, Stream stream, string path) SetWriteStream(string fileName, Stream stream,
+  // Added (issue 4): IStorage's DirectoryCreate and GetWriteStream(string), which the storages override.
+  public abstract Task DirectoryCreate(string subdirectory);
+
+  public virtual Stream GetWriteStream(string filePath) => throw new NotSupportedException($"{StorageType} writes through SetWriteStream");
+
+  public abstract (Task task, Stream stream, string tempFilePath) SetWriteStream(string fileName, Stream stream,
     int? maxBytesPerSecond = null);
 
   public IEnumerable<string> Extensions
@@ -102,7 +107,8 @@ public abstract partial class Storage : IStorage, IConnValidation, IDisposable
       _ext = value;
       // Predicates are built from the suffixed form at assignment time, so CompressionType and
       // EngineType must already be set; changing them later does not update the filter.
-      _intExt = Extensions.Select(a => (Predicate<QualifiedName>)(q => q.FilePath.EndsWithSimple($".{a}"))).ToArray();
+      // The extensions carry their leading dot (".csv", ".csv.gz"), so a file path ends with one as it stands.
+      _intExt = Extensions.Select(a => (Predicate<QualifiedName>)(q => q.FilePath.EndsWithSimple(a))).ToArray();
     }
   }
 
@@ -119,7 +125,7 @@ public abstract partial class Storage : IStorage, IConnValidation, IDisposable
 
   public IEnumerable<QualifiedName> FilesGetFilteredByExtensions(QualifiedName? tableName = null)
   {
-    return FilesGet(tableName).Select(a => a.path).FindAny(_intExt);
+    return FilesGet(tableName).Select(a => a.Name).FindAny(_intExt);
   }
 
   protected static QualifiedName? FileRemoveExtensions(QualifiedName fileName)
@@ -137,16 +143,11 @@ public abstract partial class Storage : IStorage, IConnValidation, IDisposable
         return QualifiedName.Empty;
       case 1:
       {
-        var name = fileName.Clone();
-        name.Name = extensions[0];
-        return name;
+        return fileName.WithName(extensions[0]);
       }
       default:
       {
-        var name = fileName.Clone();
-        name.Parent = extensions[0];
-        name.Name = extensions[1];
-        return name;
+        return fileName.WithParent(extensions[0]).WithName(extensions[1]);
       }
     }
   }
@@ -253,7 +254,7 @@ public abstract partial class Storage : IStorage, IConnValidation, IDisposable
 
   async Task<Result> IConnValidation.ValidateConnectionInternal(ConnectionSide a)
   {
-    var fileName = $"{Helper.RandomTablePrefix}{Helper.Shortened(Guid.NewGuid())}.test";
+    var fileName = $"{Util.Helper.RandomTablePrefix}{Util.Helper.Shortened(Guid.NewGuid())}.test";
 
     try
     {

@@ -21,6 +21,7 @@ using Meta.Partitioning;
 using Meta.Writer;
 
 using Util;
+using Constraint = Meta.Model.Constraint;
 
 namespace Meta.Interfaces;
 
@@ -384,6 +385,8 @@ public interface IDatabase : IConnValidation, IAsyncDisposable
 
   // Properties
   public IEngine Engine { get; }
+  // Added (issue 4): the connection settings, which Database holds and IDatabaseList and the importers read.
+  ConnInfo Info { get; set; }
   public EngineType? EngineTypeIntermediate { get; set; }
   Server? ParentServer { get; }
 
@@ -413,7 +416,7 @@ public interface IDatabase : IConnValidation, IAsyncDisposable
   /// This factory registry keyed by engine type starts empty and is private, so only members of
   /// this interface can reach it.
   /// </summary>
-  private static readonly Dictionary<EngineType, Func<ConnInfo, IDatabase>> creators = [];
+  internal static readonly Dictionary<EngineType, Func<ConnInfo, IDatabase>> creators = [];
 
   Task WriteReport(string folderPath, bool isTarget);
 }

@@ -4,7 +4,6 @@
  * flags tell callers which kinds the engine offers.
  */
 using Meta.Model;
-using Meta.Parsing;
 
 namespace Meta.Interfaces;
 

@@ -33,8 +33,7 @@ public abstract class Table : IDatabaseObject
 		// The default name is set on the result of Clone, not on the argument passed in.
 		if (tableName.Name.IsNullOrWhiteSpace())
         {
-            tableName = tableName.Clone();
-            tableName.Name = "MyTable";
+            tableName = tableName.WithName("MyTable");
         }
 		this.Name = tableName;
 		this.ParentDatabase = db;
@@ -349,7 +348,7 @@ public abstract class Table : IDatabaseObject
 	{
 		// Wraps the string with isDefinitelyUnqualified: false, the same wrapping every string
 		// overload in this region uses.
-		return AddConstraint( new QualifiedName( constraintName, isDefinitelyUnqualified: false ) );
+		return AddConstraint( QualifiedName.CreateFromParts( constraintName ) );
 	}
 
 	/// <summary>
@@ -376,7 +375,7 @@ public abstract class Table : IDatabaseObject
 	/// <returns>Constraint</returns>
 	public Constraint GetOrAddConstraint( string constraintName )
 	{
-		return GetOrAddConstraint( new QualifiedName( constraintName, isDefinitelyUnqualified: false ) );
+		return GetOrAddConstraint( QualifiedName.CreateFromParts( constraintName ) );
 	}
 
 	/// <summary>
@@ -397,7 +396,7 @@ public abstract class Table : IDatabaseObject
 	/// <returns>Foreign key Constraint</returns>
 	public Constraint AddOrUpdateForeignKey( string constraintName, QualifiedName refTableName )
 	{
-		return AddOrUpdateForeignKey( new QualifiedName( constraintName, isDefinitelyUnqualified: false ), refTableName );
+		return AddOrUpdateForeignKey( QualifiedName.CreateFromParts( constraintName ), refTableName );
 	}
 
 	/// <summary>
@@ -432,7 +431,7 @@ public abstract class Table : IDatabaseObject
 	/// <returns>Constraint</returns>
 	public Constraint? FindConstraint( [AllowNull] string constraintName )
 	{
-		return FindConstraint( new QualifiedName( constraintName, isDefinitelyUnqualified: false ) );
+		return FindConstraint( QualifiedName.CreateFromParts( constraintName ) );
 	}
 
 	/// <summary>

@@ -8,7 +8,6 @@ using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
 using Util;
-using Meta.Abstracts;
 using Meta.Interfaces;
 
 #pragma warning disable CS8632

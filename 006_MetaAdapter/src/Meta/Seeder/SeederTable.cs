@@ -2,7 +2,6 @@
  * Holds one table to seed: its source name and optional target name, row count, columns and
  * constraints.
  */
-using Meta.Abstracts;
 using System.Collections.Generic;
 using System.Linq;
 

@@ -8,7 +8,6 @@
  * and the nested ValuesAccessor offers list-style access built on the same methods.
  */
 using Meta.Model;
-using Meta.Seeder.Engine;
 using System;
 using System.Collections.Generic;
 

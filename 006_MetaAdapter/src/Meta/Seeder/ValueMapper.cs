@@ -21,7 +21,7 @@ namespace Meta.Seeder {
             };
         }
         private static object MapValueForNpgsql(object value, ColumnDataType dataType, EngineType engine) {
-            return IsPostgresEngine(engine) ? HandleGeographyData(value, dataType) : value;
+            return engine.IsPostgresEngine() ? HandleGeographyData(value, dataType) : value;
         }
         private static object HandleGeographyData(object value, ColumnDataType dataType) {
             // The type name check ignores case, and a null TypeName counts as no match.

@@ -5,7 +5,6 @@
  */
 using System.Diagnostics.CodeAnalysis;
 using Meta.Loader;
-using Meta.Parsing;
 
 namespace Meta.Writer;
 

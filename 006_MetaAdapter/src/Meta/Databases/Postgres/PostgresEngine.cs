@@ -8,6 +8,9 @@
 namespace Meta.Databases.Postgres;
 
 using Interfaces;
+using static Meta.ColumnType;
+using Meta.Extensions;
+using System.Collections.Frozen;
 public class PostgresEngine() : BaseEngine
 {
 	// https://www.postgresql.org/docs/13/functions-geometry.html#FUNCTIONS-GEOMETRY-CONV-BOX2D
@@ -265,7 +268,7 @@ public class PostgresEngine() : BaseEngine
 				}
 				break;
 		}
-		if (result.Format == ColumnType.Unknown)
+		if (result.Format == Meta.Model.DataTypeSizeFormat.Unknown)
 		{
 			result.ColumnType = Unknown;
 		}

@@ -7,12 +7,9 @@
  */
 using System.ComponentModel.DataAnnotations;
 using System.Text.Json.Serialization;
-using Meta.Util.Extensions;
-using Meta.Util.Interfaces;
-using Meta.Util.Json;
-using Meta.Util.Json.Attributes;
-using Meta.Util.Strings;
-using Meta.Util.Strings.Constants;
+using Util.Json;
+using Util.Json.Attributes;
+using Util.Interfaces;
 
 namespace Meta.Databases.Postgres;
 

@@ -9,7 +9,6 @@
 using System;
 using Meta.Interfaces;
 using Meta.Extensions;
-using Meta.Count.Helper;
 using Util;
 using Util.Extensions;
 using Meta.FileStorage;

@@ -6,16 +6,13 @@
  * decimal, NVARCHAR, BOOLEAN, VARBINARY or a timestamp with time zone. Some cases change the type
  * and call the method again, so that the target type's own case settles its sizes.
  */
-using Meta.Helper;
 using Meta.Interfaces;
 
 using System;
 
 using Util;
-using Util.Authentication.OAuth2;
 using Util.Extensions;
 
-using static Meta.Databases.Postgres.UiParsing;
 
 namespace Meta.Databases.Spanner;
 

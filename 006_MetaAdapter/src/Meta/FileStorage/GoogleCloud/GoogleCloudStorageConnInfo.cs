@@ -8,10 +8,9 @@ using System.ComponentModel.DataAnnotations;
 using System.Diagnostics;
 using System.Text.Json.Serialization;
 using Meta.Databases.Google;
-using Meta.Util.Interfaces;
-using Meta.Util.Json;
-using Meta.Util.Json.Attributes;
-using Meta.Util.Strings;
+using Util.Json;
+using Util.Json.Attributes;
+using Util.Interfaces;
 
 namespace Meta.FileStorage.GoogleCloud;
 

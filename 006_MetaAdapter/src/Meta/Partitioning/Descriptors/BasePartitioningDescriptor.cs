@@ -28,6 +28,9 @@ namespace Meta.Partitioning.Descriptors
             set => _columnNames = value;
         }
 
+        /// <summary>Added (issue 4): the single column a descriptor partitions on, as Partitioning.Clone reads it.</summary>
+        public string? ColumnName => _columnNames?.FirstOrDefault();
+
         public bool IsRight
         {
             get => _isRight;

@@ -19,9 +19,7 @@ using System.Linq;
 using Meta.Model;
 using Util;
 using Util.Extensions;
-using Meta.Auxiliaries;
 using Meta.Extensions;
-using Meta.Generic;
 using Meta.Interfaces;
 using Meta.Seeder.DataGenerator;
 
@@ -172,7 +170,7 @@ namespace Meta.Seeder.Generator
 
             // Success is reported whenever no exception escapes; a table whose foreign-key parent
             // was not found is still returned, with that column left short.
-            return GeneratorResponse.Ok();
+            return GeneratorResponse.Build(_tableGroups);
         }
 
         /// <summary>
@@ -786,7 +784,9 @@ namespace Meta.Seeder.Generator
                             ToRelationColumns(
                                 tableMetaData,
                                 c.PrimaryKeyColumns
-                                    .Concat(c.UniqueColumns)))
+                                    .Concat(c.UniqueColumns)),
+                            null,
+                            [])
                     );
                 }
             }

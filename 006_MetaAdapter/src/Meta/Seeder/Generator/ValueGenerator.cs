@@ -16,10 +16,8 @@ using System.Runtime.CompilerServices;
 using System.Text;
 using System.Xml;
 using System.Xml.Schema;
-using Meta.Seeder.Core;
 using Microsoft.SqlServer.Types;
 using Util.Extensions;
-using ColumnType = DravaTec.Shared.ColumnType;
 
 namespace Meta.Seeder.Generator;
 
@@ -388,6 +386,9 @@ public partial class ValueGenerator
     /// <summary>
     /// Same range as GetRandValue_TIMESPAN, but it never uses the row index.
     /// </summary>
+    // Added (issue 4): a hierarchy id in its text form, one node per row: /1/, /2/, ...
+    private static string GetRandValue_HIERARCHYID(int? index) => $"/{(index ?? 0) + 1}/";
+
     private static TimeSpan GetRandValue_INTERVAL()
     {
         return TimeSpan.FromSeconds(Random.Shared.Next(1, 86400)); // max 1 day

@@ -6,7 +6,6 @@
  * the boxed value.
  */
 using System.Collections.Generic;
-using Meta.Abstracts;
 using System.Data;
 using System;
 using System.Linq;

@@ -3,7 +3,6 @@
  * current row index for the engine.
  */
 using Meta.Loader;
-using Meta.Abstracts;
 using System.Linq;
 using System;
 

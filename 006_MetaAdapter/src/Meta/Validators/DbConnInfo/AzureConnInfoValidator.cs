@@ -8,7 +8,6 @@ using System;
 using System.Globalization;
 using FluentValidation;
 using Meta.ConnInfos;
-using Meta.Util.Extensions;
 using Meta.Validators.Shared;
 
 namespace Meta.Validators.DbConnInfo;

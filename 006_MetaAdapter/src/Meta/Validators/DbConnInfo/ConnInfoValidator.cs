@@ -9,37 +9,10 @@
  */
 using FluentValidation;
 using Meta.ConnInfos;
-using Meta.Databases.DB2.iSeries;
-using Meta.Databases.DB2.Luw;
-using Meta.Databases.DB2.zOS;
-using Meta.Databases.Firebird;
 using Meta.Databases.Postgres;
-using Meta.Databases.Redshift;
 using Meta.Databases.Spanner;
-using Meta.Databases.SQLServer;
-using Meta.Databases.SQLServer;
-using Meta.Databases.SQLServer;
-using Meta.Databases.Synapse;
-using Meta.Databases.Synapse;
 using Meta.Databases.SynapseServerless;
-using Meta.Databases.Yellowbrick;
 using Meta.FileStorage;
-using Meta.Teradata;
-using Meta.Validators.Databases.DB2.iSeries;
-using Meta.Validators.Databases.DB2.Luw;
-using Meta.Validators.Databases.DB2.zOS;
-using Meta.Validators.Databases.Firebird;
-using Meta.Validators.Databases.Postgres;
-using Meta.Validators.Databases.Redshift;
-using Meta.Validators.Databases.Spanner;
-using Meta.Validators.Databases.SQLServer;
-using Meta.Validators.Databases.SQLServer;
-using Meta.Validators.Databases.SQLServer;
-using Meta.Validators.Databases.Synapse;
-using Meta.Validators.Databases.Synapse;
-using Meta.Validators.Databases.SynapseServerless;
-using Meta.Validators.Databases.Teradata;
-using Meta.Validators.Databases.Yellowbrick;
 using Meta.Validators.Storage;
 
 namespace Meta.Validators.DbConnInfo

@@ -20,6 +20,9 @@ namespace Meta.Validators.Storage
         /// type defaults to Unknown, so the staging-folder rule applies unless a caller names CSV
         /// or Parquet.
         /// </summary>
+        // Added (issue 4): the shared validator for storages of no particular engine, which Storage uses.
+        public static StorageConnInfoValidator Validator { get; } = new();
+
         public StorageConnInfoValidator(EngineType type = EngineType.Unknown)
         {
             When(a => a.StorageType == StorageType.AmazonS3, () =>

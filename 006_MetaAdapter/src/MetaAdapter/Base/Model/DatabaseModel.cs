@@ -135,7 +135,7 @@ public class DatabaseModel : IEquatable<DatabaseModel>
             SupportsSpatial = item.SupportsSpatial,
             SupportsExtendedStrings = item.SupportsExtendedStrings,
             ComparisonMode = item.NameComparisonMode,
-            EscapeMode = item.Engine.EscapeMode,
+            EscapeMode = item.Engine.EscapeMode ?? default,
             LocalInfile = item.LocalInfile,
             MaxPacketSize = item.MaxPacketSize,
             CompatibilityLevel = item.CompatibilityLevel,

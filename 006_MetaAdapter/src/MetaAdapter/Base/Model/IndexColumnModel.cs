@@ -6,6 +6,7 @@ using System.ComponentModel;
 using System.Diagnostics;
 using System.Diagnostics.CodeAnalysis;
 using Meta.Model;
+using Index = Meta.Model.Index;
 
 namespace MetaAdapter.Base.Model;
 

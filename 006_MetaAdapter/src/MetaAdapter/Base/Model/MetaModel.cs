@@ -8,7 +8,6 @@ using System.Linq;
 using Meta;
 using Meta.Model;
 using Meta.Partitioning;
-using MetaAdapter.Base.Model.Projection;
 using Util.Extensions;
 
 namespace MetaAdapter.Base.Model;

@@ -122,8 +122,8 @@ public class PartitioningModel : IEquatable<PartitioningModel>
         // type.
         IPartitioningDescriptor descriptor = item.DatePartitioning
                                              ?? (IPartitioningDescriptor)item.ExplicitIntegralPartitioning
-                                             ?? item.ExplicitDecimalPartitioning
-                                             ?? item.SlicedNumericPartitioning
+                                             ?? (IPartitioningDescriptor)item.ExplicitDecimalPartitioning
+                                             ?? (IPartitioningDescriptor)item.SlicedNumericPartitioning
                                              ?? item.ExplicitStringPartitioning;
 
         return new Partitioning(descriptor);

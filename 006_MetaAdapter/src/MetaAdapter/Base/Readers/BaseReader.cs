@@ -29,7 +29,7 @@ public abstract class BaseReader : IDataReader
 
 	public int FieldCount => FieldNames.Length;
 
-	public abstract DataTable GetSchemaTable();
+	public virtual DataTable GetSchemaTable() => null; // readers without a schema table (CSV, JSON) give none
 	string[] _IndexedFields = [];
 
 	public string[] IndexedFields

@@ -86,7 +86,7 @@ public class SeedReader : IDataReader
 
 	char IDataRecord.GetChar(int i) => Convert.ToChar(GetValue(i));
 
-	Guid IDataRecord.GetGuid(int i) => Helper.ToGuid(GetValue(i));
+	Guid IDataRecord.GetGuid(int i) => Util.Helper.ToGuid(GetValue(i));
 
 	short IDataRecord.GetInt16(int i) => Convert.ToInt16(GetValue(i));
 
@@ -140,32 +140,32 @@ public class SeedReader : IDataReader
 		switch (type.ColumnType)
 		{
 			case ColumnType.UI1:
-				return (Helper.RandomGenerator.Next(5));
+				return (Util.Helper.RandomGenerator.Next(5));
 			case ColumnType.I1:
-				return (Helper.RandomGenerator.Next(5) - 2 ^ 7);
+				return (Util.Helper.RandomGenerator.Next(5) - 2 ^ 7);
 			case ColumnType.I2:
-				return (Helper.RandomGenerator.Next(13) - 2 ^ 15);
+				return (Util.Helper.RandomGenerator.Next(13) - 2 ^ 15);
 			case ColumnType.UI2:
-				return (Helper.RandomGenerator.Next(13));
+				return (Util.Helper.RandomGenerator.Next(13));
 			case ColumnType.I3:
-				return (Helper.RandomGenerator.Next(21) - 2 ^ 23);
+				return (Util.Helper.RandomGenerator.Next(21) - 2 ^ 23);
 			case ColumnType.UI3:
-				return (Helper.RandomGenerator.Next(21));
+				return (Util.Helper.RandomGenerator.Next(21));
 			case ColumnType.I4:
-				return (Helper.RandomGenerator.Next(29) - 2 ^ 16);
+				return (Util.Helper.RandomGenerator.Next(29) - 2 ^ 16);
 			case ColumnType.UI4:
-				return (Helper.RandomGenerator.Next(29));
+				return (Util.Helper.RandomGenerator.Next(29));
 			case ColumnType.I8:
-				return (long) (Helper.RandomGenerator.NextDouble() * 61) - 2L ^ 63L;
+				return (long) (Util.Helper.RandomGenerator.NextDouble() * 61) - 2L ^ 63L;
 			case ColumnType.UI8:
-				return (long) (Helper.RandomGenerator.NextDouble() * 61);
+				return (long) (Util.Helper.RandomGenerator.NextDouble() * 61);
 			case ColumnType.FLOAT:
 			case ColumnType.FLOAT_binprecision:
-				return (float) Helper.RandomGenerator.NextDouble();
+				return (float) Util.Helper.RandomGenerator.NextDouble();
 			case ColumnType.DOUBLE:
-				return Helper.RandomGenerator.NextDouble();
+				return Util.Helper.RandomGenerator.NextDouble();
 			case ColumnType.DECIMAL:
-				return Helper.RandomGenerator.NextDouble() * (10 ^ type.Precision);
+				return Util.Helper.RandomGenerator.NextDouble() * (10 ^ type.Precision);
 			// DATE gives midnight of the current local day, and the date-time types give the
 			// current local time.
 			case ColumnType.DATE:
@@ -177,12 +177,12 @@ public class SeedReader : IDataReader
 				return DateTime.Now;
 			case ColumnType.TIME:
 			case ColumnType.TIMESPAN:
-				return new TimeSpan(Helper.RandomGenerator.Next(23), Helper.RandomGenerator.Next(59),
-					Helper.RandomGenerator.Next(59));
+				return new TimeSpan(Util.Helper.RandomGenerator.Next(23), Util.Helper.RandomGenerator.Next(59),
+					Util.Helper.RandomGenerator.Next(59));
 			case ColumnType.TIMESTAMP:
 				return DateTime.Now;
 			case ColumnType.YEAR:
-				return Helper.RandomGenerator.Next(200) + 1900;
+				return Util.Helper.RandomGenerator.Next(200) + 1900;
 			case ColumnType.CHAR:
 			case ColumnType.VARCHAR:
 			case ColumnType.NCHAR:
@@ -190,20 +190,20 @@ public class SeedReader : IDataReader
 				// Character types get a random string whose length argument is the column's
 				// Precision. Fixed lengths follow: 255 for TINYTEXT and 10000 for the large text
 				// types.
-				return Helper.RandomString(type.Precision, true);
+				return Util.Helper.RandomString(type.Precision, true);
 			case ColumnType.BIT:
 				// BIT yields an int 1 or 0, while BOOLEAN below yields a bool.
-				return (Helper.RandomGenerator.NextDouble() >= 0.5) ? 1 : 0;
+				return (Util.Helper.RandomGenerator.NextDouble() >= 0.5) ? 1 : 0;
 			case ColumnType.BOOLEAN:
-				return (Helper.RandomGenerator.NextDouble() >= 0.5);
+				return (Util.Helper.RandomGenerator.NextDouble() >= 0.5);
 			case ColumnType.BINARY:
 			case ColumnType.VARBINARY:
 			case ColumnType.RAW_ora:
 				// Binary types follow the same pattern: Precision for sized columns, 255 for
 				// TINYBLOB and 10000 for the large ones.
-				return Helper.RandomBytes(type.Precision);
+				return Util.Helper.RandomBytes(type.Precision);
 			case ColumnType.TINYTEXT_mysql:
-				return Helper.RandomString(255, true);
+				return Util.Helper.RandomString(255, true);
 			case ColumnType.VARCHARMAX_mssql:
 			case ColumnType.NVARCHARMAX_mssql:
 			case ColumnType.TEXT:
@@ -211,16 +211,16 @@ public class SeedReader : IDataReader
 			case ColumnType.LONGTEXT_mysql:
 			case ColumnType.NTEXT:
 			case ColumnType.LONG_ora:
-				return Helper.RandomString(10000, true);
+				return Util.Helper.RandomString(10000, true);
 			case ColumnType.TINYBLOB_mysql:
-				return Helper.RandomBytes(255);
+				return Util.Helper.RandomBytes(255);
 			case ColumnType.VARBINARYMAX_mssql:
 			case ColumnType.IMAGE_mssql:
 			case ColumnType.BLOB:
 			case ColumnType.MEDIUMBLOB_mysql:
 			case ColumnType.LONGBLOB_mysql:
 			case ColumnType.LONG_RAW_ora:
-				return Helper.RandomBytes(10000);
+				return Util.Helper.RandomBytes(10000);
 			case ColumnType.GUID:
 				return Guid.NewGuid();
 			case ColumnType.MONEY_FRAC4:
@@ -229,7 +229,7 @@ public class SeedReader : IDataReader
 				// The cast to int and the division by 100 are both integer operations, so the
 				// result is a whole-number int. For example, a product of 12345.6 truncates to
 				// 12345 and then divides to 123.
-				return (int) (Helper.RandomGenerator.NextDouble() * 100000.0) / 100;
+				return (int) (Util.Helper.RandomGenerator.NextDouble() * 100000.0) / 100;
 			case ColumnType.XML:
 				// XML columns always get the same fixed document.
 				return "<NONE></NONE>";

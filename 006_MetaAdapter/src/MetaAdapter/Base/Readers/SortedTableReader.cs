@@ -123,7 +123,7 @@ public sealed class SortedTableReader : IDataReader
     public void Dispose()
     {
         _data = null;
-        Helper.FullGarbageCollect();
+        Util.Helper.FullGarbageCollect();
     }
 
     /// <summary>

@@ -542,7 +542,7 @@ namespace MetaAdapter.Base.Readers
                         : null;
 
                     byte fixedSize = targetDataType == ColumnType.BINARY
-                        ? 16
+                        ? (byte)16
                         : (byte)18;
 
                     // A parsed string GUID becomes its 16-byte array for both BINARY and RAW_ora

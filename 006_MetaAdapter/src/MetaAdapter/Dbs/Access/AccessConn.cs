@@ -41,7 +41,7 @@ namespace MetaAdapter.Dbs.Access
                 DataSource = info.Database,
             };
 
-            Helper.DebugLog("CS Builder Access - " + (Environment.Is64BitProcess ? "64-bit" : "32-bit") + " Provider: " + provider);
+            Util.Helper.DebugLog("CS Builder Access - " + (Environment.Is64BitProcess ? "64-bit" : "32-bit") + " Provider: " + provider);
 
             if (info.Password.HasContent()) OleDbHelper.TrySetOleDbProperty(builder, "Jet OLEDB:Database Password", info.Password);
             // The three system-database properties are set only when a system database path is

@@ -3,10 +3,10 @@
  * type, then an optional character set, the array suffix, NOT NULL and the default clause, all
  * after a leading space.
  */
-using MetaAdapter.Meta.Interfaces;
-using MetaAdapter.Meta.Model;
 using System;
 using System.Text;
+using Meta.Interfaces;
+using Meta.Model;
 
 namespace MetaAdapter.Dbs.CockroachDb;
 

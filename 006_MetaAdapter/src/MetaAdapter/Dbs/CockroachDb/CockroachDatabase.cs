@@ -38,7 +38,7 @@ namespace MetaAdapter.Dbs.CockroachDb
         }
 
 
-        public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string db, string user)> callback = null)
+        public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string started, string succeeded)> callback = null)
         {
             // Only the database name goes through Expanded; the owner name is inserted as given.
             // The statement runs on the master connection.
@@ -55,7 +55,7 @@ namespace MetaAdapter.Dbs.CockroachDb
         /// </summary>
         protected override string InternalSchemas => base.InternalSchemas + ",'crdb_internal'";
 
-        public override Task<(bool success, TableSizeInformation[] sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
+        public override Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
         {
             // Below major version 9 no query runs, and the method reports false with an empty
             // array.
@@ -135,7 +135,7 @@ namespace MetaAdapter.Dbs.CockroachDb
                 // result skips the row.
                 if (!SetTableForFetch(key, ref table, "convert postgres table")) return;
                 // The cast requires AddColumn on this table to return a PostgresColumn.
-                var column = (PostgresColumn)table.AddColumn(Helper.AsString(a["column_name"]));
+                var column = (PostgresColumn)table.AddColumn(Util.Helper.AsString(a["column_name"]));
                 column.Ordinal = ToInt32(a["ordinal_position"]);
                 DefineColumn(a, table, column);
             });

@@ -1,9 +1,9 @@
 /*
  * A CSV source column that adds only a readable ToString, such as "Csv Column: Price".
  */
-using MetaAdapter.Meta.Interfaces;
-using MetaAdapter.Meta.Model;
 
+using Meta.Interfaces;
+using Meta.Model;
 namespace MetaAdapter.Dbs.Csv;
 
 public class CsvColumn: TableColumn

@@ -3,8 +3,8 @@
  * throws NotSupportedException.
  */
 using System;
-using MetaAdapter.Meta;
 using System.Data;
+using Meta;
 
 namespace MetaAdapter.Dbs.Csv;
 

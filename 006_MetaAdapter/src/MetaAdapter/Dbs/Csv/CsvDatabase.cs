@@ -16,6 +16,7 @@ using Meta.Interfaces;
 using Meta.Loader;
 using Meta.Model;
 using Util.Extensions;
+using System.Data;
 
 namespace MetaAdapter.Dbs.Csv;
 
@@ -57,7 +58,7 @@ public class CsvDatabase(Meta.Server parentServer, string? name = null) : BaseFi
 		// Registers factories keyed by engine type, so later lookups for EngineType.CSV create
 		// these CSV types.
 		IDatabase.creators[EngineType.CSV] = a => new CsvDatabase(a);
-		TableColumn.Creator[EngineType.CSV] = (engine, name) => new CsvColumn(name, _engine: engine);
+		TableColumn.Creator[EngineType.CSV] = (engine, name) => new CsvColumn(name, engine);
 	}
 
 	public override bool SupportsIndexes => false;
@@ -111,7 +112,7 @@ public class CsvDatabase(Meta.Server parentServer, string? name = null) : BaseFi
 		return await Task.Run(() => CsvReader.GetApproximateSize(Storage, name, options).RecordCount ?? 0);
 	}
 
-	public override Task<(bool done, TableSizeInformation[] information)> GetApproximateTableSizesAsync(params QualifiedName[]? tableNames)
+	public override Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(params QualifiedName[]? tableNames)
 	{
 		List<TableSizeInformation> deepReferences = new(tableNames.Length);
 
@@ -147,7 +148,7 @@ public class CsvDatabase(Meta.Server parentServer, string? name = null) : BaseFi
 		// lookup that returns null or throws.
 		Encoding result = Encoding.UTF8;
 
-		if (input.EqualsSimple(DbEncoding.UTF32))
+		if (input.EqualsSimple(Encoding.UTF32.WebName))
 		{
 			result = Encoding.UTF32;
 		}
@@ -166,7 +167,7 @@ public class CsvDatabase(Meta.Server parentServer, string? name = null) : BaseFi
 
 	public override string ApplyCasing(string name, bool preserveCaseByDefault, CasingMode casing)
 	{
-		if (casing is CasingMode.Dbms)
+		if (casing is CasingMode.Default)
 		{
 			// Avoid Directory.Delete 'does not exist or could not be found.' Linux create "TABLE".csv for TABLE and FAIL
 			name = name.ToLowerInvariant().Replace(' ', '_');
@@ -177,15 +178,15 @@ public class CsvDatabase(Meta.Server parentServer, string? name = null) : BaseFi
 
 	public override QualifiedName ApplyCasing(QualifiedName name, CasingMode casing)
 	{
-		if (casing is CasingMode.Dbms)
+		if (casing is CasingMode.Default)
 		{
 			// The string overload lowercases and replaces spaces, so "Order Items" becomes
 			// "order_items". The parent segments get the same treatment before the name is rebuilt
 			// and passed to the base casing.
 			string newName = ApplyCasing(name.Name, false, casing);
-			string[] parents = ApplyCasing(name.Parent, false, casing);
+			string parent = ApplyCasing(name.Parent, false, casing);
 
-			name = new(parents, newName);
+			name = new(parent, newName);
 		}
 
 		return base.ApplyCasing(name, casing);

@@ -11,8 +11,6 @@ using System.Data;
 using System.Data.Common;
 using System.Linq;
 using IBM.Data.Db2;
-using MetaAdapter.Util;
-using MetaAdapter.Util.Extensions;
 using Meta;
 using Meta.Extensions;
 using Meta.Model;

@@ -6,7 +6,6 @@ using Meta;
 using Meta.Engines;
 using MetaAdapter.Dbs;
 using MetaAdapter.Dbs.Db2;
-using MetaAdapter.Util.Extensions;
 
 namespace MetaAdapter.Dbs.Db2
 {

@@ -18,7 +18,6 @@ using System.Runtime.InteropServices;
 using System.Threading.Tasks;
 using Meta;
 using Meta.Interfaces;
-using Meta.Ddl;
 using Meta.Loader;
 using Meta.Model;
 using MetaAdapter.Dbs.Dbf.NativeDbf;

@@ -3,6 +3,7 @@
  * caption. Date and date-time SQL literals are formatted with fixed resolved patterns and wrapped
  * in the same resolved delimiter on both sides.
  */
+using Meta;
 namespace MetaAdapter.Dbs.Dbf;
 
 public class DbfServer : Server

@@ -177,7 +177,7 @@ public class ExcelDatabase : Meta.Database
 	/// Each file is counted once, even when several of its sheets are requested, and then all of
 	/// its sheets are reported. The result is always marked complete.
 	/// </summary>
-	public override Task<(bool Complete, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
+	public override Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
 	{
 		if (tableNames == null)
 			tableNames = Array.Empty<QualifiedName>();

@@ -2,6 +2,7 @@
  * ODBC connection for FileMaker that adds nothing beyond its OdbcConn base.
  */
 using MetaAdapter.Dbs.Odbc;
+using Meta;
 
 namespace MetaAdapter.Dbs.FileMaker;
 

@@ -141,7 +141,7 @@ public class FileMakerDatabase : OdbcDatabase
         catch (Exception e)
         {
             // The failure is logged with the table name, then rethrown to the caller.
-            Helper.DebugLog(StringResolver.GetString(1332227628)+table.Name, e, null, StringResolver.GetString(1332242796));
+            Util.Helper.DebugLog(StringResolver.GetString(1332227628)+table.Name, e, null, StringResolver.GetString(1332242796));
             throw;
         }
     }

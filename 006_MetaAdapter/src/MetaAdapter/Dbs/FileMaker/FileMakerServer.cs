@@ -3,6 +3,8 @@
  * constructor.
  */
 using MetaAdapter.Dbs.Odbc;
+using Meta;
+using Meta.Engines;
 
 namespace MetaAdapter.Dbs.FileMaker;
 

@@ -294,7 +294,7 @@ public class
 
 	/// <exception cref="T:System.InvalidOperationException"></exception>
 	public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info,
-		                                                  Action<(string, string)>?
+		                                                  Action<(string started, string succeeded)>?
 			                                                  callback
 			                                                  = null)
 	{

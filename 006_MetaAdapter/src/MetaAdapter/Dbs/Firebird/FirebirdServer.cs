@@ -3,6 +3,7 @@
  * assigned, the lazily created connection is used.
  */
 using MetaAdapter.Dbs.InterBase;
+using Meta;
 
 namespace MetaAdapter.Dbs.Firebird;
 

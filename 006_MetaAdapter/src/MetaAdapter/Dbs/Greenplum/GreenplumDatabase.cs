@@ -4,6 +4,9 @@
  * Greenplum instances for other connection info.
  */
 using MetaAdapter.Dbs.Postgres;
+using Meta;
+using Meta.Interfaces;
+using Meta.Model;
 
 namespace MetaAdapter.Dbs.Greenplum;
 

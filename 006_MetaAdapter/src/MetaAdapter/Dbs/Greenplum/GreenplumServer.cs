@@ -2,6 +2,8 @@
  * PostgreSQL server variant that only swaps in the Greenplum engine.
  */
 using MetaAdapter.Dbs.Postgres;
+using Meta;
+using Meta.Engines;
 
 namespace MetaAdapter.Dbs.Greenplum;
 

@@ -12,7 +12,6 @@
 namespace MetaAdapter.Dbs.Informix
 {
 	using IBM.Data.Db2;
-	using DravaTec.Shared;
 	using Meta;
 	using Meta.Engines;
 	using Meta.Interfaces;
@@ -58,7 +57,7 @@ namespace MetaAdapter.Dbs.Informix
 			}
 			catch (Exception e)
 			{
-				Helper.DebugLog(e);
+				Util.Helper.DebugLog(e);
 				CloseSshTunnel();
 				throw;
 			};
@@ -147,7 +146,7 @@ namespace MetaAdapter.Dbs.Informix
 						// resolves to ColumnNames[1] with Desc. This relies on columns having been
 						// fetched in colno order.
 						index.AddColumn(table.ColumnNames[Math.Abs(column) - 1],
-							column > 0 ? Meta.Model.Index.IndexDirection.Asc : Meta.Model.Index.IndexDirection.Desc);
+							column > 0 ? Meta.Model.Index.IndexDirection.Ascending : Meta.Model.Index.IndexDirection.Descending);
 					};
 				};
 			};

@@ -2,6 +2,8 @@
  * Informix server using an InformixConn, whose Name joins the user name, a resolved separator and
  * the server.
  */
+using Meta;
+using Meta.Engines;
 namespace MetaAdapter.Dbs.Informix;
 
 /// <summary>

@@ -6,7 +6,6 @@ namespace MetaAdapter.Dbs.Ingres
 {
 	using global::Ingres.Client;
 	using Meta;
-	using DravaTec.Shared;
 	using System.Data;
 
 	public class IngresConn : Conn

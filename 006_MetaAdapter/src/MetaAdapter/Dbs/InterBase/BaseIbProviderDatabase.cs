@@ -77,7 +77,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
    /// directory result is returned as is, and the database is created only when that result is Ok;
    /// the work runs synchronously and comes back as a completed task.
    /// </summary>
-   public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string Script, string Description)>? callback = null) {
+   public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string started, string succeeded)>? callback = null) {
       var r = Helper.ForceCreateDirectory(Path.GetFullPath(info.Database));
       if (r.Ok) {
          InterbaseConn.CreateDatabase(info);

@@ -51,7 +51,7 @@ public class JsonDatabase : BaseFileDatabase
     public override async Task<long> GetTableRecordCountAsync(QualifiedName name, string? whereClause, int timeout = 30)
         => (await GetApproximateTableSizesAsync([name])).Item2.FirstOrDefault()?.RecordCount ?? 0;
 
-    public override Task<(bool, TableSizeInformation[])> GetApproximateTableSizesAsync(QualifiedName[]? tableNames)
+    public override Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[]? tableNames)
     {
         tableNames ??= [];
         List<TableSizeInformation> sizes = new(tableNames.Length);
@@ -85,6 +85,6 @@ public class JsonDatabase : BaseFileDatabase
         return new ColumnSelectingReader(reader, selectedColumnNames.ToArray());
     }
 
-    public override IDirectDataWriter GetDirectTableWriter(ConnInfo info, QualifiedName tableName, Loader.LoaderColumnInfo[] columns, DirectTableWriterInfo writerInfo, string tableCommentSql)
+    public override IDirectDataWriter GetDirectTableWriter(ConnInfo info, QualifiedName tableName, Meta.Loader.LoaderColumnInfo[] columns, DirectTableWriterInfo writerInfo, string tableCommentSql)
         => new NativeJson.JsonWriter(Storage, tableName, columns);
 }

@@ -1,6 +1,8 @@
 /*
  * JSON source served through a JsonConn and named after the file name in its caption.
  */
+using Meta;
+using Meta.Engines;
 namespace MetaAdapter.Dbs.Json;
 
 public class JsonServer : Server

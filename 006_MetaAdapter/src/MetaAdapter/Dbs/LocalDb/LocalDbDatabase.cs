@@ -4,6 +4,8 @@
  * EngineType.LocalDb. GetDatabase yields further LocalDB instances.
  */
 using MetaAdapter.Dbs.SqlServer;
+using Meta;
+using Meta.Interfaces;
 
 namespace MetaAdapter.Dbs.LocalDb;
 
@@ -30,7 +32,7 @@ public class LocalDbDatabase : SqlDatabase
 		// The result is true only when the server is local, Database is on a local drive and the
 		// file exists. Short-circuiting means File.Exists runs only after both earlier checks
 		// pass, and the synchronous result is wrapped as a task.
-		bool r = Helper.IsLocalhost(Info.Server) && Helper.IsPathOnLocalDrive(Info.Database) &&
+		bool r = Util.Helper.IsLocalhost(Info.Server) && Util.Helper.IsPathOnLocalDrive(Info.Database) &&
 			 File.Exists(Info.Database);
 
 		return r.ToTask();

@@ -3,6 +3,8 @@
  * parent database's engine.
  */
 using MetaAdapter.Dbs.SqlServer;
+using Meta;
+using Meta.Model;
 
 namespace MetaAdapter.Dbs.LocalDb;
 

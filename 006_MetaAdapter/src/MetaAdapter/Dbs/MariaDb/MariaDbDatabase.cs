@@ -4,6 +4,9 @@
  * MariaDB instances.
  */
 using MetaAdapter.Dbs.MySql;
+using Meta;
+using Meta.Interfaces;
+using Meta.Model;
 
 namespace MetaAdapter.Dbs.MariaDb;
 

@@ -2,6 +2,8 @@
  * MySQL server variant that only swaps in the MariaDB engine.
  */
 using MetaAdapter.Dbs.MySql;
+using Meta;
+using Meta.Engines;
 
 namespace MetaAdapter.Dbs.MariaDb;
 

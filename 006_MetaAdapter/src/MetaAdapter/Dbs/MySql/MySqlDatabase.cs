@@ -236,7 +236,7 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 	/// Failure result carrying the message instead of propagating.
 	/// </summary>
 	public override async Task<Util.ResultTuple> CreateDatabaseAsync(ConnInfo info,
-		Action<(string commandName, string logLine)> callback = null)
+		Action<(string started, string succeeded)> callback = null)
 	{
 		MySqlConnector.MySqlConnection conn = null;
 		try
@@ -341,7 +341,7 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 	/// 49152 bytes. Rows where either value or TABLE_ROWS is NULL are left out, and the first
 	/// element of the result is always true.
 	/// </summary>
-	public override async Task<(bool realSizes, TableSizeInformation[] sizes)>
+	public override async Task<(bool Success, TableSizeInformation[] Sizes)>
 		GetApproximateTableSizesAsync(QualifiedName[] tableNames = null)
 	{
 		var dbName = Name.Name;
@@ -606,7 +606,7 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 			}
 
 			var column = table.AddColumn(new QualifiedName((string)reader["COLUMN_NAME"]).Name);
-			column.NotNull = Util.Helper.StrEqI(Helper.AsString(reader["IS_NULLABLE"]), "NO");
+			column.NotNull = Util.Helper.StrEqI(Util.Helper.AsString(reader["IS_NULLABLE"]), "NO");
 			column.Incrementing = reader["EXTRA"].ToString()?.Contains("auto_increment") ?? false;
 
 			// DATA_TYPE holds only the base name, such as "int"; the unsigned flag and the
@@ -1148,8 +1148,8 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 		{
 			while (reader.Read())
 			{
-				var funcName = Helper.AsString(reader["ROUTINE_NAME"]);
-				var funcType = Helper.AsString(reader["ROUTINE_TYPE"]);
+				var funcName = Util.Helper.AsString(reader["ROUTINE_NAME"]);
+				var funcType = Util.Helper.AsString(reader["ROUTINE_TYPE"]);
 
 				bool isProcedure = funcType == "PROCEDURE";
 
@@ -1163,10 +1163,10 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 				sb.AppendLine(")");
 				if (!isProcedure)
 				{
-					sb.AppendLine($"RETURNS {Helper.AsString(reader["DTD_IDENTIFIER"])}");
+					sb.AppendLine($"RETURNS {Util.Helper.AsString(reader["DTD_IDENTIFIER"])}");
 				}
 
-				var body = Helper.AsString(VersionAtLeast("5.0.0") ? reader["ROUTINE_DEFINITION"] : reader["BODY"]);
+				var body = Util.Helper.AsString(VersionAtLeast("5.0.0") ? reader["ROUTINE_DEFINITION"] : reader["BODY"]);
 				sb.Append($"{body}{Environment.NewLine}");
 				sb.AppendLine("//");
 				sb.Append("DELIMITER ;");
@@ -1198,8 +1198,8 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 		using var reader = GetReader($"SELECT `name`, `type`, `returns`, `body` FROM `mysql`.`proc` WHERE `db` = '{Escape(Name.Name)}'");
 		while (reader.Read())
 		{
-			var name = Helper.AsString(reader["name"]);
-			var type = Helper.AsString(reader["type"]);
+			var name = Util.Helper.AsString(reader["name"]);
+			var type = Util.Helper.AsString(reader["type"]);
 			bool isProcedure = type == "PROCEDURE";
 
 			var sb = new StringBuilder("DELIMITER //");
@@ -1211,10 +1211,10 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 			sb.AppendLine(")");
 			if (!isProcedure)
 			{
-				sb.AppendLine($"RETURNS {Helper.AsString(reader["returns"])}");
+				sb.AppendLine($"RETURNS {Util.Helper.AsString(reader["returns"])}");
 			}
 
-			var body = Helper.AsString(reader["body"]);
+			var body = Util.Helper.AsString(reader["body"]);
 			sb.Append($"{body}{Environment.NewLine}");
 			sb.AppendLine("//");
 			sb.Append("DELIMITER ;");
@@ -1254,21 +1254,21 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 
 		while (reader.Read())
 		{
-			var triggerName = Helper.AsString(reader["TRIGGER_NAME"]);
+			var triggerName = Util.Helper.AsString(reader["TRIGGER_NAME"]);
 			var trigger = AddTrigger(new QualifiedName(triggerName), DateTimeZeroConst, DateTimeZeroConst);
 
 			var sb = new StringBuilder("DELIMITER //");
 			sb.Append(Environment.NewLine);
 
-			sb.Append($"CREATE TRIGGER {Helper.AsString(reader["EVENT_OBJECT_SCHEMA"])}.{triggerName} {Helper.AsString(reader["ACTION_TIMING"])} {Helper.AsString(reader["EVENT_MANIPULATION"])} ON {Helper.AsString(reader["EVENT_OBJECT_TABLE"])} FOR EACH ROW {Helper.AsString(reader["ACTION_STATEMENT"])};{Environment.NewLine}");
+			sb.Append($"CREATE TRIGGER {Util.Helper.AsString(reader["EVENT_OBJECT_SCHEMA"])}.{triggerName} {Util.Helper.AsString(reader["ACTION_TIMING"])} {Util.Helper.AsString(reader["EVENT_MANIPULATION"])} ON {Util.Helper.AsString(reader["EVENT_OBJECT_TABLE"])} FOR EACH ROW {Util.Helper.AsString(reader["ACTION_STATEMENT"])};{Environment.NewLine}");
 			sb.AppendLine("//");
 			sb.Append("DELIMITER ;");
 			trigger.Definition = sb.ToString();
-			trigger.Body = Helper.AsString(reader["ACTION_STATEMENT"]);
-			trigger.EnableAction(Helper.AsString(reader["EVENT_MANIPULATION"]));
-			ParseTriggerActionList(Helper.AsString(reader["ACTION_TIMING"]), trigger);
-			trigger.User = Helper.AsString(reader["EVENT_OBJECT_SCHEMA"]);
-			var table = FindTable(Helper.AsString(reader["EVENT_OBJECT_TABLE"]));
+			trigger.Body = Util.Helper.AsString(reader["ACTION_STATEMENT"]);
+			trigger.EnableAction(Util.Helper.AsString(reader["EVENT_MANIPULATION"]));
+			ParseTriggerActionList(Util.Helper.AsString(reader["ACTION_TIMING"]), trigger);
+			trigger.User = Util.Helper.AsString(reader["EVENT_OBJECT_SCHEMA"]);
+			var table = FindTable(Util.Helper.AsString(reader["EVENT_OBJECT_TABLE"]));
 			trigger.TableName = table.Name;
 		}
 	}

@@ -191,7 +191,7 @@ public class NetezzaDatabase : OdbcDatabase
 
     #region Netezza-Only:  Distribution
 
-    public override Task<(QualifiedName TableName, string DistributionStyle, string[] DistributionKeys)[]> FetchDistributionPolicies(QualifiedName tableNameFilter = null)
+    public override Task<(QualifiedName Table, string Type, string[] Columns)[]> FetchDistributionPolicies(QualifiedName tableNameFilter = null)
 	{
 		var where = TableFilter(tableNameFilter, SchemaName, TableName);
 

@@ -8,7 +8,6 @@ using Meta.Interfaces;
 using Meta.Model;
 using Util;
 using Util.Extensions;
-using Util.Serialization;
 using static Util.Extensions.ObjectExtensions;
 
 

@@ -17,7 +17,6 @@ using System.Data.Common;
 using Meta;
 using Meta.Interfaces;
 using Meta.Model;
-using Meta.Util;
 
 using NuoDb.Data.Client;
 

@@ -140,7 +140,7 @@ public class OdbcDatabase(Server parentServer, string name) : Database(parentSer
     /// query fails is logged and left out, yet the method still reports true. Example: three names
     /// where the second query throws give two entries.
     /// </summary>
-    public override async Task<(bool result, TableSizeInformation[] fetchedSizes)> GetApproximateTableSizesAsync(
+    public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(
         QualifiedName[] tableNames) {
         tableNames ??= [];
         var informationList = new List<TableSizeInformation>();

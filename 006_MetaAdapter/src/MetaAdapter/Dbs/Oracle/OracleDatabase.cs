@@ -425,7 +425,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
     /// Sizes come from optimizer statistics (num_rows) and segment bytes, so they are approximate.
     /// A table without statistics or segments reports 0 rather than null.
     /// </summary>
-    public override async Task<(bool Success, TableSizeInformation[]? TableSizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
+    public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
     {
         var tableSizes = new List<TableSizeInformation>(64);
 

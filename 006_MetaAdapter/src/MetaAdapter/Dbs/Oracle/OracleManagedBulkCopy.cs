@@ -7,7 +7,6 @@
  */
 using System.Data;
 using Devart.Data.Oracle;
-using Meta.Dom;
 using System.Diagnostics.CodeAnalysis;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;

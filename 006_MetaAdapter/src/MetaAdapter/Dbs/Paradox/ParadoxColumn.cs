@@ -7,7 +7,6 @@ using System;
 using Meta;
 using Meta.Interfaces;
 using Meta.Model;
-using Meta.Util;
 using MetaAdapter.Dbs.Paradox.NativeParadox;
 using Index = Meta.Model.Index;
 

@@ -7,7 +7,6 @@ using System.Data;
 using System.Data.Common;
 using Meta;
 using Meta.Interfaces;
-using Meta.Interop;
 using Meta.Model;
 using Pervasive.Data.SqlClient;
 using Util;

@@ -50,11 +50,8 @@ public sealed class PostgresBulkLoader : IBulkLoader
         // runs inside whatever transaction _db currently has open.
         _conn = (NpgsqlConnection)_db.NativeConnection;
         _columns = settings.TargetColumns;
-        //The default value for the binary_format option is hex starting with Postgresql 9.0, but earlier versions use the escape format.
-        var binaryFormat = _db.MajorVersion >= 9 ? "hex" : "escape"; 
-        // Each name passes through _db.Expanded before joining; with columns a and b on a version
-        // 9 server the statement is COPY <table> (<a>, <b>) FROM STDIN hex.
-        _sql = $"COPY {_db.Expanded(settings.TableName)} ({string.Join(", ", _columns.Select(c => _db.Expanded(c.Name)))}) FROM STDIN {binaryFormat}";
+        // The binary importer takes COPY in its binary format: COPY <table> (<a>, <b>) FROM STDIN (FORMAT BINARY).
+        _sql = $"COPY {_db.Expanded(settings.TableName)} ({string.Join(", ", _columns.Select(c => _db.Expanded(c.Name)))}) FROM STDIN (FORMAT BINARY)";
     }
 
     public long? RecordsCopied => _recordsProcessed;
@@ -266,7 +263,7 @@ public sealed class PostgresBulkLoader : IBulkLoader
                                 }
                                 catch (Exception ex)
                                 {
-                                    Helper.DebugLog(ex); //could not process value as TimeSpan, storing zero timespan
+                                    Util.Helper.DebugLog(ex); //could not process value as TimeSpan, storing zero timespan
                                 }
 
                                 writer.Write(ts2, NpgsqlDbType.Interval);
@@ -316,13 +313,13 @@ public sealed class PostgresBulkLoader : IBulkLoader
                             case ColumnType.NTEXT:
                             case ColumnType.CITEXT:
                             case ColumnType.JSON:
-                                writer.Write(_utf8Encoding.GetString(Helper.AsBytes(value) ?? Array.Empty<byte>()), NpgsqlDbType.Varchar);
+                                writer.Write(_utf8Encoding.GetString(Util.Helper.AsBytes(value) ?? Array.Empty<byte>()), NpgsqlDbType.Varchar);
                                 break;
                             case ColumnType.JSONB:
-                                writer.Write(_utf8Encoding.GetString(Helper.AsBytes(value) ?? Array.Empty<byte>()), NpgsqlDbType.Jsonb);
+                                writer.Write(_utf8Encoding.GetString(Util.Helper.AsBytes(value) ?? Array.Empty<byte>()), NpgsqlDbType.Jsonb);
                                 break;
                             case ColumnType.XML:
-                                writer.Write(_utf8Encoding.GetString(Helper.AsBytes(value) ?? Array.Empty<byte>()), NpgsqlDbType.Xml);
+                                writer.Write(_utf8Encoding.GetString(Util.Helper.AsBytes(value) ?? Array.Empty<byte>()), NpgsqlDbType.Xml);
                                 break;
                             default:
                                 throw;

@@ -150,6 +150,9 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 	/// </summary>
 	private readonly string tablesFilter;
 
+	// Added (issue 4): the Postgres section of the connection settings, which the constructor keeps.
+	private readonly Meta.Databases.Postgres.PostgresConnInfo dbInfo;
+
 	/// <summary>
 	/// Lowercase reserved names exposed through ReservedColumnNames.
 	/// </summary>
@@ -217,7 +220,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 		{
 			// On any failure the tunnel opened above is closed again and the original exception is
 			// rethrown unchanged.
-			Helper.DebugLog(e);
+			Util.Helper.DebugLog(e);
 			CloseSshTunnel();
 			throw;
 		}
@@ -255,7 +258,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 		}
 		catch (Exception e)
 		{
-			Helper.DebugLog(e);
+			Util.Helper.DebugLog(e);
 		}
 
 		// CockroachDB is excluded even when it reports a major version of 10 or higher.
@@ -571,7 +574,9 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 			var min = record["minimum_value"].ToNullableLong();
 			var max = record["maximum_value"].ToNullableLong();
 			var isCycling = record["cycle_option"].ToBoolean();
-			var cacheSize = record["cache_size"].ToNullableInteger();
+			// information_schema.sequences has no cache_size column (pg_sequences has); a missing one reads as null.
+			var cacheOrdinal = ((System.Data.IDataRecord)record).TryGetOrdinal("cache_size");
+			var cacheSize = cacheOrdinal >= 0 ? record[cacheOrdinal].ToNullableInteger() : null;
 
 			// Every sequence is recorded as a 64-bit integer with precision -1, whatever data type
 			// the server reports for it.
@@ -649,7 +654,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 	}
 
 	/// <inheritdoc />
-	public override async Task<(bool Fetched, TableSizeInformation[] result)> GetApproximateTableSizesAsync(QualifiedName[] tableNames = null)
+	public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames = null)
 	{
 		// Servers before 9 return (false, empty), so callers can tell the sizes were not fetched.
 		if (ParentServer.MajorVersion < 9)
@@ -893,7 +898,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 			}
 			catch (Exception ex)
 			{
-				Helper.DebugLog(ex);
+				Util.Helper.DebugLog(ex);
 			}
 		}
 	}
@@ -1025,7 +1030,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 	protected void DefineColumn(IDataRecord record, Table table, TableColumn col)
 	{
 		col.NotNull = Convert.ToBoolean(record["not_null"]);
-		col.Comment = Helper.AsString(record["column_comment"]);
+		col.Comment = Util.Helper.AsString(record["column_comment"]);
 
 		DefineDataType();
 		DefineDefault();
@@ -1175,7 +1180,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 		{
 			if (Convert.ToBoolean(record["has_default"]))
 			{
-				var v1 = Helper.AsString(record["column_default"]).ReplaceSimple("::regclass", string.Empty).ReplaceSimple("::text", string.Empty).Trim();
+				var v1 = Util.Helper.AsString(record["column_default"]).ReplaceSimple("::regclass", string.Empty).ReplaceSimple("::text", string.Empty).Trim();
 				v1 = PostgresEngine.TrimCastedExpression(v1);
 				col.Default = Engine.ParseDefaultValue(v1, col.DataType.ColumnType);
 				col.Incrementing = v1.StartsWithSimple("nextval") || v1.StartsWithSimple(@"""identity""");
@@ -1259,7 +1264,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 				if (columnName == null)
 				{
 					var eng = Engine.Type.Description();
-					Helper.DebugLog(eng, $"Cannot find a column on table {tableName} named {indexName} for ordinal {n}");
+					Util.Helper.DebugLog(eng, $"Cannot find a column on table {tableName} named {indexName} for ordinal {n}");
 					continue;
 				}
 
@@ -1474,12 +1479,12 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 
 				if (column.IsNullOrEmpty())
 				{
-					Helper.DebugLog(
+					Util.Helper.DebugLog(
 						$"Cannot find a column on {currentTable.Name} named {constraintName} for ordinal {columnPosition}");
 				}
 				else if (foreignColumn.IsNullOrEmpty())
 				{
-					Helper.DebugLog(
+					Util.Helper.DebugLog(
 						$"Cannot find a column on {currentTable.Name} named {constraintName} for foreign table {foreignTable.Name} for ordinal {columnPosition}");
 				}
 				else
@@ -1754,7 +1759,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 			var isDisabled = record[colTriggerIsDisabled].ToString() == "D";
 			var definition = record[colDefinition].ToNullableString();
 
-			Trigger trigger = AddTrigger(new(triggerSchema, triggerName));
+			Trigger trigger = AddTrigger(new QualifiedName(triggerSchema, triggerName));
 			trigger.TableName = new(tableSchema, tableName);
 			trigger.IsDisabled = isDisabled;
 			// ParseTime receives the timing with a constraint marker, for example "BEFORE no
@@ -1811,7 +1816,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 				case decimal from:
 					value = TimeSpan.FromTicks(decimal.ToInt64(from * TimeSpan.TicksPerSecond));
 					break;
-				case not null when Helper.IsNumber(value):
+				case not null when Util.Helper.IsNumber(value):
 					value = TimeSpan.FromSeconds(Convert.ToDouble(value));
 					break;
 			}
@@ -2179,7 +2184,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 	{
 		null or DBNull => "null",
 		bool b => b ? "true" : "false",
-		_ when Helper.IsNumber(value) => Convert.ToString(value, CultureInfo.InvariantCulture) ?? "null",
+		_ when Util.Helper.IsNumber(value) => Convert.ToString(value, CultureInfo.InvariantCulture) ?? "null",
 		_ => $"'{Escape(Convert.ToString(value, CultureInfo.InvariantCulture) ?? string.Empty)}'"
 	};
 

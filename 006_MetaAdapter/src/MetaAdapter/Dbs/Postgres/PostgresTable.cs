@@ -7,7 +7,6 @@ using System.Linq;
 using Meta;
 using Meta.Interfaces;
 using Meta.Model;
-using Meta.QueryGenerators;
 using Npgsql;
 using Util.Extensions;
 

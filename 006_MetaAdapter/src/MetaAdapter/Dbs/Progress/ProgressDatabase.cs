@@ -13,10 +13,8 @@ using System.Data;
 using Meta;
 using Meta.Interfaces;
 using Meta.Model;
-using Meta.QueryGenerators;
 using MetaAdapter.Dbs.Odbc;
 using Util.Extensions;
-using Util.Logging;
 
 namespace MetaAdapter.Dbs.Progress
 {

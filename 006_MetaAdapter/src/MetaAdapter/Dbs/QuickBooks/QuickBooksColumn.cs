@@ -7,7 +7,6 @@ using Meta.Interfaces;
 using Meta.Model;
 using MetaAdapter.Dbs.Odbc;
 using Util.Extensions;
-using Util.Logging;
 
 namespace MetaAdapter.Dbs.QuickBooks
 {

@@ -15,11 +15,9 @@ using System.Linq;
 using Meta;
 using Meta.Interfaces;
 using Meta.Model;
-using Meta.QueryGenerators;
 using MetaAdapter.Dbs.Odbc;
 using Util;
 using Util.Extensions;
-using Util.Logging;
 
 namespace MetaAdapter.Dbs.QuickBooks
 {
@@ -80,7 +78,7 @@ namespace MetaAdapter.Dbs.QuickBooks
             }
             catch (Exception ex)
             {
-                Helper.DebugLog("Unable to fetch any indexes from database", ex);
+                Util.Helper.DebugLog("Unable to fetch any indexes from database", ex);
                 // Rethrown after logging, so callers see the failure.
                 throw;
             }
@@ -189,7 +187,7 @@ namespace MetaAdapter.Dbs.QuickBooks
             {
                 // Errors are logged and swallowed, so the table keeps whatever columns were added
                 // before the failure.
-                Helper.DebugLog($"Unable to fetch any columns from the database for the table {table.Name}", ex);
+                Util.Helper.DebugLog($"Unable to fetch any columns from the database for the table {table.Name}", ex);
             }
         }
                 
@@ -246,16 +244,16 @@ namespace MetaAdapter.Dbs.QuickBooks
                         var isAsc = false;
                         if (dataTableIndexes.Columns.Contains("ASC_OR_DESC"))
                         {
-                            isAsc = Helper.AsString(dr["ASC_OR_DESC"]) != "D";
+                            isAsc = Util.Helper.AsString(dr["ASC_OR_DESC"]) != "D";
                         }
                         else if (dataTableIndexes.Columns.Contains("SORT_ORDER"))
                         {
-                            isAsc = Helper.AsString(dr["SORT_ORDER"]) != "D";
+                            isAsc = Util.Helper.AsString(dr["SORT_ORDER"]) != "D";
                         }
 
                         var isPrimaryCol = false;
 
-                        string columnName = Helper.AsString(dr["COLUMN_NAME"]);
+                        string columnName = Util.Helper.AsString(dr["COLUMN_NAME"]);
 
                         isPrimaryCol = pkInfo.Any(a => a.Item1 == columnName);
 
@@ -280,7 +278,7 @@ namespace MetaAdapter.Dbs.QuickBooks
             }
             catch (Exception ex)
             {
-                Helper.DebugLog($"Unable to fetch indexes from table {table.Name}", ex);
+                Util.Helper.DebugLog($"Unable to fetch indexes from table {table.Name}", ex);
             }
         }
         /// <summary>

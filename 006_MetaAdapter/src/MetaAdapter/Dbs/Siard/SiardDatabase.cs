@@ -26,6 +26,8 @@ using Meta.Loader;
 using Meta.Model;
 using Util;
 using Util.Extensions;
+using Constraint = Meta.Model.Constraint;
+using Index = Meta.Model.Index;
 
 namespace MetaAdapter.Dbs.Siard;
 
@@ -106,7 +108,7 @@ public class SiardDatabase(SiardServer parentServer, string name) : Meta.Databas
         _connected = false;
     }
 
-    public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string, string)> callback = null)
+    public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string started, string succeeded)> callback = null)
     {
         try
         {

@@ -8,6 +8,8 @@
 using System.Collections.Generic;
 using System.Linq;
 using Meta.Model;
+using Index = Meta.Model.Index;
+using Meta;
 
 namespace MetaAdapter.Dbs.Siard;
 

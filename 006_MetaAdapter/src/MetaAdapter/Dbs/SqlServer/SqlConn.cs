@@ -111,7 +111,7 @@ namespace MetaAdapter.Dbs.SqlServer
         }
 
         /// <summary>
-        /// Maps a network library to its protocol prefix. Default picks lpc when Helper.IsLocalhost
+        /// Maps a network library to its protocol prefix. Default picks lpc when Util.Helper.IsLocalhost
         /// accepts the server name, except for ".", which gives tcp. Any other enum value throws.
         /// </summary>
         public static string Library(SqlServerNetworkLibraryType library, string server)
@@ -125,7 +125,7 @@ namespace MetaAdapter.Dbs.SqlServer
                 case SqlServerNetworkLibraryType.SharedMemory:
                     return "lpc"; // Local procedure call (LPC)
                 case SqlServerNetworkLibraryType.Default:
-                    return Helper.IsLocalhost(server) && server != "." ? "lpc" : "tcp";
+                    return Util.Helper.IsLocalhost(server) && server != "." ? "lpc" : "tcp";
                 default:
                     throw new System.Runtime.CompilerServices.SwitchExpressionException(library);
             }

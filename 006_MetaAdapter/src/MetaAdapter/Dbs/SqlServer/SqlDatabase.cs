@@ -382,7 +382,7 @@ namespace MetaAdapter.Dbs.SqlServer
         /// connecting or from the create statement, comes back as a failure ResultTuple instead of
         /// being thrown.
         /// </summary>
-        public override async Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string Drive, string Path)>? callback = null)
+        public override async Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string started, string succeeded)>? callback = null)
         {
             string connStr = SqlServer.GetConnectionString(info.Server, info.SqlServerAuthenticationType, info.Username, info.Password, "SchemaToolApp", info.Port, 15);
             try
@@ -852,7 +852,7 @@ namespace MetaAdapter.Dbs.SqlServer
         /// and partition, built from partition rows with index id 0 or 1, that is the heap or
         /// clustered index, so nonclustered index pages are not counted again.
         /// </summary>
-        public override async Task<(bool, TableSizeInformation[])> GetApproximateTableSizesAsync(QualifiedName[]? tableNames = null)
+        public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[]? tableNames = null)
         {
             if (ParentServer.MajorVersion < 9)
                 return (false, []);

@@ -9,7 +9,6 @@
     using Meta.Extensions;
     using Meta.Interfaces;
     using Meta.Model;
-    using Meta.Util;
     using Util.Extensions;
     using System;
     using System.Collections.Generic;

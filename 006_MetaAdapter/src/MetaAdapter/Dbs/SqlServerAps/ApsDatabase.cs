@@ -17,7 +17,6 @@
     using Meta.Extensions;
     using Meta.Interfaces;
     using Meta.Model;
-    using Meta.Util;
     using MetaAdapter.Dbs.SqlServer;
     using Util.Extensions;
     using Index = Meta.Model.Index;
@@ -47,7 +46,7 @@ namespace MetaAdapter.Dbs.SqlServerAps
         public override ApproximateTableSizesMode ApproximateTableSizesCapability =>
             ApproximateTableSizesMode.AllTables;
 
-        public override async Task<(bool handled, TableSizeInformation[] sizes)> GetApproximateTableSizesAsync(
+        public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(
             QualifiedName[] tableNames)
         {
             // Each table name is matched on the object name and schema name columns, so only the

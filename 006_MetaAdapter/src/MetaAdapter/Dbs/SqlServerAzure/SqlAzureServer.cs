@@ -76,7 +76,7 @@ public class SqlAzureServer : SqlServer.SqlServer
         csb.Encrypt = encrypt ? SqlConnectionEncryptOption.Mandatory : SqlConnectionEncryptOption.Optional;
         csb.MultipleActiveResultSets = false;
         csb.Pooling = false; // default true
-        csb.ApplicationName = Helper.AppDescription;
+        csb.ApplicationName = Util.Helper.AppDescription;
         // Timeouts from 1 to 59 seconds are raised to 60, while zero, negatives and 60 or more
         // pass through unchanged. For example, 15 becomes 60 and 90 stays 90.
         csb.ConnectTimeout = timeout is > 0 and < 60 ? 60 : timeout; // default 15

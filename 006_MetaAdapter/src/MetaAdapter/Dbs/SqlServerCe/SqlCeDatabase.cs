@@ -8,7 +8,6 @@
  * shape how rows are written.
  */
 using Meta;
-using Meta.Config;
 using Meta.Extensions;
 using Meta.Interfaces;
 using Meta.Loader;
@@ -19,7 +18,6 @@ using System.Data.Common;
 using System.Data.SqlServerCe;
 using System.IO;
 using Util;
-using Util.Data.Sql;
 using Util.Extensions;
 
 namespace MetaAdapter.Dbs.SqlServerCe;
@@ -61,7 +59,7 @@ public class SqlCeDatabase(Server parentServer, string name) : Database(parentSe
 		ParentServer.Version = version;
 	}
 
-	public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string Left, string Right)>? callback = null) {
+	public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string started, string succeeded)>? callback = null) {
 		// The connection string comes from the current connection, not from the info argument, so
 		// the file created is the one this database already names.
 		SqlCeEngine en = new(((SqlCeConn)ParentServer.Connection).GetConnectionString());

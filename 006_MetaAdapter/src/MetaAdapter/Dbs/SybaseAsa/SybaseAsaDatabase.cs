@@ -197,7 +197,7 @@ public class SybaseAsaDatabase : Database, IDatabaseList
         FetchTables(sql, false);
     }
 
-    public override Task<(bool Success, TableSizeInformation[] Data)> GetApproximateTableSizesAsync(
+    public override Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(
         QualifiedName[] tableNames = null)
     {
         // Version 9 and older join the table rows on object_id; later versions join on

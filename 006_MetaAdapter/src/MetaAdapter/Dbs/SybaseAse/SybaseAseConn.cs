@@ -10,7 +10,6 @@ using System.Data;
 using AdoNetCore.AseClient;
 using FluentValidation;
 using Meta;
-using Meta.Enumerations;
 using Util;
 using Util.Extensions;
 

@@ -208,7 +208,7 @@ public class SybaseAseDatabase(Server parentServer, string name) : Database(pare
         }
     }
 
-    public override async Task<(bool Handled, TableSizeInformation[] TableInformation)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
+    public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
     {
         // Servers older than major version 15 return Handled = false with an empty array, so the
         // caller must fall back to another sizing method.

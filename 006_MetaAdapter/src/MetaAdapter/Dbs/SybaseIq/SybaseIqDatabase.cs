@@ -77,7 +77,7 @@ ORDER By 2, 1";
             }
         }
 
-        public override async Task<(bool success, TableSizeInformation[] sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
+        public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
         {
             var result = new List<TableSizeInformation>();
 

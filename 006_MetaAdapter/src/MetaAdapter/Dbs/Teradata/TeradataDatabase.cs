@@ -10,7 +10,6 @@ using Meta;
 using Meta.Interfaces;
 using Meta.Model;
 using Util;
-using Meta.Model.Partitioning;
 using Teradata.Client.Provider;
 using Util.Extensions;
 using TableSizeInformation = Meta.TableSizeInformation;
@@ -166,7 +165,7 @@ ORDER BY 1";
 	}
 
 
-		public override async Task<(bool Success, TableSizeInformation[] TableSizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
+		public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
 		{
 			// Sum with GROUP BY 1 folds all CurrentPerm rows of one table into a single byte
 			// total, limited to tables created by this database and to the requested names.
@@ -271,7 +270,7 @@ GROUP BY 1";
 				dataType.Precision = Convert.ToInt32(rdr["ColumnLength"]);
 			}
 
-			string defaultValue = Helper.AsString(rdr["DefaultValue"]);
+			string defaultValue = Util.Helper.AsString(rdr["DefaultValue"]);
 			// The engine's parser turns the raw DBC default text into a default for the mapped
 			// column type.
 			retval.Default = Engine.ParseDefaultValue(defaultValue, retval.DataType.ColumnType);

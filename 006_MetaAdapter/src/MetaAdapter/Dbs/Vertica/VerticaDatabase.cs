@@ -19,7 +19,6 @@ using Meta;
 using Meta.Extensions;
 using Meta.Interfaces;
 using Meta.Model;
-using MetaAdapter.Util;
 using Util;
 using Util.Extensions;
 using Vertica.Data.VerticaClient;
@@ -635,7 +634,7 @@ extended_table_schema AS SchemaName, extended_table_name AS TableName, extended_
 		}
 
 		/// <inheritdoc />
-		public override async Task<(bool success, TableSizeInformation[] info)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
+		public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
 		{
 			// Sizes come from joining tables with storage_containers; the filter SQL built from
 			// tableNames on table_schema and table_name is inserted before the ORDER BY.

@@ -18,10 +18,10 @@ using Meta.Interfaces;
 using Meta.Model;
 using Meta.Writer;
 using Util;
-using MetaAdapter.Dbs.Odbc.Store;
 using Meta.Extensions;
 using System.Linq;
 using Util.Extensions;
+using Index = Meta.Model.Index;
 
 namespace MetaAdapter.Dbs.VerticaOdbc;
 
@@ -290,7 +290,7 @@ public class VerticaOdbcDatabase : OdbcDatabase
         }
     }
 
-    public override async Task<(bool Faster, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(
+    public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(
         QualifiedName[] tableNames)
     {
         // One query covers all requested tables. Each row gives schema, name, bytes and record

@@ -107,7 +107,7 @@ public class VistaDbDatabase : Database
 	public override bool CanCreateBlankDatabase => true;
 
 	public override Task<ResultTuple> CreateDatabaseAsync (ConnInfo info,
-		Action<(string, string)> callback = null)
+		Action<(string started, string succeeded)> callback = null)
 	{
 		string filePath = Path.GetFullPath (info.Database);
 		// The folder is made first so the copy has somewhere to land, and a failure is returned

@@ -182,7 +182,7 @@ public partial class GoogleCloudStorage
 		return fileName;
 	}
 
-	public override IEnumerable<(QualifiedName File, long Size)> FilesGet(QualifiedName? tableName = null)
+	public override IEnumerable<(QualifiedName Name, long Length)> FilesGet(QualifiedName? tableName = null)
 	{
 		string? tablePrefix = null;
 		if (tableName is not null)
@@ -255,7 +255,7 @@ public partial class GoogleCloudStorage
 	/// <returns>A (Task, Stream) tuple. 
 	/// The failure TASK is returned and must be awaited after control returns to the adapter AND 
 	/// while the STREAM associated to upload is still open</returns>
-	public override (Task Task, Stream Stream, string? FileName) SetWriteStream(string fileName, Stream stream, int? maxBytesPerSecond = default)
+	public override (Task task, Stream stream, string tempFilePath) SetWriteStream(string fileName, Stream stream, int? maxBytesPerSecond = default)
 	{
 
 		// Google has different semantics for replacement; write goes away if not fully flushed. So just use the full file name (include extension);

@@ -10,9 +10,7 @@ using Meta.ConnInfos;
 using Meta.Extensions;
 using Meta.FileStorage;
 using System.IO;
-using Meta.Enums;
 using Util;
-using Util.Enums;
 using Util.Extensions;
 
 namespace MetaAdapter.Storage.Local;
@@ -21,7 +19,7 @@ namespace MetaAdapter.Storage.Local;
 /// Implements the Entire storage interface on a local staging folder.
 /// </summary>
 
-public class LocalStorage : Storage
+public class LocalStorage : Meta.FileStorage.Storage
 {
     private readonly string _staginFolder;
 
@@ -53,7 +51,7 @@ public class LocalStorage : Storage
         }
         catch (Exception e)
         {
-            Helper.DebugLog(e);
+            Util.Helper.DebugLog(e);
             // Exists reports false for this null value.
             return null;
         }
@@ -70,6 +68,13 @@ public class LocalStorage : Storage
         _subDirectory = new Lazy<DirectoryInfo>(CreateSubDirectory);
     }
 
+
+    // Added (issue 4): IStorage.DirectoryCreate for a local folder under the storage path.
+    public override Task DirectoryCreate(string subdirectory)
+    {
+        Directory.CreateDirectory(FileGetFullPath(subdirectory));
+        return Task.CompletedTask;
+    }
 
     public override Task<bool> DirectoryDelete(string subdirectory)
     {
@@ -99,7 +104,7 @@ public class LocalStorage : Storage
     public override string FileGetFullPath(string fileName) =>
         fileName.HasContent() ? Path.Combine(StoragePath, fileName) : null;
 
-    public override IEnumerable<(QualifiedName TableName, long ByteSize)> FilesGet(QualifiedName tableName = null)
+    public override IEnumerable<(QualifiedName Name, long Length)> FilesGet(QualifiedName tableName = null)
     {
         // With SchemaInFileName, Parent "dbo" and Name "Orders" give "dbo.Orders*.*"; an empty
         // Parent gives ".Orders", trimmed to "Orders".
@@ -135,7 +140,7 @@ public class LocalStorage : Storage
         return new FileStream(filePath, FileMode.Create, FileAccess.Write, FileShare.Read);
     }
 
-    public override (Task, Stream, string) SetWriteStream(string fileName, Stream stream, int? maxBytesPerSecond = null)
+    public override (Task task, Stream stream, string tempFilePath) SetWriteStream(string fileName, Stream stream, int? maxBytesPerSecond = null)
     {
         string csvFilePath = Path.Combine(StoragePath, fileName);
         var csvWriteStream = GetWriteStream(csvFilePath);

@@ -5,10 +5,10 @@
  * becomes Unknown and sends a telemetry event, but construction still succeeds.
  */
 using System;
-using MetaAdapter.Meta;
 using Util.Extensions;
 using Util.Telemetry.Events;
 using Util.Telemetry;
+using Meta;
 
 namespace MetaAdapter.Dbs.Advantage.NativeAdt;
 

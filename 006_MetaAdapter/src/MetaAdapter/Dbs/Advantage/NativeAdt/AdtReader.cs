@@ -12,7 +12,6 @@ using System.IO;
 using System.Linq;
 using System.Runtime.Versioning;
 using System.Text;
-using MetaAdapter.Meta.Model;
 using Util;
 using Util.Extensions;
 

@@ -9,7 +9,6 @@
  * same line reader to count rows or extrapolate a row count.
  */
 using Meta;
-using Meta.Base;
 using Meta.Deduplicator;
 using Meta.Engines;
 using Meta.FileStorage;
@@ -21,7 +20,6 @@ using System.IO.Compression;
 using System.Runtime.CompilerServices;
 using System.Text;
 using static Util.Helper;
-using static Util.UmlautAdaptor.UmlautAdaptor;
 using Util;
 using Util.Extensions;
 

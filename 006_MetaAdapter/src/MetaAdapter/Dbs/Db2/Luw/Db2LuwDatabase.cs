@@ -153,7 +153,7 @@ public class Db2LuwDatabase : Db2Database
 	/// information will be retrieved for all tables.</param>
 	/// <returns>A tuple containing a boolean value indicating whether the data retrieval was fully successful and an array
 	/// of TableSizeInformation objects with the requested size information.</returns>
-	public override async Task<(bool, TableSizeInformation[])> GetApproximateTableSizesAsync(
+	public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(
 		QualifiedName[] tableNames = null)
 	{
 		// The local function below appends each batch's rows to this list through the closure, so
@@ -195,7 +195,7 @@ public class Db2LuwDatabase : Db2Database
 		{
 			// Any exception is only logged; rows gathered by earlier batches are still returned,
 			// and the flag returned below is true in every case.
-			Helper.DebugLog(ex);
+			Util.Helper.DebugLog(ex);
 		}
 
 		return (true, ret.ToArray());
@@ -477,7 +477,7 @@ ORDER BY P.TABSCHEMA, P.TABNAME, P.SEQNO";
 			}
 			catch (Exception ex)
 			{
-				Helper.DebugLog(ex);
+				Util.Helper.DebugLog(ex);
 			}
 		}
 

@@ -1,6 +1,7 @@
 /*
  * Ties a DB2 LUW server to a Db2Conn that is created lazily from the same connection info.
  */
+using Meta;
 namespace MetaAdapter.Dbs.Db2.Luw;
 
 public sealed class Db2LuwServer : Db2Server

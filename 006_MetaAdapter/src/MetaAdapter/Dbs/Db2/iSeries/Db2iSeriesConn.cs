@@ -6,6 +6,7 @@
 using System.Data.OleDb;
 using System.Runtime.Versioning;
 using MetaAdapter.Dbs.OleDb;
+using Meta;
 
 namespace MetaAdapter.Dbs.Db2.iSeries;
 

@@ -292,7 +292,7 @@ namespace MetaAdapter.Dbs.Db2.iSeries
       	/// engine's uppercased-insensitive comparison mode. The result is always flagged as
       	/// successful; a query or conversion error propagates as an exception instead.
       	/// </summary>
-      	public override async Task<(bool success, TableSizeInformation[] sizeInfo)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
+      	public override async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[] tableNames)
         {
 			var sql =
 				@$"SELECT
@@ -430,9 +430,9 @@ namespace MetaAdapter.Dbs.Db2.iSeries
 	        }
 	        catch (Exception ex)
 	        {
-		        Helper.DebugLog(ex);
-		        Helper.DebugLog("Last col op# " + columnCount, null, null);
-		        Helper.DebugLog(reader);
+		        Util.Helper.DebugLog(ex);
+		        Util.Helper.DebugLog("Last col op# " + columnCount, null, null);
+		        Util.Helper.DebugLog(reader);
 	        }
         }
 
@@ -478,7 +478,7 @@ namespace MetaAdapter.Dbs.Db2.iSeries
                     currentTable = FindTable(theTableName);
                     if (currentTable == null)
                     {
-                        Helper.DebugLog("? Table Not Found", $"Table: {schemaName}:{tableName} (Ordinal Position: {ordinal})", null);
+                        Util.Helper.DebugLog("? Table Not Found", $"Table: {schemaName}:{tableName} (Ordinal Position: {ordinal})", null);
                         continue;
                     }
                 }
@@ -540,7 +540,7 @@ namespace MetaAdapter.Dbs.Db2.iSeries
 
                 if (table == null)
                 {
-                    Helper.DebugLog("Index Table Not Found", $"Constraint: {constraintName} (Table: {schemaName}:{tableName})", null);
+                    Util.Helper.DebugLog("Index Table Not Found", $"Constraint: {constraintName} (Table: {schemaName}:{tableName})", null);
                     continue;
                 } 
 
@@ -598,7 +598,7 @@ namespace MetaAdapter.Dbs.Db2.iSeries
 
                     if (table == null)
                     {
-	                    Helper.DebugLog("PK Table Not Found", $"Constraint: {indexName} (Table: {schemaName}:{tableName})", null);
+	                    Util.Helper.DebugLog("PK Table Not Found", $"Constraint: {indexName} (Table: {schemaName}:{tableName})", null);
 	                    index = null;
 	                    continue;
                     }
@@ -710,14 +710,14 @@ namespace MetaAdapter.Dbs.Db2.iSeries
                     // until the next ordinal-1 row.
                     if (table == null)
                     {
-	                    Helper.DebugLog("FK Table Not Found", $"Constraint: {constraintName} (Table: {schemaName}:{tableName})", null);
+	                    Util.Helper.DebugLog("FK Table Not Found", $"Constraint: {constraintName} (Table: {schemaName}:{tableName})", null);
 	                    constraint = null;
 	                    continue;
                     }
 
                     if (refTable == null)
                     {
-	                    Helper.DebugLog("FK Table Not Found", $"Constraint: {constraintName} (Table: {refSchemaName}:{refTableName}, referenced)", null);
+	                    Util.Helper.DebugLog("FK Table Not Found", $"Constraint: {constraintName} (Table: {refSchemaName}:{refTableName}, referenced)", null);
 	                    constraint = null;
 	                    continue;
                     }

@@ -3,6 +3,7 @@
  * use from the same connection info.
  */
 using System.Runtime.Versioning;
+using Meta;
 
 namespace MetaAdapter.Dbs.Db2.iSeries;
 

@@ -4,7 +4,6 @@
  */
 using Meta;
 using Meta.Interfaces;
-using Meta.Ddl;
 using Meta.Model;
 using Util;
 

@@ -7,6 +7,8 @@
  * entries for the optional table filter, builds the filtered query and reads the rows.
  */
 using System.Data;
+using Meta;
+using Meta.Model;
 
 namespace MetaAdapter.Dbs.Db2.zOs;
 
@@ -79,7 +81,7 @@ public class Db2zOsDatabase : Db2Database
 		FetchTables(sql, true);
 	}
 
-	public override Task<(bool status, TableSizeInformation[] value)> GetApproximateTableSizesAsync(
+	public override Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(
 		QualifiedName[] tableNames = null)
 	{
 		// The table filter built from tableNames sits between the view clause and the closing

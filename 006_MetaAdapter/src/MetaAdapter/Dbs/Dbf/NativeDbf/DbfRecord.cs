@@ -14,7 +14,6 @@ using System.IO;
 using System.Linq;
 using Meta;
 using Microsoft.SqlServer.Types;
-using DravaTec.Extensions;
 using Util;
 using static Util.Helper;
 

@@ -254,7 +254,7 @@ namespace MetaAdapter.Dbs.Json.NativeJson
             }
         }
         
-        public (HierarchyToken Token, string Key, object Value, bool AddQuotations) CurrentHierarchy
+        public (HierarchyToken state, string hierarchyName, object value, bool isArray) CurrentHierarchy
         {
             get { return this.currentHierarchy; }
             private set { this.currentHierarchy = value; }

@@ -1,0 +1,11 @@
+// Added (issue 4): another accessor of the program's hidden strings (the Access and Advantage engines
+// call it). Like StringResolver it decodes nothing: it returns a placeholder made from its argument
+// alone ("#" + id, invariant culture), as PLAN.md says.
+using System.Globalization;
+
+namespace Meta;
+
+public static class StringLookup
+{
+    public static string GetString(int id) => "#" + id.ToString(CultureInfo.InvariantCulture);
+}

@@ -1,0 +1,10 @@
+/*
+ * Added (issue 4): the message texts the connection validators report with, in FluentValidation's
+ * placeholder form.
+ */
+namespace Meta.Validators;
+
+public static class Localization
+{
+    public const string GuidNotEmpty = "'{PropertyName}' must not be empty.";
+}

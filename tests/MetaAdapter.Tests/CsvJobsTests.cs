@@ -1,0 +1,71 @@
+using Meta;
+using Meta.ConnInfos;
+using Meta.Interfaces;
+using Meta.Loader;
+using MetaAdapter.Base;
+using MetaAdapter.Base.Readers;
+using MetaAdapter.Dbs.Csv;
+using MetaAdapter.Storage.Local;
+using Xunit;
+
+namespace MetaAdapter.Tests;
+
+/// <summary>The jobs of the CSV engine, on files in a folder the test makes; the test hands in the storage, as a host does.</summary>
+public sealed class CsvJobsTests : IDisposable
+{
+    private readonly string _folder = Directory.CreateTempSubdirectory("meta_csv").FullName;
+
+    public CsvJobsTests()
+    {
+        BaseCreator.GetStorageFunc = (info, subDirectory, _) => new LocalStorage(info.StorageConnInfo with { StagingFolder = info.Database }, info.Type, subDirectory);
+        File.WriteAllText(Path.Combine(_folder, "people.csv"), "id,name\n1,Ann\n2,Bob\n");
+    }
+
+    public void Dispose() => Directory.Delete(_folder, true);
+
+    private IDatabase Connect()
+    {
+        CsvDatabase.Creator();
+        var db = IDatabase.NewDatabase(new ConnInfo(EngineType.CSV) { Database = _folder, FirstRowColumns = true, CsvSeparator = ',', CsvRowDelimiter = "\n" });
+        db.Connect();
+        return db;
+    }
+
+    [Fact]
+    public void Reads_a_file_as_a_table_through_TransformingReader()
+    {
+        var db = Connect();
+        db.FetchTables(false);
+        var table = Assert.Single(db.Tables);
+        Assert.Equal("people", table.Name.Name);
+        db.FetchSingleTableColumns(table, false);
+        Assert.Equal(["id", "name"], table.Columns.Select(c => c.Name));
+
+        var names = table.Columns.Select(c => c.Name).ToArray();
+        using var reader = new TransformingReader(db.GetTableReader(table.Name, names, names, null), table.Columns.ToArray(), db);
+        var rows = new List<string>();
+        while (reader.Read()) rows.Add($"{reader.GetValue(0)}:{reader.GetValue(1)}");
+        Assert.Equal(["1:Ann", "2:Bob"], rows);
+    }
+
+    [Fact]
+    public async Task Writes_rows_to_a_file_with_the_direct_writer()
+    {
+        var db = Connect();
+        var columns = new[]
+        {
+            new LoaderColumnInfo { Name = "id", DataType = new SimpleDataType(ColumnType.I4) },
+            new LoaderColumnInfo { Name = "note", DataType = new SimpleDataType(ColumnType.NTEXT) }
+        };
+        var path = Path.Combine(_folder, "out.csv");
+        await using (var stream = File.Create(path))
+        {
+            var writer = ((Database)db).GetDirectTableWriter(db.Info, stream, System.Text.Encoding.UTF8, columns);
+            await writer.WriteRow([1, "say \"hi\""], 0);
+            await writer.WriteRow([2, null], 0);
+            await writer.Finish();
+        }
+
+        Assert.Equal(["\"id\",\"note\"", "1,\"say \"\"hi\"\"\"", "2,"], File.ReadAllLines(path));
+    }
+}

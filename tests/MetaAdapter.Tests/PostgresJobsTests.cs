@@ -1,0 +1,119 @@
+using Meta;
+using Meta.Interfaces;
+using Meta.Loader;
+using Meta.Model;
+using Meta.Writer;
+using MetaAdapter.Base.Readers;
+using MetaAdapter.Dbs.Postgres;
+using Npgsql;
+using Xunit;
+
+namespace MetaAdapter.Tests;
+
+/// <summary>The jobs of the PostgreSQL adapter, against the server on 127.0.0.1:5432 (database fc_test).</summary>
+public sealed class PostgresJobsTests : IDisposable
+{
+    private const string Admin = "Host=127.0.0.1;Port=5432;Username=postgres;Password=postgres;Database=fc_test";
+    private readonly string _schema = "t" + Guid.NewGuid().ToString("N")[..10];
+
+    public PostgresJobsTests()
+    {
+        Exec($"""
+            create schema {_schema};
+            create table {_schema}.parent (id int primary key, name varchar(40) not null);
+            create table {_schema}.child (id bigint primary key, parent_id int references {_schema}.parent(id), amount numeric(10,2));
+            create index ix_child_amount on {_schema}.child (amount);
+            create sequence {_schema}.counter start 5;
+            insert into {_schema}.parent values (1, 'one'), (2, 'two');
+            """);
+    }
+
+    public void Dispose() => Exec($"drop schema {_schema} cascade");
+
+    private static void Exec(string sql)
+    {
+        using var conn = new NpgsqlConnection(Admin);
+        conn.Open();
+        using var cmd = new NpgsqlCommand(sql, conn);
+        cmd.ExecuteNonQuery();
+    }
+
+    private static IDatabase Connect()
+    {
+        PostgresDatabase.Creator();
+        var info = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" };
+        info.FillDbConnInfos();
+        var db = IDatabase.NewDatabase(info);
+        db.Connect();
+        return db;
+    }
+
+    [Fact]
+    public void NewDatabase_connects()
+    {
+        var db = Connect();
+        Assert.True(db.Connected);
+        Assert.Equal(15, db.MajorVersion);
+        db.Disconnect();
+        Assert.False(db.Connected);
+    }
+
+    [Fact]
+    public async Task Loads_schemas_tables_columns_indexes_constraints_and_sequences()
+    {
+        var db = Connect();
+        db.FetchSchemas();
+        db.FetchTables(false);
+        db.FetchAllTableColumnsAtOnce();
+        db.FetchAllIndexesAtOnce();
+        db.FetchAllConstraintsAtOnce();
+        await db.FetchSequences();
+
+        var child = db.FindTable(new QualifiedName(_schema, "child"));
+        Assert.NotNull(child);
+        Assert.Equal(["id", "parent_id", "amount"], child.Columns.Select(c => c.Name));
+        var amount = child.FindColumn("amount");
+        Assert.Equal(ColumnType.DECIMAL, amount.DataType.ColumnType);
+        Assert.Equal((10, 2), (amount.DataType.Precision, amount.DataType.Scale));
+        Assert.Contains(child.Indexes, i => i.Name == "ix_child_amount");
+        Assert.Contains(child.Indexes, i => i.IsPrimary);
+        var fk = Assert.Single(child.ForeignKeys);
+        Assert.Equal("parent", fk.ForeignTableName.Name);
+        Assert.Contains(db.Sequences, s => s.Name.Name == "counter");
+    }
+
+    [Fact]
+    public void Reads_rows_through_TransformingReader()
+    {
+        var db = Connect();
+        db.FetchTables(false);
+        var parent = db.FindTable(new QualifiedName(_schema, "parent"));
+        db.FetchSingleTableColumns(parent, false);
+        var names = parent.Columns.Select(c => c.Name).ToArray();
+        using var reader = new TransformingReader(db.GetTableReader(parent.Name, names, names.Select(db.Expanded), "id > 0"), parent.Columns.ToArray(), db);
+        var rows = new List<(int, string)>();
+        while (reader.Read()) rows.Add((Convert.ToInt32(reader.GetValue(0)), (string)reader.GetValue(1)));
+        Assert.Equal([(1, "one"), (2, "two")], rows.OrderBy(r => r.Item1));
+    }
+
+    [Fact]
+    public async Task Writes_rows_with_the_bulk_loader()
+    {
+        var db = Connect();
+        db.FetchTables(false);
+        var parent = db.FindTable(new QualifiedName(_schema, "parent"));
+        db.FetchSingleTableColumns(parent, false);
+        var columns = parent.Columns.Select(c => new LoaderColumnInfo(c)).ToArray();
+        var source = new System.Data.DataTable();
+        source.Columns.Add("id", typeof(int));
+        source.Columns.Add("name", typeof(string));
+        source.Rows.Add(3, "three");
+        source.Rows.Add(4, "four");
+
+        using var loader = db.NewBulkLoader(new BulkLoaderSettings { TableName = parent.Name, SourceColumns = columns, TargetColumns = columns });
+        await loader.WriteToServer(source.CreateDataReader(), CancellationToken.None);
+        loader.Close();
+
+        Assert.Equal(4L, await db.GetTableRecordCountAsync(parent.Name));
+    }
+}
