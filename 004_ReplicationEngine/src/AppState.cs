@@ -11,6 +11,7 @@ using System.ComponentModel;
 using Meta;
 using Util;
 using Util.Extensions;
+using Helper = Util.Helper;
 
 internal static class AppState
 {

@@ -20,7 +20,7 @@ internal static class ColumnComparisonRunner
     {
         // The total is set to the table count before anything is queued; an empty array sets zero,
         // queues nothing and still drains.
-        job.Source.SetTotal(tables.Length);
+        job.Source.SetTotalCount(tables.Length);
 
         foreach (var table in tables)
         {
@@ -38,10 +38,10 @@ internal static class ColumnComparisonRunner
             // Both data types must be ColumnDataTypeDef or the casts throw; the mapping also
             // carries the resolved target filter.
             var mapping = new ColumnMapping(
-                (QualifiedNameModel)table.GetSourceTableName(),
+                (QualifiedNameModel)table.GetSourceName(),
                 sourceColumn.Name,
                 ((ColumnDataTypeDef)sourceColumn.DataType).ColumnType,
-                (QualifiedNameModel)table.GetTargetTableName(),
+                (QualifiedNameModel)table.GetTargetName(),
                 targetColumn.Name,
                 ((ColumnDataTypeDef)targetColumn.DataType).ColumnType,
                 table.TargetWhereResolved);
@@ -49,7 +49,7 @@ internal static class ColumnComparisonRunner
             Action<WorkItemState> onExportItem = job.OnExportItem;
             var item = new WorkItemState();
             item.SetWorkItemType(WorkItemType.CompareByRowVersion);
-            item.SetSourceSlice(table.GetId());
+            item.SetSourceSlice(table.GetRunId());
             item.Extras = mapping;
             onExportItem(item);
         }

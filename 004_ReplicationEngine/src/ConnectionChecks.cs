@@ -5,12 +5,11 @@
  */
 using System.Text;
 using Meta;
-using Meta.Events;
 using Meta.Interfaces;
-using Meta.Logging;
 using MetaAdapter;
 using Util;
 using Util.Extensions;
+using Helper = Util.Helper;
 
 public static class ConnectionChecks
 {
@@ -19,7 +18,7 @@ public static class ConnectionChecks
 		var list = new List<Task<ResultTuple>>();
 		// The command timeout comes from the current work item's options, or 0 if there is no work
 		// item.
-		var num = pw.CurrentWorkItem?.Options.GetMaxLength() ?? 0;
+		var num = pw.CurrentWorkItem?.Connection.GetMaxLength() ?? 0;
 		pw.SetReconnectNeeded(!s.GetAllowNull());
 		pw.SetCancelling(!s.GetAllowEmpty());
 		var list2 = new List<IDatabase>();

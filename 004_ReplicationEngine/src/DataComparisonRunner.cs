@@ -18,17 +18,17 @@ internal static class DataComparisonRunner {
             // A missing record count sets the total to 0.
             table.GetProgressCounters().GetDiffProgress().RecordsTotal = table.GetTableSettings().Records.GetValueOrDefault();
         }
-        WorkItemState[] sourceRows = (await context.Source.GetExceptions(
+        WorkItemState[] sourceRows = (await context.Source.ListWorkItemsAsync(
             new[] { WorkItemType.LoadTableData, WorkItemType.StreamDataIntoRemoteStorage })).ToArray();
-        WorkItemState[] compareRows = (await context.Source.GetExceptions(
+        WorkItemState[] compareRows = (await context.Source.ListWorkItemsAsync(
             new[] { WorkItemType.CompareData })).ToArray();
         WorkItemState[] rexArray = sourceRows
             .Union(compareRows.Where(row => sourceRows.All(source => source.GetQualifiedName()?.EqualsSimple(row.GetQualifiedName()) == false)))
             .ToArray();
-        context.Source.AddExceptions(rexArray.Length);
+        context.Source.IncreaseMaximum(rexArray.Length);
         foreach (ReplicationTable table in tables) {
-            if (table.GetDataValidation() is DataValidation.KeyOnly or DataValidation.Data) {
-                if (compareRows.Any(exRec => exRec.GetQualifiedName()?.EqualsSimple(table.GetQualifiedTableName()) ?? false)) {
+            if (table.GetDataValidation() is DataValidation.KeyOnly or DataValidation.RecordComparison) {
+                if (compareRows.Any(exRec => exRec.GetQualifiedName()?.EqualsSimple(table.GetSourceName()) ?? false)) {
                     table.SetDataValidation(DataValidation.None);
                 }
             }

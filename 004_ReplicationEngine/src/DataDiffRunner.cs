@@ -33,7 +33,7 @@ public static class DataDiffRunner
         {
             if (readers[i].Read())
             {
-                object[] row = mode == DiffMode.Deleted ? readers[i].GetBuffer().OldValues : readers[i].GetBuffer().NewValues;
+                object[] row = mode == DiffMode.Deleted ? readers[i].GetBuffer().OtherValues : readers[i].GetBuffer().CurrentValues;
                 queue.Enqueue(i, row);
             }
         }
@@ -58,7 +58,7 @@ public static class DataDiffRunner
 
             if (readers[index].Read())
             {
-                object[] next = mode == DiffMode.Deleted ? readers[index].GetBuffer().OldValues : readers[index].GetBuffer().NewValues;
+                object[] next = mode == DiffMode.Deleted ? readers[index].GetBuffer().OtherValues : readers[index].GetBuffer().CurrentValues;
                 queue.Enqueue(index, next);
             }
         }

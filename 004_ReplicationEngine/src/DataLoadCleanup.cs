@@ -12,11 +12,11 @@ internal static class DataLoadCleanup
 {
 	internal static async Task<ResultTuple> CleanupDataLoadAsync(ExportOptions options)
 	{
-		var lrunTasks = await options.Source.PendingRunTask(WorkItemType.LoadTableData);
+		var lrunTasks = await options.Source.ListWorkItemsAsync(WorkItemType.LoadTableData);
 
 		// The tasks are materialized once, so the reported count and the loop see the same items.
 		var lruns = lrunTasks.ToArray();
-		options.Source.FailedPropertiesFound(lruns.Length);
+		options.Source.IncreaseMaximum(lruns.Length);
 		var index = -1;
 		foreach (var lrun in lruns)
 		{

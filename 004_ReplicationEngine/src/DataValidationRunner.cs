@@ -29,7 +29,7 @@ internal static class DataValidationRunner
   {
     // The total is set from every input table, before filtering, at two per table: 5 tables give
     // 10 operations.
-    options.Source.SetOperationsTotal(orderedRecords.Length * 2);
+    options.Source.SetTotalCount(orderedRecords.Length * 2);
     await options.Source.OnUpdateProgressAsync();
 
     Meta.Interfaces.IDatabase[] databases = project.GetDatabases();
@@ -41,7 +41,7 @@ internal static class DataValidationRunner
     ReplicationTable[] validOrderedRecords = orderedRecords
       .Where(
         record =>
-          record.GetDataValidation() != DataValidation.Disabled
+          record.GetDataValidation() != DataValidation.None
           && record.GetTargetName().HasContent())
       .OrderByDescending(record => record.GetTableSettings().Bytes)
       .ThenByDescending(record => record.GetTableSettings().Records)
@@ -213,7 +213,7 @@ internal static class DataValidationRunner
     WorkItemState workItem = new WorkItemState();
     workItem.SetWorkItemType(WorkItemType.DataValidationFetch);
     // The table id ties each fetch item back to its ReplicationTable.
-    workItem.SetSourceSlice(record.GetTableId());
+    workItem.SetSourceSlice(record.GetRunId());
     workItem.DataValidation = dataValidation;
     options.OnExportItem(workItem);
   }

@@ -19,13 +19,13 @@ public static class DatabaseImporter
 		GoogleCloudStorage.Cleanup();
 		await IDataImporter.SetupAll(db, diffs.CancellationToken);
 		await db.ConversionStart((from a in tables
-			where a != null && !a.GetTableName().IsNullOrEmpty()
+			where a != null && !a.GetTargetName().IsNullOrEmpty()
 			select CreateTable(a)).ToArray());
 		return ResultTuple.Success;
 
 		Meta.Model.Table CreateTable(ReplicationTable table)
 		{
-			Meta.Model.Table result = db.NewTable(table.GetTableName());
+			Meta.Model.Table result = db.NewTable(table.GetTargetName());
 			result.Comment = table.GetExtraDdl();
 			result.AddColumn(table.GetComputedColumns());
 			return result;

@@ -25,13 +25,13 @@ public static class DatabaseReplicator
 		{
 			String summary = await DatabaseReplicator.CountRowsAsync (connection, request, options).ConfigureAwait (false);
 
-			await sink.WriteAsync (new TableReference3 (request.GetSourceTable (), summary, null)).ConfigureAwait (false);
+			await sink.WriteTableReferenceAsync (new TableReference3 (request.GetSourceTable (), summary, null)).ConfigureAwait (false);
 		}
 		else
 		{
 			String script = await DatabaseReplicator.BuildCopyScriptAsync (connection, request, options, sink).ConfigureAwait (false);
 
-			await sink.WriteAsync (new TableReference3 (request.GetSourceTable (), script, null)).ConfigureAwait (false);
+			await sink.WriteTableReferenceAsync (new TableReference3 (request.GetSourceTable (), script, null)).ConfigureAwait (false);
 		}
 
 		return ResultTuple.Success;

@@ -49,7 +49,7 @@ internal sealed class DateRangeSyncer
         var sourceValue = sourceDb.Engine.SqlValue(new SimpleDataType(new ColumnDataType(sourceDb.Engine.Type, mapping.SourceType()), default(ColumnType)), false, maxValue);
         var sourceAssignment = sourceColumn + ResourceStrings.GetString(-1948798415) + sourceValue;
 
-        await writer.__nd2eb6c4f64adff24d91a19a9(new TableReference3(mapping.SourceTable(), sourceAssignment, targetAssignment)).ConfigureAwait(false);
+        await writer.WriteTableReferenceAsync(new TableReference3(mapping.SourceTable(), sourceAssignment, targetAssignment)).ConfigureAwait(false);
 
         return ResultTuple.Success;
     }

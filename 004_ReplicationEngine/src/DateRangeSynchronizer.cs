@@ -43,7 +43,7 @@ internal sealed class DateRangeSynchronizer
         string sourceValue = sourceDatabase.Engine.SqlValue(new SimpleDataType(new ColumnDataType(sourceDatabase.Engine.Type, mapping.SourceType()), default(ColumnType)), false, latestValue);
         string sourceCondition = sourceColumn + ResourceStrings.GetString(-1948798415) + sourceValue;
 
-        await writer.WriteFilterAsync(new TableReference3(mapping.SourceTable(), sourceCondition, targetCondition)).ConfigureAwait(false);
+        await writer.WriteTableReferenceAsync(new TableReference3(mapping.SourceTable(), sourceCondition, targetCondition)).ConfigureAwait(false);
 
         return ResultTuple.Success;
     }

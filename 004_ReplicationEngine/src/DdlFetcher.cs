@@ -16,6 +16,7 @@ using ReplicationEngine.WorkItems.Metadata;
 
 using Util;
 using static Util.Extensions.ReadOnlySpanExtensions;
+using Helper = Util.Helper;
 
 internal static class DdlFetcher
 {

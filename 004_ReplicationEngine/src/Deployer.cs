@@ -45,7 +45,7 @@ public static class TableLoader {
     // Blob values are diverted to an external file writer only when the target has a non-default
     // storage type, and that writer reports transferred bytes through the ChangeWriter.
     if (target.Info.StorageExternalConnInfo.StorageType != default) {
-      ExternalFileWriter writer = new(target.Info, request.TargetTable, options.AddTransferredBytesAsync);
+      ExternalFileWriter writer = new(target.Info, request.TargetTable, options.ReserveFileSequenceAsync);
       transformer.ExtractBlob = writer.WriteObject;
     }
 
@@ -61,7 +61,7 @@ public static class TableLoader {
     return (ResultTuple)await loader.Execute(transformer);
 
     // Progress reports are started and not awaited, so loading does not wait for them.
-    void ReportProgress(TransferStatistics statistics) => options.ReportProgressAsync(statistics).RunAndForget(false);
+    void ReportProgress(TransferStatistics statistics) => options.WriteStartingAsync(statistics).RunAndForget(false);
     void LogError(string message) => host.LogInfo(message, null);
     // SQL text is logged through LogRecordCount with a count of zero and the log's Slice.
     void LogSql(string sql) => host.LogRecordCount(sql, 0, log.Slice);
@@ -179,7 +179,7 @@ internal sealed class ValueRangeCheck {
     string sourceColumn = source.Expanded(mapping.TargetColumn);
     string sourceValue = source.Engine.SqlValue(new SimpleDataType(new ColumnDataType(source.Engine.Type, mapping.SourceType), default(ColumnType)), false, maxValue);
     string sourceCondition = sourceColumn + ResourceStrings.GetString(-1948798415) + sourceValue;
-    await options.WriteRangeAsync(new TableReference3(mapping.SourceTable, sourceCondition, targetCondition)).ConfigureAwait(false);
+    await options.WriteTableReferenceAsync(new TableReference3(mapping.SourceTable, sourceCondition, targetCondition)).ConfigureAwait(false);
     return ResultTuple.Success;
   }
 }

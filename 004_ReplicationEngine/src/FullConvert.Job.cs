@@ -23,7 +23,7 @@ internal static class MappingRunner
     {
         // The count is links.Length, one item per table. An empty array sets zero and still awaits
         // the drain and returns success.
-        context.Source.SetItemCount(links.Length);
+        context.Source.SetTotalCount(links.Length);
         foreach (var link in links)
         {
             QueueCompareItem(link);
@@ -51,7 +51,7 @@ internal static class MappingRunner
             // The item's type, the table's slice index and the mapping are all set before the
             // callback receives the state.
             state.SetWorkItemType(WorkItemType.CompareByRowVersion);
-            state.SetSourceSlice(link.GetSliceIndex());
+            state.SetSourceSlice(link.GetRunId());
             state.Extras = mapping;
             onExportItem(state);
         }

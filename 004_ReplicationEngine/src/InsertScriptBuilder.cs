@@ -19,6 +19,7 @@ using Meta.Interfaces;
 using Microsoft.SqlServer.Types;
 using Util;
 using Util.Extensions;
+using Helper = Util.Helper;
 
 public static class InsertScriptBuilder
 {

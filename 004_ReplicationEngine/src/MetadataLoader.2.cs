@@ -36,11 +36,11 @@ public sealed partial class MetadataLoader
         foreach (ReplicationTable table in (this.GetDatabase().OnlyWarmTables ? this.GetTables().Where(DelegateCache.Instance.IsNotDelta) : this.GetTables().Where(DelegateCache.Instance.NeedsPartialCopy)))
         {
             IDatabase database = this.GetDatabaseForTable(table);
-            if (table.GetTemperature() == StorageTemperature.Cool)
+            if (table.GetStorageTemperature() == StorageTemperature.Cool)
             {
                 table.SourceWhereResolved = table.EffectiveSourceWhere;
             }
-            table.SetTemperature(StorageTemperature.Cold);
+            table.SetStorageTemperature(StorageTemperature.Cold);
             // The cut-off column is expanded by the table's own database, so the condition uses
             // that engine's naming.
             string cutOffColumn = (table.CutOffColumnName.HasContent() ? database.Expanded(table.CutOffColumnName) : null);
@@ -137,7 +137,7 @@ public sealed partial class MetadataLoader
                     // skipped.
                     if (computedColumns.Any((Meta.Model.TableColumn a) => a?.DataType?.ColumnType == null || a.DataType.ColumnType.GetValueOrDefault() == ColumnType.None))
                     {
-                        this.Loader.LogFailure(table.GetId(), $"Table '{table.GetQualifiedName()}' has unknown column types, skipping table.", null);
+                        this.Loader.LogFailure(table.GetRunId(), $"Table '{table.GetSourceName()}' has unknown column types, skipping table.", null);
                         continue;
                     }
                     // The mode is chosen by the main database from the column types. Normalization
@@ -169,7 +169,7 @@ public sealed partial class MetadataLoader
                 }
                 catch (Exception value)
                 {
-                    this.Loader.LogFailure(table.GetId(), value.Message + "\r\nSkipping table", null);
+                    this.Loader.LogFailure(table.GetRunId(), value.Message + "\r\nSkipping table", null);
                 }
             }
         }
@@ -249,7 +249,7 @@ public sealed partial class MetadataLoader
             }
             ReplicationTable[] tables = this.Tables
                 .Where((ReplicationTable a) => a.HasSelfReferencingKeys() && a.GetLoadMode() != LoadMode.IGNORE && a.GetKeyColumnNames().Length != 0)
-                .OrderBy((ReplicationTable a) => a.GetQualifiedName())
+                .OrderBy((ReplicationTable a) => a.GetSourceName())
                 .ToArray();
             if (tables.Length == 0)
             {
@@ -270,9 +270,9 @@ public sealed partial class MetadataLoader
             }
             // The comparison, the Copying progress report and the data compare run in this order,
             // all while the relaxed nullability is in place.
-            await ReplicationJobs.RunComparisonAsync(this.Loader.metaContext, tables, this.Loader.GetActionContext(), false, defaultComparisonOptions);
-            await this.Loader.messageDispatcher.ReportAsync(new ProgressReport(ProgressStage.Copying, ResultTuple.Success, TimeSpan.Zero));
-            await this.Loader.CompareDataAsync(tables, defaultComparisonOptions);
+            await ReplicationJobs.RunComparisonAsync(this.Loader.metaContext, tables, this.Loader.GetActionContext(), false, this.Loader.defaultComparisonOptions);
+            await this.Loader.messageDispatcher.NotifyStageAfterAsync(new ProgressReport(ProgressStage.Copying, ResultTuple.Success, TimeSpan.Zero));
+            await this.Loader.CompareDataAsync(tables, this.Loader.defaultComparisonOptions);
             foreach (ReplicationTable table in tables)
             {
                 QualifiedNameMatcher matcher = new QualifiedNameMatcher();
@@ -294,7 +294,7 @@ public sealed partial class MetadataLoader
             wc.ColumnNames = columnNames;
             wc.Mode = loadMode;
             wc.Database = this.Loader.GetDatabaseForTable(wc.Table);
-            wc.TableModel = wc.Database.FindTable(wc.Table.GetQualifiedName());
+            wc.TableModel = wc.Database.FindTable(wc.Table.GetSourceName());
             // Partitioned means more than one partition. Slices exist only when partitioned
             // loading is enabled and the table's partitioning descriptor has a non-default type.
             wc.IsPartitioned = wc.Table.GetPartitionCount() > 1;

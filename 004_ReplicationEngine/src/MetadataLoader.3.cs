@@ -24,6 +24,7 @@ using ReplicationEngine.WorkItems;
 using Util;
 using Util.Extensions;
 using Util.Options.Model;
+using Helper = Util.Helper;
 
 public sealed partial class MetadataLoader {
 	/// <summary>
@@ -37,21 +38,21 @@ public sealed partial class MetadataLoader {
 		}
 
 		var indices = new List<(ReplicationTable table, IndexDefinition index)>();
-		foreach (var table in GetTables().Where(IsCreatedLoadedTable)) {
+		foreach (var table in GetTables().Where(DelegateCache.Instance.IsCreatedLoadedTable)) {
 			var engineType = GetEngine().Type;
 			// Netezza, Snowflake and Vertica targets drop primary and unique indexes; the
 			// per-engine filters below then apply to SQL Server and Synapse.
 			bool skipPrimaryAndUnique = engineType == EngineType.Netezza || engineType == EngineType.Snowflake;
 
 			var tableIndices = skipPrimaryAndUnique || GetEngine().Type.IsVerticaEngine()
-								   ? table.GetIndexes().Where(IsNotPrimaryUniqueIndex).Select(index => (table, index))
+								   ? table.GetIndexes().Where(DelegateCache.Instance.IsNotPrimaryUniqueIndex).Select(index => (table, index))
 								   : table.GetIndexes().Select(index => (table, index));
 
 			if (GetEngineType() == EngineType.MsSql) {
-				tableIndices = tableIndices.Where(IsSupportedIndexItem);
+				tableIndices = tableIndices.Where(DelegateCache.Instance.IsSupportedIndexItem);
 			}
 			else if (GetEngineType() == EngineType.Synapse) {
-				tableIndices = tableIndices.Where(IsNotClusteredItem);
+				tableIndices = tableIndices.Where(DelegateCache.Instance.IsNotClusteredItem);
 			}
 
 			indices.AddRange(tableIndices);
@@ -63,7 +64,7 @@ public sealed partial class MetadataLoader {
 		// When true, the first non-primary index in the loop waits for all queued work, so the
 		// indexes queued before it are finished first.
 		bool primaryKeysAreFinal = targetEngineType == EngineType.Access || targetEngineType == EngineType.Oracle ||
-			indices.Any(IsSubTypeFourItem);
+			indices.Any(DelegateCache.Instance.IsSubTypeFourItem);
 
 		// The sort is by index type descending, then subtype, then target name, and it fixes the
 		// queue order that primaryKeysAreFinal depends on.
@@ -89,7 +90,7 @@ public sealed partial class MetadataLoader {
 					  .Any(column => column is null)) {
 				string columnList = locInd.CustomizedColumns == null ? null : Helper.CommaSeparatedArray(locInd.CustomizedColumns);
 				Helper.DebugLog(ResourceStrings.GetString(-1948798262),
-								$"{ResourceStrings.GetString(-1948798210)}{locInd.Name}{ResourceStrings.GetString(-1948795075)}{locTab.GetName()}{ResourceStrings.GetString(-1948798235)}{columnList}{ResourceStrings.GetString(-1948798274)}",
+								$"{ResourceStrings.GetString(-1948798210)}{locInd.Name}{ResourceStrings.GetString(-1948795075)}{locTab.GetSourceName()}{ResourceStrings.GetString(-1948798235)}{columnList}{ResourceStrings.GetString(-1948798274)}",
 								null);
 				continue;
 			}
@@ -119,7 +120,7 @@ public sealed partial class MetadataLoader {
 			// last, empty-column pass and never reach the queue below.
 			if (GetEngineType() == EngineType.MsSql && !locInd.Type.IsPrimary()) {
 				var descriptor = new TableDescriptor();
-				descriptor.SetTableName(locTab.GetName());
+				descriptor.SetTableName(locTab.GetSourceName());
 				descriptor.Alias = createSql;
 				messageDispatcher.AddSpIndex(descriptor);
 
@@ -127,18 +128,18 @@ public sealed partial class MetadataLoader {
 			}
 
 			// Nothing usable was rendered, so no work item is made for this index.
-			if (indSqlCreates.Count == 0 || indSqlCreates.All(IsBlankNameText)) {
+			if (indSqlCreates.Count == 0 || indSqlCreates.All(DelegateCache.Instance.IsBlankNameText)) {
 				continue;
 			}
 
 			// The statement list goes into Columns and the index target name into Filter; the
 			// archival branch reads them back through the matching getters.
 			var indexDefinition = new IndexDefinition2();
-			indexDefinition.SetIndexName(locTab.GetName());
+			indexDefinition.SetIndexName(locTab.GetSourceName());
 			indexDefinition.SetTableName(locTab.GetTargetName());
 			indexDefinition.SetFilter(locInd.TargetName);
 			indexDefinition.SetColumns(indSqlCreates.ToArray());
-			indexDefinition.SetIncludedColumns(locInd.CustomizedTargetColumns.Select(GetIndexColumnNameText).ToArray());
+			indexDefinition.SetIncludedColumns(locInd.CustomizedTargetColumns.Select(DelegateCache.Instance.GetIndexColumnNameText).ToArray());
 			indexDefinition.SetIndexType(locInd.Type);
 
 			// Archival engines create the index at once and await it, bypassing the queue and the
@@ -158,7 +159,7 @@ public sealed partial class MetadataLoader {
 			var q = new WorkItemState();
 			q.SetWorkItemType(WorkItemType.CreateIndex);
 			q.Connection = GetPendingBatch();
-			q.SetSourceSlice(locTab.GetId());
+			q.SetSourceSlice(locTab.GetRunId());
 			q.SetIndexDefinition(indexDefinition);
 
 			// the primary keys are finished before the first other index is queued
@@ -188,7 +189,7 @@ public sealed partial class MetadataLoader {
 	/// </summary>
 	private async Task<ResultTuple> CreateTables() {
 		IEnumerable<ReplicationTable> tables = GetTablesForTemperature();
-		tables = tables.Where(HasCopyMode2);
+		tables = tables.Where(DelegateCache.Instance.HasCopyMode);
 		// Tables whose database is an export database that should export are left out.
 		tables = tables.Where(t => !(GetDatabaseForTable(t) is IExportDatabase exportDb && exportDb.ShouldExport));
 
@@ -257,7 +258,7 @@ public sealed partial class MetadataLoader {
 		((OptionValue<string>)replicationOptions.Options.ImagingFolderOption()).Value        = string.Empty;
 
 		// First pass: all tables are created in the temporary database.
-		await ProcessTablesAsync(tempDb, metaContext.GetAllTables().ToArray(), allTablesExportable, true);
+		await ProcessTablesAsync(tempDb, metaContext.GetTables().ToArray(), allTablesExportable, true);
 
 		foreach (var table in allTablesExportable) {
 			// First throws if a table or column has no captured plan entry, so the plans must
@@ -310,7 +311,7 @@ public sealed partial class MetadataLoader {
 		}
 
 		// Second pass: the same tables are built in the real target database.
-		await ProcessTablesAsync(GetDatabase(), metaContext.GetAllTables().ToArray(), allTablesExportable, true);
+		await ProcessTablesAsync(GetDatabase(), metaContext.GetTables().ToArray(), allTablesExportable, true);
 
 		foreach (var plan in tablePlans) {
 			RestoreName(plan);

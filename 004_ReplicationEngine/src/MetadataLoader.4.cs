@@ -194,25 +194,25 @@ public sealed partial class MetadataLoader
             // instead of leaving the run with nothing.
             if (Owner.GetTables().Length == 0)
             {
-                if (Owner.databaseOptions.HasExplicitTables())
+                if (Owner.databaseOptions.HasQualifiedNames)
                 {
                     // Explicit names that do not resolve are skipped; the list then holds every
                     // selected table, including ones selected before this call.
-                    foreach (var name in Owner.databaseOptions.GetExplicitTables())
+                    foreach (var name in Owner.databaseOptions.QualifiedNames)
                         Owner.metaContext.FindTable(name)?.SetIsSelected(true);
 
-                    Owner.SetTables(Owner.metaContext.GetAllTables().Where(table => table.GetIsSelected()).ToArray());
+                    Owner.SetTables(Owner.metaContext.GetTables().Where(table => table.IsSelected()).ToArray());
                 }
                 else
                 {
                     // Without explicit tables every table is taken and marked selected.
-                    Owner.SetTables(Owner.metaContext.GetAllTables().ToArray());
+                    Owner.SetTables(Owner.metaContext.GetTables().ToArray());
                     ReadOnlySpanExtensions.ForEach<ReplicationTable>(Owner.GetTables(), table => table.SetIsSelected(true));
                 }
             }
-            else if (!Owner.databaseOptions.HasExplicitTables() && Owner.databaseOptions.GetTableSelection() != TableSelection.Selected)
+            else if (!Owner.databaseOptions.HasQualifiedNames && Owner.databaseOptions.TableSelection != TableSelection.Selected)
             {
-                Owner.SetTables(Owner.metaContext.GetAllTables().ToArray());
+                Owner.SetTables(Owner.metaContext.GetTables().ToArray());
             }
         }
 
@@ -261,12 +261,12 @@ public sealed partial class MetadataLoader
 
         internal bool HasPendingInDatabase(ReplicationTable table)
         {
-            return table.GetIsSelected() && table.GetSourceName().DatabaseAlias == Database.Name.DatabaseAlias;
+            return table.IsSelected() && table.GetSourceName().DatabaseAlias == Database.Name.DatabaseAlias;
         }
 
         internal bool HasPendingInSameDatabase(ReplicationTable table)
         {
-            return table.GetIsSelected() && table.GetSourceName().DatabaseAlias == Database.Name.DatabaseAlias;
+            return table.IsSelected() && table.GetSourceName().DatabaseAlias == Database.Name.DatabaseAlias;
         }
     }
 
@@ -339,7 +339,7 @@ public sealed partial class MetadataLoader
                         {
                             // An empty type array is passed as the filter; the pending items then
                             // narrow the table list in ApplyPendingWorkItems.
-                            var awaiter = owner.messageDispatcher.GetPendingWorkItemsAsync(Array.Empty<WorkItemType>()).GetAwaiter();
+                            var awaiter = owner.messageDispatcher.ListWorkItemsAsync().GetAwaiter();
                             if (!awaiter.IsCompleted)
                             {
                                 State = 0;
@@ -387,7 +387,7 @@ public sealed partial class MetadataLoader
             FilterState = new RunIdAssigner();
             FilterState.Planner = Owner;
             if (IncludeAllTables)
-                IEnumerableExtensions.ForEach<ReplicationTable>(owner.metaContext.GetAllTables(), FilterState.AssignTable);
+                IEnumerableExtensions.ForEach<ReplicationTable>(owner.metaContext.GetTables(), FilterState.AssignTable);
 
             if (TableNames != null && TableNames.Length != 0)
             {
@@ -414,7 +414,7 @@ public sealed partial class MetadataLoader
                 owner.SetTables(Selection switch
                 {
                     TableSelection.None => Array.Empty<ReplicationTable>(),
-                    TableSelection.All => owner.metaContext.GetAllTables().ToArray(),
+                    TableSelection.All => owner.metaContext.GetTables().ToArray(),
                     TableSelection.Selected => owner.metaContext.GetSelectedTables().ToArray(),
                     TableSelection.Unselected => owner.metaContext.GetUnselectedTables().ToArray(),
                     _ => throw new SwitchExpressionException(Selection)
@@ -430,7 +430,7 @@ public sealed partial class MetadataLoader
         private void ApplyPendingWorkItems(MetadataLoader owner, IEnumerable<WorkItemState> workItems)
         {
             FilterState.WorkItems = workItems.ToArray();
-            owner.SetTables(owner.metaContext.GetAllTables().Where(FilterState.HasWorkItem).ToArray());
+            owner.SetTables(owner.metaContext.GetTables().Where(FilterState.HasWorkItem).ToArray());
         }
 
         /// <summary>
@@ -449,7 +449,7 @@ public sealed partial class MetadataLoader
             if (operation == ReplicationOperation.FetchDdl || operation == ReplicationOperation.MetadataFetch)
                 return false;
 
-            var awaiter = owner.messageDispatcher.RegisterTablesAsync(owner.GetTables()).GetAwaiter();
+            var awaiter = owner.messageDispatcher.OnRecordsChanged(owner.GetTables()).GetAwaiter();
             if (!awaiter.IsCompleted)
             {
                 State = 1;
@@ -872,7 +872,7 @@ public sealed partial class MetadataLoader
         /// </summary>
         internal bool IsChildTableItem(ReplicationTable table)
         {
-            return table.GetTableCreation() == TableCreation.Create && table.GetTargetName().HasParent();
+            return table.GetTableCreation() == TableCreation.Recreate && table.GetTargetName().HasParent();
         }
 
         internal string GetParentOfTableItem(ReplicationTable table)
@@ -896,7 +896,7 @@ public sealed partial class MetadataLoader
         /// </summary>
         internal bool HasCreatedFlagColumnsItem(ReplicationTable table)
         {
-            if (table.GetProgressCounters().GetCreationStatus() == TableCreationStatus.Created)
+            if (table.GetProgressCounters().GetStatus() == TableCreationStatus.Created)
                 return table.GetSelectedColumns().Any(HasDefinedColumn ??= new Func<ColumnDefinition, bool>(Instance.HasColumnFlagItem));
             return false;
         }
@@ -934,7 +934,7 @@ public sealed partial class MetadataLoader
         internal bool IsNotFailedDroppingItem(ReplicationTable table)
         {
             // Tables to be created qualify unless their creation status is FailedDropping.
-            return table.GetTableCreation() == TableCreation.Create && table.GetProgressCounters().GetCreationStatus() != TableCreationStatus.FailedDropping;
+            return table.GetTableCreation() == TableCreation.Recreate && table.GetProgressCounters().GetStatus() != TableCreationStatus.FailedDropping;
         }
 
         internal bool IsMultiRowTableItem(ReplicationTable table)

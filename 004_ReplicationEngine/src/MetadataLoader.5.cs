@@ -27,21 +27,21 @@ public sealed partial class MetadataLoader {
         // Holds Access file paths, so only one single-table request is queued per file. Non-Access
         // tables never enter this set.
         var tables = new HashSet<string>();
-        if (databaseOptions.GetWideInformationSchema()) {
+        if (databaseOptions.WideInformationSchema) {
             // Records source aliases that already have a batch, so each alias gets exactly one
             // batch however many tables share it.
             var aliases = new HashSet<string>();
             foreach (var table in GetTables()) {
                 var database = GetDatabaseForTable(table);
-                var sourceAlias = table.GetName().DatabaseAlias;
+                var sourceAlias = table.GetSourceName().DatabaseAlias;
                 switch (database.ApproximateTableSizesCapability) {
                     case ApproximateTableSizesMode.FetchSingle: {
                             // The check is short-circuited, so a non-Access table is never added
                             // to the set and is never skipped here.
-                            if (database.Engine.Type == EngineType.Access && !tables.Add(table.GetName().FilePath)) {
+                            if (database.Engine.Type == EngineType.Access && !tables.Add(table.GetSourceName().FilePath)) {
                                 continue;
                             }
-                            EnqueueSourceAndTargetWork(CreateApproximateSizesItem(sourceAlias, new[] { table.GetName() }));
+                            EnqueueSourceAndTargetWork(CreateApproximateSizesItem(sourceAlias, new[] { table.GetSourceName() }));
                             break;
                         }
                     case ApproximateTableSizesMode.IndividualBatches:
@@ -49,8 +49,8 @@ public sealed partial class MetadataLoader {
                             // Gathers every mapped table on the same alias. For example, tables
                             // A.x, A.y and B.z produce two requests: [A.x, A.y] when A.x is
                             // reached and [B.z] when B.z is reached.
-                            var tableNames = GetTables().Where(alias => alias.GetName().DatabaseAlias == sourceAlias)
-                                .Select(t => t.GetName()).ToArray();
+                            var tableNames = GetTables().Where(alias => alias.GetSourceName().DatabaseAlias == sourceAlias)
+                                .Select(t => t.GetSourceName()).ToArray();
                             EnqueueSourceAndTargetWork(CreateApproximateSizesItem(sourceAlias, tableNames));
                         }
                         break;
@@ -128,14 +128,14 @@ public sealed partial class MetadataLoader {
         internal bool NeedsColumnFetch(ReplicationTable table) {
             // Returns true both when the database cannot find the table (null) and when its
             // columns have not been fetched yet.
-            return Owner.GetDatabaseForTable(table).FindTable(table.GetName())?.ColumnsFetched != true;
+            return Owner.GetDatabaseForTable(table).FindTable(table.GetSourceName())?.ColumnsFetched != true;
         }
 
         internal bool NeedsSchemaFetch() {
             // Returns false when GetMailerNotify and GetMailerCertCheck are both true. It also
             // returns false for a FetchDdl operation when no target engine is configured.
             return (!Owner.replicationOptions.GetMailerNotify() || !Owner.replicationOptions.GetMailerCertCheck())
-                && (Owner.GetOperation() != ReplicationOperation.FetchDdl || Owner.databaseOptions.HasTargetEngine());
+                && (Owner.GetOperation() != ReplicationOperation.FetchDdl || Owner.databaseOptions.HasTargetEngine);
         }
 
         internal void AddDefaultStages() {
@@ -188,14 +188,14 @@ public sealed partial class MetadataLoader {
                         table.CutOffColumnName.HasContent())) {
                     if (!Owner.GetDatabase().OnlyWarmTables) {
                         if (Owner.GetTables().Any(table => table.GetDataCopying()
-                                is DataCopying.Full or
+                                is DataCopying.Everything or
                                 DataCopying.ColdHot
                                 or DataCopying.FullHot)) {
                             AddCutOffStages(ProgressStage.CutOffHot);
                         }
                     }
                     if (Owner.GetDatabase().OnlyWarmTables || Owner.GetTables().Any(table =>
-                            table.GetDataCopying() == DataCopying.Full ||
+                            table.GetDataCopying() == DataCopying.Everything ||
                             table.GetDataCopying() == DataCopying.ColdWarm
                             || table.GetDataCopying() == DataCopying.FullWarm)) {
                         AddCutOffStages(ProgressStage.CutOffWarm);
@@ -247,7 +247,7 @@ public sealed partial class MetadataLoader {
                 // other target gets LoadData.
                 Stages.Add(Owner.GetEngine().IsDataWarehouse && !Owner.CanUseSingleInserts()
                     ? ProgressStage.TransferData
-                    : ProgressStage.LoadData);
+                    : ProgressStage.Copying);
             }
         }
 

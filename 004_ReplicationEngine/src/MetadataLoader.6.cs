@@ -37,8 +37,8 @@ public sealed partial class MetadataLoader {
         context.CreatedTables = new List<(ReplicationTable, int)>();
         if (context.ShouldCreateTables)
         {
-            ReplicationTable[] singleTables = GetTables().Where(IsNotFailedDroppingItem).ToArray();
-            ReplicationTable[] partitionedTables = GetTables().Where(IsMultiRowTableItem).ToArray();
+            ReplicationTable[] singleTables = GetTables().Where(DelegateCache.Instance.IsNotFailedDroppingItem).ToArray();
+            ReplicationTable[] partitionedTables = GetTables().Where(DelegateCache.Instance.IsMultiRowTableItem).ToArray();
             // One step per unpartitioned table plus one per partition; for example, 3 single
             // tables and one table with 4 partitions give 7 expected steps.
             int total = singleTables.Length + partitionedTables.Sum(a => a.GetPartitionCount());
@@ -47,13 +47,13 @@ public sealed partial class MetadataLoader {
             {
                 // Partition 0 marks an unpartitioned table, while partitioned tables use
                 // partitions 1 through the count.
-                await context.CreateTableAsync(table, 0);
+                await context.RegisterTableAsync(table, 0);
             }
             foreach (ReplicationTable table in partitionedTables)
             {
                 for (int partition = 1; partition <= table.GetPartitionCount(); partition++)
                 {
-                    await context.CreateTableAsync(table, partition);
+                    await context.RegisterTableAsync(table, partition);
                 }
             }
             // All create requests must complete before the table names are requested back.
@@ -102,7 +102,7 @@ public sealed partial class MetadataLoader {
                 WorkItemState workItem = new WorkItemState();
                 workItem.SetWorkItemType(WorkItemType.DeltaCopyPreparation);
                 workItem.Connection = GetPendingBatch();
-                workItem.SetSourceSlice(table.GetSliceIndex());
+                workItem.SetSourceSlice(table.GetRunId());
                 workItem.SetDeltaCopyContext(request2);
                 WorkItemState workItem2 = workItem;
                 list.Add(table);
@@ -110,7 +110,7 @@ public sealed partial class MetadataLoader {
             }
             else
             {
-                LogInfo(table.GetSliceIndex(), $"{ResourceStrings.GetString(-1948797986)}{table.GetSourceName()}{ResourceStrings.GetString(-1948797956)}");
+                LogInfo(table.GetRunId(), $"{ResourceStrings.GetString(-1948797986)}{table.GetSourceName()}{ResourceStrings.GetString(-1948797956)}");
             }
         }
         // Tables that qualified but had unusable keys are in neither otherTables nor list, so they
@@ -128,7 +128,7 @@ public sealed partial class MetadataLoader {
             // The completion source is created before dispatching, and the method waits on it
             // after clearing the queue. It returns only once something completes flushCompletion.
             flushCompletion = new TaskCompletionSource();
-            await dispatcher.Dispatch(connectivityQueue.ToArray());
+            await dispatcher.ConnectivityOpened.Invoke(connectivityQueue.ToArray());
             connectivityQueue.Clear();
             await flushCompletion.Task;
         }
@@ -152,7 +152,7 @@ public sealed partial class MetadataLoader {
                 await IDataImporter.CleanupAll(null);
                 break;
         }
-        await messageDispatcher.SendAsync(new ProgressStageHolder(GetCurrentStage()));
+        await messageDispatcher.NotifyStageBeforeAsync(new ProgressStageHolder(GetCurrentStage()));
     }
 
     private async Task<ResultTuple> ReadTargetMetadataAsync()
@@ -184,7 +184,7 @@ public sealed partial class MetadataLoader {
         batch.Tables = GetTablesForTemperature()
             .Where(batch.IsEligibleForLoad)
             .OrderByDescending(a => a.GetTableSettings().Bytes)
-            .ThenByDescending(GetRecordCount)
+            .ThenByDescending(DelegateCache.Instance.GetRowCountItem)
             .ToArray();
         // Progress is counted in columns, summed over all selected tables.
         batch.Progress = batch.Tables.Sum(GetColumnCount);

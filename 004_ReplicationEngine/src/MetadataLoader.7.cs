@@ -24,6 +24,7 @@ using System.Threading.Tasks;
 using Util;
 using Util.Extensions;
 using Util.Helpers;
+using Helper = Util.Helper;
 
 public sealed partial class MetadataLoader
 {
@@ -58,7 +59,7 @@ public sealed partial class MetadataLoader
                     var workItem = new WorkItemState();
                     workItem.SetWorkItemType(WorkItemType.DropMySqlTempIndex);
                     workItem.Connection = GetPendingBatch();
-                    workItem.SetSourceSlice(table.GetIdRunTable());
+                    workItem.SetSourceSlice(table.GetRunId());
                     workItem.SetTempIndexDefinition(mapping);
                     EnqueueSourceAndTargetWork(workItem);
                     count++;
@@ -96,7 +97,7 @@ public sealed partial class MetadataLoader
             // target, and no work item is queued for it.
             if (columnName == null)
             {
-                LogInfo(table.GetIdRunTable(), $"{ResourceStrings.GetString(-1948798203)}{table.GetTargetName()}{ResourceStrings.GetString(-1948798397)}");
+                LogInfo(table.GetRunId(), $"{ResourceStrings.GetString(-1948798203)}{table.GetTargetName()}{ResourceStrings.GetString(-1948798397)}");
             }
             else
             {
@@ -104,7 +105,7 @@ public sealed partial class MetadataLoader
                 var workItem = new WorkItemState();
                 workItem.SetWorkItemType(WorkItemType.ResetIdentityCounters);
                 workItem.Connection = GetPendingBatch();
-                workItem.SetSourceSlice(table.GetIdRunTable());
+                workItem.SetSourceSlice(table.GetRunId());
                 workItem.SetIdentityCounterReset(mapping);
                 EnqueueSourceAndTargetWork(workItem);
             }
@@ -341,7 +342,7 @@ public sealed partial class MetadataLoader
             // is partitioned or has slices, and 0 otherwise.
             var statistics = new TransferStatistics
             {
-                IdRunTable = Table.GetIdRunTable(),
+                IdRunTable = Table.GetRunId(),
                 IdJobGroup = Random.Shared.Next(),
                 Partition = IsPartitioned | HasSlices ? slice : 0,
                 BytesPerRecord = Table.GetTableSettings().BytesPerRecord,
@@ -420,17 +421,19 @@ public sealed partial class MetadataLoader
                     verified = importer.CanIngestPerSlice(Context.Loader.GetDatabase()) && Table.IsExternal();
                 }
 
-                var request = new LoadRequest2();
-                request.SourceName = Table.GetSourceName();
-                request.TargetName = Table.GetTargetName();
-                request.Notes = args.Name;
-                request.ColumnMappings = new LoaderColumnMappingSet(SourceColumns, TargetColumns);
-                request.ColumnNames = ColumnNames;
+                var request = new LoadRequest2
+                {
+                    SourceName = Table.GetSourceName(),
+                    TargetName = Table.GetTargetName(),
+                    Notes = args.Name,
+                    ColumnMappings = new LoaderColumnMappingSet(SourceColumns, TargetColumns),
+                    ColumnNames = ColumnNames,
+                    Options = args.Owner,
+                    IsIncremental = Context.Loader.databaseOptions.IsIncremental,
+                    WriterInfo = Context.Loader.BuildWriterInfo(Table),
+                    Connection = connection,
+                };
                 request.SetPartitionIds(Context.Loader.GetCompareColumnIndexes(Table));
-                request.Options = args.Owner;
-                request.IsIncremental = Context.Loader.databaseOptions.IsDryRun();
-                request.WriterInfo = Context.Loader.BuildWriterInfo(Table);
-                request.Connection = connection;
                 request.SetEngineType(Context.Loader.GetEngineType());
                 request.SetLastRunTime(Context.Loader.GetStartTime());
                 request.SetStorageTemperature(Context.Loader.GetTemperature());
@@ -494,16 +497,16 @@ public sealed partial class MetadataLoader
                 TempTableName = args.Name,
                 LoadBehavior = Mode,
                 ColumnMappings = new LoaderColumnMappingSet(SourceColumns, TargetColumns),
-                KeyColumns = ColumnNames
+                KeyColumns = ColumnNames,
+                Log = statistics,
+                IsDryRun = Context.Loader.databaseOptions.IsIncremental,
+                // The staging and error table fields are filled from the database's before-load
+                // and after-load SQL for the target and its computed columns.
+                StagingName = Context.Loader.GetDatabase().SqlToRunBeforeLoad(Table.GetTargetName(), Table.GetComputedColumns()),
+                ErrorTableName = Context.Loader.GetDatabase().SqlToRunAfterLoad(Table.GetTargetName(), Table.GetComputedColumns()),
+                WriterInfo = Context.Loader.BuildWriterInfo(Table),
             };
             request.SetIndexes(Context.Loader.GetCompareColumnIndexes(Table));
-            request.Log = statistics;
-            request.IsDryRun = Context.Loader.databaseOptions.IsDryRun();
-            // The staging and error table fields are filled from the database's before-load and
-            // after-load SQL for the target and its computed columns.
-            request.StagingName = Context.Loader.GetDatabase().SqlToRunBeforeLoad(Table.GetTargetName(), Table.GetComputedColumns());
-            request.ErrorTableName = Context.Loader.GetDatabase().SqlToRunAfterLoad(Table.GetTargetName(), Table.GetComputedColumns());
-            request.WriterInfo = Context.Loader.BuildWriterInfo(Table);
             request.SetCreatedAt(Context.Loader.GetStartTime());
 
             var workItem = new WorkItemState();

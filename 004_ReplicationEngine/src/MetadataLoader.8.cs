@@ -86,24 +86,26 @@ public sealed partial class MetadataLoader
 						var sliceStatistics = ObjectExtensions.Clone(statistics);
 						sliceStatistics.Slice = slice;
 
-						var request = new TableLoadRequest();
-						request.SourceName = group.Table.GetSourceName();
-						request.TargetName = group.Table.GetTargetName();
-						request.CustomComparisonKey = Owner.metaContext.GetComparisonKey();
-						request.SetFilterType(ReplicationRunner.CommandFilterType.All);
-						request.ColumnMappings = columnMapping;
-						request.ComparisonOptions = Options;
-						request.SelectedColumns = columnNames;
-						request.ExcludedColumns = columnNames.Select(columnMapping.GetTargetNameOf).ToArray();
-						request.KeyColumns = targetTable.Indexes.Where(index => index.IsUnique).Select(index => index.Name).ToArray();
-						request.SetLoadMode(loadMode);
-						request.SetSkipIdentical(Owner.replicationOptions.SkipIdenticalRows());
-						request.SetTruncateFirst(Owner.databaseOptions.TruncateBeforeLoad());
-						request.Statistics = sliceStatistics;
-						// In simulation both where clauses stay null, so no before-load or
-						// after-load SQL is attached.
-						request.SourceWhereClause = Owner.replicationOptions.IsSimulation() ? null : Owner.GetDatabase().SqlToRunBeforeLoad(group.Table.GetTargetName(), group.Table.GetComputedColumns());
-						request.TargetWhereClause = Owner.replicationOptions.IsSimulation() ? null : Owner.GetDatabase().SqlToRunAfterLoad(group.Table.GetTargetName(), group.Table.GetComputedColumns());
+						var request = new TableLoadRequest
+						{
+							SourceName = group.Table.GetSourceName(),
+							TargetName = group.Table.GetTargetName(),
+							CustomComparisonKey = Owner.metaContext.GetComparisonKey(),
+							FilterType = ReplicationRunner.CommandFilterType.All,
+							ColumnMappings = columnMapping,
+							ComparisonOptions = Options,
+							SelectedColumns = columnNames,
+							ExcludedColumns = columnNames.Select(columnMapping.GetTargetNameOf).ToArray(),
+							KeyColumns = targetTable.Indexes.Where(index => index.IsUnique).Select(index => index.Name).ToArray(),
+							LoadMode = loadMode,
+							SkipIdentical = Owner.replicationOptions.SkipIdenticalRows(),
+							TruncateFirst = Owner.databaseOptions.TruncateBeforeLoad,
+							Statistics = sliceStatistics,
+							// In simulation both where clauses stay null, so no before-load or
+							// after-load SQL is attached.
+							SourceWhereClause = Owner.replicationOptions.IsSimulation() ? null : Owner.GetDatabase().SqlToRunBeforeLoad(group.Table.GetTargetName(), group.Table.GetComputedColumns()),
+							TargetWhereClause = Owner.replicationOptions.IsSimulation() ? null : Owner.GetDatabase().SqlToRunAfterLoad(group.Table.GetTargetName(), group.Table.GetComputedColumns()),
+						};
 
 						var workItem = new WorkItemState();
 						workItem.SetWorkItemType(WorkItemType.SynchronizeData);
@@ -168,7 +170,7 @@ public sealed partial class MetadataLoader
 			var record = new ExtendedStringRecord();
 			record.SetSequenceNumber(GetWorkerId());
 			record.Name = result.ErrorMessage;
-			messageDispatcher.Send(record);
+			messageDispatcher.ForwardVyEvent(record);
 		}
 
 		// With ignoreFailure set, the failure is still reported above, but the caller always
@@ -226,18 +228,18 @@ public sealed partial class MetadataLoader
 			// is only logged at info level and no work is queued.
 			if (columnName == null)
 			{
-				LogInfo(table.GetId(), $"{ResourceStrings.GetString(-1948798281)}{table.GetTargetName()}{ResourceStrings.GetString(-1948798397)}");
+				LogInfo(table.GetRunId(), $"{ResourceStrings.GetString(-1948798281)}{table.GetTargetName()}{ResourceStrings.GetString(-1948798397)}");
 			}
 			else
 			{
 				var workItem = new WorkItemState();
 				workItem.SetWorkItemType(WorkItemType.CreateSequence);
 				workItem.Connection = GetPendingBatch();
-				workItem.SetSourceSlice(table.GetId());
+				workItem.SetSourceSlice(table.GetRunId());
 
 				// The sequence reference carries the source name, the target name and the column
 				// name for the worker that creates it.
-				var sequence = new ObjectReference { EngineType = GetEngine().Type };
+				var sequence = new ObjectReference { Engine = GetEngine().Type };
 				sequence.SetSecondaryName(table.GetSourceName());
 				sequence.SetPrimaryName(table.GetTargetName());
 				sequence.SetDescription(columnName);
@@ -282,7 +284,7 @@ public sealed partial class MetadataLoader
 			if (existing.Table != null && matcher.IndexOrdinal < 2)
 			{
 				matcher.Table.GetProgressCounters().SetStatus(TableCreationStatus.Created);
-				Owner.LogInfo(matcher.Table.GetId(), $"{ResourceStrings.GetString(-1948796882)}{matcher.Table.GetTargetName()}{ResourceStrings.GetString(-1948796454)}{existing.Table.GetSourceName()}{ResourceStrings.GetString(-1948809089)}");
+				Owner.LogInfo(matcher.Table.GetRunId(), $"{ResourceStrings.GetString(-1948796882)}{matcher.Table.GetTargetName()}{ResourceStrings.GetString(-1948796454)}{existing.Table.GetSourceName()}{ResourceStrings.GetString(-1948809089)}");
 				return false;
 			}
 
@@ -331,7 +333,7 @@ public sealed partial class MetadataLoader
 
 			if (problem.HasContent())
 			{
-				Owner.LogFailure(matcher.Table.GetId(), $"{ResourceStrings.GetString(-1948796640)}{matcher.Table.GetSourceName()}{ResourceStrings.GetString(-1948795189)}{problem}{ResourceStrings.GetString(-1948809089)}", null);
+				Owner.LogFailure(matcher.Table.GetRunId(), $"{ResourceStrings.GetString(-1948796640)}{matcher.Table.GetSourceName()}{ResourceStrings.GetString(-1948795189)}{problem}{ResourceStrings.GetString(-1948809089)}", null);
 				return false;
 			}
 
@@ -375,7 +377,7 @@ public sealed partial class MetadataLoader
 			var workItem = new WorkItemState();
 			workItem.SetWorkItemType(WorkItemType.CreateTable);
 			workItem.Connection = Owner.GetPendingBatch();
-			workItem.SetSourceSlice(pair.Owner.GetId());
+			workItem.SetSourceSlice(pair.Owner.GetRunId());
 			workItem.SetTableDefinition(BuildCreateTableCommand(ref pair));
 
 			Owner.EnqueueSourceAndTargetWork(workItem);
@@ -434,7 +436,7 @@ public sealed partial class MetadataLoader
 			// relation condition is null.
 			var tableComment = pair.Owner.GetExtraDdl().HasContent() ? Owner.GetDatabase().TableCommentSql(pair.Name, pair.Owner.GetExtraDdl()) : null;
 
-			var sqlDefinition = new DiffTableDefinition();
+			var sqlDefinition = new DiffTableDefinition { ColumnTuples = pair.Owner.InfoRows.ToArray() };
 			sqlDefinition.SetCreateType(CreateTableType.Sql);
 			sqlDefinition.SetSourceName(pair.Owner.GetSourceName());
 			sqlDefinition.SetTargetName(pair.Name);
@@ -442,7 +444,6 @@ public sealed partial class MetadataLoader
 			sqlDefinition.SetTargetSchema(pair.Owner.GetTargetSchema());
 			sqlDefinition.SetSourceAlias(pair.Owner.GetSourceAlias());
 			sqlDefinition.SetTargetAlias(pair.Owner.GeneratedDdl);
-			sqlDefinition.ColumnTuples = pair.Owner.InfoRows.ToArray();
 
 			var relation = new RelationSpec();
 			relation.SetSourceName(pair.Owner.GetSourceName());
@@ -512,7 +513,7 @@ public sealed partial class MetadataLoader
 					// used: simulation, no table-creation support, an archival engine, creation
 					// turned off, or a target that already exists.
 					state.SetStatus(Owner.replicationOptions.IsSimulation() || !Owner.GetDatabase().SupportsTableCreation || Owner.GetEngine().IsArchival() || !ShouldCreateTables || existingTable is not null
-						? TableCreationStatus.UseExisting
+						? TableCreationStatus.UsedExisting
 						: TableCreationStatus.Create);
 				}
 

@@ -42,7 +42,7 @@ public sealed partial class MetadataLoader
         {
             // Only the first tuple element takes part in the match; the other five fields are
             // ignored.
-            return entry.Item1.eev() == table.eev();
+            return entry.Item1.GetSourceName() == table.GetSourceName();
         }
     }
 
@@ -54,7 +54,7 @@ public sealed partial class MetadataLoader
         {
             // Uses EqualsSimple against the work item's qualified name rather than the == operator
             // used by the other filters.
-            return table.eev().EqualsSimple(sourceTable.GetQualifiedName());
+            return table.GetSourceName().EqualsSimple(sourceTable.GetQualifiedName());
         }
     }
 
@@ -76,7 +76,7 @@ public sealed partial class MetadataLoader
         {
             // The referenced table names carry a database alias while the constraint's foreign
             // table name does not, so the alias is stripped before comparing.
-            return table.eev().WithoutDatabaseAlias() == constraint.ForeignTableName;
+            return table.GetSourceName().WithoutDatabaseAlias() == constraint.ForeignTableName;
         }
     }
 
@@ -97,7 +97,7 @@ public sealed partial class MetadataLoader
 
         var foreignKeys = CollectForeignKeys();
         // The collected count is passed to the dispatcher before any key is processed.
-        messageDispatcher.__n2f4c6a8c671cc11e25cb84ff(foreignKeys.Count);
+        messageDispatcher.IncreaseMaximum(foreignKeys.Count);
 
         // Archival engines take a separate processing path instead of applying the keys directly.
         if (GetEngine().IsArchival())
@@ -134,9 +134,9 @@ public sealed partial class MetadataLoader
             {
                 // A missing target table in ExpectExisting mode only records a
                 // FailedFindingExisting status; execution goes on to the replication step below.
-                if (database.FindTableExisting(q.eex(), q.eev().Parent) is null && q.GetTableCreation() == ReplicationEngine.Options.TableCreation.ExpectExisting)
+                if (database.FindTableExisting(q.GetTargetName(), q.GetSourceName().Parent) is null && q.GetTableCreation() == ReplicationEngine.Options.TableCreation.ExpectExisting)
                 {
-                    q.GetProgressCounters().jla(ReplicationEngine.TableCreationStatus.FailedFindingExisting);
+                    q.GetProgressCounters().SetStatus(ReplicationEngine.TableCreationStatus.FailedFindingExisting);
                 }
 
                 // Missing source tables are always logged here, whatever the logging options say.
@@ -146,14 +146,14 @@ public sealed partial class MetadataLoader
                 // so this test does not depend on the table lookup.
                 if (sourceDb is not null)
                 {
-                    q.ReplicateTable(parent.metaContext.cmg(), parent.replicationOptions, sourceDb, database, tableOptions);
+                    q.ReplicateTable(parent.metaContext.GetProjectType(), parent.replicationOptions, sourceDb, database, tableOptions);
                 }
             }
             catch (Exception exception)
             {
                 // Failures are logged per table and not rethrown, so one table's failure does not
                 // stop the rest.
-                parent.LogFailure(q.eep(), ResourceStrings.GetString(-1948794962), exception);
+                parent.LogFailure(q.GetRunId(), ResourceStrings.GetString(-1948794962), exception);
             }
         }
 
@@ -163,7 +163,7 @@ public sealed partial class MetadataLoader
             {
                 // Whether a missing table is logged depends on the iyd() option; a missing table
                 // means no indexes are built.
-                var (_, t) = GetTableAndDatabase(q, ResourceStrings.GetString(-1948795045), parent.metaContext.cmi().iyd());
+                var (_, t) = GetTableAndDatabase(q, ResourceStrings.GetString(-1948795045), parent.metaContext.GetOptions().GetIndexesEnabled());
 
                 if (t is null)
                     return;
@@ -172,7 +172,7 @@ public sealed partial class MetadataLoader
             }
             catch (Exception exception)
             {
-                parent.LogFailure(q.eep(), ResourceStrings.GetString(-1948795045), exception);
+                parent.LogFailure(q.GetRunId(), ResourceStrings.GetString(-1948795045), exception);
             }
         }
 
@@ -182,9 +182,9 @@ public sealed partial class MetadataLoader
             // duplicates them.
             q.ClearIndexes();
             bool flag = parent.GetEngineType().IsSynapseEngine();
-            // A clustered columnstore is added only when q.dzn() asks for it, the source has none
+            // A clustered columnstore is added only when q.GetTableIndexing() asks for it, the source has none
             // of its own and the target is not Synapse.
-            bool columnStoreClusteredIndex = q.dzn() == ReplicationEngine.Options.TableIndexing.ClusteredColumnstoreIndex
+            bool columnStoreClusteredIndex = q.GetTableIndexing() == ReplicationEngine.Options.TableIndexing.ClusteredColumnstoreIndex
                                     && table.Indexes.All((Meta.Model.Index @if) => @if.SubType != Meta.Model.IndexSubType.ClusteredColumnStore)
                                     && !flag;
 
@@ -212,7 +212,7 @@ public sealed partial class MetadataLoader
                     }
                     // Only tables that this run creates, on non-Synapse targets, have their
                     // primary keys checked for nullable columns.
-                    if (item.IsPrimary && q.GetTableCreation() == ReplicationEngine.Options.TableCreation.Create && !flag)
+                    if (item.IsPrimary && q.GetTableCreation() == ReplicationEngine.Options.TableCreation.Recreate && !flag)
                     {
                         var columnNames = item.ColumnNames;
                         foreach (string col in columnNames)
@@ -223,7 +223,7 @@ public sealed partial class MetadataLoader
                             // later decides whether the index survives.
                             if (target == null)
                             {
-                                Util.Helper.DebugLog(ResourceStrings.GetString(-1948795045), $"{ResourceStrings.GetString(-1948795072)}{col}{ResourceStrings.GetString(-1948795017)}{q.eev()}{ResourceStrings.GetString(-1948805368)}");
+                                Util.Helper.DebugLog(ResourceStrings.GetString(-1948795045), $"{ResourceStrings.GetString(-1948795072)}{col}{ResourceStrings.GetString(-1948795017)}{q.GetSourceName()}{ResourceStrings.GetString(-1948805368)}");
                                 continue;
                             }
                             // Example: a primary key on (Id, Code) with Code nullable, on a target
@@ -233,7 +233,7 @@ public sealed partial class MetadataLoader
                             {
                                 item.Type = Meta.Model.IndexType.NonClusteredOrConstraint;
                                 item.SubType = Meta.Model.IndexSubType.Unique;
-                                parent.LogInfo(q.eep(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795120)}{item.Name}{ResourceStrings.GetString(-1948795075)}{q.eev()}{ResourceStrings.GetString(-1948795096)}");
+                                parent.LogInfo(q.GetRunId(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795120)}{item.Name}{ResourceStrings.GetString(-1948795075)}{q.GetSourceName()}{ResourceStrings.GetString(-1948795096)}");
 
                             }
 
@@ -257,7 +257,7 @@ public sealed partial class MetadataLoader
                 {
                     // Each index has its own try block, so one bad index is logged by name and the
                     // rest are still built.
-                    parent.LogFailure(q.eep(), ResourceStrings.GetString(-1948795765) + item.Name, exception);
+                    parent.LogFailure(q.GetRunId(), ResourceStrings.GetString(-1948795765) + item.Name, exception);
                 }
             }
         }
@@ -266,7 +266,7 @@ public sealed partial class MetadataLoader
         {
             // The index is given no column names, so BuildIndex sees zero columns; its
             // ClusteredColumnStore subtype is what lets it pass the empty-column check.
-            var ccsindex = new Meta.Model.Index(ResourceStrings.GetString(-1948795727) + q.eev().ToIdentifierString(), q.eev(), Meta.Model.IndexType.Clustered) { SubType = Meta.Model.IndexSubType.ClusteredColumnStore };
+            var ccsindex = new Meta.Model.Index(ResourceStrings.GetString(-1948795727) + q.GetSourceName().ToIdentifierString(), q.GetSourceName(), Meta.Model.IndexType.Clustered) { SubType = Meta.Model.IndexSubType.ClusteredColumnStore };
             var result = BuildIndex(q, ccsindex);
             if (result is not null)
                 q.AddIndex(result);
@@ -289,7 +289,7 @@ public sealed partial class MetadataLoader
             // column list passes this check, because Any on an empty array is false.
             if (targetColumns.Any(DelegateCache.Instance.IsNullColumn2))
             {
-                parent.LogInfo(q.eep(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795740)}{sourceIndex.Name}{ResourceStrings.GetString(-1948795075)}{q.eev()}{ResourceStrings.GetString(-1948795828)}{Util.Helper.CommaSeparatedArray(sourceIndex.ColumnNames)}{ResourceStrings.GetString(-1948805368)}");
+                parent.LogInfo(q.GetRunId(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795740)}{sourceIndex.Name}{ResourceStrings.GetString(-1948795075)}{q.GetSourceName()}{ResourceStrings.GetString(-1948795828)}{Util.Helper.CommaSeparatedArray(sourceIndex.ColumnNames)}{ResourceStrings.GetString(-1948805368)}");
                 return null;
             }
             // A fresh column made for the target engine is placed on the context before the
@@ -314,8 +314,8 @@ public sealed partial class MetadataLoader
                 // Each non-indexable column is named once in the message, even if it appears more
                 // than once.
                 var convertedList = string.Join(ResourceStrings.GetString(-1948807396), targetColumns.Where(context.IsNotIndexable).Select(DelegateCache.Instance.GetColumnAlias2).Distinct());
-                if (parent.metaContext.cmi().iyd())
-                    parent.LogInfo(q.eep(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795889)}{indexType}{ResourceStrings.GetString(-1948795847)}{sourceIndex.Name}{ResourceStrings.GetString(-1948795075)}{q.eev()}{ResourceStrings.GetString(-1948796590)}{convertedList.Capitalize()}{ResourceStrings.GetString(-1948795863)}");
+                if (parent.metaContext.GetOptions().GetIndexesEnabled())
+                    parent.LogInfo(q.GetRunId(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795889)}{indexType}{ResourceStrings.GetString(-1948795847)}{sourceIndex.Name}{ResourceStrings.GetString(-1948795075)}{q.GetSourceName()}{ResourceStrings.GetString(-1948796590)}{convertedList.Capitalize()}{ResourceStrings.GetString(-1948795863)}");
                 return null;
             }
             // Nonclustered columnstore indexes are skipped on SQLAzureFabric when the server's
@@ -325,7 +325,7 @@ public sealed partial class MetadataLoader
                         && database.ParentServer.MajorVersion < 10;
             if (nonClusteredColumnstoreOverClusteredIndex)
             {
-                parent.LogInfo(q.eep(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795405)}{sourceIndex.Name}{ResourceStrings.GetString(-1948795075)}{q.eev()}{ResourceStrings.GetString(-1948795501)}{database.ParentServer.Version}{ResourceStrings.GetString(-1948795486)}");
+                parent.LogInfo(q.GetRunId(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795405)}{sourceIndex.Name}{ResourceStrings.GetString(-1948795075)}{q.GetSourceName()}{ResourceStrings.GetString(-1948795501)}{database.ParentServer.Version}{ResourceStrings.GetString(-1948795486)}");
                 return null;
             }
             bool noColumnsConverted = targetIncludeColumnsToConvert.Length == 0;
@@ -350,7 +350,7 @@ public sealed partial class MetadataLoader
             {
                 // The iyf() option controls whether a missing table is logged; a missing table
                 // means no foreign keys are built.
-                var (_, t) = GetTableAndDatabase(q, ResourceStrings.GetString(-1948795539), parent.metaContext.cmi().iyf());
+                var (_, t) = GetTableAndDatabase(q, ResourceStrings.GetString(-1948795539), parent.metaContext.GetOptions().GetForeignKeysEnabled());
 
                 if (t is null)
                     return;
@@ -359,7 +359,7 @@ public sealed partial class MetadataLoader
             }
             catch (Exception exception)
             {
-                parent.LogFailure(q.eep(), ResourceStrings.GetString(-1948795539), exception);
+                parent.LogFailure(q.GetRunId(), ResourceStrings.GetString(-1948795539), exception);
             }
         }
 
@@ -369,7 +369,7 @@ public sealed partial class MetadataLoader
             // adding to them.
             q.ClearForeignKeys();
             // Candidate referenced tables come only from the same database alias as this table.
-            ReplicationTable[] referencedList = parent.metaContext.cnm(q.eev().DatabaseAlias);
+            ReplicationTable[] referencedList = parent.metaContext.GetTablesByAlias(q.GetSourceName().DatabaseAlias);
             // Only enabled, trusted foreign key constraints are carried over; disabled or
             // untrusted ones are skipped without a log entry.
             foreach (Meta.Model.Constraint item in table.Constraints.Where(by => by.Type == Meta.Model.ConstraintType.ForeignKey && !by.Disabled && by.Trusted))
@@ -390,7 +390,7 @@ public sealed partial class MetadataLoader
                 {
                     // Failures are logged by constraint name, and the loop goes on with the next
                     // constraint.
-                    parent.LogFailure(q.eep(), $"{ResourceStrings.GetString(-1948795539)}{ResourceStrings.GetString(-1948795632)}{item.Name}{ResourceStrings.GetString(-1948808330)}", exception);
+                    parent.LogFailure(q.GetRunId(), $"{ResourceStrings.GetString(-1948795539)}{ResourceStrings.GetString(-1948795632)}{item.Name}{ResourceStrings.GetString(-1948808330)}", exception);
                 }
             }
         }
@@ -399,16 +399,16 @@ public sealed partial class MetadataLoader
         {
             var context = new ForeignKeyBuildContext { Table = sourceTable, OtherTable = targetForeignTable };
             // A key is built only when both tables are present and the referenced table passes
-            // dyx().
-            if (sourceTable is null || targetForeignTable is null || !targetForeignTable.dyx())
+            // IsSelected().
+            if (sourceTable is null || targetForeignTable is null || !targetForeignTable.IsSelected())
                 return null;
 
-            // The constraint name takes the parent from the source table's eex() name, then is
+            // The constraint name takes the parent from the source table's GetTargetName() name, then is
             // sanitized, cased per the options, and parsed with the target's name-comparison mode,
             // in that order.
-            var targetName = fkConstraint.Name with { Parent = sourceTable.eex()?.Parent };
+            var targetName = fkConstraint.Name with { Parent = sourceTable.GetTargetName()?.Parent };
             targetName = parent.GetDatabase().Sanitized(targetName);
-            targetName = parent.GetDatabase().ApplyCasing(targetName, parent.replicationOptions.jbh());
+            targetName = parent.GetDatabase().ApplyCasing(targetName, parent.replicationOptions.GetIdentifierCasing());
             targetName = Meta.QualifiedName.ParsedCaseSensitivity(targetName, parent.GetDatabase().NameComparisonMode);
             var sourceColumns = fkConstraint.Columns.Select(context.FindColumn).ToArray();
             var sourceForeignColumns = fkConstraint.ForeignColumns.Select(context.FindOtherColumn).ToArray();
@@ -423,12 +423,12 @@ public sealed partial class MetadataLoader
 
             // The foreign table name is given the source table's database alias so it matches the
             // aliased names used elsewhere.
-            var sourceForeignTableName = fkConstraint.ForeignTableName.WithDatabaseAlias(sourceTable.eev().DatabaseAlias);
+            var sourceForeignTableName = fkConstraint.ForeignTableName.WithDatabaseAlias(sourceTable.GetSourceName().DatabaseAlias);
             var foreignKeyTarget = new global::ForeignKeyDefinition(fkConstraint.Name)
             {
                 TargetName = targetName,
                 ForeignTableName = sourceForeignTableName,
-                TargetForeignTableName = targetForeignTable.eex(),
+                TargetForeignTableName = targetForeignTable.GetTargetName(),
                 SourceColumns = sourceColumns.Select(DelegateCache.Instance.GetColumnNameText2).ToArray(),
                 SourceForeignColumns = sourceForeignColumns.Select(DelegateCache.Instance.GetOriginalName).ToArray(),
                 TargetColumns = sourceColumns.Select(e => e.GetDataType()).ToArray(),
@@ -446,12 +446,12 @@ public sealed partial class MetadataLoader
             // The database is returned even when the table is not found, so callers must check the
             // table before using it.
             Meta.Interfaces.IDatabase db = parent.GetDatabaseForTable(q);
-            Meta.Model.Table table = db.FindTable(q.eev());
+            Meta.Model.Table table = db.FindTable(q.GetSourceName());
             if (table is null && logMissing)
             {
                 // The failure entry has no exception, and the operation text is placed at the
                 // front of the message.
-                parent.LogFailure(q.eep(), $"{operation}{ResourceStrings.GetString(-1948795639)}{q.eev()}{ResourceStrings.GetString(-1948795613)}", null);
+                parent.LogFailure(q.GetRunId(), $"{operation}{ResourceStrings.GetString(-1948795639)}{q.GetSourceName()}{ResourceStrings.GetString(-1948795613)}", null);
             }
             return (db, table);
         }
@@ -467,7 +467,7 @@ public sealed partial class MetadataLoader
         {
             try
             {
-                var results = await messageDispatcher.__nf91c2aecb879aec7c689e72a(BuildProgressStages);
+                var results = await messageDispatcher.GetStagesAsync(BuildProgressStages);
 
                 for (int i = 0; i < results.Length; i++)
                 {
@@ -477,9 +477,9 @@ public sealed partial class MetadataLoader
                     if (GetCancellationToken().IsCancellationRequested || result.Failed) break;
 
                     SetCurrentStage(stage);
-                    // CompleteRunAsync is awaited before every stage, and the stage itself is run
+                    // BeginStageAsync is awaited before every stage, and the stage itself is run
                     // on the thread pool through Task.Run.
-                    await CompleteRunAsync();
+                    await BeginStageAsync();
                     result = await Task.Run(RunCurrentStageAsync);
                     await OnStageCompletedAsync(result);
 
@@ -518,7 +518,7 @@ public sealed partial class MetadataLoader
                     record.SetMaxRows((int)GetCurrentStage());
                     record.Name = exception.Message;
                     record.SetDescription(message);
-                    messageDispatcher.__n7c6ecfb838c1351e3c0aa2c6(record);
+                    messageDispatcher.ForwardGkEvent(record);
                 }
             }
         }

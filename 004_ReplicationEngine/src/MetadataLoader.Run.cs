@@ -179,7 +179,7 @@ public sealed partial class MetadataLoader
                 // File formats get a row limit only when output is compressed, the table has fewer
                 // than two slices and a positive maximum is set; otherwise FileRowLimit keeps its
                 // default.
-                if (databaseOptions.IsCompressed()
+                if (databaseOptions.IsCompressed
                     && table.GetProgressCounters().GetSliceInfo().Slices < 2
                     && replicationOptions.GetMaxRows() > 0)
                 {
@@ -216,7 +216,7 @@ public sealed partial class MetadataLoader
     private int[] GetCompareColumnIndexes(ReplicationTable table)
     {
         // When the options are disabled, no column is compared and an empty array is returned.
-        if (!databaseOptions.IsEnabled())
+        if (!databaseOptions.IsEnabled)
         {
             return Array.Empty<int>();
         }
@@ -275,7 +275,8 @@ public sealed partial class MetadataLoader
         Interlocked.Increment(ref pendingWorkCount);
         if (workItem.Connection == null)
         {
-            workItem = workItem with { Connection = GetPendingBatch() };
+            workItem = workItem.Clone();
+            workItem.Connection = GetPendingBatch();
         }
 
         if (runImmediately)
@@ -292,7 +293,8 @@ public sealed partial class MetadataLoader
     {
         if (workItem.Connection == null)
         {
-            workItem = workItem with { Connection = GetPendingBatch() };
+            workItem = workItem.Clone();
+            workItem.Connection = GetPendingBatch();
         }
 
         // Adds the dispatcher's concurrency rather than one, so completion needs that many
@@ -327,13 +329,13 @@ public sealed partial class MetadataLoader
 
     public Task<ResultTuple> RunFullAsync()
     {
-        return RunAsync(replicationOptions.GetErrorScript(), false);
+        return RunValidationCommandAsync(replicationOptions.GetErrorScript(), false);
     }
 
     public Task<ResultTuple> RunFullCancelableAsync()
     {
         // The cancelable variant passes a different option value and sets RunAsync's flag to true.
-        return RunAsync(replicationOptions.GetNotifyBody(), true);
+        return RunValidationCommandAsync(replicationOptions.GetNotifyBody(), true);
     }
 
     /// <summary>
@@ -474,9 +476,9 @@ public sealed partial class MetadataLoader
             null, null);
 
         var executionOptions = new ExecutionOptions();
-        executionOptions.SetIsEnabled(databaseOptions.IsEnabled());
-        executionOptions.SetIsStrict(databaseOptions.IsReadOnly());
-        executionOptions.SetAppName(databaseOptions.Application());
+        executionOptions.SetIsEnabled(databaseOptions.IsEnabled);
+        executionOptions.SetIsStrict(databaseOptions.IsReadOnly);
+        executionOptions.SetAppName(databaseOptions.Application);
         executionOptions.SetIsExtended(isExtended);
         session.tableOptions = executionOptions;
 
@@ -498,7 +500,7 @@ public sealed partial class MetadataLoader
         // For targets with index support and two of the AppName values, a second table pass runs
         // after constraints.
         bool createsAfterConstraints = session.database.SupportsIndexes
-            && databaseOptions.Application() is AppName.Replicator or AppName.OmniLoader;
+            && databaseOptions.Application is AppName.Replicator or AppName.OmniLoader;
         if (createsAfterConstraints && !GetCancellationToken().IsCancellationRequested)
         {
             Parallel.ForEach(tablesToProcess, session.EnsureTableExists);
@@ -526,7 +528,7 @@ public sealed partial class MetadataLoader
         var workItem = new WorkItemState();
         workItem.SetWorkItemType(WorkItemType.CreateForeignKey);
         workItem.Connection = GetPendingBatch();
-        workItem.SetSourceSlice(item.Table.GetId());
+        workItem.SetSourceSlice(item.Table.GetRunId());
         workItem.SetForeignKeyDefinition(definition);
         // Queued rather than run at once, though it is already counted as pending.
         EnqueueSourceAndTargetWork(workItem);
@@ -609,10 +611,8 @@ public sealed partial class MetadataLoader
     {
         var workItem = new WorkItemState();
         workItem.SetWorkItemType(WorkItemType.ApproximateTableSizes);
-        var sizeEstimator = new TableReference();
-        sizeEstimator.SetName(name);
-        // The table names are stored through SetColumns on the estimator.
-        sizeEstimator.SetColumns(tableNames);
+        // The table names are stored as the estimator's Columns.
+        var sizeEstimator = new TableReference { Name = name, Columns = tableNames };
         workItem.SetTableSizeEstimator(sizeEstimator);
         return workItem;
     }
@@ -622,7 +622,7 @@ public sealed partial class MetadataLoader
         RecordStatistics statistics = table.GetComparisonStats();
         return new RecordStatistics
         {
-            IdRunTable = table.GetId(),
+            IdRunTable = table.GetRunId(),
             IdJobGroup = Random.Shared.Next(),
             SourceTableName = table.GetSourceName(),
             BytesPerRecord = table.GetTableSettings().BytesPerRecord,

@@ -312,7 +312,7 @@ public sealed partial class MetadataLoader
         // then table metadata with false run in that order.
         if (runContext.SkipTableLoad)
         {
-            if (!databaseOptions.IsMetadataPreloaded())
+            if (!databaseOptions.IsMetadataPreloaded)
             {
                 await runContext.QueueAllMetadata();
                 await runContext.LoadTablesAsync();
@@ -460,7 +460,7 @@ public sealed partial class MetadataLoader
         try
         {
             SetCurrentStage(ProgressStage.Disconnecting);
-            await CompleteRunAsync();
+            await BeginStageAsync();
             ResultTuple result = await RunCurrentStageAsync();
             await OnStageCompletedAsync(result);
         }

@@ -193,7 +193,7 @@ public static class MetadataLoader2
             var snapshot = responseBuilder.Clone();
             snapshot.SetSection(MetadataSection.IndexInfos);
             snapshot.SetIndexes(indexInfos);
-            return client.WriteAsync(snapshot);
+            return client.WriteSnapshotAsync(snapshot);
         }
 
         Task PublishFkInfosAsync()
@@ -202,7 +202,7 @@ public static class MetadataLoader2
             var snapshot = responseBuilder.Clone();
             snapshot.SetSection(MetadataSection.FkInfos);
             snapshot.SetForeignKeys(fkInfos);
-            return client.WriteAsync(snapshot);
+            return client.WriteSnapshotAsync(snapshot);
         }
 
         async Task LoadSingleTableAsync(QualifiedName qualifiedName)
@@ -280,7 +280,7 @@ public static class MetadataLoader2
                 var snapshot = responseBuilder.Clone();
                 snapshot.SetSection(MetadataSection.SingleTable);
                 snapshot.SetTables([(TableModel)table]);
-                return client.WriteAsync(snapshot);
+                return client.WriteSnapshotAsync(snapshot);
             }
         }
 
@@ -316,7 +316,7 @@ public static class MetadataLoader2
             var snapshot = responseBuilder.Clone();
             snapshot.SetSection(MetadataSection.SingleTableTarget);
             snapshot.SetTables([(TableModel)table]);
-            return client.WriteAsync(snapshot);
+            return client.WriteSnapshotAsync(snapshot);
         }
 
         async Task LoadTableNamesAsync()
@@ -345,7 +345,7 @@ public static class MetadataLoader2
             var snapshot = responseBuilder.Clone();
             snapshot.SetSection(MetadataSection.Schemas);
             snapshot.SetSchemas(schemas);
-            return client.WriteAsync(snapshot);
+            return client.WriteSnapshotAsync(snapshot);
         }
 
         Task PublishUserDataTypesAsync()
@@ -354,7 +354,7 @@ public static class MetadataLoader2
             var snapshot = responseBuilder.Clone();
             snapshot.SetSection(MetadataSection.UserDataTypes);
             snapshot.SetUserDataTypes(userDataTypes);
-            return client.WriteAsync(snapshot);
+            return client.WriteSnapshotAsync(snapshot);
         }
 
         Task PublishSequencesAsync()
@@ -363,7 +363,7 @@ public static class MetadataLoader2
             var snapshot = responseBuilder.Clone();
             snapshot.SetSection(MetadataSection.Sequences);
             snapshot.SetSequences(sequences);
-            return client.WriteAsync(snapshot);
+            return client.WriteSnapshotAsync(snapshot);
         }
 
         // Sends the same table payload as PublishTablesAsync under the TableNames section. On the
@@ -374,7 +374,7 @@ public static class MetadataLoader2
             var snapshot = responseBuilder.Clone();
             snapshot.SetSection(MetadataSection.TableNames);
             snapshot.SetTables(tables);
-            return client.WriteAsync(snapshot);
+            return client.WriteSnapshotAsync(snapshot);
         }
 
         Task PublishTablesAsync()
@@ -383,7 +383,7 @@ public static class MetadataLoader2
             var snapshot = responseBuilder.Clone();
             snapshot.SetSection(MetadataSection.Tables);
             snapshot.SetTables(tables);
-            return client.WriteAsync(snapshot);
+            return client.WriteSnapshotAsync(snapshot);
         }
 
         // A null policies array sends nothing. For example, three policies produce three
@@ -409,7 +409,7 @@ public static class MetadataLoader2
                 var snapshot = responseBuilder.Clone();
                 snapshot.SetSection(MetadataSection.DistributionPolicies);
                 snapshot.SetExtras(key);
-                tasks.Add(client.WriteAsync(snapshot));
+                tasks.Add(client.WriteSnapshotAsync(snapshot));
             }
 
             return Task.WhenAll(tasks);
@@ -429,7 +429,7 @@ public static class MetadataLoader2
                 var snapshot = responseBuilder.Clone();
                 snapshot.SetSection(MetadataSection.IncrementsFromTriggers);
                 snapshot.SetOptions(reference);
-                tasks.Add(client.WriteAsync(snapshot));
+                tasks.Add(client.WriteSnapshotAsync(snapshot));
             }
 
             return Task.WhenAll(tasks);

@@ -35,6 +35,7 @@ using Util.Extensions;
 using Util.Helpers;
 using Util.Json;
 using Helper = Util.Helper;
+using FullConvertConsole;
 
 /// <summary>
 ///     Central state object created per performed run: wraps the metadata loader, keeps the job queue,
@@ -182,6 +183,11 @@ public sealed class MetadataSource
     private readonly ConcurrentDictionary<QualifiedName, long?> tableHashes = new();
 
     /// <summary>
+    ///     Values fetched for validation, by table and side (true for the source)
+    /// </summary>
+    private readonly ConcurrentDictionary<(QualifiedName, bool), ValidationTask> fetchedValidations = new();
+
+    /// <summary>
     ///     Track precomputed table count (can be null)
     /// </summary>
     private readonly ConcurrentDictionary<QualifiedName, long?[]> tableCounts = new();
@@ -234,8 +240,8 @@ public sealed class MetadataSource
         var wrappedCallbacks = WrapCallbacks(callbacks);
         var metadataLoader = new MetadataLoader(workerId, options, Project(), Operation(), wrappedCallbacks,
             dataSource, cancellationToken);
-        metadataLoader.SetCurrentLabel(options.Label());
-        metadataLoader.SetPendingBatch(options.Filter());
+        metadataLoader.SetCurrentLabel(options.Label);
+        metadataLoader.SetPendingBatch(options.Filter);
         loader = metadataLoader;
         // LogInitialize reads the loader's start time, so it has to follow the assignment of
         // loader above.
@@ -243,10 +249,10 @@ public sealed class MetadataSource
         // Sorted by GetIndex. TableAt, progress_stage and import_job index this array by position,
         // so they rely on a table's position matching the index that its jobs and records carry.
         tables = loader.GetTables().OrderBy(a => a.GetIndex()).ToArray();
-        tableNames = Tables().Select(a => a.GetName()).ToArray();
+        tableNames = Tables().Select(a => a.GetSourceName()).ToArray();
         // Dictionary.Add throws on a repeated key, so two project tables with the same qualified
         // name stop construction.
-        foreach (var table in Tables()) TableIndexes().Add(table.GetName(), table.GetIndex());
+        foreach (var table in Tables()) TableIndexes().Add(table.GetSourceName(), table.GetIndex());
     }
 
     /// <summary>
@@ -298,16 +304,18 @@ public sealed class MetadataSource
             // prints the report, writes the JSON log and closes all loggers.
             statistics_update(stopwatch, reportModel, reportResult);
 
-            var runRecord = new ProjectRunRecord();
-            runRecord.SetRunId(WorkerId());
-            runRecord.SetOperation(Operation());
-            runRecord.SetOutcome(reportModel.GetRunOutcome());
-            // GetExtraInfo returns the model registered in statistics_model, so the saved details
-            // carry the populated statistics.
-            runRecord.SetDetailsJson(Project().GetExtraInfo().ToJson(null));
-            // The duration covers the whole method up to here, report writing included, because
-            // the stopwatch was started first.
-            runRecord.SetDuration(stopwatch.Elapsed);
+            var runRecord = new ProjectRunRecord
+            {
+                RunId = WorkerId(),
+                Operation = Operation(),
+                Outcome = reportModel.GetRunOutcome(),
+                // GetExtraInfo returns the model registered in statistics_model, so the saved
+                // details carry the populated statistics.
+                DetailsJson = Project().GetExtraInfo().ToJson(null),
+                // The duration covers the whole method up to here, report writing included,
+                // because the stopwatch was started first.
+                Duration = stopwatch.Elapsed,
+            };
 
             await dataSource.SaveProjectRunAsync(runRecord);
             return reportResult;
@@ -813,16 +821,16 @@ public sealed class MetadataSource
 
     public Task ApplyKeyRange(KeyRange range)
     {
-        var table = Project().FindTable(range.GetQualifiedName());
+        var table = Project().FindTable(range.QualifiedName);
         if (table != null)
         {
             // Key ranges follow the same reset-then-add rule as partitions. Example: segments 1, 2
             // and 3 of 1000, 1000 and 500 records leave RecordsRun at 2500. An unknown table is
             // ignored.
-            if (range.GetSegmentIndex() <= 1)
-                table.GetTableSettings().RecordsRun = range.GetSegmentLength();
+            if (range.SegmentIndex <= 1)
+                table.GetTableSettings().RecordsRun = range.SegmentLength;
             else
-                table.GetTableSettings().RecordsRun += range.GetSegmentLength();
+                table.GetTableSettings().RecordsRun += range.SegmentLength;
         }
 
         return Task.CompletedTask;
@@ -842,7 +850,7 @@ public sealed class MetadataSource
     public Task SetTableCreationStatus(QualifiedName tableName, TableCreationStatus status)
     {
         // The table must exist, because FindTable's result is used without a check.
-        Project().FindTable(tableName).GetProgressCounters().SetCreationStatus(status);
+        Project().FindTable(tableName).GetProgressCounters().SetStatus(status);
         return Task.CompletedTask;
     }
 
@@ -956,6 +964,22 @@ public sealed class MetadataSource
         }
     }
 
+    /// <summary>
+    /// Added (issue 9): keeps a value fetched for validation, per table and side, until the compare
+    /// step reads it back through FindValidation.
+    /// </summary>
+    public Task StoreValidation(ValidationTask task)
+    {
+        fetchedValidations[(task.GetTableName(), task.IsEnabled())] = task;
+        return Task.CompletedTask;
+    }
+
+    /// <summary>
+    /// Returns the value fetched for the query's table and side, or the query itself when none was.
+    /// </summary>
+    public Task<ValidationTask> FindValidation(ValidationTask query) =>
+        Task.FromResult(fetchedValidations.TryGetValue((query.GetTableName(), query.IsEnabled()), out var found) ? found : query);
+
     public Task ApplyValidation(ValidationTask task)
     {
         // TryAdd keeps the first value reported for a table and ignores later ones. For TableHash
@@ -1014,7 +1038,7 @@ public sealed class MetadataSource
         // without a table name.
         if (table != null)
         {
-            tableName = table.GetName();
+            tableName = table.GetSourceName();
             FailedTableIndexes().Add(tableIndex.Value);
         }
 
@@ -1100,7 +1124,7 @@ public sealed class MetadataSource
     {
         // For None and MetadataFetch runs no log is created, so all six loggers stay null and
         // later writes are skipped.
-        if (Operation() is ReplicationOperation.None or ReplicationOperation.MetadataFetch) return;
+        if (Operation() is ReplicationOperation.Invalid or ReplicationOperation.MetadataFetch) return;
 
         var validationLogName = ResourceStrings.GetString(-1948802781);
         var logSaving = settings.GetLogSaving();
@@ -1409,22 +1433,22 @@ public sealed class MetadataSource
         var details_text = new List<Dictionary<string, object>>();
         // Selected tables are deduplicated by name and unnamed tables are skipped, so each table
         // appears once in the details.
-        foreach (var table in Project().GetSelectedTables().DistinctBy(a => a.GetName()))
+        foreach (var table in Project().GetSelectedTables().DistinctBy(a => a.GetSourceName()))
         {
-            if (table.GetName() == null) continue;
+            if (table.GetSourceName() == null) continue;
 
             // A missing transfer statistics object is replaced with a new one, so in that case the
             // conversion details show its default values.
-            var stage_statistics = table.GetProgressCounters().GetTransferStatistics() ?? new TransferStatistics();
+            var stage_statistics = table.GetProgressCounters().GetResult() ?? new TransferStatistics();
 
             // A table counts as successful when no error collection is keyed by its name.
             var detail = new Dictionary<string, object>
             {
-                { ResourceStrings.GetString(-1948796094), table.GetName().Parent },
-                { ResourceStrings.GetString(-1948796041), table.GetName().Name },
+                { ResourceStrings.GetString(-1948796094), table.GetSourceName().Parent },
+                { ResourceStrings.GetString(-1948796041), table.GetSourceName().Name },
                 { ResourceStrings.GetString(-1948796054), table.GetTargetName()?.Parent },
                 { ResourceStrings.GetString(-1948796139), table.GetTargetName()?.Name },
-                { ResourceStrings.GetString(-1948796154), TableErrors().All(a => a.Key != table.GetName()) }
+                { ResourceStrings.GetString(-1948796154), TableErrors().All(a => a.Key != table.GetSourceName()) }
             };
 
             // This switch matches the exact project type, so types other than Conversion and
@@ -1479,7 +1503,7 @@ public sealed class MetadataSource
             }
 
             // Error messages are attached only when the table has a non-empty collection.
-            TableErrors().TryGetValue(table.GetName(), out var table_error_messages);
+            TableErrors().TryGetValue(table.GetSourceName(), out var table_error_messages);
             if (table_error_messages != null && table_error_messages.Length > 0)
                 detail.Add(ResourceStrings.GetString(-1948805228), table_error_messages);
 
@@ -1656,15 +1680,15 @@ public sealed class MetadataSource
                 case WorkItemType.LoadTableData:
                 case WorkItemType.StreamDataIntoRemoteStorage:
                 {
-                    host_table.GetProgressCounters().GetTransferStatistics().RecordsProcessed = 0;
-                    host_table.GetProgressCounters().GetTransferStatistics().BytesProcessed = 0;
-                    host_table.GetProgressCounters().GetTransferStatistics().TimeTotalMs = 0;
-                    host_table.GetProgressCounters().GetTransferStatistics().TimeCopyToRemoteMs = 0;
+                    host_table.GetProgressCounters().GetResult().RecordsProcessed = 0;
+                    host_table.GetProgressCounters().GetResult().BytesProcessed = 0;
+                    host_table.GetProgressCounters().GetResult().TimeTotalMs = 0;
+                    host_table.GetProgressCounters().GetResult().TimeCopyToRemoteMs = 0;
                     break;
                 }
                 case WorkItemType.ImportData:
                 {
-                    host_table.GetProgressCounters().GetTransferStatistics().TimeInsertFromRemoteMs = 0;
+                    host_table.GetProgressCounters().GetResult().TimeInsertFromRemoteMs = 0;
                     break;
                 }
             }
@@ -1684,14 +1708,14 @@ public sealed class MetadataSource
                 case WorkItemType.StreamDataIntoRemoteStorage:
                 {
                     var worker_progress = Item.GetSlice();
-                    host_table.GetProgressCounters().GetTransferStatistics().RecordsProcessed +=
+                    host_table.GetProgressCounters().GetResult().RecordsProcessed +=
                         worker_progress.RecordsProcessed;
-                    host_table.GetProgressCounters().GetTransferStatistics().BytesProcessed +=
+                    host_table.GetProgressCounters().GetResult().BytesProcessed +=
                         worker_progress.BytesProcessed;
-                    host_table.GetProgressCounters().GetTransferStatistics().TimeTotalMs +=
+                    host_table.GetProgressCounters().GetResult().TimeTotalMs +=
                         worker_progress.TimeTotalMs;
                     // The copy time comes from the job's own timer, not from the slice statistics.
-                    host_table.GetProgressCounters().GetTransferStatistics().TimeCopyToRemoteMs +=
+                    host_table.GetProgressCounters().GetResult().TimeCopyToRemoteMs +=
                         Item.Timer.ElapsedMilliseconds;
                     // Without a matching target table the model update is skipped, and continue
                     // moves on to the next job.
@@ -1699,13 +1723,13 @@ public sealed class MetadataSource
 
                     // The target table's Records and Bytes follow the running totals, so they
                     // reflect every job processed so far in this pass.
-                    table.Records = host_table.GetProgressCounters().GetTransferStatistics().RecordsProcessed;
-                    table.Bytes = host_table.GetProgressCounters().GetTransferStatistics().BytesProcessed;
+                    table.Records = host_table.GetProgressCounters().GetResult().RecordsProcessed;
+                    table.Bytes = host_table.GetProgressCounters().GetResult().BytesProcessed;
                     break;
                 }
                 case WorkItemType.ImportData:
                 {
-                    host_table.GetProgressCounters().GetTransferStatistics().TimeInsertFromRemoteMs +=
+                    host_table.GetProgressCounters().GetResult().TimeInsertFromRemoteMs +=
                         Item.Timer.ElapsedMilliseconds;
                     break;
                 }

@@ -116,26 +116,26 @@ internal static class TableCleanup
     {
         try
         {
-            var connInfo = target.GetConnInfo();
+            var connInfo = target.ConnInfo;
             // The cast runs only for read-only targets and throws if the external conn info is
             // another type. That exception lands in the catch below.
-            var storageConnInfo = target.IsReadOnly() ? (Meta.ConnInfos.StorageConnInfo)connInfo.StorageExternalConnInfo : target.GetStorageConnInfo();
-            var directory = target.IsReadOnly()
-                ? Meta.FileStorage.Storage.GetExternalTableDirectory(target.GetTableName())
-                : Meta.FileStorage.Storage.GetTableDirectory(null, default, (Meta.QualifiedName)null, target.GetTemperature(), storageConnInfo.DataHandling);
+            var storageConnInfo = target.IsReadOnly ? (Meta.ConnInfos.StorageConnInfo)connInfo.StorageExternalConnInfo : target.StorageConnInfo;
+            var directory = target.IsReadOnly
+                ? Meta.FileStorage.Storage.GetExternalTableDirectory(target.TableName)
+                : Meta.FileStorage.Storage.GetTableDirectory(null, default, (Meta.QualifiedName)null, target.Temperature, storageConnInfo.DataHandling);
 
-            var directoryDeleted = await DeleteDirectoryAsync(connInfo, directory, target.IsReadOnly());
+            var directoryDeleted = await DeleteDirectoryAsync(connInfo, directory, target.IsReadOnly);
 
             // Also taken when no storage could be created, because DeleteDirectoryAsync then
             // returns false.
             if(directoryDeleted is not true)
             {
-                executor.LogMessage(ResourceStrings.GetString(-1948843830) + target.GetTemperature().Description() + ResourceStrings.GetString(-1948843794), null);
+                executor.LogMessage(ResourceStrings.GetString(-1948843830) + target.Temperature.Description() + ResourceStrings.GetString(-1948843794), null);
             }
 
         }
         catch(System.Exception e)
-        { executor.LogMessage(ResourceStrings.GetString(-1948843830) + target.GetTemperature().Description() + ResourceStrings.GetString(-1948843794), e.ToReport(false)); }
+        { executor.LogMessage(ResourceStrings.GetString(-1948843830) + target.Temperature.Description() + ResourceStrings.GetString(-1948843794), e.ToReport(false)); }
 
         return Util.ResultTuple.Success;
     }

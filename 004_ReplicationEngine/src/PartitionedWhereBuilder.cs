@@ -34,7 +34,7 @@ public sealed class PartitionedWhereBuilder(IDatabase database, ReplicationTable
     private readonly int megabytesPerPartition = partitionMegabytes;
     private readonly int commandTimeout = timeout;
     /// <summary>
-    /// Called with the value of replication.eep() and a message; when null, failures still fall
+    /// Called with the value of replication.GetId() and a message; when null, failures still fall
     /// back to emptyResult but are not reported.
     /// </summary>
     private readonly Action<int?, string>? report = error;
@@ -62,10 +62,10 @@ public sealed class PartitionedWhereBuilder(IDatabase database, ReplicationTable
             if (FindTableFor(isSource, ref column) is { } table && column is not null)
             {
                 // The source side looks the column up by its own name. The target side first maps
-                // it through FindColumnMapping, then falls back to replication.ebj(column)?.lob.
+                // it through FindColumnMapping, then falls back to the target column of the mapping with that target name.
                 var tableColumn = isSource
                     ? table.FindColumn(column)
-                    : table.FindColumn(replication.FindColumnMapping(column)?.dfi()) ?? replication.ebj(column)?.lob;
+                    : table.FindColumn(replication.FindColumnMapping(column)?.GetDataType()) ?? replication.FindColumnByTargetName(column)?.TargetColumn2;
                 // A column missing from the metadata is treated as an ANSI string column, so it
                 // takes the text path.
                 if (tableColumn is null)
@@ -87,7 +87,7 @@ public sealed class PartitionedWhereBuilder(IDatabase database, ReplicationTable
             {
                 // Reached when the table is not found or no column could be determined; the
                 // message names the source or target table depending on isSource.
-                report?.Invoke(replication.eep(), $"{ResourceStrings.GetString(-1948842398)}{(isSource ? ResourceStrings.GetString(-1948805062) : ResourceStrings.GetString(-1948841013))}{ResourceStrings.GetString(-1948842495)}{(isSource ? replication.eev() : replication.eex())}{ResourceStrings.GetString(-1948805368)}");
+                report?.Invoke(replication.GetRunId(), $"{ResourceStrings.GetString(-1948842398)}{(isSource ? ResourceStrings.GetString(-1948805062) : ResourceStrings.GetString(-1948841013))}{ResourceStrings.GetString(-1948842495)}{(isSource ? replication.GetSourceName() : replication.GetTargetName())}{ResourceStrings.GetString(-1948805368)}");
             }
         }
         return whereConditions;
@@ -100,8 +100,8 @@ public sealed class PartitionedWhereBuilder(IDatabase database, ReplicationTable
     public Table? FindTableFor(bool isSource, ref string column)
     {
         Table? table = isSource
-            ? db.FindTable(replication.eev())
-            : db.FindTable(replication.eex());
+            ? db.FindTable(replication.GetSourceName())
+            : db.FindTable(replication.GetTargetName());
 
         // Assigns only when column is null, and does so even if the table lookup returned null.
         column ??= replication.GetSliceColumnOrDefault(table);
@@ -289,7 +289,7 @@ public sealed class PartitionedWhereBuilder(IDatabase database, ReplicationTable
         {
             // Errors are reported rather than thrown, so callers see missing bounds and return
             // unsplit.
-            report?.Invoke(replication.eep(), $"{ResourceStrings.GetString(-1948842055)}{column}{ResourceStrings.GetString(-1948795075)}{table}{ResourceStrings.GetString(-1948843824)}{ex.Message}{ResourceStrings.GetString(-1948809089)}");
+            report?.Invoke(replication.GetRunId(), $"{ResourceStrings.GetString(-1948842055)}{column}{ResourceStrings.GetString(-1948795075)}{table}{ResourceStrings.GetString(-1948843824)}{ex.Message}{ResourceStrings.GetString(-1948809089)}");
         }
 
         return (min, max);
@@ -300,7 +300,7 @@ public sealed class PartitionedWhereBuilder(IDatabase database, ReplicationTable
     /// </summary>
     private string[] ReportFallback(Exception ex, QualifiedName table, string column)
     {
-        report?.Invoke(replication.eep(), $"{ResourceStrings.GetString(-1948842118)}{column}{ResourceStrings.GetString(-1948795075)}{table}{ResourceStrings.GetString(-1948843824)}{ex.Message}{ResourceStrings.GetString(-1948809089)}");
+        report?.Invoke(replication.GetRunId(), $"{ResourceStrings.GetString(-1948842118)}{column}{ResourceStrings.GetString(-1948795075)}{table}{ResourceStrings.GetString(-1948843824)}{ex.Message}{ResourceStrings.GetString(-1948809089)}");
         return emptyResult;
     }
 

@@ -32,6 +32,7 @@ using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
 using System.Xml;
+using Helper = Util.Helper;
 
 #endregion
 
@@ -64,14 +65,14 @@ public sealed class Program
         // Arguments are parsed first because the trace log strategy and the activation code used
         // by ValidateLicense come from them.
         if (!PrepareArguments(args))
-            return (int)ReturnCode.InvalidCommandLineArguments;
+            return (int)ReturnCode.InvalidArguments;
 
         if (!ValidateLicense())
             return (int)ReturnCode.InvalidLicense;
 
         if (!LoadProject() || _project == null)
         {
-            return (int)ReturnCode.InvalidProject;
+            return (int)ReturnCode.ErrorOpeningProject;
         }
 
         // When an action is given, the project file is only saved with it and the process exits
@@ -80,7 +81,7 @@ public sealed class Program
         {
             _project.SaveProjectFile(_arguments.GetAction());
             Print($"Changed operation type to '{_arguments.GetAction()}'. Run again to kick off the replication.");
-            return (int)ReturnCode.Success;
+            return (int)ReturnCode.Perfect;
         }
 
         // Bidirectional projects are refused with InvalidLicense unless AppState.IsCancelled() is
@@ -365,26 +366,29 @@ public sealed class Program
         else
         {
             code = _arguments.GetLoadSchema()
-                       ? ReplicationOperation.Create
-                       : ReplicationOperation.Data;
+                       ? ReplicationOperation.Conversion
+                       : ReplicationOperation.DataReplication;
         }
 
-        ReplicationOptions2 options = new ReplicationOptions2();
-        options.SetExecutingApp(AppName.FullConvert);
-        options.SetRunInServerMode(AppState.IsActive());
-        options.SetInteractive(false);
-        options.SetIncludeSchemaModification(true);
-        options.SetOutputPath(AppState.GetOutputPath());
-        // The page size follows the project batch size, which LoadProject sets to 1 when AppState
-        // is not busy.
-        options.SetPageSize(_project.GetOptions().GetBatchSize());
+        NameOptions nameOptions = new NameOptions { IsRequired = _project.GetOptions().GetLogEnabled() };
 
-        NameOptions nameOptions = new NameOptions();
-        nameOptions.IsRequired = _project.GetOptions().GetLogEnabled();
-        options.SetNameOptions(nameOptions);
-        // Only the tables enabled by OverrideTablesCallback are replicated.
-        options.SetTablesSelection(TableSelection.Selected);
-        options.SetUseTimestampForTmpTables(true);
+        // The run-in-server-mode (trial) flag is the record's IsIncremental, which the loader hands
+        // to the readers' trial watermark; the output path is its Label.
+        ReplicationOptions2 options = new ReplicationOptions2
+        {
+            Application = AppName.FullConvert,
+            IsIncremental = AppState.IsActive(),
+            IsInteractive = false,
+            IncludeSchemaModification = true,
+            Label = AppState.GetOutputPath(),
+            // The page size follows the project batch size, which LoadProject sets to 1 when
+            // AppState is not busy.
+            PageSize = _project.GetOptions().GetBatchSize(),
+            Filter = nameOptions,
+            // Only the tables enabled by OverrideTablesCallback are replicated.
+            TableSelection = TableSelection.Selected,
+            UseTimestampForTmpTables = true,
+        };
 
         ReplicationCoordinator coordinator = new ReplicationCoordinator(
             _project,
@@ -404,11 +408,11 @@ public sealed class Program
         }
 
         // The status summary is e-mailed, or skipped, before the return code is chosen.
-        SendEmail(coordinator.GetStatusLog().GetSummary().ToString());
+        SendEmail(coordinator.GetStatusLog().ReplicationConsoleOutput().ToString());
 
         return _projectCritical
-                   ? ReturnCode.ErrorExecutingTask
-                   : ReturnCode.Success;
+                   ? ReturnCode.ShowstopperError
+                   : ReturnCode.Perfect;
     }
 
     private static async Task CheckUpdateTask()
@@ -429,8 +433,8 @@ public sealed class Program
 
         // NoEmailing never sends, and OnlyIfError sends only when _projectCritical is set; any
         // other behaviour sends after every run.
-        if (settings.GetMailerBehavior() == MailerBehavior.NoEmailing ||
-            !_projectCritical && settings.GetMailerBehavior() == MailerBehavior.OnlyIfError)
+        if (settings.GetMailerBehavior() == MailerBehavior.Never ||
+            !_projectCritical && settings.GetMailerBehavior() == MailerBehavior.OnError)
         {
             return;
         }

@@ -23,6 +23,7 @@ using Util.Helpers;
 using Util.Json;
 using Util.Telemetry;
 using Util.Telemetry.Events;
+using Helper = Util.Helper;
 
 /// <summary>
 /// Represents the report of a project run, used for tracking and reporting
@@ -888,8 +889,8 @@ public sealed class ProjectRunReport : IToReport, IEquatable<ProjectRunReport>
                 // Tables without transfer statistics are skipped, and the array is read again by
                 // the two sums below.
                 SetConversionResults(tables
-                    .Where(t => t.GetProgressCounters().GetTransferStatistics() != null)
-                    .Select(t => t.GetProgressCounters().GetTransferStatistics())
+                    .Where(t => t.GetProgressCounters().GetResult() != null)
+                    .Select(t => t.GetProgressCounters().GetResult())
                     .ToArray());
                 // Processed records and bytes are the sums over all tables with transfer
                 // statistics.

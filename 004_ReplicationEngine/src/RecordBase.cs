@@ -1,10 +1,9 @@
 /// <summary>
 /// Serves as the abstract base for copyable records that carry a sequence number, optional row
-/// limits, a timeout, a label, a required name and a description. Equality, hashing and text output
+/// limits, a timeout, a label, a name and a description. Equality, hashing and text output
 /// all walk the same seven fields, led by RecordType, so a subclass that overrides RecordType never
 /// equals an instance of another class holding the same values. Derived types implement Clone. The
-/// protected copy constructor copies every field and, because it is marked SetsRequiredMembers,
-/// counts as having set Name.
+/// protected copy constructor copies every field.
 /// </summary>
 public abstract class RecordBase : IEquatable<RecordBase?>
 {
@@ -77,10 +76,11 @@ public abstract class RecordBase : IEquatable<RecordBase?>
         _label = value;
     }
 
-    public required string Name
+    // Settable (issue 9): the workers and the loader fill a new record's name after creating it.
+    public string Name
     {
         get;
-        init;
+        set;
     }
 
     public string? GetDescription()

@@ -36,14 +36,13 @@ public static class RecordCountJobs {
 
         void Enqueue(ReplicationTable table, string partitionFilter, int partition) {
             string where = Meta.Database.CombineWhere(table.SourceWhereResolved, partitionFilter);
-            SourceTableDescriptor descriptor = new SourceTableDescriptor();
-            descriptor.SetSourceTableName(table.GetSourceTableName());
-            descriptor.Label = where;
+            SourceTableDescriptor descriptor = new SourceTableDescriptor { Label = where };
+            descriptor.SetSourceTableName(table.GetSourceName());
             // Receives the partition number, which is 0 for an unpartitioned table.
             descriptor.SetRetryCount(partition);
             WorkItemState item = new WorkItemState();
             item.SetWorkItemType(WorkItemType.CountRecords);
-            item.SetSourceSlice(table.GetTableId());
+            item.SetSourceSlice(table.GetRunId());
             item.SetRecordCounter(descriptor);
             dispatcher.OnExportItem(item);
         }

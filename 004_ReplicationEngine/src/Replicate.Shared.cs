@@ -27,10 +27,7 @@ internal static class StorageCleanupScheduler
         // A temperature applies only to storage with ImportPathStructure; otherwise it is cleared
         // to null, so a Cold request becomes a cleanup with no temperature.
         var effectiveTemperature = !storage.ImportPathStructure ? null : temperature;
-        var target = new StorageTarget();
-        target.SetConnInfo(connInfo);
-        target.SetStorageConnInfo(storage);
-        target.SetTemperature(effectiveTemperature);
+        var target = new StorageTarget { ConnInfo = connInfo, StorageConnInfo = storage, Temperature = effectiveTemperature };
         var state = new WorkItemState();
         state.SetWorkItemType(WorkItemType.StorageCleanup);
         state.SchemaSettings = target;
@@ -43,10 +40,7 @@ internal static class StorageCleanupScheduler
     /// </summary>
     private static void ScheduleTableCleanup(ExportOptions options, ConnInfo connInfo, QualifiedName name)
     {
-        var target = new StorageTarget();
-        target.SetConnInfo(connInfo);
-        target.SetTableName(name);
-        target.SetIsReadOnly(true);
+        var target = new StorageTarget { ConnInfo = connInfo, TableName = name, IsReadOnly = true };
         var state = new WorkItemState();
         state.SetWorkItemType(WorkItemType.StorageCleanup);
         state.SchemaSettings = target;

@@ -37,14 +37,14 @@ public sealed class ReplicationCoordinator
         // The events must be set before the next lines, since the status log and the handler both
         // read them through GetOptions.
         SetOptions(events ?? new ReplicationEvents());
-        ReplicationCallbacks callbacks = new ReplicationCallbacks(EnqueueJobs, AssignRetryCounts, BroadcastJob, project.GetOptions().GetMaxDegreeOfParallelism());
+        ReplicationCallbacks callbacks = new ReplicationCallbacks(EnqueueJobs, AssignRetryCounts, BroadcastJob, project.GetOptions().GetParallelism());
         statusLog = new MetadataSource(0, project, operation, settings, callbacks, GetOptions(), token);
 
         GetOptions().SetEngine(GetStatusLog());
         handler = new ReplicationHandler(GetOptions(), GetStatusLog());
         // Worker count equals the project's maximum degree of parallelism, the same value passed
         // to the callbacks.
-        for (int i = 0; i < project.GetOptions().GetMaxDegreeOfParallelism(); i++)
+        for (int i = 0; i < project.GetOptions().GetParallelism(); i++)
         {
             WorkItemExecutor worker = new WorkItemExecutor(Guid.NewGuid(), 0, handler, cancellationToken);
             worker.SetPaused(true);
@@ -119,9 +119,9 @@ public sealed class ReplicationCoordinator
     {
         IDatabase database = project.GetFirstDatabase();
         IDatabase database2 = project.GetTargetDatabase();
-        GetStatusLog().AppendLog(ResourceStrings.GetString(-1948806251), twoColumns: true);
-        GetStatusLog().AppendLog(ResourceStrings.GetString(-1948806324) + settings.Label(), twoColumns: true);
-        GetStatusLog().AppendLog($"{ResourceStrings.GetString(-1948806279)}{Environment.ProcessId}{ResourceStrings.GetString(-1948806291)}{DateTime.Now.ToString(ResourceStrings.GetString(-1948806298))}{ResourceStrings.GetString(-1948807411)}", twoColumns: true);
+        GetStatusLog().ConsoleWrite(ResourceStrings.GetString(-1948806251), NewLine: true);
+        GetStatusLog().ConsoleWrite(ResourceStrings.GetString(-1948806324) + settings.Label, NewLine: true);
+        GetStatusLog().ConsoleWrite($"{ResourceStrings.GetString(-1948806279)}{Environment.ProcessId}{ResourceStrings.GetString(-1948806291)}{DateTime.Now.ToString(ResourceStrings.GetString(-1948806298))}{ResourceStrings.GetString(-1948807411)}", NewLine: true);
         StringBuilder stringBuilder = new StringBuilder(1024);
         stringBuilder.AppendLine(ResourceStrings.GetString(-1948806251));
         if (project.GetFilePath().HasContent())
@@ -134,8 +134,8 @@ public sealed class ReplicationCoordinator
         stringBuilder3.AppendLine($"{ResourceStrings.GetString(-1948806344)}{database.Description}{ResourceStrings.GetString(-1948806291)}{database.Engine}{ResourceStrings.GetString(-1948806353)}{database.Version}{ResourceStrings.GetString(-1948807411)}");
         StringBuilder stringBuilder4 = stringBuilder;
         stringBuilder4.AppendLine($"{ResourceStrings.GetString(-1948806361)}{database2.Description}{ResourceStrings.GetString(-1948806291)}{database2.Engine}{ResourceStrings.GetString(-1948806353)}{database2.Version}{ResourceStrings.GetString(-1948807411)}");
-        int num = GetStatusLog().GetProject().GetTableCount();
-        int num2 = GetStatusLog().GetProject().GetSelectedTableCount();
+        int num = GetStatusLog().Project().GetTableCount();
+        int num2 = GetStatusLog().Project().GetSelectedTableCount();
         string text = ((num2 == 1) ? ResourceStrings.GetString(-1948804431) : ResourceStrings.GetString(-1948804664));
 
         // When only some tables are selected, both the selected and total counts are written; when
@@ -148,7 +148,7 @@ public sealed class ReplicationCoordinator
         stringBuilder.AppendLine(ResourceStrings.GetString(-1948806251));
         // The summary is built first and then appended as one entry, so its lines stay together in
         // the log.
-        GetStatusLog().AppendLog(stringBuilder.ToString(), twoColumns: false);
+        GetStatusLog().ConsoleWrite(stringBuilder.ToString(), NewLine: false);
     }
 
     public ReplicationEvents GetOptions()
@@ -180,6 +180,6 @@ public sealed class ReplicationCoordinator
 
     public Task<ResultTuple> GetStatusAsync()
     {
-        return GetStatusLog().GetResultAsync();
+        return GetStatusLog().Run();
     }
 }

@@ -15,6 +15,7 @@ using ReplicationEngine;
 using ReplicationEngine.WorkItems;
 using Util;
 using Util.Extensions;
+using FullConvertConsole;
 
 public sealed class ReplicationEvents : DataSource
 {
@@ -44,7 +45,7 @@ public sealed class ReplicationEvents : DataSource
     /// <summary>
     /// Without a pause handler this returns a completed task, so callers can always await it.
     /// </summary>
-    public Task NotifyPause(ProjectRunRecord record) => GetPauseHandler()?.Invoke(record.GetDuration()) ?? Task.CompletedTask;
+    public Task NotifyPause(ProjectRunRecord record) => GetPauseHandler()?.Invoke(record.Duration) ?? Task.CompletedTask;
 
     public Func<ProgressStage, ProgressStagePhase, ResultTuple, TimeSpan, Task> GetProgressHandler() => _progressHandler;
 
@@ -57,7 +58,7 @@ public sealed class ReplicationEvents : DataSource
 
     public Task NotifyStageBeforeAsync(ProgressStageHolder holder)
     {
-        GetEngine().BeginStage(holder);
+        GetEngine().ProgressInitialize(holder);
         // The Before phase has no result yet, so null and a zero duration are passed; the After
         // phase carries the report's result and elapsed time.
         return GetProgressHandler()?.Invoke(holder.GetStage(), ProgressStagePhase.Before, null!, TimeSpan.Zero) ?? Task.CompletedTask;
@@ -65,7 +66,7 @@ public sealed class ReplicationEvents : DataSource
 
     public async Task NotifyStageAfterAsync(ProgressReport report)
     {
-        GetEngine().EndStage(report);
+        GetEngine().ProgressUpdate(report);
 
         Func<ProgressStage, ProgressStagePhase, ResultTuple, TimeSpan, Task> func = GetProgressHandler();
         await (func?.Invoke(report.GetStage(), ProgressStagePhase.After, report.GetResult(), report.GetElapsed()) ?? Task.CompletedTask);
@@ -104,7 +105,7 @@ public sealed class ReplicationEvents : DataSource
 
     public Task NotifyItemCompleted(ItemKey key)
     {
-        GetEngine().CompleteItem(key.GetSequence());
+        GetEngine().StartJob(key.GetSequence());
 
         Func<int, Task> func = GetItemHandler();
         // The handler gets the item's sequence number and is not awaited, so its failures do not
@@ -119,11 +120,11 @@ public sealed class ReplicationEvents : DataSource
     {
         // The engine stores the result first, so the handler runs only after the result has been
         // recorded.
-        await GetEngine().RecordItemResultAsync(record.GetOrdinal(), record.GetResult());
+        await GetEngine().CompleteJobAsync(record.Ordinal, record.Result);
 
         Func<int, ResultTuple, Task> func = GetItemResultHandler();
         if (func != null)
-            func(record.GetOrdinal(), record.GetResult()).RunAndForget();
+            func(record.Ordinal, record.Result).RunAndForget();
     }
 
     public Func<TransferStatistics, Task> StartingHandler { get; set; }
@@ -132,7 +133,7 @@ public sealed class ReplicationEvents : DataSource
 
     public Task NotifyStarting(TransferStatistics statistics)
     {
-        GetEngine().RecordStarting(statistics);
+        GetEngine().UpdateProgress(statistics);
 
         Func<TransferStatistics, Task> func = StartingHandler;
         if (func != null)
@@ -143,7 +144,7 @@ public sealed class ReplicationEvents : DataSource
 
     public Task NotifySummary(RecordStatistics statistics)
     {
-        GetEngine().RecordSummary(statistics);
+        GetEngine().UpdateProgress(statistics);
 
         Func<RecordStatistics, Task> func = SummaryHandler;
         if (func != null)
@@ -160,11 +161,11 @@ public sealed class ReplicationEvents : DataSource
         return Task.CompletedTask;
     }
 
-    public void ForwardGkEvent(ReplicationRecord record) => GetEngine()?.AddReplicationRecord(record);
+    public void ForwardGkEvent(ReplicationRecord record) => GetEngine()?.AddError(record);
 
-    public void ForwardVyEvent(ExtendedStringRecord record) => GetEngine()?.AddStringRecord(record);
+    public void ForwardVyEvent(ExtendedStringRecord record) => GetEngine()?.AddError(record);
 
-    public void ForwardGfEvent(StatusRecord record) => GetEngine()?.AddStatusRecord(record);
+    public void ForwardGfEvent(StatusRecord record) => GetEngine()?.AddWarning(record);
 
     public void LogDiagnostic(CompletionEvent completion) =>
         Helper.DebugLog(completion.Source, completion.GetMessage(), null);
@@ -173,7 +174,7 @@ public sealed class ReplicationEvents : DataSource
     /// Table processing starts in the background, and this method returns before it finishes.
     /// </summary>
     public void DispatchAsync(TableDescriptor descriptor) =>
-        GetEngine().ProcessTableAsync(descriptor).RunAndForget(false);
+        GetEngine().LogDataValidationFailure(descriptor).RunAndForget(false);
 
     public MetadataSource GetEngine() => _engine;
 
@@ -182,12 +183,12 @@ public sealed class ReplicationEvents : DataSource
         _engine = engine;
     }
 
-    public void ForwardSnapshot(DatabaseSnapshot snapshot) => GetEngine().AddSnapshot(snapshot);
+    public void ForwardSnapshot(DatabaseSnapshot snapshot) => GetEngine().ApplyMetadata(snapshot);
 
     public Task ForwardExport(TableSizeList sizes)
     {
         // The sizes are handed over synchronously, so the returned task is already complete.
-        GetEngine().SetTableSizes(sizes.GetSizes());
+        GetEngine().ApplyTableSizes(sizes.GetSizes());
         return Task.CompletedTask;
     }
 

@@ -6,6 +6,7 @@
 using Meta;
 using System;
 using System.Threading.Tasks;
+using FullConvertConsole;
 
 /// <summary>
 ///     レプリケーションの進行状況をリスナーへ、テーブル情報をメタデータストアへ転送します。
@@ -33,12 +34,12 @@ public sealed class ReplicationHandler(ReplicationEvents listener, MetadataSourc
     /// <summary>
     /// Only the record's source name and status are passed on.
     /// </summary>
-    public Task WriteTableStatusAsync(TableStatusRecord a) => metadata.icf(a.GetSourceName(), a.GetStatus());
-    public Task ResetTableAsync(QualifiedName a) => metadata.ici(a);
+    public Task WriteTableStatusAsync(TableStatusRecord a) => metadata.SetTableCreationStatus(a.SourceName, a.Status);
+    public Task ResetTableAsync(QualifiedName a) => metadata.DropTable(a);
     public Task WriteTableSizesAsync(TableSizeList a) => events.ForwardExport(a);
-    public Task WriteTableReferenceAsync(TableReference3 a) => metadata.ice(a);
-    public Task WriteKeyRangeAsync(KeyRange a) => metadata.icd(a);
-    public Task<bool> ContainsTableAsync(QualifiedName a) => metadata.ich(a);
+    public Task WriteTableReferenceAsync(TableReference3 a) => metadata.ApplyWhereClauses(a);
+    public Task WriteKeyRangeAsync(KeyRange a) => metadata.ApplyKeyRange(a);
+    public Task<bool> ContainsTableAsync(QualifiedName a) => metadata.IsTableDroppedAsync(a);
 
     public Task WriteStartingAsync(TransferStatistics a) => events.NotifyStarting(a);
     public Task WriteSummaryAsync(RecordStatistics a) => events.NotifySummary(a);
@@ -52,4 +53,9 @@ public sealed class ReplicationHandler(ReplicationEvents listener, MetadataSourc
     public void ForwardGfEvent(StatusRecord a) => events.ForwardGfEvent(a);
     public void DispatchAsync(TableDescriptor a) => events.DispatchAsync(a);
     public void LogDiagnostic(CompletionEvent a) => events.LogDiagnostic(a);
+    public Task WriteDdlScriptAsync(DdlScript a) => metadata.ApplyDdl(a);
+    public Task WriteValidationAsync(ValidationTask a) => metadata.StoreValidation(a);
+    public Task<ValidationTask> RunValidationAsync(ValidationTask a) => metadata.FindValidation(a);
+    public Task WriteValidationResultAsync(ValidationTask a) => metadata.ApplyValidation(a);
+    public Task<ulong> ReserveFileSequenceAsync(ulong count) => Task.FromResult(metadata.ProgressTaskIdAdd(count));
 }

@@ -22,7 +22,7 @@ public static class ReplicationJobs
 {
     public static async Task<ResultTuple> RunComparisonAsync(ReplicationProject source, ReplicationTable[] tables, ExportOptions hooks, bool keepExistingFiles, DataComparisonOptions options)
     {
-        hooks.Source.SetTotal(tables.Length);
+        hooks.Source.SetTotalCount(tables.Length);
 
         var databases = source.GetDatabases();
         var targetDb = source.GetTargetDatabase();
@@ -44,7 +44,7 @@ public static class ReplicationJobs
             {
                 // Picks the source database whose alias matches the table's source name; with no
                 // match First throws, and the catch below skips the table.
-                var sourceTableLoaded = new PartitionedWhereBuilder(databases.First(a => a.Name.DatabaseAlias == sourceLog.GetSourceTableName().DatabaseAlias), sourceLog, sourceLog.SourceWhereResolved, sourceLog.GetTableSettings()?.Bytes, pipeline.GetParallelism(), pipeline.GetRetentionDays(), hooks.InfoLogger);
+                var sourceTableLoaded = new PartitionedWhereBuilder(databases.First(a => a.Name.DatabaseAlias == sourceLog.GetSourceName().DatabaseAlias), sourceLog, sourceLog.SourceWhereResolved, sourceLog.GetTableSettings()?.Bytes, pipeline.GetParallelism(), pipeline.GetRetentionDays(), hooks.InfoLogger);
                 var tableLoaded = new PartitionedWhereBuilder(targetDb, sourceLog, sourceLog.TargetWhereResolved, sourceLog.GetTableSettings()?.Bytes, pipeline.GetParallelism(), pipeline.GetRetentionDays(), hooks.InfoLogger);
 
                 var sourcePkColumns = sourceTableLoaded.GetPartitionFilters(true, null);
@@ -79,7 +79,7 @@ public static class ReplicationJobs
                 var sourceColumns = allSourceColumns.Where(columnMap.ContainsSource).ToArray();
                 if (sourceColumns.Length < allSourceColumns.Length)
                 {
-                    hooks.InfoLogger(sourceLog.GetIdRunTable(), $"Ignoring non-mapped columns: ({String.Join(", ", allSourceColumns.Except(sourceColumns))})");
+                    hooks.InfoLogger(sourceLog.GetRunId(), $"Ignoring non-mapped columns: ({String.Join(", ", allSourceColumns.Except(sourceColumns))})");
                 }
 
                 if (sourceColumns.Length == 0)
@@ -101,8 +101,8 @@ public static class ReplicationJobs
                     slicedWorkItem.Slice = slices++;
                     var workModel = new ComparisonTask
                     {
-                        SourceTable = sourceLog.GetSourceTableName(),
-                        TargetTable = sourceLog.GetTargetTableName(),
+                        SourceTable = sourceLog.GetSourceName(),
+                        TargetTable = sourceLog.GetTargetName(),
                         Label = sourcePk,
                         Alias = targetPk,
                         ColumnMappings = columnMap,
@@ -126,7 +126,7 @@ public static class ReplicationJobs
             {
                 // An error in one table is logged under its run table id, and the loop goes on to
                 // the next table.
-                hooks.ErrorLogger(sourceLog.GetIdRunTable(), "Unable to deploy DataComparer table worker", e);
+                hooks.ErrorLogger(sourceLog.GetRunId(), "Unable to deploy DataComparer table worker", e);
             }
         }
 
@@ -165,9 +165,9 @@ public static class ReplicationJobs
     {
         var tableWorkItem = new RecordStatistics
         {
-            IdRunTable = log.GetIdRunTable(),
+            IdRunTable = log.GetRunId(),
             IdJobGroup = Random.Shared.Next(),
-            SourceTableName = log.GetSourceTableName(),
+            SourceTableName = log.GetSourceName(),
             BytesPerRecord = log.GetTableSettings().BytesPerRecord,
             RecordsTotal = (log.GetTableSettings().RecordsRun ?? 0) / slices,
             Slices = slices

@@ -12,8 +12,8 @@ public static class ReplicationOperationExtensions
 	public static bool IsExtended(this ReplicationOperation operation)
 	{
 		return operation is not (ReplicationOperation.Conversion
-								 or ReplicationOperation.Comparison
-								 or ReplicationOperation.Replication);
+								 or ReplicationOperation.DataComparison
+								 or ReplicationOperation.DataReplication);
 	}
 
 	public static bool IsConversion(this ReplicationOperation operation)

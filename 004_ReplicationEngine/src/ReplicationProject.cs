@@ -28,6 +28,7 @@ using Util.Json.Converters;
 using Util.Json.Resolvers;
 using Util.Telemetry;
 using Util.Telemetry.Events;
+using Helper = Util.Helper;
 
 public partial class ReplicationProject : SpectralCoreProject, IToReport
 {
@@ -313,8 +314,8 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
         // Tables of this alias whose left name no longer exists in the source are dropped. For
         // example, if the source lost Orders, its mapping is removed.
         var staleTableNames = Tables.Values
-            .Where(a => a.GetLeftTable().DatabaseAlias == alias && source.FindTable(a.GetLeftTable()) is null)
-            .Select(a => a.GetLeftTable());
+            .Where(a => a.GetSourceName().DatabaseAlias == alias && source.FindTable(a.GetSourceName()) is null)
+            .Select(a => a.GetSourceName());
         foreach (var name in staleTableNames)
         {
             RemoveTable(name);
@@ -341,7 +342,7 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
         {
             var t = new ReplicationTable(GetProjectType(),
                 table.Name.WithDatabaseAlias(alias));
-            t.SetSelected(storeTargetNames);
+            t.SetIsSelected(storeTargetNames);
             var newTable = t;
             AddTable(newTable, db.NameComparisonMode);
         }
@@ -372,7 +373,7 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
         db.Name = db.Name with { DatabaseAlias = newAlias };
         foreach (var tbl in tables)
         {
-            tbl.SetLeftTable(tbl.GetLeftTable() with { DatabaseAlias = newAlias });
+            tbl.SetSourceName(tbl.GetSourceName() with { DatabaseAlias = newAlias });
         }
         // The key is swapped by removing and then adding. Add throws if newAlias is already in
         // use, and at that point the old entry is already gone.
@@ -422,12 +423,12 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
     {
         // These queries are lazy and read the live dictionary each time they are enumerated.
         // GetSelectedTableCount counts again on every call.
-        return Tables.Values.Where(a => !a.GetSelected());
+        return Tables.Values.Where(a => !a.IsSelected());
     }
 
     public IEnumerable<ReplicationTable> GetSelectedTables()
     {
-        return Tables.Values.Where(a => a.GetSelected());
+        return Tables.Values.Where(a => a.IsSelected());
     }
 
     public int GetSelectedTableCount()
@@ -437,7 +438,7 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
 
     public IEnumerable<QualifiedName> GetSelectedTableNames()
     {
-        return GetSelectedTables().Select(a => a.GetLeftTable());
+        return GetSelectedTables().Select(a => a.GetSourceName());
     }
 
     public ReplicationTable? FindTable(QualifiedName? tableName)
@@ -467,7 +468,7 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
     public ReplicationTable? FindTableByName(QualifiedName tableName)
     {
         // Searches by the right (target) name with a linear scan, not through the dictionary keys.
-        return Tables.Values.FirstOrDefault(a => a.GetRightTable() == tableName);
+        return Tables.Values.FirstOrDefault(a => a.GetTargetName() == tableName);
     }
 
     /// <summary>
@@ -480,26 +481,26 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
     {
         // The lowercased key drives duplicate detection only when the source compares names
         // case-insensitively.
-        var keyLowerCased = newTable.GetLeftTable().Lowercased();
+        var keyLowerCased = newTable.GetSourceName().Lowercased();
         
         // For example, with a case-insensitive source, adding dbo.ORDERS while dbo.Orders exists
         // finds the old entry through the lowercase index. The old mapping is removed, renamed to
         // dbo.ORDERS and re-added, and newTable is discarded.
-        if (Tables.TryGetValue(newTable.GetLeftTable(), out var existingTable) ||
+        if (Tables.TryGetValue(newTable.GetSourceName(), out var existingTable) ||
             nameComparisonMode == IdentifierComparisonMode.CaseInsensitive && TablesByLowerName.TryGetValue(keyLowerCased, out existingTable))
         {
-            var s = $"{ResourceStrings.GetString(-1948782029)}{newTable.GetLeftTable()}{ResourceStrings.GetString(-1948809089)}";
+            var s = $"{ResourceStrings.GetString(-1948782029)}{newTable.GetSourceName()}{ResourceStrings.GetString(-1948809089)}";
             Helper.DebugLog(ResourceStrings.GetString(-1948800903), s, null);
-            RemoveTable(existingTable.GetLeftTable());
-            existingTable.SetLeftTable(newTable.GetLeftTable());
-            Tables.TryAdd(existingTable.GetLeftTable(), existingTable);
+            RemoveTable(existingTable.GetSourceName());
+            existingTable.SetSourceName(newTable.GetSourceName());
+            Tables.TryAdd(existingTable.GetSourceName(), existingTable);
             TablesByLowerName.TryAdd(keyLowerCased, existingTable);
             return;
         }
 
         // TryAdd leaves an entry that is already present in place, which matters when loading
         // tables in parallel.
-        Tables.TryAdd(newTable.GetLeftTable(), newTable);
+        Tables.TryAdd(newTable.GetSourceName(), newTable);
         TablesByLowerName.TryAdd(keyLowerCased, newTable);
     }
     
@@ -510,7 +511,7 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
             // Tables built here always use the Full project type and the names exactly as given,
             // with no alias.
             var t = new ReplicationTable(ReplicationProjectType.Full, qName);
-            t.SetSelected(storeTargetNames);
+            t.SetIsSelected(storeTargetNames);
             var newTable = t;
             AddTable(newTable, nameComparisonMode);
         }
@@ -533,14 +534,14 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
         // Returns a snapshot array, so callers such as RemoveTablesByAlias can remove tables while
         // iterating. A null or empty alias selects the tables of the unnamed source.
         var tmpAlias = alias.HasContent() ? alias : string.Empty;
-        return Tables.Values.Where(a => a.GetLeftTable().DatabaseAlias == tmpAlias).ToArray();
+        return Tables.Values.Where(a => a.GetSourceName().DatabaseAlias == tmpAlias).ToArray();
     }
 
     public void RemoveTablesByAlias(string? alias)
     {
         foreach (var tbl in GetTablesByAlias(alias))
         {
-            RemoveTable(tbl.GetLeftTable());
+            RemoveTable(tbl.GetSourceName());
         }
     }
 
@@ -616,7 +617,7 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
             if (n.Name == null) return;
             var t = new ReplicationTable(dto.Type, n.Name);
             t.ApplyTableMapping(n);
-            var db = GetDatabase(t.GetLeftTable().DatabaseAlias);
+            var db = GetDatabase(t.GetSourceName().DatabaseAlias);
             AddTable(t, db.NameComparisonMode);
         });
 
@@ -654,11 +655,11 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
     {
         return new TableReplicationPlan
         {
-            Name = t.GetLeftTable(),
+            Name = t.GetSourceName(),
             SourceTableData = t.GetTableSettings(),
-            TargetName = t.GetRightTable(),
-            IsSelected = t.GetSelected(),
-            UsingCustomComparisonKey = t.GetUsingCustomComparisonKey(),
+            TargetName = t.GetTargetName(),
+            IsSelected = t.IsSelected(),
+            UsingCustomComparisonKey = t.IsUsingCustomComparisonKey(),
             SourceComparisonKey = t.GetSourceComparisonKey(),
             IsManuallyMapped = t.IsManuallyMapped(),
 
@@ -673,8 +674,8 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
             DataValidation = t.GetDataValidation(),
             ComparisonStats = t.GetComparisonStats(),
             VersioningColumnName = t.VersioningColumnName,
-            PartitioningSourceOnly = t.GetPartitioningSourceOnly(),
-            PartitioningWhereExpressions = t.GetPartitioningWhereExpressions(),
+            PartitioningSourceOnly = t.IsPartitioningSourceOnly(),
+            PartitioningWhereExpressions = t.GetPartitionWhereExpressions(),
             SourceWhereClause = t.SourceWhereClause,
             TargetWhereClause = t.TargetWhereClause,
 
@@ -700,24 +701,26 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
     {
         // Copies each column's settings into the serializable column definition, one property
         // each.
-        var c = new ColumnDefinition2();
-        c.Name = col.GetColumnName();
-        c.IsSelected = col.IsNullable();
-        c.IsUserDefined = col.IsUserDefined();
-        c.TargetName = col.GetDataType();
-        c.TargetDatatypeName = col.GetTypeName();
-        c.TargetArrayDataTypeName = col.ElementType;
-        c.TargetPrecision = col.GetPrecision();
-        c.TargetScale = col.GetScale();
-        c.TargetNotNull = col.GetNotNull();
-        c.TargetDefault = col.DefaultValue;
-        c.TargetIncrementing = col.GetIncrementing();
-        c.TargetComment = col.GetComment();
-        c.TargetCollation = col.GetCollation();
-        c.TargetCaseSpecific = col.GetCaseSpecific();
-        c.TargetCharacterSet = col.GetCharacterSet();
-        c.TargetUserTypeName = col.GetUserTypeName();
-        c.TargetComputeExpression = col.GetComputeExpression();
+        var c = new ColumnDefinition2
+        {
+            Name = col.GetColumnName(),
+            IsSelected = col.IsNullable(),
+            IsUserDefined = col.IsUserDefined(),
+            TargetName = col.GetDataType(),
+            TargetDatatypeName = col.GetTypeName(),
+            TargetArrayDataTypeName = col.ElementType,
+            TargetPrecision = col.GetPrecision(),
+            TargetScale = col.GetScale(),
+            TargetNotNull = col.GetNotNull(),
+            TargetDefault = col.DefaultValue,
+            TargetIncrementing = col.GetIncrementing(),
+            TargetComment = col.GetComment(),
+            TargetCollation = col.GetCollation(),
+            TargetCaseSpecific = col.GetCaseSpecific(),
+            TargetCharacterSet = col.GetCharacterSet(),
+            TargetUserTypeName = col.GetUserTypeName(),
+            TargetComputeExpression = col.GetComputeExpression(),
+        };
         return c;
     }
 

@@ -35,10 +35,10 @@ using static MetaAdapter.Creator;
 using Console = System.Console;
 using Convert = System.Convert;
 using Exception = System.Exception;
-using static ResourceLoader;
 using static ResourceStrings;
 using File = System.IO.File;
 using static Meta.Model.TableColumn;
+using Helper = Util.Helper;
 
 /// <summary>
 ///   Contains all data specific to a databases to database or csv to database project.
@@ -186,11 +186,11 @@ public sealed class ReplicationProject3 : ReplicationProject
                     project.SaveProjectFile(filePath);
                 }
 
-                // Only a ProjectOverrideSettings instance gets iwp applied. Other IProjectOverride
+                // Only a ProjectOverrideSettings instance gets Apply called. Other IProjectOverride
                 // implementations are ignored on the JSON path.
                 if (projectOverride is ProjectOverrideSettings overrideSettings)
                 {
-                    overrideSettings.iwp(project);
+                    overrideSettings.Apply(project);
                 }
             }
 
@@ -587,8 +587,8 @@ public sealed class ReplicationProject3 : ReplicationProject
 
             var qualifiedTableName = name;
             var table = new ReplicationTable(ReplicationProjectType.CsvToDb, qualifiedTableName);
-            // dyy is set to true for every table read from a file-based project.
-            table.dyy(true);
+            // SetIsSelected is set to true for every table read from a file-based project.
+            table.SetIsSelected(true);
 
             project.AddTable(table, project.GetFirstDatabase().NameComparisonMode);
         }
@@ -659,7 +659,7 @@ public sealed class ReplicationProject3 : ReplicationProject
                     var tableName = new QualifiedName(columnNode.Attributes?[ResourceStrings.GetString(-1948804611)].Value!,
                         columnNode.Attributes?[ResourceStrings.GetString(-1948804622)].Value!);
                     var newTable = new ReplicationTable(ReplicationProjectType.CsvToDb, tableName);
-                    newTable.dyy(tableNode.BoolAttribute(ResourceStrings.GetString(-1948804635)));
+                    newTable.SetIsSelected(tableNode.BoolAttribute(ResourceStrings.GetString(-1948804635)));
 
                     var table = newTable;
 
@@ -668,18 +668,18 @@ public sealed class ReplicationProject3 : ReplicationProject
                     if (tableNode.BoolAttribute(ResourceStrings.GetString(-1948804705)))
                     {
                         var settingsNode = tableNode.ChildNodes.OfType<XmlNode>().First(id => id.Name == ResourceStrings.GetString(-1948804519));
-                        table.dza(true);
+                        table.SetIsManuallyMapped(true);
                         table.SourceWhereClause = settingsNode.Attributes?[ResourceStrings.GetString(-1948804728)].InnerText;
-                        table.eey(QualifiedName.SqlServerParse(settingsNode.Attributes?[ResourceStrings.GetString(-1948804677)].Value!));
+                        table.SetTargetName(QualifiedName.SqlServerParse(settingsNode.Attributes?[ResourceStrings.GetString(-1948804677)].Value!));
                         var mode = settingsNode.Attributes?[ResourceStrings.GetString(-1948804699)].Value!;
                         var createNew = settingsNode.BoolAttribute(ResourceStrings.GetString(-1948804777));
                         // The two flags are stored inverted, so a true attribute turns the
                         // corresponding setting off.
-                        table.dzi(!settingsNode.BoolAttribute(ResourceStrings.GetString(-1948804746)));
-                        table.dzk(!settingsNode.BoolAttribute(ResourceStrings.GetString(-1948804767)));
+                        table.SetCreateIndexes(!settingsNode.BoolAttribute(ResourceStrings.GetString(-1948804746)));
+                        table.SetCreateForeignKeys(!settingsNode.BoolAttribute(ResourceStrings.GetString(-1948804767)));
                         // A true createNew flag maps to CreateNew, and anything else maps to
                         // CreateOrUseExisting.
-                        table.SetTableCreation(createNew ? TableCreation.CreateNew : TableCreation.CreateOrUseExisting);
+                        table.SetTableCreation(createNew ? TableCreation.Recreate : TableCreation.ExpectExisting);
                         // Only two mode values are accepted. A third known mode throws its own
                         // message, and any other value throws SwitchExpressionException, which
                         // stops the whole load.
@@ -706,9 +706,9 @@ public sealed class ReplicationProject3 : ReplicationProject
                         }
                     }
 
-                    // This overwrites the dyy value set from the same attribute above, using a
+                    // This overwrites the SetIsSelected value set from the same attribute above, using a
                     // string equality check.
-                    table.dyy(tableNode.Attributes?[ResourceStrings.GetString(-1948804635)].Value == ResourceStrings.GetString(-1948803350));
+                    table.SetIsSelected(tableNode.Attributes?[ResourceStrings.GetString(-1948804635)].Value == ResourceStrings.GetString(-1948803350));
 
                     project.AddTable(table, project.GetFirstDatabase().NameComparisonMode);
                 }
@@ -1187,10 +1187,10 @@ public sealed class ReplicationProject3 : ReplicationProject
             throw new Exception(ResourceStrings.GetString(-1948806477));
         }
 
-        // The table is constructed with a fixed resource name, and dza is set to true before any
+        // The table is constructed with a fixed resource name, and SetIsManuallyMapped is set to true before any
         // child is read so that a later child can change it.
         ReplicationTable newTable = new(ReplicationProjectType.DbToDb, new QualifiedName(ResourceStrings.GetString(-1948806584), false));
-        newTable.dza(true);
+        newTable.SetIsManuallyMapped(true);
         var table = newTable;
 
         foreach (XmlNode child in node.ChildNodes)
@@ -1200,23 +1200,23 @@ public sealed class ReplicationProject3 : ReplicationProject
             {
                 // Convert.ToBoolean accepts True or False in any letter case and throws
                 // FormatException on other text.
-                table.dyy(Convert.ToBoolean(child.InnerText));
+                table.SetIsSelected(Convert.ToBoolean(child.InnerText));
             }
             else if (childName == ResourceStrings.GetString(-1948806545))
             {
-                table.eew(ParseQualifiedName(child.InnerText));
+                table.SetSourceName(ParseQualifiedName(child.InnerText));
             }
             else if (childName == ResourceStrings.GetString(-1948806626))
             {
-                table.eey(ParseQualifiedName(child.InnerText));
+                table.SetTargetName(ParseQualifiedName(child.InnerText));
             }
             else if (childName == ResourceStrings.GetString(-1948806605))
             {
-                table.dza(Convert.ToBoolean(child.InnerText));
+                table.SetIsManuallyMapped(Convert.ToBoolean(child.InnerText));
             }
             else if (childName == ResourceStrings.GetString(-1948806197))
             {
-                table.edd(Convert.ToBoolean(child.InnerText));
+                table.SetUsingCustomComparisonKey(Convert.ToBoolean(child.InnerText));
             }
             else if (childName == ResourceStrings.GetString(-1948806643))
             {
@@ -1236,16 +1236,16 @@ public sealed class ReplicationProject3 : ReplicationProject
             else if (childName == ResourceStrings.GetString(-1948806156))
             {
                 // Every key child contributes its inner text, in document order.
-                table.edf((from XmlNode keyNode in child.ChildNodes
+                table.SetSourceComparisonKey((from XmlNode keyNode in child.ChildNodes
                            select keyNode.InnerText).ToArray());
             }
         }
 
-        // When edc returns false, the settings' Keys are filled from ede after all children have
+        // When IsUsingCustomComparisonKey returns false, the settings' Keys are filled from GetSourceComparisonKey after all children have
         // been read.
-        if (!table.edc())
+        if (!table.IsUsingCustomComparisonKey())
         {
-            table.GetTableSettings().Keys = table.ede();
+            table.GetTableSettings().Keys = table.GetSourceComparisonKey();
         }
 
         return table;
@@ -1327,7 +1327,7 @@ public sealed class ReplicationProject3 : ReplicationProject
             // Every table takes the project's current type, so the options must already be set
             // before this is called.
             var table = new ReplicationTable(GetProjectType(), name);
-            table.dyy(include);
+            table.SetIsSelected(include);
             AddTable(table, comparisonMode);
         }
     }

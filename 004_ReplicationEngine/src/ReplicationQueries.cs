@@ -113,7 +113,7 @@ public static class ReplicationQueries
             stats.TimeTotalMs = stopwatch.ElapsedMilliseconds;
             // The report is not awaited, so a failure in ReportStatisticsAsync does not stop the
             // diff.
-            writer.ReportStatisticsAsync(stats).RunAndForget();
+            writer.WriteSummaryAsync(stats).RunAndForget();
         }
     }
 }

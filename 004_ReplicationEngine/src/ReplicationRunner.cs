@@ -63,7 +63,7 @@ public static class ReplicationRunner
             status.TimeTotalMs = clock.ElapsedMilliseconds;
             status.RecordsProcessed = status.GetTotalChanges();
 
-            reporter.WriteStats(status).RunAndForget();
+            reporter.WriteSummaryAsync(status).RunAndForget();
         }
 
         async Task<ResultTuple> AddRecordsAsync(DiffDataReader diff)
@@ -82,11 +82,11 @@ public static class ReplicationRunner
             reader.ShouldCountBytes = false; // manual byte counting instead
             // With truncate-first, only one record passes through the reader, just as the delete
             // and change loops stop after their first row.
-            reader.RecordLimit = request.IsTruncateFirst() ? 1 : null;
+            reader.RecordLimit = request.TruncateFirst ? 1 : null;
 
             // When GetAllowEmpty is set and the load mode doesn't log complete statements, no load
             // runs and the phase counts as success; outcome is the variable shared with RunAsync.
-            if (settings.GetAllowEmpty() && !Loader.LogsCompleteStatements(request.GetLoadMode()))
+            if (settings.GetAllowEmpty() && !Loader.LogsCompleteStatements(request.LoadMode))
                 outcome = ResultTuple.Success;
             else
                 outcome = await LoadRowsAsync(reader);
@@ -105,7 +105,7 @@ public static class ReplicationRunner
 
             // Exceptions from Execute become a failure result instead of propagating, and the
             // loader is disposed asynchronously either way.
-            await using (var loader = new Loader(host.CurrentDatabase, request.TargetName, request.ColumnMappings, request.GetLoadMode(), null, null, settings.GetAllowEmpty()))
+            await using (var loader = new Loader(host.CurrentDatabase, request.TargetName, request.ColumnMappings, request.LoadMode, null, null, settings.GetAllowEmpty()))
             {
                 loader.ProgressCallback = ReportProgress;
                 loader.ReportError = host.LogFailure;
@@ -133,7 +133,7 @@ public static class ReplicationRunner
         {
             // Both the delete and update writers receive deletedIndexes, the selected column
             // indexes.
-            var writer = new BatchSqlWriter(targetDatabase, request.TargetName, request.ColumnMappings.GetTargetColumns(), deletedIndexes, request.IsSkipIdentical());
+            var writer = new BatchSqlWriter(targetDatabase, request.TargetName, request.ColumnMappings.GetTargetColumns(), deletedIndexes, request.SkipIdentical);
             writer.SetTimeout(settings.GetMaxLength());
             writer.SetDryRun(settings.GetAllowEmpty());
             // Transactions are used only when the engine supports them, no dry run is set and
@@ -141,7 +141,7 @@ public static class ReplicationRunner
             writer.SetUseTransactions(
                 !Meta.EngineTypeExtensions.IsNonTransactionableEngine(targetDatabase.Engine)
                 && !settings.GetAllowEmpty()
-                && !request.IsSkipIdentical());
+                && !request.SkipIdentical);
             writer.SetCancellationToken(host.GetCancellationToken());
             writer.StatementCallback = s => host.LogRecordCount(s, 0, 0);
             writer.ErrorCallback = host.LogFailure;
@@ -167,7 +167,7 @@ public static class ReplicationRunner
                 status.DeletedRecords = writer.GetRowCount();
                 status.BytesProcessed = startBytes + writer.GetBytesWritten();
 
-                if (request.IsTruncateFirst())
+                if (request.TruncateFirst)
                     break;
             }
 
@@ -218,7 +218,7 @@ public static class ReplicationRunner
                     status.ChangedRecords = writer.GetRowCount();
                     status.BytesProcessed = startBytes + writer.GetBytesWritten();
 
-                    if (request.IsTruncateFirst())
+                    if (request.TruncateFirst)
                         break;
                 }
                 catch (Exception e)
@@ -266,7 +266,7 @@ public static class ReplicationRunner
                     changedIndexes = request.GetUnselectedColumnIndexes().ToArray();
 
                     // perform a delete
-                    if (request.GetFilterType() is CommandFilterType.Delete or CommandFilterType.All)
+                    if (request.FilterType is CommandFilterType.Delete or CommandFilterType.All)
                     {
                         // Operation labels the current phase for heartbeat reports, and hasError
                         // keeps any failure without stopping later phases.
@@ -275,14 +275,14 @@ public static class ReplicationRunner
                     }
 
                     // perform an insert
-                    if (request.GetFilterType() is CommandFilterType.Insert or CommandFilterType.All)
+                    if (request.FilterType is CommandFilterType.Insert or CommandFilterType.All)
                     {
                         status.Operation = ResourceStrings.GetString(-1948843687);
                         hasError |= (await AddRecordsAsync(added)).Failed;
                     }
 
                     // perform an update
-                    if (request.GetFilterType() is CommandFilterType.Update or CommandFilterType.All)
+                    if (request.FilterType is CommandFilterType.Update or CommandFilterType.All)
                     {
                         status.Operation = ResourceStrings.GetString(-1948843708);
                         hasError |= ApplyChanges(changed).Failed;

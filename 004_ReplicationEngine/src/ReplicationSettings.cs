@@ -25,6 +25,7 @@ using Util;
 using Util.Email;
 using Util.Extensions;
 using Util.Options.Model;
+using Helper = Util.Helper;
 
 public class ReplicationSettings
 {

@@ -15,12 +15,8 @@ using Meta.Interfaces;
 using Meta.Loader;
 using Meta.Model;
 using MetaAdapter;
-using Parser = Dvtk.Api.Engines.Parser;
 using ReplicationEngine;
 using ReplicationEngine.Options;
-using ReplicationEngine.Tools.DDLVerifier;
-using ReplicationEngine.Tools.LoaderUtility;
-using ReplicationEngine.Tools.TableStats;
 using System.Collections.Concurrent;
 using System.Collections.Frozen;
 using System.Collections.Immutable;
@@ -456,7 +452,7 @@ public sealed partial class ReplicationTable {
     }
     else {
       // Use predefined config
-      if (policy == DistributionPolicy.Automatic && settings.DistributionDescription.HasContent()) {
+      if (policy == DistributionPolicy.Default && settings.DistributionDescription.HasContent()) {
         infoNotes[InfoType.Distribution] = ResourceStrings.GetString(-1948785248);
         string[] configured = settings.HashDistributionColumns.Select(FindColumnMapping).Where(static column => column is not null).Select(static column => column.GetDataType()).ToArray();
         distribution = BuildDistributionClause(database, settings.DistributionPolicy, configured, true);
@@ -498,8 +494,8 @@ public sealed partial class ReplicationTable {
         // the byte size is known and below 2 GB, else Hash with keys or Round_Robin without.
         // Example: 1.5 GB with keys gives Replicate, 5 GB with keys gives Hash, and an unknown
         // size without keys gives Round_Robin.
-        if (policy == DistributionPolicy.Automatic || policy == DistributionPolicy.Hash && !hasKeys) {
-          DistributionPolicy preferred = hasKeys ? DistributionPolicy.Hash : DistributionPolicy.Round_Robin;
+        if (policy == DistributionPolicy.Default || policy == DistributionPolicy.Hash && !hasKeys) {
+          DistributionPolicy preferred = hasKeys ? DistributionPolicy.Hash : DistributionPolicy.RoundRobin;
           bool hasSize = settings.Bytes.HasValue;
           // BytesGB is compared even when Bytes is unknown, but hasSize decides whether the
           // comparison is used.
@@ -1391,6 +1387,14 @@ public sealed partial class ReplicationTable {
 
   #endregion
 
+  // Added (issue 9): the table's number in the current run, which MetadataLoader assigns; work
+  // items carry it as their source slice and log records as their table position.
+  private int runId;
+
+  public int GetRunId() => runId;
+
+  public void SetRunId(int value) => runId = value;
+
   [JsonIgnore]
   public ReplicationSettings ProjectOptions { get; set; }
 
@@ -1493,7 +1497,7 @@ public sealed partial class ReplicationTable {
 
       // Copy modes Everything and Nothing disable index and foreign-key creation and drop
       // partition filters, manual mapping or not.
-      if (GetDataCopying() is DataCopying.Everything or DataCopying.Nothing) {
+      if (GetDataCopying() is DataCopying.Everything or DataCopying.None) {
         SetCreateIndexes(false);
         SetCreateForeignKeys(false);
 
@@ -1564,7 +1568,7 @@ public sealed partial class ReplicationTable {
     if (plan.Columns != null)
       foreach (ColumnDefinition2 mapped in plan.Columns) {
         ColumnDefinition column = new(mapped.Name);
-        column.SetColumnKind(mapped.IsUserDefined ? CustomizedColumnType.UserDefined : CustomizedColumnType.Default);
+        column.SetColumnKind(mapped.IsUserDefined ? CustomizedColumnType.UserDefined : CustomizedColumnType.Mapped);
         column.SetIsNullable(mapped.IsSelected);
         column.SetDataType(mapped.TargetName);
         column.SetTypeName(mapped.TargetDatatypeName);

@@ -21,6 +21,7 @@ using Meta;
 
 using Util;
 using Util.Extensions;
+using Helper = Util.Helper;
 
 public sealed partial class RowSerializer : IDisposable
 {

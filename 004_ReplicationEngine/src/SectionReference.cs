@@ -8,7 +8,6 @@
 using System.Runtime.CompilerServices;
 using System.Text;
 using Meta;
-using ReplicationEngine.Extensions;
 using ReplicationEngine.WorkItems.Metadata;
 
 public sealed class SectionReference : IEquatable<SectionReference>

@@ -27,9 +27,9 @@ public static class SequenceSetup
     /// </summary>
     public static Task<ResultTuple> EnsureSequence(WorkItemExecutor executor, ObjectReference reference, NameOptions options)
     {
-        if (!reference.TargetEngine.IsPostgresEngine())
+        if (!reference.Engine.IsPostgresEngine())
         {
-            if (!reference.TargetEngine.IsOracleEngine())
+            if (!reference.Engine.IsOracleEngine())
             {
                 return ResultTuple.SuccessTask;
             }

@@ -41,7 +41,7 @@ internal static class TableComparer
                                     .OrderByDescending(t => t.GetTableSettings().Bytes)
                                     .ThenByDescending(t => t.GetTableSettings().Records))
         {
-            AddCompare(SourceTable, SourceTable.GetName());
+            AddCompare(SourceTable, SourceTable.GetSourceName());
 
             if (!SourceDataBase.Engine.IsDataWarehouse || !SourceTable.HasCutOffWarmColumns()) continue;
 
@@ -49,9 +49,9 @@ internal static class TableComparer
             // expression throws.
             var ExtName = SourceDataBase.Engine.Type switch
             {
-                EngineType.Snowflake => Meta.Engines.SnowflakeEngine.GetExternalTableName(SourceTable.GetName()),
+                EngineType.Snowflake => Meta.Engines.SnowflakeEngine.GetExternalTableName(SourceTable.GetSourceName()),
                 EngineType.Synapse or EngineType.Empty =>
-                    Meta.Engines.SynapseEngine.ExternalTable_GetName(SourceTable.GetName())
+                    Meta.Engines.SynapseEngine.ExternalTable_GetName(SourceTable.GetSourceName())
             };
 
             AddCompare(SourceTable, ExtName);

@@ -146,7 +146,7 @@ public static class TableCreator
         }
 
         // The status record is keyed by source name and is sent whether creation succeeded or not.
-        await writer.__naeb53312e8462cc28313e49d(new TableStatusRecord(table.GetSourceName(), create.Ok ? ReplicationEngine.TableCreationStatus.Success : ReplicationEngine.TableCreationStatus.Fail));
+        await writer.WriteTableStatusAsync(new TableStatusRecord(table.GetSourceName(), create.Ok ? ReplicationEngine.TableCreationStatus.Created : ReplicationEngine.TableCreationStatus.FailedCreating));
 
         // comments
 

@@ -32,7 +32,7 @@ public sealed class TableDescriptor : IEquatable<TableDescriptor> {
     public void SetStartIndex(int value) => _startIndex = value;
     public int GetEndIndex() => _endIndex;
     public void SetEndIndex(int value) => _endIndex = value;
-    public string Alias { get => _alias; init => _alias = value; }
+    public string Alias { get => _alias; set => _alias = value; }
     public bool IsIncluded() => _included;
     public void SetIncluded(bool value) => _included = value;
     public string GetFilter() => _filter;

@@ -20,7 +20,7 @@ public static class TableDropper {
             foreach (QualifiedNamePair column in table.GetColumns()) {
                 // A column whose left name the reporter already marks as processed gets no
                 // statement.
-                if (await reporter.IsProcessedAsync(column.GetLeft())) {
+                if (await reporter.ContainsTableAsync(column.GetLeft())) {
                     continue;
                 }
                 string tableName = connection.CurrentDatabase.Expanded(column.GetLeft());
@@ -56,9 +56,9 @@ public static class TableDropper {
             }
         }
         if (result.Ok) {
-            await reporter.RemoveTableAsync(table.GetTargetName());
+            await reporter.ResetTableAsync(table.GetTargetName());
         } else {
-            await reporter.ReportStatusAsync(new TableStatusRecord(table.GetSourceName(), TableCreationStatus.FailedDropping));
+            await reporter.WriteTableStatusAsync(new TableStatusRecord(table.GetSourceName(), TableCreationStatus.FailedDropping));
             result = ResultTuple.Failure(
                 $"{ResourceStrings.GetString(-1948843428)}{table.GetTargetName()}{ResourceStrings.GetString(-1948840466)}{result.ErrorMessage}",
                 ResourceStrings.GetString(-1948840926));

@@ -24,7 +24,7 @@ internal sealed class TableExportRunner
 		{
 			// The first database with the same alias wins. If none matches, or the match is not an
 			// IExportDatabase, the table is skipped without notice.
-			var db = Databases.FirstOrDefault(d => d.Name.DatabaseAlias == entity.GetSourceTableName().DatabaseAlias) as IExportDatabase;
+			var db = Databases.FirstOrDefault(d => d.Name.DatabaseAlias == entity.GetSourceName().DatabaseAlias) as IExportDatabase;
 			if (db is not null && db.ShouldExport)
 			{
 				var columnsFromRecords = entity.GetNonComputedColumns().Select(c => (ColumnModel)c).ToArray();
@@ -43,7 +43,7 @@ internal sealed class TableExportRunner
 				WorkItemState item = new WorkItemState();
 				item.SetWorkItemType(WorkItemType.ExportData);
 				item.SetExportDataInfo(wi);
-				item.SetSourceSlice(entity.GetTableId());
+				item.SetSourceSlice(entity.GetRunId());
 				Options.OnExportItem(item);
 				entityCount++;
 			}
@@ -58,8 +58,8 @@ internal sealed class TableExportRunner
 	private static TransferStatistics CreateStatistics(ReplicationTable entity)
 	{
 		TransferStatistics statistics = new TransferStatistics();
-		statistics.IdRunTable = entity.GetTableId();
-		statistics.SourceTableName = entity.GetSourceTableName();
+		statistics.IdRunTable = entity.GetRunId();
+		statistics.SourceTableName = entity.GetSourceName();
 		statistics.BytesPerRecord = entity.GetTableSettings().BytesPerRecord;
 		// A null RecordsRun becomes 0.
 		statistics.RecordsTotal = entity.GetTableSettings().RecordsRun.GetValueOrDefault();

@@ -22,6 +22,7 @@ using System.Net.Http;
 using System.Text;
 using Util;
 using Util.Extensions;
+using Helper = Util.Helper;
 #pragma warning disable S105
 
 
@@ -46,7 +47,7 @@ public static class TableExporter {
 			progress.TimeTotalMs = clock.ElapsedMilliseconds;
 			// ReportProgress runs from the timer callback and from the finally block. The task
 			// returned by AddWorkItem is not awaited here.
-			reporter.AddWorkItem(progress).RunAndForget(false);
+			reporter.WriteStartingAsync(progress).RunAndForget(false);
 		}
 
 		async Task<bool> ReadBatchAsync(TransformingReader input, int index) {
@@ -190,7 +191,7 @@ public static class TableExporter {
 			transformReader.WhitelistedOffsets = job.GetPartitionIds();
 
 			if (targetDb.Info.StorageExternalConnInfo.StorageType != StorageType.Local) {
-				var bin = new ExternalFileWriter(targetDb.Info, job.TargetName, reporter.BinBlockStatus);
+				var bin = new ExternalFileWriter(targetDb.Info, job.TargetName, reporter.ReserveFileSequenceAsync);
 				transformReader.ExtractBlob = bin.WriteObject;
 			}
 

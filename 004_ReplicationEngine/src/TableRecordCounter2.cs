@@ -10,7 +10,7 @@ public static class TableRecordCounter2 {
 		long recordCount = await sourceDatabase.GetTableRecordCountAsync(request.GetSourceTableName(), request.Label, options.GetMaxLength());
 		// The key range written here pairs the table name and retry count with the count just
 		// fetched.
-		await executor.WriteRecordCountAsync(new KeyRange(request.GetSourceTableName(), request.GetRetryCount(), recordCount));
+		await executor.WriteKeyRangeAsync(new KeyRange(request.GetSourceTableName(), request.GetRetryCount(), recordCount));
 		return Util.ResultTuple.Success;
 	}
 }

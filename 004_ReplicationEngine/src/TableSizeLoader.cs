@@ -14,12 +14,12 @@ public static class TableSizeLoader
            TableReference  table,
            ChangeWriter  writer)
     {
-        var alias = table.GetName();
+        var alias = table.Name;
         var database = executor.GetDatabaseByAlias(alias);
         using var _h = database.Logger.Suspend();
-        (bool _, var sizes) = await database.GetApproximateTableSizesAsync(table.GetColumns());
+        (bool _, var sizes) = await database.GetApproximateTableSizesAsync(table.Columns);
         (sizes ?? []).ForEach(size => size.Name = size.Name.WithDatabaseAlias(alias));
-        await writer.__n3f14589cb0d89ebde4bd85f5(new TableSizeList(sizes ?? []));
+        await writer.WriteTableSizesAsync(new TableSizeList(sizes ?? []));
         return ResultTuple.Success;
     }
 }

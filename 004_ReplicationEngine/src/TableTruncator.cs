@@ -22,7 +22,7 @@ public static class TableTruncator {
         // sql holds the fallback if it ran, so the log shows the last statement tried.
         connection.LogRecordCount(sql, 0, 0);
         if (result.Failed) {
-            await reporter.ReportStatusAsync(new TableStatusRecord(table.GetSource(), TableCreationStatus.FailedTruncating));
+            await reporter.WriteTableStatusAsync(new TableStatusRecord(table.GetSource(), TableCreationStatus.FailedTruncating));
             result = ResultTuple.Failure(
                 $"{ResourceStrings.GetString(-1948843850)}{table.GetTarget()}{ResourceStrings.GetString(-1948840466)}{result.ErrorMessage}{ResourceStrings.GetString(-1948809089)}",
                 ResourceStrings.GetString(-1948840926));

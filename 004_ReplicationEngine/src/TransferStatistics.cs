@@ -6,7 +6,6 @@
 using Meta;
 using MetaAdapter;
 using ReplicationEngine;
-using ReplicationEngine.Extensions;
 using Util;
 
 public sealed class TransferStatistics : ExportProgress

@@ -29,8 +29,7 @@ internal static class UserDataTypeSync
     /// </summary>
     private static void CreateUserDataType(UserDataType databaseUserDataType, ExportOptions exportOptions)
     {
-        var data = new UserDataTypeRef();
-        data.SetUserDataType((UserDataTypeModel)databaseUserDataType);
+        var data = new UserDataTypeRef { UserDataType = (UserDataTypeModel)databaseUserDataType };
 
         var workItem = new WorkItemState();
         workItem.SetWorkItemType(WorkItemType.CreateUserDataType);
@@ -80,7 +79,7 @@ internal static class UserDataTypeSync
                 .ExceptNull()
                 .ToArray();
 
-            exportOptions.Source.SetUserDataTypeCount(databaseUserDataTypes.Length);
+            exportOptions.Source.SetTotalCount(databaseUserDataTypes.Length);
 
             foreach(var databaseUserDataType in databaseUserDataTypes)
             { CreateUserDataType(databaseUserDataType, exportOptions); }

@@ -43,6 +43,6 @@ public static partial class ValidationTasks
 		var validationTask = new ValidationTask(spec.SourceName, spec.GetEnabled(), DataValidation.RecordCount);
 		validationTask.SetRowCount(recordCount);
 
-		await writer.WriteAsync(validationTask);
+		await writer.WriteValidationAsync(validationTask);
 	}
 }

@@ -92,7 +92,7 @@ internal
     {
         // rowBuffer is filled from the values before the mode picks a writer, and a mode outside
         // the three cases writes nothing.
-        rowBuffer.joc(values,
+        rowBuffer.AssignValues(values,
             mode,
             false);
 
@@ -130,7 +130,7 @@ internal
             var detectUpdates = options.DetectUpdates;
             // Changed columns are tracked only when updates are detected and the changed file
             // header's dcc() returns false.
-            var trackChangedColumns = detectUpdates && !changedWriter.GetFileHeader().dcc();
+            var trackChangedColumns = detectUpdates && !changedWriter.GetFileHeader().HasWholeRows();
 
             // The non-short-circuit & makes both readers advance and both flags update even when
             // the first read fails, so the drains below see the real state of each side.
@@ -139,7 +139,7 @@ internal
                 ReadTarget(target,
                      ref targetHasRow))
             {
-                rowBuffer.jnz(source,
+                rowBuffer.LoadValues(source,
                     target);
 
                 while (!cancellationToken.IsCancellationRequested)
@@ -151,8 +151,8 @@ internal
                         // so the rows are checked for changes and both move; 4 against 3 is
                         // positive, so 3 is deleted, the target ends and the loop exits, leaving 4
                         // for the source drain.
-                        var comparison = rowComparer.Compare(rowBuffer.lsi,
-                            rowBuffer.lsj);
+                        var comparison = rowComparer.Compare(rowBuffer.CurrentValues,
+                            rowBuffer.OtherValues);
 
                         if (comparison is 0)
                         {
@@ -160,23 +160,23 @@ internal
 
                             if (trackChangedColumns)
                             {
-                                var changedColumns = keyComparer.itx(rowBuffer.lsi,
-                                    rowBuffer.lsj,
+                                var changedColumns = keyComparer.CompareRowsAndReport(rowBuffer.CurrentValues,
+                                    rowBuffer.OtherValues,
                                     out var same);
 
-                                // The rows count as unequal when itx's out flag is true, and only
+                                // The rows count as unequal when CompareRowsAndReport's out flag is true, and only
                                 // then are the changed columns stored in rowBuffer.
                                 equal = !same;
 
                                 if (!equal)
                                 {
-                                    rowBuffer.jny(changedColumns);
+                                    rowBuffer.SetColumnMask(changedColumns);
                                 }
                             }
                             else
                             {
-                                equal = keyComparer.Equals(rowBuffer.lsi,
-                                    rowBuffer.lsj);
+                                equal = keyComparer.Equals(rowBuffer.CurrentValues,
+                                    rowBuffer.OtherValues);
                             }
 
                             if (!equal)
@@ -199,7 +199,7 @@ internal
                                 ReadTarget(target,
                                     ref targetHasRow))
                             {
-                                rowBuffer.jnz(source,
+                                rowBuffer.LoadValues(source,
                                     target);
 
                                 continue;
@@ -221,7 +221,7 @@ internal
                             if (ReadSource(source,
                                     ref sourceHasRow))
                             {
-                                rowBuffer.job(source);
+                                rowBuffer.LoadCurrentValues(source);
 
                                 continue;
                             }
@@ -240,7 +240,7 @@ internal
                         if (ReadTarget(target,
                                 ref targetHasRow))
                         {
-                            rowBuffer.joa(target);
+                            rowBuffer.LoadOtherValues(target);
 
                             continue;
                         }
@@ -259,7 +259,7 @@ internal
                             ReadTarget(target,
                                 ref targetHasRow))
                         {
-                            rowBuffer.jnz(source,
+                            rowBuffer.LoadValues(source,
                                 target);
 
                             continue;
@@ -267,14 +267,14 @@ internal
 
                         if (sourceHasRow)
                         {
-                            rowBuffer.job(source);
+                            rowBuffer.LoadCurrentValues(source);
 
                             continue;
                         }
 
                         if (targetHasRow)
                         {
-                            rowBuffer.joa(target);
+                            rowBuffer.LoadOtherValues(target);
 
                             continue;
                         }
@@ -381,14 +381,14 @@ internal
             {
                 if (isSource)
                 {
-                    rowBuffer.job(reader);
+                    rowBuffer.LoadCurrentValues(reader);
                     addedWriter.WriteRow(rowBuffer);
                     stats.AddedRecords++;
                     hasMore = ReadSource(reader, ref sourceHasRow);
                 }
                 else
                 {
-                    rowBuffer.joa(reader);
+                    rowBuffer.LoadOtherValues(reader);
                     deletedWriter.WriteRow(rowBuffer);
                     stats.DeletedRecords++;
                     hasMore = ReadTarget(reader, ref targetHasRow);

@@ -15,6 +15,8 @@ using Meta.Interfaces;
 using Util;
 using Util.Extensions;
 using WorkItems = ReplicationEngine.WorkItems;
+using FullConvertConsole;
+using Helper = Util.Helper;
 
 public sealed class WorkItemExecutor
 {
@@ -137,7 +139,7 @@ public sealed class WorkItemExecutor
                     wu.Connection, changeWriter),
                 WorkItems.WorkItemType.CreateSchema => SchemaSqlRunner.RunSchemaSql(this, wu.GetSchemaDefinition(),
                     wu.Connection),
-                WorkItems.WorkItemType.CreateUserDataType => UserDataTypeMigrator.MigrateAsync(this,
+                WorkItems.WorkItemType.CreateUserDataType => UserDataTypeMigrator.MigrateUserDataTypeAsync(this,
                     wu.GetUserTypeDefinition(), wu.Connection, changeWriter),
                 WorkItems.WorkItemType.CreateTable => TableCreator.CreateTableAsync(this, wu.GetTableDefinition(),
                     wu.Connection, changeWriter),
@@ -222,7 +224,7 @@ public sealed class WorkItemExecutor
         record.SetTimeoutSeconds(GetWorkItemOffset());
         record.Name = e.ToReport(false);
         record.SetDescription(e.StackTrace);
-        changeWriter.WriteReplicationRecord(record);
+        changeWriter.ForwardGkEvent(record);
     }
 
     public void LogMessage(StringBuilder? message, string? stackTrace)
@@ -244,7 +246,7 @@ public sealed class WorkItemExecutor
         record.SetTimeoutSeconds(GetWorkItemOffset());
         record.Name = errorText;
         record.SetDescription(stackTrace);
-        changeWriter.WriteStatusRecord(record);
+        changeWriter.ForwardGfEvent(record);
     }
 
     /// <summary>
@@ -270,7 +272,7 @@ public sealed class WorkItemExecutor
         record.SetTimeoutSeconds(GetWorkItemOffset());
         record.Name = errorText;
         record.SetDescription(stackTrace);
-        changeWriter.WriteExtendedStringRecord(record);
+        changeWriter.ForwardVyEvent(record);
     }
 
     /// <summary>
@@ -278,7 +280,7 @@ public sealed class WorkItemExecutor
     /// </summary>
     public void LogTrace(string message, string object_name)
     {
-        changeWriter.WriteCompletionEvent(new CompletionEvent(object_name, message));
+        changeWriter.LogDiagnostic(new CompletionEvent(object_name, message));
     }
 
     /// <summary>
@@ -295,7 +297,7 @@ public sealed class WorkItemExecutor
         descriptor.SetStartIndex(totalCount);
         descriptor.SetEndIndex(returnCount);
         descriptor.Alias = logList;
-        changeWriter.WriteTableDescriptor(descriptor);
+        changeWriter.DispatchAsync(descriptor);
     }
 
     /// <summary>
@@ -307,7 +309,7 @@ public sealed class WorkItemExecutor
         descriptor.SetIncluded(true);
         descriptor.Alias = informationSchema;
         descriptor.SetFilter(body);
-        changeWriter.WriteTableDescriptor(descriptor);
+        changeWriter.DispatchAsync(descriptor);
     }
 
     public Guid GetWorkerId() => sessionId;

@@ -15,7 +15,7 @@ internal static class WorkItemProcessor
 	internal static async Task<Util.ResultTuple> ProcessWorkItemsAsync(ReplicationSettings req, ExportOptions diffs)
 	{
 		// One call fetches both kinds, and the kinds are then split locally by GetWorkItemType.
-		WorkItemState[] array = (await diffs.Source.GetWorkItemsAsync(new ReplicationEngine.WorkItems.WorkItemType[2]
+		WorkItemState[] array = (await diffs.Source.ListWorkItemsAsync(new ReplicationEngine.WorkItems.WorkItemType[2]
 		{
 			ReplicationEngine.WorkItems.WorkItemType.CreateIndex,
 			ReplicationEngine.WorkItems.WorkItemType.CreateForeignKey
@@ -23,7 +23,7 @@ internal static class WorkItemProcessor
 		WorkItemState[] indexes = array.WhereAndTrue((WorkItemState a) => a.GetWorkItemType() == ReplicationEngine.WorkItems.WorkItemType.CreateIndex, req.GetIndexesEnabled()).ToArray();
 		WorkItemState[] foreignKeys = array.WhereAndTrue((WorkItemState a) => a.GetWorkItemType() == ReplicationEngine.WorkItems.WorkItemType.CreateForeignKey, req.GetForeignKeysEnabled()).ToArray();
 		// The total is added once for both batches, before processing starts.
-		diffs.Source.AddTotal(indexes.Length + foreignKeys.Length);
+		diffs.Source.IncreaseMaximum(indexes.Length + foreignKeys.Length);
 		await ProcessItemsAsync(indexes);
 		// The second batch starts only after the first has been fully drained.
 		await ProcessItemsAsync(foreignKeys);

@@ -124,7 +124,7 @@ public sealed class WorkItemState : IEquatable<WorkItemState>
     public NameOptions Connection
     {
         get => connection;
-		init => connection = value;
+		set => connection = value;
     }
 
     public ConnInfoSet GetTableMap() => tableMap;
@@ -222,43 +222,43 @@ public sealed class WorkItemState : IEquatable<WorkItemState>
     public QualifiedNameMapping CleanupLoad
     {
         get => cleanupLoad;
-		init => cleanupLoad = value;
+		set => cleanupLoad = value;
     }
 
     public StorageTarget SchemaSettings
     {
         get => schemaSettings;
-		init => schemaSettings = value;
+		set => schemaSettings = value;
     }
 
     public ReplicationSpec DataValidation
     {
         get => dataValidation;
-		init => dataValidation = value;
+		set => dataValidation = value;
     }
 
     internal ColumnMapping Extras
     {
         get => extras;
-		init => extras = value;
+		set => extras = value;
     }
 
     public DdlStatement DdlFetch
     {
         get => ddlFetch;
-		init => ddlFetch = value;
+		set => ddlFetch = value;
     }
 
     public string BuildObjectName() => GetWorkItemType() switch
     {
-        ReplicationEngine.WorkItems.WorkItemType.ApproximateTableSizes => GetTableSizeEstimator().GetName() ?? string.Empty,
+        ReplicationEngine.WorkItems.WorkItemType.ApproximateTableSizes => GetTableSizeEstimator().Name ?? string.Empty,
         ReplicationEngine.WorkItems.WorkItemType.Connect => ResourceStrings.GetString(-1948838202),
         ReplicationEngine.WorkItems.WorkItemType.CountRecords => $"{GetRecordCounter().GetSourceTableName()}",
         ReplicationEngine.WorkItems.WorkItemType.CreateForeignKey => GetForeignKeyDefinition().GetChildSchema().Name ?? string.Empty,
         ReplicationEngine.WorkItems.WorkItemType.CreateIndex => GetIndexDefinition().GetFilter() ?? string.Empty,
         ReplicationEngine.WorkItems.WorkItemType.CreateSequence => $"{GetSequenceDefinition().GetPrimaryName()}",
         ReplicationEngine.WorkItems.WorkItemType.CreateSchema => GetSchemaDefinition().GetText(),
-        ReplicationEngine.WorkItems.WorkItemType.CreateUserDataType => GetUserTypeDefinition().GetUserDataType().Name.ToString(),
+        ReplicationEngine.WorkItems.WorkItemType.CreateUserDataType => GetUserTypeDefinition().UserDataType.Name.ToString(),
         ReplicationEngine.WorkItems.WorkItemType.CreateTable => $"{GetTableDefinition().GetTargetName()}",
         ReplicationEngine.WorkItems.WorkItemType.DeltaCopyPreparation => $"{GetQualifiedName()}",
         ReplicationEngine.WorkItems.WorkItemType.Disconnect => ResourceStrings.GetString(-1948838162),
@@ -385,7 +385,7 @@ public sealed class WorkItemState : IEquatable<WorkItemState>
         ReplicationEngine.WorkItems.WorkItemType.CreateIndex => $"{ResourceStrings.GetString(-1948837905)}{GetIndexDefinition().GetTableName()}",
         ReplicationEngine.WorkItems.WorkItemType.CreateSequence => $"{ResourceStrings.GetString(-1948837990)}{GetSequenceDefinition().GetPrimaryName()}",
         ReplicationEngine.WorkItems.WorkItemType.CreateSchema => ResourceStrings.GetString(-1948838016) + GetSchemaDefinition().GetText(),
-        ReplicationEngine.WorkItems.WorkItemType.CreateUserDataType => $"{ResourceStrings.GetString(-1948837972)}{GetUserTypeDefinition().GetUserDataType().Name}",
+        ReplicationEngine.WorkItems.WorkItemType.CreateUserDataType => $"{ResourceStrings.GetString(-1948837972)}{GetUserTypeDefinition().UserDataType.Name}",
         ReplicationEngine.WorkItems.WorkItemType.CreateTable => ResourceStrings.GetString(-1948838058) + GetTableDefinition().GetTargetName().AliasedName,
         ReplicationEngine.WorkItems.WorkItemType.DeltaCopyPreparation => ResourceStrings.GetString(-1948838079),
         ReplicationEngine.WorkItems.WorkItemType.DropMySqlTempIndex => $"{ResourceStrings.GetString(-1948838044)}{GetTempIndexDefinition().GetTargetName()}",

@@ -18,6 +18,7 @@ using ReplicationEngine.Diff;
 using Util;
 using Util.Extensions;
 using Util.Helpers;
+using Helper = Util.Helper;
 
 /// <summary>
 /// Plain get/set pairs over nullable fields; nothing here checks that any part is set before
@@ -194,7 +195,7 @@ internal sealed class TableDiffer : DiffOperation {
             // Per-column change flags are computed only when updates are detected and at least one
             // changed-file header keeps changed columns. Otherwise a single equality test per row
             // is enough.
-            Boolean trackChangedColumns = detectUpdates && changedWriters.Any(d => !d.GetFileHeader().OmitsChangedColumns());
+            Boolean trackChangedColumns = detectUpdates && changedWriters.Any(d => !d.GetFileHeader().HasWholeRows());
             // Only the deleted and added counters are reset here; the other counters keep whatever
             // values they already hold.
             stats.DeletedRecords = 0;
@@ -205,8 +206,8 @@ internal sealed class TableDiffer : DiffOperation {
             hasB = readerB?.Read() ?? false;
             while (hasA && hasB && !cancellationToken.IsCancellationRequested) {
                 try {
-                    valuesA = readerA.GetBuffer().SourceValues;
-                    valuesB = readerB.GetBuffer().TargetValues;
+                    valuesA = readerA.GetBuffer().CurrentValues;
+                    valuesB = readerB.GetBuffer().OtherValues;
                     // A positive result means the target row sorts after the source row. The
                     // source key therefore has no match on the target side and is a deletion.
                     comparison = rowComparer.Compare(valuesB, valuesA);
@@ -236,19 +237,19 @@ internal sealed class TableDiffer : DiffOperation {
                     } else if (trackChangedColumns) {
                         // Returns one flag per column, and the out value says whether any flag is
                         // set.
-                        Span<Boolean> changedColumns = keyComparer.CompareColumns(valuesB, valuesA, out Boolean differs);
+                        Span<Boolean> changedColumns = keyComparer.CompareRowsAndReport(valuesB, valuesA, out Boolean differs);
                         changed = differs;
                         if (changed) {
                             // rowBuffer is shared and is refilled only for a changed pair, just
                             // before it is written. Each write therefore carries the pair just
                             // compared.
-                            rowBuffer.SetValues(valuesB, valuesA);
-                            rowBuffer.SetChangedColumns(changedColumns);
+                            rowBuffer.LoadValues(valuesB, valuesA);
+                            rowBuffer.SetColumnMask(changedColumns);
                         }
                     } else {
                         changed = !keyComparer.Equals(valuesB, valuesA);
                         if (changed) {
-                            rowBuffer.SetValues(valuesB, valuesA);
+                            rowBuffer.LoadValues(valuesB, valuesA);
                         }
                     }
                     if (changed) {

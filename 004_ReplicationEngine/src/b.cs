@@ -33,6 +33,15 @@ public sealed record ReplicationOptions2
     public bool IsLocked { get; init; }
     public bool IsPaused { get; set; }
     public int Priority { get; set; }
+    // Added (issue 9): the settings that Program gives and the loader reads and that had no member.
+    public int PageSize { get; init; }
+    public bool IsInteractive { get; init; }
+    public bool IncludeSchemaModification { get; init; }
+    public bool UseTimestampForTmpTables { get; init; }
+    public bool IsMetadataPreloaded { get; init; }
+    public bool TruncateBeforeLoad { get; init; }
+    public bool HasTargetEngine { get; init; }
+    public bool WideInformationSchema { get; init; }
 }
 
 /// <summary>

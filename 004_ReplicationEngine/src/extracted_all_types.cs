@@ -554,7 +554,7 @@ internal static class UserDataTypeMigrator
 	{
 		// Direct cast: a GetUserDataType result of another type throws InvalidCastException here,
 		// before anything is logged or run.
-		var type = (UserDataType)typeRef.GetUserDataType();
+		var type = (UserDataType)typeRef.UserDataType;
 		// A type whose SystemType holds its default value is logged by name and skipped, and no
 		// DDL is built for it.
 		if (type.SystemType == default)

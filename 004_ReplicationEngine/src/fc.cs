@@ -369,7 +369,7 @@ public static class TableExporter2
 			statistics.BytesProcessed = statistics.BytesTotal;
 			statistics.RecordsProcessed = statistics.RecordsTotal;
 			statistics.TimeTotalMs = stopwatch.ElapsedMilliseconds;
-			reporter.__n2cf03ffc21ee970df46c4205(statistics);
+			reporter.WriteStartingAsync(statistics);
 		}
 	}
 }

@@ -82,5 +82,34 @@ namespace ReplicationEngine
         [EnumMember(Value="recovery")]
         [Description("Recovery")]
         Recovery = 90,
+
+        // Added (issue 9): the operations the console engine names that had no member.
+        [EnumMember(Value="import")]
+        [Description("Import")]
+        Import = 40,
+
+        [EnumMember(Value="export")]
+        [Description("Export")]
+        Export = 41,
+
+        [EnumMember(Value="replicate_bidirectional")]
+        [Description("Bidirectional replication")]
+        BiReplication = 35,
+
+        [EnumMember(Value="replicate_validate")]
+        [Description("Replicate and validate")]
+        ReplicateAndValidate = 36,
+
+        [EnumMember(Value="sync_validate")]
+        [Description("Synchronize and validate")]
+        SyncAndValidate = 37,
+
+        [EnumMember(Value="row_version_compare")]
+        [Description("Row version comparison")]
+        RowVersionComparison = 38,
+
+        [EnumMember(Value="row_version_replicate")]
+        [Description("Row version replication")]
+        RowVersionReplication = 39,
     }
 }

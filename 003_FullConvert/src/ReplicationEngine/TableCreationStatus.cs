@@ -12,5 +12,11 @@ namespace ReplicationEngine
         FailedFindingExisting = 4,
         FailedDropping = 5,
         FailedTruncating = 6,
+        // Added (issue 9): the states the console engine sets before and instead of creating.
+        Create = 7,
+        Skipped = 8,
+        SkippedMissing = 9,
+        Partial = 10,
+        NotCreated = 11,
     }
 }

@@ -17,7 +17,6 @@ using Util;
 using Util.Extended;
 using Util.Extensions;
 using Util.Helpers;
-using Work.Interfaces;
 
 public sealed class JobTracker
 {

@@ -19,6 +19,7 @@ using MetaAdapter.Base.Readers;
 using Util;
 using Util.Extensions;
 using Timer = System.Threading.Timer;
+using Helper = Util.Helper;
 
 namespace ReplicationEngine;
 

@@ -7,6 +7,8 @@ namespace ReplicationEngine.Diff
     {
         Deleted = 0,
         Added = 1,
-        Changed = 2
+        Changed = 2,
+        // Added (issue 9): a reader over whole rows, which reads the other values.
+        FULL = 3
     }
 }

@@ -32,6 +32,15 @@ namespace ReplicationEngine.Options
         /// </summary>
         [EnumMember(Value="Append")]
         [Display(Name="Append records", Description="Do not tuch existing data. Copy all records from the source.")]
-        Append = 3
+        Append = 3,
+        // Added (issue 9): the copy modes by storage temperature that the console engine names.
+        [EnumMember(Value="FullHot")]
+        FullHot = 4,
+        [EnumMember(Value="FullWarm")]
+        FullWarm = 5,
+        [EnumMember(Value="ColdHot")]
+        ColdHot = 6,
+        [EnumMember(Value="ColdWarm")]
+        ColdWarm = 7
     }
 }

@@ -30,6 +30,10 @@ namespace ReplicationEngine.Options
         [EnumMember(Value="RecordComparison")]
         [Description("Record comparison")]
         [Display(Name = "Record comparison", Description = "Compares the row/column values of all data between source and target tables.")]
-        RecordComparison = 4
+        RecordComparison = 4,
+        // Added (issue 9): a comparison of the key columns only.
+        [EnumMember(Value="KeyOnly")]
+        [Description("Key comparison")]
+        KeyOnly = 5
     }
 }

@@ -1,0 +1,412 @@
+/*
+ * Added (issue 9): the core of MetadataLoader that its other pieces call and that no file held:
+ * the constructor and fields, the run state (stage, temperature, tables, pending batch), the
+ * database lookups, the work queue's drain (FinishPendingWorkAsync), the log records, and the stage
+ * loop's missing parts. RunCoreAsync runs RunPipelineAsync (MetadataLoader.9.cs): the stage list
+ * comes from StageBuilder (MetadataLoader.5.cs) and RunCurrentStageAsync runs the loader method
+ * that exists for each stage. Queued items reach the workers through the callbacks that
+ * MetadataSource wraps; each finished item comes back as DecrementPendingAndSignal.
+ */
+#nullable disable
+
+using System.Collections.Concurrent;
+using System.Diagnostics;
+using FullConvertConsole;
+using Meta;
+using Meta.FileStorage;
+using Meta.Interfaces;
+using ReplicationEngine;
+using ReplicationEngine.Options;
+using ReplicationEngine.WorkItems;
+using Util;
+
+public sealed partial class MetadataLoader
+{
+    private readonly int workerId;
+    private readonly ReplicationOptions2 databaseOptions;
+    private readonly ReplicationProject metaContext;
+    private readonly ReplicationSettings replicationOptions;
+    private readonly ReplicationOperation operation;
+    private readonly ReplicationCallbacks dispatcher;
+    private readonly DataSource messageDispatcher;
+    private readonly CancellationToken cancellationToken;
+
+    /// <summary>
+    /// Items that wait for the next drain, with the connectivity they need.
+    /// </summary>
+    private readonly ConcurrentQueue<(WorkItemState, WorkerConnectivity)> connectivityQueue = new();
+
+    /// <summary>
+    /// Items handed on and not yet finished; DecrementPendingAndSignal completes
+    /// pendingWorkCompletion when it returns to zero.
+    /// </summary>
+    private int pendingWorkCount;
+    private TaskCompletionSource pendingWorkCompletion = CompletedSource();
+    private TaskCompletionSource flushCompletion;
+
+    /// <summary>
+    /// Time of the current stage; BeginStageAsync restarts it.
+    /// </summary>
+    private readonly Stopwatch stopwatch = new();
+    private readonly Stopwatch runStopwatch = new();
+    private DateTime startTime;
+
+    private readonly DataComparisonOptions defaultComparisonOptions;
+
+    private ReplicationTable[] tables;
+    private NameOptions pendingBatch;
+    private string currentLabel;
+    private ProgressStage currentStage;
+    private ProgressStage previousStage;
+    private StorageTemperature temperature;
+    private ulong transferredBytes;
+
+    public MetadataLoader(int workerId, ReplicationOptions2 options, ReplicationProject project, ReplicationOperation operation,
+        ReplicationCallbacks callbacks, DataSource dataSource, CancellationToken cancellationToken)
+    {
+        this.workerId = workerId;
+        databaseOptions = options;
+        metaContext = project;
+        replicationOptions = project.GetOptions();
+        this.operation = operation;
+        dispatcher = callbacks;
+        messageDispatcher = dataSource;
+        this.cancellationToken = cancellationToken;
+        defaultComparisonOptions = replicationOptions;
+        tables = project.GetTables().ToArray();
+        startTime = DateTime.Now;
+        runStopwatch.Start();
+    }
+
+    private static TaskCompletionSource CompletedSource()
+    {
+        var source = new TaskCompletionSource(TaskCreationOptions.RunContinuationsAsynchronously);
+        source.TrySetResult();
+        return source;
+    }
+
+    public Task<ResultTuple> RunCoreAsync() => RunPipelineAsync();
+
+    public int GetWorkerId() => workerId;
+
+    public ReplicationOperation GetOperation() => operation;
+
+    public CancellationToken GetCancellationToken() => cancellationToken;
+
+    public DateTime GetStartTime() => startTime;
+
+    public TimeSpan GetElapsed() => runStopwatch.Elapsed;
+
+    public void SetCurrentLabel(string value) => currentLabel = value;
+
+    /// <summary>
+    /// The run's label, shown beside the stage.
+    /// </summary>
+    public string StatusText => currentLabel;
+
+    public NameOptions GetPendingBatch() => pendingBatch;
+
+    public void SetPendingBatch(NameOptions value) => pendingBatch = value;
+
+    public void SetTransferredBytes(ulong value) => transferredBytes = value;
+
+    public ReplicationTable[] GetTables() => tables;
+
+    public void SetTables(ReplicationTable[] value) => tables = value ?? [];
+
+    public int GetTableCount() => tables.Length;
+
+    public ProgressStage GetCurrentStage() => currentStage;
+
+    public void SetCurrentStage(ProgressStage value) => currentStage = value;
+
+    public ProgressStage GetPreviousStage() => previousStage;
+
+    public void SetPreviousStage(ProgressStage value) => previousStage = value;
+
+    public StorageTemperature GetTemperature() => temperature;
+
+    public void SetTemperature(StorageTemperature value) => temperature = value;
+
+    /// <summary>
+    /// The tables whose storage temperature is the run's current one: all of them while it is at
+    /// its default, the cut-off tables while a cut-off stage has moved it.
+    /// </summary>
+    private IEnumerable<ReplicationTable> GetTablesForTemperature() =>
+        GetTables().Where(table => table.GetStorageTemperature() == GetTemperature());
+
+    /// <summary>
+    /// The target database.
+    /// </summary>
+    public IDatabase GetDatabase() => metaContext.GetTargetDatabase();
+
+    public IEngine GetEngine() => GetDatabase().Engine;
+
+    public EngineType GetEngineType() => GetEngine().Type;
+
+    public IDatabase[] GetSourceDatabases() => metaContext.GetDatabases();
+
+    public IDatabase GetDatabaseByAlias(string alias) =>
+        GetSourceDatabases().FirstOrDefault(database => database.Name.DatabaseAlias == alias);
+
+    /// <summary>
+    /// The source database that holds the table, found by its source name's alias; the first
+    /// source when the name carries none.
+    /// </summary>
+    public IDatabase GetDatabaseForTable(ReplicationTable table) =>
+        GetDatabaseByAlias(table.GetSourceName().DatabaseAlias) ?? metaContext.GetFirstDatabase();
+
+    private static bool IsExpectExisting(ReplicationTable table) =>
+        table.GetTableCreation() == TableCreation.ExpectExisting;
+
+    /// <summary>
+    /// Delta copies apply to target tables that already exist and keep their rows.
+    /// </summary>
+    private static bool IsDeltaOnExisting(ReplicationTable table) =>
+        table.GetDataCopying() == DataCopying.Delta && IsExpectExisting(table);
+
+    /// <summary>
+    /// Load progress is counted in selected columns.
+    /// </summary>
+    private static int GetColumnCount(ReplicationTable table) => table.GetSelectedColumns().Length;
+
+    /// <summary>
+    /// Whether the target takes rows through single-row inserts.
+    /// </summary>
+    private bool CanUseSingleInserts() => GetDatabase().SupportsSingleInserts;
+
+    /// <summary>
+    /// Hands every queued item to the workers and waits until each one handed on so far has
+    /// finished.
+    /// </summary>
+    private async Task FinishPendingWorkAsync()
+    {
+        if (connectivityQueue.IsEmpty && Volatile.Read(ref pendingWorkCount) == 0)
+            return;
+
+        // A new completion source is made before anything is handed on, so a signal cannot be
+        // missed; the count can already be zero when the dispatch returns.
+        pendingWorkCompletion = new TaskCompletionSource(TaskCreationOptions.RunContinuationsAsynchronously);
+        var items = connectivityQueue.ToArray();
+        connectivityQueue.Clear();
+        if (items.Length > 0)
+            await dispatcher.ConnectivityOpened.Invoke(items);
+
+        if (Volatile.Read(ref pendingWorkCount) == 0)
+            pendingWorkCompletion.TrySetResult();
+
+        await pendingWorkCompletion.Task.WaitAsync(GetCancellationToken());
+    }
+
+    /// <summary>
+    /// The hooks that the comparison runners take: queue and drain through this loader, report to
+    /// its data source and log.
+    /// </summary>
+    internal ExportOptions GetActionContext() => new()
+    {
+        Source = messageDispatcher,
+        BatchSize = replicationOptions.GetBatchSize(),
+        PageSize = databaseOptions.PageSize,
+        CancellationToken = GetCancellationToken(),
+        OnExportItem = EnqueueSourceAndTargetWork,
+        OnImportItem = EnqueueSourceAndTargetWork,
+        OnCompactItem = EnqueueSourceAndTargetWork,
+        OnVerifyItem = EnqueueSourceAndTargetWork,
+        DrainAsync = FinishPendingWorkAsync,
+        ErrorLogger = LogFailure,
+        InfoLogger = LogInfo,
+    };
+
+    /// <summary>
+    /// Records a message about the table with the given position as a warning of the run.
+    /// </summary>
+    public void LogInfo(int? tableIndex, string message)
+    {
+        var record = new StatusRecord();
+        record.SetSequenceNumber(GetWorkerId());
+        record.SetTimeoutSeconds(tableIndex);
+        record.Name = message;
+        messageDispatcher.ForwardGfEvent(record);
+    }
+
+    /// <summary>
+    /// Records a failure about the table with the given position as an error of the run.
+    /// </summary>
+    public void LogFailure(int? tableIndex, string message, Exception exception)
+    {
+        var record = new ExtendedStringRecord();
+        record.SetSequenceNumber(GetWorkerId());
+        record.SetTimeoutSeconds(tableIndex);
+        record.Name = exception == null ? message : $"{message}{Environment.NewLine}{exception.Message}";
+        record.SetDescription(exception?.StackTrace);
+        messageDispatcher.ForwardVyEvent(record);
+    }
+
+    /// <summary>
+    /// The stages of this run in order: connect and read the metadata, then the operation's own
+    /// stages and the validation stages.
+    /// </summary>
+    private ProgressStage[] BuildProgressStages()
+    {
+        var builder = new StageBuilder { Owner = this, Stages = [] };
+        builder.Stages.Add(ProgressStage.Connecting);
+        if (builder.NeedsSchemaFetch())
+            builder.Stages.Add(ProgressStage.ReadingMetadata);
+
+        switch (GetOperation())
+        {
+            case ReplicationOperation.MetadataFetch or ReplicationOperation.FetchDdl:
+                break;
+            case ReplicationOperation.DataComparison or ReplicationOperation.ComparisonByRowVersion
+                or ReplicationOperation.RowVersionComparison:
+                builder.AddCompareStages();
+                builder.AddValidationStages();
+                break;
+            default:
+                builder.AddDefaultStages();
+                builder.AddValidationStages();
+                break;
+        }
+
+        return builder.Stages.ToArray();
+    }
+
+    /// <summary>
+    /// Runs the loader method of the current stage. Stages that have none here finish at once.
+    /// </summary>
+    private Task<ResultTuple> RunCurrentStageAsync() => GetCurrentStage() switch
+    {
+        ProgressStage.Connecting => ConnectAsync(),
+        ProgressStage.Disconnecting => DisconnectWorkersAsync(),
+        ProgressStage.ReadingMetadata => LoadMetadataAsync(),
+        ProgressStage.ReadingTargetMetadata => ReadTargetMetadataAsync(),
+        ProgressStage.TableRecordCount => InitializeTableCountsAsync(),
+        ProgressStage.Mapping => CreateTables(),
+        ProgressStage.Deduplicating => RunDeduplicatedPlanAsync(),
+        ProgressStage.ConversionPrepare => ExecuteEngineSpecificWork(),
+        ProgressStage.CreatingSchemas => CreateSchemasForWorkItemsAsync(),
+        ProgressStage.DroppingTables => CreateDropFkWorkItemsAsync(),
+        ProgressStage.CreatingTables => CreateTargetTablesAsync(),
+        ProgressStage.TruncatingTables => TruncateTablesAsync(),
+        ProgressStage.DeltaCopyPreparation => PrepareDeltaCopyAsync(),
+        ProgressStage.CutOffHot => ApplyCutOffFiltersAsync(),
+        ProgressStage.CutOffWarm => PrepareLoadAsync(),
+        ProgressStage.ExportData => CreateStreamDataIntoRemoteStorageWorkItemsAsync(),
+        ProgressStage.Copying or ProgressStage.TransferData => CopyDataAsync(),
+        ProgressStage.CreatingIndexes => CreateIndices(),
+        ProgressStage.DropMySqlTempIndexes => CreateMySqlTempIndexDropWorkItemsAsync(),
+        ProgressStage.CreatingSequences => CreateSequencesAsync(),
+        ProgressStage.CreatingForeignKeys => SyncForeignKeysAsync(),
+        ProgressStage.ConversionCleanup => CreateResetIdentityCountersWorkItemsAsync(),
+        ProgressStage.CompareData => CompareAllTablesAsync(),
+        _ => ResultTuple.SuccessTask,
+    };
+
+    /// <summary>
+    /// Reports the finished stage with its result and time.
+    /// </summary>
+    private Task OnStageCompletedAsync(ResultTuple result) =>
+        messageDispatcher.NotifyStageAfterAsync(new ProgressReport(GetCurrentStage(), result, stopwatch.Elapsed));
+
+    /// <summary>
+    /// Ends the run: the workers close their databases.
+    /// </summary>
+    private Task FinishAsync() => DisconnectAsync();
+
+    /// <summary>
+    /// Every worker opens the source and target databases: one Connect item goes to each.
+    /// </summary>
+    private async Task<ResultTuple> ConnectAsync()
+    {
+        var sources = GetSourceDatabases();
+        var tableMap = new ConnInfoSet
+        {
+            TableNames = sources.Select(database => database.Name.DatabaseAlias).ToArray(),
+            ConnInfos = sources.Select(database => database.Info).ToArray(),
+            TargetConnection = GetDatabase().Info,
+        };
+        var workItem = new WorkItemState();
+        workItem.SetWorkItemType(WorkItemType.Connect);
+        workItem.SetTableMap(tableMap);
+        DispatchWork(workItem);
+        await FinishPendingWorkAsync();
+        return ResultTuple.Success;
+    }
+
+    private async Task<ResultTuple> DisconnectWorkersAsync()
+    {
+        var workItem = new WorkItemState();
+        workItem.SetWorkItemType(WorkItemType.Disconnect);
+        DispatchWork(workItem);
+        await FinishPendingWorkAsync();
+        return ResultTuple.Success;
+    }
+
+    /// <summary>
+    /// Empties the target tables whose rows are replaced (Everything or None) and that are
+    /// expected to exist already.
+    /// </summary>
+    private async Task<ResultTuple> TruncateTablesAsync()
+    {
+        var names = GetTables()
+            .Where(table => table.GetTableCreation() == TableCreation.ExpectExisting
+                            && table.GetDataCopying() is DataCopying.Everything or DataCopying.None)
+            .Select(table => table.GetTargetName());
+        await TruncateDataLoadTablesAsync(names, false);
+        return ResultTuple.Success;
+    }
+
+    private async Task<ResultTuple> CompareAllTablesAsync()
+    {
+        await CompareDataAsync(GetTables(), defaultComparisonOptions);
+        return ResultTuple.Success;
+    }
+
+    /// <summary>
+    /// Queues the data comparison of the tables with the given options.
+    /// </summary>
+    private Task CompareDataAsync(IEnumerable<ReplicationTable> tablesToCompare, DataComparisonOptions options) =>
+        new ComparisonContext { Owner = this, Options = options }.CompareTablesAsync(tablesToCompare, false);
+    /// <summary>
+    /// A table to create and the name it gets on the target.
+    /// </summary>
+    private struct NameOwnerPair
+    {
+        public ReplicationTable Owner;
+        public QualifiedName Name;
+    }
+
+    private sealed class ColumnBinding
+    {
+        public ColumnDefinition Column;
+
+        /// <summary>
+        /// True when the foreign key uses this column as one of its own columns.
+        /// </summary>
+        internal bool ReferencesColumn(global::ForeignKeyDefinition foreignKey) =>
+            foreignKey.SourceColumns.AsSpan().Contains(Column.SourceColumn2.Name);
+    }
+
+    private sealed class AliasPredicate
+    {
+        public string ColumnName;
+
+        internal bool MatchesColumn(ColumnDefinition column) => column.GetColumnName() == ColumnName;
+    }
+
+    private sealed class TableWorkItemMatcher
+    {
+        public ReplicationTable Table;
+
+        internal bool MatchesTable(WorkItemState item) => item.GetQualifiedName() == Table.GetSourceName();
+    }
+
+    private sealed class IndexTableContext
+    {
+        public MetadataLoader Owner;
+    }
+    private sealed partial class ComparisonGroup
+    {
+        public ReplicationTable Table;
+    }
+}
