@@ -8,17 +8,8 @@
 
 using System.Text;
 using System.Runtime.CompilerServices;
-using Parser.Base.Ast.Alter;
-using Parser.Base.Ast.Create;
-using Parser.Base.Ast.Expression;
-using Parser.Base.Ast.Extended;
-using Parser.Base.Ast.Merge;
-using Parser.Base.Ast.Search;
-using Parser.Base.Ast;
 using Parser.Base;
 using Parser.Base.Interfaces.Ast;
-using Parser.Commons;
-
 internal sealed class PlaceholderNode2 : AstNode
 {
     public override string NodeName => StringResolver.GetString(-322488292);

@@ -11,7 +11,6 @@
 using Parser.TSQL.Base;
 using System.Linq;
 using System.Text;
-using Parser.Shared;
 internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 {
     /// <summary>

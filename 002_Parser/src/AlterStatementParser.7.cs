@@ -595,7 +595,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     // is the final name part. One pair of enclosing brackets or double quotes is
                     // removed before the lookup. For example, "[nvarchar]" (length 10) becomes
                     // Substring(1, 8), which is "nvarchar".
-                    node.SetDataType(TSqlSemanticLookahead.ParseDataType(Helper.IsEnclosed(TokenText.AsSpan(), '[', ']') || Helper.IsEnclosed(TokenText.AsSpan(), '"', '"') ? TokenText.Substring(1, TokenText.Length - 2) : TokenText));
+                    node.SetDataType(TSqlSemanticLookahead.ParseDataType(Util.Helper.IsEnclosed(TokenText.AsSpan(), '[', ']') || Util.Helper.IsEnclosed(TokenText.AsSpan(), '"', '"') ? TokenText.Substring(1, TokenText.Length - 2) : TokenText));
                     // A name that does not resolve to a known type becomes UserDefined and keeps
                     // the full multi-part name in TypeName. Schema-qualified names such as
                     // dbo.MyType end up here.

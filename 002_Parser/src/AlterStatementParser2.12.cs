@@ -13,10 +13,7 @@ using System;
 using Parser.Base;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
-using Parser.TSQL.Base.Extension;
 using Parser.TSQL.FabricWarehouse;
-using Parser.TSQL.FabricSql;
-
 internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 {
 	/// <summary>

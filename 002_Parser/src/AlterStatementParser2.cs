@@ -10,7 +10,6 @@
  */
 using Parser.Base;
 using Parser.Base.Interfaces.Ast;
-using Parser.Base.Interfaces.Text;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
 using System;

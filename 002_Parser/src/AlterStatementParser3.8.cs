@@ -498,7 +498,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 					// enclosing brackets or double quotes is stripped: "[nvarchar]" has length 10,
 					// so Substring(1, 8) yields "nvarchar". Unlike the branch above, the text is
 					// not lowercased here.
-					string typeText = Helper.IsEnclosed(TokenText.AsSpan(), '[', ']') || Helper.IsEnclosed(TokenText.AsSpan(), '"', '"')
+					string typeText = Util.Helper.IsEnclosed(TokenText.AsSpan(), '[', ']') || Util.Helper.IsEnclosed(TokenText.AsSpan(), '"', '"')
 						? TokenText.Substring(1, TokenText.Length - 2)
 						: TokenText;
 					node.SetDataType(ParseDataType(typeText));
@@ -706,7 +706,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 					// Strips one pair of enclosing brackets or double quotes, as in
 					// TryParseDataType: "[int]" becomes "int".
-					string typeText = Helper.IsEnclosed(TokenText.AsSpan(), '[', ']') || Helper.IsEnclosed(TokenText.AsSpan(), '"', '"')
+					string typeText = Util.Helper.IsEnclosed(TokenText.AsSpan(), '[', ']') || Util.Helper.IsEnclosed(TokenText.AsSpan(), '"', '"')
 						? TokenText.Substring(1, TokenText.Length - 2)
 						: TokenText;
 					// The mapped type is used only as a check and is then discarded. Unknown names

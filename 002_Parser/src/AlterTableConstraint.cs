@@ -12,36 +12,8 @@
 using System;
 using System.Runtime.CompilerServices;
 using Parser.TSQL.Base;
-using Parser.Base.Ast.Create;
-using Parser.Base.Ast.Search;
-using Parser.Base.Ast.Alter;
-using Parser.Base.Ast.Drop;
-using Parser.Base.Ast.Expression;
-using Parser.Base.Ast.Extended;
-using Parser.Base.Ast.Merge;
-using Parser.Base.Ast.Select;
-using Parser.Base.Ast.Set;
-using Parser.Base.Ast.Source;
-using Parser.Base.Ast.ValuesOrCondition;
-using Parser.Base.Ast.With;
-using Parser.Base.Ast.Insert;
-using Parser.Base.Ast.Update;
-using Parser.Base.Ast.Use;
-using Parser.Base.Ast.Extractor;
-using Parser.Base.Ast.Procedure;
-using Parser.Base.Ast.Routine;
-using Parser.Base.Ast;
-using Parser.Commons;
 using Parser.Base;
 using Parser.Base.Interfaces.Ast;
-using Parser.Base.Interfaces.Ast.Create;
-using Parser.Base.Interfaces.Ast.Search;
-using Parser.Base.Interfaces.Ast.Alter;
-using Parser.Base.Interfaces.Ast.Drop;
-using Parser.Base.Interfaces.Ast.Update;
-using Parser.Base.Interfaces.Ast.Extended;
-using Parser.Base.Interfaces.Ast.ValuesOrCondition;
-
 internal sealed class AlterTableConstraint : AstNode, ITableConstraint
 {
     #region Fields

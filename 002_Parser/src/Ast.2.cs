@@ -17,7 +17,7 @@ internal sealed class SetStatement3 : Parser.TSQL.Base.Ast.Statement
     {
     }
 
-    [@Child] internal SimpleName Left
+    [Child] internal SimpleName Left
     {
         get => _left;
         set
@@ -29,7 +29,7 @@ internal sealed class SetStatement3 : Parser.TSQL.Base.Ast.Statement
         }
     }
 
-    [@Child] internal SimpleName Right
+    [Child] internal SimpleName Right
     {
         get => _right;
         set
@@ -63,7 +63,7 @@ internal sealed class PrintStatement : Parser.TSQL.Base.Ast.Statement
     {
     }
 
-    [@Child] internal SimpleName Expression
+    [Child] internal SimpleName Expression
     {
         get => _expression;
         set

@@ -15,14 +15,10 @@ using System.Linq;
 using System.Numerics;
 using System.Runtime.CompilerServices;
 using Parser.Base;
-using Parser.Data;
 using Parser.Omni;
 using Parser.Omni.Ast;
 using Parser.TSQL;
-using Parser.TSQL.Ast;
 using Parser.TSQL.Base;
-using Parser.TSQL.DDL.Types;
-
 internal partial class AstConverter
 {
     /// <summary>

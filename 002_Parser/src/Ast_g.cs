@@ -91,7 +91,7 @@ internal sealed class CompoundStatement4 : Parser.TSQL.Base.Ast.Statement
 	private OwnedList<PairNode2> extras;
 	private SimpleName head;
 	private QuotedStringLiteral body;
-	private PairedClauseNode3 tail;
+	private Parser.TSQL.Base.PairedClauseNode3 tail;
 
 	public CompoundStatement4(Parser.Base.TextRange textRange) : base(textRange) { }
 
@@ -110,7 +110,7 @@ internal sealed class CompoundStatement4 : Parser.TSQL.Base.Ast.Statement
 	}
 
 	[Child]
-	internal PairedClauseNode3 Tail
+	internal Parser.TSQL.Base.PairedClauseNode3 Tail
 	{
 		get { return tail; }
 		set { tail = value; if (null != value) value.SetParentNode(this); }

@@ -66,7 +66,7 @@ internal sealed class ColumnDefinitionNode8 : AstNode
         get => myColumnOptions ??= new(this);
     }
 
-    public override string NodeName => StringResolver.GetString2(-322511035);
+    public override string NodeName => StringResolver.GetString(-322511035);
 
     public override void AcceptChildren<Visitor>(ref Visitor visitor)
     {

@@ -11,6 +11,8 @@ using Parser.Db2.Ast;
 
 internal sealed class CompoundStatement9 : Statement, ILabelableStatement
 {
+   void ILabelableStatement.SetLabel(IdentifierExpression label) => Label = label;
+
    /// <summary>
    /// Plain value kept outside the tree: it is not visited and is not copied into the block that
    /// AsOmniBlock builds.

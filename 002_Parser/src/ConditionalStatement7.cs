@@ -29,7 +29,7 @@ internal sealed class ConditionalStatement7 : Parser.TSQL.Base.Ast.Statement
         }
     }
 
-    public override string NodeName => StringResolver.GetString2(-322546803);
+    public override string NodeName => StringResolver.GetString(-322546803);
 
     public override void AcceptChildren<Visitor>(ref Visitor visitor)
     {

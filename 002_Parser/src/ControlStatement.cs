@@ -5,18 +5,6 @@
 #nullable enable
 
 using System.Text;
-using Parser.Base.Ast.Alter;
-using Parser.Base.Ast.Create;
-using Parser.Base.Ast.Drop;
-using Parser.Base.Ast.Expression;
-using Parser.Base.Ast.Extended;
-using Parser.Base.Ast.Merge;
-using Parser.Base.Ast.Search;
-using Parser.Base.Ast.Select;
-using Parser.Base.Ast.Update;
-using Parser.Base.Ast.Stmts;
-using Parser.Base.Ast;
-using Parser.Commons;
 using Parser.Base;
 using Parser.Base.Interfaces.Ast;
 

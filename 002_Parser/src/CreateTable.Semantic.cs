@@ -82,11 +82,11 @@ internal sealed class CreateTableStatement5 : Parser.Teradata.Ast.Statement, ICr
             .Where(p => p.GetItemType() is TableItemType.Column or TableItemType.TableConstraint)
             .Select(p => p.ToOmniCreateTableItem())
             .ToArray();
-        // PrimaryKey and UniqueKey options are skipped, because TransformIndexType would throw on
-        // them. Each remaining option becomes a TableIndex wrapped in an Index-typed
+        // NO PRIMARY INDEX and PARTITION BY options are skipped, because TransformIndexType would
+        // throw on them. Each remaining option becomes a TableIndex wrapped in an Index-typed
         // CreateTableItem, and its Name is null when the option has no Column.
         var indexes = IndexOptions
-            .Where(p => p.GetOptionType() is not (TableIndexOptionType.PrimaryKey or TableIndexOptionType.UniqueKey))
+            .Where(p => p.GetOptionType() is not (TableIndexOptionType.NoPrimaryIndex or TableIndexOptionType.PartitionBy or TableIndexOptionType.Invalid))
             .Select(i => new TableIndex(i.TextRange)
             {
                 Type = TransformIndexType(i.GetOptionType(), GetTableType(), ColumnsHaveNotNullConstraint(i.Columns.Select(n => n.Name).ToArray(), columns.Select(c => c.Column).ToArray())),

@@ -24,7 +24,7 @@ using Util;
 /// </summary>
 internal sealed class CreateTableStatement2 : Parser.Db2.Ast.Statement, ICreateTable, IObjectDeclaration, IStatement
 {
-    private CreateTableType _type;
+    private Parser.Db2.CreateTableType _type;
     private OwnedList<Db2CreateTableItem>? _items;
     private OwnedList<TableDefinitionStatement3>? _suffixes;
     private QualifiedName2? _tableName;
@@ -90,7 +90,7 @@ internal sealed class CreateTableStatement2 : Parser.Db2.Ast.Statement, ICreateT
     /// <summary>
     /// The type of the create table statement.
     /// </summary>
-    internal CreateTableType Type
+    internal Parser.Db2.CreateTableType Type
     {
         get => _type;
         set => _type = value;

@@ -8,7 +8,6 @@
  * StringOutput, and AcceptChildren passes the children to a visitor in a fixed order.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 using Parser.TSQL.Base.Ast;
 using Parser.TSQL.SqlServer;

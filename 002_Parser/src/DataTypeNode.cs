@@ -9,25 +9,8 @@
 
 using System;
 using System.Runtime.CompilerServices;
-using Parser.Base.Ast.Create;
-using Parser.Base.Ast.Expression;
-using Parser.Base.Ast.Search;
-using Parser.Base.Ast.Source;
-using Parser.Base.Ast.With;
-using Parser.Base.Ast.Merge;
-using Parser.Base.Ast.ValuesOrCondition;
-using Parser.Base.Ast.Insert;
-using Parser.Base.Ast.Alter;
-using Parser.Base.Ast.Update;
-using Parser.Base.Ast.Extended;
-using Parser.Base.Ast;
-using Parser.Commons;
 using Parser.Base;
 using Parser.Base.Interfaces.Ast;
-using Parser.Base.Interfaces.Ast.Create;
-using Parser.Base.Interfaces.Ast.Search;
-using Parser.Base.Interfaces.Ast.ValuesOrCondition;
-using Parser.Base.Interfaces.Ast.Update;
 using Parser.Db2;
 using Db2 = Parser.Db2;
 using Omni = Parser.Omni;

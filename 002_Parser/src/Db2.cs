@@ -30,7 +30,7 @@ internal sealed class ItemListNode11 : AstNode
     /// Reading Items, even from AcceptChildren, therefore allocates an empty list on a node that
     /// had none.
     /// </summary>
-    [@Child] internal OwnedList<ColumnReference> Items
+    [Child] internal OwnedList<ColumnReference> Items
     {
         [global::System.Runtime.CompilerServices.MethodImpl(
             global::System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)] get
@@ -81,7 +81,7 @@ internal sealed class FunctionCallNode : AstNode
         _designatorType = value;
     }
 
-    [@Child] internal QualifiedName2 First
+    [Child] internal QualifiedName2 First
     {
         get => _first;
         // Assigning a child records this node as its parent; assigning null only clears the field,
@@ -93,7 +93,7 @@ internal sealed class FunctionCallNode : AstNode
         }
     }
 
-    [@Child] internal QualifiedName2 Second
+    [Child] internal QualifiedName2 Second
     {
         get => _second;
         set
@@ -103,7 +103,7 @@ internal sealed class FunctionCallNode : AstNode
         }
     }
 
-    [@Child] internal OwnedList<DataTypeNode> Arguments
+    [Child] internal OwnedList<DataTypeNode> Arguments
     {
         [global::System.Runtime.CompilerServices.MethodImpl(
             global::System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)] get
@@ -139,7 +139,7 @@ internal sealed class AssignmentNode4 : AstNode
     {
     }
 
-    [@Child] internal QuotedStringLiteral Target
+    [Child] internal QuotedStringLiteral Target
     {
         get => _target;
         set
@@ -149,7 +149,7 @@ internal sealed class AssignmentNode4 : AstNode
         }
     }
 
-    [@Child] internal PlatformTypeNode Value
+    [Child] internal PlatformTypeNode Value
     {
         get => _value;
         set
@@ -198,7 +198,7 @@ internal sealed class InPredicate2 : AstNode
         _isNegated = value;
     }
 
-    [@Child] internal SimpleName Operand
+    [Child] internal SimpleName Operand
     {
         get => _operand;
         set
@@ -208,7 +208,7 @@ internal sealed class InPredicate2 : AstNode
         }
     }
 
-    [@Child] internal OwnedList<SizeSpecification> Values
+    [Child] internal OwnedList<SizeSpecification> Values
     {
         [global::System.Runtime.CompilerServices.MethodImpl(
             global::System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)] get
@@ -242,7 +242,7 @@ internal sealed class ParenthesizedNode4 : AstNode
     {
     }
 
-    [@Child] internal SqlExpression Inner
+    [Child] internal SqlExpression Inner
     {
         get => _inner;
         set
@@ -276,7 +276,7 @@ internal sealed class LikePredicate : AstNode
     {
     }
 
-    [@Child] internal SimpleName Operand
+    [Child] internal SimpleName Operand
     {
         get => _operand;
         set
@@ -286,7 +286,7 @@ internal sealed class LikePredicate : AstNode
         }
     }
 
-    [@Child] internal DataTypeReference Pattern
+    [Child] internal DataTypeReference Pattern
     {
         get => _pattern;
         set
@@ -369,7 +369,7 @@ internal sealed class CreateViewStatement5 : Parser.Db2.Ast.Statement
         _orReplace = value;
     }
 
-    [@Child] internal QualifiedName2 ViewName
+    [Child] internal QualifiedName2 ViewName
     {
         get => _viewName;
         set
@@ -379,7 +379,7 @@ internal sealed class CreateViewStatement5 : Parser.Db2.Ast.Statement
         }
     }
 
-    [@Child] internal FullSelectNode Query
+    [Child] internal FullSelectNode Query
     {
         get => _query;
         set
@@ -389,7 +389,7 @@ internal sealed class CreateViewStatement5 : Parser.Db2.Ast.Statement
         }
     }
 
-    [@Child] internal IdentifierExpression Comment
+    [Child] internal IdentifierExpression Comment
     {
         get => _comment;
         set
@@ -399,7 +399,7 @@ internal sealed class CreateViewStatement5 : Parser.Db2.Ast.Statement
         }
     }
 
-    [@Child] internal TableReferenceNode Columns
+    [Child] internal TableReferenceNode Columns
     {
         get => _columns;
         set
@@ -409,7 +409,7 @@ internal sealed class CreateViewStatement5 : Parser.Db2.Ast.Statement
         }
     }
 
-    [@Child] internal PairedOptionNode CheckOption
+    [Child] internal PairedOptionNode CheckOption
     {
         get => _checkOption;
         set
@@ -419,7 +419,7 @@ internal sealed class CreateViewStatement5 : Parser.Db2.Ast.Statement
         }
     }
 
-    [@Child] internal WithClauseNode2 With
+    [Child] internal WithClauseNode2 With
     {
         get => _with;
         set
@@ -429,7 +429,7 @@ internal sealed class CreateViewStatement5 : Parser.Db2.Ast.Statement
         }
     }
 
-    [@Child] internal OwnedList<IdentifierExpression> Aliases
+    [Child] internal OwnedList<IdentifierExpression> Aliases
     {
         // Like Options below, this list is created on first read and owned by the statement, so
         // BuildOmniView and AcceptChildren can enumerate it without a null check.
@@ -438,7 +438,7 @@ internal sealed class CreateViewStatement5 : Parser.Db2.Ast.Statement
         => _aliases ??= new(this);
     }
 
-    [@Child] internal OwnedList<CreateViewOptionNode> Options
+    [Child] internal OwnedList<CreateViewOptionNode> Options
     {
         [global::System.Runtime.CompilerServices.MethodImpl(
             global::System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)] get

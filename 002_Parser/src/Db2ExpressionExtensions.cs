@@ -22,7 +22,7 @@ internal static class Db2ExpressionExtensions
             {
                 QualifiedName2 binary  => binary,
                 IdentifierExpression constant => new QualifiedName2(constant.TextRange) {Object = constant},
-                _ => throw new Exception(StringResolver.GetString2(-322513425)),
+                _ => throw new Exception(StringResolver.GetString(-322513425)),
             };
 
         }

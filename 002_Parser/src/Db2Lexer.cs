@@ -130,16 +130,16 @@ internal sealed class Db2Lexer : BaseLexer
                     return 21;
                 case '>' | ('=' << 16):
                     reader.Read();
-                    return (short)TokenId.GreaterThanEquals;
+                    return (short)TokenId.GreaterThanOrEqual;
                 case '<' | ('=' << 16):
                     reader.Read();
-                    return (short)TokenId.LessThanEquals;
+                    return (short)TokenId.LessThanOrEqual;
                 case '<' | ('>' << 16):
                     reader.Read();
-                    return (short)TokenId.NotEquals;
+                    return (short)TokenId.Inequality;
                 case '!' | ('=' << 16):
                     reader.Read();
-                    return (short)TokenId.NotEquals;
+                    return (short)TokenId.Inequality;
                 case '/' | ('*' << 16):
                     // The comment readers consume their own text; the reader still sits on '*' or
                     // on the second '-'.

@@ -5,7 +5,6 @@
  * order, while ToOmniUpdate reads only the table, alias, SET items, WHERE and WITH parts.
  */
 using Parser.Base;
-using Parser.Db2.Ast.Visitor;
 using Parser.Omni.Ast;
 using System.Linq;
 using System.Runtime.CompilerServices;

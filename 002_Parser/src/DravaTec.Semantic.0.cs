@@ -1015,12 +1015,12 @@ internal sealed class MemoryOptionNode : AstNode
     }
 
     [Child]
-    internal OwnedList<PeriodDefinition> Options
+    internal OwnedList<Parser.TSQL.Base.PeriodDefinition> Options
     {
         [MethodImpl(MethodImplOptions.AggressiveInlining)]
         get
         {
-            return this.options ?? (this.options = new OwnedList<PeriodDefinition>(this));
+            return this.options ?? (this.options = new OwnedList<Parser.TSQL.Base.PeriodDefinition>(this));
         }
     }
 
@@ -1052,7 +1052,7 @@ internal sealed class MemoryOptionNode : AstNode
     }
 
     private Parser.TSQL.SqlServer.MemoryTableOptionType optionType;
-    private OwnedList<PeriodDefinition> options;
+    private OwnedList<Parser.TSQL.Base.PeriodDefinition> options;
     private OnOffOptionNode size;
 }
 

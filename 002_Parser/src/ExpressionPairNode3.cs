@@ -51,7 +51,7 @@ internal sealed class ExpressionPairNode3 : AstNode
         }
     }
 
-    public override string NodeName => StringResolver.GetString2(-322552736);
+    public override string NodeName => StringResolver.GetString(-322552736);
 
     public override void AcceptChildren<Visitor>(ref Visitor visitor)
     {

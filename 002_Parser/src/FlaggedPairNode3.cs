@@ -34,7 +34,7 @@ internal sealed class FlaggedPairNode3 : AstNode
         }
     }
 
-    public override string NodeName => StringResolver.GetString2(-322547116);
+    public override string NodeName => StringResolver.GetString(-322547116);
 
     public override void AcceptChildren<Visitor>(ref Visitor visitor)
     {

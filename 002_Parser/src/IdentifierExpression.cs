@@ -64,7 +64,7 @@ internal class IdentifierExpression : Parser.Db2.Ast.Expression, IIdentifier, IN
     internal static IdentifierExpression ParseRange(BaseSemantic parentNode, TextRange textRange)
     {
         string text = parentNode.GetText(textRange);
-        if (!Helper.IsEnclosed(text.AsSpan(), '"', '"'))
+        if (!Util.Helper.IsEnclosed(text.AsSpan(), '"', '"'))
             return new IdentifierExpression(text, textRange);
 
         BracketedIdentifier3 quoted = new(textRange);
@@ -108,6 +108,6 @@ internal class IdentifierExpression : Parser.Db2.Ast.Expression, IIdentifier, IN
             info.AssignNameNode(this);
     }
 
-    public bool IsResolved => Info is not null && Info.ResolvedAs != ResolvedType.None;
+    public bool IsResolved => Info is not null && Info.ResolvedAs != ResolvedKind.Unresolved;
     public override string NodeName => StringResolver.GetString(-322512371);
 }

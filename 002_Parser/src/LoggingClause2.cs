@@ -7,18 +7,8 @@
 
 
 using Parser.Teradata;
-using Parser.Base.Ast.Expression;
-using Parser.Base.Ast.Alter;
-using Parser.Base.Ast.Drop;
-using Parser.Base.Ast.Extended;
-using Parser.Base.Ast.Merge;
-using Parser.Base.Ast.Search;
-using Parser.Base.Ast.Select;
-using Parser.Base.Ast;
 using Parser.Base;
 using Parser.Base.Interfaces.Ast;
-using Parser.Commons;
-
 internal sealed class LoggingClause2 : AstNode
 {
     private bool _isLogged;

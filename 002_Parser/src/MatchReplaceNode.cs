@@ -4,8 +4,6 @@
  * the non-null ones in that order, then the base class's children.
  */
 using Parser.Base;
-using Parser.Db2.Ast.Visitor;
-
 internal sealed class MatchReplaceNode : AstNode
 {
 	private PairNode6 _target;

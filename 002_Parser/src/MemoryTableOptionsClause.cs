@@ -14,7 +14,7 @@ internal sealed class MemoryTableOptionsClause : AstNode
    /// visited.
    /// </summary>
    private MemoryTableOptionType _type;
-   private OwnedList<PeriodDefinition>? _options;
+   private OwnedList<Parser.TSQL.Base.PeriodDefinition>? _options;
    private OnOffOptionNode? _durability;
 
    public MemoryTableOptionsClause(TextRange range) : base(range)
@@ -44,12 +44,12 @@ internal sealed class MemoryTableOptionsClause : AstNode
 
 
    [Child]
-   internal OwnedList<PeriodDefinition> Options
+   internal OwnedList<Parser.TSQL.Base.PeriodDefinition> Options
    {
       // Lazily allocated, so the property is never null once read and entries added through it get
       // this node as their owner.
       [MethodImpl(MethodImplOptions.AggressiveInlining)]
-      get => _options ??= new OwnedList<PeriodDefinition>(this);
+      get => _options ??= new OwnedList<Parser.TSQL.Base.PeriodDefinition>(this);
    }
 
 

@@ -23,7 +23,7 @@ internal sealed class OptionalStatement2 : Parser.TSQL.Base.Ast.Statement
         }
     }
 
-    public override string NodeName => StringResolver.GetString2(-322536529);
+    public override string NodeName => StringResolver.GetString(-322536529);
 
     public override void AcceptChildren<Visitor>(ref Visitor visitor)
     {

@@ -30,7 +30,7 @@ internal sealed class OrderByItem2 : AstNode
         }
     }
 
-    public override string NodeName => StringResolver.GetString2(-322622513);
+    public override string NodeName => StringResolver.GetString(-322622513);
 
     public override void AcceptChildren<Visitor>(ref Visitor visitor)
     {

@@ -13,27 +13,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections.Immutable;
 using Parser.Base;
-using Parser.Diagnostics;
 using Parser.TSQL.Base;
-using Parser.TSQL.Bnf;
-using Parser.TSQL.Ast;
-using Parser.TSQL.Ast.Bases;
-using Parser.TSQL.Ast.Constraints;
-using Parser.TSQL.Ast.DataManipulationLanguage;
-using Parser.TSQL.Ast.DataTypes;
-using Parser.TSQL.Ast.Executables;
-using Parser.TSQL.Ast.Expressions;
-using Parser.TSQL.Ast.Expressions.BuiltInFunctions;
-using Parser.TSQL.Ast.Expressions.Functions;
-using Parser.TSQL.Ast.Expressions.MixedExpressions;
-using Parser.TSQL.Ast.QueryExpressions;
-using Parser.TSQL.Ast.TableReferences;
-using Commands;
-using Parser.TSQL.Ast.Constants;
-using Parser.TSQL.Ast.DataDefinitionLanguage;
-using Parser.TSQL.Feature;
-using Parser.TSQL.Language;
-
 #nullable disable annotations
 #pragma warning disable 0162   // CS0162:  Unreachable code detected.
 #pragma warning disable 0219   // CS0219:  Variable is assigned but its value is never used.

@@ -18,7 +18,7 @@ using Parser.TSQL.Base.Ast;
 #pragma warning restore CS8618,CS9264
 
 internal sealed class GrantStatement3 : Parser.TSQL.Base.Ast.Statement{
-	private PrivilegesType privilegesType;
+	private Parser.TSQL.Base.PrivilegesType privilegesType;
 	private bool withGrantOption;
 	private OwnedList<PermissionNode> privileges;
 	private OwnedList<FullyQualifiedNameNode> users;
@@ -27,11 +27,11 @@ internal sealed class GrantStatement3 : Parser.TSQL.Base.Ast.Statement{
 	public GrantStatement3(TextRange location) : base(location){
 	}
 
-	internal PrivilegesType GetPrivilegesType() {
+	internal Parser.TSQL.Base.PrivilegesType GetPrivilegesType() {
 		return privilegesType;
 	}
 
-	internal void SetPrivilegesType(PrivilegesType privilegesType) {
+	internal void SetPrivilegesType(Parser.TSQL.Base.PrivilegesType privilegesType) {
 		this.privilegesType = privilegesType;
 	}
 

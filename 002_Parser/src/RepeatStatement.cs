@@ -11,6 +11,8 @@ using OmniAst = Parser.Omni.Ast;
 
 internal sealed class RepeatStatement : Db2Ast.Statement, ILabelableStatement
 {
+   void ILabelableStatement.SetLabel(IdentifierExpression label) => StartLabel = label;
+
    private OwnedList<Db2Ast.Statement> _statements;
    private IdentifierExpression _startLabel;
    private Db2Ast.Expression _condition;

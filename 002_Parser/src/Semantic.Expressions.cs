@@ -180,7 +180,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		// wraps it as ((a OR b) OR c), with both nodes starting at a's offset.
 		while (PeekTokenKind () == TokenId.Or)
 		{
-			var op = new TeradataBinaryExpression(RangeFrom(operation_start_offset));
+			var op = new Parser.TSQL.Base.TeradataBinaryExpression(RangeFrom(operation_start_offset));
 			op.SetOperatorKind(OperatorType.Or);
 
 			op.Left = a;

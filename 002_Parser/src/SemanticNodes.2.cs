@@ -1055,13 +1055,13 @@ internal sealed class CreateFunctionStatement3(TextRange tr) : Parser.Db2.Ast.St
             ? new[] { bodyStatement }
             : Array.Empty<Parser.Omni.Ast.Statement>();
         // ReturnColumns takes priority. For example, with two return columns and a ReturnType set,
-        // the type is Table; with no return columns and a ReturnType set, it is Scalar; with
-        // neither, it is Unspecified.
+        // the type is ReturnsTable; with no return columns and a ReturnType set, it is ReturnsType;
+        // with neither, it stays Invalid.
         function.Type = ReturnColumns.Count > 0
-            ? Parser.Omni.CreateFunctionType.Table
+            ? Parser.Omni.CreateFunctionType.ReturnsTable
             : ReturnType != null
-                ? Parser.Omni.CreateFunctionType.Scalar
-                : Parser.Omni.CreateFunctionType.Unspecified;
+                ? Parser.Omni.CreateFunctionType.ReturnsType
+                : Parser.Omni.CreateFunctionType.Invalid;
         return function;
     }
 

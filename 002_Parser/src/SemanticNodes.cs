@@ -65,6 +65,8 @@ internal sealed class AssignmentNode7 : Parser.TSQL.Base.Ast.Statement
 
 internal sealed class LoopNode : Parser.Db2.Ast.Statement, ILabelableStatement
 {
+    void ILabelableStatement.SetLabel(IdentifierExpression label) => Label = label;
+
     private OwnedList<Parser.Db2.Ast.Statement> statements;
     private IdentifierExpression label;
     private IdentifierExpression endLabel;

@@ -8,7 +8,6 @@
  * expressions and table references. Lookup tables indexed by token id decide whether some optional
  * branches are taken.
  */
-using DravaTec.Data;
 using Parser;
 using Parser.Base;
 using Parser.Db2;

@@ -9,8 +9,6 @@
  * it sets the node's end offset from Token, so the span covers the whole clause.
  */
 using Parser.TSQL.Base;
-using Parser.TSQL.Extensions;
-
 internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 {
     /// <summary>

@@ -19,7 +19,7 @@ internal sealed class CaseStatement : Statement
     /// Branches.
     /// </summary>
     private OwnedList<SymmetricKeyStatement>? _whenClauses;
-    private OwnedList<EncryptionMechanismNode>? _branches;
+    private OwnedList<Parser.TSQL.Base.EncryptionMechanismNode>? _branches;
     private SimpleName? _subject;
     private SimpleName? _elseResult;
     private SimpleName? _tail;
@@ -61,10 +61,10 @@ internal sealed class CaseStatement : Statement
     }
 
     [Child]
-    internal OwnedList<EncryptionMechanismNode> Branches
+    internal OwnedList<Parser.TSQL.Base.EncryptionMechanismNode> Branches
     {
         [MethodImpl(MethodImplOptions.AggressiveInlining)]
-        get => _branches ??= new OwnedList<EncryptionMechanismNode>(this);
+        get => _branches ??= new OwnedList<Parser.TSQL.Base.EncryptionMechanismNode>(this);
     }
 
     public override String NodeName => StringResolver.GetString(-322554030);
@@ -100,7 +100,7 @@ internal sealed class CaseStatement : Statement
         }
         if (Branches != null)
         {
-            foreach (EncryptionMechanismNode child in Branches)
+            foreach (Parser.TSQL.Base.EncryptionMechanismNode child in Branches)
             {
                 if (child != null)
                 {

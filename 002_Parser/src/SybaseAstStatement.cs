@@ -470,7 +470,7 @@ sealed class CreateTableStatement4 : Parser.TSQL.Base.Ast.Statement, ICreateTabl
     /// KEY and code UNIQUE followed by a table-level FOREIGN KEY give three entries: PrimaryKey,
     /// UniqueKey, ForeignKey.
     /// </summary>
-    public IReadOnlyList<(string Ddl, ConstraintType Kind)> ConstraintsToAlterTables()
+    public IReadOnlyList<(string Ddl, ConstraintType Type)> ConstraintsToAlterTables()
     {
         var cs = Columns;
 

@@ -401,7 +401,7 @@ internal sealed class LimitClause2 : AstNode
 /// </summary>
 internal sealed class ClauseNode2 : AstNode
 {
-	private OwnedList<FourChildNode> items;
+	private OwnedList<Parser.Db2.Ast.FourChildNode> items;
 
 	private NumericLiteral first;
 
@@ -484,12 +484,12 @@ internal sealed class ClauseNode2 : AstNode
 	}
 
 	[Child]
-	internal OwnedList<FourChildNode> Items
+	internal OwnedList<Parser.Db2.Ast.FourChildNode> Items
 	{
 		[MethodImpl(MethodImplOptions.AggressiveInlining)]
 		get
 		{
-			return items ?? (items = new OwnedList<FourChildNode>(this));
+			return items ?? (items = new OwnedList<Parser.Db2.Ast.FourChildNode>(this));
 		}
 	}
 
@@ -527,7 +527,7 @@ internal sealed class ClauseNode2 : AstNode
 		// Items are visited only after all five literal slots.
 		if (Items != null)
 		{
-			foreach (FourChildNode item in Items)
+			foreach (Parser.Db2.Ast.FourChildNode item in Items)
 			{
 				if (item != null)
 				{

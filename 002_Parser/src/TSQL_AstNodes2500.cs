@@ -7,14 +7,10 @@
  * Omni tree. TokenRecord stands apart as a value-equality record of text, span and bound tokens.
  */
 using Parser.Base;
-using Parser.Base.Exc;
 using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
-using Parser.Base.Util;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
-using Parser.TSQL.Keywords;
-using Parser.TSQL.Lexis;
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;

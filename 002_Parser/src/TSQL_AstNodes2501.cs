@@ -7,14 +7,10 @@
  * enum-typed settings are held through Get/Set pairs and are never traversed.
  */
 using Parser.Base;
-using Parser.Base.Exc;
 using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
-using Parser.Base.Util;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
-using Parser.TSQL.Keywords;
-using Parser.TSQL.Lexis;
 using System.Collections.Concurrent;
 using System.Collections.Immutable;
 using System.Diagnostics.CodeAnalysis;

@@ -8,19 +8,6 @@
  */
 using System.Collections.Immutable;
 using Parser.TSQL.Base;
-using Parser.TSQL.Clauses.From;
-using Parser.TSQL.Expressions;
-using Parser.TSQL.Extensions;
-using Parser.TSQL.GrammarTree.ParseTree;
-using Parser.TSQL.GrammarTree.Rules;
-using Parser.TSQL.GrammarTree.Statements;
-using Parser.TSQL.GrammarTree.TokenParsers;
-using Parser.TSQL.GrammarTree.Tokens;
-using Parser.TSQL.Interfaces;
-using Parser.TSQL.Statements;
-using Parser.TSQL.TableReferences;
-using DravaTec.Shared;
-
 internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 {
     private bool ParseTripleArgumentClause(out DelimitedStatement node)

@@ -134,9 +134,9 @@ internal sealed class TableConstraintNode3(TextRange range) : AstNode(range)
                         NotForReplication = false, 
                         Columns = ForeignKey.Children.Select(x => x.ToOmniIdentifier()).ToArray(), 
                         References = new Omni.Ast.ReferencesClause(ForeignKey.Head.TextRange) {
-                            ReferencedTable = ForeignKey.Head.barj.ToOmniFullName(),
-                            ReferencedColumns = ForeignKey.Head.bark.Select(x => x.ToOmniIdentifier()).ToArray(),
-                            CheckOption = ForeignKey.Head.txn()
+                            ReferencedTable = ForeignKey.Head.Expression.ToOmniFullName(),
+                            ReferencedColumns = ForeignKey.Head.Arguments.Select(x => x.ToOmniIdentifier()).ToArray(),
+                            CheckOption = ForeignKey.Head.GetNullableFlag()
                         }
                     }
                 };

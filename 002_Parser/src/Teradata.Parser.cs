@@ -62,7 +62,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 				default: return false;
 			}
 			// The list needs at least one column, so "UNIQUE ()" fails inside ParseObjectName.
-			if (!ExpectToken(TokenId.LeftParenthesis)) return false;
+			if (!ExpectToken(TokenId.OpenParen)) return false;
 			if (!ParseObjectName(out IdentifierNode? column)) return false;
 			constraint.KeyColumns.Add(column!);
 			while (PeekTokenKind() == TokenId.Comma) {
@@ -70,17 +70,17 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 				if (!ParseObjectName(out IdentifierNode? nextColumn)) return false;
 				constraint.KeyColumns.Add(nextColumn!);
 			}
-			if (!ExpectToken(TokenId.RightParenthesis)) return false;
+			if (!ExpectToken(TokenId.CloseParen)) return false;
 		} else {
 			kind = PeekTokenKind();
 			switch (kind) {
 				case TokenId.Check: {
 					Advance();
 					constraint.SetConstraintType(TableConstraintType.Check);
-					if (!ExpectToken(TokenId.LeftParenthesis)) return false;
+					if (!ExpectToken(TokenId.OpenParen)) return false;
 					if (!ParseOrExpression(out Expression? checkExpression)) return false;
 					constraint.CheckExpression = checkExpression;
-					if (!ExpectToken(TokenId.RightParenthesis)) return false;
+					if (!ExpectToken(TokenId.CloseParen)) return false;
 					break;
 				}
 				// FOREIGN is not consumed here; ParseForeignKeyReference starts reading at that
@@ -120,12 +120,12 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 				if (!ParseNormalizeClause(out NormalizeClauseNode? normalize)) return false;
 				item.DefaultValue = normalize;
 				item.SetItemType(TableItemType.Normalization);
-			} else if (IsCurrentTokenPair(TokenId.Row, TokenId.LeftParenthesis)) {
+			} else if (IsCurrentTokenPair(TokenId.Row, TokenId.OpenParen)) {
 				Advance();
 				// HasIdentity marks the ROW form; the bare parenthesized group below reads the
 				// same way but leaves this flag unset.
 				item.SetHasIdentity(true);
-				if (!ExpectToken(TokenId.LeftParenthesis)) return false;
+				if (!ExpectToken(TokenId.OpenParen)) return false;
 				if (!TryParseTargetClause(out ColumnDefinitionNode3? rowColumn)) return false;
 				item.Columns.Add(rowColumn!);
 				while (PeekTokenKind() == TokenId.Comma) {
@@ -133,7 +133,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 					if (!TryParseTargetClause(out ColumnDefinitionNode3? nextRowColumn)) return false;
 					item.Columns.Add(nextRowColumn!);
 				}
-				if (!ExpectToken(TokenId.RightParenthesis)) return false;
+				if (!ExpectToken(TokenId.CloseParen)) return false;
 				// Column options repeat while the lookahead can start one. CONSTRAINT, UNIQUE,
 				// PRIMARY, CHECK and REFERENCES count only when IsConstraintDefinitionStart is
 				// false, and AS counts only together with IsTemporalAsClause. Each option goes
@@ -143,7 +143,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 					|| (IsCurrentToken(TokenId.As) && IsTemporalAsClause())
 					|| IsCurrentToken(TokenId.Null)
 					|| IsCurrentTokenPair(TokenId.Not, TokenId.Null)
-					|| IsCurrentTokenPair(TokenId.Not, TokenId.CaseSpecific)
+					|| IsCurrentTokenPair(TokenId.Not, TokenId.Casespecific)
 					|| IsCharacterLengthStart()
 					|| IsFormatClauseStart()) {
 					if (!ParseColumnOption(out ColumnDefinition3? rowOption)) return false;
@@ -179,7 +179,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 							item.Constraint = tableConstraint;
 							item.SetItemType(TableItemType.TableConstraint);
 							break;
-						} else if (IsCurrentToken(TokenId.LeftParenthesis)) {
+						} else if (IsCurrentToken(TokenId.OpenParen)) {
 							Advance();
 							if (!TryParseTargetClause(out ColumnDefinitionNode3? listColumn)) return false;
 							item.Columns.Add(listColumn!);
@@ -188,13 +188,13 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 								if (!TryParseTargetClause(out ColumnDefinitionNode3? nextListColumn)) return false;
 								item.Columns.Add(nextListColumn!);
 							}
-							if (!ExpectToken(TokenId.RightParenthesis)) return false;
+							if (!ExpectToken(TokenId.CloseParen)) return false;
 							while (GetParseTable34()[LookAheadToken.Id] != 0
 								|| (!IsConstraintDefinitionStart() && (IsCurrentToken(TokenId.Constraint) || IsCurrentToken(TokenId.Unique) || IsCurrentToken(TokenId.Primary) || IsCurrentToken(TokenId.Check) || IsCurrentToken(TokenId.References)))
 								|| (IsCurrentToken(TokenId.As) && IsTemporalAsClause())
 								|| IsCurrentToken(TokenId.Null)
 								|| IsCurrentTokenPair(TokenId.Not, TokenId.Null)
-								|| IsCurrentTokenPair(TokenId.Not, TokenId.CaseSpecific)
+								|| IsCurrentTokenPair(TokenId.Not, TokenId.Casespecific)
 								|| IsCharacterLengthStart()
 								|| IsFormatClauseStart()) {
 								if (!ParseColumnOption(out ColumnDefinition3? listOption)) return false;
@@ -242,7 +242,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		definition = new ExpressionListNode9(LookAheadToken.TextRange);
 		if (!ParseObjectName(out QualifiedNameExpression? name)) return false;
 		definition.Header = name;
-		if (IsCurrentToken(TokenId.LeftParenthesis)) {
+		if (IsCurrentToken(TokenId.OpenParen)) {
 			Advance();
 			definition.SetFlag(true);
 			if (GetParseTable05()[LookAheadToken.Id] != 0 || IsSubqueryStart() || IsCurrentToken(TokenId.Select) || IsCurrentToken(TokenId.Sel) || IsCurrentToken(TokenId.With) || IsCurrentToken(TokenId.Case) || IsCurrentToken(TokenId.UnicodeIdentifier) || IsPlainColumnName() || IsSelectItemStart()) {
@@ -261,7 +261,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 					}
 				} else return false;
 			}
-			if (!ExpectToken(TokenId.RightParenthesis)) return false;
+			if (!ExpectToken(TokenId.CloseParen)) return false;
 		}
 		definition.EndOffset = Token.EndOffset;
 		return true;
@@ -314,7 +314,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		holder = new ListHolderNode(LookAheadToken.TextRange);
 		if (!ParseObjectName(out IdentifierNode? name)) return false;
 		holder.Header = name;
-		if (!ExpectToken(TokenId.LeftParenthesis)) return false;
+		if (!ExpectToken(TokenId.OpenParen)) return false;
 		if (!ParseRoutineTransform(out RoutineTransformNode? entry)) return false;
 		holder.Entries.Add(entry!);
 		while (PeekTokenKind() == TokenId.Comma) {
@@ -322,7 +322,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			if (!ParseRoutineTransform(out RoutineTransformNode? nextEntry)) return false;
 			holder.Entries.Add(nextEntry!);
 		}
-		if (!ExpectToken(TokenId.RightParenthesis)) return false;
+		if (!ExpectToken(TokenId.CloseParen)) return false;
 		holder.EndOffset = Token.EndOffset;
 		return true;
 	}
@@ -384,7 +384,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		reference.SecondItem = secondItem;
 		// The list is entered only when '(' is followed directly by an identifier; any other '('
 		// is left unconsumed for the caller.
-		if (IsCurrentTokenPair(TokenId.LeftParenthesis, TokenId.Identifier) || IsCurrentTokenPair(TokenId.LeftParenthesis, TokenId.QuotedIdentifier)) {
+		if (IsCurrentTokenPair(TokenId.OpenParen, TokenId.Identifier) || IsCurrentTokenPair(TokenId.OpenParen, TokenId.QuotedIdentifier)) {
 			Advance();
 			if (!ParseObjectName(out IdentifierNode? referenceItem)) return false;
 			reference.ReferenceItems.Add(referenceItem!);
@@ -393,7 +393,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 				if (!ParseObjectName(out IdentifierNode? nextReferenceItem)) return false;
 				reference.ReferenceItems.Add(nextReferenceItem!);
 			}
-			if (!ExpectToken(TokenId.RightParenthesis)) return false;
+			if (!ExpectToken(TokenId.CloseParen)) return false;
 		}
 		reference.EndOffset = Token.EndOffset;
 		return true;
@@ -451,7 +451,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			Advance();
 			if (!ParseOrExpression(out Expression? value)) return false;
 			assignment.Value = value;
-		} else if (IsCurrentToken(TokenId.LeftParenthesis)) {
+		} else if (IsCurrentToken(TokenId.OpenParen)) {
 			Advance();
 			if (GetParseTable05()[LookAheadToken.Id] != 0 || IsCurrentToken(TokenId.Case) || IsCurrentToken(TokenId.UnicodeIdentifier) || IsPlainColumnName() || IsSelectItemStart() || IsSubqueryStart()) {
 				if (!ParseOrExpression(out listValue)) return false;
@@ -460,7 +460,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 					if (!ParseOrExpression(out listValue)) return false;
 				}
 			}
-			if (!ExpectToken(TokenId.RightParenthesis)) return false;
+			if (!ExpectToken(TokenId.CloseParen)) return false;
 		} else return false;
 		assignment.EndOffset = Token.EndOffset;
 		return true;
@@ -583,7 +583,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			|| (!IsConstraintDefinitionStart() && (IsCurrentToken(TokenId.Constraint) || IsCurrentToken(TokenId.Unique) || IsCurrentToken(TokenId.Primary) || IsCurrentToken(TokenId.Check) || IsCurrentToken(TokenId.References)))
 			|| IsCurrentToken(TokenId.Null)
 			|| IsCurrentTokenPair(TokenId.Not, TokenId.Null)
-			|| IsCurrentTokenPair(TokenId.Not, TokenId.CaseSpecific)
+			|| IsCurrentTokenPair(TokenId.Not, TokenId.Casespecific)
 			|| IsCharacterLengthStart()
 			|| IsFormatClauseStart()) {
 			// AS is handled first, and its expression goes into Argument.
@@ -596,7 +596,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 				|| (IsCurrentToken(TokenId.As) && IsTemporalAsClause())
 				|| IsCurrentToken(TokenId.Null)
 				|| IsCurrentTokenPair(TokenId.Not, TokenId.Null)
-				|| IsCurrentTokenPair(TokenId.Not, TokenId.CaseSpecific)
+				|| IsCurrentTokenPair(TokenId.Not, TokenId.Casespecific)
 				|| IsCharacterLengthStart()
 				|| IsFormatClauseStart()) {
 				// DEFAULT, when present, is read before the option loop, and its value also goes
@@ -611,7 +611,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 					|| (IsCurrentToken(TokenId.As) && IsTemporalAsClause())
 					|| IsCurrentToken(TokenId.Null)
 					|| IsCurrentTokenPair(TokenId.Not, TokenId.Null)
-					|| IsCurrentTokenPair(TokenId.Not, TokenId.CaseSpecific)
+					|| IsCurrentTokenPair(TokenId.Not, TokenId.Casespecific)
 					|| IsCharacterLengthStart()
 					|| IsFormatClauseStart()) {
 					if (!ParseColumnOption(out ColumnDefinition3? option)) return false;
@@ -809,7 +809,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 				} else return false;
 			}
 		}
-		if (!ExpectToken(TokenId.RightParenthesis)) return false;
+		if (!ExpectToken(TokenId.CloseParen)) return false;
 		window.EndOffset = Token.EndOffset;
 		return true;
 	}
@@ -824,12 +824,12 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		_ => false
 	};
 	/// <summary>
-	/// Ids from 42 to 518 inclusive always count, ids of 519 and above never do, and ids of 41 or
-	/// below count only for the same three kinds as IsIdentifierStart. For example, 42 and 518 give
-	/// true, while 519 gives false.
+	/// Ids from 42 up to KeywordEnd (exclusive) always count, ids of KeywordEnd and above never do,
+	/// and ids of 41 or below count only for the same three kinds as IsIdentifierStart. For
+	/// example, 42 gives true, while KeywordEnd gives false.
 	/// </summary>
 	private static bool IsIdentifierLike(short tokenId) => tokenId > 41
-		? tokenId < 519
+		? tokenId < (short)TokenId.KeywordEnd
 		: (TokenId)tokenId switch {
 			TokenId.Identifier
 				or TokenId.QuotedIdentifier

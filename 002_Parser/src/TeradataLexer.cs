@@ -83,31 +83,31 @@ internal sealed class TeradataLexer : BaseLexer
         {
             case (uint)('|' | '|' << 16):
                 buffer.Read();
-                return (short)TokenId.BitwiseConcatenate;
+                return (short)TokenId.Concatenation;
             case (uint)('<' | '>' << 16):
                 buffer.Read();
-                return (short)TokenId.NotEqual;
+                return (short)TokenId.Inequality;
             case (uint)('<' | '<' << 16):
                 buffer.Read();
-                return (short)TokenId.LeftShift;
+                return (short)TokenId.BitwiseShiftLeft;
             case (uint)('<' | '=' << 16):
                 buffer.Read();
                 return (short)TokenId.LessThanOrEqual;
             case (uint)('!' | '=' << 16):
                 buffer.Read();
-                return (short)TokenId.NotEqual;
+                return (short)TokenId.Inequality;
             case (uint)('!' | '>' << 16):
                 buffer.Read();
-                return (short)TokenId.NotGreaterThan;
+                return (short)TokenId.LessThanOrEqual;
             case (uint)('!' | '<' << 16):
                 buffer.Read();
-                return (short)TokenId.NotLessThan;
+                return (short)TokenId.GreaterThanOrEqual;
             case (uint)('>' | '=' << 16):
                 buffer.Read();
                 return (short)TokenId.GreaterThanOrEqual;
             case (uint)('>' | '>' << 16):
                 buffer.Read();
-                return (short)TokenId.RightShift;
+                return (short)TokenId.BitwiseShiftRight;
             case (uint)('-' | '-' << 16):
                 return (short)HandleSingleLineComment(buffer);
             case (uint)('/' | '*' << 16):
@@ -242,7 +242,7 @@ internal sealed class TeradataLexer : BaseLexer
         if (tokenId > 18 && tokenId < 40)
             return TokenType.Operator;
 
-        if (tokenId > 41 && tokenId < 519)
+        if (tokenId > 41 && tokenId < (short)TokenId.KeywordEnd)
             return TokenType.ReservedKeyword;
 
         return TokenType.Unclassified;

@@ -270,7 +270,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
 		{
 		case Parser.Teradata.TokenId.IntegerLiteral:
 		case Parser.Teradata.TokenId.Minus:
-		case Parser.Teradata.TokenId.Plus:
+		case Parser.Teradata.TokenId.Addition:
 			return true;
 		default:
 			return false;

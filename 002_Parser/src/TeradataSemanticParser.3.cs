@@ -155,7 +155,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                         }
                         // The node's range starts at start, which covers the left operand as well
                         // as the operator.
-                        var binary = new TeradataBinaryExpression(RangeFrom(start));
+                        var binary = new Parser.TSQL.Base.TeradataBinaryExpression(RangeFrom(start));
                         binary.SetOperatorKind(multiplicativeOperator);
                         binary.Left = left;
                         Parser.Teradata.Ast.Expression right;
@@ -234,7 +234,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                                     return false;
                                 }
                         }
-                        var binary = new TeradataBinaryExpression(RangeFrom(start));
+                        var binary = new Parser.TSQL.Base.TeradataBinaryExpression(RangeFrom(start));
                         binary.SetOperatorKind(additiveOperator);
                         binary.Left = left;
                         Parser.Teradata.Ast.Expression right;
@@ -379,7 +379,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                                         // The IN node is created right after "(". Its end offset
                                         // is refreshed after the closing parenthesis by the loop's
                                         // end-offset update.
-                                        if (!ExpectToken(Parser.Teradata.TokenId.LeftParenthesis))
+                                        if (!ExpectToken(Parser.Teradata.TokenId.OpenParen))
                                         {
                                             return false;
                                         }
@@ -439,7 +439,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                                             }
                                             // If no value can start here, the parse fails, so an
                                             // empty list such as "x IN ()" returns false.
-                                            if (((startsExpression || IsCurrentToken(Parser.Teradata.TokenId.LeftBrace)) || IsCurrentToken(Parser.Teradata.TokenId.LeftBracket)) || IsPlainColumnName() || IsSelectItemStart() || IsSubqueryStart())
+                                            if (((startsExpression || IsCurrentToken(Parser.Teradata.TokenId.LeftBrace)) || IsCurrentToken(Parser.Teradata.TokenId.OpenBracket)) || IsPlainColumnName() || IsSelectItemStart() || IsSubqueryStart())
                                             {
                                                 Parser.Teradata.Ast.Expression firstValue;
                                                 // Each list item is parsed at level 4, so items are
@@ -468,7 +468,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                                                 return false;
                                             }
                                         }
-                                        if (!ExpectToken(Parser.Teradata.TokenId.RightParenthesis))
+                                        if (!ExpectToken(Parser.Teradata.TokenId.CloseParen))
                                         {
                                             return false;
                                         }
@@ -542,7 +542,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                             }
                             // The comparison node uses the whole-expression start and takes the
                             // predicate built so far as its left side.
-                            var comparison = new TeradataBinaryExpression(RangeFrom(start));
+                            var comparison = new Parser.TSQL.Base.TeradataBinaryExpression(RangeFrom(start));
                             comparison.SetOperatorKind(comparisonOperator);
                             comparison.Left = predicate;
                             // Without a quantifier, the right side is parsed at level 3. Chained
@@ -593,7 +593,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                                 quantified.TestExpression = predicate;
                                 quantified.SetQuantifiedComparisonType(quantifier);
                                 quantified.SetOperatorType(comparisonOperator);
-                                if (!ExpectToken(Parser.Teradata.TokenId.LeftParenthesis))
+                                if (!ExpectToken(Parser.Teradata.TokenId.OpenParen))
                                 {
                                     return false;
                                 }
@@ -643,7 +643,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                                             startsExpression = false;
                                             break;
                                     }
-                                    if (((startsExpression || IsCurrentToken(Parser.Teradata.TokenId.LeftBrace)) || IsCurrentToken(Parser.Teradata.TokenId.LeftBracket)) || IsPlainColumnName() || IsSelectItemStart() || IsSubqueryStart())
+                                    if (((startsExpression || IsCurrentToken(Parser.Teradata.TokenId.LeftBrace)) || IsCurrentToken(Parser.Teradata.TokenId.OpenBracket)) || IsPlainColumnName() || IsSelectItemStart() || IsSubqueryStart())
                                     {
                                         Parser.Teradata.Ast.Expression firstValue;
                                         // Quantified list values go through ParseOrExpression
@@ -671,7 +671,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                                         return false;
                                     }
                                 }
-                                if (!ExpectToken(Parser.Teradata.TokenId.RightParenthesis))
+                                if (!ExpectToken(Parser.Teradata.TokenId.CloseParen))
                                 {
                                     return false;
                                 }
@@ -689,7 +689,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                     {
                         // The conjunction node is created before AND is consumed, with the
                         // expression so far as its left side.
-                        var conjunction = new TeradataBinaryExpression(RangeFrom(start));
+                        var conjunction = new Parser.TSQL.Base.TeradataBinaryExpression(RangeFrom(start));
                         conjunction.SetOperatorKind(Parser.Teradata.OperatorType.And);
                         conjunction.Left = current;
                         if (!ExpectToken(Parser.Teradata.TokenId.And))
@@ -788,7 +788,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
         Advance();
         var functionName = StringResolver.GetString(-322560807);
         function.Name = new QualifiedNameExpression((IdentifierNode)null, (IdentifierNode)null, (IdentifierNode)null, new IdentifierNode(functionName, Token.TextRange), Token.TextRange);
-        if (!(ExpectToken(Parser.Teradata.TokenId.LeftParenthesis)))
+        if (!(ExpectToken(Parser.Teradata.TokenId.OpenParen)))
         {
             return false;
         }
@@ -860,7 +860,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
             // In the field form, Arguments holds exactly one expression: the source.
             function.Arguments.Add(source);
         }
-        else if (((GetParseTable05()[((int)(LookAheadToken).Id)] != 0 || IsCurrentToken(Parser.Teradata.TokenId.LeftBrace)) || IsCurrentToken(Parser.Teradata.TokenId.LeftBracket) || IsPlainColumnName() || IsSelectItemStart() || IsSubqueryStart()))
+        else if (((GetParseTable05()[((int)(LookAheadToken).Id)] != 0 || IsCurrentToken(Parser.Teradata.TokenId.LeftBrace)) || IsCurrentToken(Parser.Teradata.TokenId.OpenBracket) || IsPlainColumnName() || IsSelectItemStart() || IsSubqueryStart()))
         {
             // In the second form, the first expression becomes the only argument. An optional
             // LOCATOR and an optional data type may follow it.
@@ -890,7 +890,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
         }
         // Both forms must end with ")". Any token left over, such as a second comma-separated
         // argument, fails here.
-        if (!(ExpectToken(Parser.Teradata.TokenId.RightParenthesis)))
+        if (!(ExpectToken(Parser.Teradata.TokenId.CloseParen)))
         {
             return false;
         }
@@ -990,7 +990,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                         // The parenthesized form allows an empty list. "opt()" leaves Arguments
                         // empty, and "opt(a, b)" adds a and b.
                         Advance();
-                        if (GetParseTable05()[((int)(LookAheadToken).Id)] != 0 || IsCurrentToken(Parser.Teradata.TokenId.LeftBrace) || IsCurrentToken(Parser.Teradata.TokenId.LeftBracket) || IsPlainColumnName() || IsSelectItemStart() || IsSubqueryStart())
+                        if (GetParseTable05()[((int)(LookAheadToken).Id)] != 0 || IsCurrentToken(Parser.Teradata.TokenId.LeftBrace) || IsCurrentToken(Parser.Teradata.TokenId.OpenBracket) || IsPlainColumnName() || IsSelectItemStart() || IsSubqueryStart())
                         {
                             Parser.Teradata.Ast.Expression firstArgument;
                             if (!(ParseOrExpression(out firstArgument)))
@@ -1010,7 +1010,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                             }
                         }
                         // The closing parenthesis is required even for an empty list.
-                        if (!(ExpectToken(Parser.Teradata.TokenId.RightParenthesis)))
+                        if (!(ExpectToken(Parser.Teradata.TokenId.CloseParen)))
                         {
                             return false;
                         }

@@ -172,7 +172,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
         QualifiedNameExpression name;
         if (!ParseObjectName(out name)) return false;
         result.Name = name;
-        if (!ExpectToken(TokenId.LeftParenthesis)) return false;
+        if (!ExpectToken(TokenId.OpenParen)) return false;
         ReadOnlySpan<byte> argumentStart = GetKeywordBitmaskF();
         // The list is entered only when the lookahead can start an expression; otherwise the
         // closing parenthesis must come next.
@@ -201,7 +201,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
         }
         // Every argument path ends here, so a list without its closing parenthesis fails the whole
         // call.
-        if (!ExpectToken(TokenId.RightParenthesis)) return false;
+        if (!ExpectToken(TokenId.CloseParen)) return false;
         result.EndOffset = Token.EndOffset;
         return true;
     }
@@ -287,7 +287,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                 // The parenthesized list is optional and may be empty. TD_TRIGGER2 to TD_TRIGGER4
                 // start a select statement, which is stored as ReturnType; anything else starts a
                 // comma-separated expression list.
-                if (IsCurrentToken(TokenId.LeftParenthesis))
+                if (IsCurrentToken(TokenId.OpenParen))
                 {
                     Advance();
                     ReadOnlySpan<byte> argumentStart = GetParseTable05();
@@ -320,7 +320,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                             else return false;
                         }
                     }
-                    if (!ExpectToken(TokenId.RightParenthesis)) return false;
+                    if (!ExpectToken(TokenId.CloseParen)) return false;
                 }
                 // The outer check lets only In or Out reach the switch, and the chosen keyword
                 // must be followed by a ParameterId token.
@@ -352,13 +352,13 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             {
                 Advance();
                 // MAP must be followed by JSON and then exactly one parenthesized expression.
-                if (!ExpectToken(TokenId.JSON)) return false;
+                if (!ExpectToken(TokenId.Json)) return false;
                 result.SetKind(FunctionMappingItemKind.MapJson);
-                if (!ExpectToken(TokenId.LeftParenthesis)) return false;
+                if (!ExpectToken(TokenId.OpenParen)) return false;
                 Expression argument;
                 if (!ParseOrExpression(out argument)) return false;
                 result.Arguments.Add(argument);
-                if (!ExpectToken(TokenId.RightParenthesis)) return false;
+                if (!ExpectToken(TokenId.CloseParen)) return false;
                 break;
             }
 
@@ -371,7 +371,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                     Advance();
                     result.SetDeterministic(true);
                     result.SetKind(FunctionMappingItemKind.UsingParam);
-                    if (IsCurrentToken(TokenId.LeftParenthesis))
+                    if (IsCurrentToken(TokenId.OpenParen))
                     {
                         Advance();
                         ReadOnlySpan<byte> argumentStart = GetParseTable05();
@@ -402,7 +402,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                                 else return false;
                             }
                         }
-                        if (!ExpectToken(TokenId.RightParenthesis)) return false;
+                        if (!ExpectToken(TokenId.CloseParen)) return false;
                     }
                     if (IsCurrentToken(TokenId.In) || IsCurrentToken(TokenId.Out))
                     {
@@ -429,7 +429,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                         // The argument list and In/Out suffix follow the same rules as in the
                         // USING branch: the list is optional and may be empty, and an In or Out
                         // keyword must be followed by ParameterId.
-                        if (IsCurrentToken(TokenId.LeftParenthesis))
+                        if (IsCurrentToken(TokenId.OpenParen))
                         {
                             Advance();
                             ReadOnlySpan<byte> argumentStart = GetParseTable05();
@@ -460,7 +460,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                                     else return false;
                                 }
                             }
-                            if (!ExpectToken(TokenId.RightParenthesis)) return false;
+                            if (!ExpectToken(TokenId.CloseParen)) return false;
                         }
                         if (IsCurrentToken(TokenId.In) || IsCurrentToken(TokenId.Out))
                         {
@@ -496,7 +496,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
         {
             // A name is read only when the lookahead is ReadOnly or Replace. If that token is
             // followed by RightParenthesis or FOR_ALL, no name is read at all.
-            if (!IsCurrentTokenPair(TokenId.ReadOnly, TokenId.RightParenthesis) && !IsCurrentTokenPair(TokenId.ReadOnly, TokenId.FOR_ALL) && !IsCurrentTokenPair(TokenId.Replace, TokenId.RightParenthesis) && !IsCurrentTokenPair(TokenId.Replace, TokenId.FOR_ALL))
+            if (!IsCurrentTokenPair(TokenId.ReadOnly, TokenId.CloseParen) && !IsCurrentTokenPair(TokenId.ReadOnly, TokenId.FOR_ALL) && !IsCurrentTokenPair(TokenId.Replace, TokenId.CloseParen) && !IsCurrentTokenPair(TokenId.Replace, TokenId.FOR_ALL))
             {
                 IdentifierNode name;
                 // This uses the IdentifierNode overload of ParseObjectName, so Left holds an
@@ -545,7 +545,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
         if (PeekTokenKind() == TokenId.All)
         {
             Advance();
-            result.SetPrivilege(Privilege.All);
+            result.Action = Privilege.All;
         }
         else
         {
@@ -556,12 +556,12 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             {
                 switch (PeekTokenKind())
                 {
-                case TokenId.Create: Advance(); result.SetPrivilege(Privilege.Create); break;
-                case TokenId.Drop: Advance(); result.SetPrivilege(Privilege.Drop); break;
-                case TokenId.Alter: Advance(); result.SetPrivilege(Privilege.Alter); break;
-                case TokenId.Execute: Advance(); result.SetPrivilege(Privilege.Execute); break;
-                case TokenId.Checkpoint: Advance(); result.SetPrivilege(Privilege.Checkpoint); break;
-                case TokenId.Dump: Advance(); result.SetPrivilege(Privilege.Dump); break;
+                case TokenId.Create: Advance(); result.Action = Privilege.Create; break;
+                case TokenId.Drop: Advance(); result.Action = Privilege.Drop; break;
+                case TokenId.Alter: Advance(); result.Action = Privilege.Alter; break;
+                case TokenId.Execute: Advance(); result.Action = Privilege.Execute; break;
+                case TokenId.Checkpoint: Advance(); result.Action = Privilege.Checkpoint; break;
+                case TokenId.Dump: Advance(); result.Action = Privilege.Dump; break;
                 default: return false;
                 }
                 // The object kind is optional, and when table 26 does not mark the lookahead the
@@ -572,19 +572,19 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                 {
                     switch (PeekTokenKind())
                     {
-                    case TokenId.Procedure: Advance(); result.SetObjectKind(ObjectKind.Procedure); break;
-                    case TokenId.Function: Advance(); result.SetObjectKind(ObjectKind.Function); break;
-                    case TokenId.Macro: Advance(); result.SetObjectKind(ObjectKind.Macro); break;
-                    case TokenId.View: Advance(); result.SetObjectKind(ObjectKind.View); break;
-                    case TokenId.Table: Advance(); result.SetObjectKind(ObjectKind.Table); break;
-                    case TokenId.Trigger: Advance(); result.SetObjectKind(ObjectKind.Trigger); break;
-                    case TokenId.Database: Advance(); result.SetObjectKind(ObjectKind.Database); break;
-                    case TokenId.User: Advance(); result.SetObjectKind(ObjectKind.User); break;
-                    case TokenId.Role: Advance(); result.SetObjectKind(ObjectKind.Role); break;
-                    case TokenId.Profile: Advance(); result.SetObjectKind(ObjectKind.Profile); break;
-                    case TokenId.Authorization: Advance(); result.SetObjectKind(ObjectKind.Authorization); break;
-                    case TokenId.Type: Advance(); result.SetObjectKind(ObjectKind.Type); break;
-                    case TokenId.Method: Advance(); result.SetObjectKind(ObjectKind.Method); break;
+                    case TokenId.Procedure: Advance(); result.Object = ObjectKind.Procedure; break;
+                    case TokenId.Function: Advance(); result.Object = ObjectKind.Function; break;
+                    case TokenId.Macro: Advance(); result.Object = ObjectKind.Macro; break;
+                    case TokenId.View: Advance(); result.Object = ObjectKind.View; break;
+                    case TokenId.Table: Advance(); result.Object = ObjectKind.Table; break;
+                    case TokenId.Trigger: Advance(); result.Object = ObjectKind.Trigger; break;
+                    case TokenId.Database: Advance(); result.Object = ObjectKind.Database; break;
+                    case TokenId.User: Advance(); result.Object = ObjectKind.User; break;
+                    case TokenId.Role: Advance(); result.Object = ObjectKind.Role; break;
+                    case TokenId.Profile: Advance(); result.Object = ObjectKind.Profile; break;
+                    case TokenId.Authorization: Advance(); result.Object = ObjectKind.Authorization; break;
+                    case TokenId.Type: Advance(); result.Object = ObjectKind.Type; break;
+                    case TokenId.Method: Advance(); result.Object = ObjectKind.Method; break;
                     default: return false;
                     }
                 }
@@ -593,12 +593,12 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             {
                 switch (PeekTokenKind())
                 {
-                case TokenId.Select: Advance(); result.SetPrivilege(Privilege.Select); break;
-                case TokenId.Insert: Advance(); result.SetPrivilege(Privilege.Insert); break;
-                case TokenId.Update: Advance(); result.SetPrivilege(Privilege.Update); break;
-                case TokenId.Delete: Advance(); result.SetPrivilege(Privilege.Delete); break;
-                case TokenId.References: Advance(); result.SetPrivilege(Privilege.References); break;
-                case TokenId.Index: Advance(); result.SetPrivilege(Privilege.Index); break;
+                case TokenId.Select: Advance(); result.Action = Privilege.Select; break;
+                case TokenId.Insert: Advance(); result.Action = Privilege.Insert; break;
+                case TokenId.Update: Advance(); result.Action = Privilege.Update; break;
+                case TokenId.Delete: Advance(); result.Action = Privilege.Delete; break;
+                case TokenId.References: Advance(); result.Action = Privilege.References; break;
+                case TokenId.Index: Advance(); result.Action = Privilege.Index; break;
                 default:
                     {
                         // Any other token must start a name, which becomes Target, and no
@@ -687,7 +687,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                 // For example, ROLLUP(a, b) sets the kind to Rollup and leaves two entries in
                 // SimpleExpressions.
                 result.SetGroupByKind(GroupByClauseItemKind.Rollup);
-                if (!ExpectToken(TokenId.LeftParenthesis)) return false;
+                if (!ExpectToken(TokenId.OpenParen)) return false;
                 Expression expression;
                 if (!ParseOrExpression(out expression)) return false;
                 result.SimpleExpressions.Add(expression);
@@ -698,7 +698,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                     if (!ParseOrExpression(out nextExpression)) return false;
                     result.SimpleExpressions.Add(nextExpression);
                 }
-                if (!ExpectToken(TokenId.RightParenthesis)) return false;
+                if (!ExpectToken(TokenId.CloseParen)) return false;
                 break;
             }
 
@@ -708,7 +708,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                 // CUBE follows the same rules as ROLLUP: at least one expression, with more after
                 // commas.
                 result.SetGroupByKind(GroupByClauseItemKind.Cube);
-                if (!ExpectToken(TokenId.LeftParenthesis)) return false;
+                if (!ExpectToken(TokenId.OpenParen)) return false;
                 Expression expression;
                 if (!ParseOrExpression(out expression)) return false;
                 result.SimpleExpressions.Add(expression);
@@ -719,7 +719,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                     if (!ParseOrExpression(out nextExpression)) return false;
                     result.SimpleExpressions.Add(nextExpression);
                 }
-                if (!ExpectToken(TokenId.RightParenthesis)) return false;
+                if (!ExpectToken(TokenId.CloseParen)) return false;
                 break;
             }
 
@@ -730,7 +730,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                 // least one set.
                 if (!ExpectToken(TokenId.Sets)) return false;
                 result.SetGroupByKind(GroupByClauseItemKind.GroupingSets);
-                if (!ExpectToken(TokenId.LeftParenthesis)) return false;
+                if (!ExpectToken(TokenId.OpenParen)) return false;
                 ExpressionListNode7 groupingSet;
                 // Each element is read by ParseGroupingSet, which accepts either a parenthesized
                 // list or a bare expression.
@@ -743,7 +743,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                     if (!ParseGroupingSet(out nextGroupingSet)) return false;
                     result.GroupingSets.Add(nextGroupingSet);
                 }
-                if (!ExpectToken(TokenId.RightParenthesis)) return false;
+                if (!ExpectToken(TokenId.CloseParen)) return false;
                 break;
             }
 
@@ -796,7 +796,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                     result.Expressions.Add(nextExpression);
                 }
             }
-            if (!ExpectToken(TokenId.RightParenthesis)) return false;
+            if (!ExpectToken(TokenId.CloseParen)) return false;
         }
         else
         {
@@ -822,7 +822,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
     private bool ParseHandlerCondition(out HandlerClause result)
     {
         result = new HandlerClause(LookAheadToken.TextRange);
-        if (IsCurrentToken(TokenId.SQLSTATE))
+        if (IsCurrentToken(TokenId.Sqlstate))
         {
             Advance();
             result.SetConditionKind(HandlerConditionKind.SqlState);
@@ -836,17 +836,17 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             if (!ParseNameToken(out state)) return false;
             result.Condition = state;
         }
-        else if (IsCurrentToken(TokenId.SQLEXCEPTION))
+        else if (IsCurrentToken(TokenId.Sqlexception))
         {
             Advance();
             result.SetConditionKind(HandlerConditionKind.SqlException);
         }
-        else if (IsCurrentToken(TokenId.SQLWARNING))
+        else if (IsCurrentToken(TokenId.Sqlwarning))
         {
             Advance();
             result.SetConditionKind(HandlerConditionKind.SqlWarning);
         }
-        else if (IsCurrentToken(TokenId.IntValue))
+        else if (IsCurrentToken(TokenId.IntegerLiteral))
         {
             // An IntValue token must be followed by Found, and the pair sets the NotFound kind.
             Advance();

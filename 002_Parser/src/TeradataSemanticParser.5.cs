@@ -429,7 +429,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic {
         assignment.Column = column;
         // The equals sign is required; a bare name without it fails after the name has been
         // consumed.
-        if (!ExpectToken(TokenId.Equal)) {
+        if (!ExpectToken(TokenId.Equality)) {
             return false;
         }
         if (!ParseOrExpression(out Expression value)) {
@@ -456,7 +456,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic {
             if (!ParseObjectName(out target)) {
                 return false;
             }
-            if (!ExpectToken(TokenId.Equal)) {
+            if (!ExpectToken(TokenId.Equality)) {
                 return false;
             }
         }
@@ -489,7 +489,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic {
                 if (PeekTokenKind() == TokenId.Comma) {
                     Advance();
                 }
-                if (!ParseColumnDefinition(out attribute)) {
+                if (!ParseColumnOption(out attribute)) {
                     return false;
                 }
             }

@@ -210,14 +210,14 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			// CASESPECIFIC, NOT CASESPECIFIC, NOT NULL, a character length or a FORMAT clause.
 			while (GetParseTable33()[(int)LookAheadToken.Id] != 0 ||
 				(!IsConstraintDefinitionStart() &&
-					(IsCurrentToken(TokenId.FromKeyword) ||
+					(IsCurrentToken(TokenId.From) ||
 					IsCurrentToken(TokenId.Group) ||
 					IsCurrentToken(TokenId.Union) ||
 					IsCurrentToken(TokenId.Where) ||
 					IsCurrentToken(TokenId.Except))) ||
 				(IsCurrentToken(TokenId.As) && IsTemporalAsClause()) ||
-				IsCurrentToken(TokenId.CaseSpecific) ||
-				IsCurrentTokenPair(TokenId.Not, TokenId.CaseSpecific) ||
+				IsCurrentToken(TokenId.Casespecific) ||
+				IsCurrentTokenPair(TokenId.Not, TokenId.Casespecific) ||
 				IsCurrentTokenPair(TokenId.Not, TokenId.Null) ||
 				IsCharacterLengthStart() ||
 				IsFormatClauseStart())
@@ -227,12 +227,12 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 				if (PeekTokenKind() == TokenId.Comma)
 					Advance();
 
-				if (!ParseColumnDefinition(out ColumnDefinition3 t3))
+				if (!ParseColumnOption(out ColumnDefinition3 t3))
 					return false;
 				a.Extras.Add(t3);
 			}
 
-			if (!ExpectToken(TokenId.RParen))
+			if (!ExpectToken(TokenId.CloseParen))
 				return false;
 		}
 
@@ -268,7 +268,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			// makes the clause fail.
 			if (GetParseTable04()[(int)LookAheadToken.Id] != 0 ||
 				IsCurrentToken(TokenId.Current) ||
-				IsCurrentToken(TokenId.VarChar) ||
+				IsCurrentToken(TokenId.Varchar) ||
 				IsPlainColumnName() ||
 				IsSelectItemStart() ||
 				IsSubqueryStart())
@@ -277,7 +277,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 					Advance();
 				else if (GetParseTable05()[(int)LookAheadToken.Id] != 0 ||
 					IsCurrentToken(TokenId.Current) ||
-					IsCurrentToken(TokenId.VarChar) ||
+					IsCurrentToken(TokenId.Varchar) ||
 					IsPlainColumnName() ||
 					IsSelectItemStart() ||
 					IsSubqueryStart())
@@ -325,7 +325,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 
 				if (GetParseTable04()[(int)LookAheadToken.Id] != 0 ||
 					IsCurrentToken(TokenId.Current) ||
-					IsCurrentToken(TokenId.VarChar) ||
+					IsCurrentToken(TokenId.Varchar) ||
 					IsPlainColumnName() ||
 					IsSelectItemStart() ||
 					IsSubqueryStart())
@@ -334,7 +334,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 						Advance();
 					else if (GetParseTable05()[(int)LookAheadToken.Id] != 0 ||
 						IsCurrentToken(TokenId.Current) ||
-						IsCurrentToken(TokenId.VarChar) ||
+						IsCurrentToken(TokenId.Varchar) ||
 						IsPlainColumnName() ||
 						IsSelectItemStart() ||
 						IsSubqueryStart())
@@ -349,7 +349,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		}
 
 		// This closing parenthesis matches the token skipped at the start of the method.
-		if (!ExpectToken(TokenId.RParen))
+		if (!ExpectToken(TokenId.CloseParen))
 			return false;
 
 		// A second type block after the closing parenthesis follows the same rules as the first.
@@ -378,14 +378,14 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 
 			while (GetParseTable33()[(int)LookAheadToken.Id] != 0 ||
 				(!IsConstraintDefinitionStart() &&
-					(IsCurrentToken(TokenId.FromKeyword) ||
+					(IsCurrentToken(TokenId.From) ||
 					IsCurrentToken(TokenId.Group) ||
 					IsCurrentToken(TokenId.Union) ||
 					IsCurrentToken(TokenId.Where) ||
 					IsCurrentToken(TokenId.Except))) ||
 				(IsCurrentToken(TokenId.As) && IsTemporalAsClause()) ||
-				IsCurrentToken(TokenId.CaseSpecific) ||
-				IsCurrentTokenPair(TokenId.Not, TokenId.CaseSpecific) ||
+				IsCurrentToken(TokenId.Casespecific) ||
+				IsCurrentTokenPair(TokenId.Not, TokenId.Casespecific) ||
 				IsCurrentTokenPair(TokenId.Not, TokenId.Null) ||
 				IsCharacterLengthStart() ||
 				IsFormatClauseStart())
@@ -393,12 +393,12 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 				if (PeekTokenKind() == TokenId.Comma)
 					Advance();
 
-				if (!ParseColumnDefinition(out ColumnDefinition3 t7))
+				if (!ParseColumnOption(out ColumnDefinition3 t7))
 					return false;
 				a.Extras.Add(t7);
 			}
 
-			if (!ExpectToken(TokenId.RParen))
+			if (!ExpectToken(TokenId.CloseParen))
 				return false;
 		}
 		a.EndOffset = Token.EndOffset;
@@ -420,7 +420,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		// that keyword in the source.
 		a.Name = new QualifiedNameExpression(null, null, null, new IdentifierNode(StringResolver.GetString(-322466479), Token.TextRange), Token.TextRange);
 
-		if (!ExpectToken(TokenId.LParen))
+		if (!ExpectToken(TokenId.OpenParen))
 			return false;
 
 		if (!ParseOrExpression(out Parser.Teradata.Ast.Expression t1))
@@ -436,7 +436,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			a.Arguments.Add(t2);
 		}
 
-		if (!ExpectToken(TokenId.RParen))
+		if (!ExpectToken(TokenId.CloseParen))
 			return false;
 		a.EndOffset = Token.EndOffset;
 		return true;
@@ -452,7 +452,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 
 		a.Name = new QualifiedNameExpression(null, null, null, new IdentifierNode(StringResolver.GetString(-322626243), Token.TextRange), Token.TextRange);
 
-		if (!ExpectToken(TokenId.LParen))
+		if (!ExpectToken(TokenId.OpenParen))
 			return false;
 
 		if (!ParseOrExpression(out Parser.Teradata.Ast.Expression t1))
@@ -468,7 +468,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			a.Arguments.Add(t2);
 		}
 
-		if (!ExpectToken(TokenId.RParen))
+		if (!ExpectToken(TokenId.CloseParen))
 			return false;
 		a.EndOffset = Token.EndOffset;
 		return true;
@@ -491,7 +491,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			return false;
 		a.Value = t1;
 
-		if (!ExpectToken(TokenId.LParen))
+		if (!ExpectToken(TokenId.OpenParen))
 			return false;
 
 		if (!ParseObjectName(out IdentifierNode t2))
@@ -505,7 +505,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			return false;
 		a.Upper = t3;
 
-		if (!ExpectToken(TokenId.RParen))
+		if (!ExpectToken(TokenId.CloseParen))
 			return false;
 		a.EndOffset = Token.EndOffset;
 		return true;
@@ -522,7 +522,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 
 		a.Name = new QualifiedNameExpression(null, null, null, new IdentifierNode(StringResolver.GetString(-322466437), Token.TextRange), Token.TextRange);
 
-		if (!ExpectToken(TokenId.LParen))
+		if (!ExpectToken(TokenId.OpenParen))
 			return false;
 
 		if (!ParseOrExpression(out Parser.Teradata.Ast.Expression t1))
@@ -538,7 +538,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			a.Arguments.Add(t2);
 		}
 
-		if (!ExpectToken(TokenId.RParen))
+		if (!ExpectToken(TokenId.CloseParen))
 			return false;
 		a.EndOffset = Token.EndOffset;
 		return true;
@@ -580,7 +580,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 
 		if (IsCurrentToken(TokenId.In) ||
 			IsCurrentToken(TokenId.Out) ||
-			IsCurrentToken(TokenId.InOut))
+			IsCurrentToken(TokenId.Inout))
 		{
 			if (IsCurrentToken(TokenId.In))
 			{
@@ -592,7 +592,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 				Advance();
 				a.SetParameterType(ParameterDeclarationType.Out);
 			}
-			else if (IsCurrentToken(TokenId.InOut))
+			else if (IsCurrentToken(TokenId.Inout))
 			{
 				if (!ParseObjectName(out id))
 					return false;
@@ -673,7 +673,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		}
 		else if (IsTokenOrAssignedToken(TokenId.For))
 		{
-			if (!ParseForStatement(out TeradataBlockStatement t8))
+			if (!ParseForStatement(out Parser.Db2.Ast.TeradataBlockStatement t8))
 				return false;
 			a = t8;
 		}
@@ -1080,7 +1080,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 	}
 
 	/// <summary>
-	/// Skips the leading keyword and requires ( value LIKE item, then an optional AND item and an
+	/// Skips the leading keyword and requires ( value BETWEEN item, then an optional AND item and an
 	/// optional EACH primary. This first group fills Argument1, Argument4, Argument2 and Argument3.
 	/// Further comma-separated groups take the same shape. The clause ends with an optional
 	/// trailing option and a required RParen.
@@ -1094,14 +1094,14 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 
 		Advance();
 
-		if (!ExpectToken(TokenId.LParen))
+		if (!ExpectToken(TokenId.OpenParen))
 			return false;
 
-		if (!ParseValueExpression(out Parser.Teradata.Ast.Expression t1))
+		if (!ParseAdditiveExpression(out Parser.Teradata.Ast.Expression t1))
 			return false;
 		a.Argument1 = t1;
 
-		if (!ExpectToken(TokenId.Like))
+		if (!ExpectToken(TokenId.Between))
 			return false;
 
 		if (!ParseSelectItem(out Parser.Teradata.Ast.Expression t2))
@@ -1192,7 +1192,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			}
 		}
 
-		if (!ExpectToken(TokenId.RParen))
+		if (!ExpectToken(TokenId.CloseParen))
 			return false;
 		a.EndOffset = Token.EndOffset;
 		return true;

@@ -194,7 +194,7 @@ private bool ParseViewDefinition(out ChildListNode4 result)  {
     while (PeekTokenKind() == TokenId.Comma)    {
       Advance();
       ColumnDefinition3 column;
-      if (!ParseColumnDefinition(out column))      {
+      if (!ParseColumnOption(out column))      {
         return false;
       }
       result.Items.Add(column);
@@ -223,7 +223,7 @@ private bool ParseViewDefinition(out ChildListNode4 result)  {
       while (GetParseTable34()[(int)LookAheadToken.Id] != 0 || !IsConstraintDefinitionStart() && (IsCurrentToken((TokenId)79) || IsCurrentToken((TokenId)223) || IsCurrentToken((TokenId)184) || IsCurrentToken((TokenId)69) || IsCurrentToken((TokenId)194)) || IsCurrentToken((TokenId)51) && IsTemporalAsClause() || IsCurrentToken((TokenId)253) || IsCurrentTokenPair((TokenId)165, (TokenId)253) || IsCurrentTokenPair((TokenId)165, (TokenId)77) || IsCharacterLengthStart() || IsFormatClauseStart())
       {
         ColumnDefinition3 column;
-        if (!ParseColumnDefinition(out column))      {
+        if (!ParseColumnOption(out column))      {
           return false;
         }
         result.Items.Add(column);
@@ -1096,7 +1096,7 @@ private bool ParseStatement2(out Statement result)  {
               result = explainStatement;
               break;
             case TokenId.Alter:
-              AlterTableStatement alterStatement;
+              Parser.TSQL.Base.AlterTableStatement alterStatement;
               if (!ParseAlterStatement(out alterStatement))              {
                 return false;
               }

@@ -264,9 +264,9 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
     private bool IsPlainColumnName()
     {
         var currentTokenId = PeekTokenKind();
-        // Only token ids strictly between 41 and 519 can pass, so ids 41 and 519 are both rejected
-        // here.
-        if ((short)currentTokenId <= 41 || (short)currentTokenId >= 519)
+        // Only token ids strictly between 41 and KeywordEnd can pass, so ids 41 and KeywordEnd are
+        // both rejected here.
+        if ((short)currentTokenId <= 41 || currentTokenId >= TokenId.KeywordEnd)
         {
             return false;
         }
@@ -411,7 +411,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
     {
         // An integer or real literal followed by token id 218 qualifies; neither token is
         // consumed.
-        var tokenId = GetLookAheadTokenId();
+        var tokenId = GetLookAheadTokenId(0);
         if (tokenId != (short)TokenId.IntegerLiteral && tokenId != (short)TokenId.RealLiteral)
         {
             return false;
@@ -428,7 +428,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             return true;
         }
 
-        var tokenId = GetLookAheadTokenId();
+        var tokenId = GetLookAheadTokenId(0);
 
         return (tokenId == (short)TokenId.Multiset || tokenId == (short)TokenId.Set) &&
             GetLookAheadTokenId(1) == 108;
@@ -436,7 +436,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 
     private PrecisionUnitType ReadPrecisionUnit()
     {
-        var token = GetLookAheadTokenId();
+        var token = GetLookAheadTokenId(0);
         // Only an identifier or quoted identifier of exactly one char can be a unit, so kb yields
         // Invalid.
         if (token != (short)TokenId.Identifier && token != (short)TokenId.QuotedIdentifier)
@@ -761,7 +761,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
     {
         // True for an identifier or quoted identifier followed by token id 4, the same prefix that
         // IsTokenOrAssignedToken accepts.
-        var tokenId = GetLookAheadTokenId();
+        var tokenId = GetLookAheadTokenId(0);
         return (tokenId == (short)TokenId.Identifier || tokenId == (short)TokenId.QuotedIdentifier) &&
             GetLookAheadTokenId(1) == 4;
     }
@@ -1065,7 +1065,8 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 
     private static ReadOnlySpan<byte> GetKeywordBitmaskA()
     {
-        // The 65 longs are reinterpreted in place as a 520-byte span without copying. The byte
+        // The 71 longs are reinterpreted in place as a 568-byte span without copying; the last six
+        // (zero) cover the token ids above 519, so every TokenId value can index the span. The byte
         // order within each long follows the platform's endianness.
         ReadOnlySpan<long> values = new long[]
         {
@@ -1078,13 +1079,14 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             1L, 65536L, 256L, 0L, 0L, 0L, 0L, 0L,
             0L, 0L, 0L, 65536L, 0L, 0L, 0L, 0L,
             0L,
+            0L, 0L, 0L, 0L, 0L, 0L,
         };
         return MemoryMarshal.Cast<long, byte>(values);
     }
 
     private static ReadOnlySpan<byte> GetKeywordBitmaskB()
     {
-        // Built like GetKeywordBitmaskA: 65 longs read as 520 bytes.
+        // Built like GetKeywordBitmaskA: 71 longs read as 568 bytes.
         ReadOnlySpan<long> values = new long[]
         {
             0L, 0L, 0L, 0L, 0L, 65536L, 0L, 0L,
@@ -1096,13 +1098,14 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             1L, 65536L, 0L, 0L, 0L, 0L, 0L, 0L,
             0L, 0L, 0L, 0L, 0L, 0L, 0L, 0L,
             0L,
+            0L, 0L, 0L, 0L, 0L, 0L,
         };
         return MemoryMarshal.Cast<long, byte>(values);
     }
 
     private static ReadOnlySpan<byte> GetKeywordBitmaskC()
     {
-        // Built like GetKeywordBitmaskA: 65 longs read as 520 bytes.
+        // Built like GetKeywordBitmaskA: 71 longs read as 568 bytes.
         ReadOnlySpan<long> values = new long[]
         {
             72340168526266368L, 4294967296L, 0L, 0L, 1099511627776L, 4294967296L, 1099511627776L, 0L,
@@ -1114,13 +1117,14 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             65536L, 0L, 0L, 0L, 0L, 0L, 0L, 0L,
             4311744512L, 0L, 281474976710656L, 0L, 0L, 0L, 0L, 0L,
             0L,
+            0L, 0L, 0L, 0L, 0L, 0L,
         };
         return MemoryMarshal.Cast<long, byte>(values);
     }
 
     private static ReadOnlySpan<byte> GetKeywordBitmaskD()
     {
-        // Built like GetKeywordBitmaskA: 65 longs read as 520 bytes.
+        // Built like GetKeywordBitmaskA: 71 longs read as 568 bytes.
         ReadOnlySpan<long> values = new long[]
         {
             1099511627776L, 0L, 0L, 0L, 0L, 4311744512L, 1099511627776L, 0L,
@@ -1132,13 +1136,14 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             1099528404992L, 281474976710656L, 0L, 65536L, 0L, 0L, 0L, 0L,
             0L, 0L, 0L, 0L, 0L, 0L, 0L, 0L,
             0L,
+            0L, 0L, 0L, 0L, 0L, 0L,
         };
         return MemoryMarshal.Cast<long, byte>(values);
     }
 
     private static ReadOnlySpan<byte> GetKeywordBitmaskE()
     {
-        // Built like GetKeywordBitmaskA: 65 longs read as 520 bytes.
+        // Built like GetKeywordBitmaskA: 71 longs read as 568 bytes.
         ReadOnlySpan<long> values = new long[]
         {
             0L, 0L, 0L, 0L, 0L, 4311744512L, 1099511627776L, 0L,
@@ -1150,13 +1155,14 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             1099528404992L, 281474976710656L, 0L, 65536L, 0L, 0L, 0L, 0L,
             0L, 0L, 0L, 0L, 0L, 0L, 0L, 0L,
             0L,
+            0L, 0L, 0L, 0L, 0L, 0L,
         };
         return MemoryMarshal.Cast<long, byte>(values);
     }
 
     private static ReadOnlySpan<byte> GetKeywordBitmaskF()
     {
-        // Built like GetKeywordBitmaskA: 65 longs read as 520 bytes.
+        // Built like GetKeywordBitmaskA: 71 longs read as 568 bytes.
         ReadOnlySpan<long> values = new long[]
         {
             72339069014638592L, 72057598349672448L, 16777216L, 0L, 72340168526266624L, 1099511627776L, 281474976710656L, 72057594037927936L,
@@ -1168,6 +1174,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             0L, 0L, 0L, 0L, 0L, 0L, 0L, 0L,
             0L, 0L, 0L, 0L, 0L, 0L, 0L, 0L,
             0L,
+            0L, 0L, 0L, 0L, 0L, 0L,
         };
         return MemoryMarshal.Cast<long, byte>(values);
     }

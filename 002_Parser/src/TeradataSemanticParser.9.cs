@@ -1012,7 +1012,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 	/// </summary>
 	private bool IsNotFlagged()
 	{
-		return !this.IsCurrentToken(TokenId.ExclamationMark);
+		return !this.IsCurrentToken(TokenId.Exclamation);
 	}
 
 	private bool IsStringLiteral()

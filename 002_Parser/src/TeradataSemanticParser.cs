@@ -158,7 +158,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             case TokenId.Values:
                 Advance();
                 item.SetConstraintKind(ConstraintItemKind.Values);
-                if (!ExpectToken(TokenId.LParen)) return false;
+                if (!ExpectToken(TokenId.OpenParen)) return false;
                 if (!ParseConstraintValue(out var value)) return false;
                 item.Items.Add(value);
                 while (PeekTokenKind() == TokenId.Comma)
@@ -167,7 +167,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                     if (!ParseConstraintValue(out value)) return false;
                     item.Items.Add(value);
                 }
-                if (!ExpectToken(TokenId.RParen)) return false;
+                if (!ExpectToken(TokenId.CloseParen)) return false;
                 break;
             default:
                 {
@@ -280,23 +280,23 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             }
             else if (PeekTokenKind() == TokenId.Recursive || PeekTokenKind() == TokenId.View)
             {
-                if (!ParseViewDefinition(out var view)) return false;
+                if (!ParseCreateViewStatement(out CreateViewStatement4 view)) return false;
                 stmt = view;
             }
             else if (PeekTokenKind() == TokenId.Macro)
             {
-                if (!ParseMacroDefinition(out var macro)) return false;
+                if (!ParseMacro(out MacroStatement macro)) return false;
                 stmt = macro;
             }
             else if (GetIndexStartTokens()[(int)LookAheadToken.Id] != 0)
             {
-                if (!ParseIndexStatement(out var index)) return false;
+                if (!ParseIndexStatement(out IndexStatement index)) return false;
                 stmt = index;
             }
             else if (PeekTokenKind() == TokenId.Type)
             {
                 // TYPE is handled by ParseColumnDefinition.
-                if (!ParseColumnDefinition(out var type)) return false;
+                if (!ParseColumnDefinition(out ArrayStatement type)) return false;
                 stmt = type;
             }
             else if (GetUserObjectStartTokens()[(int)LookAheadToken.Id] != 0 || IsCurrentToken(TokenId.Profile))
@@ -311,11 +311,11 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                 switch (PeekTokenKind())
                 {
                     case TokenId.Function:
-                        if (!ParseFunctionDefinition(out var function)) return false;
+                        if (!ParseFunction(out FunctionOptions function)) return false;
                         stmt = function;
                         break;
                     case TokenId.Procedure:
-                        if (!ParseProcedureDefinition(out var procedure)) return false;
+                        if (!ParseProcedure(out RoutineStatement procedure)) return false;
                         stmt = procedure;
                         break;
                     case TokenId.Authorization:
@@ -362,7 +362,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                         }
                         else if (GetFunctionStartTokens()[(int)LookAheadToken.Id] != 0)
                         {
-                            if (!ParseCreateFunctionStatement(out var functionStmt)) return false;
+                            if (!ParseCreateFunction(out CreateFunctionStatement4 functionStmt)) return false;
                             stmt = functionStmt;
                         }
                         else if (PeekTokenKind() == TokenId.Trigger)
@@ -373,7 +373,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                         else if (PeekTokenKind() == TokenId.Map)
                         {
                             // MAP is handled by ParseIndexDefinition.
-                            if (!ParseIndexDefinition(out var map)) return false;
+                            if (!ParseIndexDefinition(out DistributionStatement map)) return false;
                             stmt = map;
                         }
                         else
@@ -463,7 +463,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             {
                 if (!TryParseNameAndType(out var external_file_ref)) return false; stmt.Items.Add(external_file_ref);
             }
-            while (IsCurrentToken(TokenId.String))
+            while (IsCurrentToken(TokenId.StringLiteral))
             {
                 if (!TryParseNameAndType(out var external_file_ref)) return false; stmt.Items.Add(external_file_ref);
             }
@@ -521,7 +521,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             if (PeekTokenKind() == TokenId.No)
             {
                 Advance();
-                stmt.SetIsNegated(true);
+                stmt.SetFlag(true);
             }
             if (!ParseObjectName(out IdentifierNode rls)) return false;
             stmt.Alternative = rls;
@@ -660,7 +660,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                 // Parentheses set IsRecursive even when they are empty. When the first token
                 // cannot start an expression, the argument list is skipped and the method goes
                 // straight to the closing parenthesis.
-                if (IsCurrentToken(TokenId.LParen))
+                if (IsCurrentToken(TokenId.OpenParen))
                 {
                     Advance(); stmt.SetIsRecursive(true);
                     var starts = GetParseTable05();
@@ -675,7 +675,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                             Advance(); if (!ParseOrExpression(out arg)) return false; stmt.Expressions.Add(arg);
                         }
                     }
-                    if (!ExpectToken(TokenId.RParen)) return false;
+                    if (!ExpectToken(TokenId.CloseParen)) return false;
                 }
                 // An optional FOR name is stored in Condition.
                 if (PeekTokenKind() == TokenId.For)

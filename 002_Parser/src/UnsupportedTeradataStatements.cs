@@ -562,7 +562,7 @@ internal sealed class CloseCursorStatement : Parser.Db2.Ast.Statement
     /// string, so any qualifier is not carried over.
     /// </summary>
     internal Parser.Omni.Ast.CloseCursor ToOmniCloseCursor()
-        => new (TextRange) { CursorName = CursorNameNode!.Object.AsString() };
+        => new (TextRange) { CursorName = CursorNameNode!.Object.ToOmniIdentifier() };
         
     public override string NodeName => "Omni's CLOSE CURSOR Statement";
 

@@ -2,10 +2,7 @@ using System.Collections.Generic;
 using System.Collections.Immutable;
 using Parser;
 using Parser.Base;
-using Parser.TSQL.AST;
 using Parser.TSQL.Base;
-using DravaTec.Shared.Data;
-
 /// <summary>
 ///  Contains T-SQL parsing methods.
 /// </summary>

@@ -15,9 +15,6 @@ using Parser.Omni;
 using Parser.Omni.Ast;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
-using Parser.TSQL.Statements;
-using TSQL;
-using TSQL.Statements;
 using Parser.Teradata;
 using Parser.Teradata.Ast;
 

@@ -1,7 +1,4 @@
 using Parser.Base;
-using Parser.Base.Attributes;
-using Parser.Base.Extensions;
-using Parser.Semantic.Semantic;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
 using System;

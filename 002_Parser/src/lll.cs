@@ -74,7 +74,7 @@ internal sealed class ItemListNode9 : Parser.Base.AstNode
 /// Adds only its own NodeName; every operand and all other behaviour come from
 /// TeradataBinaryExpression.
 /// </summary>
-internal sealed class NamedNode2 : TeradataBinaryExpression
+internal sealed class NamedNode2 : Parser.TSQL.Base.TeradataBinaryExpression
 {
 
     public NamedNode2(Parser.Base.TextRange textRange) : base(textRange)
@@ -635,7 +635,7 @@ internal sealed class DeleteStatement3 : Parser.Teradata.Ast.Statement
     private bool isMultiple;
     private bool isPartial;
     /// <summary>
-    /// Only the value ObjectKind.None can be converted by ToOmniDelete.
+    /// Only the default value ObjectKind.Invalid (no object kind) can be converted by ToOmniDelete.
     /// </summary>
     private Parser.Teradata.ObjectKind kind;
     private Parser.Base.OwnedList<FromItem> fromItems;
@@ -647,8 +647,8 @@ internal sealed class DeleteStatement3 : Parser.Teradata.Ast.Statement
     {
     }
     /// <summary>
-    /// Handles only an object kind of None with a named target table; any other case throws
-    /// NotImplementedException before any Omni node is built. Example: Kind None, a table with an
+    /// Handles only the default object kind (Invalid) with a named target table; any other case throws
+    /// NotImplementedException before any Omni node is built. Example: Kind Invalid, a table with an
     /// alias name, no from-items and no WHERE gives a Delete whose From and Where are both null.
     /// </summary>
     internal Parser.Omni.Ast.Delete ToOmniDelete()
@@ -656,12 +656,12 @@ internal sealed class DeleteStatement3 : Parser.Teradata.Ast.Statement
         // Table?.AliasName short-circuits, so a missing Table also leads to the throw rather than
         // a NullReferenceException; after this test Table and AliasName are known to be non-null
         // for the initializer.
-        if (GetKind() != Parser.Teradata.ObjectKind.None || Table?.AliasName == null)
+        if (GetKind() != Parser.Teradata.ObjectKind.Invalid || Table?.AliasName == null)
         {
             throw new NotImplementedException(StringResolver.GetString(-322620002));
         }
         // The table name is wrapped in NameWithDescendants with the table's range; the alias comes
-        // from AliasValue?.vme() and is null when there is no alias value. From is built only when
+        // from AliasValue?.ToOmniIdentifier() and is null when there is no alias value. From is built only when
         // there is at least one from-item. Where.Expression is read without a test, so a Where
         // node must carry an expression.
         return new Parser.Omni.Ast.Delete(TextRange)
@@ -670,7 +670,7 @@ internal sealed class DeleteStatement3 : Parser.Teradata.Ast.Statement
             {
                 Name = Table.AliasName.ToOmniFullName(),
             },
-            AliasTableName = Table.AliasValue?.vme(),
+            AliasTableName = Table.AliasValue?.ToOmniIdentifier(),
             From = FromItems.Count > 0 ? BuildFromClause() : null,
             Where = Where == null ? null : new Parser.Omni.Ast.WhereClause(Where.TextRange)
             {
@@ -866,7 +866,7 @@ internal sealed class EntriesNode : Parser.Base.AstNode
 internal sealed class SetStatement2 : Parser.Db2.Ast.Statement
 {
     private Parser.Db2.SetType setType;
-    private Parser.Base.OwnedList<PathItem> options;
+    private Parser.Base.OwnedList<Parser.Db2.Ast.PathItem> options;
     private Parser.Base.OwnedList<SetAssignmentNode> assignments;
     private IdentifierExpression target;
 
@@ -914,12 +914,12 @@ internal sealed class SetStatement2 : Parser.Db2.Ast.Statement
         }
     }
     [Parser.Base.Child]
-    internal Parser.Base.OwnedList<PathItem> Options
+    internal Parser.Base.OwnedList<Parser.Db2.Ast.PathItem> Options
     {
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
         get
         {
-            return options ?? (options = new Parser.Base.OwnedList<PathItem>(this));
+            return options ?? (options = new Parser.Base.OwnedList<Parser.Db2.Ast.PathItem>(this));
         }
     }
     [Parser.Base.Child]
@@ -949,7 +949,7 @@ internal sealed class SetStatement2 : Parser.Db2.Ast.Statement
         }
         if (Options != null)
         {
-            foreach (PathItem option in Options)
+            foreach (Parser.Db2.Ast.PathItem option in Options)
             {
                 if (option != null)
                 {
@@ -1415,6 +1415,8 @@ internal sealed class DatabaseOptions : Parser.Base.AstNode
 /// </summary>
 internal sealed class ForLoopStatement2 : Parser.Db2.Ast.Statement, ILabelableStatement
 {
+    void ILabelableStatement.SetLabel(IdentifierExpression label) => Label = label;
+
     private Parser.Base.OwnedList<Parser.Db2.Ast.Statement> statements;
     private IdentifierExpression label;
     private IdentifierExpression iterator;

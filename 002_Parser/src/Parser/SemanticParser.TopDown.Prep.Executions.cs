@@ -8,20 +8,9 @@
  */
 using System.Collections.Immutable;
 
-using Parser.ASTBuilder.TSQL;
 using Parser.Base;
-using Parser.Options;
-using Parser.Shared;
 using Parser.TSQL;
 using Parser.TSQL.Base;
-using Parser.TSQL.Interfaces;
-using Parser.XmlUtility;
-
-using DravaTec.Data;
-using DravaTec.Extensions.Collections;
-using DravaTec.Extensions.Strings;
-using DravaTec.Shared;
-
 namespace Parser;
 
 internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead

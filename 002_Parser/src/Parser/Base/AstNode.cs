@@ -12,7 +12,7 @@ using Parser.Base.Interfaces;
 
 namespace Parser.Base;
 
-public abstract class AstNode
+public abstract partial class AstNode
 {
     private TextRange _textRange;
     private AstNode _parentNode;

@@ -2,8 +2,6 @@
  * Root node of a parsed script: it owns the top-level statements in the order they were added,
  * becomes their parent, and keeps the source ranges reported to it as syntax errors.
  */
-using Parser.Ast;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.Base;

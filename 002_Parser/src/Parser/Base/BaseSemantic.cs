@@ -10,7 +10,6 @@
 using System.Diagnostics.CodeAnalysis;
 using System.Runtime.CompilerServices;
 using System.Collections.Frozen;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.Base;

@@ -11,16 +11,12 @@
 using System;
 using System.Collections.Generic;
 using System.Text;
-using Gibraltar.Data;
 using Meta;
 using Parser.Base;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces;
-using Parser.Base.Internals;
 using Parser.Omni;
 using Parser.Omni.Ast;
-using Parser.Shared.Resolution;
-
 namespace Parser.Base;
 
 /// <summary>

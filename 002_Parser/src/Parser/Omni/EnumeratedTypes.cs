@@ -671,6 +671,7 @@ namespace Parser.Omni
         DefaultValues,
         Execute, // Not a Postgres only exec, but a real sql_statement via Exec like a Go
         MultiTable,
+        Set,
     }
     public enum InsteadOfOperationType
     {

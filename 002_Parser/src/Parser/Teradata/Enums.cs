@@ -92,7 +92,7 @@ namespace Parser.Teradata
     internal enum FrameKind { Invalid, Range, Rows }
     internal enum FunctionMappingItemKind { Invalid, Server, Security, Using, For, MapJson, UsingParam }
     internal enum GeneratedType { Invalid, ByDefault, Always }
-    internal enum GroupByClauseItemKind { Invalid, Rollup, Cube, GroupingSets }
+    internal enum GroupByClauseItemKind { Invalid, Rollup, Cube, GroupingSets, Expression }
     internal enum HandlerConditionKind { SqlState, SqlException, SqlWarning, NotFound, Named }
     internal enum HandlerKind { Continue, Exit, Undo }
     internal enum HelpKind { Table, View, Column, Index, Statistics, Database, User, Macro, Procedure, Trigger, Function, Type, Constraint, Session, Cast, JoinIndex, HashIndex, Method, SpecificMethod, SpecificFunction, Transform, Schema, Other }

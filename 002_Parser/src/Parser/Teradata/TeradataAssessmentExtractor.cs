@@ -106,12 +106,12 @@ namespace Parser.Teradata
       }
 
       /// <summary>
-      /// Prefers the classification, then the parameter type, each upper-cased; otherwise it falls
-      /// back to the target text as written, without upper-casing.
+      /// Prefers the privilege, then the object kind, each upper-cased; otherwise it falls back to
+      /// the target text as written, without upper-casing.
       /// </summary>
-      private static string UpperCaseOrNull( PrivilegeStatement a ) => a is null ? null : a.ProcedureParameterClassification( ) != ProcedureParameterClassificationTypes.Unknown
-         ? a.ProcedureParameterClassification( ).ToString( ).ToUpperInvariant( )
-         : a.ParameterType( ) != ParameterType.Unknown ? a.ParameterType( ).ToString( ).ToUpperInvariant( ) : a.Target?.AsString;
+      private static string UpperCaseOrNull( PrivilegeStatement a ) => a is null ? null : a.Action != Privilege.Invalid
+         ? a.Action.ToString( ).ToUpperInvariant( )
+         : a.Object != ObjectKind.Invalid ? a.Object.ToString( ).ToUpperInvariant( ) : a.Target?.AsString;
 
       /// <summary>
       /// Accepts only an integer literal or a negated one, so -5 gives -5; other expressions, or

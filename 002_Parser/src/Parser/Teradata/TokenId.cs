@@ -596,13 +596,66 @@ namespace Parser.Teradata
         Varray = 515,
         Without = 516,
         Work = 517,
+        Bt = 518,
+        Csv = 519,
+        Echo = 520,
+        Et = 521,
+        Get = 522,
+        Ifpmode = 523,
+        Indexes = 524,
+        Label = 525,
+        Multisession = 526,
+        Overriding = 527,
+        Position = 528,
+        Print = 529,
+        Sampleid = 530,
+        Stamp = 531,
+        Substring = 532,
+        Translate = 533,
+        Trim = 534,
         /// <summary>
-        /// NonReservedKeywordEnd (518) is one below KeywordEnd (519), so both ranges end together
-        /// with no member between them; a new non-reserved keyword takes 518 and both sentinels
+        /// NonReservedKeywordEnd (535) is one below KeywordEnd (536), so both ranges end together
+        /// with no member between them; a new non-reserved keyword takes 535 and both sentinels
         /// move up by one.
         /// </summary>
-        NonReservedKeywordEnd = 518,
+        NonReservedKeywordEnd = 535,
         // </non-reserved keyword>
-        KeywordEnd = 519,
+        KeywordEnd = 536,
+
+        // <parser-only>
+        // Token kinds the parser tests for and the lexer does not produce (literal forms, host
+        // variables and named parse-tree ids of the grammar). They stand after KeywordEnd, outside
+        // every fence, so the numbers the parser casts to stay as they are.
+        ByteLiteral = 537,
+        GraphicLiteral = 538,
+        HexByteLiteral = 539,
+        HexLiteral = 540,
+        KanjiLiteral = 541,
+        UnicodeStringLiteral = 542,
+        UnicodeIdentifier = 543,
+        Identifier2 = 544,
+        HostVariable = 545,
+        Variable = 546,
+        Introducer = 547,
+        LeftBrace = 548,
+        QuestionMark = 549,
+        ScopingOperatorLeft = 550,
+        BuiltIn = 551,
+        CountOfLp1 = 552,
+        FOR_ALL = 553,
+        HelpStmt = 554,
+        IterateWs = 555,
+        LeaveWs = 556,
+        ParameterId = 557,
+        ParseTree_AllColumnsId = 558,
+        ReadOnly = 559,
+        ResultSet = 560,
+        SpoolAttr = 561,
+        SpoolAttrlist = 562,
+        TableId = 563,
+        TD_TRIGGER2 = 564,
+        TD_TRIGGER3 = 565,
+        TD_TRIGGER4 = 566,
+        // </parser-only>
     }
 }

@@ -11,7 +11,6 @@
  */
 using Meta;
 using Meta.Interfaces;
-using Parser.Base.Exceptions;
 using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
 using System;
@@ -595,7 +594,7 @@ public abstract class BaseBinder : IBinder
 			{
 				var range = child.TextRange;
 				if (!dict.ContainsKey(range))
-					dict[range] = new UnknownReference(((INameNode)child).FullName2, range);
+					dict[range] = new UnknownReference(((INameNode)child).FullName2, range, InvalidReferenceType.Reference);
 			}
 		}
 		var res = new InvalidReference[dict.Count];
@@ -1086,7 +1085,7 @@ public abstract class BaseBinder : IBinder
 		if (fullName.GetSchema() is null && fullName.FullName2.WithParent(defaultSchema).Equals(info.EndReference.Name))
 			newFQN = fullName.FullName2.WithParent(defaultSchema);
 
-		var renamedFQN = Helper.SchemaMappedName(newFQN.AsQualified(), mapping.SourceDatabase, mapping.TargetDatabase,
+		var renamedFQN = global::Meta.Helper.SchemaMappedName(newFQN.AsQualified(), mapping.SourceDatabase, mapping.TargetDatabase,
 			mapping.SchemaMapping ?? string.Empty, mapping.TableMapping ?? string.Empty, mapping.ColumnMapping ?? string.Empty);
 
 		// A mapping that yields the name as written is not recorded as a change.

@@ -78,7 +78,7 @@ public partial class BaseContextManager
     /// Lists only this context's own objects, not the parent's, and is empty when nothing has been
     /// registered.
     /// </summary>
-    public IEnumerable<ContextInfo> Objects => _frozen?.Values ?? _writable?.Values ?? [];
+    public IEnumerable<ContextInfo> Objects => (IEnumerable<ContextInfo>?)_frozen?.Values ?? (IEnumerable<ContextInfo>?)_writable?.Values ?? [];
 
     internal int           CountObjects()      => _frozen?.Count ?? _writable?.Count ?? 0;
     internal bool          HasLinkedContexts() => _linked is { Count: > 0 };
@@ -129,6 +129,13 @@ public partial class BaseContextManager
 
     internal ICreateType? FindType( FullyQualifiedName name )
         => FindObjectConstruct<ICreateType>( name );
+
+    /// <summary>
+    /// The construct (the declaring statement) of the object the name finds, when it is a T; null
+    /// when the name finds nothing or something else.
+    /// </summary>
+    private T? FindObjectConstruct<T>( FullyQualifiedName name ) where T : class
+        => FindObject( name )?.Construct as T;
 
     public void SetDefaultSchema( string schema ) => _defaultSchema = schema;
     public void SetDatabaseName( string dbName )  => _dbName        = dbName;

@@ -8,9 +8,9 @@
  */
 using System.Text;
 using Parser.Base.Interfaces;
-using Parser.Base.Meta;
 using Parser.Omni;
 using Util;
+using Meta;
 
 namespace Parser.Base.Binding;
 
@@ -523,7 +523,7 @@ public class ContextInfo
             
                 // The count goes through Helper.Pluralize, so the word agrees with the number of
                 // items.
-                if (Items.Count > 0) rd += StringResolver.GetString(-322510393) + Helper.Pluralize(Items.Count, StringResolver.GetString(-322510340)) + StringResolver.GetString(-322502800);
+                if (Items.Count > 0) rd += StringResolver.GetString(-322510393) + global::Util.Helper.Pluralize(Items.Count, StringResolver.GetString(-322510340)) + StringResolver.GetString(-322502800);
             
                 if (Parent is not null) rd += StringResolver.GetString(-322510349) + Parent.Name + StringResolver.GetString(-322510381) + Parent.GetContextTypeString();
                 

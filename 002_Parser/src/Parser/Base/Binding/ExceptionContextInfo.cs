@@ -4,7 +4,6 @@
  * named arguments keep them from being swapped.
  */
 using Parser.Base.Interfaces;
-using Meta = Parser.Base.Meta;
 
 namespace Parser.Base.Binding;
 

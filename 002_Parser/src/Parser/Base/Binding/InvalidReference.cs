@@ -3,7 +3,6 @@
  * and what kind of failure it is. Its text form leaves out the kind when that kind is plain
  * Reference.
  */
-using Meta = Parser.Base.Meta;
 
 namespace Parser.Base.Binding;
 

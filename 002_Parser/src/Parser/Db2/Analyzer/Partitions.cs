@@ -15,12 +15,11 @@ using Meta.Partitioning;
 using Meta.Partitioning.Descriptors;
 
 using Parser.Base;
-using Parser.Db2.Statements;
 using Util;
 using Util.Extensions;
 
-using static Parser.Db2.Ast.TableItemType;
-using static Parser.Db2.Ast.TableSuffixType;
+using static Parser.Db2.TableItemType;
+using static Parser.Db2.TableSuffixType;
 
 
 namespace Parser.Db2.Analyzer

@@ -15,7 +15,6 @@ using Parser.Base.Binding;
 using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
 using Parser.Db2.Ast;
-using Parser.Db2.Semantic;
 using Util.Extensions;
 
 namespace Parser.Db2.Binding;

@@ -7,8 +7,6 @@
  * class's children.
  */
 using Parser.Base;
-using Parser.Meta;
-
 namespace Parser.Omni.Ast;
 
 public sealed class AlterTableItem : AstNode

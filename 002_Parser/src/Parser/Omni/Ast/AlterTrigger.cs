@@ -5,8 +5,6 @@
  * passed to the visitor.
  */
 using Parser.Base;
-using Parser.Meta;
-
 namespace Parser.Omni.Ast;
 
 public sealed class AlterTrigger : Statement

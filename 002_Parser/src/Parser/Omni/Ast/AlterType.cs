@@ -10,8 +10,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Parser.Base;
-using Parser.Meta;
-
 // ReSharper disable ForCanBeConvertedToForeach
 // ReSharper disable LoopCanBeConvertedToQuery
 
@@ -185,9 +183,8 @@ public sealed class AlterType : Statement
         AlterTypeType type,
         TextRange textRange)
     {
-        var alterType = new AlterType(textRange);
+        var alterType = new AlterType(textRange) { OwnerName = ownerName };
         alterType.SetOwnerScopeType(ownerScope);
-        alterType.OwnerName = ownerName;
         return alterType;
     }
 
@@ -266,11 +263,13 @@ public sealed class AlterType : Statement
         AlterTypeType type,
         TextRange textRange)
     {
-        var alterType = new AlterType(textRange);
+        var alterType = new AlterType(textRange)
+        {
+            NewEnumValue = newEnumValue,
+            BeforeNeighborEnumValue = beforeNeighborEnumValue,
+            AfterNeighborEnumValue = afterNeighborEnumValue,
+        };
         alterType.SetIfExists(ifNotExists);
-        alterType.NewEnumValue = newEnumValue;
-        alterType.BeforeNeighborEnumValue = beforeNeighborEnumValue;
-        alterType.AfterNeighborEnumValue = afterNeighborEnumValue;
         return alterType;
     }
 

@@ -4,8 +4,6 @@
  * children.
  */
 using Parser.Base;
-using Parser.Meta;
-
 namespace Parser.Omni.Ast;
 
 public sealed class AlterView : Statement

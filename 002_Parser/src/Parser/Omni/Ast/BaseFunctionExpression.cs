@@ -3,8 +3,6 @@
  * parented to this node. This layer visits the name before passing on to the Expression base.
  */
 using Parser.Base;
-using Parser.Meta;
-
 namespace Parser.Omni.Ast;
 
 public abstract class BaseFunctionExpression : Expression

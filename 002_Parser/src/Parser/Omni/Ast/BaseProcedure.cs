@@ -6,8 +6,7 @@
  * base's children. SecurityDefiner is a settable flag and is not visited.
  */
 using Parser.Base;
-using Parser.Meta;
-
+using Meta;
 namespace Parser.Omni.Ast;
 
 public abstract class BaseProcedure : ObjectDeclaration

@@ -4,8 +4,6 @@
  * this node. The visitor sees the children that are present in argument order.
  */
 using Parser.Base;
-using DravaTec.Shared;
-
 namespace Parser.Omni.Ast;
 
 public sealed class CharIndexFunction(TextRange textRange) : SpecificFunction(textRange)

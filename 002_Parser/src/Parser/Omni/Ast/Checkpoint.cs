@@ -3,8 +3,6 @@
  * duration is absent, the visitor goes straight to the base walk.
  */
 using Parser.Base;
-using DravaTec.Shared;
-
 namespace Parser.Omni.Ast;
 
 public sealed class Checkpoint(TextRange textRange) : Statement(textRange)

@@ -3,8 +3,6 @@
  * changed after construction, and each new cursor name is linked back to this node.
  */
 using Parser.Base;
-using DravaTec.Shared;
-
 namespace Parser.Omni.Ast;
 
 public sealed class CloseCursor(TextRange textRange) : Statement(textRange)

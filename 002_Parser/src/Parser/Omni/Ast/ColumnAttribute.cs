@@ -7,8 +7,6 @@
  */
 using System;
 using Parser.Base;
-using DravaTec.Shared;
-
 namespace Parser.Omni.Ast;
 
 public sealed class ColumnAttribute(TextRange textRange) : AstNode(textRange)

@@ -7,9 +7,6 @@
  */
 using System;
 using Parser.Base;
-using Parser.Omni.Ast.Visitors;
-using DravaTec.Shared;
-
 namespace Parser.Omni.Ast;
 
 public class ColumnConstraint(TextRange textRange) : AstNode(textRange)

@@ -5,9 +5,6 @@
  */
 using System;
 using Parser.Base;
-using Parser.Omni.Ast.Visitors;
-using DravaTec.Shared;
-
 namespace Parser.Omni.Ast;
 
 public sealed class ColumnDefinition(TextRange textRange) : AstNode(textRange)

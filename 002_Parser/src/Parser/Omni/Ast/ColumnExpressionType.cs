@@ -2,7 +2,6 @@
  * Says whether a column expression is standard or a variable operation; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.Omni.Ast;

@@ -3,8 +3,6 @@
  * flag and the indexed column expressions.
  */
 using Parser.Base;
-using DravaTec.Shared;
-
 namespace Parser.Omni.Ast;
 
 public sealed class ColumnIndex(TextRange textRange) : AstNode(textRange)

@@ -3,8 +3,6 @@
  * CommitOperation, and only a present name is visited before the base walk.
  */
 using Parser.Base;
-using DravaTec.Shared;
-
 namespace Parser.Omni.Ast;
 
 public sealed class CommitTran(TextRange textRange) : Statement(textRange)

@@ -6,8 +6,6 @@
  * beyond its display name, so its traversal is whatever AggregateFunction provides.
  */
 using Parser.Base;
-using Parser.Base.Attributes;
-
 namespace Parser.Omni.Ast
 {
     public sealed class CreateAggregateFunctionOption : AggregateFunction

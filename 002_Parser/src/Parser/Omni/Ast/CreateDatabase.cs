@@ -5,7 +5,6 @@
  * class's children.
  */
 using Parser.Base;
-using Parser.Base.Attributes;
 using System;
 using System.Data.Common;
 using System.Text;

@@ -4,7 +4,6 @@
  * then the path, then the base class's children.
  */
 using Parser.Base;
-using Parser.Base.Attributes;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces.Ast;
 using Meta;

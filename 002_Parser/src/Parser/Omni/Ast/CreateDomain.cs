@@ -6,8 +6,6 @@
  */
 using System;
 using Parser.Base;
-using Parser.Base.Attributes;
-
 namespace Parser.Omni.Ast
 {
     public enum CreateDomainConstraintType

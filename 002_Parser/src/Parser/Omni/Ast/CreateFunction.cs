@@ -9,8 +9,6 @@
  */
 using System;
 using Parser.Base;
-using Parser.Base.Attributes;
-
 namespace Parser.Omni.Ast
 {
     /// <summary>
@@ -75,13 +73,13 @@ namespace Parser.Omni.Ast
         public ParameterDeclaration[] Parameters { get { return field; } init { field = value; if (value != null) { foreach (var i in value) { i?.SetParentNode(this); } } } } = [];
 
         [Child]
-        public Statement[] BodyStatements { get { return field; } init { field = value; if (value != null) { foreach (var i in value) { i?.SetParentNode(this); } } } }
+        public Statement[] BodyStatements { get { return field; } set { field = value; if (value != null) { foreach (var i in value) { i?.SetParentNode(this); } } } }
         [Child]
         public Identifier ReturnVariable { get; init { field = value; value?.SetParentNode(this); } }
         [Child]
         public DataTypeDefinition ReturnType { get; init { field = value; value?.SetParentNode(this); } }
 
-        public CreateFunctionType Type { get; init; }
+        public Parser.Omni.CreateFunctionType Type { get; set; }
 
         [Child]
         public CreateFunctionItem[] CreateFunctionItems { get { return field; } init { field = value; if (value != null) { foreach (var i in value) { i?.SetParentNode(this); } } } } = [];

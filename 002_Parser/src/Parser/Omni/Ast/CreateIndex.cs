@@ -7,7 +7,6 @@
  */
 using System;
 using Parser.Base;
-using Parser.Base.Attributes;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.Omni.Ast

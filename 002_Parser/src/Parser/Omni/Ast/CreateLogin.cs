@@ -4,8 +4,6 @@
  * password, then the base class's children.
  */
 using Parser.Base;
-using Parser.Base.Attributes;
-
 namespace Parser.Omni.Ast
 {
     public sealed class CreateLogin : Statement

@@ -5,7 +5,6 @@
  * walking the clause therefore reaches every item and using item beneath it.
  */
 using Parser.Base;
-using Parser.Base.Attributes;
 using System;
 
 namespace Parser.Omni.Ast

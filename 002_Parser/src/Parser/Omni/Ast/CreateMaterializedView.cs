@@ -6,9 +6,6 @@
  * unset stays null and is skipped during the walk.
  */
 using Parser.Base;
-using Parser.Base.Errors;
-using Parser.Base.Visitors;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -4,9 +4,6 @@
  * visited in that order.
  */
 using Parser.Base;
-using Parser.Base.Errors;
-using Parser.Base.Visitors;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -6,9 +6,6 @@
  * these items and walks them after its single-valued clauses.
  */
 using Parser.Base;
-using Parser.Base.Errors;
-using Parser.Base.Visitors;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -4,11 +4,8 @@
  * the statement itself.
  */
 using Parser.Base;
-using Parser.Base.Errors;
 using Parser.Base.Interfaces.Ast;
-using Parser.Base.Visitors;
-using Parser.Meta;
-
+using Meta;
 namespace Parser.Omni.Ast;
 
 /// <summary>

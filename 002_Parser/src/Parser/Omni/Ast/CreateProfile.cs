@@ -3,9 +3,6 @@
  * and visited before the base children.
  */
 using Parser.Base;
-using Parser.Base.Errors;
-using Parser.Base.Visitors;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

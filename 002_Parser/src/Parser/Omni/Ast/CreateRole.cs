@@ -3,9 +3,6 @@
  * Both are linked back to this node when assigned.
  */
 using Parser.Base;
-using Parser.Base.Errors;
-using Parser.Base.Visitors;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

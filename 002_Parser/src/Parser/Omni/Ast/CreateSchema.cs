@@ -3,9 +3,6 @@
  * linked back to this node.
  */
 using Parser.Base;
-using Parser.Base.Errors;
-using Parser.Base.Visitors;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

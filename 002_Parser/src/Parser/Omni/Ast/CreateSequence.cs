@@ -6,9 +6,6 @@
  * node, and descends into an option's expressions only when it walks that node.
  */
 using Parser.Base;
-using Parser.Base.Errors;
-using Parser.Base.Visitors;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

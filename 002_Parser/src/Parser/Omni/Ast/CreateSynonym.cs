@@ -3,10 +3,7 @@
  * the name of the object it stands for. Both names are linked back and visited.
  */
 using Parser.Base;
-using Parser.Base.Errors;
-using Parser.Base.Visitors;
-using Parser.Meta;
-
+using Meta;
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -14,9 +14,9 @@ namespace Parser.Omni.Ast
         public CreateTrigger(TextRange textRange) : base(textRange)
         {
         }
-        private readonly TriggerOnType onType;
-        private readonly TriggerActionTime time;
-        private readonly TriggerEventType[] events;
+        private TriggerOnType onType;
+        private TriggerActionTime time;
+        private TriggerEventType[] events;
 
         /// <summary>
         /// Hides the Name inherited from ObjectDeclaration with this node's own FullName.
@@ -27,7 +27,7 @@ namespace Parser.Omni.Ast
         public new FullName Name
         {
             get => name;
-            init
+            set
             {
                 name = value;
                 value?.SetParentNode(this);
@@ -39,7 +39,7 @@ namespace Parser.Omni.Ast
         public FullName TableName
         {
             get => tableName;
-            init
+            set
             {
                 tableName = value;
                 value?.SetParentNode(this);
@@ -51,7 +51,7 @@ namespace Parser.Omni.Ast
         public Statement[] Body
         {
             get => body;
-            init
+            set
             {
                 body = value;
                 if (value != null)
@@ -61,14 +61,14 @@ namespace Parser.Omni.Ast
         }
         private Statement[] body;
 
-        public TriggerOnType On { get => onType; init => onType = value; }
+        public TriggerOnType On { get => onType; set => onType = value; }
 
-        public TriggerActionTime Time { get => time; init => time = value; }
+        public TriggerActionTime Time { get => time; set => time = value; }
 
         /// <summary>
         /// Events holds enum values only, so it is neither parented nor visited.
         /// </summary>
-        public TriggerEventType[] Events { get => events; init => events = value; }
+        public TriggerEventType[] Events { get => events; set => events = value; }
 
         [Child]
         public TriggerSource Source

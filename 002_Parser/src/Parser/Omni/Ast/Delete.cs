@@ -23,7 +23,7 @@ public sealed class Delete : Statement
         get;
         // Assigning null stores null and sets no parent; every single-child property below follows
         // the same pattern.
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -34,7 +34,7 @@ public sealed class Delete : Statement
     public WhereClause? Where 
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -45,7 +45,7 @@ public sealed class Delete : Statement
     public WithClause? With 
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -67,7 +67,7 @@ public sealed class Delete : Statement
     public NameWithDescendants? Table 
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -128,7 +128,7 @@ public sealed class Delete : Statement
     public Identifier? AliasTableName 
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);

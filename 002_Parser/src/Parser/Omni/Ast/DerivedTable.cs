@@ -54,7 +54,7 @@ public sealed class DerivedTable : AstNode
     public Alias? Alias 
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);

@@ -20,10 +20,10 @@ namespace Parser.Omni.Ast
         }
 
         [Child]
-        public required Iterator Iterator
+        public Iterator Iterator
         {
             get => iterator;
-            init
+            set
             {
                 iterator = value;
                 value?.SetParentNode(this);
@@ -34,7 +34,7 @@ namespace Parser.Omni.Ast
         public Identifier EndLabel
         {
             get => endLabel;
-            init
+            set
             {
                 endLabel = value;
                 value?.SetParentNode(this);
@@ -42,10 +42,10 @@ namespace Parser.Omni.Ast
         }
 
         [Child]
-        public required Statement[] Statements
+        public Statement[] Statements
         {
             get => statements;
-            init
+            set
             {
                 statements = value;
                 if (value != null)

@@ -104,7 +104,7 @@ public class FullName : Expression, IFullName, INameNode {
 	public bool HasParent => this.Parent != null;
 	internal bool HasDatabase() => this.Parent2 != null;
 
-	public bool IsResolved => this.Info != null && this.Info.ResolvedAs != ContextType.Unknown;
+	public bool IsResolved => this.Info != null && this.Info.ResolvedAs != ResolvedKind.Unresolved;
 
 	public bool IsStar => this.Obj.Name == "$__qForeachObj__$";
 

@@ -160,7 +160,7 @@ public sealed class TruncateItem(TextRange textRange) : AstNode(textRange)
 
 public sealed class TruncateStatement(TextRange textRange) : Statement(textRange)
 {
-    [Child] public FullName? TableName { get; init => field = Parent(value); }
+    [Child] public FullName? TableName { get; set => field = Parent(value); }
 
     [Child] public TruncateItem[]? TruncateItems { get; init => field = Parent(value); }
 

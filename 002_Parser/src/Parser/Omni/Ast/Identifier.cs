@@ -6,8 +6,7 @@
 using Parser.Base.Binding;
 using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
-using Parser.Omni.Meta;
-
+using Meta;
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -281,8 +281,8 @@ namespace Parser.Omni.Ast
                 }
                 // These forms carry no literal rows and yield exactly one empty array, so callers
                 // see one row for them rather than zero.
-                case InsertType.Select:
-                case InsertType.Default:
+                case InsertType.Query:
+                case InsertType.DefaultValues:
                 case InsertType.Set:
                     yield return Array.Empty<Object>();
                     break;

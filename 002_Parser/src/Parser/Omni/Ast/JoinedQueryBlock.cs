@@ -17,7 +17,7 @@ public sealed class JoinedQueryBlock : AstNode
     /// <summary>
     /// Represents the join type of the query block.
     /// </summary>
-    public QueryJoinType JoinType { get; init; }
+    public QueryJoinType JoinType { get; set; }
 
     /// <summary>
     /// Represents the subquery associated with the join.
@@ -26,7 +26,7 @@ public sealed class JoinedQueryBlock : AstNode
     public Subquery? Subquery
     {
         get => field;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);

@@ -11,7 +11,7 @@ public sealed class NameWithDescendants(TextRange textRange) : AstNode(textRange
     [Child] public FullName Name
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);

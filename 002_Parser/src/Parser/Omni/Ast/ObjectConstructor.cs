@@ -3,8 +3,6 @@
  * non-null argument are linked to this node and visited in that order.
  */
 using Parser.Base;
-using Parser.Omni.Meta;
-
 namespace Parser.Omni.Ast;
 
 public sealed class ObjectConstructor : Expression

@@ -3,8 +3,7 @@
  * CanReplace is a flag fixed at construction.
  */
 using Parser.Base;
-using Parser.Omni.Meta;
-
+using Meta;
 namespace Parser.Omni.Ast;
 
 public abstract class ObjectDeclaration : Statement

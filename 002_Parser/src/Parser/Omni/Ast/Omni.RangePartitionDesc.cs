@@ -6,8 +6,6 @@
  * order, then calls the base class.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

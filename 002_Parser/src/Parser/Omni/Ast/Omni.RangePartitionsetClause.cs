@@ -6,8 +6,6 @@
  * descriptors, then the three column arrays in that fixed order, and finally calls the base class.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

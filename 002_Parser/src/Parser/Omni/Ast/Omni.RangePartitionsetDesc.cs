@@ -5,8 +5,6 @@
  * order, skipping nulls.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

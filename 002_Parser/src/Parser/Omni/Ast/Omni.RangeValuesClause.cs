@@ -3,8 +3,6 @@
  * node and visited in array order.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 public sealed class RangeValuesClause(TextRange textRange) : AstNode(textRange)

@@ -2,8 +2,6 @@
  * Node with no children or fields beyond its base node name.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 public class ReadOnlyClause(TextRange textRange) : AstNode(textRange)

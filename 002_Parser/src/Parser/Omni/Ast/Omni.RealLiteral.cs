@@ -3,16 +3,14 @@
  * helper each time, and no parsed value is stored.
  */
 using Parser.Base;
-using Parser.Omni.Util;
-
 namespace Parser.Omni.Ast;
 
 public class RealLiteral(string valueText, TextRange textRange) : ConstantExpression(valueText, textRange)
 {
-    public double AsDouble() => Helper.AsDoubleSafe(this.ValueText);
+    public double AsDouble() => global::Util.Helper.AsDoubleSafe(this.ValueText);
     public override object? Evaluate()
     {
-        return Helper.AsDoubleSafe(this.ValueText);
+        return global::Util.Helper.AsDoubleSafe(this.ValueText);
     }
     public override string NodeName => nameof(RealLiteral);
 }

@@ -5,8 +5,6 @@
  * then calls the base class.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -5,8 +5,6 @@
  * delete action, then the update action, and only then the columns.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

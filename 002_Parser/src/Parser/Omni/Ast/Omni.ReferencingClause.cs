@@ -3,8 +3,6 @@
  * visited in array order, before the base class call.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 public class ReferencingClause(TextRange textRange) : AstNode(textRange)

@@ -4,8 +4,6 @@
  */
 using System;
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 public class ReferencingClauseItem(TextRange textRange) : AstNode(textRange)

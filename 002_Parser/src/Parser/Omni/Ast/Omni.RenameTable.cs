@@ -4,8 +4,6 @@
  * order.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

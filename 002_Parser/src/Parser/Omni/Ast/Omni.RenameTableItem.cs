@@ -3,8 +3,6 @@
  * visited old name first, then new name, each only when present.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

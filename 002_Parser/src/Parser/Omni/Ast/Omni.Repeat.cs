@@ -5,8 +5,6 @@
  * before the body. The two labels are stored independently, and this class does not compare them.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -3,8 +3,6 @@
  * replacement. The children are visited in that order.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -3,8 +3,6 @@
  * construction and is re-parented to this statement each time.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

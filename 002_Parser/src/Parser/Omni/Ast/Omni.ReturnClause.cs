@@ -3,8 +3,6 @@
  * optional call specification, each parented on assignment and visited data type first.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -4,8 +4,6 @@
  * in order. The flag is not a node and is never visited.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

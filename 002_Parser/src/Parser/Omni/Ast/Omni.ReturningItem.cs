@@ -3,8 +3,6 @@
  * when it is not null.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 public sealed class ReturningItem(TextRange textRange) : AstNode(textRange)

@@ -3,8 +3,6 @@
  * assignment and visited name first, then type. Each is skipped when null.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

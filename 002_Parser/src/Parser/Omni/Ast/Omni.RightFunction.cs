@@ -3,8 +3,6 @@
  * count expression, each parented on assignment and visited in that order before the base call.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -4,8 +4,6 @@
  * both may be null, and then only the base call runs.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 /// <summary>

@@ -4,8 +4,6 @@
  * name first, then each non-null expression in array order, then calls the base class.
  */
 using Parser.Base;
-using Parser.Omni.Visitor;
-
 namespace Parser.Omni.Ast;
 
 public class RoutineClause(TextRange textRange) : AstNode(textRange)

@@ -24,13 +24,15 @@ public sealed class PhysicalPropertiesItem : AstNode
     /// Created empty with the node and never reassigned because it is readonly, so callers add to
     /// the same list that traversal later walks.
     /// </summary>
-    private readonly OwnedList<IndexOrgTableClauseItem> _indexOrgTableClauseItems = [];
-    private readonly OwnedList<SegmentAttributesClauseItem> _segmentAttributesClauseItems = [];
+    private readonly OwnedList<IndexOrgTableClauseItem> _indexOrgTableClauseItems;
+    private readonly OwnedList<SegmentAttributesClauseItem> _segmentAttributesClauseItems;
 
     /// <inheritdoc />
     public PhysicalPropertiesItem(TextRange textRange)
         : base(textRange)
     {
+        _indexOrgTableClauseItems = new(this);
+        _segmentAttributesClauseItems = new(this);
     }
 
     internal PhysicalPropertiesItemType GetItemType() => _type;

@@ -17,7 +17,7 @@ public sealed class RowLimitingClause : AstNode
     public Expression? Offset
     {
         get => _offset;
-        init
+        set
         {
             _offset = value;
             value?.SetParentNode( this );
@@ -28,7 +28,7 @@ public sealed class RowLimitingClause : AstNode
     public Expression? Count
     {
         get => _count;
-        init
+        set
         {
             _count = value;
             value?.SetParentNode( this );

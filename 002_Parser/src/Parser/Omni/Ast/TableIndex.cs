@@ -9,11 +9,11 @@ namespace Parser.Omni.Ast;
 
 public sealed class TableIndex : AstNode
 {
-	private readonly IndexType type;
+	private readonly Parser.Omni.IndexType type;
 	
 	public TableIndex(TextRange textRange) : base(textRange) { }
 
-	public IndexType Type 
+	public Parser.Omni.IndexType Type 
 	{ 
 		get => type; 
 		init => type = value; 

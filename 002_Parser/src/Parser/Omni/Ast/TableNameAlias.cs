@@ -3,8 +3,7 @@
  * construction and visited in that order.
  */
 using Parser.Base;
-using Parser.Meta;
-
+using Meta;
 namespace Parser.Omni.Ast;
 
 public class TableNameAlias : AstNode

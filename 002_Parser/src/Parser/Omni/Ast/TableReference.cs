@@ -10,8 +10,6 @@ using System;
 using System.Collections.Generic;
 using Parser.Base;
 using Parser.Base.Binding;
-using Parser.Base.Utils;
-
 namespace Parser.Omni.Ast;
 
 
@@ -85,7 +83,7 @@ public class TableReference : AstNode
 
     [Child]
     public DerivedTable? DerivedTable { get => derivedTable;
-        init
+        set
         {
             this.derivedTable = value;
             value?.SetParentNode(this);

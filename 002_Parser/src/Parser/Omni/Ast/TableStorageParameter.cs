@@ -6,8 +6,6 @@
 using System;
 using Parser.Base;
 using Parser.Base.Binding;
-using Parser.Base.Utils;
-
 namespace Parser.Omni.Ast;
 
 

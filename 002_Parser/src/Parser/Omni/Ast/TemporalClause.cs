@@ -7,8 +7,6 @@
 using System;
 using Parser.Base;
 using Parser.Base.Binding;
-using Parser.Base.Utils;
-
 namespace Parser.Omni.Ast;
 
 

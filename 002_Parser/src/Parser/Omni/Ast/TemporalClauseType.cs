@@ -2,7 +2,6 @@
  * Lists the forms of a temporal clause, from ALL and AS OF to range forms; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.Omni.Ast;

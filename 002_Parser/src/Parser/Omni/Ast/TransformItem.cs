@@ -4,8 +4,6 @@
  */
 using Parser.Base;
 using Parser.Base.Binding;
-using Parser.Base.Utils;
-
 namespace Parser.Omni.Ast;
 
 

@@ -5,8 +5,6 @@
 using System;
 using Parser.Base;
 using Parser.Base.Binding;
-using Parser.Base.Utils;
-
 namespace Parser.Omni.Ast;
 
 

@@ -8,8 +8,8 @@ namespace Parser.Omni.Ast;
 
 public sealed class WhereClause(TextRange textRange) : AstNode(textRange)
 {
-    public WhereType Type { get;init; }
-    [Child] public Expression Expression { get=>field; init{field = value; value?.SetParentNode(this);} }
+    public WhereType Type { get;set; }
+    [Child] public Expression Expression { get=>field; set{field = value; value?.SetParentNode(this);} }
     [Child] public Identifier CursorName { get=>field; init{field = value; value?.SetParentNode(this);} }
     public bool GlobalCursor { get;init; }
 

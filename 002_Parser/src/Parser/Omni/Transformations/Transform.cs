@@ -265,7 +265,7 @@ public static class Transform
             && a.TableReference
                 is { Type:
                     TableReferenceType.DerivedTable
-              or TableReferenceType.TableNameRef})
+              or TableReferenceType.TableNameAlias})
            .Select(a => a.TableReference!)
            .ToList();
         if (tables.Count == 0)

@@ -2,7 +2,6 @@
  * Internal choice of what to abort after a wait: blockers, self or none; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

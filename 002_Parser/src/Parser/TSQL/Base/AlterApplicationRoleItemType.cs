@@ -2,7 +2,6 @@
  * Lists the settings an application role change can carry; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -2,7 +2,6 @@
  * Says whether a key password option is for decryption or for encryption; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

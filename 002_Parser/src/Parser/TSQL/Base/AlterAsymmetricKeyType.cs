@@ -2,7 +2,6 @@
  * Gives the asymmetric key change: remove the key, or set one with a key; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

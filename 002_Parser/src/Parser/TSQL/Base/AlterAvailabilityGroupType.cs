@@ -4,7 +4,6 @@
  * Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -3,7 +3,6 @@
  * the priority level.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -2,7 +2,6 @@
  * Says whether a column encryption key value is added or dropped; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -3,7 +3,6 @@
  * 13) are separate runs, with Collate, NotNull, Null and Sparse outside them; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -2,7 +2,6 @@
  * Lists the cryptographic provider changes: from file, enable or disable; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -2,7 +2,6 @@
  * Says whether an event session change alters its items or its state; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -2,7 +2,6 @@
  * Lists the external language changes: add, set or remove a platform; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -2,7 +2,6 @@
  * Lists the fulltext catalog changes: rebuild, reorganize or set as default; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

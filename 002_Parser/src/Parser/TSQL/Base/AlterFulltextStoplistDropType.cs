@@ -2,7 +2,6 @@
  * Says what a stoplist drop removes: everything, all of a language, or one language.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -2,7 +2,6 @@
  * Lists the master key changes: regenerate, add or drop encryption; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

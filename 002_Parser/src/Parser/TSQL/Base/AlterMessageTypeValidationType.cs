@@ -2,7 +2,6 @@
  * Lists the message type validation choices; None is a real choice, and Invalid is zero.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

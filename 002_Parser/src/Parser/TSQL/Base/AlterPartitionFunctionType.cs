@@ -2,7 +2,6 @@
  * Says whether a partition function change splits or merges a range; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

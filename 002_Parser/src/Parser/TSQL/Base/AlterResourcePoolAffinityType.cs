@@ -2,7 +2,6 @@
  * Lists the affinity forms for a resource pool: auto scheduler, scheduler ranges or NUMA ranges.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -3,7 +3,6 @@
  * memory and I/O per volume, plus a CPU cap; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -2,7 +2,6 @@
  * Lists the role changes: add a member, drop a member, or set a new name; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -2,7 +2,6 @@
  * Says whether a search property list change adds or drops; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

@@ -2,7 +2,6 @@
  * Gives the action of a security policy item: add, alter or drop; zero is Invalid.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 
 namespace Parser.TSQL.Base;

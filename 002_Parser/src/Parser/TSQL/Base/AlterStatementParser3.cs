@@ -7,12 +7,7 @@
  * another rule or report an error at the same position. The method keeps no state of its own; its
  * only side effect is moving the token position.
  */
-using Parser.TSQL.AST;
 using Parser.TSQL.Base;
-using Parser.TSQL.Bindings;
-using Parser.TSQL.Data;
-using Parser.TSQL.Dml;
-using Parser.TSQL.Metadata;
 namespace Parser.TSQL.Base;
 internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 {

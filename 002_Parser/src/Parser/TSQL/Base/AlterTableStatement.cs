@@ -59,31 +59,31 @@ namespace Parser.TSQL.Base
         /// that reads these fields directly can meet null.
         /// </summary>
         Parser.Base.OwnedList<Parser.TSQL.Base.AlterCompileNode> columns;
-        Parser.Base.OwnedList<Parser.TSQL.Base.DataTypeNode2> indexes;
-        Parser.Base.OwnedList<Parser.TSQL.Base.OperandPairNode4> constraints;
-        Parser.Base.OwnedList<Parser.TSQL.Base.PairChildNode> partitions;
-        Parser.Base.OwnedList<Parser.TSQL.Base.RoutineCharacteristicsNode> rules;
-        Parser.Base.OwnedList<Parser.TSQL.Base.AlterTableActionNode> options;
+        Parser.Base.OwnedList<global::DataTypeNode2> indexes;
+        Parser.Base.OwnedList<global::OperandPairNode4> constraints;
+        Parser.Base.OwnedList<global::PairChildNode> partitions;
+        Parser.Base.OwnedList<global::RoutineCharacteristicsNode> rules;
+        Parser.Base.OwnedList<global::AlterTableActionNode> options;
         /// <summary>
         /// Single children should be assigned through their properties, since only the property
         /// setters link the child to this statement as parent.
         /// </summary>
-        Parser.TSQL.Base.QualifiedNameExpression primary;
-        Parser.TSQL.Base.QualifiedNameExpression secondary;
-        Parser.TSQL.Base.QualifiedNameExpression tertiary;
+        global::QualifiedNameExpression primary;
+        global::QualifiedNameExpression secondary;
+        global::QualifiedNameExpression tertiary;
         /// <summary>
         /// quaternary is an IdentifierNode, while primary, secondary, tertiary, left, right and
         /// extra are qualified-name expressions.
         /// </summary>
-        Parser.TSQL.Base.IdentifierNode quaternary;
+        global::IdentifierNode quaternary;
         /// <summary>
         /// rangeNode holds a StringLiteral2 and backs the Range property; it is a child node, not
         /// the TextRange given to the constructor.
         /// </summary>
-        Parser.TSQL.Base.StringLiteral2 rangeNode;
-        Parser.TSQL.Base.QualifiedNameExpression left;
-        Parser.TSQL.Base.QualifiedNameExpression right;
-        Parser.TSQL.Base.QualifiedNameExpression extra;
+        global::StringLiteral2 rangeNode;
+        global::QualifiedNameExpression left;
+        global::QualifiedNameExpression right;
+        global::QualifiedNameExpression extra;
 
         // Methods
         public AlterTableStatement(Parser.Base.TextRange range) : base(range)
@@ -276,7 +276,7 @@ namespace Parser.TSQL.Base
 
         // Properties
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QualifiedNameExpression Primary
+        internal global::QualifiedNameExpression Primary
         {
             get
             {
@@ -291,7 +291,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QualifiedNameExpression Secondary
+        internal global::QualifiedNameExpression Secondary
         {
             get
             {
@@ -304,7 +304,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QualifiedNameExpression Tertiary
+        internal global::QualifiedNameExpression Tertiary
         {
             get
             {
@@ -317,7 +317,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.IdentifierNode Quaternary
+        internal global::IdentifierNode Quaternary
         {
             get
             {
@@ -332,7 +332,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.StringLiteral2 Range
+        internal global::StringLiteral2 Range
         {
             get
             {
@@ -347,7 +347,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QualifiedNameExpression Left
+        internal global::QualifiedNameExpression Left
         {
             get
             {
@@ -362,7 +362,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QualifiedNameExpression Right
+        internal global::QualifiedNameExpression Right
         {
             get
             {
@@ -375,7 +375,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QualifiedNameExpression Extra
+        internal global::QualifiedNameExpression Extra
         {
             get
             {
@@ -401,52 +401,52 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.DataTypeNode2> Indexes
+        internal Parser.Base.OwnedList<global::DataTypeNode2> Indexes
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
-                return this.indexes ?? (this.indexes = new Parser.Base.OwnedList<Parser.TSQL.Base.DataTypeNode2>(this));
+                return this.indexes ?? (this.indexes = new Parser.Base.OwnedList<global::DataTypeNode2>(this));
             }
         }
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.OperandPairNode4> Constraints
+        internal Parser.Base.OwnedList<global::OperandPairNode4> Constraints
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
                 // Constraints holds OperandPairNode4 entries; like every list here it is owned by
                 // this statement from the moment it is created.
-                return this.constraints ?? (this.constraints = new Parser.Base.OwnedList<Parser.TSQL.Base.OperandPairNode4>(this));
+                return this.constraints ?? (this.constraints = new Parser.Base.OwnedList<global::OperandPairNode4>(this));
             }
         }
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.PairChildNode> Partitions
+        internal Parser.Base.OwnedList<global::PairChildNode> Partitions
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
-                return this.partitions ?? (this.partitions = new Parser.Base.OwnedList<Parser.TSQL.Base.PairChildNode>(this));
+                return this.partitions ?? (this.partitions = new Parser.Base.OwnedList<global::PairChildNode>(this));
             }
         }
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.RoutineCharacteristicsNode> Rules
+        internal Parser.Base.OwnedList<global::RoutineCharacteristicsNode> Rules
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
-                return this.rules ?? (this.rules = new Parser.Base.OwnedList<Parser.TSQL.Base.RoutineCharacteristicsNode>(this));
+                return this.rules ?? (this.rules = new Parser.Base.OwnedList<global::RoutineCharacteristicsNode>(this));
             }
         }
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.AlterTableActionNode> Options
+        internal Parser.Base.OwnedList<global::AlterTableActionNode> Options
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
                 // Options holds AlterTableActionNode entries and is separate from the scalar
                 // option fields above; it is created lazily like the other lists.
-                return this.options ?? (this.options = new Parser.Base.OwnedList<Parser.TSQL.Base.AlterTableActionNode>(this));
+                return this.options ?? (this.options = new Parser.Base.OwnedList<global::AlterTableActionNode>(this));
             }
         }
     }

@@ -18,13 +18,13 @@ namespace Parser.TSQL.Base
         // Collections
         Parser.Base.OwnedList<Parser.Teradata.Ast.Statement> branches;
         // Directives
-        Parser.TSQL.Base.IdentifierNode trueBranch;
+        global::IdentifierNode trueBranch;
         Parser.Teradata.Ast.Expression condition;
         /// <summary>
         /// Both branch fields are identifier nodes, not statements; nested statements live only in
         /// the branches list.
         /// </summary>
-        Parser.TSQL.Base.IdentifierNode falseBranch;
+        global::IdentifierNode falseBranch;
 
         // Methods
         public ConditionalStatement(Parser.Base.TextRange range) : base(range)
@@ -59,7 +59,7 @@ namespace Parser.TSQL.Base
 
         // Properties
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.IdentifierNode TrueBranch
+        internal global::IdentifierNode TrueBranch
         {
             get
             {
@@ -87,7 +87,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.IdentifierNode FalseBranch
+        internal global::IdentifierNode FalseBranch
         {
             get
             {

@@ -21,19 +21,19 @@ namespace Parser.TSQL.Base
         // Properties
         Parser.TSQL.Base.CreateServerAuditType auditType;
         // Collections
-        Parser.Base.OwnedList<Parser.TSQL.Base.AuditOptionClause> options;
+        Parser.Base.OwnedList<global::AuditOptionClause> options;
         /// <summary>
         /// The two lists are separate, so a visitor meets their entries in two runs rather than
         /// interleaved.
         /// </summary>
-        Parser.Base.OwnedList<Parser.TSQL.Base.AlterServerAuditFileOption> filters;
+        Parser.Base.OwnedList<global::AlterServerAuditFileOption> filters;
         // Directives
-        Parser.TSQL.Base.SimpleName name;
+        global::SimpleName name;
         /// <summary>
         /// Target is typed as a general SqlExpression, not a name, so any expression node can be
         /// stored here.
         /// </summary>
-        Parser.TSQL.Base.SqlExpression target;
+        global::SqlExpression target;
 
         // Methods
         public CreateServerAuditStatement(Parser.Base.TextRange range) : base(range)
@@ -81,7 +81,7 @@ namespace Parser.TSQL.Base
 
         // Properties
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.SimpleName Name
+        internal global::SimpleName Name
         {
             get
             {
@@ -94,7 +94,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.SqlExpression Target
+        internal global::SqlExpression Target
         {
             get
             {
@@ -109,22 +109,22 @@ namespace Parser.TSQL.Base
 
         // Collections
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.AuditOptionClause> Options
+        internal Parser.Base.OwnedList<global::AuditOptionClause> Options
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
-                return this.options ?? (this.options = new Parser.Base.OwnedList<Parser.TSQL.Base.AuditOptionClause>(this));
+                return this.options ?? (this.options = new Parser.Base.OwnedList<global::AuditOptionClause>(this));
             }
         }
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.AlterServerAuditFileOption> Filters
+        internal Parser.Base.OwnedList<global::AlterServerAuditFileOption> Filters
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
                 // Like Options, this list is made on first read, so visiting allocates both lists.
-                return this.filters ?? (this.filters = new Parser.Base.OwnedList<Parser.TSQL.Base.AlterServerAuditFileOption>(this));
+                return this.filters ?? (this.filters = new Parser.Base.OwnedList<global::AlterServerAuditFileOption>(this));
             }
         }
     }

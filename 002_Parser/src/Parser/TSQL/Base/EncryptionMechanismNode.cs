@@ -18,18 +18,18 @@ namespace Parser.TSQL.Base
         // Properties
         Parser.TSQL.Base.EncryptingMechanismType mechanismType;
         // Directives
-        Parser.TSQL.Base.SimpleName keyName;
+        global::SimpleName keyName;
         /// <summary>
         /// valueNode backs the Value property; inside that setter, value is the incoming node, not
         /// this field.
         /// </summary>
-        Parser.TSQL.Base.SimpleName valueNode;
+        global::SimpleName valueNode;
         /// <summary>
         /// The password is a SimpleName node like the key name, so it is linked and visited as an
         /// ordinary child.
         /// </summary>
-        Parser.TSQL.Base.SimpleName password;
-        Parser.TSQL.Base.QuotedStringLiteral option;
+        global::SimpleName password;
+        global::QuotedStringLiteral option;
 
         // Methods
         public EncryptionMechanismNode(Parser.Base.TextRange range) : base(range)
@@ -76,7 +76,7 @@ namespace Parser.TSQL.Base
 
         // Properties
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.SimpleName KeyName
+        internal global::SimpleName KeyName
         {
             get
             {
@@ -89,7 +89,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.SimpleName Value
+        internal global::SimpleName Value
         {
             get
             {
@@ -103,7 +103,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.SimpleName Password
+        internal global::SimpleName Password
         {
             get
             {
@@ -116,7 +116,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QuotedStringLiteral Option
+        internal global::QuotedStringLiteral Option
         {
             get
             {

@@ -17,11 +17,11 @@ namespace Parser.TSQL.Base
     internal sealed class MultiPartStatement2 : Parser.TSQL.Base.Ast.Statement
     {
         // Collections
-        Parser.Base.OwnedList<Parser.TSQL.Base.ColumnAlterStatement> items;
+        Parser.Base.OwnedList<global::ColumnAlterStatement> items;
         // Directives
-        Parser.TSQL.Base.SimpleName first;
-        Parser.TSQL.Base.SimpleName second;
-        Parser.TSQL.Base.OnOffOptionNode third;
+        global::SimpleName first;
+        global::SimpleName second;
+        global::OnOffOptionNode third;
 
         // Methods
         public MultiPartStatement2(Parser.Base.TextRange range) : base(range)
@@ -56,7 +56,7 @@ namespace Parser.TSQL.Base
 
         // Properties
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.SimpleName First
+        internal global::SimpleName First
         {
             get
             {
@@ -71,7 +71,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.SimpleName Second
+        internal global::SimpleName Second
         {
             get
             {
@@ -84,7 +84,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.OnOffOptionNode Third
+        internal global::OnOffOptionNode Third
         {
             get
             {
@@ -99,14 +99,14 @@ namespace Parser.TSQL.Base
 
         // Collections
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.ColumnAlterStatement> Items
+        internal Parser.Base.OwnedList<global::ColumnAlterStatement> Items
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
                 // Reading Items creates the list if needed, so AcceptChildren leaves every visited
                 // statement with an allocated, possibly empty list.
-                return this.items ?? (this.items = new Parser.Base.OwnedList<Parser.TSQL.Base.ColumnAlterStatement>(this));
+                return this.items ?? (this.items = new Parser.Base.OwnedList<global::ColumnAlterStatement>(this));
             }
         }
     }

@@ -25,15 +25,15 @@ namespace Parser.TSQL.Base
         /// </summary>
         Parser.Teradata.ObjectKind objectKind;
         // Collections
-        Parser.Base.OwnedList<Parser.TSQL.Base.LoggingNode> attributes;
-        Parser.Base.OwnedList<Parser.TSQL.Base.QualifiedNameExpression> items;
+        Parser.Base.OwnedList<global::LoggingNode> attributes;
+        Parser.Base.OwnedList<global::QualifiedNameExpression> items;
         // Directives
-        Parser.TSQL.Base.QualifiedNameExpression name;
+        global::QualifiedNameExpression name;
         /// <summary>
         /// Body has the same type as Name, so the two are told apart only by which property the
         /// parser assigns.
         /// </summary>
-        Parser.TSQL.Base.QualifiedNameExpression body;
+        global::QualifiedNameExpression body;
 
         // Methods
         public ObjectDefinitionNode(Parser.Base.TextRange range) : base(range)
@@ -97,7 +97,7 @@ namespace Parser.TSQL.Base
 
         // Properties
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QualifiedNameExpression Name
+        internal global::QualifiedNameExpression Name
         {
             get
             {
@@ -112,7 +112,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QualifiedNameExpression Body
+        internal global::QualifiedNameExpression Body
         {
             get
             {
@@ -127,23 +127,23 @@ namespace Parser.TSQL.Base
 
         // Collections
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.LoggingNode> Attributes
+        internal Parser.Base.OwnedList<global::LoggingNode> Attributes
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
-                return this.attributes ?? (this.attributes = new Parser.Base.OwnedList<Parser.TSQL.Base.LoggingNode>(this));
+                return this.attributes ?? (this.attributes = new Parser.Base.OwnedList<global::LoggingNode>(this));
             }
         }
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.QualifiedNameExpression> Items
+        internal Parser.Base.OwnedList<global::QualifiedNameExpression> Items
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
                 // Reading Items creates the list on first access, so visiting allocates it even
                 // when it is empty.
-                return this.items ?? (this.items = new Parser.Base.OwnedList<Parser.TSQL.Base.QualifiedNameExpression>(this));
+                return this.items ?? (this.items = new Parser.Base.OwnedList<global::QualifiedNameExpression>(this));
             }
         }
     }

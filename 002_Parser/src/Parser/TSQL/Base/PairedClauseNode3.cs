@@ -15,10 +15,10 @@ namespace Parser.TSQL.Base
     internal sealed class PairedClauseNode3 : Parser.Base.AstNode
     {
         // Collections
-        Parser.Base.OwnedList<Parser.TSQL.Base.QuotedStringLiteral> clauses;
+        Parser.Base.OwnedList<global::QuotedStringLiteral> clauses;
         // Directives
-        Parser.TSQL.Base.QuotedStringLiteral head;
-        Parser.TSQL.Base.NumericLiteral tail;
+        global::QuotedStringLiteral head;
+        global::NumericLiteral tail;
 
         // Methods
         public PairedClauseNode3(Parser.Base.TextRange range) : base(range)
@@ -52,7 +52,7 @@ namespace Parser.TSQL.Base
 
         // Properties
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QuotedStringLiteral Head
+        internal global::QuotedStringLiteral Head
         {
             get
             {
@@ -67,7 +67,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.NumericLiteral Tail
+        internal global::NumericLiteral Tail
         {
             get
             {
@@ -82,14 +82,14 @@ namespace Parser.TSQL.Base
 
         // Collections
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.QuotedStringLiteral> Clauses
+        internal Parser.Base.OwnedList<global::QuotedStringLiteral> Clauses
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
                 // The list is owned by this node from creation and is made on first read,
                 // including the read that AcceptChildren performs.
-                return this.clauses ?? (this.clauses = new Parser.Base.OwnedList<Parser.TSQL.Base.QuotedStringLiteral>(this));
+                return this.clauses ?? (this.clauses = new Parser.Base.OwnedList<global::QuotedStringLiteral>(this));
             }
         }
     }

@@ -17,13 +17,13 @@ namespace Parser.TSQL.Base
         // Properties
         Parser.TSQL.Base.PeriodUnit periodUnit;
         // Directives
-        Parser.TSQL.Base.FullyQualifiedNameNode start;
-        Parser.TSQL.Base.NumericLiteral end;
+        global::FullyQualifiedNameNode start;
+        global::NumericLiteral end;
         /// <summary>
         /// rangeNode backs the Range property and is a child node, unrelated to the TextRange
         /// passed to the constructor.
         /// </summary>
-        Parser.TSQL.Base.OnOffOptionNode rangeNode;
+        global::OnOffOptionNode rangeNode;
 
         // Methods
         public PeriodDefinition(Parser.Base.TextRange range) : base(range)
@@ -68,7 +68,7 @@ namespace Parser.TSQL.Base
 
         // Properties
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.FullyQualifiedNameNode Start
+        internal global::FullyQualifiedNameNode Start
         {
             get
             {
@@ -81,7 +81,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.NumericLiteral End
+        internal global::NumericLiteral End
         {
             get
             {
@@ -94,7 +94,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.OnOffOptionNode Range
+        internal global::OnOffOptionNode Range
         {
             get
             {

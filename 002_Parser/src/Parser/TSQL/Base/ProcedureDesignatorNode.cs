@@ -17,14 +17,14 @@ namespace Parser.TSQL.Base
         // Properties
         Parser.Db2.ProcedureDesignatorType designatorType;
         // Collections
-        Parser.Base.OwnedList<Parser.TSQL.Base.DataTypeNode> arguments;
+        Parser.Base.OwnedList<global::DataTypeNode> arguments;
         // Directives
-        Parser.TSQL.Base.QualifiedName2 owner;
+        global::QualifiedName2 owner;
         /// <summary>
         /// Owner and Name share one type, so only the property used tells them apart; nothing here
         /// inspects their content.
         /// </summary>
-        Parser.TSQL.Base.QualifiedName2 name;
+        global::QualifiedName2 name;
 
         // Methods
         public ProcedureDesignatorNode(Parser.Base.TextRange range) : base(range)
@@ -69,7 +69,7 @@ namespace Parser.TSQL.Base
 
         // Properties
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QualifiedName2 Owner
+        internal global::QualifiedName2 Owner
         {
             get
             {
@@ -83,7 +83,7 @@ namespace Parser.TSQL.Base
             }
         }
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.QualifiedName2 Name
+        internal global::QualifiedName2 Name
         {
             get
             {
@@ -98,14 +98,14 @@ namespace Parser.TSQL.Base
 
         // Collections
         [Parser.Base.Child]
-        internal Parser.Base.OwnedList<Parser.TSQL.Base.DataTypeNode> Arguments
+        internal Parser.Base.OwnedList<global::DataTypeNode> Arguments
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
             get
             {
                 // The list is made on first access, including the access in AcceptChildren, which
                 // skips null entries.
-                return this.arguments ?? (this.arguments = new Parser.Base.OwnedList<Parser.TSQL.Base.DataTypeNode>(this));
+                return this.arguments ?? (this.arguments = new Parser.Base.OwnedList<global::DataTypeNode>(this));
             }
         }
     }

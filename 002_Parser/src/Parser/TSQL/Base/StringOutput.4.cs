@@ -13,8 +13,6 @@ using System.Linq;
 using System.Text;
 using Parser.Base;
 using Parser.TSQL.Base.Ast;
-using Parser.TSQL.Base.Ast.Sql;
-
 namespace Parser.TSQL.Base
 {
 	public partial class StringOutput : BaseStringOutput

@@ -11,15 +11,7 @@
 using System;
 using Parser.Base;
 using Parser.TSQL.Base.Ast;
-using Parser.TSQL.Base.Ast.Cte;
-using Parser.TSQL.Base.Ast.Ddl;
-using Parser.TSQL.Base.Ast.OpenXml;
-using Parser.TSQL.Base.Expression;
-using Parser.Util;
-using Parser.Util.Extensions;
 using Statement = Parser.TSQL.Base.Ast.Statement;
-using Parser.TSQL.Base.Expression.Representation;
-
 namespace Parser.TSQL.Base
 {
     public partial class StringOutput : BaseStringOutput

@@ -17,7 +17,7 @@ namespace Parser.TSQL.Base
     internal sealed class WrappedStatement4 : Parser.TSQL.Base.Ast.Statement
     {
         // Directives
-        Parser.TSQL.Base.SimpleName inner;
+        global::SimpleName inner;
 
         // Methods
         public WrappedStatement4(Parser.Base.TextRange range) : base(range)
@@ -46,7 +46,7 @@ namespace Parser.TSQL.Base
 
         // Properties
         [Parser.Base.Child]
-        internal Parser.TSQL.Base.SimpleName Inner
+        internal global::SimpleName Inner
         {
             get
             {

@@ -12,15 +12,7 @@ using System.Text;
 using Parser.Base;
 using Parser.TSQL;
 using Parser.TSQL.Base;
-using Parser.Compare;
-using Parser.ParserHelper;
-using DravaTec.Shared;
-using DravaTec.Semantic.Conversion;
-using Parser.TSQL.Fragment;
-using Parser.TSQL.Statement;
 using System.Diagnostics.CodeAnalysis;
-using Parser.Semantic;
-
 namespace Parser.TSQL.FabricWarehouse
 {
     public partial class StringOutput : BaseStringOutput

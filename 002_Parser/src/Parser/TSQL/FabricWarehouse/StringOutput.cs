@@ -9,11 +9,7 @@
  * as literals or from numeric StringResolver keys, and several printers share keys.
  */
 using Parser.Base;
-using Parser.Base.Ast.Expression;
-using Parser.Base.Ast.Statement;
-using Parser.Base.Extensions;
 using Parser.TSQL.Base;
-using Parser.TSQL.Base.ExtendedAst;
 using Parser.TSQL.FabricWarehouse;
 using System;
 using System.Linq;

@@ -3,12 +3,8 @@
  * interface member forwards unchanged to the base class method of the same name.
  */
 using Meta;
-using Parser.Utility;
 using Parser.Base.Interfaces;
-using Parser.Base.Errors;
 using Parser.TSQL.Base;
-
-using Common.DB.SqlTypes;
 
 namespace Parser.TSQL.SqlServer
 {

@@ -46,8 +46,8 @@ public static class Partitions
 
         /* First lets look if our data is date partitioned */
         var partitioning = root.First as ExpressionGroup
-                           ?? (root.Items.Count > 0 ? root.Items[0].Value as ExpressionGroup : null);
-        // The group is taken from root.First, or else from the value of the first item; without a
+                           ?? (root.Items.Count > 0 ? root.Items[0].LowerBound as ExpressionGroup : null);
+        // The group is taken from root.First, or else from the lower bound of the first item; without a
         // group there is nothing to classify.
         if (partitioning == null) return noPartitioning;
 
@@ -81,8 +81,8 @@ public static class Partitions
             // yield four boundaries: Jan 1, Feb 1, Mar 1 and Apr 1.
             var partitions = GenerateRange(start, end, quantity, partitioningTimePeriod);
             var result = new DatePartitioning(columnName, 
-                new SimpleDataType(new ColumnDataType(EngineType.Teradata, ColumnType.DateTime),
-                    ColumnType.Char),
+                new SimpleDataType(new ColumnDataType(EngineType.Teradata, ColumnType.DATETIME),
+                    ColumnType.CHAR),
                 partitions
                 );
 
@@ -110,7 +110,7 @@ public static class Partitions
         }
     
         /* Third we look if our data is just hashed by columns */
-        var firstnode = Helper.FindNodes<ExtractFunctionExpression>(partitioning.Argument1)
+        var firstnode = Parser.Base.Helper.FindNodes<ExtractFunctionExpression>(partitioning.Argument1)
             .FirstOrDefault(a => a.Name.AsString.EqInsensitive("no primary".AsSpan()));
         // Only the first extract function whose name matches "no primary", ignoring case, is used.
         if (firstnode != null)

@@ -3,7 +3,6 @@
  * copying the syntax errors and converting each statement in order.
  */
 using Parser.Base;
-using Parser.Base.Utils;
 using Parser.Omni.Ast;
 
 namespace Parser.Teradata.Ast;

@@ -1,5 +1,5 @@
 /*
- * Base for Teradata expression nodes, each of which must convert itself to an Omni expression.
+ * Base for Teradata expression nodes; those that have an Omni counterpart convert themselves to it.
  */
 using Parser.Base;
 using Parser.Omni.Ast;
@@ -14,5 +14,9 @@ public abstract class Expression(TextRange textRange) : AstNode(textRange), Base
         throw new Base.ParserException("Expression not Implemented");
     }
 
-    public abstract Omni.Ast.Expression AsOmniExpression();
+    /// <summary>
+    /// Subclasses that can be translated override this; the base version throws, as on the Db2 side.
+    /// </summary>
+    public virtual Omni.Ast.Expression AsOmniExpression()
+        => throw new Base.ParserException("Not translatable");
 }

@@ -327,7 +327,7 @@ public sealed class TeradataBinder : BaseBinder
                     HandleCreateIndex(index);
                     break;
 
-                case AlterTableStatement alterTable:
+                case Parser.TSQL.Base.AlterTableStatement alterTable:
                     HandleAlterTable(alterTable);
                     break;
 
@@ -612,7 +612,7 @@ public sealed class TeradataBinder : BaseBinder
     /// The table must resolve by its full name through LookupObject; otherwise the statement and
     /// its actions stay unbound.
     /// </summary>
-    private void HandleAlterTable(AlterTableStatement statement)
+    private void HandleAlterTable(Parser.TSQL.Base.AlterTableStatement statement)
     {
         if (statement.Primary is null)
         {
@@ -813,11 +813,11 @@ public sealed class TeradataBinder : BaseBinder
                 // Local foreign key columns are matched against this table's columns and
                 // referenced columns against the resolved table's items. Neither list is bound
                 // when the referenced table does not resolve.
-                var resolved = CheckObjectReference(constraint.ForeignKey!.References.Table, constraint);
+                var resolved = CheckObjectReference(constraint.ForeignKey!.Head.Expression, constraint);
 
                 if (resolved is not null)
                 {
-                    foreach (var column in constraint.ForeignKey.Columns)
+                    foreach (var column in constraint.ForeignKey.Children)
                     {
                         var columnInfo = refInfo.FirstOrDefault(c => c.Is(column.Name, Engine));
 
@@ -827,7 +827,7 @@ public sealed class TeradataBinder : BaseBinder
                         }
                     }
 
-                    foreach (var column in constraint.ForeignKey.References.Columns)
+                    foreach (var column in constraint.ForeignKey.Head.Arguments)
                     {
                         var columnInfo = resolved.FindItem(column.Name);
 
@@ -892,7 +892,7 @@ public sealed class TeradataBinder : BaseBinder
                 HandleFlaggedExpression(flagged);
                 return;
 
-            case TeradataBinaryExpression binary:
+            case Parser.TSQL.Base.TeradataBinaryExpression binary:
                 HandleBinaryExpression(binary);
                 return;
 
@@ -952,7 +952,7 @@ public sealed class TeradataBinder : BaseBinder
             case ListExpressionNode list:
                 foreach (var item in list.Items)
                 {
-                    HandleExpression(item.Expression);
+                    HandleExpression(item.Clause);
                 }
 
                 return;
@@ -1028,7 +1028,7 @@ public sealed class TeradataBinder : BaseBinder
         HandleExpression(expression.Inner);
     }
 
-    private void HandleBinaryExpression(TeradataBinaryExpression expression)
+    private void HandleBinaryExpression(Parser.TSQL.Base.TeradataBinaryExpression expression)
     {
         HandleExpression(expression.Left);
         HandleExpression(expression.Right);
@@ -1115,14 +1115,14 @@ public sealed class TeradataBinder : BaseBinder
             HandleExpression(ordering.SortKey);
         }
 
-        var start = window.Start?.Value;
+        var start = window.Start?.Offset;
 
         if (start is not null)
         {
             HandleExpression(start);
         }
 
-        var end = window.End?.Value;
+        var end = window.End?.Offset;
 
         if (end is not null)
         {
@@ -1287,12 +1287,12 @@ public sealed class TeradataBinder : BaseBinder
 
         if (query.Where is not null)
         {
-            HandleExpression(query.Where.Condition);
+            HandleExpression(query.Where.Expression);
         }
 
         if (query.GroupBy is not null)
         {
-            foreach (var grouping in query.GroupBy.Items)
+            foreach (var grouping in query.GroupBy.Columns)
             {
                 HandleExpression(grouping.PrimaryExpression);
             }
@@ -1487,7 +1487,7 @@ public sealed class TeradataBinder : BaseBinder
 
             if (update.Where is not null)
             {
-                HandleExpression(update.Where.Condition);
+                HandleExpression(update.Where.Expression);
             }
         }
         finally
@@ -1511,7 +1511,7 @@ public sealed class TeradataBinder : BaseBinder
 
             if (deleteTable.Where is not null)
             {
-                HandleExpression(deleteTable.Where.Condition);
+                HandleExpression(deleteTable.Where.Expression);
             }
         }
         finally
@@ -1981,7 +1981,7 @@ public sealed class TeradataBinder : BaseBinder
             return;
         }
 
-        LogUnknown(new(columnName.Name, false), columnName, InvalidReferenceType.Column);
+        LogUnknown(new FullyQualifiedName(columnName.Name, false), columnName, InvalidReferenceType.Column);
     }
 
     /// <summary>
@@ -2632,7 +2632,7 @@ public sealed class TeradataBinder : BaseBinder
             // The loop gets its own scope, in which the label, cursor and variable names are
             // declared before the cursor statement and the body are bound, so both can reference
             // them. OrderClause is resolved last, as the closing label.
-            case TeradataBlockStatement forLoop:
+            case Parser.Db2.Ast.TeradataBlockStatement forLoop:
                 Scope = Scope.Enter(forLoop);
 
                 try

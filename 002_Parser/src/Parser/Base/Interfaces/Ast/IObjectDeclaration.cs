@@ -3,8 +3,7 @@
  * Info.
  */
 using Parser.Base.Binding;
-using Parser.Base.Interfaces.Meta;
-
+using Meta;
 namespace Parser.Base.Interfaces.Ast;
 
 public interface IObjectDeclaration : IStatement

@@ -3,7 +3,6 @@
  * through one method. The interface holds no state of its own.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 using Parser.Omni.Ast;
 

@@ -3,7 +3,6 @@
  * statement and can return its common-form Statement.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 using Parser.Omni.Ast;
 

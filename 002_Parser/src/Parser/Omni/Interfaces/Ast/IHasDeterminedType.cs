@@ -2,7 +2,6 @@
  * Exposes a read-only data type definition that has been worked out for an item.
  */
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 using Parser.Omni.Ast;
 

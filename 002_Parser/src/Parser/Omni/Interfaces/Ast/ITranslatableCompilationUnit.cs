@@ -5,7 +5,6 @@
  */
 using System.Collections.Generic;
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Interfaces.Ast;
 using Parser.Omni.Ast;
 

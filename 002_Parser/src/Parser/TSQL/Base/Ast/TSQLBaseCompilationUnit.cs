@@ -3,7 +3,6 @@
  * supply conversion to the Omni compilation unit.
  */
 using Parser.Base;
-using Parser.Diagnostics;
 using Parser.Omni.Ast;
 using Parser.TSQL.Base.Ast;
 namespace Parser.TSQL.Base.Ast;

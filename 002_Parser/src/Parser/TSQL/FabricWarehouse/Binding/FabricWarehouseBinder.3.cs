@@ -14,22 +14,10 @@ using System;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces;
 using Parser.Base;
-using Parser.Base.ClassUtils;
-using Parser.Base.Ddl.Operations;
 using Parser.Base.Interfaces.Ast;
-using Parser.Base.Runtime;
 using Parser.TSQL.Base;
-using Parser.TSQL.CodeObjects;
 using Meta;
-using Parser.TSQL.ClassUtils.Ddl.Operations;
-using Parser.TSQL.Base.Ast.Ddl.Operations;
-using Parser.TSQL.Base.Ddl.Operations;
-using Parser.TSQL.Base.Interfaces.Ast.Ddl.Operations;
-using Parser.TSQL.Base.Interfaces.Ast.General;
-using Parser.TSQL.Base.Interfaces.Ast.Reference;
 using NodeType = Parser.TSQL.Base.Ast.NodeType;
-using Parser.TSQL.Base.Ast.General;
-using Parser.Base.Sql;
 using Util.Extensions;
 
 public partial class FabricWarehouseBinder : BaseBinder

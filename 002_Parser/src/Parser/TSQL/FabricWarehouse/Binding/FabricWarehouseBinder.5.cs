@@ -10,19 +10,16 @@
  * many replace it. Query binding enters a child scope for each query level and always leaves it,
  * keeping or discarding that level's declarations depending on the caller.
  */
-using Parser.Base.AstTraversal;
 using Util.Extensions;
 using Parser.TSQL.FabricWarehouse.Ast;
 using System;
 using System.Linq;
-using Parser.Base.Ast;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
 using Parser.Base;
-using Parser.TSQL.Base.Visitor;
 using Meta;
 
 namespace Parser.TSQL.FabricWarehouse.Binding

@@ -11,10 +11,8 @@ using System.Collections.Generic;
 using System.Linq;
 using Meta;
 using Parser.Base;
-using Parser.Base.Args;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces;
-using Parser.TSQL.Language.Binding;
 using Util.Extensions;
 
 namespace Parser.TSQL.FabricWarehouse.Binding;

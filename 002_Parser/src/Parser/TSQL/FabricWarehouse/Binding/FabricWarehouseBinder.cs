@@ -2,7 +2,6 @@
  * Builds a binder whose context is either the one passed in or a new one over the shared master
  * context, then takes the binder's scope from that context.
  */
-using DravaTec.Shared.Types;
 using System.Collections.Generic;
 using Parser.Base.Binding;
 

@@ -14,7 +14,6 @@ using System;
 using System.Linq;
 using Parser.Base;
 using Parser.Base.Binding;
-using Parser.Base.Common;
 using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
 using Parser.TSQL.Base;

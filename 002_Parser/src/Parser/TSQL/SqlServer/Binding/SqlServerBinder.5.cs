@@ -13,11 +13,9 @@
 using System.Runtime.CompilerServices;
 using Meta;
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces;
 using Parser.TSQL.Base;
-using Parser.TSQL.Base.Abstraction;
 using Parser.TSQL.Base.Ast;
 using Util;
 using Util.Extensions;

@@ -13,15 +13,12 @@ using System.Collections.Generic;
 using System.Linq;
 using Meta;
 using Parser.Base;
-using Parser.Base.Ast.Common;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
 using Parser.TSQL.SqlServer.Ast;
-using Parser.Util.Extensions;
-
 namespace Parser.TSQL.SqlServer.Binding;
 
 public partial class SqlServerBinder : BaseBinder

@@ -17,7 +17,6 @@ using Meta;
 using Parser.Base;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces;
-using Parser.Base.Lexer;
 using Parser.Omni;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;

@@ -9,7 +9,6 @@
  */
 using Parser.Base;
 using Parser.Base.Interfaces;
-using Parser.TSQL.SqlServer.Syntax.Interfaces;
 using System.Collections.Immutable;
 
 namespace Parser.TSQL.SqlServer.Transformation

@@ -7,11 +7,7 @@
  * first appearances.
  */
 using Parser.Base;
-using Parser.Base.Analyzer;
-using Parser.TSQL.Analyzer;
-using Parser.TSQL.AST;
 using Parser.TSQL.Base;
-using Parser.TSQL.Compiler;
 using System.Collections.Frozen;
 
 using Util;

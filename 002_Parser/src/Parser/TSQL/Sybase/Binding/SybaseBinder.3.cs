@@ -14,7 +14,6 @@ using System.Collections.Generic;
 using System.Linq;
 using Parser.Base;
 using Parser.Base.Binding;
-using Parser.Base.Extensions;
 using Parser.Base.Interfaces;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;

@@ -16,7 +16,6 @@ using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
-using Parser.TSQL.Synapse.Meta;
 using Util.Extensions;
 
 namespace Parser.TSQL.Synapse.Binding;

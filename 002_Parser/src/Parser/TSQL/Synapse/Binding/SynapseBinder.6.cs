@@ -15,8 +15,6 @@ using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
-using Parser.TSQL.Base.Errors;
-using Parser.TSQL.Subparsers;
 using Parser.TSQL.Synapse.Ast;
 using static Parser.TSQL.Base.BaseTSqlSemanticEngine;
 using AffectedObject = Parser.Base.Binding.AffectedObject;

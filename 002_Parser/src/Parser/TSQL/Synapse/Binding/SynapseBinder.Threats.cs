@@ -11,14 +11,10 @@
 using System;
 using System.Linq;
 using Parser.Base;
-using Parser.Base.Ast;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces;
-using Parser.Base.Interfaces.ItemList;
-using Parser.TSQL.Ast;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
-using Parser.TSQL.Base.Visitor.VisitorBase;
 using Util.Extensions;
 
 namespace Parser.TSQL.Synapse.Binding;

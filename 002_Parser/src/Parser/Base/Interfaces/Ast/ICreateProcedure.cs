@@ -1,0 +1,8 @@
+/*
+ * Statement that declares a procedure.
+ */
+namespace Parser.Base.Interfaces.Ast;
+
+public interface ICreateProcedure : IObjectDeclaration, IStatement
+{
+}

@@ -1,0 +1,9 @@
+/*
+ * A function call that may be DISTINCT.
+ */
+namespace Parser.Base.Interfaces;
+
+public interface IHasDistinct
+{
+    bool Distinct { get; }
+}

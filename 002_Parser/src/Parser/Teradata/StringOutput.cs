@@ -1,0 +1,419 @@
+/*
+ * Prints a Teradata syntax tree back as SQL text, for Api.ReEmit and for the native-statement
+ * fallback of Statement.AsOmniStatement. Keywords are spelled from the names of the TokenId members
+ * (upper-cased), as the keyword table is built from them. The statements and expressions that the
+ * parser's query, DML and DROP rules build are printed; any other node type raises
+ * NotImplementedException naming that type, which BaseStringOutput.Script hands on to the caller.
+ */
+using System.Linq;
+using Parser.Base;
+using Parser.Base.Interfaces.Ast;
+using Parser.Teradata.Ast;
+
+namespace Parser.Teradata;
+
+internal sealed class StringOutput : BaseStringOutput
+{
+    private void Kw(TokenId keyword) => Out(keyword.ToString().ToUpperInvariant());
+
+    private void KwSpace(TokenId keyword)
+    {
+        Kw(keyword);
+        Out(" ");
+    }
+
+    private void SpaceKw(TokenId keyword)
+    {
+        Out(" ");
+        Kw(keyword);
+    }
+
+    protected override void PrintStatement(AstNode statement)
+    {
+        if (Builder.Length > 0)
+            Out("\n");
+        PrintStatementBody(statement);
+        Out(";");
+    }
+
+    private void PrintStatementBody(AstNode statement)
+    {
+        switch (statement)
+        {
+            case SubquerySelectStatement select:
+                PrintQuery(select.Query);
+                break;
+            case TeradataInsertStatement insert:
+                KwSpace(TokenId.Insert);
+                KwSpace(TokenId.Into);
+                PrintExpression(insert.TableSource);
+                if (insert.InsertColumnList.Count > 0)
+                {
+                    Out(" (");
+                    PrintList(insert.InsertColumnList);
+                    Out(")");
+                }
+                if (insert.QuerySourceNode is not null)
+                {
+                    Out(" ");
+                    PrintQuery(insert.QuerySourceNode);
+                }
+                else
+                {
+                    SpaceKw(TokenId.Values);
+                    Out(" (");
+                    PrintList(insert.ValueExpressionList);
+                    Out(")");
+                }
+                break;
+            case TeradataUpdateStatement update:
+                KwSpace(TokenId.Update);
+                PrintTarget(update.Table);
+                SpaceKw(TokenId.Set);
+                Out(" ");
+                var first = true;
+                foreach (var assignment in update.Assignments)
+                {
+                    if (!first)
+                        Out(", ");
+                    first = false;
+                    PrintExpression(assignment.Target);
+                    Out(" = ");
+                    PrintExpression(assignment.Value);
+                }
+                if (update.Where is not null)
+                {
+                    SpaceKw(TokenId.Where);
+                    Out(" ");
+                    PrintExpression(update.Where.Expression);
+                }
+                break;
+            case DeleteStatement3 delete:
+                KwSpace(TokenId.Delete);
+                KwSpace(TokenId.From);
+                PrintTarget(delete.Table);
+                if (delete.Where is not null)
+                {
+                    SpaceKw(TokenId.Where);
+                    Out(" ");
+                    PrintExpression(delete.Where.Expression);
+                }
+                break;
+            case DropStatementNode drop when drop.Name is not null:
+                KwSpace(TokenId.Drop);
+                switch (drop.GetObjectKind())
+                {
+                    case DropObjectKind.TemporaryTable: KwSpace(TokenId.Temporary); Kw(TokenId.Table); break;
+                    case DropObjectKind.JoinIndex: KwSpace(TokenId.Join); Kw(TokenId.Index); break;
+                    case DropObjectKind.HashIndex: KwSpace(TokenId.Hash); Kw(TokenId.Index); break;
+                    case var kind: Out(kind.ToString().ToUpperInvariant()); break;
+                }
+                Out(" ");
+                PrintExpression(drop.Name);
+                break;
+            case CreateViewStatement4 view:
+                KwSpace(view.GetIsReplace() ? TokenId.Replace : TokenId.Create);
+                KwSpace(TokenId.View);
+                PrintExpression(view.Name);
+                if (view.Aliases.Count > 0)
+                {
+                    Out(" (");
+                    PrintList(view.Aliases);
+                    Out(")");
+                }
+                SpaceKw(TokenId.As);
+                Out(" ");
+                PrintQuery(view.Select);
+                break;
+            default:
+                throw new NotImplementedException(statement.GetType().Name);
+        }
+    }
+
+    private void PrintTarget(AliasDeclaration target)
+    {
+        PrintExpression(target.AliasName);
+        if (target.AliasValue is not null)
+        {
+            Out(" ");
+            PrintExpression(target.AliasValue);
+        }
+    }
+
+    private void PrintQuery(SubqueryExpression query)
+    {
+        if (query.Ctes.Count > 0)
+        {
+            KwSpace(TokenId.With);
+            if (query.GetRecursive())
+                KwSpace(TokenId.Recursive);
+            var firstCte = true;
+            foreach (var cte in query.Ctes)
+            {
+                if (!firstCte)
+                    Out(", ");
+                firstCte = false;
+                PrintExpression(cte.Head);
+                if (cte.Items.Count > 0)
+                {
+                    Out(" (");
+                    PrintList(cte.Items);
+                    Out(")");
+                }
+                SpaceKw(TokenId.As);
+                Out(" (");
+                PrintQuery(cte.Tail);
+                Out(") ");
+            }
+        }
+        PrintQuerySpecification(query.QueryBlock);
+        foreach (var operation in query.JoinedQueries)
+        {
+            Out(" ");
+            if (operation.GetJoinType() == QueryJoinType.UnionAll)
+            {
+                KwSpace(TokenId.Union);
+                Kw(TokenId.All);
+            }
+            else
+            {
+                Out(operation.GetJoinType().ToString().ToUpperInvariant());
+            }
+            Out(" ");
+            PrintQuerySpecification(operation.Query);
+        }
+        if (query.OrderBy is not null)
+            throw new NotImplementedException(query.OrderBy.GetType().Name);
+    }
+
+    private void PrintQuerySpecification(QuerySpecification2 query)
+    {
+        Kw(TokenId.Select);
+        if (query.GetQuantifier() == SelectQuantifierType.Distinct)
+            SpaceKw(TokenId.Distinct);
+        else if (query.GetQuantifier() == SelectQuantifierType.All)
+            SpaceKw(TokenId.All);
+        if (query.TopExpression is not null)
+        {
+            SpaceKw(TokenId.Top);
+            Out(" ");
+            PrintExpression(query.TopExpression);
+            if (query.GetWithTies())
+            {
+                SpaceKw(TokenId.With);
+                SpaceKw(TokenId.Ties);
+            }
+        }
+        Out(" ");
+        var firstItem = true;
+        foreach (var item in query.SelectItems)
+        {
+            if (!firstItem)
+                Out(", ");
+            firstItem = false;
+            PrintExpression(item.SelectExpression);
+            if (item.Alias is not null)
+            {
+                SpaceKw(TokenId.As);
+                Out(" ");
+                PrintExpression(item.Alias);
+            }
+        }
+        if (query.FromItems.Count > 0)
+        {
+            SpaceKw(TokenId.From);
+            Out(" ");
+            var firstSource = true;
+            foreach (var source in query.FromItems)
+            {
+                if (!firstSource)
+                    Out(", ");
+                firstSource = false;
+                PrintTableReference(source.Source);
+                foreach (var join in source.Joins)
+                {
+                    var (side, outer) = join.GetJoinType() switch
+                    {
+                        TableJoinType.LeftOuter => (TokenId.Left, true),
+                        TableJoinType.RightOuter => (TokenId.Right, true),
+                        TableJoinType.FullOuter => (TokenId.Full, true),
+                        TableJoinType.Cross => (TokenId.Cross, false),
+                        _ => (TokenId.Inner, false),
+                    };
+                    SpaceKw(side);
+                    if (outer)
+                        SpaceKw(TokenId.Outer);
+                    SpaceKw(TokenId.Join);
+                    Out(" ");
+                    PrintTableReference(join.Table);
+                    if (join.Condition is not null)
+                    {
+                        SpaceKw(TokenId.On);
+                        Out(" ");
+                        PrintExpression(join.Condition);
+                    }
+                }
+            }
+        }
+        if (query.Where is not null)
+        {
+            SpaceKw(TokenId.Where);
+            Out(" ");
+            PrintExpression(query.Where.Expression);
+        }
+        if (query.GroupBy is not null)
+        {
+            SpaceKw(TokenId.Group);
+            SpaceKw(TokenId.By);
+            Out(" ");
+            var firstGroup = true;
+            foreach (var grouping in query.GroupBy.Columns)
+            {
+                if (!firstGroup)
+                    Out(", ");
+                firstGroup = false;
+                PrintExpression(grouping.PrimaryExpression);
+            }
+        }
+        if (query.HavingExpression is not null)
+        {
+            SpaceKw(TokenId.Having);
+            Out(" ");
+            PrintExpression(query.HavingExpression);
+        }
+        if (query.Qualify is not null)
+        {
+            SpaceKw(TokenId.Qualify);
+            Out(" ");
+            PrintExpression(query.Qualify);
+        }
+    }
+
+    private void PrintTableReference(TableReferenceNode2 table)
+    {
+        if (table.DerivedTable is not null)
+        {
+            Out("(");
+            PrintQuery(table.DerivedTable);
+            Out(")");
+        }
+        else
+        {
+            PrintExpression(table.TableName);
+        }
+        if (table.Alias is not null)
+        {
+            SpaceKw(TokenId.As);
+            Out(" ");
+            PrintExpression(table.Alias);
+            if (table.ColumnAliases.Count > 0)
+            {
+                Out(" (");
+                PrintList(table.ColumnAliases);
+                Out(")");
+            }
+        }
+    }
+
+    private void PrintList<T>(IEnumerable<T> items) where T : IExpression
+    {
+        var first = true;
+        foreach (var item in items)
+        {
+            if (!first)
+                Out(", ");
+            first = false;
+            PrintExpression(item);
+        }
+    }
+
+    public override void PrintExpression(IExpression expression)
+    {
+        switch (expression)
+        {
+            case IdentifierNode identifier:
+                Out(identifier.IsDelimited ? "\"" + identifier.Name.Replace("\"", "\"\"") + "\"" : identifier.Name);
+                break;
+            case QualifiedNameExpression name:
+                var parts = new[] { name.Server, name.Database, name.Schema, name.ObjectName }.Where(p => p is not null).ToArray();
+                for (var i = 0; i < parts.Length; i++)
+                {
+                    if (i > 0)
+                        Out(".");
+                    PrintExpression(parts[i]);
+                }
+                break;
+            case StringLiteral2 text:
+                Out(text.GetText());
+                break;
+            case NamedNodeBase literal:
+                // Integer and other literal nodes keep the text written in the script.
+                Out(literal.GetText());
+                break;
+            case DateTimeLiteralExpression date:
+                KwSpace(TokenId.Date);
+                Out(date.Literal.GetText());
+                break;
+            case AfterTargetNode timestamp:
+                KwSpace(TokenId.Timestamp);
+                Out(timestamp.Name.GetText());
+                break;
+            case Parser.TSQL.Base.TeradataBinaryExpression binary:
+                PrintExpression(binary.Left);
+                Out(binary.GetOperatorKind() switch
+                {
+                    OperatorType.Addition => " + ",
+                    OperatorType.Subtraction => " - ",
+                    OperatorType.Multiplication => " * ",
+                    OperatorType.Division => " / ",
+                    OperatorType.Equality => " = ",
+                    OperatorType.Inequality => " <> ",
+                    OperatorType.GreaterThan => " > ",
+                    OperatorType.LessThan => " < ",
+                    OperatorType.GreaterThanOrEqual => " >= ",
+                    OperatorType.LessThanOrEqual => " <= ",
+                    OperatorType.Concatenation => " || ",
+                    OperatorType.And => " " + TokenId.And.ToString().ToUpperInvariant() + " ",
+                    OperatorType.Or => " " + TokenId.Or.ToString().ToUpperInvariant() + " ",
+                    OperatorType.Modulo => " " + TokenId.Mod.ToString().ToUpperInvariant() + " ",
+                    var other => throw new NotImplementedException(other.ToString()),
+                });
+                PrintExpression(binary.Right);
+                break;
+            case UnaryExpression2 unary:
+                Out(unary.GetOperatorType() switch
+                {
+                    UnaryOperatorType.Negative => "-",
+                    UnaryOperatorType.Positive => "+",
+                    UnaryOperatorType.Prior => TokenId.Prior.ToString().ToUpperInvariant() + " ",
+                    var other => throw new NotImplementedException(other.ToString()),
+                });
+                PrintExpression(unary.Operand);
+                break;
+            case ExtractFunctionExpression function when function.Name is not null:
+                PrintExpression(function.Name);
+                Out("(");
+                PrintList(function.Arguments);
+                Out(")");
+                break;
+            case SubqueryExpression subquery:
+                Out("(");
+                PrintQuery(subquery);
+                Out(")");
+                break;
+            case BetweenPredicate between:
+                PrintExpression(between.TestExpression);
+                if (between.IsNegated())
+                    SpaceKw(TokenId.Not);
+                SpaceKw(TokenId.Between);
+                Out(" ");
+                PrintExpression(between.LowerBound);
+                SpaceKw(TokenId.And);
+                Out(" ");
+                PrintExpression(between.UpperBound);
+                break;
+            default:
+                throw new NotImplementedException(expression?.GetType().Name);
+        }
+    }
+}
