@@ -1,7 +1,7 @@
 /*
  * The other half of FontAwesome.Xaml: the icon named in FA5 notation ("fa-address-book",
  * "fas fa-address-book") or by its member name ("AddressBook"), cached by name. An unknown name
- * gives default(FontAwesomeIcon).
+ * gives default(FontAwesomeIcon). Name gives an icon's FA5 name back.
  */
 using System.Collections.Concurrent;
 using System.Globalization;
@@ -20,4 +20,8 @@ public partial class FontAwesome
             .Select(p => char.ToUpper(p[0], CultureInfo.InvariantCulture) + p[1..]));
         return Enum.TryParse<FontAwesomeIcon>(pascal, true, out var icon) ? icon : default;
     });
+
+    /// <summary>The icon's name in FA5 notation (AddressBook gives "fa-address-book"), which Icon reads back.</summary>
+    public static string Name(FontAwesomeIcon icon)
+        => "fa-" + string.Concat(icon.ToString().Select((c, i) => i > 0 && char.IsUpper(c) ? "-" + char.ToLowerInvariant(c) : char.ToLowerInvariant(c).ToString()));
 }

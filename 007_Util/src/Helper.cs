@@ -2,6 +2,10 @@
  * Shared helpers of every part: debug logging, application and assembly facts, value conversion,
  * string tests, size/unit formatting, random test values, file and process conveniences.
  * Written from what the callers in all parts use (issue 3); the members follow their call sites.
+ * Members that the callers also write as x.Name(...) on a string, object, byte array, Guid, date or
+ * span are extension methods, so both call forms reach the one member; AsString and AsBytes, which
+ * callers also call by their bare name through `using static Util.Helper` (where extension methods
+ * don't import), stay plain and ObjectExtensions hands the x.AsString() form to them.
  */
 using System.Buffers.Binary;
 using System.Diagnostics;
@@ -29,52 +33,53 @@ public static class Helper
     /// <summary>True when the program runs as a console program.</summary>
     public static bool IsConsole { get; set; }
 
-    /// <summary>Writes a titled entry to the debug output (Trace listeners) and, when debugging, to Log.</summary>
-    public static void DebugLog(string title, object text, object more = null, [CallerMemberName] string callerName = null)
+    /// <summary>Writes a titled entry to the debug output (Trace listeners) and, when debugging, to Log; returns the line written.</summary>
+    public static string DebugLog(string title, object text, object more = null, [CallerMemberName] string functionName = null)
     {
         var sb = new StringBuilder();
         sb.Append(title);
         if (text is not null) sb.Append(' ').Append(text is Exception te ? StackedExceptionMessages(te) : text.ToString());
         if (more is not null) sb.Append(" [").Append(more is Exception me ? StackedExceptionMessages(me) : more.ToString()).Append(']');
-        Write(sb.ToString(), callerName);
+        return Write(sb.ToString(), functionName);
     }
 
-    /// <summary>Writes an exception with an optional title and additional information to the debug output.</summary>
-    public static void DebugLog(Exception exception, string title = null, string additionalInfo = null, string mode = null, [CallerMemberName] string callerName = null)
+    /// <summary>Writes an exception with an optional title and additional information to the debug output; returns the line written.</summary>
+    public static string DebugLog(Exception exception, string title = null, string additionalInfo = null, string mode = null, [CallerMemberName] string functionName = null)
     {
         var text = (title is null ? string.Empty : title + " ")
                    + (mode is null ? string.Empty : "(" + mode + ") ")
                    + StackedExceptionDetails(exception)
                    + (additionalInfo is null ? string.Empty : " [" + additionalInfo + "]");
-        Write(text, callerName);
+        return Write(text, functionName);
     }
 
-    /// <summary>Writes any value (an exception, a record, a reader...) to the debug output.</summary>
-    public static void DebugLog<T>(T value, string title = null, string additionalInfo = null, string mode = null, [CallerMemberName] string callerName = null)
+    /// <summary>Writes an exception raised while working on an object (a reader, a record...) with a title and a message.</summary>
+    public static string DebugLog(Exception exception, object context, string title, string message, [CallerMemberName] string functionName = null)
+        => DebugLog(exception, title, context is null ? message : message + " " + context, null, functionName);
+
+    /// <summary>Writes any value (an exception, a record, a reader...) to the debug output; returns the line written.</summary>
+    public static string DebugLog<T>(T value, string title = null, string additionalInfo = null, string mode = null, [CallerMemberName] string functionName = null)
     {
         if (value is Exception ex)
-        {
-            DebugLog(ex, title, additionalInfo, mode, callerName);
-            return;
-        }
+            return DebugLog(ex, title, additionalInfo, mode, functionName);
         if (value is string titleText && mode is null)
         {
             // a text first is the title, as in DebugLog(string, object, object)
-            DebugLog(titleText, (object)title, additionalInfo, callerName);
-            return;
+            return DebugLog(titleText, (object)title, additionalInfo, functionName);
         }
         var text = (title is null ? string.Empty : title + " ")
                    + (mode is null ? string.Empty : "(" + mode + ") ")
                    + (value?.ToString() ?? "null")
                    + (additionalInfo is null ? string.Empty : " [" + additionalInfo + "]");
-        Write(text, callerName);
+        return Write(text, functionName);
     }
 
-    private static void Write(string text, string callerName)
+    private static string Write(string text, string functionName)
     {
-        var line = $"{DateTime.Now:HH:mm:ss.fff} {callerName}: {text}";
+        var line = $"{DateTime.Now:HH:mm:ss.fff} {functionName}: {text}";
         Trace.WriteLine(line);
         if (IsDebug) Debug.WriteLine(line);
+        return line;
     }
 
     /// <summary>Writes a message to the console (and the debug output).</summary>
@@ -215,7 +220,7 @@ public static class Helper
     public static void Www(string url) => OpenFile(url);
 
     /// <summary>Opens a file (or address) with the program the system associates with it.</summary>
-    public static void OpenFile(string path)
+    public static void OpenFile(this string path)
     {
         try
         {
@@ -258,7 +263,7 @@ public static class Helper
     }
 
     /// <summary>Hex digits of the bytes (upper case, no prefix); null for null.</summary>
-    public static string AsBytesHexString(byte[] bytes) => bytes is null ? null : Convert.ToHexString(bytes);
+    public static string AsBytesHexString(this byte[] bytes) => bytes is null ? null : Convert.ToHexString(bytes);
 
     /// <summary>Bytes of a hex string, with or without a 0x prefix.</summary>
     public static byte[] ParseHexString(string hex)
@@ -269,7 +274,7 @@ public static class Helper
     }
 
     /// <summary>A Guid from a Guid, its 16 bytes or its text.</summary>
-    public static Guid ToGuid(object value) => value switch
+    public static Guid ToGuid(this object value) => value switch
     {
         Guid g => g,
         byte[] b => new Guid(b),
@@ -293,7 +298,7 @@ public static class Helper
     }
 
     /// <summary>True for the numeric CLR types.</summary>
-    public static bool IsNumber(object value) => value is sbyte or byte or short or ushort or int or uint or long or ulong or float or double or decimal;
+    public static bool IsNumber(this object value) => value is sbyte or byte or short or ushort or int or uint or long or ulong or float or double or decimal;
 
     /// <summary>Parses a number written with either '.' or ',' as decimal separator; 0 when it isn't one.</summary>
     public static double AsDoubleSafe(ReadOnlySpan<char> text)
@@ -356,28 +361,28 @@ public static class Helper
     }
 
     /// <summary>Parses a date/time as databases write it (invariant culture).</summary>
-    public static DateTime ParseDbDateTime(string text)
+    public static DateTime ParseDbDateTime(this string text)
         => DateTime.Parse(text.Trim().Trim('\''), CultureInfo.InvariantCulture, DateTimeStyles.AllowWhiteSpaces);
 
     /// <summary>A date/time as databases write it: yyyy-MM-dd HH:mm:ss (with milliseconds when asked).</summary>
-    public static string DbDateTime(DateTime value, bool milliseconds)
+    public static string DbDateTime(this DateTime value, bool milliseconds)
         => value.ToString(milliseconds ? "yyyy-MM-dd HH:mm:ss.fff" : "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture);
 
     // ---------------------------------------------------------------- strings
 
-    public static bool StrEqI(string a, string b) => string.Equals(a, b, StringComparison.OrdinalIgnoreCase);
+    public static bool StrEqI(this string a, string b) => string.Equals(a, b, StringComparison.OrdinalIgnoreCase);
 
-    public static bool StrEqAnyI(string value, params string[] candidates) => candidates.Any(c => StrEqI(value, c));
+    public static bool StrEqAnyI(this string value, params string[] candidates) => candidates.Any(c => StrEqI(value, c));
 
-    public static string StrLeft(string text, int length) => text is null || text.Length <= length ? text : text[..length];
+    public static string StrLeft(this string text, int length) => text is null || text.Length <= length ? text : text[..length];
 
-    public static bool IsEnclosed(ReadOnlySpan<char> text, char open, char close)
+    public static bool IsEnclosed(this ReadOnlySpan<char> text, char open, char close)
         => text.Length >= 2 && text[0] == open && text[^1] == close;
 
     public static bool IsEnclosedWithParens(string text) => IsEnclosed(text, '(', ')');
 
     /// <summary>Removes one pair of the given delimiters around the text.</summary>
-    public static string WithoutDelimiters(string text, char open, char close)
+    public static string WithoutDelimiters(this string text, char open, char close)
         => text is not null && IsEnclosed(text, open, close) ? text[1..^1] : text;
 
     /// <summary>Removes every pair of the given delimiters around the text.</summary>
@@ -388,12 +393,12 @@ public static class Helper
     }
 
     /// <summary>Removes wrapping parentheses, as in a default value ((0)).</summary>
-    public static string TrimWrappingBrackets(string text) => TrimWrapping(text?.Trim(), '(', ')');
+    public static string TrimWrappingBrackets(this string text) => TrimWrapping(text?.Trim(), '(', ')');
 
-    public static string TrimWrappingSingleQuotes(string text) => TrimWrapping(text?.Trim(), '\'', '\'');
+    public static string TrimWrappingSingleQuotes(this string text) => TrimWrapping(text?.Trim(), '\'', '\'');
 
     /// <summary>The text between the first open and the last close delimiter.</summary>
-    public static string ExtractSpanExclusive(string text, char open, char close)
+    public static string ExtractSpanExclusive(this string text, char open, char close)
     {
         if (text is null) return null;
         var start = text.IndexOf(open);
@@ -401,7 +406,7 @@ public static class Helper
         return start < 0 || end <= start ? text : text.Substring(start + 1, end - start - 1);
     }
 
-    public static string CommaSeparatedArray<T>(IEnumerable<T> items) => items is null ? string.Empty : string.Join(", ", items);
+    public static string CommaSeparatedArray<T>(this IEnumerable<T> items) => items is null ? string.Empty : string.Join(", ", items);
 
     /// <summary>Joins two WHERE conditions with AND; either may be empty.</summary>
     public static string MergeWhereClauses(string first, string second)
@@ -412,7 +417,7 @@ public static class Helper
     }
 
     /// <summary>The first eight characters of an id.</summary>
-    public static string Shortened(Guid id) => id.ToString("N")[..8];
+    public static string Shortened(this Guid id) => id.ToString("N")[..8];
 
     public static string Shortened(string id) => id is null || id.Length <= 8 ? id : id[..8];
 
@@ -584,6 +589,16 @@ public static class Helper
         listener.Stop();
         return port;
     }
+
+    /// <summary>Size of the file in bytes; 0 when there is no such file.</summary>
+    public static long GetFileSize(this string path)
+    {
+        var info = new FileInfo(path);
+        return info.Exists ? info.Length : 0;
+    }
+
+    /// <summary>Everything left in the stream, read from where it stands.</summary>
+    public static byte[] ToFullByteArray(this Stream stream) => ReadAll(stream);
 
     public static async Task<byte[]> ToFullByteArrayAsync(Stream stream)
     {

@@ -1,7 +1,7 @@
 /*
  * Outcome of a job step as the other parts pass it around: success, cancellation or failure with a
  * message, a title (caption), an exception and details. Failures are written to the debug log when
- * they are made, as Result does. A Result converts to it.
+ * they are made, as Result does. A Result converts to it, and it converts to a Result.
  */
 using System.Runtime.CompilerServices;
 using System.Text;
@@ -47,6 +47,9 @@ public record ResultTuple
     public string Warning { get; init; }
 
     public bool HasWarning() => !string.IsNullOrWhiteSpace(Warning);
+
+    /// <summary>True when the caller has downgraded a failure to a warning (the run goes on).</summary>
+    public bool IsWarning { get; set; }
 
     public static ResultTuple Success => success;
 
@@ -96,8 +99,16 @@ public record ResultTuple
         return r;
     }
 
+    /// <summary>A ResultTuple as a Result: success keeps its message; failure and cancellation become a failure with message and exception.</summary>
+    public static implicit operator Result(ResultTuple result)
+    {
+        if (result is null) return Result.Failed;
+        if (result.Ok) return result.Message is null ? Result.Successful : Result.Success(result.Message);
+        return Result.Failure(result.Message, result.Exception);
+    }
+
     /// <summary>A Result as a ResultTuple: success stays success (with its message), failure keeps message and exception.</summary>
-    public static explicit operator ResultTuple(Result result)
+    public static implicit operator ResultTuple(Result result)
     {
         if (result is null) return fail;
         if (result.IsSuccess) return result.Message is null ? success : new ResultTuple { Message = result.Message };

@@ -1,5 +1,6 @@
 /*
- * Combines bytes into a uint in little-endian order, so [0x01, 0x02] gives 0x0201, which is 513.
+ * Combines bytes into a uint in little-endian order, so [0x01, 0x02] gives 0x0201, which is 513,
+ * and reads 16 bytes as a Guid in the order its text is written.
  */
 using System.Runtime.CompilerServices;
 
@@ -29,5 +30,14 @@ public static class ByteArrayExtensions
         }
 
         return uIntValue;
+    }
+
+    /// <summary>
+    /// The Guid whose text shows the bytes in their own order (big-endian, as Oracle's RAW(16) and
+    /// the RFC write it): 00112233-4455-6677-8899-AABBCCDDEEFF for the bytes 00 11 22 ... FF.
+    /// </summary>
+    public static Guid AsGuidNaturalOrder(this byte[] byteArray)
+    {
+        return new Guid(byteArray, bigEndian: true);
     }
 }

@@ -36,7 +36,7 @@ public static class EnumExtensions
     public static DateTime Truncate(this DateTime value, long ticks)
         => ticks <= 0 ? value : new DateTime(value.Ticks - value.Ticks % ticks, value.Kind);
 
-    public static void AddRange(this Dictionary<string, string> dictionary, IEnumerable<KeyValuePair<string, string>> items)
+    public static void AddRange<TKey, TValue>(this Dictionary<TKey, TValue> dictionary, IEnumerable<KeyValuePair<TKey, TValue>> items)
     {
         foreach (var (k, v) in items)
             dictionary[k] = v;

@@ -20,6 +20,9 @@ public static class IntExtensions {
    /// <returns>
    /// The number of digits the provided int32 TEntity has, including a possible minus sign.
    /// </returns>
+   public static string PluralizeUnit(this int item, string unit)
+      => Helper.PluralizeUnit(item, unit);
+
    public static int NoOfDigits(this int item) {
       // Zero is handled separately because Log10(0) is negative infinity, which would not convert
       // to a digit count.

@@ -567,7 +567,7 @@ public static partial class ObjectExtensions {
       // When TryParseBoolean rejects the cleaned text, Convert.ToBoolean runs on the original
       // item, not on the text. A numeric value is true when nonzero and false when zero, while a
       // string other than True or False throws FormatException. ToBoolean and ToNullableBoolean
-      // below skip the cleaning and call Convert.ToBoolean directly.
+      // below skip the cleaning: they try the trimmed text in the table, then Convert.ToBoolean.
       return Convert.ToBoolean(item);
    }
    /// <summary>
@@ -575,13 +575,15 @@ public static partial class ObjectExtensions {
    /// </summary>
    /// <param name="value">对象</param>
    public static bool ToBoolean(this object value)
-      => Convert.ToBoolean(value);
+      // Text goes through the yes/no table first, so "YES" and "NO" (information_schema's
+      // answers) convert; anything else keeps Convert.ToBoolean's rules.
+      => value is string text && text.Trim().TryParseBoolean(out var result) ? result : Convert.ToBoolean(value);
    /// <summary>
    /// 转为布尔型,值为null或DBNull时，返回null
    /// </summary>
    /// <param name="value">对象</param>
    public static bool? ToNullableBoolean(this object value)
-      => value == null || value is DBNull ? null : Convert.ToBoolean(value);
+      => value == null || value is DBNull ? null : value.ToBoolean();
    #endregion
 
    #region 转为字符串  ToNullableString(this object value)
@@ -828,6 +830,19 @@ public static partial class ObjectExtensions {
       => item is DateTimeOffset dto ? dto.ToSqlDateTimeTz(msPrecision) : item.ToSqlDateTime(msPrecision, 1, 9999);
    #endregion
 
+   #region 转为文本和字节  AsString / AsBytes
+   /// <summary>
+   /// The value as text (invariant culture); null for null and DBNull. See <see cref="Helper.AsString(object)"/>.
+   /// </summary>
+   public static string? AsString(this object? value) => Helper.AsString(value);
+
+   /// <summary>
+   /// The value as bytes (byte arrays as they are, a Guid's 16 bytes, UTF-8 text, a stream's
+   /// content); null for null and DBNull. See <see cref="Helper.AsBytes(object)"/>.
+   /// </summary>
+   public static byte[]? AsBytes(this object? value) => Helper.AsBytes(value);
+   #endregion
+
    #region 判断空值
    /// <summary>
    /// 判断对象是否为null或DBNull.Value
@@ -836,5 +851,11 @@ public static partial class ObjectExtensions {
    [MethodImpl(MethodImplOptions.AggressiveInlining)]
    public static bool IsDbNull([NotNullWhen(false)] this object? item)
       => item == null || item is DBNull ? true : false;
+
+   /// <summary>
+   /// True when a nullable value has no value or holds its type's default (0, the first enum member).
+   /// </summary>
+   public static bool IsNullOrDefault<T>(this T? item) where T : struct
+      => !item.HasValue || EqualityComparer<T>.Default.Equals(item.Value, default);
    #endregion
 }

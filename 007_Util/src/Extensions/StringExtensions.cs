@@ -500,6 +500,47 @@ public static class StringExtensions
         return $"[{name}]";
     }
 
+    /// <summary>
+    /// Formats the text with the arguments in the invariant culture, as string.Format does; null
+    /// stays null.
+    /// </summary>
+    [return: System.Diagnostics.CodeAnalysis.NotNullIfNotNull("format")]
+    public static string? FormatString(this string? format, params object?[] args)
+    {
+        return format == null ? null : string.Format(System.Globalization.CultureInfo.InvariantCulture, format, args);
+    }
+
+    /// <summary>
+    /// True when the whole text is a whole number (invariant culture, sign allowed, no spaces).
+    /// </summary>
+    public static bool IsInteger([System.Diagnostics.CodeAnalysis.NotNullWhen(true)] this string? item)
+    {
+        return long.TryParse(item, System.Globalization.NumberStyles.AllowLeadingSign, System.Globalization.CultureInfo.InvariantCulture, out _);
+    }
+
+    /// <summary>
+    /// True for one address of the form local@domain.tld (what MailAddress reads as exactly that
+    /// address, with a dot in the domain).
+    /// </summary>
+    public static bool IsValidEmail([System.Diagnostics.CodeAnalysis.NotNullWhen(true)] this string? item)
+    {
+        return item != null
+            && System.Net.Mail.MailAddress.TryCreate(item.Trim(), out var address)
+            && address.Address == item.Trim()
+            && address.Host.Contains('.');
+    }
+
+    /// <summary>
+    /// Spells the German umlauts and sharp s with plain letters, so "Größe" gives "Groesse".
+    /// </summary>
+    [return: System.Diagnostics.CodeAnalysis.NotNullIfNotNull("item")]
+    public static string? RemoveUmlauts(this string? item)
+    {
+        return item?.Replace("ä", "ae").Replace("ö", "oe").Replace("ü", "ue")
+            .Replace("Ä", "Ae").Replace("Ö", "Oe").Replace("Ü", "Ue")
+            .Replace("ß", "ss");
+    }
+
     public static string Repeat(this string item, int count)
     {
         // Concatenates count copies, so "ab" with 3 gives "ababab" and with 0 gives ""; a negative

@@ -20,7 +20,7 @@ public static class TaskHelper {
     /// 如果异步方法为空，则跳过执行
     /// </summary>
     /// <param name="task">异步方法</param>
-    public static async ValueTask HandleNull( Func<Task> task ) {
+    public static async ValueTask HandleNull( this Func<Task> task ) {
         // A null delegate completes at once without invoking anything.
         if( task != null )
             await task();
@@ -40,7 +40,7 @@ public static class TaskHelper {
     /// 如果异步方法为空，则跳过执行
     /// </summary>
     /// <param name="task">异步方法</param>
-    public static async ValueTask HandleNull(Task task) {
+    public static async ValueTask HandleNull(this Task task) {
         if( task != null )
             await task;
     }

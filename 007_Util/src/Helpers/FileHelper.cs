@@ -101,12 +101,20 @@ public static class FileHelper
         await File.WriteAllTextAsync(path, text, Encoding.UTF8).ConfigureAwait(false);
     }
 
-    /// <summary>Saves the text Brotli-compressed.</summary>
-    public static async Task CompressAndSaveAsync(string path, string text)
+    /// <summary>Saves the text Brotli-compressed; a failure to write comes back as a failed result.</summary>
+    public static async Task<ResultTuple> CompressAndSaveAsync(string path, string text)
     {
-        DirectoryTryCreate(Path.GetDirectoryName(Path.GetFullPath(path)));
-        var data = await CompressionHelper.BrotliCompressAsync(text).ConfigureAwait(false);
-        await File.WriteAllBytesAsync(path, data ?? []).ConfigureAwait(false);
+        try
+        {
+            DirectoryTryCreate(Path.GetDirectoryName(Path.GetFullPath(path)));
+            var data = await CompressionHelper.BrotliCompressAsync(text).ConfigureAwait(false);
+            await File.WriteAllBytesAsync(path, data ?? []).ConfigureAwait(false);
+            return ResultTuple.Success;
+        }
+        catch (Exception ex)
+        {
+            return ResultTuple.Failure(ex, nameof(CompressAndSaveAsync));
+        }
     }
 
     /// <summary>Reads a file saved by CompressAndSaveAsync; null when there is none.</summary>

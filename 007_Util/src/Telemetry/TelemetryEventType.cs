@@ -86,5 +86,11 @@ public enum TelemetryEventType
     RunFinish,
 
     [EnumMember(Value = "run-error")]
-    RunError
+    RunError,
+
+    /// <summary>
+    /// The figures of a finished run (its report dictionary), sent for analysis.
+    /// </summary>
+    [EnumMember(Value = "analytics")]
+    Analytics
 }

@@ -76,7 +76,7 @@ public static class TelemetryHelper
     /// <summary>
     /// 生成可发送的时间字符串
     /// </summary>
-    public static string SanitizeToString(DateTime? item)
+    public static string SanitizeToString(this DateTime? item)
         => SanitizeToStringNullable(item ?? DateTime.UtcNow)!;
 
     /// <summary>

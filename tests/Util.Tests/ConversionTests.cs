@@ -1,0 +1,51 @@
+using Util.Extensions;
+using Xunit;
+
+namespace Util.Tests;
+
+/// <summary>The value conversions that the adapters read database answers and write SQL literals with.</summary>
+public class ConversionTests
+{
+    [Theory]
+    [InlineData("YES", true)]   // information_schema (PostgreSQL, MariaDB) answers YES/NO
+    [InlineData("NO", false)]
+    [InlineData(" yes ", true)]
+    [InlineData("True", true)]
+    [InlineData(1, true)]
+    [InlineData(0L, false)]
+    public void ToBoolean_ReadsYesNoTextAndKeepsConvertRules(object value, bool expected)
+    {
+        Assert.Equal(expected, value.ToBoolean());
+        Assert.Equal(expected, value.ToNullableBoolean());
+    }
+
+    [Fact]
+    public void ToBoolean_RejectsOtherText()
+    {
+        Assert.Throws<FormatException>(() => ((object)"maybe").ToBoolean());
+    }
+
+    [Fact]
+    public void ToSql_FormatsDatesHandedInAsObjects()
+    {
+        object dt = new DateTime(2024, 1, 15, 10, 30, 45, 123);
+        Assert.Equal("2024-01-15 10:30:45.123", dt.ToSqlDateTime(3));
+        Assert.Equal("2024-01-15 10:30:45", dt.ToSqlDateTime(0));
+        Assert.Equal("2024-01-15", dt.ToSqlDate());
+        Assert.Equal("10:30:45.123", dt.ToSqlTime());
+        Assert.Equal("1753-01-01 00:00:00", ((object)new DateTime(1200, 5, 5)).ToSqlDateTime(3, 1753, 9999));
+
+        object dto = new DateTimeOffset(2024, 1, 15, 10, 30, 45, TimeSpan.FromHours(2));
+        Assert.Equal("2024-01-15 10:30:45 +02:00", dto.ToSqlDateTimeTz());
+        Assert.Equal("2024-01-15 10:30:45", dto.ToSqlDateTime());
+        Assert.Equal("2024-01-15 10:30:45", ((object)"2024-01-15 10:30:45").ToSqlDateTime());
+    }
+
+    [Fact]
+    public void AsGuidNaturalOrder_ReadsTheBytesInTheOrderTheTextShows()
+    {
+        var bytes = Convert.FromHexString("00112233445566778899AABBCCDDEEFF");
+        Assert.Equal(new Guid("00112233-4455-6677-8899-aabbccddeeff"), bytes.AsGuidNaturalOrder());
+        Assert.NotEqual(bytes.AsGuidNaturalOrder(), bytes.ToGuid());
+    }
+}
