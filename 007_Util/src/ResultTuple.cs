@@ -10,9 +10,10 @@ namespace Util;
 
 public record ResultTuple
 {
-    private static readonly ResultTuple success = new();
-    private static readonly ResultTuple canceled = new() { Ok = false, Cancelled = true };
-    private static readonly ResultTuple fail = new() { Ok = false };
+    // New instances each time: IsWarning is settable, so a shared instance would carry it over.
+    private static ResultTuple success => new();
+    private static ResultTuple canceled => new() { Ok = false, Cancelled = true };
+    private static ResultTuple fail => new() { Ok = false };
 
     /// <summary>A successful result.</summary>
     public ResultTuple() => Ok = true;
