@@ -222,65 +222,57 @@ public static class InsertScriptBuilder
     {
         return type switch
         {
-            ColumnType.Byte             => RandomSignedInteger(1),
-            ColumnType.Int16            => RandomSignedInteger(2),
-            ColumnType.Int24            => RandomSignedInteger(3),
-            ColumnType.Int32            => RandomSignedInteger(4),
-            ColumnType.Int64            => RandomSignedInteger(8),
-            ColumnType.UByte            => RandomUnsignedInteger(1),
-            ColumnType.UInt16           => RandomUnsignedInteger(2),
-            ColumnType.UInt24           => RandomUnsignedInteger(3),
-            ColumnType.UInt32           => RandomUnsignedInteger(4),
-            ColumnType.BigInt           => RandomUnsignedInteger(8),
-            ColumnType.Year             => 1900 + Helper.RandomGenerator.Next(100),
-            ColumnType.Real             => RandomDecimal(precision, scale),
-            ColumnType.Money            => RandomDecimal(precision, scale),
-            ColumnType.Decimal          => RandomDecimal(precision, scale),
-            ColumnType.Double           => RandomDecimal(precision, scale),
-            ColumnType.Float32          => RandomDecimal(precision, scale),
-            ColumnType.Float16          => RandomDecimal(precision, scale),
-            ColumnType.Float64          => RandomDecimal(precision, scale),
-            ColumnType.Time             => RandomRecentDateTime(),
-            ColumnType.Date             => RandomRecentDate(),
-            ColumnType.DateTime         => RandomRecentDate(),
-            ColumnType.DateTimeOffset   => RandomRecentDate(),
-            ColumnType.DateTime2        => RandomRecentDate(),
-            ColumnType.SmallDateTime    => RandomRecentDate(),
-            ColumnType.Char             => RandomString(precision),
-            ColumnType.String           => RandomString(precision),
-            ColumnType.NChar            => RandomString(precision),
-            ColumnType.LChar            => RandomString(precision),
-            ColumnType.Text             => RandomString(Math.Min(131072, @params.MaxLength)),
-            ColumnType.NText            => RandomString(Math.Min(131072, @params.MaxLength)),
-            ColumnType.Raw              => RandomString(Math.Min(32768, @params.MaxLength)),
-            ColumnType.Set              => RandomString(Math.Min(131072, @params.MaxLength)),
-            ColumnType.TinyString       => RandomString(Math.Min(65535, @params.MaxLength)),
-            ColumnType.UniqueIdentifier => RandomString(precision),
-            ColumnType.Enum             => RandomString(Math.Min(131072, @params.MaxLength)),
-            ColumnType.Bit              => RandomSignedInteger(1),
-            ColumnType.Boolean          => RandomSignedInteger(1) == 1L,
-            ColumnType.Binary           => RandomBinary(precision),
-            ColumnType.VarBinary        => RandomBinary(precision),
+            ColumnType.I1             => RandomSignedInteger(1),
+            ColumnType.I2            => RandomSignedInteger(2),
+            ColumnType.I3            => RandomSignedInteger(3),
+            ColumnType.I4            => RandomSignedInteger(4),
+            ColumnType.I8            => RandomSignedInteger(8),
+            ColumnType.UI1            => RandomUnsignedInteger(1),
+            ColumnType.UI2           => RandomUnsignedInteger(2),
+            ColumnType.UI3           => RandomUnsignedInteger(3),
+            ColumnType.UI4           => RandomUnsignedInteger(4),
+            ColumnType.UI8          => RandomUnsignedInteger(8),
+            ColumnType.YEAR             => 1900 + Helper.RandomGenerator.Next(100),
+            ColumnType.FLOAT_binprecision             => RandomDecimal(precision, scale),
+            ColumnType.MONEY_FRAC4            => RandomDecimal(precision, scale),
+            ColumnType.DECIMAL          => RandomDecimal(precision, scale),
+            ColumnType.DOUBLE           => RandomDecimal(precision, scale),
+            ColumnType.TIME             => RandomRecentDateTime(),
+            ColumnType.DATE             => RandomRecentDate(),
+            ColumnType.DATETIME         => RandomRecentDate(),
+            ColumnType.TIMESTAMP_WITH_TZ   => RandomRecentDate(),
+            ColumnType.DATETIME2_mssql        => RandomRecentDate(),
+            ColumnType.SMALLDATETIME_mssql    => RandomRecentDate(),
+            ColumnType.CHAR             => RandomString(precision),
+            ColumnType.VARCHAR           => RandomString(precision),
+            ColumnType.NCHAR            => RandomString(precision),
+            ColumnType.TEXT             => RandomString(Math.Min(131072, @params.MaxLength)),
+            ColumnType.NTEXT            => RandomString(Math.Min(131072, @params.MaxLength)),
+            ColumnType.RAW_ora              => RandomString(Math.Min(32768, @params.MaxLength)),
+            ColumnType.SET_mysql              => RandomString(Math.Min(131072, @params.MaxLength)),
+            ColumnType.TINYTEXT_mysql       => RandomString(Math.Min(65535, @params.MaxLength)),
+            ColumnType.ENUM             => RandomString(Math.Min(131072, @params.MaxLength)),
+            ColumnType.BIT              => RandomSignedInteger(1),
+            ColumnType.BOOLEAN          => RandomSignedInteger(1) == 1L,
+            ColumnType.BINARY           => RandomBinary(precision),
+            ColumnType.VARBINARY        => RandomBinary(precision),
             ColumnType.BLOB             => RandomBinary(Math.Min(131072, @params.MaxLength)),
-            ColumnType.LongBlob         => RandomBinary(Math.Min(131072, @params.MaxLength)),
-            ColumnType.TinyBinary       => RandomBinary(Math.Min(128, @params.MaxLength)),
-            ColumnType.NBlob            => RandomString(Math.Min(65536, @params.MaxLength)),
-            ColumnType.LongVarBinary    => RandomBinary(Math.Min(131072, @params.MaxLength)),
-            ColumnType.Guid             => Guid.NewGuid(),
-            ColumnType.MediumBlob       => RandomBinary(Math.Min(32768, @params.MaxLength)),
-            ColumnType.HierarchyId      => default(SqlHierarchyId),
-            ColumnType.Json             => RandomPersonLine(),
-            ColumnType.DbSpecificType   => RandomString(Math.Min(131072, @params.MaxLength)),
+            ColumnType.LONGBLOB_mysql         => RandomBinary(Math.Min(131072, @params.MaxLength)),
+            ColumnType.VARBINARYMAX_mssql    => RandomBinary(Math.Min(131072, @params.MaxLength)),
+            ColumnType.GUID             => Guid.NewGuid(),
+            ColumnType.MEDIUMBLOB_mysql       => RandomBinary(Math.Min(32768, @params.MaxLength)),
+            ColumnType.HIERARCHYID      => default(SqlHierarchyId),
+            ColumnType.JSON             => RandomPersonLine(),
+            ColumnType.UserDefinedType   => RandomString(Math.Min(131072, @params.MaxLength)),
             ColumnType.Unknown          => RandomBinary(Math.Min(Math.Min(precision, @params.MaxLength), 2000)),
-            ColumnType.CUnknown         => RandomBinary(Math.Min(131072, @params.MaxLength)),
-            ColumnType.SysName          => RandomString(precision),
-            ColumnType.Xml              => RandomLongText(),
-            ColumnType.JsonB            => RandomLongText(),
-            ColumnType.CiText           => RandomString(precision),
-            ColumnType.Variant          => throw new NotImplementedException(
+            ColumnType.NVARCHAR          => RandomString(precision),
+            ColumnType.XML              => RandomLongText(),
+            ColumnType.JSONB            => RandomLongText(),
+            ColumnType.CITEXT           => RandomString(precision),
+            ColumnType.SQLVARIANT          => throw new NotImplementedException(
                                                $"{ResourceStrings.GetString(-1948780999)}{ResourceStrings.GetString(-1948795189)}{type}{ResourceStrings.GetString(-1948806353)}"),
-            ColumnType.Geometry         => SqlGeometry(),
-            ColumnType.Geography        => SqlGeographyPoint(),
+            ColumnType.GEOMETRY         => SqlGeometry(),
+            ColumnType.GEOGRAPHY        => SqlGeographyPoint(),
             _                           => throw new NotImplementedException(
                                                $"{ResourceStrings.GetString(-1948780999)}{ResourceStrings.GetString(-1948795189)}{type}{ResourceStrings.GetString(-1948806353)}{ResourceStrings.GetString(-1948781010)}")
         };
@@ -348,7 +340,7 @@ public static class InsertScriptBuilder
                 return new DateTime(1970, 1, 1).ToSqlDate() ?? string.Empty;
             }
 
-            if (type == ColumnType.Boolean)
+            if (type == ColumnType.BOOLEAN)
             {
                 return "null";
             }
@@ -379,16 +371,16 @@ public static class InsertScriptBuilder
         {
             switch (columnType.Type)
             {
-                case ColumnType.UByte:
-                case ColumnType.Byte:
-                case ColumnType.Int16:
-                case ColumnType.UInt16:
-                case ColumnType.Int24:
-                case ColumnType.UInt24:
-                case ColumnType.Int32:
-                case ColumnType.UInt32:
-                case ColumnType.Int64:
-                case ColumnType.Year:
+                case ColumnType.UI1:
+                case ColumnType.I1:
+                case ColumnType.I2:
+                case ColumnType.UI2:
+                case ColumnType.I3:
+                case ColumnType.UI3:
+                case ColumnType.I4:
+                case ColumnType.UI4:
+                case ColumnType.I8:
+                case ColumnType.YEAR:
                 {
                     // A TimeSpan in an integer column is written as whole seconds, truncated; 90.7
                     // seconds gives "90".
@@ -407,7 +399,7 @@ public static class InsertScriptBuilder
 
                 // BigInt is converted as unsigned, so values above Int64.MaxValue produced by
                 // RandomUnsignedInteger(8) print correctly.
-                case ColumnType.BigInt:
+                case ColumnType.UI8:
                 {
                     if (!testEmpty)
                     {
@@ -417,12 +409,9 @@ public static class InsertScriptBuilder
                     return "NULL";
                 }
 
-                case ColumnType.Real:
-                case ColumnType.Decimal:
-                case ColumnType.Double:
-                case ColumnType.Float16:
-                case ColumnType.Float32:
-                case ColumnType.Float64:
+                case ColumnType.FLOAT_binprecision:
+                case ColumnType.DECIMAL:
+                case ColumnType.DOUBLE:
                     {
                         if (!testEmpty)
                         {
@@ -435,39 +424,36 @@ public static class InsertScriptBuilder
                         return "NULL";
                     }
 
-                case ColumnType.DateTime:
-                case ColumnType.DateTime2:
-                case ColumnType.DateTimeOffset:
-                case ColumnType.Timestamp:
-                case ColumnType.SmallDateTime:
+                case ColumnType.DATETIME:
+                case ColumnType.DATETIME2_mssql:
+                case ColumnType.TIMESTAMP_WITH_TZ:
+                case ColumnType.TIMESTAMP:
+                case ColumnType.SMALLDATETIME_mssql:
                     {
                         return obj.ToSqlDateTime(columnType.Precision, 1, 9999);
                     }
 
-                case ColumnType.Date:
+                case ColumnType.DATE:
                     return obj.ToSqlDate();
 
-                case ColumnType.Time:
+                case ColumnType.TIME:
                     return obj.ToSqlTime(7);
 
-                case ColumnType.Char:
-                case ColumnType.LChar:
-                case ColumnType.Raw:
-                case ColumnType.Set:
-                case ColumnType.Enum:
-                case ColumnType.Text:
-                case ColumnType.NText:
-                case ColumnType.NChar:
-                case ColumnType.String:
-                case ColumnType.TinyString:
-                case ColumnType.UniqueIdentifier:
-                case ColumnType.HierarchyId:
-                case ColumnType.Geometry:
-                case ColumnType.Geography:
-                case ColumnType.Json:
-                case ColumnType.CUnknown:
-                case ColumnType.Class:
-                case ColumnType.DbSpecificType:
+                case ColumnType.CHAR:
+                case ColumnType.RAW_ora:
+                case ColumnType.SET_mysql:
+                case ColumnType.ENUM:
+                case ColumnType.TEXT:
+                case ColumnType.NTEXT:
+                case ColumnType.NCHAR:
+                case ColumnType.VARCHAR:
+                case ColumnType.TINYTEXT_mysql:
+                case ColumnType.HIERARCHYID:
+                case ColumnType.GEOMETRY:
+                case ColumnType.GEOGRAPHY:
+                case ColumnType.JSON:
+                case ColumnType.AssemblyType:
+                case ColumnType.UserDefinedType:
                     {
                         // A byte array in a text column is written as \x followed by lowercase hex
                         // pairs, then escaped by the engine; bytes {1, 255} become \x01ff before
@@ -487,7 +473,7 @@ public static class InsertScriptBuilder
                     }
                 // Bit accepts a string parsed by Convert.ToBoolean, or any number; every non-zero
                 // number, including the negative ones from RandomSignedInteger(1), becomes "1".
-                case ColumnType.Bit:
+                case ColumnType.BIT:
                 {
                     if (obj is string val)
                     {
@@ -501,21 +487,19 @@ public static class InsertScriptBuilder
                 }
                 // The true and false literals are looked up from the resource table rather than
                 // written inline.
-                case ColumnType.Boolean:
+                case ColumnType.BOOLEAN:
                 {
                     return Convert.ToBoolean(obj)
                                ? ResourceStrings.GetString(-1948803350)
                                : ResourceStrings.GetString(-1948780707);
                 }
-                case ColumnType.Binary:
-                case ColumnType.VarBinary:
+                case ColumnType.BINARY:
+                case ColumnType.VARBINARY:
                 case ColumnType.BLOB:
-                case ColumnType.NBlob:
-                case ColumnType.TinyBinary:
-                case ColumnType.LongVarBinary:
-                case ColumnType.MediumBlob:
-                case ColumnType.LongBlob:
-                case ColumnType.Variant:
+                case ColumnType.VARBINARYMAX_mssql:
+                case ColumnType.MEDIUMBLOB_mysql:
+                case ColumnType.LONGBLOB_mysql:
+                case ColumnType.SQLVARIANT:
                 case ColumnType.Unknown:
                     {
                         // Helper.AsBytes supplies the bytes, which are hex-encoded; Postgres gets
@@ -528,7 +512,7 @@ public static class InsertScriptBuilder
 
                         return hexEncoded;
                     }
-                case ColumnType.Guid:
+                case ColumnType.GUID:
                         return $"{Util.Helper.ToGuid(obj)}";
 
                 default:

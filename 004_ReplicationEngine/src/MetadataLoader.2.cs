@@ -135,7 +135,7 @@ public sealed partial class MetadataLoader
                     List<Meta.Model.TableColumn> computedColumns = table.GetComputedColumns().ToList();
                     // A computed column with no type or type None makes the whole table be
                     // skipped.
-                    if (computedColumns.Any((Meta.Model.TableColumn a) => a?.DataType?.ColumnType == null || a.DataType.ColumnType.GetValueOrDefault() == ColumnType.None))
+                    if (computedColumns.Any((Meta.Model.TableColumn a) => a?.DataType?.ColumnType == null || a.DataType.ColumnType.GetValueOrDefault() == ColumnType.Unknown))
                     {
                         this.Loader.LogFailure(table.GetRunId(), $"Table '{table.GetSourceName()}' has unknown column types, skipping table.", null);
                         continue;

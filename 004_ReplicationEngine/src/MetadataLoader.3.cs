@@ -48,7 +48,7 @@ public sealed partial class MetadataLoader {
 								   ? table.GetIndexes().Where(DelegateCache.Instance.IsNotPrimaryUniqueIndex).Select(index => (table, index))
 								   : table.GetIndexes().Select(index => (table, index));
 
-			if (GetEngineType() == EngineType.MsSql) {
+			if (GetEngineType() == EngineType.SQLServer) {
 				tableIndices = tableIndices.Where(DelegateCache.Instance.IsSupportedIndexItem);
 			}
 			else if (GetEngineType() == EngineType.Synapse) {
@@ -118,7 +118,7 @@ public sealed partial class MetadataLoader {
 
 			// Non-primary SQL Server indexes go to the dispatcher with the statement from the
 			// last, empty-column pass and never reach the queue below.
-			if (GetEngineType() == EngineType.MsSql && !locInd.Type.IsPrimary()) {
+			if (GetEngineType() == EngineType.SQLServer && !locInd.Type.IsPrimary()) {
 				var descriptor = new TableDescriptor();
 				descriptor.SetTableName(locTab.GetSourceName());
 				descriptor.Alias = createSql;
@@ -224,7 +224,7 @@ public sealed partial class MetadataLoader {
 
 					if (t.UsesFileStreaming()) {
 						var dataType = c.TargetColumn2?.DataType;
-						if (dataType != null && ((ColumnDataTypeDef)dataType).ColumnType != ColumnType.NoType) {
+						if (dataType != null && ((ColumnDataTypeDef)dataType).ColumnType != ColumnType.Unknown) {
 							c.SourceColumn2.DataTypeEventual = c.SourceColumn2.DataType;
 						}
 					}

@@ -455,7 +455,7 @@ public sealed partial class MetadataLoader
                 return;
             }
 
-            if (Database.Engine.Type == EngineType.FileDelimited)
+            if (Database.Engine.Type == EngineType.CSV)
             {
                 // Each file matching the table's source name becomes its own load, and the file
                 // count overwrites Slices; zero files queue nothing.

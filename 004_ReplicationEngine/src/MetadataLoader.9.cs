@@ -321,7 +321,7 @@ public sealed partial class MetadataLoader
             // Nonclustered columnstore indexes are skipped on SQLAzureFabric when the server's
             // major version is below 10.
             bool nonClusteredColumnstoreOverClusteredIndex = sourceIndex.SubType == Meta.Model.IndexSubType.NonClusteredColumnStore
-                        && parent.GetEngine().Type == Meta.EngineType.SQLAzureFabric
+                        && parent.GetEngine().Type == Meta.EngineType.SqlAzure
                         && database.ParentServer.MajorVersion < 10;
             if (nonClusteredColumnstoreOverClusteredIndex)
             {

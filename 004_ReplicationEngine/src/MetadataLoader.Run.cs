@@ -59,7 +59,7 @@ public sealed partial class MetadataLoader
         // engine is Db2.
         if (!engineType.IsOracleEngine() || GetDatabase().ParentServer.MajorVersion >= 12)
         {
-            if (!engineType.IsPostgresEngine() || engineType == EngineType.PostgreSql)
+            if (!engineType.IsPostgresEngine() || engineType == EngineType.Postgres)
             {
                 return engineType.IsDb2Engine();
             }
@@ -168,7 +168,7 @@ public sealed partial class MetadataLoader
         var writerInfo = new DirectTableWriterInfo();
         switch (GetEngine().Type)
         {
-            case EngineType.Csv:
+            case EngineType.CSV:
             case EngineType.Json:
             case EngineType.Xml:
             case EngineType.Yaml:

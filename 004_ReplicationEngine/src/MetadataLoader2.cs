@@ -248,7 +248,7 @@ public static class MetadataLoader2
 
             // For MongoDb every known table is sent, one snapshot each. Only the requested table
             // had its columns, indexes and constraints fetched above.
-            if (database.Engine.Type == EngineType.MongoDb)
+            if (database.Engine.Type == EngineType.MongoDB)
             {
                 foreach (var current in database.Tables)
                 {

@@ -1,8 +1,9 @@
 /*
  * Added (issue 9): keys that the console's source and target overrides (-s, -t "key=value;...") are
- * read by. Program builds a new project from the database given under db.
+ * read by. Program builds a new project from the database given under db, the key that
+ * ProjectOverrideSettings.BasicallyValid also asks both sides for.
  */
 public static class Names
 {
-    public const string db = "db";
+    public static readonly string db = ResourceStrings.GetString(-1948804364);
 }

@@ -71,7 +71,7 @@ public sealed class PartitionedWhereBuilder(IDatabase database, ReplicationTable
                 if (tableColumn is null)
                 {
                     tableColumn = MetaAdapter.Creator.NewColumn(db.Engine, column);
-                    tableColumn.DataType = new ColumnDataType(db.Engine.Type, new SimpleDataType(ColumnType.StringAnsi));
+                    tableColumn.DataType = new ColumnDataType(db.Engine.Type, new SimpleDataType(ColumnType.VARCHAR));
                 }
                 ColumnType firstColumnType = tableColumn.DataType.ColumnType;
 

@@ -116,11 +116,11 @@ public sealed class Program
         // readable in the log.
         Print("fullconvert.exe " + string.Join(' ', args.Select(p => $"\"{p}\"")));
 
-        ResultTuple isValidArgument = _arguments.IsValidArguments(args);
+        ResultTuple isValidArgument = _arguments.ParseCommandLine(args);
 
         // The trace log is created after parsing, so the strategy from the arguments applies, and
         // before the failure message, so that message is logged too.
-        Helper.TraceLogCreate(_arguments.GetTraceLogStrategy(), false);
+        Helper.TraceLogCreate(_arguments.Log(), false);
         Print($"Current directory: {Directory.GetCurrentDirectory()}");
 
         if (isValidArgument.Failed)
@@ -209,7 +209,7 @@ public sealed class Program
     {
         // Whether this path exists selects a cold start (build the project from overrides) or a
         // warm start (open the file).
-        string path = _arguments.GetProjectPath();
+        string path = _arguments.ProjPath() ?? _arguments.Noop();
 
         try
         {
@@ -274,7 +274,7 @@ public sealed class Program
 
     private static void CreateNewProject()
     {
-        ReplicationProjectType projectType = _arguments.GetProjectType();
+        ReplicationProjectType projectType = _arguments.InitialSetup();
         // The new project gets default settings for the requested project type before the
         // databases are attached.
         ReplicationProject3 prj = new ReplicationProject3();
@@ -287,7 +287,7 @@ public sealed class Program
         IDatabase targetConn = Creator.NewDatabase(CreateConnInfo(true));
         _project.AddSourceAndTarget(sourceConn, targetConn);
         // Links the overrides back to the newly built project.
-        _arguments.SetProject(_project);
+        _arguments.Apply(_project);
     }
 
     private static void OverrideTablesCallback()
@@ -479,7 +479,7 @@ public sealed class Program
         // Captured once, so every overridden log path is resolved with the same timestamp and
         // saving strategy.
         DateTime now = DateTime.Now;
-        LogSavingStrategy strategy = _arguments.GetLoggerSavingStrategy();
+        LogSavingStrategy strategy = _arguments.LogSaving();
 
         // Each override is applied only when its file argument was given; the other settings keep
         // the project's values.
@@ -528,8 +528,8 @@ public sealed class Program
 
         // Picks the target or the source keys, so the same code builds both ends.
         IEnumerable<string> input = target
-                                        ? _arguments.GetTargetKeys()
-                                        : _arguments.GetSourceKeys();
+                                        ? _arguments.TargetOverrides()
+                                        : _arguments.SourceOverrides();
 
         // The XML takes the shape <conninfo><key>value</key>…</conninfo>, with one child per
         // overridden key, and ConnInfo.ReadOldXml reads that shape.

@@ -39,9 +39,9 @@ public sealed class ProjectOverrideSettings : IProjectOverride
     private string destProvider;
 
     /// <summary>
-    /// Stays Never unless the log-saving switch supplies a value.
+    /// Stays NoLogging unless the log-saving switch supplies a value.
     /// </summary>
-    private LogSavingStrategy logSaving = LogSavingStrategy.Never;
+    private LogSavingStrategy logSaving = LogSavingStrategy.NoLogging;
     private string projPath2;
     private string destPath2;
     private string sourcePath2;
@@ -158,6 +158,32 @@ public sealed class ProjectOverrideSettings : IProjectOverride
                     case var _ when option == ResourceStrings.GetString(-1948810198):
                         if (++i == args.Length) return NoParam(command);
                         SourcePath2(args[i]);
+                        break;
+                    // Added (issue 10): the values Program reads that no switch above carries. These
+                    // switch names are this build's own; the ones above stay hidden in ResourceStrings.
+                    case "--activate":
+                        if (++i == args.Length) return NoParam(command);
+                        activationCode = args[i];
+                        break;
+                    case "--action":
+                        if (++i == args.Length) return NoParam(command);
+                        action = args[i];
+                        break;
+                    case "--loadschema":
+                        loadSchema = true;
+                        break;
+                    case "--tables":
+                        if (++i == args.Length) return NoParam(command);
+                        tables = args[i].Split(';', StringSplitOptions.RemoveEmptyEntries | StringSplitOptions.TrimEntries);
+                        break;
+                    case "--errorlog":
+                    case "--changedlog":
+                    case "--sqlvaliditylog":
+                    case "--rollbacklog":
+                    case "--syncinfolog":
+                    case "--warnlog":
+                        if (++i == args.Length) return NoParam(command);
+                        logFiles[option] = args[i];
                         break;
                     default:
                         // The first unrecognised argument is remembered through Noop, and any
@@ -480,6 +506,24 @@ public sealed class ProjectOverrideSettings : IProjectOverride
         }
         return result;
     }
+
+    // Added (issue 10): what the switches above marked "Added" store, read by Program.
+    private string activationCode;
+    private string action;
+    private bool loadSchema;
+    private string[] tables = Array.Empty<string>();
+    private readonly Dictionary<string, string> logFiles = new Dictionary<string, string>();
+
+    public string GetActivationCode() => activationCode;
+    public string GetAction() => action;
+    public bool GetLoadSchema() => loadSchema;
+    public string[] GetTables() => tables;
+    public string GetErrorLoggerFile() => logFiles.GetValueOrDefault("--errorlog");
+    public string GetChangedLoggerFile() => logFiles.GetValueOrDefault("--changedlog");
+    public string GetSqlValidityLoggerFile() => logFiles.GetValueOrDefault("--sqlvaliditylog");
+    public string GetRollbackStatementsFile() => logFiles.GetValueOrDefault("--rollbacklog");
+    public string GetSynchronizationInfoLoggerFile() => logFiles.GetValueOrDefault("--syncinfolog");
+    public string GetWarnLoggerFile() => logFiles.GetValueOrDefault("--warnlog");
 
     /// <summary>
     /// Backing field for Noop, which the default case of ParseCommandLine sets.

@@ -30,7 +30,7 @@ using Util.Telemetry;
 using Util.Telemetry.Events;
 using Helper = Util.Helper;
 
-public partial class ReplicationProject : SpectralCoreProject, IToReport
+public partial class ReplicationProject : ProjectFile, IToReport
 {
     /// <summary>
     /// Used for the model JSON written by SaveModelAsync and SaveProjectFileAsync and read by
@@ -81,7 +81,7 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
     /// Defaults to a Full project. The project type lives inside these settings, so replacing them
     /// through SetOptions also changes GetProjectType.
     /// </summary>
-    private ReplicationSettings _options = new (ReplicationProjectType.Full);
+    private ReplicationSettings _options = new (ReplicationProjectType.Conversion);
 
     /// <summary>
     /// Tables keyed by their exact left (source) qualified name. TablesByLowerName holds the same
@@ -510,7 +510,7 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
         {
             // Tables built here always use the Full project type and the names exactly as given,
             // with no alias.
-            var t = new ReplicationTable(ReplicationProjectType.Full, qName);
+            var t = new ReplicationTable(ReplicationProjectType.Conversion, qName);
             t.SetIsSelected(storeTargetNames);
             var newTable = t;
             AddTable(newTable, nameComparisonMode);
@@ -560,12 +560,12 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
 
     protected byte[] SerializeProjectBytes(string app, string version)
     {
-        return SpectralCoreProject.ToBytes(JsonSerializer.SerializeToUtf8Bytes(GetProjectData(app, version), JsonHelper.OptionsDefault), DataVersion.V1);
+        return ProjectFile.ToBytes(JsonSerializer.SerializeToUtf8Bytes(GetProjectData(app, version), JsonHelper.OptionsDefault), DataVersion.V1);
     }
 
     protected byte[] EncryptProject(string app, string version, byte[] key)
     {
-        return Util.Crypto.Crypto.Encryptor.Encrypt(SerializeProjectBytes(app, version), key);
+        return Util.Crypto.Encryptor.Encrypt(SerializeProjectBytes(app, version), key);
     }
 
     protected async Task LoadProjectAsync(ReplicationProject2 dto)
@@ -579,7 +579,7 @@ public partial class ReplicationProject : SpectralCoreProject, IToReport
         }
 
         // Core settings
-        GetOptions().SetProjectType(dto.Type == ReplicationProjectType.Unknown ? ReplicationProjectType.Full : dto.Type);
+        GetOptions().SetProjectType(dto.Type == ReplicationProjectType.Unknown ? ReplicationProjectType.Conversion : dto.Type);
         
         SetDescription(dto.Description);
 

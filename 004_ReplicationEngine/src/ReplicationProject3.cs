@@ -2,7 +2,7 @@
  * Opens a migration project from disk by trying formats in turn. ReadProjectContent checks a
  * four-byte signature for the two encrypted legacy formats; on a match it decrypts with Blowfish,
  * unzips, parses the XML and hands it to the legacy readers. Otherwise the text is read through
- * DravaTecProject and handled as XML when it starts with '<', or as JSON. Every XML reader walks
+ * ProjectFile.FromFile and handled as XML when it starts with '<', or as JSON. Every XML reader walks
  * the root's children in document order, so elements that set versions, types and connections must
  * come before the elements that depend on them. Most connection errors are swallowed so a project
  * can load partially, while version and format mismatches return null or throw. SaveProjectFile
@@ -157,9 +157,9 @@ public sealed class ReplicationProject3 : ReplicationProject
             project.SetFilePath(filePath);
             project.SetProjectId(0);
             project.SetProjectUuid(Guid.Empty);
-            // The file is read a second time here, as text, through DravaTecProject with the
+            // The file is read a second time here, as text, through ProjectFile.FromFile with the
             // project password.
-            var content = await DravaTecProject.FromFile(filePath, ProjectPassword);
+            var content = await ProjectFile.FromFile(filePath, ProjectPassword);
             // Empty or whitespace-only content is rejected with an exception, which the outer
             // catch logs and rethrows.
             if (content.IsNullOrWhiteSpace())
@@ -798,7 +798,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         {
             info = info with
             {
-                Type = EngineType.Csv,
+                Type = EngineType.CSV,
                 Database = GetChildText(node, ResourceStrings.GetString(-1948803979)),
                 FirstRowColumns = GetChildText(node, ResourceStrings.GetString(-1948803990)) == ResourceStrings.GetString(-1948804068)
             };
@@ -807,7 +807,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         {
             info = info with
             {
-                Type = EngineType.Dbf,
+                Type = EngineType.DBF,
                 Database = GetChildText(node, ResourceStrings.GetString(-1948803979))
             };
         }
@@ -843,7 +843,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         {
             info = info with
             {
-                Type = EngineType.InterBase,
+                Type = EngineType.Interbase,
                 Server = GetChildText(node, ResourceStrings.GetString(-1948804076)),
                 Database = GetChildText(node, ResourceStrings.GetString(-1948804087)),
                 Username = GetChildText(node, ResourceStrings.GetString(-1948804040)),
@@ -857,7 +857,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         {
             info = info with
             {
-                Type = EngineType.MySql,
+                Type = EngineType.MySQL,
                 Server = GetChildText(node, ResourceStrings.GetString(-1948804076)),
                 Database = GetChildText(node, ResourceStrings.GetString(-1948804087)),
                 Username = GetChildText(node, ResourceStrings.GetString(-1948804040)),
@@ -869,7 +869,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         {
             info = info with
             {
-                Type = EngineType.Odbc,
+                Type = EngineType.ODBC,
                 OdbcDsn = GetChildText(node, ResourceStrings.GetString(-1948803642)),
                 Username = GetChildText(node, ResourceStrings.GetString(-1948803592)),
                 Password = GetChildText(node, ResourceStrings.GetString(-1948803608))
@@ -905,7 +905,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         {
             info = info with
             {
-                Type = EngineType.Postgre,
+                Type = EngineType.Postgres,
                 Server = GetChildText(node, ResourceStrings.GetString(-1948804076)),
                 Database = GetChildText(node, ResourceStrings.GetString(-1948804087)),
                 Username = GetChildText(node, ResourceStrings.GetString(-1948804040)),
@@ -937,7 +937,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         {
             info = info with
             {
-                Type = EngineType.SqlCe,
+                Type = EngineType.SQLCE,
                 Database = GetChildText(node, ResourceStrings.GetString(-1948804087)),
                 Password = GetChildText(node, ResourceStrings.GetString(-1948803965))
             };
@@ -945,7 +945,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         else if (connectionType == ResourceStrings.GetString(-1948803896))
         {
             var copy = info with { };
-            copy.Type = EngineType.SqlServer;
+            copy.Type = EngineType.SQLServer;
             copy.Server = GetChildText(node, ResourceStrings.GetString(-1948804076));
             copy.Database = GetChildText(node, ResourceStrings.GetString(-1948804087));
             copy.Username = GetChildText(node, ResourceStrings.GetString(-1948804040));
@@ -962,7 +962,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         {
             info = info with
             {
-                Type = EngineType.Sqlite,
+                Type = EngineType.SQLite,
                 Database = GetChildText(node, ResourceStrings.GetString(-1948803956))
             };
         }

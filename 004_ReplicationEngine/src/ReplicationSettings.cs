@@ -69,7 +69,7 @@ public class ReplicationSettings
 	/// The project type given here is the starting value of the options; FullConversion when
 	/// omitted.
 	/// </summary>
-	public ReplicationSettings(ReplicationProjectType type = ReplicationProjectType.FullConversion)
+	public ReplicationSettings(ReplicationProjectType type = ReplicationProjectType.Conversion)
 	{
 		_optionHandler = new ReplicationOptions(type);
 	}
@@ -102,14 +102,14 @@ public class ReplicationSettings
 				SetCasingMode(CasingMode.UpperCaseStrict);
 			}
 
-			if (targetType == EngineType.SQLServerAzureDW)
+			if (targetType == EngineType.Synapse)
 			{
 				SetTableIndexing(TableIndexing.ClusteredColumnstoreIndex);
 			}
 
 			// For these two engines the option behind SetSlicedIngest is turned off; other engines
 			// that pass IsFabricEngine get only the casing change above.
-			if (targetType is EngineType.FabricLakehouse or EngineType.FabricDataWarehouse)
+			if (targetType is EngineType.FabricLakehouse or EngineType.FabricWarehouse)
 			{
 				SetSlicedIngest(false);
 			}
@@ -199,7 +199,7 @@ public class ReplicationSettings
 
 		// Enabled when at least one attached database supports partitions or runs on Redshift; an
 		// empty array leaves it disabled.
-		Options.GetRetryOnFailure().Enabled = _allDatabases.Any(database => database.SupportsPartitions || database.Engine.Type == EngineType.Redshift);
+		Options.GetRetryOnFailure().Enabled = _allDatabases.Any(database => database.SupportsPartitions || database.Engine.Type == EngineType.RedShift);
 
 		Options.GetTriggers().Enabled = _target.SupportsPartitions && allowRecreating;
 
@@ -288,7 +288,7 @@ public class ReplicationSettings
 	{
 		// FabricLakehouse full conversions always recreate tables and copy everything;
 		// UpdateEngineDependentOptions disables both options for that engine.
-		if (_target.Engine.Type == EngineType.FabricLakehouse && GetProjectType() == ReplicationProjectType.FullConversion)
+		if (_target.Engine.Type == EngineType.FabricLakehouse && GetProjectType() == ReplicationProjectType.Conversion)
 		{
 			SetTableCreation(TableCreation.Recreate);
 
@@ -377,7 +377,7 @@ public class ReplicationSettings
 				// Full conversion recreates tables and sets the option behind SetCreateTables. It
 				// also sets both values behind SetIndexesEnabled and SetForeignKeysEnabled to
 				// whether the option behind GetForeignKeys is enabled.
-				case ReplicationProjectType.FullConversion:
+				case ReplicationProjectType.Conversion:
 
 					SetTableCreation(TableCreation.Recreate);
 

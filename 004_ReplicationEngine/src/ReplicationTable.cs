@@ -305,7 +305,7 @@ public sealed partial class ReplicationTable {
       // Only DB2, Teradata and Synapse have a partition analyzer. Any parser exception is logged
       // and becomes null, so callers see unknown partitioning instead of a failure.
       return engineType switch {
-        EngineType.Db2 => Parser.Db2.Analyzer.Partitions.AnalyzePartitions(ddl),
+        EngineType.DB2Luw => Parser.Db2.Analyzer.Partitions.AnalyzePartitions(ddl),
         EngineType.Teradata => Parser.Teradata.Analyzer.Partitions.AnalyzePartitions(ddl),
         EngineType.Synapse => Parser.TSQL.Synapse.Analyzer.Partitions.AnalyzePartitions(ddl),
         _ => null
@@ -729,10 +729,9 @@ public sealed partial class ReplicationTable {
       return type;
 
     return type switch {
-      ColumnType.Char => ColumnType.NChar,
-      ColumnType.VarChar => ColumnType.NVarChar,
-      ColumnType.Text => ColumnType.NText,
-      ColumnType.Clob => ColumnType.NClob,
+      ColumnType.CHAR => ColumnType.NCHAR,
+      ColumnType.VARCHAR => ColumnType.NVARCHAR,
+      ColumnType.TEXT => ColumnType.NTEXT,
       _ => type
     };
   }
@@ -762,44 +761,44 @@ public sealed partial class ReplicationTable {
     ColumnDataType sourceType = column.SourceColumn2.DataType;
     ColumnDataType targetType = column.TargetColumn2.DataType;
     switch (engine.Type) {
-      case EngineType.PostgreSql:
+      case EngineType.Postgres:
         // Int and BigInt stay; anything else becomes Int.
-        if (targetType.ColumnType is ColumnType.Int or ColumnType.BigInt)
+        if (targetType.ColumnType is ColumnType.I4 or ColumnType.I8)
           return;
-        targetType.ColumnType = ColumnType.Int;
+        targetType.ColumnType = ColumnType.I4;
         column.SetTypeName(targetType.TypeName);
         return;
-      case EngineType.MySql:
-      case EngineType.MariaDb:
+      case EngineType.MySQL:
+      case EngineType.MariaDB:
         // MySQL and MariaDB also accept the unsigned integer types.
-        if (targetType.ColumnType is ColumnType.Int or ColumnType.BigInt or ColumnType.UnsignedInt or ColumnType.UnsignedBigInt)
+        if (targetType.ColumnType is ColumnType.I4 or ColumnType.I8 or ColumnType.UI4 or ColumnType.UI8)
           return;
-        targetType.ColumnType = ColumnType.Int;
+        targetType.ColumnType = ColumnType.I4;
         column.SetTypeName(targetType.TypeName);
         return;
       case EngineType.Firebird:
       case EngineType.Informix:
-      case EngineType.Sqlite:
-        if (targetType.ColumnType is ColumnType.Int or ColumnType.BigInt)
+      case EngineType.SQLite:
+        if (targetType.ColumnType is ColumnType.I4 or ColumnType.I8)
           return;
         // A scale-0 decimal source becomes BigInt above precision 12 and Int otherwise, while
         // other types keep their mapped type but still refresh the name. Example: DECIMAL(15,0)
         // becomes BigInt, and DECIMAL(10,0) becomes Int.
-        if (sourceType.ColumnType == ColumnType.Decimal && sourceType.Scale == 0)
-          targetType.ColumnType = sourceType.Precision > 12 ? ColumnType.BigInt : ColumnType.Int;
+        if (sourceType.ColumnType == ColumnType.DECIMAL && sourceType.Scale == 0)
+          targetType.ColumnType = sourceType.Precision > 12 ? ColumnType.I8 : ColumnType.I4;
         column.SetTypeName(targetType.TypeName);
         return;
-      case EngineType.SqlServer:
+      case EngineType.SQLServer:
       case EngineType.Synapse:
-        if (targetType.ColumnType is ColumnType.Int or ColumnType.BigInt)
+        if (targetType.ColumnType is ColumnType.I4 or ColumnType.I8)
           return;
-        targetType.ColumnType = ColumnType.Int;
+        targetType.ColumnType = ColumnType.I4;
         column.SetTypeName(targetType.TypeName);
         return;
       case EngineType.Deltalake:
         // Delta Lake always uses BigInt for identity columns.
-        if (targetType.ColumnType != ColumnType.BigInt) {
-          targetType.ColumnType = ColumnType.BigInt;
+        if (targetType.ColumnType != ColumnType.I8) {
+          targetType.ColumnType = ColumnType.I8;
           column.SetTypeName(targetType.TypeName);
         }
         return;
@@ -960,7 +959,7 @@ public sealed partial class ReplicationTable {
     // lacks the mapped schema. The second is a name without a schema on a target that supports
     // schemas or is Fabric, with a default schema set.
     if (mapped.HasParent() && target.Engine.Type.IsOracleEngine() && !target.SchemaExists(mapped.Parent) ||
-      !mapped.HasParent() && (target.Engine.SupportsSchemas || target.Engine.Type == EngineType.Fabric) && target.DefaultSchema.HasContent())
+      !mapped.HasParent() && (target.Engine.SupportsSchemas || target.Engine.Type == EngineType.FabricWarehouse) && target.DefaultSchema.HasContent())
       mapped = mapped with { Parent = target.DefaultSchema };
 
     mapped = target.Sanitized(mapped, -1);
@@ -1353,7 +1352,7 @@ public sealed partial class ReplicationTable {
     }
     else if (GetTableCreation() == TableCreation.Recreate && engineType.IsMySqlEngine()) {
       // Make sure it can be created on MySQL
-      IEngine engine = EngineTypeExtensions.CreateEngine(EngineType.MariaDb);
+      IEngine engine = EngineTypeExtensions.CreateEngine(EngineType.MariaDB);
       TableColumn parser = Creator.NewColumn(engine, ResourceStrings.GetString(-1948802776));
       error = MySqlEngine.ValidateRowSize(selected.Select(column => new SimpleDataType(parser.ParseTypeName(column.GetTypeName())) { Precision = column.GetPrecision(), Scale = column.GetScale() }).ToArray());
     }
@@ -1865,13 +1864,13 @@ public sealed partial class ReplicationTable {
             // columns sanitized for the target engine instead of being type-mapped.
             if (storesExternally && dataType.ColumnType.IsBinaryOrBlob()) {
               // Store a reference to the externally stored content
-              dataType.ColumnType = ColumnType.NVarChar;
+              dataType.ColumnType = ColumnType.NVARCHAR;
               dataType.Precision = 256;
               dataType = state.Target.Engine.SanitizedDataType(dataType, DatabaseAttributes.New(state.Target, state.Source.Engine.Type, finalType));
             }
             else {
               // resolve the system type of a user data type
-              if (dataType.ColumnType == ColumnType.Object && !GetUseUserDataTypes()) {
+              if (dataType.ColumnType == ColumnType.UserDefinedType && !GetUseUserDataTypes()) {
                 UserDataType userType = state.Source.UserDataTypes.FirstOrDefault(type => type.Name == dataType.UserTypeName);
                 if (userType != null) {
                   dataType.ColumnType = userType.SystemType;
@@ -1892,7 +1891,7 @@ public sealed partial class ReplicationTable {
               }
 
               // Special support for handling arrays
-              if (dataType.ColumnType == ColumnType.Array) {
+              if (dataType.ColumnType == ColumnType.ARRAY) {
                 // Array element types start from the source element type and go through the same
                 // mapping and Unicode step. Only the resulting type name is stored.
                 ColumnDataType elementType = sourceColumn.DataType.ArrayElementType.Clone();
@@ -1941,7 +1940,7 @@ public sealed partial class ReplicationTable {
               // Workaround for MySQL sometimes requiring a length specification
               if (column.TargetColumn2.Default is not { Type: DefaultValueType.DefaultEngineValue } && state.Target.Engine.Type.IsMySqlEngine() &&
                 state.Target.VersionAtLeast(ResourceStrings.GetString(-1948779272)) && column.DefaultValue.HasContent() &&
-                dataType.ColumnType == ColumnType.Uuid && column.GetPrecision() > 0)
+                dataType.ColumnType == ColumnType.GUID && column.GetPrecision() > 0)
                 column.DefaultValue += $"{ResourceStrings.GetString(-1948807403)}{column.GetPrecision()}{ResourceStrings.GetString(-1948807411)}";
             }
 
@@ -2046,7 +2045,7 @@ public sealed partial class ReplicationTable {
 
           column.TargetColumn2.ParseTypeName(column.GetTypeName());
 
-          if (column.TargetColumn2.DataType.ColumnType == ColumnType.Array) {
+          if (column.TargetColumn2.DataType.ColumnType == ColumnType.ARRAY) {
             // Set up array element base type
             ColumnDataTypeDef elementType = new ColumnDataType(state.Target.Engine.Type).FindDefinition(column.ElementType);
             column.ElementType = elementType?.Name;

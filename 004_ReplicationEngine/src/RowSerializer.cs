@@ -217,49 +217,46 @@ public sealed partial class RowSerializer : IDisposable
     {
         switch (kind)
         {
-            case ColumnType.Byte:
+            case ColumnType.UI1:
                 w.Write(Convert.ToByte(value));
                 return;
-            case ColumnType.SByte:
+            case ColumnType.I1:
                 w.Write(Convert.ToSByte(value));
                 return;
-            case ColumnType.Int16:
-            case ColumnType.Year:
+            case ColumnType.I2:
+            case ColumnType.YEAR:
                 w.Write(Convert.ToInt16(value));
                 return;
-            case ColumnType.UInt16:
+            case ColumnType.UI2:
                 w.Write(Convert.ToUInt16(value));
                 return;
-            case ColumnType.Int32:
-            case ColumnType.Integer:
-            case ColumnType.Medium:
+            case ColumnType.I4:
+            case ColumnType.I3:
                 w.Write(Convert.ToInt32(value));
                 return;
-            case ColumnType.UInt32:
+            case ColumnType.UI4:
                 w.Write(Convert.ToUInt32(value));
                 return;
-            case ColumnType.Int64:
+            case ColumnType.I8:
                 w.Write(Convert.ToInt64(value));
                 return;
-            case ColumnType.UInt64:
+            case ColumnType.UI8:
                 w.Write(Convert.ToUInt64(value));
                 return;
-            case ColumnType.Float:
-            case ColumnType.Single:
-            case ColumnType.Double:
+            case ColumnType.FLOAT:
+            case ColumnType.FLOAT_binprecision:
+            case ColumnType.DOUBLE:
                 w.Write(Convert.ToDouble(value));
                 return;
-            case ColumnType.Decimal:
-            case ColumnType.SmallDecimal:
-            case ColumnType.LargeDecimal:
-            case ColumnType.Currency:
+            case ColumnType.DECIMAL:
+            case ColumnType.MONEY_FRAC4:
                 w.Write(Convert.ToDecimal(value));
                 return;
-            case ColumnType.DateTime:
-            case ColumnType.DateTime2:
-            case ColumnType.LargeTmST:
-            case ColumnType.SmTiStamp:
-            case ColumnType.Date:
+            case ColumnType.DATETIME:
+            case ColumnType.DATETIME2_mssql:
+            case ColumnType.TIMESTAMP:
+            case ColumnType.SMALLDATETIME_mssql:
+            case ColumnType.DATE:
                 {
                     // A DateTimeOffset is reduced to its UTC instant, and a TimeSpan becomes an
                     // offset from DateTime.MinValue, so time-of-day values fit this 8-byte slot.
@@ -277,7 +274,7 @@ public sealed partial class RowSerializer : IDisposable
                     w.Write(ticks);
                     return;
                 }
-            case ColumnType.DateTimeOffset:
+            case ColumnType.TIMESTAMP_WITH_TZ:
                 {
                     // Strict split contract:
                     // [Local Wall-Clock DateTime ToBinary (Int64)][Offset.Ticks (Int64)]
@@ -312,9 +309,9 @@ public sealed partial class RowSerializer : IDisposable
                         return;
                     }
                 }
-            case ColumnType.TimeSpan:
-            case ColumnType.Time:
-            case ColumnType.Interval:
+            case ColumnType.TIMESPAN:
+            case ColumnType.TIME:
+            case ColumnType.INTERVAL:
                 {
                     // A long is taken as raw ticks, and so is any other number, so 90 means 90
                     // ticks and not 90 seconds. A DateTime gives its full tick count, and anything
@@ -330,8 +327,8 @@ public sealed partial class RowSerializer : IDisposable
                     w.Write(ticks);
                     return;
                 }
-            case ColumnType.Boolean:
-            case ColumnType.Bit:
+            case ColumnType.BOOLEAN:
+            case ColumnType.BIT:
                 {
                     // Non-bool values count as true when they are non-zero, so 2 is stored as
                     // true. BinaryWriter writes a bool as the byte 1 or 0.
@@ -339,17 +336,17 @@ public sealed partial class RowSerializer : IDisposable
                     w.Write(b);
                     return;
                 }
-            case ColumnType.Binary:
-            case ColumnType.VarBinary:
-            case ColumnType.LargeBinary:
-            case ColumnType.Image:
-            case ColumnType.Blob:
-            case ColumnType.TinyBlob:
-            case ColumnType.MediumBlob:
-            case ColumnType.LongBlob:
-            case ColumnType.RowVersion:
-            case ColumnType.Geometry:
-            case ColumnType.Geography:
+            case ColumnType.BINARY:
+            case ColumnType.VARBINARY:
+            case ColumnType.VARBINARYMAX_mssql:
+            case ColumnType.IMAGE_mssql:
+            case ColumnType.BLOB:
+            case ColumnType.TINYBLOB_mysql:
+            case ColumnType.MEDIUMBLOB_mysql:
+            case ColumnType.LONGBLOB_mysql:
+            case ColumnType.TIMESTAMP_BIN:
+            case ColumnType.GEOMETRY:
+            case ColumnType.GEOGRAPHY:
                 {
                     // A Guid becomes its 16 bytes. If Helper.AsBytes yields null, an empty array
                     // is written, with a length of 0.
@@ -364,7 +361,7 @@ public sealed partial class RowSerializer : IDisposable
                     w.Write(data);
                     return;
                 }
-            case ColumnType.UniqueIdentifier:
+            case ColumnType.GUID:
                 {
                     // Written like binary data, with a length prefix before the Guid's 16 bytes.
                     byte[] data = Helper.ToGuid(value).ToByteArray();
@@ -372,7 +369,7 @@ public sealed partial class RowSerializer : IDisposable
                     w.Write(data);
                     return;
                 }
-            case ColumnType.SetO:
+            case ColumnType.SET_mysql:
                 {
                     // Set values are stored as a count followed by the member strings.
                     var items = new List<string>();
@@ -398,10 +395,10 @@ public sealed partial class RowSerializer : IDisposable
                     }
                     return;
                 }
-            case ColumnType.Xml:
+            case ColumnType.XML:
                 w.Write(Convert.ToString(value) ?? string.Empty);
                 return;
-            case ColumnType.HierarchyId:
+            case ColumnType.HIERARCHYID:
                 {
                     // Stored as its text form, which DeserializeValue turns back into a value with
                     // SqlHierarchyId.Parse.
@@ -433,41 +430,38 @@ public sealed partial class RowSerializer : IDisposable
         {
             switch (valueType)
             {
-                case ColumnType.Byte:
+                case ColumnType.UI1:
                     return r.ReadByte();
-                case ColumnType.SByte:
+                case ColumnType.I1:
                     return r.ReadSByte();
-                case ColumnType.Int16:
-                case ColumnType.Year:
+                case ColumnType.I2:
+                case ColumnType.YEAR:
                     return r.ReadInt16();
-                case ColumnType.UInt16:
+                case ColumnType.UI2:
                     return r.ReadUInt16();
-                case ColumnType.Int32:
-                case ColumnType.Integer:
-                case ColumnType.Medium:
+                case ColumnType.I4:
+                case ColumnType.I3:
                     return r.ReadInt32();
-                case ColumnType.UInt32:
+                case ColumnType.UI4:
                     return r.ReadUInt32();
-                case ColumnType.Int64:
+                case ColumnType.I8:
                     return r.ReadInt64();
-                case ColumnType.UInt64:
+                case ColumnType.UI8:
                     return r.ReadUInt64();
-                case ColumnType.Float:
-                case ColumnType.Single:
-                case ColumnType.Double:
+                case ColumnType.FLOAT:
+                case ColumnType.FLOAT_binprecision:
+                case ColumnType.DOUBLE:
                     return r.ReadDouble();
-                case ColumnType.Decimal:
-                case ColumnType.SmallDecimal:
-                case ColumnType.LargeDecimal:
-                case ColumnType.Currency:
+                case ColumnType.DECIMAL:
+                case ColumnType.MONEY_FRAC4:
                     return r.ReadDecimal();
-                case ColumnType.DateTime:
-                case ColumnType.DateTime2:
-                case ColumnType.LargeTmST:
-                case ColumnType.SmTiStamp:
-                case ColumnType.Date:
+                case ColumnType.DATETIME:
+                case ColumnType.DATETIME2_mssql:
+                case ColumnType.TIMESTAMP:
+                case ColumnType.SMALLDATETIME_mssql:
+                case ColumnType.DATE:
                     return DateTime.FromBinary(r.ReadInt64());
-                case ColumnType.DateTimeOffset:
+                case ColumnType.TIMESTAMP_WITH_TZ:
                     {
                         // Strict split contract:
                         // Local wall-clock first, then the offset ticks.
@@ -478,32 +472,32 @@ public sealed partial class RowSerializer : IDisposable
                         // offset would make this constructor throw.
                         return new DateTimeOffset(unspecified, offset);
                     }
-                case ColumnType.TimeSpan:
-                case ColumnType.Time:
-                case ColumnType.Interval:
+                case ColumnType.TIMESPAN:
+                case ColumnType.TIME:
+                case ColumnType.INTERVAL:
                     return TimeSpan.FromTicks(r.ReadInt64());
-                case ColumnType.Boolean:
-                case ColumnType.Bit:
+                case ColumnType.BOOLEAN:
+                case ColumnType.BIT:
                     // Only the byte 1 reads as true, which matches how BinaryWriter writes a bool.
                     return r.ReadByte() == 1;
-                case ColumnType.Binary:
-                case ColumnType.VarBinary:
-                case ColumnType.LargeBinary:
-                case ColumnType.Image:
-                case ColumnType.Blob:
-                case ColumnType.TinyBlob:
-                case ColumnType.MediumBlob:
-                case ColumnType.LongBlob:
-                case ColumnType.RowVersion:
-                case ColumnType.Geometry:
-                case ColumnType.Geography:
+                case ColumnType.BINARY:
+                case ColumnType.VARBINARY:
+                case ColumnType.VARBINARYMAX_mssql:
+                case ColumnType.IMAGE_mssql:
+                case ColumnType.BLOB:
+                case ColumnType.TINYBLOB_mysql:
+                case ColumnType.MEDIUMBLOB_mysql:
+                case ColumnType.LONGBLOB_mysql:
+                case ColumnType.TIMESTAMP_BIN:
+                case ColumnType.GEOMETRY:
+                case ColumnType.GEOGRAPHY:
                     {
                         // Binary columns come back as byte[] even when a Guid was written, because
                         // the Guid's bytes are not turned back into a Guid.
                         var len = r.ReadInt32();
                         return r.ReadBytes(len);
                     }
-                case ColumnType.SetO:
+                case ColumnType.SET_mysql:
                     {
                         // Sets come back as string[], whatever collection type was written.
                         var items = new string[r.ReadInt32()];
@@ -514,14 +508,14 @@ public sealed partial class RowSerializer : IDisposable
 
                         return items;
                     }
-                case ColumnType.UniqueIdentifier:
+                case ColumnType.GUID:
                     {
                         // The Guid constructor needs exactly 16 bytes; any other length throws and
                         // ends up in the catch below.
                         var len = r.ReadInt32();
                         return new Guid(r.ReadBytes(len));
                     }
-                case ColumnType.HierarchyId:
+                case ColumnType.HIERARCHYID:
                     return Microsoft.SqlServer.Types.SqlHierarchyId.Parse(r.ReadString());
                 default:
                     return r.ReadString();

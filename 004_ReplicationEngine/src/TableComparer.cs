@@ -50,7 +50,7 @@ internal static class TableComparer
             var ExtName = SourceDataBase.Engine.Type switch
             {
                 EngineType.Snowflake => Meta.Engines.SnowflakeEngine.GetExternalTableName(SourceTable.GetSourceName()),
-                EngineType.Synapse or EngineType.Empty =>
+                EngineType.Synapse or EngineType.Unknown =>
                     Meta.Engines.SynapseEngine.ExternalTable_GetName(SourceTable.GetSourceName())
             };
 

@@ -707,10 +707,10 @@ public class Loader : global::System.IAsyncDisposable
     {
         switch (this.targetEngineType)
         {
-            case EngineType.Maria:
+            case EngineType.MariaDB:
                 this.recordsPerChunk = 100;
                 break;
-            case EngineType.MsAccess:
+            case EngineType.Access:
                 this.maxBlockSize = 32 * 1024;
                 // Access allows 30 rows per statement only in a 64-bit process, and otherwise one
                 // row.

@@ -18,7 +18,11 @@ public partial class LicenseInfo
     {
     }
 
-    internal static readonly string LicensingServer = ResourceStrings.GetString(-1948828948);
+    /// <summary>
+    /// The licence server's address. A setting, so that a run or a test can point it at this
+    /// machine (127.0.0.1).
+    /// </summary>
+    internal static string LicensingServer { get; set; } = ResourceStrings.GetString(-1948828948);
 
     internal string App { get; private set; }
     internal string AppPretty { get; private set; }
