@@ -18,7 +18,7 @@ internal sealed class BoundaryQuery
         string cmdText = $"{StringResources.GetString(-1029182447)}{quotedSourceKeyColumn}{StringResources.GetString(-1029182461)}{sourceTable}{whereClause}{source.Engine.StatementDelimiter}";    
         DateTime? start = null;
 
-        using (IDataReader reader = await source.GetReaderAsync(cmdText, options.GetMaxRetries())) 
+        using (IDataReader reader = await source.GetReaderAsync(cmdText, options.MaxRetries)) 
 		{	
 			if (reader.Read()) 
 				start = reader[0].ToNullableDateTime();

@@ -18,9 +18,9 @@ public static class CounterIncrement
 
         var query = StringResources.GetString(-1029182447) + columnName + StringResources.GetString(-1029182461) + tableName;
 
-        var current = options.GetSkipValidation()
+        var current = options.SkipValidation
             ? null
-            : await context.pem.ExecuteScalarAsync(query, options.GetMaxRetries());
+            : await context.pem.ExecuteScalarAsync(query, options.MaxRetries);
 
         // Convert.ToDecimal(null) is 0, so a null read yields 1 on either branch; a stored 41
         // yields 42.
@@ -30,9 +30,9 @@ public static class CounterIncrement
 
         context.hiy(sql, 0, 0);
 
-        var result = options.GetSkipValidation()
+        var result = options.SkipValidation
             ? ResultTuple.Success
-            : await context.pem.ExecuteSqlSafeAsync(sql, options.GetMaxRetries());
+            : await context.pem.ExecuteSqlSafeAsync(sql, options.MaxRetries);
 
         if (result.Failed)
         {

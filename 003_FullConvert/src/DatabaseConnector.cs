@@ -23,7 +23,7 @@ internal static class DatabaseConnector
   {
     // With both flags set, this returns success at once: nothing is connected, validated or
     // queued.
-    if (options != null && options.GetVerbose() && options.GetSkipValidation())
+    if (options != null && options.Verbose && options.SkipValidation)
       return (ResultTuple) Result.Successful;
     Result result = await DatabaseConnector.ConnectDatabasesAsync(databases, targetDatabase, options);
     if (result.IsSuccess)
@@ -36,7 +36,7 @@ internal static class DatabaseConnector
     IDatabase targetDatabase,
     ExecutionOptions options)
   {
-    if (!options.GetVerbose())
+    if (!options.Verbose)
     {
       // Sources are tried in array order, and the first failure returns, so later sources are
       // neither connected nor validated.
@@ -48,8 +48,8 @@ internal static class DatabaseConnector
         await DatabaseConnector.ValidateStorageAsync(database);
       }
     }
-    // This runs after all source checks, including when GetVerbose skipped them.
-    if (!options.GetSkipValidation())
+    // This runs after all source checks, including when Verbose skipped them.
+    if (!options.SkipValidation)
     {
       Result connectResult = (Result) await targetDatabase.TryConnectAsync();
       if (!(bool) connectResult)

@@ -13,10 +13,10 @@ public sealed record DatabaseProfile
         Timestamp = Helper.DbDateTime(DateTime.Now, true);
     }
 
-    public SourceDescriptor? Source { get; init; }
+    public ModelDescriptor? Source { get; init; }
     public ModelDescriptor? Target { get; init; }
-    public AgentDescriptor? Agent { get; init; }
-    public SessionDescriptor? Session { get; init; }
+    public ModelDescriptor? Agent { get; init; }
+    public ModelDescriptor? Session { get; init; }
 
     public string? Host { get; init; }
     public string? Database { get; init; }

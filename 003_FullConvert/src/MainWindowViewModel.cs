@@ -34,7 +34,7 @@ public static class SqlExecution
             // statement then has no filter. A filter such as "id > 5" follows the resource prefix.
             var whereClause = request.pel.HasContent() ? StringResources.GetString(-1029296765) + request.pel : null;
             var query = StringResources.GetString(-1029182952) + queryString + StringResources.GetString(-1029182592) + whereClause;
-            await database.ExecuteSqlAsync(query, options.GetMaxRetries());
+            await database.ExecuteSqlAsync(query, options.MaxRetries);
         }
         return ResultTuple.Success;
     }
@@ -139,9 +139,9 @@ public static class DatabaseConnector2
         var connectTasks = new List<Task<ResultTuple>>();
         // Falls back to 0 when context.pen is null. The same value is set on every source and on
         // the target.
-        int commandTimeout = context.pen?.Context.GetMaxRetries() ?? 0;
-        context.hji(!options.GetVerbose());
-        context.hjk(!options.GetSkipValidation());
+        int commandTimeout = context.pen?.Context.MaxRetries ?? 0;
+        context.hji(!options.Verbose);
+        context.hjk(!options.SkipValidation);
         var sources = new List<IDatabase>();
         // pft needs at least as many entries as pfu, because alias i is read for source i.
         for (int i = 0; i < connectionTargets.pfu.Length; i++)
@@ -149,20 +149,20 @@ public static class DatabaseConnector2
             IDatabase source = Creator.NewDatabase(WithFreeSshPort(connectionTargets.pfu[i]));
             source.Name = source.Name with { DatabaseAlias = connectionTargets.pft[i] };
             source.ParentServer.Connection.CommandTimeoutSeconds = commandTimeout;
-            source.DryRun = options.GetVerbose();
+            source.DryRun = options.Verbose;
             StartLogging(source, false, context);
             sources.Add(source);
             // In verbose mode the source is a dry run and no connection attempt is started for it.
-            if (!options.GetVerbose())
+            if (!options.Verbose)
             {
                 connectTasks.Add(source.ConnectAsync());
             }
         }
         IDatabase target = Creator.NewDatabase(WithFreeSshPort(connectionTargets.pfv));
         target.ParentServer.Connection.CommandTimeoutSeconds = commandTimeout;
-        target.DryRun = options.GetSkipValidation();
+        target.DryRun = options.SkipValidation;
         StartLogging(target, true, context);
-        if (!options.GetSkipValidation())
+        if (!options.SkipValidation)
         {
             connectTasks.Add(target.ConnectAsync());
         }
@@ -175,7 +175,7 @@ public static class DatabaseConnector2
         target.ShouldFixConnection = target.Connected;
         context.him(sources, target);
         var message = new StringBuilder();
-        if (!options.GetVerbose())
+        if (!options.Verbose)
         {
             // Joins the aliases of the sources that did not connect; two failures give both
             // aliases with the separator between them. No failures give an empty string, and no
@@ -188,7 +188,7 @@ public static class DatabaseConnector2
         }
         // Reported only when a target connection was attempted, so a skipped validation never adds
         // this line.
-        if (!options.GetSkipValidation() && !target.Connected)
+        if (!options.SkipValidation && !target.Connected)
         {
             message.AppendLine(StringResources.GetString(-1029181156));
         }

@@ -24,7 +24,7 @@ using MetaAdapter.Base.Model;
 using ReplicationEngine.WorkItems;
 using Util.Extensions;
 
-public static class EntryPoint
+public static class ImportScheduler
 {
     /// <summary>
     /// Held for the whole of ScheduleImport, so that the Contains check and the Add on a bag act as
@@ -85,7 +85,7 @@ public static class EntryPoint
                 }
                 // True when any database in dbs is SQL Server and has a non-empty charset that
                 // differs from the resource string. An empty dbs array gives false.
-                var utf16 = dbs.Any((IDatabase a) => a.Engine.Type == EngineType.SqlServer && a.Info.Charset.HasContent() && a.Info.Charset != StringResources.GetString(-1029289500));
+                var utf16 = dbs.Any((IDatabase a) => a.Engine.Type == EngineType.SQLServer && a.Info.Charset.HasContent() && a.Info.Charset != StringResources.GetString(-1029289500));
                 var add = table.GetActiveColumns().Any((CustomizedColumn a) => a.TargetIncrementing);
                 TableColumn[] array = table.GetTargetTableColumns();
                 // HasUnloadedTargetColumns is true when the selected and target column counts

@@ -12,9 +12,9 @@ public static class RecordCounter
 {
     public static async Task<ResultTuple> RunRecordCountsAsync(TableReplicationConfig[] tables, ExecutionOptions options, ExportContext context)
     {
-        // When GetVerbose is true, returns success at once without queueing anything or touching
+        // When Verbose is true, returns success at once without queueing anything or touching
         // any table's RecordsRun.
-        if (options.GetVerbose())
+        if (options.Verbose)
         {
             return ResultTuple.Success;
         }

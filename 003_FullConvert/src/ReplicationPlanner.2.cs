@@ -100,7 +100,7 @@ public sealed partial class ReplicationPlanner
 
             // Filtered indexes are refused only when the engine is SQL Server and the database's
             // parent server reports a major version below 10.
-            if (index.SubType == IndexSubType.Filtered && Owner.GetEngine().Type == EngineType.SqlServer && Database.ParentServer.MajorVersion < 10)
+            if (index.SubType == IndexSubType.Filtered && Owner.GetEngine().Type == EngineType.SQLServer && Database.ParentServer.MajorVersion < 10)
             {
                 Owner.ReportMessage(table.GetRetryCount(),
                     $"{StringResources.GetString(-1029292412)}{StringResources.GetString(-1029293988)}{index.Name}{StringResources.GetString(-1029292306)}{table.Name}{StringResources.GetString(-1029293956)}{Database.ParentServer.Version}{StringResources.GetString(-1029293939)}");

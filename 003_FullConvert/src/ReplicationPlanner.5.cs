@@ -211,12 +211,12 @@ public sealed partial class ReplicationPlanner
 
 			await WaitForIdleAsync();
 			// Each wave is awaited to idle, and SQL Server adds another 100 ms.
-			if (GetEngine().Type != EngineType.SqlServer) continue;
+			if (GetEngine().Type != EngineType.SQLServer) continue;
 			await Task.Delay(100);
 		}
 
 		// SQL Server alone gets a final 5 second pause, unless cancelled.
-		if (GetEngine().Type != EngineType.SqlServer) return ResultTuple.Success;
+		if (GetEngine().Type != EngineType.SQLServer) return ResultTuple.Success;
 		if (GetCancellationToken().IsCancellationRequested) return ResultTuple.Success;
 		await Task.Delay(5000)
 							.ConfigureAwait(false);

@@ -343,7 +343,7 @@ public sealed partial class ReplicationPlanner
     {
         // Skipped for file streaming unless the engine is Sqlite, and always skipped for BigQuery
         // and Snowflake.
-        var skip = GetPrimaryDatabase().UsesFileStreaming && GetEngine().Type != EngineType.Sqlite;
+        var skip = GetPrimaryDatabase().UsesFileStreaming && GetEngine().Type != EngineType.SQLite;
 
         if (!skip)
         {

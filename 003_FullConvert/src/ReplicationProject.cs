@@ -527,7 +527,7 @@ public sealed class ReplicationProject : ReplicationProject3
 		{
 			info = info with
 			{
-				Type = EngineType.Csv,
+				Type = EngineType.CSV,
 				Database = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261697)),
 				FirstRowColumns = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261710)) == StringResources.GetString(-1029261724),
 			};
@@ -536,7 +536,7 @@ public sealed class ReplicationProject : ReplicationProject3
 		{
 			info = info with
 			{
-				Type = EngineType.Dbase,
+				Type = EngineType.DBF,
 				Database = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261697)),
 			};
 		}
@@ -586,7 +586,7 @@ public sealed class ReplicationProject : ReplicationProject3
 		{
 			info = info with
 			{
-				Type = EngineType.MySql,
+				Type = EngineType.MySQL,
 				Server = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261668)),
 				Database = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261677)),
 				Username = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261696)),
@@ -598,7 +598,7 @@ public sealed class ReplicationProject : ReplicationProject3
 		{
 			info = info with
 			{
-				Type = EngineType.Odbc,
+				Type = EngineType.ODBC,
 				OdbcDsn = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261618)),
 				Username = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261632)),
 				Password = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261584)),
@@ -634,7 +634,7 @@ public sealed class ReplicationProject : ReplicationProject3
 		{
 			info = info with
 			{
-				Type = EngineType.PostgreSql,
+				Type = EngineType.Postgres,
 				Server = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261668)),
 				Database = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261677)),
 				Username = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261696)),
@@ -647,7 +647,7 @@ public sealed class ReplicationProject : ReplicationProject3
 			string authentication;
 			info = info with
 			{
-				Type = connType == StringResources.GetString(-1029261437) ? EngineType.SqlServer : EngineType.Sybase,
+				Type = connType == StringResources.GetString(-1029261437) ? EngineType.SQLServer : EngineType.Sybase,
 				Server = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261668)),
 				Database = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261677)),
 				Username = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261696)),
@@ -664,7 +664,7 @@ public sealed class ReplicationProject : ReplicationProject3
 		{
 			info = info with
 			{
-				Type = EngineType.SqlServerCompact,
+				Type = EngineType.SQLCE,
 				Database = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261677)),
 				Password = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261819)),
 			};
@@ -673,7 +673,7 @@ public sealed class ReplicationProject : ReplicationProject3
 		{
 			info = info with
 			{
-				Type = EngineType.Sqlite,
+				Type = EngineType.SQLite,
 				Database = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261804)),
 			};
 		}

@@ -1440,7 +1440,7 @@ public sealed class ReplicationRunner
 
                     break;
 
-                case ReplicationProjectType.Sync:
+                case ReplicationProjectType.Replication:
                     tableEntry.Add(StringResources.GetString(-1029292721), source.GetComparisonKey());
                     TableStats sourceStats = source.GetSourceStats();
                     tableEntry.Add(StringResources.GetString(-1029291118), sourceStats.TimeTotalSec);

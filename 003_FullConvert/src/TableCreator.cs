@@ -13,13 +13,13 @@ public static class TableCreator {
         string sourceTableName = itemThread.pem.Expanded(meteTable.hha());
         string sourceTableNameN = StringResources.GetString(-1029182566) + sourceTableName;
         // A skipped validation counts as success, so the second statement never runs in that case.
-        var result = rule.GetSkipValidation()
+        var result = rule.SkipValidation
             ? Util.ResultTuple.Success
-            : await itemThread.pem.ExecuteSqlSafeAsync(sourceTableNameN, rule.GetMaxRetries());
+            : await itemThread.pem.ExecuteSqlSafeAsync(sourceTableNameN, rule.MaxRetries);
 
         if (result.Failed) {
             sourceTableNameN = StringResources.GetString(-1029296800) + sourceTableName + StringResources.GetString(-1029182592);
-            result = await itemThread.pem.ExecuteSqlSafeAsync(sourceTableNameN, rule.GetMaxRetries());
+            result = await itemThread.pem.ExecuteSqlSafeAsync(sourceTableNameN, rule.MaxRetries);
         }
 
         itemThread.hiy(sourceTableNameN, 0, 0);

@@ -42,14 +42,14 @@ internal static class AppState
 
     private static readonly FrozenSet<EngineType> supportedEngines = new HashSet<EngineType>()
     {
-        EngineType.DB2iSeriesJTOpen,
-        EngineType.DB2iSeriesCToolkit
+        EngineType.DB2iSeries,
+        EngineType.DB2iSeries
     }.ToFrozenSet();
 
     private static readonly FrozenSet<EngineType> restrictedEngines = new HashSet<EngineType>()
     {
-        EngineType.DB2zOSJTOpen,
-        EngineType.DB2zOSCToolkit
+        EngineType.DB2zOS,
+        EngineType.DB2zOS
     }.ToFrozenSet();
 
     internal static void AddPropertyChanged(PropertyChangedEventHandler h)
@@ -236,13 +236,13 @@ public sealed class ValueRecord : RecordBase, IEquatable<ValueRecord>
     {
     }
 
-    protected override Type EqualityContract => typeof(ValueRecord);
+    protected override Type RecordType => typeof(ValueRecord);
 
     public override string ToString()
     {
         var vb = new global::System.Text.StringBuilder(nameof(ValueRecord));
         vb.Append($" {{");
-        if (PrintMembers(vb))
+        if (AppendFields(vb))
         {
             vb.Append(' ');
         }
@@ -250,8 +250,8 @@ public sealed class ValueRecord : RecordBase, IEquatable<ValueRecord>
         return vb.ToString();
     }
 
-    protected override bool PrintMembers(global::System.Text.StringBuilder builder)
-        => base.PrintMembers(builder);
+    protected override bool AppendFields(global::System.Text.StringBuilder builder)
+        => base.AppendFields(builder);
 
     public static bool operator !=(ValueRecord left, ValueRecord right) => !(left == right);
 

@@ -26,6 +26,8 @@ public partial class App
         // numbers and dates in bindings with the user's culture instead of en-US.
         FrameworkPropertyMetadata propertyMetadata = new(XmlLanguage.GetLanguage(System.Globalization.CultureInfo.CurrentCulture.IetfLanguageTag));
         FrameworkElement.LanguageProperty.OverrideMetadata(typeof(FrameworkElement), propertyMetadata);
+        // The Caliburn.Micro bootstrapper hooks this application's Startup and shows the shell.
+        _ = new global::App.Controls.App();
     }
 
     private static void OnCurrentDomainUnhandledException(object sender, UnhandledExceptionEventArgs unhandledExceptionEventArgs)

@@ -11,7 +11,6 @@ using System.IO;
 using System.Reactive.Linq;
 using System.Windows;
 using ReactiveUI;
-using DravaTec.DesktopUI;
 using Util;
 using Util.DesktopLicensing;
 using Util.Extensions;

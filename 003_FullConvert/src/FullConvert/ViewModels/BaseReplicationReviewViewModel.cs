@@ -19,8 +19,8 @@ using System.Windows.Controls;
 using System.Windows.Data;
 using System.Windows.Threading;
 using ActiproSoftware.Windows.Controls.DataGrid;
-using FullConvert.Util;
-using FullConvert.Util.Extensions;
+using Util;
+using Util.Extensions;
 using FullConvert.Views.RviewDiff;
 using ReplicationEngine.Diff;
 

@@ -4,7 +4,6 @@
  * holds its items in an observable collection, and its item count is brought in line with that
  * collection when items are added in bulk.
  */
-using ActiproSoftware.Windows;
 using ActiproSoftware.Windows.Extensions;
 using System;
 using System.Collections.Generic;
@@ -46,7 +45,7 @@ namespace FullConvert.ViewModels
 
                 _name = value;
 
-                NotifyPropertyChanged(ChangeNames.Name);
+                NotifyPropertyChanged(PropertyChangedArgsCache.Name);
             }
         }
 
@@ -63,7 +62,7 @@ namespace FullConvert.ViewModels
 
                 _description = value;
 
-                NotifyPropertyChanged(ChangeNames.Description);
+                NotifyPropertyChanged(PropertyChangedArgsCache.Description);
             }
         }
 
@@ -81,7 +80,7 @@ namespace FullConvert.ViewModels
 
                 _toolTip = value;
 
-                NotifyPropertyChanged(ChangeNames.ToolTip);
+                NotifyPropertyChanged(PropertyChangedArgsCache.ToolTip);
             }
         }
 
@@ -116,7 +115,7 @@ namespace FullConvert.ViewModels
 
                 _name = value;
 
-                NotifyPropertyChanged(ChangeNames.Name);
+                NotifyPropertyChanged(PropertyChangedArgsCache.Name);
             }
         }
 
@@ -140,7 +139,7 @@ namespace FullConvert.ViewModels
 
                 _count = value;
 
-                NotifyPropertyChanged(ChangeNames.Count);
+                NotifyPropertyChanged(PropertyChangedArgsCache.Count);
             }
         }
 

@@ -234,7 +234,7 @@ public class ConnInfoViewModel : ViewModelBase
 
                 // Only these three engines qualify; Postgres is excluded here even though
                 // IsMySqlOrPostgres includes it.
-                UsesCharsetOnConnect = x is EngineType.MySql or EngineType.MariaDb or EngineType.TiDb;
+                UsesCharsetOnConnect = x is EngineType.MySQL or EngineType.MariaDB or EngineType.TiDb;
 
                 CanListDatabases = x.SupportsDatabaseList();
             });
@@ -1626,7 +1626,7 @@ public class ConnInfoViewModel : ViewModelBase
 
         switch (Engine)
         {
-            case EngineType.MsAccess:
+            case EngineType.Access:
             {
                 if (FileDialogHelper.OpenFile(ref selected, "Microsoft Access Database |*.mdb;*.accdb"))
                 {
@@ -1634,7 +1634,7 @@ public class ConnInfoViewModel : ViewModelBase
                 }
                 break;
             }
-            case EngineType.CsvFile:
+            case EngineType.CSV:
             {
                 if (FileDialogHelper.OpenFile(ref selected, "Comma Separated Value |*.csv"))
                 {
@@ -1642,7 +1642,7 @@ public class ConnInfoViewModel : ViewModelBase
                 }
                 break;
             }
-            case EngineType.DBase:
+            case EngineType.DBF:
             {
                 if (FileDialogHelper.OpenFile(ref selected, "dBase Files |*.dbf"))
                 {
@@ -1650,7 +1650,7 @@ public class ConnInfoViewModel : ViewModelBase
                 }
                 break;
             }
-            case EngineType.ExcelFile:
+            case EngineType.Excel:
             {
                 // The "*.xls*" pattern already matches .xlsx files; the second pattern adds
                 // nothing beyond it.
@@ -1660,7 +1660,7 @@ public class ConnInfoViewModel : ViewModelBase
                 }
                 break;
             }
-            case EngineType.FireBird:
+            case EngineType.Firebird:
             {
                 if (FileDialogHelper.OpenFile(ref selected, "Firebird Database |*.fdb"))
                 {
@@ -1676,7 +1676,7 @@ public class ConnInfoViewModel : ViewModelBase
                 }
                 break;
             }
-            case EngineType.SqLite:
+            case EngineType.SQLite:
             {
                 if (FileDialogHelper.OpenFile(ref selected, "SQLite Database |*.sqlite3;*.sqlite"))
                 {
@@ -1889,7 +1889,7 @@ public class ConnInfoViewModel : ViewModelBase
         Engine = engineType;
 
         CanUseSsl = EngineTypeExtensions.SupportSslEngines.Contains(Engine);
-        PasswordVisible = Engine != EngineType.InformixNative;
+        PasswordVisible = Engine != EngineType.Informix;
 
         var info = new ConnInfo(engineType, ConnInfo.IsTargetToConnectionSide(IsTarget));
         Populate(info);
@@ -1956,7 +1956,7 @@ public class ConnInfoViewModel : ViewModelBase
         SiardInfoViewModel = new SiardConnInfoViewModel(info.SiardInfo);
         Sid = info.OracleSid;
         SqlAuthentication = info.SqlServerAuthenticationType;
-        IsQuickBooks = info.Type == EngineType.QuickBooksOnline;
+        IsQuickBooks = info.Type == EngineType.QuickBooks;
         SshAuthentication = info.SshAuthentication;
         SshKeyFile = info.SshKeyFile;
         SshKeyFilePassword = info.SshKeyFilePassword;

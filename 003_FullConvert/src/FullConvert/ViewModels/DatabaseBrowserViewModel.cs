@@ -16,9 +16,8 @@ using System.Linq;
 using System.Linq.Expressions;
 using System.Reactive;
 using System.Threading.Tasks;
-using FullConvert.Util;
-using FullConvert.Util.Extensions;
-using Meta = SpectralCore.Semantic;
+using Util;
+using Util.Extensions;
 using MetaAdapter = FullConvert.Util.MetadataAdapter;
 using System.Reactive.Linq;
 

@@ -5,12 +5,11 @@
  * when EqComparer.CompareValue finds the values unequal.
  */
 using System;
-using Meta = SpectralCore.Semantic;
 using ReplicationEngine.Diff;
 using ReplicationEngine;
 using ReplicationEngine.Options;
 using System.Windows;
-using FullConvert.Util.Extensions;
+using Util.Extensions;
 
 namespace FullConvert.ViewModels;
 

@@ -3,7 +3,6 @@
  * and wraps each field of the shared diffRow cache according to mode.
  */
 using System.Collections.Generic;
-using Meta = SpectralCore.Semantic;
 using ReplicationEngine.Diff;
 using ReplicationEngine.Options;
 

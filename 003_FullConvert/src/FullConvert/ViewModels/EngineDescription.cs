@@ -1,7 +1,6 @@
 /*
  * Pairs an engine type with its display name, computed once at construction.
  */
-using Meta = SpectralCore.Semantic;
 
 namespace FullConvert.ViewModels;
 

@@ -158,7 +158,7 @@ public class EngineSelectionViewModel : NotifyingModel
 			OnPropertyChanged();
 			OnPropertyChanged(nameof(EngineName));
 		}
-	} = new(EngineType.None);
+	} = new(EngineType.Unknown);
 
 	public ConnectionControlViewModel Connection
 	{
@@ -201,8 +201,8 @@ public class EngineSelectionViewModel : NotifyingModel
 
 	public string EngineName
 	{
-		// Yields null for EngineType.None so the UI shows no name until a real engine is chosen.
-		get => ActiveEngineDescription?.Type != EngineType.None ? ActiveEngineDescription?.Name : null;
+		// Yields null for EngineType.Unknown so the UI shows no name until a real engine is chosen.
+		get => ActiveEngineDescription?.Type != EngineType.Unknown ? ActiveEngineDescription?.Name : null;
 		set
 		{
 			if (string.Equals(EngineName, value, StringComparison.Ordinal))
@@ -222,7 +222,7 @@ public class EngineSelectionViewModel : NotifyingModel
 	void SelectEngine()
 	{
 		var engineType = ActiveEngineDescription.Type;
-		var engine = engineType == EngineType.None ? null : engineType.CreateEngine();
+		var engine = engineType == EngineType.Unknown ? null : engineType.CreateEngine();
 
 		IsDatabaseDisabled = false;
 		IsDataWarehouseTarget = IsTarget && (engine?.IsDataWarehouse ?? false);
@@ -243,7 +243,7 @@ public class EngineSelectionViewModel : NotifyingModel
 			ErrorMessage = string.Empty;
 		}
 
-		HasActiveEngine = engineType != EngineType.None;
+		HasActiveEngine = engineType != EngineType.Unknown;
 	}
 
 	public bool IsDatabaseDisabled

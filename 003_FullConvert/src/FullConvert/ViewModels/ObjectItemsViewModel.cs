@@ -6,7 +6,7 @@
 using System;
 using System.Linq;
 
-using FullConvert.Util;
+using Util;
 
 using Meta;
 

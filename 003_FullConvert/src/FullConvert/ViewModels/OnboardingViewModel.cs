@@ -13,8 +13,7 @@ using System;
 using Caliburn.Micro;
 using Serilog;
 
-using FullConvert.Util;
-using FullConvert.Util.Workers;
+using Util;
 
 using System.Linq;
 using System.Reactive.Linq;

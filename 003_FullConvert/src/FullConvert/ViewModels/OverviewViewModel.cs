@@ -120,7 +120,7 @@ public class OverviewViewModel : NotifyingModel, IViewModel
     /// <summary>
     /// Falls back to Convert when no project is loaded.
     /// </summary>
-    public ReplicationProjectType ProjectType => Project?.Type ?? ReplicationProjectType.Convert;
+    public ReplicationProjectType ProjectType => Project?.Type ?? ReplicationProjectType.Conversion;
 
     public string ProjectTypeCaption
     {
@@ -387,8 +387,8 @@ public class OverviewViewModel : NotifyingModel, IViewModel
         ProjectFilename = Project.GetFallbackName();
         ProjectTypeCaption = $"{Project.Type.DisplayName()} Project";
 
-        IsConversionProject = project.Type == ReplicationProjectType.Convert;
-        IsDataSynchronizationProject = project.Type == ReplicationProjectType.Synchronize;
+        IsConversionProject = project.Type == ReplicationProjectType.Conversion;
+        IsDataSynchronizationProject = project.Type == ReplicationProjectType.Replication;
 
         SourceConnectionValid = project.SourceConnectionValid;
         TargetConnectionValid = project.TargetConnectionValid;
@@ -496,7 +496,7 @@ public class OverviewViewModel : NotifyingModel, IViewModel
                 task = Task.Run(async () => await converter.RunJobAsync());
                 // Syncing is true for synchronisation projects or when any table expects an
                 // existing target table; then both sides' tables are counted.
-                var syncing = ProjectType == ReplicationProjectType.Synchronize ||
+                var syncing = ProjectType == ReplicationProjectType.Replication ||
                               Main.Project.GetTables().Any(t => t.TableCreation == TableCreation.ExpectExisting);
                 Waiting.Start(syncing ? "Comparing metadata..." : "List and fetch metadata",
                     WaitingScreenMode.Donut);

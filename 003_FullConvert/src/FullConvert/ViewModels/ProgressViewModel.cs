@@ -103,9 +103,11 @@ public class ProgressViewModel : NotifyingModel
         request.SetIsInteractive(true);
         request.SetLicenseEmail(AppState.LicenseEmail());
         request.SetMaxWorkers(mailerSettings.GetRowLimit());
-        var executionOptions = new ExecutionOptions();
-        executionOptions.SetSkipValidation(mailerSettings.GetAllowAnonymous());
-        executionOptions.NeverCountRecords = mailerSettings.NeverCountRecords;
+        var executionOptions = new ExecutionOptions
+        {
+            SkipValidation = mailerSettings.GetAllowAnonymous(),
+            NeverCountRecords = mailerSettings.NeverCountRecords
+        };
         request.SetExecutionOptions(executionOptions);
         request.SetTableSelection(TableSelection.Selected);
         request.SetIdempotentDataCopy(true);

@@ -16,10 +16,6 @@ using System.Runtime.CompilerServices;
 using System.Windows;
 using DynamicData.Binding;
 using ReactiveUI;
-using FullConvert.Shared;
-using FullConvert.Shared.Extensions;
-using Meta = DravaTec.Shared.Model;
-using Util = FullConvert.Shared;
 
 namespace FullConvert.ViewModels;
 

@@ -21,7 +21,6 @@ using DynamicData;
 using DynamicData.Binding;
 using Meta;
 using ReplicationEngine;
-using DravaTec.Data;
 using static Util.Extensions.ReadOnlySpanExtensions;
 using static Util.Extensions.StringExtensions;
 using static Util.Extensions.TimeSpanExtensions;

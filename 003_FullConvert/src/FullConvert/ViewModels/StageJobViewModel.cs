@@ -96,7 +96,7 @@ namespace FullConvert.ViewModels
                 }
 
                 shouldDisplayProgress = value;
-                NotifyPropertyChanged(ChangeNames.ShouldDisplayProgress);
+                NotifyPropertyChanged(PropertyChangedArgsCache.ShouldDisplayProgress);
             }
         }
 
@@ -119,7 +119,7 @@ namespace FullConvert.ViewModels
                 }
 
                 isSubItem = value;
-                NotifyPropertyChanged(ChangeNames.IsSubItem);
+                NotifyPropertyChanged(PropertyChangedArgsCache.IsSubItem);
             }
         }
 
@@ -138,7 +138,7 @@ namespace FullConvert.ViewModels
                 }
 
                 description = value;
-                NotifyPropertyChanged(ChangeNames.Description);
+                NotifyPropertyChanged(PropertyChangedArgsCache.Description);
             }
         }
 
@@ -155,7 +155,7 @@ namespace FullConvert.ViewModels
                 }
 
                 hasDescription = value;
-                NotifyPropertyChanged(ChangeNames.HasDescription);
+                NotifyPropertyChanged(PropertyChangedArgsCache.HasDescription);
             }
         }
         /// <summary>
@@ -175,7 +175,7 @@ namespace FullConvert.ViewModels
                 }
 
                 isSlowMode = value;
-                NotifyPropertyChanged(ChangeNames.IsSlowMode);
+                NotifyPropertyChanged(PropertyChangedArgsCache.IsSlowMode);
             }
         }
 
@@ -192,7 +192,7 @@ namespace FullConvert.ViewModels
                 }
 
                 loadMode = value;
-                NotifyPropertyChanged(ChangeNames.LoadMode);
+                NotifyPropertyChanged(PropertyChangedArgsCache.LoadMode);
             }
         }
 
@@ -213,7 +213,7 @@ namespace FullConvert.ViewModels
                 }
 
                 partitions = value;
-                NotifyPropertyChanged(ChangeNames.Partitions);
+                NotifyPropertyChanged(PropertyChangedArgsCache.Partitions);
             }
         }
 
@@ -230,7 +230,7 @@ namespace FullConvert.ViewModels
                 }
 
                 partition = value;
-                NotifyPropertyChanged(ChangeNames.Partition);
+                NotifyPropertyChanged(PropertyChangedArgsCache.Partition);
             }
         }
 
@@ -251,7 +251,7 @@ namespace FullConvert.ViewModels
                 }
 
                 chunks = value;
-                NotifyPropertyChanged(ChangeNames.Chunks);
+                NotifyPropertyChanged(PropertyChangedArgsCache.Chunks);
             }
         }
 
@@ -268,7 +268,7 @@ namespace FullConvert.ViewModels
                 }
 
                 chunk = value;
-                NotifyPropertyChanged(ChangeNames.Chunk);
+                NotifyPropertyChanged(PropertyChangedArgsCache.Chunk);
             }
         }
 
@@ -288,7 +288,7 @@ namespace FullConvert.ViewModels
                 }
 
                 percentage = value;
-                NotifyPropertyChanged(ChangeNames.Percentage);
+                NotifyPropertyChanged(PropertyChangedArgsCache.Percentage);
             }
         }
 
@@ -305,7 +305,7 @@ namespace FullConvert.ViewModels
                 }
 
                 hasRecordCount = value;
-                NotifyPropertyChanged(ChangeNames.HasRecordCount);
+                NotifyPropertyChanged(PropertyChangedArgsCache.HasRecordCount);
             }
         }
 
@@ -327,7 +327,7 @@ namespace FullConvert.ViewModels
                 }
 
                 recordsTotal = value;
-                NotifyPropertyChanged(ChangeNames.RecordsTotal);
+                NotifyPropertyChanged(PropertyChangedArgsCache.RecordsTotal);
             }
         }
 
@@ -344,7 +344,7 @@ namespace FullConvert.ViewModels
                 }
 
                 recordsTotalUnit = value;
-                NotifyPropertyChanged(ChangeNames.RecordsTotalUnit);
+                NotifyPropertyChanged(PropertyChangedArgsCache.RecordsTotalUnit);
             }
         }
 
@@ -361,7 +361,7 @@ namespace FullConvert.ViewModels
                 }
 
                 recordsProcessed = value;
-                NotifyPropertyChanged(ChangeNames.RecordsProcessed);
+                NotifyPropertyChanged(PropertyChangedArgsCache.RecordsProcessed);
             }
         }
 
@@ -378,7 +378,7 @@ namespace FullConvert.ViewModels
                 }
 
                 recordsProcessedUnit = value;
-                NotifyPropertyChanged(ChangeNames.RecordsProcessedUnit);
+                NotifyPropertyChanged(PropertyChangedArgsCache.RecordsProcessedUnit);
             }
         }
 
@@ -395,7 +395,7 @@ namespace FullConvert.ViewModels
                 }
 
                 recordsThroughput = value;
-                NotifyPropertyChanged(ChangeNames.RecordsThroughput);
+                NotifyPropertyChanged(PropertyChangedArgsCache.RecordsThroughput);
             }
         }
 
@@ -412,7 +412,7 @@ namespace FullConvert.ViewModels
                 }
 
                 recordsThroughputUnit = value;
-                NotifyPropertyChanged(ChangeNames.RecordsThroughputUnit);
+                NotifyPropertyChanged(PropertyChangedArgsCache.RecordsThroughputUnit);
             }
         }
 
@@ -429,7 +429,7 @@ namespace FullConvert.ViewModels
                 }
 
                 bytesTotal = value;
-                NotifyPropertyChanged(ChangeNames.BytesTotal);
+                NotifyPropertyChanged(PropertyChangedArgsCache.BytesTotal);
             }
         }
 
@@ -446,7 +446,7 @@ namespace FullConvert.ViewModels
                 }
 
                 bytesTotalUnit = value;
-                NotifyPropertyChanged(ChangeNames.BytesTotalUnit);
+                NotifyPropertyChanged(PropertyChangedArgsCache.BytesTotalUnit);
             }
         }
 
@@ -467,7 +467,7 @@ namespace FullConvert.ViewModels
                 }
 
                 bytesRead = value;
-                NotifyPropertyChanged(ChangeNames.BytesRead);
+                NotifyPropertyChanged(PropertyChangedArgsCache.BytesRead);
             }
         }
 
@@ -484,7 +484,7 @@ namespace FullConvert.ViewModels
                 }
 
                 bytesReadUnit = value;
-                NotifyPropertyChanged(ChangeNames.BytesReadUnit);
+                NotifyPropertyChanged(PropertyChangedArgsCache.BytesReadUnit);
             }
         }
 
@@ -505,7 +505,7 @@ namespace FullConvert.ViewModels
                 }
 
                 bytesThroughput = value;
-                NotifyPropertyChanged(ChangeNames.BytesThroughput);
+                NotifyPropertyChanged(PropertyChangedArgsCache.BytesThroughput);
             }
         }
 
@@ -522,7 +522,7 @@ namespace FullConvert.ViewModels
                 }
 
                 bytesThroughputUnit = value;
-                NotifyPropertyChanged(ChangeNames.BytesThroughputUnit);
+                NotifyPropertyChanged(PropertyChangedArgsCache.BytesThroughputUnit);
             }
         }
 
@@ -545,7 +545,7 @@ namespace FullConvert.ViewModels
                 }
 
                 copyStatus = value;
-                NotifyPropertyChanged(ChangeNames.CopyStatus);
+                NotifyPropertyChanged(PropertyChangedArgsCache.CopyStatus);
             }
         }
 
@@ -590,7 +590,7 @@ namespace FullConvert.ViewModels
                 }
 
                 dataDiffStats = value;
-                NotifyPropertyChanged(ChangeNames.DataDiffStats);
+                NotifyPropertyChanged(PropertyChangedArgsCache.DataDiffStats);
             }
         }
 

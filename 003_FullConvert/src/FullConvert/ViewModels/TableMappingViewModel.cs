@@ -679,7 +679,7 @@ public class TableMappingViewModel : NotifyingModel
         }
 
         await RebuildAsync();
-        IsMatchingExisting    = Table.TableCreation == TableCreation.ExpectExisting || Caller.ProjectType == ReplicationProjectType.Synchronize;
+        IsMatchingExisting    = Table.TableCreation == TableCreation.ExpectExisting || Caller.ProjectType == ReplicationProjectType.Replication;
         var canCreateIndexesAndFKs = !IsMatchingExisting;
         CreateIndexes       = Table.CreateIndexes     && canCreateIndexesAndFKs;
         CreateForeignKeys   = Table.CreateForeignKeys && canCreateIndexesAndFKs;
@@ -749,11 +749,11 @@ public class TableMappingViewModel : NotifyingModel
     {
         switch (TableModel.ProjectType)
         {
-            case ReplicationProjectType.Convert:
+            case ReplicationProjectType.Conversion:
                 IsManuallyMappedInPlaceEditable = mapping.GetFirst() && mapping.GetSecond() == TableCreation.Recreate;
                 IsManuallyMappedTargetColumnSelectableOnly = mapping.GetFirst() && mapping.GetSecond() == TableCreation.ExpectExisting;
                 return;
-            case ReplicationProjectType.Synchronize:
+            case ReplicationProjectType.Replication:
                 IsManuallyMappedInPlaceEditable = false;
                 IsManuallyMappedTargetColumnSelectableOnly = mapping.GetFirst();
                 return;
@@ -1054,7 +1054,7 @@ public class TableMappingViewModel : NotifyingModel
 	/// </summary>
 	protected BusyIndicator Waiting => Caller.Waiting;
 
-    public bool IsConversionProject => TableModel.ProjectType == ReplicationProjectType.Convert;
+    public bool IsConversionProject => TableModel.ProjectType == ReplicationProjectType.Conversion;
 
     public bool IsKeyEditVisible
     {

@@ -14,13 +14,12 @@ using System.Reactive.Linq;
 using System.Threading;
 using System.Threading.Tasks;
 using System.Windows;
-using FullConvert.Util;
+using Util;
 using ReactiveUI;
-using SpectralCore.Shared.Common;
 
 namespace FullConvert.ViewModels;
 
-public class WaitingViewModel : ViewModelBase2, INotifyPropertyChanged
+public class WaitingViewModel : ViewModelBase2, INotifyPropertyChanged, BusyIndicator
 {
     /// <summary>
     /// Holds the IsWaiting flag that WaitForUserToDismiss polls; every entry point sets it, and

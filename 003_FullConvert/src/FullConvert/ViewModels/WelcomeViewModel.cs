@@ -1,9 +1,8 @@
-using FullConvert.Models;
-using FullConvert.Util;
-using FullConvert.Util.Extensions;
-using FullConvert.Util.Helpers;
-using FullConvert.Util.Telemetry;
-using FullConvert.Util.Telemetry.Events;
+using Util;
+using Util.Extensions;
+using Util.Helpers;
+using Util.Telemetry;
+using Util.Telemetry.Events;
 using Microsoft.Win32;
 using System;
 using System.Collections.Generic;

@@ -2,7 +2,6 @@
  * Extends the replication review for comparison runs: a rebuild also recomputes data differences,
  * and replicating unloads the shown data before the overview applies the compared changes.
  */
-using ActiproSoftware.Windows.Controls.Ribbon;
 using Caliburn.Micro;
 using System;
 

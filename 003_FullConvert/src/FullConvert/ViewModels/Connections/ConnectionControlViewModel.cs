@@ -139,7 +139,7 @@ namespace FullConvert.ViewModels.Connections
         {
             // Several engines share a panel. For example, Redshift and Cockroach both show the
             // postgres panel, and Mysql and TeradataSql both show the relational one. Any type not
-            // listed, EngineType.None included, falls to the not-implemented panel.
+            // listed, EngineType.Unknown included, falls to the not-implemented panel.
             switch (engine)
             {
                 case EngineType.Access:
@@ -148,30 +148,29 @@ namespace FullConvert.ViewModels.Connections
                 case EngineType.Advantage:
                     WhatToShow = advantage.Value;
                     break;
-                case EngineType.Csv:
+                case EngineType.CSV:
                     WhatToShow = csv.Value;
                     break;
                 case EngineType.Db2:
-                case EngineType.OleDb:
+                case EngineType.OLEDB:
                 case EngineType.Ansi:
                     WhatToShow = db2.Value;
                     break;
-                case EngineType.Postgre:
-                case EngineType.Npgsql:
-                case EngineType.Redshift:
-                case EngineType.Cockroach:
+                case EngineType.Postgres:
+                case EngineType.RedShift:
+                case EngineType.CockroachDB:
                     WhatToShow = postgres.Value;
                     break;
                 case EngineType.Firebird:
                 case EngineType.Vfp:
-                case EngineType.Mysql:
+                case EngineType.MySQL:
                 case EngineType.MySqlClient:
-                case EngineType.Mariadb:
+                case EngineType.MariaDB:
                 case EngineType.MariadbClient:
                 case EngineType.Optane:
-                case EngineType.Nuodb:
+                case EngineType.NuoDb:
                 case EngineType.SqlAzureSynapse:
-                case EngineType.TeradataSql:
+                case EngineType.Teradata:
                     WhatToShow = relational.Value;
                     break;
                 case EngineType.Parquet:
@@ -188,14 +187,14 @@ namespace FullConvert.ViewModels.Connections
                     folder.Value.Model.SupportsAuthentication = EngineTypeExtensions.SupportAuthenticationEngines.Contains(engine);
                     folder.Value.Model.CanSpecifyCharset = EngineTypeExtensions.SupportCharsetOverridingEngines.Contains(engine);
                     break;
-                case EngineType.Xlsx:
+                case EngineType.Excel:
                     WhatToShow = excel.Value;
                     break;
                 case EngineType.Json:
                     WhatToShow = json.Value;
                     break;
-                case EngineType.Odbc:
-                case EngineType.DbfFile:
+                case EngineType.ODBC:
+                case EngineType.DBF:
                 case EngineType.DataLake:
                 case EngineType.OslOleDb:
                 case EngineType.A2A:
@@ -205,7 +204,7 @@ namespace FullConvert.ViewModels.Connections
                 case EngineType.Interbase:
                     WhatToShow = firebird.Value;
                     break;
-                case EngineType.Localdb:
+                case EngineType.LocalDb:
                     WhatToShow = localdb.Value;
                     break;
                 case EngineType.Oracle:
@@ -224,19 +223,19 @@ namespace FullConvert.ViewModels.Connections
                 case EngineType.SqlAzure:
                     WhatToShow = sqlAzure.Value;
                     break;
-                case EngineType.SqlCompact:
+                case EngineType.SQLCE:
                     WhatToShow = sqlce.Value;
                     break;
-                case EngineType.Sqlite:
+                case EngineType.SQLite:
                     WhatToShow = sqlite.Value;
                     break;
-                case EngineType.SqlServer:
+                case EngineType.SQLServer:
                     WhatToShow = sqlServer.Value;
                     break;
                 case EngineType.VistaDB:
                     WhatToShow = vistadb.Value;
                     break;                
-                case EngineType.Virtual:
+                case EngineType.VirtualSeeding:
                     WhatToShow = virt.Value;
                     break;
                 default:
@@ -252,7 +251,7 @@ namespace FullConvert.ViewModels.Connections
 
             // HasEngine is false both for None and for any engine that landed on the
             // not-implemented panel.
-            HasEngine = engine != EngineType.None && WhatToShow != notImplemented.Value;
+            HasEngine = engine != EngineType.Unknown && WhatToShow != notImplemented.Value;
             // Prefill runs after the panel is chosen, so it acts on the new panel's model.
             WhatToShow?.Model.Prefill(engine);
 

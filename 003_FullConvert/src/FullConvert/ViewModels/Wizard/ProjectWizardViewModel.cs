@@ -310,7 +310,7 @@ namespace FullConvert.ViewModels.Wizard
         {
             switch (info.Type)
             {
-                case EngineType.Sqlite:
+                case EngineType.SQLite:
                     EnsureDatabaseFile(ref info, BaseEngine.FileExtensionLdb);
                     break;
 
@@ -318,7 +318,7 @@ namespace FullConvert.ViewModels.Wizard
                     EnsureDatabaseFile(ref info, ".accdb");
                     break;
 
-                case EngineType.Csv:
+                case EngineType.CSV:
                     EnsureDatabaseFile(ref info, ".csv");
                     break;
 
@@ -326,7 +326,7 @@ namespace FullConvert.ViewModels.Wizard
                     EnsureDatabaseDirectory(ref info);
                     break;
 
-                case EngineType.SqlCe:
+                case EngineType.SQLCE:
                     EnsureDatabaseFile(ref info, ".sdf");
                     break;
 
@@ -486,8 +486,8 @@ namespace FullConvert.ViewModels.Wizard
 
             ParallelWorkers = AppState.IsPremium();
 
-            Source.Model.ActiveEngine = EngineType.None;
-            Target.Model.ActiveEngine = EngineType.None;
+            Source.Model.ActiveEngine = EngineType.Unknown;
+            Target.Model.ActiveEngine = EngineType.Unknown;
 
             Source.Model.HasErrorMessage = false;
             Source.Model.IsDatabaseDisabled = false;

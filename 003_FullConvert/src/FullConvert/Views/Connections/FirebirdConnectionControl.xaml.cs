@@ -2,7 +2,7 @@
  * Firebird connection settings control that sets Engine after InitializeComponent, on the view
  * model that the base constructor already created.
  */
-using FullConvert.Meta;
+using Meta;
 
 namespace FullConvert.Views.Connections
 {

@@ -2,7 +2,7 @@
  * LocalDB connection settings control that sets Engine after InitializeComponent, on the view
  * model that the base constructor already created.
  */
-using FullConvert.Meta;
+using Meta;
 
 namespace FullConvert.Views.Connections
 {
@@ -14,7 +14,7 @@ namespace FullConvert.Views.Connections
         public LocalDbConnectionControl()
         {
             InitializeComponent();
-            Model.Engine = EngineType.LocalDB;
+            Model.Engine = EngineType.LocalDb;
         }
     }
 }

@@ -2,7 +2,7 @@
  * Connection control that sets its inherited view model's engine to EngineType.Unknown after
  * loading its XAML layout.
  */
-using FullConvert.Meta;
+using Meta;
 
 namespace FullConvert.Views.Connections
 {

@@ -21,7 +21,7 @@ public partial class OdbcConnectionControl : BaseConnectionControlView
     public OdbcConnectionControl()
     {
         InitializeComponent();
-        Model.Engine = EngineType.Odbc;
+        Model.Engine = EngineType.ODBC;
     }
 
     private void Dsn_OnDropDownOpened(object? sender, EventArgs e)

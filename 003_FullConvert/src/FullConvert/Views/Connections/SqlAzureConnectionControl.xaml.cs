@@ -27,7 +27,7 @@ public partial class SqlAzureConnectionControl : BaseConnectionControlView
     public SqlAzureConnectionControl()
     {
         InitializeComponent();
-        Model.Engine = EngineType.SqlServer;
+        Model.Engine = EngineType.SQLServer;
     }
 
     private async void ComboBox_OnDropDownOpened(object? sender, EventArgs e)

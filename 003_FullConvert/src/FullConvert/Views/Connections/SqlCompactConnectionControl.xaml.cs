@@ -19,6 +19,6 @@ public partial class SqlCompactConnectionControl : BaseConnectionControlView
     public SqlCompactConnectionControl()
     {
         InitializeComponent();
-        Model.Engine = EngineType.SqlServerCompact;
+        Model.Engine = EngineType.SQLCE;
     }
 }

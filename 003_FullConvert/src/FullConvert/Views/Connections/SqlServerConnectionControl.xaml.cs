@@ -30,7 +30,7 @@ public partial class SqlServerConnectionControl : BaseConnectionControlView
     public SqlServerConnectionControl()
     {
         InitializeComponent();
-        Model.Engine = EngineType.SqlServer;
+        Model.Engine = EngineType.SQLServer;
     }
 
     private async void ComboBox_OnDropDownOpened(object? sender, EventArgs e)

@@ -19,6 +19,6 @@ public partial class SqliteConnectionControl : BaseConnectionControlView
     public SqliteConnectionControl()
     {
         InitializeComponent();
-        Model.Engine = EngineType.Sqlite;
+        Model.Engine = EngineType.SQLite;
     }
 }

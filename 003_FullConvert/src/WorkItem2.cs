@@ -1,0 +1,132 @@
+/*
+ * One unit of work that the planner queues and a worker (DataContext) carries out: its type, the
+ * execution options it runs with (Context), the source and target ids it reports under (the job
+ * group and the table's run id), the attempt number the replicator gives it, and the one payload
+ * that its type needs. Clone copies every field, so a chunk sent to several workers carries the
+ * same payload under a new attempt number.
+ */
+#nullable disable
+
+using Meta;
+using ReplicationEngine.WorkItems;
+
+public sealed class WorkItem2
+{
+    private int sourceId;
+    private int targetId;
+    private int attempt;
+    private int generation;
+    private ImportSettingsRecord import;
+    private MetadataRequest metadata;
+    private ComparisonInfo comparison;
+    private ScriptPayload transfer;
+    private ExportInfo export;
+    private SchemaDefinition schema;
+    private TableDefinition table;
+    private IndexDefinition2 index;
+    private ObjectIdentity sequence;
+    private NameMapping truncation;
+    private DeltaCopyInfo deltaCopy;
+    private TableLoadOptions synchronization;
+    private TableReference identityReset;
+    private ConnectRequest schedule;
+    private CountRequest recordCount;
+    private LoadTableDataItem tableLoad;
+
+    public WorkItemType Type { get; set; }
+
+    /// <summary>The execution options the planner hands to every item.</summary>
+    public ExecutionOptions Context { get; set; }
+
+    public DdlTargetKey DdlFetch { get; set; }
+
+    public LoaderOptions Validation { get; set; }
+
+    public BoundarySpec Policy { get; set; }
+
+    public CleanupInfo Cleanup { get; set; }
+
+    public void SetSourceId(int value) => sourceId = value;
+
+    public void SetSourceId(int? value) => sourceId = value.GetValueOrDefault();
+
+    public int GetSourceId() => sourceId;
+
+    public void SetTargetId(int value) => targetId = value;
+
+    public int GetTargetId() => targetId;
+
+    public void SetAttempt(int value) => attempt = value;
+
+    public int GetAttempt() => attempt;
+
+    public void SetGeneration(int value) => generation = value;
+
+    public void SetImport(ImportSettingsRecord value) => import = value;
+
+    public ImportSettingsRecord GetImport() => import;
+
+    public void SetMetadata(MetadataRequest value) => metadata = value;
+
+    public MetadataRequest GetMetadata() => metadata;
+
+    public void SetComparison(ComparisonInfo value) => comparison = value;
+
+    public ComparisonInfo GetComparison() => comparison;
+
+    public void SetTransfer(ScriptPayload value) => transfer = value;
+
+    public ScriptPayload GetTransfer() => transfer;
+
+    public void SetExport(ExportInfo value) => export = value;
+
+    public ExportInfo GetExport() => export;
+
+    public void SetSchema(SchemaDefinition value) => schema = value;
+
+    public SchemaDefinition GetSchema() => schema;
+
+    public void SetTable(TableDefinition value) => table = value;
+
+    public TableDefinition GetTable() => table;
+
+    public void SetIndex(IndexDefinition2 value) => index = value;
+
+    public IndexDefinition2 GetIndex() => index;
+
+    public void SetSequence(ObjectIdentity value) => sequence = value;
+
+    public ObjectIdentity GetSequence() => sequence;
+
+    public void SetTruncation(NameMapping value) => truncation = value;
+
+    public NameMapping GetTruncation() => truncation;
+
+    public void SetDeltaCopy(DeltaCopyInfo value) => deltaCopy = value;
+
+    public DeltaCopyInfo GetDeltaCopy() => deltaCopy;
+
+    public void SetSynchronization(TableLoadOptions value) => synchronization = value;
+
+    public TableLoadOptions GetSynchronization() => synchronization;
+
+    public void SetIdentityReset(TableReference value) => identityReset = value;
+
+    public TableReference GetIdentityReset() => identityReset;
+
+    public void SetSchedule(ConnectRequest value) => schedule = value;
+
+    public ConnectRequest GetSchedule() => schedule;
+
+    public void SetRecordCount(CountRequest value) => recordCount = value;
+
+    public CountRequest GetRecordCount() => recordCount;
+
+    public LoadTableDataItem GetTableLoad() => tableLoad;
+
+    /// <summary>The name of the table the payload is about, or null when the payload names none.</summary>
+    public QualifiedName GetQualifiedName() =>
+        synchronization?.SourceName ?? tableLoad?.TableName ?? metadata?.TableName ?? Validation?.TableName;
+
+    public WorkItem2 Clone() => (WorkItem2)MemberwiseClone();
+}
