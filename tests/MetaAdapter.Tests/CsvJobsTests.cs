@@ -10,14 +10,13 @@ using Xunit;
 
 namespace MetaAdapter.Tests;
 
-/// <summary>The jobs of the CSV engine, on files in a folder the test makes; the test hands in the storage, as a host does.</summary>
+/// <summary>The jobs of the CSV engine, on files in a folder the test makes; Creator hands the engine its local storage.</summary>
 public sealed class CsvJobsTests : IDisposable
 {
     private readonly string _folder = Directory.CreateTempSubdirectory("meta_csv").FullName;
 
     public CsvJobsTests()
     {
-        BaseCreator.GetStorageFunc = (info, subDirectory, _) => new LocalStorage(info.StorageConnInfo with { StagingFolder = info.Database }, info.Type, subDirectory);
         File.WriteAllText(Path.Combine(_folder, "people.csv"), "id,name\n1,Ann\n2,Bob\n");
     }
 
@@ -25,8 +24,7 @@ public sealed class CsvJobsTests : IDisposable
 
     private IDatabase Connect()
     {
-        CsvDatabase.Creator();
-        var db = IDatabase.NewDatabase(new ConnInfo(EngineType.CSV) { Database = _folder, FirstRowColumns = true, CsvSeparator = ',', CsvRowDelimiter = "\n" });
+        var db = Creator.NewDatabase(new ConnInfo(EngineType.CSV) { Database = _folder, FirstRowColumns = true, CsvSeparator = ',', CsvRowDelimiter = "\n" });
         db.Connect();
         return db;
     }

@@ -33,8 +33,7 @@ public sealed class MariaDbJobsTests : IDisposable
 
     private static IDatabase Connect()
     {
-        MariaDbDatabase.Creator();
-        var db = IDatabase.NewDatabase(new ConnInfo(EngineType.MariaDB) { Server = "127.0.0.1", Port = 3306, Username = "fc", Password = "fc", Database = "fc_test" });
+        var db = Creator.NewDatabase(new ConnInfo(EngineType.MariaDB) { Server = "127.0.0.1", Port = 3306, Username = "fc", Password = "fc", Database = "fc_test" });
         db.Connect();
         return db;
     }

@@ -40,10 +40,9 @@ public sealed class PostgresJobsTests : IDisposable
 
     private static IDatabase Connect()
     {
-        PostgresDatabase.Creator();
         var info = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" };
         info.FillDbConnInfos();
-        var db = IDatabase.NewDatabase(info);
+        var db = Creator.NewDatabase(info);
         db.Connect();
         return db;
     }

@@ -34,8 +34,7 @@ public sealed class SqliteJobsTests : IDisposable
 
     private IDatabase Connect()
     {
-        SqliteDatabase.Creator();
-        var db = IDatabase.NewDatabase(new ConnInfo(EngineType.SQLite) { Database = _file });
+        var db = Creator.NewDatabase(new ConnInfo(EngineType.SQLite) { Database = _file });
         db.Connect();
         return db;
     }

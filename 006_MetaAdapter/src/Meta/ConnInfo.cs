@@ -1503,13 +1503,13 @@ public partial record ConnInfo : IToReport
       TelemetryEventType eventType;
       if (errorMessage.HasContent())
       {
-         eventType = TelemetryEventType.DatabaseConnectionFailed;
+         eventType = TelemetryEventType.ConnError;
          // The exception text goes into the event only when the app is not the command-line app.
          if (Util.Helper.AppName != AppName.Cli)
             eventProperties.Add("Exception",errorMessage);
       } 
       else
-         eventType = isSource ? TelemetryEventType.SourceConnectionSuccess : TelemetryEventType.TargetConnectionSuccess;
+         eventType = isSource ? TelemetryEventType.ConnSource : TelemetryEventType.ConnTarget;
       // Copy values from work project definition
       eventProperties.AddRange(((IToReport)this).ToReportDictionary());
       // Record and send the event to telemetry service or app reporting data

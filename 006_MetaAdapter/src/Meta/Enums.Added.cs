@@ -13,10 +13,10 @@ namespace Meta
         TEMP_TABLE, TableTruncateInsert, TruncInsertCopy, UNLOGGED
     }
 
-    /// <summary>Kind of file storage; the key of Creator's storage factories.</summary>
+    /// <summary>Kind of file storage; the key of Creator's storage factories. Unset, the default, lets a file engine take local storage.</summary>
     public enum StorageType
     {
-        None, Unset, LocalStorage, AzureDataLakeStorage, AzureDataLakeStorageGen2, AzureBlobStorage, AzureBlob, AzureStorage,
+        Unset, None, LocalStorage, AzureDataLakeStorage, AzureDataLakeStorageGen2, AzureBlobStorage, AzureBlob, AzureStorage,
         AmazonS3, GoogleCloudStorage, GoogleStorage, FabricLakehouse, AzureKeyVaultService
     }
 

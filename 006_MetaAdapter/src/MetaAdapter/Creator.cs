@@ -41,7 +41,7 @@ public static class Creator
             // Each concrete IDatabase needs a public static parameterless method with the resolved
             // name. If one lacks it, the null-forgiving call throws, and that failure surfaces as
             // a TypeInitializationException.
-            databaseType.GetMethod(StringResolver.GetString(1332243138))!.Invoke(null, null);
+            (databaseType.GetMethod(StringResolver.GetString(1332243138)) ?? DeclaredCreator(databaseType, typeof(void)))!.Invoke(null, null);
         }
 
         // Storage type None maps to a factory that returns null, so a connection configured
@@ -53,8 +53,9 @@ public static class Creator
         foreach (Type storageClass in types.Where(t => typeof(IStorage).IsAssignableFrom(t)))
         {
             (StorageType storageType, Func<StorageConnInfo, EngineType, string?, IStorage?> factory) =
-                ((StorageType, Func<StorageConnInfo, EngineType, string?, IStorage?>))storageClass
-                    .GetMethod(StringResolver.GetString(1332243138))!.Invoke(null, null)!;
+                ((StorageType, Func<StorageConnInfo, EngineType, string?, IStorage?>))(storageClass
+                    .GetMethod(StringResolver.GetString(1332243138)) ?? DeclaredCreator(storageClass,
+                        typeof((StorageType, Func<StorageConnInfo, EngineType, string?, IStorage?>))))!.Invoke(null, null)!;
             StorageFactories.Add(storageType, factory);
         }
 
@@ -63,6 +64,13 @@ public static class Creator
         BaseCreator.GetStorageFunc = NewStorage;
         BaseCreator.GetExternalStorageFunc = NewExternalStorage;
     }
+
+    // The name looked up above is a hidden string, and its placeholder ("#" + id) names no method; then
+    // the one public static parameterless method that the type itself declares with the return type
+    // the registration expects stands for it.
+    private static MethodInfo? DeclaredCreator(Type type, Type returnType) =>
+        type.GetMethods(BindingFlags.Public | BindingFlags.Static | BindingFlags.DeclaredOnly)
+            .SingleOrDefault(m => m.GetParameters().Length == 0 && m.ReturnType == returnType);
 
     /// <summary>
     /// Every exception is caught and returned as null, so callers must check for null and do not

@@ -87,16 +87,16 @@ public class PostgresEngine() : BaseEngine
 	}
 	/// <summary>
 	/// Null stays null, and NUL characters are removed in every mode. The default mode doubles
-	/// single quotes, so "it's" becomes "it''s". AllKnown also doubles backslashes, and
-	/// BackslashesAndQuotes doubles backslashes only.
+	/// single quotes, so "it's" becomes "it''s". Both also doubles backslashes, and Backslash
+	/// doubles backslashes only.
 	/// </summary>
 	[return: System.Diagnostics.CodeAnalysis.NotNullIfNotNull(nameof(value))]
 	public override string Escape(string value) => value switch
 	{
 		null => null, _ => (EscapeMode switch
 		{
-			Util.QuoteEscape.BackslashesAndQuotes => value.Replace("\0", string.Empty).Replace(@"\", @"\\"),
-			Util.QuoteEscape.AllKnown => value.Replace("\0", string.Empty).Replace("'", "''").Replace(@"\", @"\\"),
+			Util.QuoteEscape.Backslash => value.Replace("\0", string.Empty).Replace(@"\", @"\\"),
+			Util.QuoteEscape.Both => value.Replace("\0", string.Empty).Replace("'", "''").Replace(@"\", @"\\"),
 			_ => value.Replace("\0", string.Empty).Replace("'", "''")
 		})
 	};

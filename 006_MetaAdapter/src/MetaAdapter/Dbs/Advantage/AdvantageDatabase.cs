@@ -92,7 +92,7 @@ public class AdvantageDatabase : Database
             }
             catch (Exception e)
             {
-                Helper.DebugLog(e);
+                Util.Helper.DebugLog(e);
                 CloseSshTunnel();
                 throw;
             }
@@ -183,7 +183,7 @@ public class AdvantageDatabase : Database
                 if (file.Length > 0)
                 {
                     // Create the table.
-                    AddTable(new(Path.GetFileNameWithoutExtension(file.Name), false));
+                    AddTable(new QualifiedName(Path.GetFileNameWithoutExtension(file.Name), false));
                 }
             }
         }
@@ -238,7 +238,7 @@ public class AdvantageDatabase : Database
         }
         catch (Exception e)
         {
-            Helper.DebugLog(e);
+            Util.Helper.DebugLog(e);
         }
     }
 
@@ -272,7 +272,7 @@ public class AdvantageDatabase : Database
         }
         catch (Exception e)
         {
-            Helper.DebugLog(e);
+            Util.Helper.DebugLog(e);
         }
     }
 
@@ -320,7 +320,7 @@ public class AdvantageDatabase : Database
         {
             // A bad row is logged and skipped, so one column's failure does not stop the other
             // columns from loading.
-            Helper.DebugLog(nameof(ReadColumnMetadata), e, $"Failed to load settings for column [{columnName}] in table {table.Name}.");
+            Util.Helper.DebugLog(nameof(ReadColumnMetadata), e, $"Failed to load settings for column [{columnName}] in table {table.Name}.");
         }
     }
 
@@ -363,7 +363,7 @@ public class AdvantageDatabase : Database
         }
         catch (Exception wtf)
         {
-            Helper.DebugLog(wtf);
+            Util.Helper.DebugLog(wtf);
         }
     }
 
@@ -391,7 +391,7 @@ public class AdvantageDatabase : Database
         }
         catch (Exception e)
         {
-            Helper.DebugLog(e);
+            Util.Helper.DebugLog(e);
         }
     }
 
@@ -442,7 +442,7 @@ public class AdvantageDatabase : Database
         {
             // Get clean column name.
             // User may have escaped with brackets or quotes, but Advantage prefers quotes for fields.
-            var cleanColumn = Helper.TrimWrapping(column, '"', '"').Trim();
+            var cleanColumn = Util.Helper.TrimWrapping(column, '"', '"').Trim();
             // If desc, remove trailing marker.
             if (cleanColumn.EndsWithSimple(" DESC") &&
                  (cleanColumn.StartsWithSimple("\"") || cleanColumn.StartsWithSimple("[")))
@@ -474,7 +474,7 @@ public class AdvantageDatabase : Database
         }
         catch (Exception fail)
         {
-            Helper.DebugLog(fail);
+            Util.Helper.DebugLog(fail);
         }
     }
 
@@ -497,7 +497,7 @@ public class AdvantageDatabase : Database
         }
         catch (Exception e)
         {
-            Helper.DebugLog(e);
+            Util.Helper.DebugLog(e);
         }
     }
 
@@ -561,7 +561,7 @@ public class AdvantageDatabase : Database
         }
         catch (Exception e)
         {
-            Helper.DebugLog(e);
+            Util.Helper.DebugLog(e);
         }
     }
     

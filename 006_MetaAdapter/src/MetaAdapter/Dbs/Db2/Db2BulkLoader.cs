@@ -25,7 +25,7 @@ public sealed class Db2BulkLoader : IBulkLoader
 			BulkCopyTimeout = 0,
 			NotifyAfter = settings.NotifyAfter
 		};
-		settings.GetColumnNames().ForEach(mapping => loader.ColumnMappings.Add(mapping.sourceName, mapping.destinationName));
+		settings.GetColumnNames().ForEach(mapping => loader.ColumnMappings.Add(mapping.sourcColumn, mapping.targetColumn));
 		// The callback gets the running count every NotifyAfter rows; RecordsCopied is always
 		// null, so this callback is the only progress report.
 		if (settings.Callback != null)

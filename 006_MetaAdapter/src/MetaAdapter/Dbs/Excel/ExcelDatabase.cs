@@ -313,6 +313,6 @@ public class ExcelDatabase : Meta.Database
 	/// <summary>
 	/// Creates an ExcelWriter from the connection info, table name and column layout.
 	/// </summary>
-	public override IDirectDataWriter GetDirectTableWriter(ConnInfo info, QualifiedName tableName, Loader.LoaderColumnInfo[] columns, DirectTableWriterInfo writerInfo, string tableCommentSql)
+	public override IDirectDataWriter GetDirectTableWriter(ConnInfo info, QualifiedName tableName, Meta.Loader.LoaderColumnInfo[] columns, DirectTableWriterInfo writerInfo, string tableCommentSql)
 		=> new ExcelWriter(info, tableName, columns);
 }

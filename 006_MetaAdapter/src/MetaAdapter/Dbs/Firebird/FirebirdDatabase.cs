@@ -132,7 +132,7 @@ public class
 		try { NativeConnection.Open(); ReadServerVersion(); }
 		catch (Exception x)
 		{
-			Helper.DebugLog("Connect", x, null, "P");
+			Util.Helper.DebugLog("Connect", x, null, "P");
 			// Any open failure gets one try of the embedded fallback; if it succeeds,
 			// TryClientLibrary has already reconnected through a nested Connect, so nothing more
 			// is done here.
@@ -164,7 +164,7 @@ public class
 		string db = Info.Database;
 		// Embedded libraries open the file directly, so the database path must be local and on a
 		// drive of this machine.
-		if (!Helper.IsLocalPath(db) || !Helper.IsPathOnLocalDrive(db))
+		if (!Util.Helper.IsLocalPath(db) || !Util.Helper.IsPathOnLocalDrive(db))
 		{
 			return
 				ResultTuple.Failure(
@@ -186,7 +186,7 @@ public class
 
 		try
 		{
-			var  currentFolder = Helper.AssemblyFolder;
+			var  currentFolder = Util.Helper.AssemblyFolder;
 			Byte pageMajorVer;
 			using (var f = new BinaryReader(File.OpenRead(db)))
 			{
@@ -204,14 +204,14 @@ public class
 				if (Info.Charset == "NONE") { Info = Info with { Charset = "ISO8859_1" }; }
 
 				//Determine the required version of embedded Firebird-1.5 library:
-				if (Helper.IsX64)
+				if (Util.Helper.IsX64)
 				{
 					// In a 64-bit process such a file gets a failure naming sourcePath without any
 					// library being tried; 32-bit processes go on to the library list below.
 					string sourcePath
 						= Path.Combine(currentFolder,
 							"Firebird",
-							Helper.AssemblyName,
+							Util.Helper.AssemblyName,
 							"FbEmbedFiles_v15");
 
 					Sb = new StringBuilder(1024);
@@ -300,7 +300,7 @@ public class
 	{
 		// A failed result from the directory step is returned before any attempt to create the
 		// database.
-		var result = Helper.ForceCreateDirectory(Path.GetFullPath(info.Database));
+		var result = Util.Helper.ForceCreateDirectory(Path.GetFullPath(info.Database));
 		if (!result.Ok) { return Task.FromResult(result); }
 
 		try { FirebirdConn.CreateDatabase(info); }
@@ -309,7 +309,7 @@ public class
 			// On a creation error the embedded fallback is tried once; if it connects, creation is
 			// repeated with the same info, otherwise the first error is only logged.
 			if (TryConnectEmbedded().Ok) { FirebirdConn.CreateDatabase(info); }
-			else { Helper.DebugLog(x, "TryConnectEmbedded", "P"); }
+			else { Util.Helper.DebugLog(x, "TryConnectEmbedded", "P"); }
 		}
 
 		// The task always completes synchronously, and once the directory step passes it always
@@ -519,7 +519,7 @@ public class
 	public override bool DetectsIncrementsFromTriggers => true;
 
 	/// <inheritdoc />
-	public override (QualifiedName TableName, string ColumnName)[]
+	public override (QualifiedName Table, string Column)[]
 		DetectIncrementsFromTriggers()
 	{
 		// Generators and triggers are fetched first because DetectAutoincrements reads the

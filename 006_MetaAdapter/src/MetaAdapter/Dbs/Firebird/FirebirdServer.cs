@@ -5,10 +5,14 @@
 using MetaAdapter.Dbs.InterBase;
 using Meta;
 
+using Meta.Engines;
 namespace MetaAdapter.Dbs.Firebird;
 
 public class FirebirdServer : Server
 {
+	// Added (issue 5): the constructor FirebirdDatabase calls; the connection is made when first asked for.
+	public FirebirdServer(ConnInfo info) : base(new FirebirdEngine()) => _connectionLazy = new Lazy<Conn>(() => new FirebirdConn(info));
+
 	Conn _connection = null;
 	public override Conn Connection
 	{

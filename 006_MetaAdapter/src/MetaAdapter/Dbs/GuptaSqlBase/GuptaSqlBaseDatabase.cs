@@ -18,6 +18,8 @@ using Meta.Interfaces;
 using Meta.Model;
 using Util.Extensions;
 
+using Constraint = Meta.Model.Constraint;
+using Index = Meta.Model.Index;
 namespace MetaAdapter.Dbs.GuptaSqlBase;
 
 public class GuptaSqlBaseDatabase : Database

@@ -4,6 +4,8 @@
  */
 using Gupta.SQLBase.Data;
 
+using Meta;
+using Meta.Engines;
 namespace MetaAdapter.Dbs.GuptaSqlBase;
 
 public class GuptaSqlBaseServer : Server

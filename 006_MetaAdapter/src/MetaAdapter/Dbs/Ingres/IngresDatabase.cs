@@ -53,6 +53,13 @@ public class IngresDatabase : Meta.Database, IDatabaseList
     /// </summary>
     public IngresConnection NativeConnection => (IngresConnection)ParentServer.Connection.DbConnection;
 
+    /// <summary>Opens the server's connection and takes the version it reports, as the other providers' adapters do.</summary>
+    public override void Connect()
+    {
+        NativeConnection.Open();
+        ParentServer.Version = NativeConnection.ServerVersion;
+    }
+
     /// <summary>
     /// Zero or negative timeouts become 30 seconds; for example 0 gives 30 and 45 stays 45.
     /// </summary>

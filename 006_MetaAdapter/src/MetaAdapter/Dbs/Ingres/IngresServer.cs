@@ -4,6 +4,8 @@
  */
 using Ingres.Client;
 
+using Meta;
+using Meta.Engines;
 namespace MetaAdapter.Dbs.Ingres;
 
 /// <summary>

@@ -78,7 +78,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
    /// the work runs synchronously and comes back as a completed task.
    /// </summary>
    public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string started, string succeeded)>? callback = null) {
-      var r = Helper.ForceCreateDirectory(Path.GetFullPath(info.Database));
+      var r = Util.Helper.ForceCreateDirectory(Path.GetFullPath(info.Database));
       if (r.Ok) {
          InterbaseConn.CreateDatabase(info);
       }
@@ -386,8 +386,8 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
       // The first column name comes from SEGIS, the segments of the UNIQUE constraint's index. The
       // second comes from SEGMEN, the segments of the foreign key's index.
       constraint.AddFkColumn(((string)rdr["SEGIS_FIELD_NAME"]).Trim(), ((string)rdr["SEGMEN_FIELD_NAME"]).Trim());
-      var delRule = Helper.AsString(rdr["RFC_DELETE_RULE"]);
-      var updRule = Helper.AsString(rdr["RFC_UPDATE_RULE"]);
+      var delRule = Util.Helper.AsString(rdr["RFC_DELETE_RULE"]);
+      var updRule = Util.Helper.AsString(rdr["RFC_UPDATE_RULE"]);
       // Rule text such as CASCADE is parsed into the model's action for delete and update.
       constraint.DeleteAction = Constraint.ParseForeignKeyActionWithoutRestrict(delRule);
       constraint.UpdateAction = Constraint.ParseForeignKeyActionWithoutRestrict(updRule);
@@ -486,11 +486,11 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
 
       using var rd = GetReader(sqlTr);
       while (rd.Read()) {
-         var trgSrc = Helper.AsString(rd["RDB$TRIGGER_SOURCE"]);
+         var trgSrc = Util.Helper.AsString(rd["RDB$TRIGGER_SOURCE"]);
          // Triggers whose source begins with ALTER, in any case and after trimming, are skipped.
          if (trgSrc.ToUpper().Trim().StartsWith("ALTER")) continue;
-         var trgName = Helper.AsString(rd["RDB$TRIGGER_NAME"]).Trim();
-         var tabName = Helper.AsString(rd["RDB$RELATION_NAME"]).Trim();
+         var trgName = Util.Helper.AsString(rd["RDB$TRIGGER_NAME"]).Trim();
+         var tabName = Util.Helper.AsString(rd["RDB$RELATION_NAME"]).Trim();
          // The trigger is added before its table is looked up. When the table isn't found, it
          // stays in the list with only its name and the current time set.
          var trigger = AddTrigger((trgName, false), DateTime.Now, DateTime.Now);
@@ -598,7 +598,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
       // && binds tighter than ||. A non-empty server that isn't localhost yields true without
       // checking anything; otherwise the database path must be on a local drive and the file must
       // exist.
-      return (Info.Server.HasContent() && !Helper.IsLocalhost(Info.Server) || Helper.IsPathOnLocalDrive(Info.Database) && File.Exists(Info.Database)).ToTask();
+      return (Info.Server.HasContent() && !Util.Helper.IsLocalhost(Info.Server) || Util.Helper.IsPathOnLocalDrive(Info.Database) && File.Exists(Info.Database)).ToTask();
    }
 
    #endregion
@@ -766,8 +766,8 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
                   FROM RDB$PROCEDURES WHERE (RDB$SYSTEM_FLAG = 0 OR RDB$SYSTEM_FLAG is null) ORDER BY RDB$PROCEDURE_NAME";
       using var rd = GetReader(sqlSp);
       while (rd.Read()) {
-         var spName = Helper.AsString(rd["RDB$PROCEDURE_NAME"]).Trim();
-         var spSource = Helper.AsString(rd["RDB$PROCEDURE_SOURCE"]).Trim();
+         var spName = Util.Helper.AsString(rd["RDB$PROCEDURE_NAME"]).Trim();
+         var spSource = Util.Helper.AsString(rd["RDB$PROCEDURE_SOURCE"]).Trim();
          var sp = AddProcedure((spName, false));
 
          sp.Definition = CreateProcedureDdl(sp, spSource);
@@ -789,7 +789,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
 
       using (var rp = GetReader(sqlPars)) {
          while (rp.Read()) {
-            var pName = Helper.AsString(rp[0]).Trim();
+            var pName = Util.Helper.AsString(rp[0]).Trim();
             var prm = sp.AddParameter(pName);
             // RDB$PARAMETER_TYPE 0 marks an input; any nonzero value marks an output.
             prm.Output = Convert.ToBoolean(rp[1]);
@@ -797,7 +797,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
             // The parameter's field source name is mapped to a model type through the Firebird
             // definitions. A TEXT type with a positive length becomes CHAR, and the length is
             // stored as precision.
-            var firebDef = ColumnDataTypeDef.FindDefinition(Helper.AsString(rp[2]).Trim(), DatabaseTypes.Firebird);
+            var firebDef = ColumnDataTypeDef.FindDefinition(Util.Helper.AsString(rp[2]).Trim(), DatabaseTypes.Firebird);
             prm.Type = firebDef.ColumnType;
             var firebFieldLen = Convert.ToInt32(rp[3]);
             if (prm.Type == ColumnType.TEXT && firebFieldLen > 0) {
@@ -924,7 +924,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
       // text from DataType.ToString().
       var col = new InterbaseColumn("RDB$FIELD_TYPE", Engine);
       while (rdr.Read()) {
-         var name = Helper.AsString(rdr["RDB$FIELD_NAME"]).Trim();
+         var name = Util.Helper.AsString(rdr["RDB$FIELD_NAME"]).Trim();
          GetColumnType(rdr, col, ReaderFieldNames(rdr));
          var dom = new InterbaseDomain(name, col.DataType.ToString());
          // NotNull, validation and default are set only when the catalog value isn't null.
@@ -933,25 +933,25 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
          }
 
          if (rdr["RDB$VALIDATION_SOURCE"] is not DBNull) {
-            dom.Validation = Helper.AsString(rdr["RDB$VALIDATION_SOURCE"]).Trim();
+            dom.Validation = Util.Helper.AsString(rdr["RDB$VALIDATION_SOURCE"]).Trim();
          }
 
          if (rdr["RDB$DEFAULT_SOURCE"] is not DBNull) {
-            dom.Default = Helper.AsString(rdr["RDB$DEFAULT_SOURCE"]).Trim();
+            dom.Default = Util.Helper.AsString(rdr["RDB$DEFAULT_SOURCE"]).Trim();
          }
 
          var chSet = rdr["RDB$CHARACTER_SET_NAME"];
          if (chSet is DBNull) {
             dom.Charset = null;
          } else {
-            dom.Charset = Helper.AsString(chSet);
+            dom.Charset = Util.Helper.AsString(chSet);
          }
 
          var coll = rdr["RDB$COLLATION_NAME"];
          if (coll is DBNull) {
             dom.Collation = null;
          } else {
-            dom.Collation = Helper.AsString(coll).Trim();
+            dom.Collation = Util.Helper.AsString(coll).Trim();
          }
 
          // Add throws on a duplicate name, so the dictionary must be empty, which the Clear above
@@ -970,7 +970,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
                   FROM RDB$GENERATORS WHERE RDB$SYSTEM_FLAG IS DISTINCT FROM 1 ORDER BY RDB$GENERATOR_NAME";
       using var rdr = GetReader(sql);
       while (rdr.Read()) {
-         var g = new InterbaseGenerator(Helper.AsString(rdr["RDB$GENERATOR_NAME"]).Trim());
+         var g = new InterbaseGenerator(Util.Helper.AsString(rdr["RDB$GENERATOR_NAME"]).Trim());
          _generators.Add(g.Name, g);
       }
    }
@@ -981,11 +981,11 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
                   FROM RDB$EXCEPTIONS WHERE RDB$SYSTEM_FLAG IS DISTINCT FROM 1 ORDER BY RDB$EXCEPTION_NAME";
       using var rdr = GetReader(sql);
       while (rdr.Read()) {
-         var name = Helper.AsString(rdr["RDB$EXCEPTION_NAME"]).Trim();
+         var name = Util.Helper.AsString(rdr["RDB$EXCEPTION_NAME"]).Trim();
          var num = Convert.ToInt32(rdr["RDB$EXCEPTION_NUMBER"]);
-         var msg = Helper.AsString(rdr["RDB$MESSAGE"]).Trim();
+         var msg = Util.Helper.AsString(rdr["RDB$MESSAGE"]).Trim();
          // The description stays untrimmed and becomes null when the column is null.
-         var descr = !(rdr["RDB$DESCRIPTION"] is DBNull) ? Helper.AsString(rdr["RDB$DESCRIPTION"]) : null;
+         var descr = !(rdr["RDB$DESCRIPTION"] is DBNull) ? Util.Helper.AsString(rdr["RDB$DESCRIPTION"]) : null;
          var ex = new InterbaseException(name, num, msg, descr);
          _exceptions.Add(name, ex);
       }
@@ -1008,7 +1008,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
       var cols = new List<string>();
       Meta.Model.View? prevView = null;
       while (rdr.Read()) {
-         var viewName = Helper.AsString(rdr["RDB$RELATION_NAME"]).Trim();
+         var viewName = Util.Helper.AsString(rdr["RDB$RELATION_NAME"]).Trim();
          var view = FindView((viewName, false));
          // Because ClearViews ran first and each view is added once, a failed lookup marks the
          // first row of a new view; the previous view is finished with the columns collected so
@@ -1020,13 +1020,13 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
 
             cols.Clear();
             view = new Meta.Model.View((viewName, false)) {
-               Source = Helper.AsString(rdr["RDB$VIEW_SOURCE"]).Trim()
+               Source = Util.Helper.AsString(rdr["RDB$VIEW_SOURCE"]).Trim()
             };
             AddView(view);
          }
 
          // Column names are collected in field position order for CreateViewDdl.
-         cols.Add(Helper.AsString(rdr["RDB$FIELD_NAME"]).Trim());
+         cols.Add(Util.Helper.AsString(rdr["RDB$FIELD_NAME"]).Trim());
          prevView = view;
       }
 

@@ -30,7 +30,7 @@ public class InterbaseConn : Conn
     /// <summary>
     /// Debug builds always use one provider name; other builds choose by process bitness.
     /// </summary>
-    protected static string LcpiProviderName => Helper.IsDebug switch {
+    protected static string LcpiProviderName => Util.Helper.IsDebug switch {
         false => Environment.Is64BitProcess ? "LCPI.IBProvider.2008.NET4.2" : "LCPI.IBProvider.NET4.2",
         true => "LCPI.IBProvider.NET6.0"
     };

@@ -114,7 +114,7 @@ public class InterbaseDatabase : BaseIbProviderDatabase
 
             Function previousFunction = null;
             while (rdrUDFMeta.Read()) {
-                var functionName = Helper.AsString(rdrUDFMeta["FUNCTION_NAME"]).Trim();
+                var functionName = Util.Helper.AsString(rdrUDFMeta["FUNCTION_NAME"]).Trim();
                 var function = FindFunction(new QualifiedName(functionName));
                 // A name not seen before means the previous function's parameters are complete, so
                 // its DDL is built now.
@@ -127,8 +127,8 @@ public class InterbaseDatabase : BaseIbProviderDatabase
 
                     function = AddFunction(new QualifiedName(functionName));
                     function.Mechanism = Convert.ToInt32(rdrUDFMeta["MECHANISM"]);
-                    function.EntryPoint = Helper.AsString(rdrUDFMeta["ENTRYPOINT"]).Trim();
-                    function.ModuleName = Helper.AsString(rdrUDFMeta["MODULE_NAME"]).Trim();
+                    function.EntryPoint = Util.Helper.AsString(rdrUDFMeta["ENTRYPOINT"]).Trim();
+                    function.ModuleName = Util.Helper.AsString(rdrUDFMeta["MODULE_NAME"]).Trim();
                 }
 
                 var parameter = function.AddParameter($"{functionName}_{paramCount}");
@@ -137,7 +137,7 @@ public class InterbaseDatabase : BaseIbProviderDatabase
                 parameter.StrType = dataType.DataType.ToString();
                 parameter.Precision = dataType.DataType.Precision;
                 parameter.Scale = dataType.DataType.Scale;
-                parameter.Charset = Helper.AsString(rdrUDFMeta["CHARACTER_SET_NAME"]).Trim();
+                parameter.Charset = Util.Helper.AsString(rdrUDFMeta["CHARACTER_SET_NAME"]).Trim();
                 // RETURN_ARGUMENT 0 marks a returned value. Otherwise only the parameter whose
                 // FIELD_POSITION equals RETURN_ARGUMENT is flagged; with RETURN_ARGUMENT 2,
                 // position 2 becomes true and position 1 keeps its default.

@@ -2,6 +2,8 @@
  * InterBase server using an InterbaseConn, named as user name, a resolved separator and the
  * server. A resolved default stands in when Server is empty.
  */
+using Meta;
+using Meta.Engines;
 namespace MetaAdapter.Dbs.InterBase;
 
 public class InterbaseServer : Server

@@ -58,7 +58,7 @@ public class JsonDatabase : BaseFileDatabase
         Parallel.ForEach(tableNames, tableName =>
         {
             using NativeJson.JsonReader reader = new(Storage, tableName.FilePath);
-            reader.Initialize(loadRecords: true);
+            reader.Initialize(getSize: true);
             TableSizeInformation sizeInfo = new() { Name = tableName, RecordCount = reader.RecordCount, Bytes = reader.ByteCount };
             // List is not thread-safe, so adds from the parallel bodies are serialized; result
             // order follows completion, not input order.
@@ -72,7 +72,7 @@ public class JsonDatabase : BaseFileDatabase
     public override void FetchSingleTableColumns(Table table, bool includeViews)
     {
         using NativeJson.JsonReader reader = new(Storage, table.Name.FilePath);
-        reader.Initialize(loadRecords: false);
+        reader.Initialize(getSize: false);
         reader.Columns.ForEach(column => table.AddColumn(column));
     }
 
@@ -81,7 +81,7 @@ public class JsonDatabase : BaseFileDatabase
         NativeJson.JsonReader reader = new(Storage, tableName.FilePath);
         // Records are not preloaded, and the reader is kept out of a using block because the
         // returned wrapper reads from it after this method returns.
-        reader.Initialize(loadRecords: false);
+        reader.Initialize(getSize: false);
         return new ColumnSelectingReader(reader, selectedColumnNames.ToArray());
     }
 

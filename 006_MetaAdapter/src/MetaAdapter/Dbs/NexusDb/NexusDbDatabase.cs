@@ -165,7 +165,7 @@ namespace MetaAdapter.Dbs.NexusDb
                     // this order.
                     if ((bool)reader["IS_DEFAULT"])
                     {
-                        column.Default = this.Engine.ParseDefaultValue(Helper.AsString(reader["FIELD_DEFAULT"]), column.DataType.ColumnType);
+                        column.Default = this.Engine.ParseDefaultValue(Util.Helper.AsString(reader["FIELD_DEFAULT"]), column.DataType.ColumnType);
                     }
                     var precision = reader["FIELD_TYPE_PRECISION"];
                     var scale = reader["FIELD_TYPE_SCALE"];
@@ -280,10 +280,10 @@ namespace MetaAdapter.Dbs.NexusDb
                         // The referenced table and the delete and update actions are read only
                         // from the first row of each constraint.
                         constraint.ForeignTableName = new QualifiedName((string)reader["REFERENCED_TABLE_NAME"]);
-                        constraint.DeleteAction = Constraint.ParseForeignKeyAction(Helper.AsString(reader["DELETE_RULE"]));
+                        constraint.DeleteAction = Constraint.ParseForeignKeyAction(Util.Helper.AsString(reader["DELETE_RULE"]));
                         // The query always returns an empty UPDATE_RULE, so the update action is
                         // whatever ParseForeignKeyAction makes of an empty string.
-                        constraint.UpdateAction = Constraint.ParseForeignKeyAction (Helper.AsString(reader["UPDATE_RULE"]));
+                        constraint.UpdateAction = Constraint.ParseForeignKeyAction (Util.Helper.AsString(reader["UPDATE_RULE"]));
                     }
                     constraint.AddFkColumn((string)reader["FIELD_NAME"], (string)reader["REFERENCED_FIELD_NAME"]);
                 }

@@ -156,7 +156,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
         }
         else
         {
-            Helper.DebugLog("Server version not available", null, null);
+            Util.Helper.DebugLog("Server version not available", null, null);
         }
     }
 
@@ -355,7 +355,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             string owner = row[0].ToNullableString() ?? UserNameConnected(),
                 name = row[1].ToString()!,
                 comment = row["comments"].ToNullableString();
-            AddTable(new(owner, name)).Comment = comment;
+            AddTable(new QualifiedName(owner, name)).Comment = comment;
         });
     }
 
@@ -436,7 +436,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             long numRows = row["num_rows"].ToNullableLong() ?? 0;
             long tableBytes = row["bytes"].ToNullableLong() ?? 0;
 
-            var foundName = QualifiedName.ParsedCaseSensitivity(new(owner, name), NameComparisonMode);
+            var foundName = QualifiedName.ParsedCaseSensitivity(new QualifiedName(owner, name), NameComparisonMode);
             tableSizes.Add(new TableSizeInformation
                 {
                     Name = foundName, RecordCount = numRows, Bytes = tableBytes
@@ -824,7 +824,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             {
                 // A failing row is logged and only that column is lost; the loop goes on with the
                 // next row.
-                Helper.DebugLog(e, null, "Index not added");
+                Util.Helper.DebugLog(e, null, "Index not added");
             }
         }
     }
@@ -872,7 +872,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
         }
         catch (Exception exc)
         {
-            Helper.DebugLog(exc, null, "DROP ALL INDEXES: ");
+            Util.Helper.DebugLog(exc, null, "DROP ALL INDEXES: ");
             return false;
         }
     }
@@ -941,7 +941,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
                 tableIndexes.TryAdd(constraintName, currIndex);
             }
             else
-                Helper.DebugLog("Adding index deferred", $"Constraint {constraintName}: no index {indexName} exists!", null);
+                Util.Helper.DebugLog("Adding index deferred", $"Constraint {constraintName}: no index {indexName} exists!", null);
         }, null);
 
 
@@ -1004,12 +1004,12 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
                 }
                 else
                 {
-                    Helper.DebugLog("Adding index deferred", $"FOREIGN KEY {constraintName} of {currTable!.Name} has more columns than index {currIndex.Name}!", null);
+                    Util.Helper.DebugLog("Adding index deferred", $"FOREIGN KEY {constraintName} of {currTable!.Name} has more columns than index {currIndex.Name}!", null);
                 }
             }
             else
             {
-                Helper.DebugLog("Adding index deferred", $"FOREIGN KEY {constraintName}: no constraint {referencedConstraintName} exists!", null);
+                Util.Helper.DebugLog("Adding index deferred", $"FOREIGN KEY {constraintName}: no constraint {referencedConstraintName} exists!", null);
             }
         });
     }
@@ -1122,9 +1122,9 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             decimal max = Convert.ToDecimal(reader["MAX_VALUE"]);
             decimal inc = Convert.ToDecimal(reader["INCREMENT_BY"]);
             int cache = Convert.ToInt32(reader["CACHE_SIZE"]);
-            bool cycle = Helper.AsString(reader["CYCLE_FLAG"]) != "N";
+            bool cycle = Util.Helper.AsString(reader["CYCLE_FLAG"]) != "N";
             string cycleVerb = cycle ? "CYCLE" : "NOCYCLE";
-            bool order = Helper.AsString(reader["ORDER_FLAG"]) != "N";
+            bool order = Util.Helper.AsString(reader["ORDER_FLAG"]) != "N";
             string orderVerb = order ? "ORDER" : "NOORDER";
 
             // A cache size of 0 becomes NOCACHE; any other size is written as CACHE n, for example
@@ -1230,7 +1230,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             }
 
             // accumulate ddl
-            ddlBuilder.Append(Helper.AsString(reader["TEXT"]));
+            ddlBuilder.Append(Util.Helper.AsString(reader["TEXT"]));
             prevPackageType = packageType;
             previousPackageName = packageName;
         }
@@ -1664,7 +1664,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             {
                 var creationError = new CreationError
                 {
-                    Code = Convert.ToInt32(reader["ATTRIBUTE"]), Text = Helper.AsString(reader["MESSAGE"]), Position = Convert.ToInt32(reader["POSITION"]), Line = Convert.ToInt32(reader["LINE"])
+                    Code = Convert.ToInt32(reader["ATTRIBUTE"]), Text = Util.Helper.AsString(reader["MESSAGE"]), Position = Convert.ToInt32(reader["POSITION"]), Line = Convert.ToInt32(reader["LINE"])
                 };
 
                 errorList.Add(creationError);

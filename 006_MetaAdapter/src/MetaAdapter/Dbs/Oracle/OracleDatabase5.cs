@@ -110,7 +110,7 @@ public partial class OracleDatabase
     /// </summary>
     private void AddTriggerRecord(IDataRecord row)
     {
-        string owner = Helper.AsString(row["OWNER"]);
+        string owner = Util.Helper.AsString(row["OWNER"]);
         string triggerName = (string)row["trigger_name"];
         string tableOwner = (string)row["table_owner"];
         string tableName = (string)row["table_name"];

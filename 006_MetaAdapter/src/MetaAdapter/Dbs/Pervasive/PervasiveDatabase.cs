@@ -183,7 +183,7 @@ namespace MetaAdapter.Dbs.Pervasive
 			using var reader = GetReader(sqlTypes);
 			while (reader.Read())
 			{
-				var col = table.AddColumn(Helper.AsString(reader["FIELD_NAME"]).TrimEnd());
+				var col = table.AddColumn(Util.Helper.AsString(reader["FIELD_NAME"]).TrimEnd());
 				DecodeColumnOfTable(reader, table, col);
 			}
 		}
@@ -343,13 +343,13 @@ namespace MetaAdapter.Dbs.Pervasive
 
 				// The literal sequences &#8221 and &#8220 are removed and the result trimmed
 				// before the engine parses the default against the decoded type.
-				var dflt = Helper.AsString(reader["FIELD_DEFAULT"]).Replace("&#8221", string.Empty)
+				var dflt = Util.Helper.AsString(reader["FIELD_DEFAULT"]).Replace("&#8221", string.Empty)
 					.Replace("&#8220", string.Empty).Trim();
 				col.Default = Engine.ParseDefaultValue(dflt, dataType.ColumnType);
 			}
 			catch (Exception e)
 			{
-				Helper.DebugLog(e);
+				Util.Helper.DebugLog(e);
 			}
 		}
 

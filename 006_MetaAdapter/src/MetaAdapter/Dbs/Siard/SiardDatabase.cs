@@ -211,7 +211,7 @@ public class SiardDatabase(SiardServer parentServer, string name) : Meta.Databas
             }
             catch (Exception ex)
             {
-                Helper.DebugLog(ex);
+                Util.Helper.DebugLog(ex);
             }
         }
     }
@@ -366,13 +366,21 @@ public class SiardDatabase(SiardServer parentServer, string name) : Meta.Databas
         }
         catch (Exception e)
         {
-            Helper.DebugLog(e);
+            Util.Helper.DebugLog(e);
         }
 
         IsTargetReadOnly = otherUsersCount > 0;
     }
 
     #endregion
+
+    // Added (issue 5): a SIARD archive runs no SQL, so it hands out no ADO.NET commands, as the other
+    // file engines (BaseFileDatabase) do.
+    public override DbDataAdapter GetAdapter(string sql) => throw new NotSupportedException();
+    public override DbCommandBuilder GetCommandBuilder(DbDataAdapter adapter) => throw new NotSupportedException();
+    public override DbCommand GetCommand(string sql, int timeout = 30) => throw new NotSupportedException();
+    public override DbParameter GetParameter(CommandParameter parameter) => throw new NotSupportedException();
+    protected override DbParameter GetParameter(string name, ParameterDirection parameterDirection, ColumnType dataType, int size) => throw new NotSupportedException();
 
     public override bool UseParameterizedDml(ColumnType type)
     {
@@ -430,7 +438,7 @@ public class SiardDatabase(SiardServer parentServer, string name) : Meta.Databas
         }
         catch (Exception e)
         {
-            Helper.DebugLog(e);
+            Util.Helper.DebugLog(e);
         }
 
         // Schemas must exist before tables, because FetchTables(Table[]) drops any table whose
@@ -558,7 +566,7 @@ public class SiardDatabase(SiardServer parentServer, string name) : Meta.Databas
         }
         catch (Exception ex)
         {
-            Helper.DebugLog(ex);
+            Util.Helper.DebugLog(ex);
         }
 
         return reader;

@@ -6,10 +6,14 @@ using System.Globalization;
 using Meta;
 using Meta.Interfaces;
 
+using Meta.Engines;
 namespace MetaAdapter.Dbs.SqlServerCe;
 
 public class SqlCeServer : Server
 {
+    // Added (issue 5): the constructor SqlCeDatabase calls; the connection is made when first asked for.
+    public SqlCeServer(ConnInfo info) : base(new SqlCeEngine()) => _connectionLazy = new Lazy<Conn>(() => new SqlCeConn(info));
+
     public override Conn Connection => _connectionLazy.Value;
 
     /// <summary>

@@ -3,6 +3,7 @@
  */
 using Meta.Model;
 
+using Meta;
 namespace MetaAdapter.Dbs.SqlServerCe;
 
 public class SqlCeTable(QualifiedName name, SqlCeDatabase db) : Table(name, db)

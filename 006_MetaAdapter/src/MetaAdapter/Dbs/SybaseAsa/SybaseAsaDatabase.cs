@@ -19,6 +19,8 @@ using Util;
 using Util.Extensions;
 using Index = Meta.Model.Index;
 
+using Constraint = Meta.Model.Constraint;
+
 namespace MetaAdapter.Dbs.SybaseAsa;
 
 /// <summary>
@@ -337,7 +339,7 @@ public class SybaseAsaDatabase : Database, IDatabaseList
 
         // The default is parsed from the value read into ownerColName. If that value equals
         // AUTOINC, the parsed default is cleared and the column is marked incrementing instead.
-        defaultValue = Helper.TrimWrappingBrackets(ownerColName);
+        defaultValue = Util.Helper.TrimWrappingBrackets(ownerColName);
         c.Default = Engine.ParseDefaultValue(defaultValue, c.DataType.ColumnType);
         if (ownerColName.EqualsSimple("AUTOINC"))
         {

@@ -5,10 +5,21 @@
 using Meta;
 using Meta.Interfaces;
 
+using Meta.Engines;
 namespace MetaAdapter.Dbs.SybaseAsa;
 
 public partial class SybaseAsaServer : Server
 {
+    // Added (issue 5): the constructor SybaseAsaDatabase calls; Name reads the settings it was made
+    // from (ServerConn), and the connection is made when first asked for.
+    public SybaseAsaServer(ConnInfo info) : base(new SybaseAsaEngine())
+    {
+        ServerConn = info;
+        _connectionLazy = new Lazy<Conn>(() => new SybaseAsaConn(info));
+    }
+
+    private ConnInfo ServerConn { get; }
+
     public override Conn Connection => _connectionLazy.Value;
 
     /// <summary>

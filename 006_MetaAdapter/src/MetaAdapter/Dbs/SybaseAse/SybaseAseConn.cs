@@ -115,7 +115,7 @@ namespace MetaAdapter.Dbs.SybaseAse
                 }
                 catch (Exception ex)
                 {
-                    Helper.DebugLog(ex, (string)null, "AseEncodingProvider.GetEncoding");
+                    Util.Helper.DebugLog(ex, (string)null, "AseEncodingProvider.GetEncoding");
                 }
                 // A name that is not found or that fails falls back to code page 38598, so this
                 // method never returns null.

@@ -109,7 +109,7 @@ ORDER By 2, 1";
                 catch (Exception ex)
                 {
                     /* Just continue; nothing to do here */
-                    Helper.DebugLog(ex, null, "UnableToReadTableSize");
+                    Util.Helper.DebugLog(ex, null, "UnableToReadTableSize");
                 }
             }
 

@@ -14,6 +14,8 @@ using Teradata.Client.Provider;
 using Util.Extensions;
 using TableSizeInformation = Meta.TableSizeInformation;
 
+using Index = Meta.Model.Index;
+
 
 namespace MetaAdapter.Dbs.Teradata
 {
@@ -156,7 +158,7 @@ ORDER BY 1";
 			string createText = (string)r["Expression"];
 
 			// Rows for tables that are not loaded are skipped.
-			if (!TryGetTable(tableName, out var table))
+			if (!TryGetTable(tableName, out var table, string.Empty))
 				return;
 
 			string tailTrimmer = "quarter(";
@@ -350,9 +352,9 @@ WHERE TYPE IN('P', 'S', 'K', 'U') AND DatabaseName = '" + SqlLiteral(Name.Name) 
 		public override void FetchAllIndexesAtOnce()
 		{
 			// Clears indexes on every loaded table, including tables that get no rows below.
-			foreach (var table in Tables)
+			foreach (var loaded in Tables)
 			{
-				table.ClearIndexes();
+				loaded.ClearIndexes();
 			}
 			string sql = @"SELECT TableName, IndexName, UniqueFlag, ColumnName, IndexNumber
 FROM DBC.IndicesV
@@ -502,10 +504,10 @@ WHERE TYPE IN('P', 'S', 'K', 'U') AND DatabaseName = '" + SqlLiteral(Name.Name) 
 				case ColumnType.UI4: return TdType.Integer;
 				case ColumnType.YEAR: return TdType.Integer;
 
-				case ColumnType.FLOAT: return TdType.Float;
-				case ColumnType.DOUBLE: return TdType.Float;
-				case ColumnType.TIMESPAN: return TdType.Float;
-				case ColumnType.INTERVAL: return TdType.Float;
+				case ColumnType.FLOAT: return TdType.Double;
+				case ColumnType.DOUBLE: return TdType.Double;
+				case ColumnType.TIMESPAN: return TdType.Double;
+				case ColumnType.INTERVAL: return TdType.Double;
 				case ColumnType.DECIMAL: return TdType.Decimal;
 				case ColumnType.MONEY_FRAC2: return TdType.Decimal;
 				case ColumnType.MONEY_FRAC4: return TdType.Decimal;
@@ -559,7 +561,7 @@ WHERE TYPE IN('P', 'S', 'K', 'U') AND DatabaseName = '" + SqlLiteral(Name.Name) 
 		{
 			string name = ((string)rdr["Name"]).TrimEnd();
 			string createText = (string)rdr["Expression"];
-			if (!TryGetTable(name, out var table))
+			if (!TryGetTable(name, out var table, string.Empty))
 				return;
 
 			string temp = "CHECK (";

@@ -126,11 +126,11 @@ public abstract class BaseVerticaBulkCopy : IDisposable
             {
                 if (val is Guid v)
                 {
-                    values[i] = ColumnInfo.PREFIX + Helper.AsBytesHexString(v.ToByteArray());
+                    values[i] = ColumnInfo.PREFIX + Util.Helper.AsBytesHexString(v.ToByteArray());
                 }
                 else if (val is byte[] b)
                 {
-                    values[i] = ColumnInfo.PREFIX + Helper.AsBytesHexString(b);
+                    values[i] = ColumnInfo.PREFIX + Util.Helper.AsBytesHexString(b);
                 }
             }
         }

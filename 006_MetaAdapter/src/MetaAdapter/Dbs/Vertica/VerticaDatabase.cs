@@ -283,7 +283,7 @@ ORDER BY c.SchemaName, c.TableName, c.position;";
 
 			// The default text is parsed for the column's type; for a known non-text type, a
 			// default that prints as "()" is cleared, leaving no default.
-			column.Default = Engine.ParseDefaultValue(Helper.AsString(reader["ColumnDefault"]), column.DataType.ColumnType);
+			column.Default = Engine.ParseDefaultValue(Util.Helper.AsString(reader["ColumnDefault"]), column.DataType.ColumnType);
 			if (!type.IsUnknown && !type.ColumnType.IsText() && column.Default.ToString() == "()")
 				column.Default.Clear();
 		}
@@ -412,7 +412,7 @@ ORDER BY extended_table_schema, extended_table_name, extended_constraint_name, c
 				Table table = null;
 				while (reader.Read())
 				{
-					var name = new QualifiedName(Helper.AsString(reader["SchemaName"]), (string)reader["TableName"]);
+					var name = new QualifiedName(Util.Helper.AsString(reader["SchemaName"]), (string)reader["TableName"]);
 					if (name != lastName)
 					{
 						table = FindTable(name);
@@ -457,8 +457,8 @@ extended_table_schema AS SchemaName, extended_table_name AS TableName, extended_
 				FkInfos.Clear();
 				while (reader.Read())
 				{
-					var table = new QualifiedName(Helper.AsString(reader["SchemaName"]), reader["TableName"].ToString());
-					var fTable = new QualifiedName(Helper.AsString(reader["foreign_table_schema"]), reader["foreign_table_name"].ToString());
+					var table = new QualifiedName(Util.Helper.AsString(reader["SchemaName"]), reader["TableName"].ToString());
+					var fTable = new QualifiedName(Util.Helper.AsString(reader["foreign_table_schema"]), reader["foreign_table_name"].ToString());
 					// Only the constraint name takes the database's name-comparison mode; the
 					// table names are plain qualified names.
 					var name = new QualifiedName(reader["extended_constraint_name"].ToString(), NameComparisonMode);

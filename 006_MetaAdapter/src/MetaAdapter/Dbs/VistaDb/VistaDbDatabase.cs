@@ -28,7 +28,7 @@ using Constraint = Meta.Model.Constraint;
 
 namespace MetaAdapter.Dbs.VistaDb;
 
-public class VistaDbDatabase : Database
+public class VistaDbDatabase : Database, IDatabaseList
 {
 	public VistaDbDatabase (Server parentServer, string name) : base (parentServer, name){}
 
@@ -166,7 +166,7 @@ public class VistaDbDatabase : Database
 			// The character length becomes Precision only for non-numeric types. Otherwise the
 			// datetime precision is used, if present. A varchar(50) gets Precision 50, and a
 			// numeric column skips its character length.
-			if (!(colLength is DBNull) && !Helper.IsNumber (tableColumn.DataType.ColumnType))
+			if (!(colLength is DBNull) && !Util.Helper.IsNumber (tableColumn.DataType.ColumnType))
 			{
 				columnDataType.Precision = Convert.ToInt32 (colLength);
 			}

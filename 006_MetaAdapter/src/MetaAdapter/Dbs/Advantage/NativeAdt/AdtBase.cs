@@ -82,7 +82,7 @@ namespace MetaAdapter.Dbs.Advantage.NativeAdt
         /// Returns table file (.adt) with a different extension.
         /// </summary>
         /// <param name="ext">Target extension. Should include delimiting ".", too.</param>
-        protected string FileNameWithExtension(string ext) => Helper.FileNameWithExtension(this.FileName, ext);
+        protected string FileNameWithExtension(string ext) => Util.Helper.FileNameWithExtension(this.FileName, ext);
 
         internal string GetFileBaseName() => Path.GetFileNameWithoutExtension(FileName);
 

@@ -14,6 +14,7 @@ using System.Runtime.Versioning;
 using System.Text;
 using Util;
 using Util.Extensions;
+using Meta.Model;
 
 namespace MetaAdapter.Dbs.Advantage.NativeAdt
 {

@@ -282,7 +282,7 @@ namespace MetaAdapter.Dbs.Db2.iSeries
             {
                 var name = Reader["TABLE_NAME"].ToString()?.TrimEnd();
                 var schema = Reader["TABLE_SCHEMA"].ToString()?.TrimEnd();
-                AddTable(new (schema, name));
+                AddTable(new QualifiedName(schema, name));
             }
         }
 
@@ -313,7 +313,7 @@ namespace MetaAdapter.Dbs.Db2.iSeries
 					// range are kept.
 					var bytes = reader["size_in_bytes"].ToLong();
 					var rows = reader["rows"].ToLong();
-					var resolvedName = QualifiedName.ParsedCaseSensitivity(new (schema, name), NameComparisonMode);
+					var resolvedName = QualifiedName.ParsedCaseSensitivity(new QualifiedName(schema, name), NameComparisonMode);
 					info.Add(new ()
 					{
 						Name = resolvedName,

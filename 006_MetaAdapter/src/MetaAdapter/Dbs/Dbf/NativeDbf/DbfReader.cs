@@ -273,7 +273,7 @@ public sealed class DbfReader : BaseReader, IDataReader
 
             if (c1 == StringResolver.GetString(1332245379))
             {
-                if (Helper.StrEqI(c2, dbfName))
+                if (Util.Helper.StrEqI(c2, dbfName))
                 {
                     recNo = reader.GetInt32(0);
                 }
@@ -308,14 +308,14 @@ public sealed class DbfReader : BaseReader, IDataReader
 
         reader.BaseStream.Seek(512, SeekOrigin.Begin);
 
-        var offsetId = Helper.ReverseUInt32(reader.ReadUInt32());
+        var offsetId = Util.Helper.ReverseUInt32(reader.ReadUInt32());
 
         if (offsetId < 1 || offsetId > 5)
         {
             return;
         }
 
-        var fieldNamesLength = (int) Helper.ReverseUInt32(reader.ReadUInt32());
+        var fieldNamesLength = (int) Util.Helper.ReverseUInt32(reader.ReadUInt32());
 
         if (fieldNamesLength > 10000)
         {

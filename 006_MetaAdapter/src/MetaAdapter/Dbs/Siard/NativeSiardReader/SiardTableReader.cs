@@ -446,7 +446,7 @@ public sealed class SiardTableReader : BaseReader
                 }
                 else
                 {
-                    Helper.DebugLog($"Unmapped column in table {_tableName} (siard: no columns schema, use string)! " +
+                    Util.Helper.DebugLog($"Unmapped column in table {_tableName} (siard: no columns schema, use string)! " +
                                     $"Data value will be read from XML @ c{rowFromOrPElement.Name.LocalName.Substring(1)}. " +
                                     $"Columns defined: {_columns.Count}.");
 
@@ -461,7 +461,7 @@ public sealed class SiardTableReader : BaseReader
                     {
                         _dataRow[columnIndex] = !isBinaryDataType
                             ? rowFromOrPElement.Value.DecodeSiard()
-                            : Helper.ParseHexString("0x" + rowFromOrPElement.Value);
+                            : Util.Helper.ParseHexString("0x" + rowFromOrPElement.Value);
                     }
                     else
                     {
@@ -595,12 +595,12 @@ public sealed class SiardTableReader : BaseReader
                         {
                             digest ??= digestAttribute?.Value;
 
-                            var bytes = Helper.AsBytes(_dataRow[columnIndex]);
+                            var bytes = Util.Helper.AsBytes(_dataRow[columnIndex]);
                             var calcDigest = digestType switch
                             {
-                                SiardDigestType.Md5 => Helper.AsBytesHexString(_md5.ComputeHash(bytes)),
-                                SiardDigestType.Sha1 => Helper.AsBytesHexString(_sha1.ComputeHash(bytes)),
-                                SiardDigestType.Sha256 => Helper.AsBytesHexString(_sha256.ComputeHash(bytes)),
+                                SiardDigestType.Md5 => Util.Helper.AsBytesHexString(_md5.ComputeHash(bytes)),
+                                SiardDigestType.Sha1 => Util.Helper.AsBytesHexString(_sha1.ComputeHash(bytes)),
+                                SiardDigestType.Sha256 => Util.Helper.AsBytesHexString(_sha256.ComputeHash(bytes)),
                                 _ => string.Empty
                             };
 
@@ -620,8 +620,8 @@ public sealed class SiardTableReader : BaseReader
                     var value = rowFromOrPElement.Value.DecodeSiard();
                     _dataRow[columnIndex] = columnType.ColumnType switch
                     {
-                        ColumnType.DECIMAL => Helper.StrToDecimalAnyDelimiter(value),
-                        ColumnType.FLOAT or ColumnType.DOUBLE => Helper.StrToDoubleAnyDelimiter(value),
+                        ColumnType.DECIMAL => Util.Helper.StrToDecimalAnyDelimiter(value),
+                        ColumnType.FLOAT or ColumnType.DOUBLE => Util.Helper.StrToDoubleAnyDelimiter(value),
                         ColumnType.BIT or ColumnType.BOOLEAN => Convert.ToBoolean(value),
                         ColumnType.TIME or ColumnType.DATE or ColumnType.DATETIME or ColumnType.TIMESTAMP_WITH_TZ =>
                             value.HasContent()
