@@ -48,6 +48,14 @@ public static class EnumExtensions
             dictionary[k] = v;
     }
 
+    /// <summary>Adds the value to the key's list, starting the list on the key's first value.</summary>
+    public static void Append<TKey, TValue>(this Dictionary<TKey, List<TValue>> dictionary, TKey key, TValue value)
+    {
+        if (!dictionary.TryGetValue(key, out var list))
+            dictionary[key] = list = new List<TValue>();
+        list.Add(value);
+    }
+
     /// <summary>Writes the text to the debug log.</summary>
     public static void DebugLog(this string text, string title = null, [CallerMemberName] string callerName = null)
         => Helper.DebugLog(title ?? text, title is null ? null : text, null, callerName);
