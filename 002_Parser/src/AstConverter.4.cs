@@ -305,7 +305,7 @@ internal partial class AstConverter
            Name = this.ToOmniFullName(ast.FunctionName),
            ReturnVariable = this.ToOmniIdentifier(ast.ExecuteAs),
            Parameters = ast.Parameters.Select(this.ToOmniParameter).ToArray(),
-           BodyStatements = (ast.FunctionOptions ?? ast.Declaration) is var body && body != null ? 
+           BodyStatements = ((Parser.TSQL.Base.Ast.Statement)ast.FunctionOptions ?? ast.Declaration) is var body && body != null ? 
                 new Parser.Omni.Ast.Statement[]{ConvertStatement2(body)} : 
                 [],
             ReturnType = this.ToOmniDataType(ast.ReturnType),

@@ -303,10 +303,7 @@ internal static class TestParameterBuilder3
 		Meta.FullyQualifiedName end = ReferenceIsTable( node2 ) ? node2?.FullName2 : null;
 		if ( start is not null && end is not null )
 		{
-			ReferenceData referenceData = data.Clone();
-			referenceData.Type = ParameterOperatorType.Between;
-			referenceData.Start = start;
-			referenceData.End = end;
+			ReferenceData referenceData = data with { Type = ParameterOperatorType.Between, Start = start, End = end };
 			return referenceData;
 		}
 
@@ -371,15 +368,15 @@ internal static class TestParameterBuilder3
 				or DataType.Money
 				or DataType.SmallInt
 				or DataType.SmallMoney
-				or DataType.TinyInt => ColumnType.Number,
+				or DataType.TinyInt => ColumnType.DECIMAL,
 			DataType.Date
 				or DataType.DateTime
 				or DataType.DateTime2
 				or DataType.DateTimeOffset
 				or DataType.SmallDateTime
-				or DataType.Time => ColumnType.DateTime,
+				or DataType.Time => ColumnType.DATETIME,
 			DataType.Binary
-				or DataType.Bit => ColumnType.Bit,
+				or DataType.Bit => ColumnType.BIT,
 			DataType.Varchar
 				or DataType.Text
 				or DataType.Char
@@ -393,8 +390,8 @@ internal static class TestParameterBuilder3
 				or DataType.UniqueIdentifier
 				or DataType.VarcharMax
 				or DataType.Geometry
-				or DataType.Geography => ColumnType.String,
-			DataType.HierarchyId => ColumnType.HierarchyId,
+				or DataType.Geography => ColumnType.VARCHAR,
+			DataType.HierarchyId => ColumnType.HIERARCHYID,
 			_ => null
 		};
 	}

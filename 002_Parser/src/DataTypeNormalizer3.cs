@@ -25,7 +25,7 @@ internal static class DataTypeNormalizer3
          case DataType.DateTime:
          case DataType.SmallDateTime:
 
-            return DataTypeSpec.Create2(DataType.DateTime2, NumericLiteral.Create(6), null);
+            return DataTypeSpec.Create2(DataType.DateTime2, NumericLiteral.FromValue(6), null);
 
          case DataType.DateTime2:
          case DataType.DateTimeOffset:
@@ -33,28 +33,28 @@ internal static class DataTypeNormalizer3
             // The explicit precision is kept only up to 6: DATETIMEOFFSET(7) becomes DATETIME2(6)
             // and DATETIME2(3) stays DATETIME2(3); with no precision the result is DATETIME2(6).
             if (n.FirstChild is not null)
-               return DataTypeSpec.Create2(DataType.DateTime2, NumericLiteral.Create(Math.Min(sze, 6)), null);
+               return DataTypeSpec.Create2(DataType.DateTime2, NumericLiteral.FromValue(Math.Min(sze, 6)), null);
 
-            return DataTypeSpec.Create2(DataType.DateTime2, NumericLiteral.Create(6), null);
+            return DataTypeSpec.Create2(DataType.DateTime2, NumericLiteral.FromValue(6), null);
 
          case DataType.Time:
 
             if (n.FirstChild is not null)
-               return DataTypeSpec.Create2(DataType.Time, NumericLiteral.Create(Math.Min(sze, 6)), null);
+               return DataTypeSpec.Create2(DataType.Time, NumericLiteral.FromValue(Math.Min(sze, 6)), null);
 
-            return DataTypeSpec.Create2(DataType.Time, NumericLiteral.Create(6), null);
+            return DataTypeSpec.Create2(DataType.Time, NumericLiteral.FromValue(6), null);
 
          case DataType.Money:
 
-            return DataTypeSpec.Create2(DataType.Numeric, NumericLiteral.Create(19), NumericLiteral.Create(4));
+            return DataTypeSpec.Create2(DataType.Numeric, NumericLiteral.FromValue(19), NumericLiteral.FromValue(4));
 
          case DataType.SmallMoney:
 
-            return DataTypeSpec.Create2(DataType.Numeric, NumericLiteral.Create(10), NumericLiteral.Create(4));
+            return DataTypeSpec.Create2(DataType.Numeric, NumericLiteral.FromValue(10), NumericLiteral.FromValue(4));
 
          case DataType.Decimal:
 
-            return DataTypeSpec.Create2(DataType.Numeric, NumericLiteral.Create(sze), NumericLiteral.Create(scale));
+            return DataTypeSpec.Create2(DataType.Numeric, NumericLiteral.FromValue(sze), NumericLiteral.FromValue(scale));
 
 
          case DataType.NChar:
@@ -63,19 +63,19 @@ internal static class DataTypeNormalizer3
             // would be 10000 and is clamped to 8000, and NCHAR with no length becomes CHAR(2).
             sze = Math.Clamp(sze * 2, 0, 8000);
 
-            return DataTypeSpec.Create2(DataType.Char, NumericLiteral.Create(sze), null);
+            return DataTypeSpec.Create2(DataType.Char, NumericLiteral.FromValue(sze), null);
 
 
          case DataType.NVarchar:
 
             sze = Math.Clamp(sze * 2, 0, 8000);
 
-            return DataTypeSpec.Create2(DataType.Varchar, NumericLiteral.Create(sze), null);
+            return DataTypeSpec.Create2(DataType.Varchar, NumericLiteral.FromValue(sze), null);
 
 
          case DataType.HierarchyId:
 
-            return DataTypeSpec.Create2(DataType.Varchar, NumericLiteral.Create(255), null);
+            return DataTypeSpec.Create2(DataType.Varchar, NumericLiteral.FromValue(255), null);
 
 
          case DataType.TinyInt:
@@ -85,7 +85,7 @@ internal static class DataTypeNormalizer3
 
          case DataType.Binary:
 
-            return DataTypeSpec.Create2(DataType.VarBinary, NumericLiteral.Create(sze), null);
+            return DataTypeSpec.Create2(DataType.VarBinary, NumericLiteral.FromValue(sze), null);
 
          case DataType.Geography:
          case DataType.Geometry:
@@ -99,7 +99,7 @@ internal static class DataTypeNormalizer3
 
          case DataType.SysName:
 
-            return DataTypeSpec.Create2(DataType.Varchar, NumericLiteral.Create(128), null);
+            return DataTypeSpec.Create2(DataType.Varchar, NumericLiteral.FromValue(128), null);
 
          // Null signals that this type has no mapping here, for example INT, VARCHAR or BIT.
          default:

@@ -159,7 +159,7 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
 							return false;
 					}
 					var expressionParsed = new Db2BinaryExpression(RangeFrom(expressionStartOffset));
-					expressionParsed.SetOperatorType(operatorType);
+					expressionParsed.SetOperator(operatorType);
 					expressionParsed.LeftExpression = leftOperand;
 					// A right side at level 6 admits only unary and primary operands, so a * b * c
 					// is built left to right as (a * b) * c by this loop.
@@ -200,7 +200,7 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
 							return false;
 					}
 					var expressionParsed = new Db2BinaryExpression(RangeFrom(expressionStartOffset));
-					expressionParsed.SetOperatorType(operatorType);
+					expressionParsed.SetOperator(operatorType);
 					expressionParsed.LeftExpression = leftOperand;
 					// Level 5 lets the right side absorb *, / and CONCAT, so a + b * c becomes a +
 					// (b * c), while a following + or - stays with this loop.
@@ -403,7 +403,7 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
 						}
 
 						var comparisonExpression = new Db2BinaryExpression(RangeFrom(expressionStartOffset));
-						comparisonExpression.SetOperatorType(comparisonOperator);
+						comparisonExpression.SetOperator(comparisonOperator);
 						comparisonExpression.LeftExpression = leftMostOperand;
 
 						if (!ParseExpressionAtLevel(3, out Expression comparisonRightOperand))
@@ -423,7 +423,7 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
 					// Built before the keyword is consumed so that its range begins at the
 					// expression start.
 					var and = new Db2BinaryExpression(RangeFrom(expressionStartOffset));
-					and.SetOperatorType(OperatorType.And);
+					and.SetOperator(OperatorType.And);
 					and.LeftExpression = leftOperand;
 
 					if (!ConsumeToken(TokenId.And))

@@ -1600,7 +1600,7 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
 
     internal  bool IsLiteralToken()
     {
-        return this.LookAheadToken.Id == (short)TokenId.Eof;
+        return this.LookAheadToken.Id == (short)TokenId.Dot;
     }
 
     internal  bool IsSpecificToken()
@@ -1621,9 +1621,9 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
 
     private  bool MatchesWord(string text)
     {
-        // TryGetLookAheadToken fails at end of input, so no text is read past the last token;
+        // HasLookAheadToken fails at end of input, so no text is read past the last token;
         // EqInsensitive ignores case, so "period" and "PERIOD" both match.
-        return this.TryGetLookAheadToken(out var token) && Lex.GetText(token.TextRange).EqInsensitive(text.AsSpan());
+        return this.HasLookAheadToken && Lex.GetText(this.LookAheadToken.TextRange).EqInsensitive(text.AsSpan());
     }
 
     /// <summary>Advances past the current token (A in A B C) if it has the specified TokenId,

@@ -421,7 +421,7 @@ internal static class QueryTranslator
 
 		return names
 			.Select(_ => useShortNames
-				? _.FullName2 with { Name = StringResolver.GetString(-322441981) + _.Name.TrimEnd('_') }
+				? _.FullName2.WithName(StringResolver.GetString(-322441981) + _.Name.TrimEnd('_'))
 				: _.FullName2)
 			.Where(_ => !_.Equals(reference.GetReference().FullName2) && referencesByName.ContainsKey(_))
 			.Distinct()

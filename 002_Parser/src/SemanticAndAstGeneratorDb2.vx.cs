@@ -855,7 +855,7 @@ internal sealed partial class Db2SemanticParser : Parser.Base.BaseSemantic
             // A second name after a slash is joined to the first. ParseAt builds one identifier
             // from the start of the first name to the end of the second, so "a/b" is stored as a
             // single Condition.
-            if (LookAheadIs2(Db2TokenId.Slash))
+            if (LookAheadIs2(Db2TokenId.Division))
             {
                 Advance();
                 if (!ParseName(out IdentifierExpression d)) { return false; }

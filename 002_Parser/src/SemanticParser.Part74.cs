@@ -73,7 +73,7 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
             return false;
         getDiagnosticsStatementItem.Name = targetSpecification;
 
-        if (!ConsumeToken(TokenId.Equal))
+        if (!ConsumeToken(TokenId.Equality))
             return false;
 
         if (!ParseIdentifier(

@@ -630,38 +630,38 @@ internal static class DataTypeMapper2
         {
             // datetime/smalldatetime -> datetime2(6)
             DataType.DateTime or DataType.SmallDateTime =>
-                DataTypeSpecifier.Create4(DataType.DateTime2, NumericLiteral.Create(6), null),
+                DataTypeSpecifier.Create4(DataType.DateTime2, NumericLiteral.FromValue(6), null),
 
             // datetime2/datetimeoffset -> datetime2(min(val, 6))
             DataType.DateTime2 or DataType.DateTimeOffset =>
                 dt.FirstChild != null
-                    ? DataTypeSpecifier.Create4(DataType.DateTime2, NumericLiteral.Create(Math.Min(precision, 6)), null)
-                    : DataTypeSpecifier.Create4(DataType.DateTime2, NumericLiteral.Create(6), null),
+                    ? DataTypeSpecifier.Create4(DataType.DateTime2, NumericLiteral.FromValue(Math.Min(precision, 6)), null)
+                    : DataTypeSpecifier.Create4(DataType.DateTime2, NumericLiteral.FromValue(6), null),
 
             // time -> time(min(val, 6))
             DataType.Time =>
                 dt.FirstChild != null
-                    ? DataTypeSpecifier.Create4(DataType.Time, NumericLiteral.Create(Math.Min(precision, 6)), null)
-                    : DataTypeSpecifier.Create4(DataType.Time, NumericLiteral.Create(6), null),
+                    ? DataTypeSpecifier.Create4(DataType.Time, NumericLiteral.FromValue(Math.Min(precision, 6)), null)
+                    : DataTypeSpecifier.Create4(DataType.Time, NumericLiteral.FromValue(6), null),
 
             // money/smallmoney
-            DataType.Money => DataTypeSpecifier.Create4(DataType.Numeric, NumericLiteral.Create(19), NumericLiteral.Create(4)),
-            DataType.SmallMoney => DataTypeSpecifier.Create4(DataType.Numeric, NumericLiteral.Create(10), NumericLiteral.Create(4)),
+            DataType.Money => DataTypeSpecifier.Create4(DataType.Numeric, NumericLiteral.FromValue(19), NumericLiteral.FromValue(4)),
+            DataType.SmallMoney => DataTypeSpecifier.Create4(DataType.Numeric, NumericLiteral.FromValue(10), NumericLiteral.FromValue(4)),
 
             // decimal -> numeric
-            DataType.Decimal => DataTypeSpecifier.Create4(DataType.Numeric, NumericLiteral.Create(precision), NumericLiteral.Create(scale)),
+            DataType.Decimal => DataTypeSpecifier.Create4(DataType.Numeric, NumericLiteral.FromValue(precision), NumericLiteral.FromValue(scale)),
 
             // nchar -> char(clamp(2 * val, 0, 8000))
             DataType.NChar =>
-                DataTypeSpecifier.Create4(DataType.Char, NumericLiteral.Create(precision = Math.Clamp(precision * 2, 0, 8000)), null),
+                DataTypeSpecifier.Create4(DataType.Char, NumericLiteral.FromValue(precision = Math.Clamp(precision * 2, 0, 8000)), null),
 
             // nvarchar -> varchar(clamp(2 * val, 0, 8000))
             DataType.NVarchar =>
-                DataTypeSpecifier.Create4(DataType.Varchar, NumericLiteral.Create(precision = Math.Clamp(precision * 2, 0, 8000)), null),
+                DataTypeSpecifier.Create4(DataType.Varchar, NumericLiteral.FromValue(precision = Math.Clamp(precision * 2, 0, 8000)), null),
 
             // hierarchyid -> varchar(255)
             DataType.HierarchyId =>
-                DataTypeSpecifier.Create4(DataType.Varchar, NumericLiteral.Create(255), null),
+                DataTypeSpecifier.Create4(DataType.Varchar, NumericLiteral.FromValue(255), null),
 
             // tinyint -> smallint
             DataType.TinyInt =>
@@ -669,7 +669,7 @@ internal static class DataTypeMapper2
 
             // binary -> varbinary
             DataType.Binary =>
-                DataTypeSpecifier.Create4(DataType.VarBinary, NumericLiteral.Create(precision), null),
+                DataTypeSpecifier.Create4(DataType.VarBinary, NumericLiteral.FromValue(precision), null),
 
             // geography/geometry/ntext/nvarchar(max)/sql_variant/text/xml -> varchar(max)
             DataType.Geography or
@@ -683,7 +683,7 @@ internal static class DataTypeMapper2
 
             // sysname -> varchar(128)
             DataType.SysName =>
-                DataTypeSpecifier.Create4(DataType.Varchar, NumericLiteral.Create(128), null),
+                DataTypeSpecifier.Create4(DataType.Varchar, NumericLiteral.FromValue(128), null),
 
             // default -> null (no conversion)
             _ => null

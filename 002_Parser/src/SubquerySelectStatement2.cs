@@ -47,6 +47,8 @@ internal sealed class SubquerySelectStatement2 : Statement, ICteScope
     }
 
 
+    void ICteScope.SetWithClause(WithClauseNode2 withClause) => WithClause = withClause;
+
     public override string NodeName => StringResolver.GetString(-322515162);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)

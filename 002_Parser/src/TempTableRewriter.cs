@@ -594,10 +594,9 @@ internal static class TempTableRewriter
     // dropped, and duplicates are removed.
     return references.Select(
                        i => prefixNames
-                              ? i.FullName2 with {
-                                Name = StringResolver.GetString( -322441981 ) +
-                                       i.Name.TrimEnd( '_' )
-                              }
+                              ? i.FullName2.WithName(
+                                StringResolver.GetString( -322441981 ) +
+                                       i.Name.TrimEnd( '_' ) )
                               : i.FullName2
                      )
                      .Where(

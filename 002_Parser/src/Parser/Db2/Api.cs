@@ -39,6 +39,6 @@ public static class Api
 
         return unit.SyntaxErrors.Count == 0
             ? Util.ResultTuple.Success
-            : Util.ResultTuple.Failure(unit.SyntaxErrors.DescribeFirstError(sql), $"Syntax error:");
+            : Util.ResultTuple.Failure(Parser.Base.Helper.DescribeFirstError(unit.SyntaxErrors, sql), $"Syntax error:");
     }
 }

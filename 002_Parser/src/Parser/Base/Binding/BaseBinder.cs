@@ -312,7 +312,7 @@ public abstract class BaseBinder : IBinder
 			var info = this.Scope.Find(qname) ?? FindObject(qname);
 			if (info == null)
 			{
-				info = FindObject(qname with { Parent = CurrentSchema }) ?? FindObject(qname with { Parent = "dbo" });
+				info = FindObject(qname.WithParent(CurrentSchema)) ?? FindObject(qname.WithParent("dbo"));
 			}
 			return info;
 		}
@@ -328,8 +328,8 @@ public abstract class BaseBinder : IBinder
 		var info = this.Scope.Find(qname);
 		if (info == null)
 		{
-			var fqna = qname with { Parent = CurrentSchema };
-			info = this.Scope.Find(fqna) ?? FindObject(qname) ?? FindObject(qname with { Parent = CurrentSchema });
+			var fqna = qname.WithParent(CurrentSchema);
+			info = this.Scope.Find(fqna) ?? FindObject(qname) ?? FindObject(qname.WithParent(CurrentSchema));
 		}
 		return info;
 	}
@@ -353,7 +353,7 @@ public abstract class BaseBinder : IBinder
 	protected FullyQualifiedName FullyQualifiedName(FullyQualifiedName name)
 	{
 		if (name.HasParent()) return name;
-		return name with { Parent = CurrentSchema };
+		return name.WithParent(CurrentSchema);
 	}
 
 	/// <summary>
@@ -409,7 +409,7 @@ public abstract class BaseBinder : IBinder
 	{
 		if (!Context.HasLinkedContexts())
 		{
-			objName = objName with { Parent3 = string.Empty };
+			objName = new FullyQualifiedName(string.Empty, objName.Parent2, objName.Parent, objName.Name);
 		}
 
 		if (objName.HasParent2())
@@ -539,7 +539,7 @@ public abstract class BaseBinder : IBinder
 		var res = FindObject(fqn);
 		if (res == null && !fqn.HasParent())
 		{
-			res = FindObject(fqn with { Parent = "dbo" });
+			res = FindObject(fqn.WithParent("dbo"));
 		}
 
 		return res;

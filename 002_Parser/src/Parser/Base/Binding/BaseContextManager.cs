@@ -187,7 +187,7 @@ public partial class BaseContextManager
        // and the lookup retried; for example, x.dbo.T becomes dbo.T.
        if (!HasLinkedContexts() && !name.HasParent3())
        {
-           name = name with { Parent2 = string.Empty };
+           name = new FullyQualifiedName(name.Parent3, string.Empty, name.Parent, name.Name);
        }
        if (TryGetObject( name, out value ))
            return value;
@@ -399,7 +399,7 @@ public partial class BaseContextManager
         if (name.HasParent())
             return name;
 
-        return name with { Parent = DefaultSchema ?? string.Empty };
+        return name.WithParent(DefaultSchema ?? string.Empty);
     }
 
     /// <summary>

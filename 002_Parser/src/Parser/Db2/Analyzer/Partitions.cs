@@ -70,14 +70,14 @@ namespace Parser.Db2.Analyzer
 				return result;
 			}
 
-			// Each partition must list exactly one value. With no partitions this check passes and
-			// the value list ends up empty.
-			if (partitioning.Attributes.Select(p => p.Target.ValueList.Values.Count).Any(p => p != 1))
+			// Each partition must list exactly one STARTING value; a partition without STARTING
+			// counts as none. With no partitions this check passes and the value list ends up empty.
+			if (partitioning.Attributes.Select(p => p.Target.Right?.Items.Count ?? 0).Any(p => p != 1))
 			{
 				return result;
 			}
 
-			var ex = partitioning.Attributes.Select(p => p.Target.ValueList.Values[0].Expression).ToArray();
+			var ex = partitioning.Attributes.Select(p => p.Target.Right.Items[0].Expression).ToArray();
 
 			var columnType = column.DataType.GetDataType();
 

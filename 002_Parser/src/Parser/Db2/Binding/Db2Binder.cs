@@ -354,7 +354,7 @@ public sealed partial class Db2Binder : BaseBinder
 		// S, MYTYPE is looked up as S.MYTYPE.
 		if (!fqn.HasParent() && HasDefaultSchema)
 		{
-			fqn = fqn with { Parent = DefaultSchema };
+			fqn = fqn.WithParent(DefaultSchema);
 		}
 
 		var type = FindObject(fqn);

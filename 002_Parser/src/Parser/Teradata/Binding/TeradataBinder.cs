@@ -1831,7 +1831,7 @@ public sealed class TeradataBinder : BaseBinder
             return false;
         }
 
-        var simpleName = fqn with { Name = fqn.Name.TrimStart(':') };
+        var simpleName = fqn.WithName(fqn.Name.TrimStart(':'));
 
         for (var s = Scope; s != null; s = s.Parent)
         {

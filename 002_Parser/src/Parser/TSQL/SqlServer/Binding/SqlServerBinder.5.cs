@@ -901,7 +901,7 @@ public partial class SqlServerBinder : BaseBinder
 			case DataType.UserDefined:
 			{
 				var fqn = a.TypeName.FullName2;
-				if (!fqn.HasParent() && HasDefaultSchema) fqn = fqn with { Parent = DefaultSchema };
+				if (!fqn.HasParent() && HasDefaultSchema) fqn = fqn.WithParent(DefaultSchema);
 				if (FindObject(fqn) is { } k && k.Type == ContextType.Type) DefineReference(a.TypeName, ContextType.Type, a, k);
 				else if (!a.TypeName.IsResolved) _ = new ContextInfo(a.TypeName, ResolvedKind.Reference, ContextType.Type);
 				return k;

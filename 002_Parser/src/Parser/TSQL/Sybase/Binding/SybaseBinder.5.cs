@@ -978,7 +978,7 @@ public partial class SybaseBinder : BaseBinder
                 // record with-expression builds a new name and leaves node.FirstName unchanged.
                 if (!fqn.HasParent() && HasDefaultSchema)
                 {
-                    fqn = fqn with { Parent = DefaultSchema };
+                    fqn = fqn.WithParent(DefaultSchema);
                 }
 
                 var s = FindObject(fqn);

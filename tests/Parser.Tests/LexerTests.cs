@@ -1,0 +1,43 @@
+using System.Linq;
+using Xunit;
+
+namespace Parser.Tests;
+
+public class LexerTests
+{
+    // The Teradata keyword table is built from the TokenId names, so keywords lex as their own
+    // tokens whatever their case, while other words stay identifiers.
+    [Fact]
+    public void TeradataLexer_gives_keyword_punctuation_and_literal_tokens()
+    {
+        var lexer = new TeradataLexer("select Col1, 42 FROM db1.t1;", false);
+
+        var ids = lexer.Tokens.Select(t => (Parser.Teradata.TokenId)t.Id).ToArray();
+
+        Assert.Equal(
+            new[]
+            {
+                Parser.Teradata.TokenId.Select, Parser.Teradata.TokenId.Identifier, Parser.Teradata.TokenId.Comma,
+                Parser.Teradata.TokenId.IntegerLiteral, Parser.Teradata.TokenId.From, Parser.Teradata.TokenId.Identifier,
+                Parser.Teradata.TokenId.Dot, Parser.Teradata.TokenId.Identifier, Parser.Teradata.TokenId.Semicolon,
+            },
+            ids);
+        Assert.Equal("Col1", lexer.GetText(lexer.Tokens[1]));
+    }
+
+    [Fact]
+    public void Db2Lexer_gives_operator_literal_and_quoted_identifier_tokens()
+    {
+        var lexer = new Db2Lexer("\"My Col\" >= 1.5 || 'x'", false);
+
+        var ids = lexer.Tokens.Select(t => (Parser.Db2.TokenId)t.Id).ToArray();
+
+        Assert.Equal(
+            new[]
+            {
+                Parser.Db2.TokenId.QuotedIdentifier, Parser.Db2.TokenId.GreaterThanOrEqual, Parser.Db2.TokenId.RealLiteral,
+                Parser.Db2.TokenId.Concatenation, Parser.Db2.TokenId.StringLiteral,
+            },
+            ids);
+    }
+}
