@@ -28,7 +28,7 @@ internal sealed class BoundaryQuery
         string startCondition = quotedSourceKeyColumn + StringResources.GetString(-1029293077) + quotedStartValue;
 
         IDatabase target = context.GetTargetDatabase((QualifiedName)spec.TargetTableName);
-        string quotedKeyColumnName = target.Expanded(spec.KeyColumn);
+        string quotedKeyColumnName = target.Expanded(spec.TargetKeyColumn);
         string quotedSqlStartValue = target.Engine.SqlValue(new SimpleDataType(new ColumnDataType(target.Engine.Type, spec.TargetKeyDataType), default(ColumnType)), false, start);
         string startConditionSql = quotedKeyColumnName + StringResources.GetString(-1029293077) + quotedSqlStartValue;
 

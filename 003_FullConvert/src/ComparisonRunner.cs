@@ -31,7 +31,7 @@ internal static class ComparisonRunner
 			var item = new WorkItem2 { Type = WorkItemType.CompareByRowVersion };
 			item.SetTargetId(mapping.GetRetryCount());
 			item.Policy = table;
-			context.SubmitWork(item);
+			context.pfl(item);
 		}
 
 		// The pending count is raised by the full number of mappings before any item is submitted.
@@ -41,7 +41,7 @@ internal static class ComparisonRunner
 			Schedule(mapping);
 		}
 
-		await context.SubmitWorkAsync();
+		await context.pfp();
 
 		return ResultTuple.Success;
 	}

@@ -72,8 +72,8 @@ internal static class DatabaseConnector
     };
     WorkItem2 workItem = new WorkItem2() { Type = WorkItemType.Connect };
     workItem.SetSchedule(request);
-    context.EnqueueWorkItem(workItem);
-    await context.WaitForCompletionAsync();
+    context.pfl(workItem);
+    await context.pfp();
   }
 
   internal static async ValueTask ValidateStorageAsync(IDatabase database)

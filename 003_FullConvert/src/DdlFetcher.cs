@@ -17,7 +17,7 @@ internal static class DdlFetcher
         // Each database is handled on its own, so a failure for one is logged and the rest are
         // still queued.
         databases.ForEach(database => CreateFetchDdlItems(database, context));
-        await context.FlushWorkItems();
+        await context.pfp();
 
         // Success is returned no matter what was skipped or logged above.
         return ResultTuple.Success;
@@ -31,7 +31,7 @@ internal static class DdlFetcher
             {
                 // Databases that cannot parse DDL are reported through the status callback, if one
                 // is set, and produce no jobs.
-                context.ReportStatus?.Invoke(default, $"Database {database.Name} isn't {nameof(IParsingDatabase)} ({database.Name.AliasedName})");
+                context.pfr?.Invoke(default, $"Database {database.Name} isn't {nameof(IParsingDatabase)} ({database.Name.AliasedName})");
                 return;
             }
 
@@ -42,7 +42,7 @@ internal static class DdlFetcher
                 var key = new DdlTargetKey
                             { DdlType = ddlType, IsTarget = isTarget, Label = db.Name.DatabaseAlias };
                 var workItem = new WorkItem2 { Type = WorkItemType.FetchDdl, DdlFetch = key };
-                context.QueueWorkItem(workItem);
+                context.pfl(workItem);
             }
         }
         catch(Exception e)

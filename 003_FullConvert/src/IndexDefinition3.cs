@@ -6,7 +6,7 @@
  * so saved files carry only the customized arrays.
  */
 using Meta.Model;
-using Meta.Model.Index;
+using static Meta.Model.Index;
 using System;
 using System.Linq;
 using System.Text.Json.Serialization;

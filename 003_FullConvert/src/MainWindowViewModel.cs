@@ -144,10 +144,10 @@ public static class DatabaseConnector2
         context.hjk(!options.SkipValidation);
         var sources = new List<IDatabase>();
         // pft needs at least as many entries as pfu, because alias i is read for source i.
-        for (int i = 0; i < connectionTargets.pfu.Length; i++)
+        for (int i = 0; i < connectionTargets.SourceConnections.Length; i++)
         {
-            IDatabase source = Creator.NewDatabase(WithFreeSshPort(connectionTargets.pfu[i]));
-            source.Name = source.Name with { DatabaseAlias = connectionTargets.pft[i] };
+            IDatabase source = Creator.NewDatabase(WithFreeSshPort(connectionTargets.SourceConnections[i]));
+            source.Name = source.Name with { DatabaseAlias = connectionTargets.SourceAliases[i] };
             source.ParentServer.Connection.CommandTimeoutSeconds = commandTimeout;
             source.DryRun = options.Verbose;
             StartLogging(source, false, context);
@@ -158,7 +158,7 @@ public static class DatabaseConnector2
                 connectTasks.Add(source.ConnectAsync());
             }
         }
-        IDatabase target = Creator.NewDatabase(WithFreeSshPort(connectionTargets.pfv));
+        IDatabase target = Creator.NewDatabase(WithFreeSshPort(connectionTargets.TargetConnection));
         target.ParentServer.Connection.CommandTimeoutSeconds = commandTimeout;
         target.DryRun = options.SkipValidation;
         StartLogging(target, true, context);

@@ -12,7 +12,6 @@ using Meta.Extensions;
 using Meta.Interfaces;
 using Meta.Model;
 using ReplicationEngine;
-using ReplicationEngine.Extensions;
 using ReplicationEngine.Options;
 using ReplicationEngine.WorkItems;
 using System.Diagnostics;

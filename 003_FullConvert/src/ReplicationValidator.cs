@@ -5,7 +5,7 @@
  * through LoadOrchestrator when any table asks for it. Each hash or count check becomes a source
  * fetch and a target fetch work item on the shared ExportContext queue, plus a second pair for the
  * external table when the warm range is cut off. Nothing here compares results; the code builds
- * loader options, enqueues the work, then awaits WaitForWorkItems.
+ * loader options, enqueues the work, then awaits pfp.
  */
 using Meta;
 using Meta.Engines;
@@ -42,7 +42,7 @@ internal static class ReplicationValidator
         QueueTableHashValidations(databases, database, ordered, (ValueComparisonOptions) options, context);
         QueueRecordCountValidations(database, ordered, context);
         await RunRecordComparisonAsync(project, ordered, context);
-        await context.WaitForWorkItems();
+        await context.pfp();
         // Success is returned whenever the awaited steps complete without throwing.
         return ResultTuple.Success;
     }
@@ -141,11 +141,11 @@ internal static class ReplicationValidator
         WorkItem2 sourceFetch = new WorkItem2 { Type = WorkItemType.DataValidationFetch };
         sourceFetch.SetTargetId(table.GetRetryCount());
         sourceFetch.Validation = source;
-        context.EnqueueWorkItem(sourceFetch);
+        context.pfl(sourceFetch);
         WorkItem2 targetFetch = new WorkItem2 { Type = WorkItemType.DataValidationFetch };
         targetFetch.SetTargetId(table.GetRetryCount());
         targetFetch.Validation = target;
-        context.EnqueueWorkItem(targetFetch);
+        context.pfl(targetFetch);
         if (!table.HasCutOffWarmRange())
             return;
         // Only Snowflake, Synapse and TSql engines yield an external table name; any other engine
@@ -168,11 +168,11 @@ internal static class ReplicationValidator
         WorkItem2 sourceExternalFetch = new WorkItem2 { Type = WorkItemType.DataValidationFetch };
         sourceExternalFetch.SetTargetId(table.GetRetryCount());
         sourceExternalFetch.Validation = sourceExternal;
-        context.EnqueueWorkItem(sourceExternalFetch);
+        context.pfl(sourceExternalFetch);
         WorkItem2 targetExternalFetch = new WorkItem2 { Type = WorkItemType.DataValidationFetch };
         targetExternalFetch.SetTargetId(table.GetRetryCount());
         targetExternalFetch.Validation = targetExternal;
-        context.EnqueueWorkItem(targetExternalFetch);
+        context.pfl(targetExternalFetch);
     }
 
     private static string GetTablePath(IDatabase database, QualifiedName name)

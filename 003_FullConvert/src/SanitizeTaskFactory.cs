@@ -13,9 +13,9 @@ public static class SanitizeTaskFactory
 	{
 		var item = new WorkItem2 { Type = WorkItemType.CompareSanitize };
 		item.SetSourceId(Random.Shared.Next());
-		item.SetTargetId(table.Target.IdRunTable);
+		item.SetTargetId(table.Stats.IdRunTable);
 		item.SetComparison(table);
-		context.SubmitWorkItem(item);
+		context.pfl(item);
 		return ResultTuple.SuccessTask;
 	}
 }

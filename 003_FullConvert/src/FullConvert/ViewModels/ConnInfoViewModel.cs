@@ -18,7 +18,6 @@ using Meta.ConnInfos;
 using Meta.Databases.Postgres;
 using Meta.Databases.Siard;
 using Meta.FileStorage;
-using Meta.Helpers;
 using Microsoft.Win32;
 using ReactiveUI;
 

@@ -18,7 +18,6 @@ using System.Reactive;
 using System.Threading.Tasks;
 using Util;
 using Util.Extensions;
-using MetaAdapter = FullConvert.Util.MetadataAdapter;
 using System.Reactive.Linq;
 
 namespace FullConvert.ViewModels;

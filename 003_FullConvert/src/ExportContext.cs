@@ -1,0 +1,26 @@
+/*
+ * The planner's queue as its job helpers see it (issue 11), written from its callers (TableExporter,
+ * ScriptRunner, RecordCounter, DdlFetcher, DatabaseConnector, ReplicationValidator, SanitizeTaskFactory,
+ * DatabaseEngine.Objects, ComparisonRunner): the planner hands in its own members as delegates, so a
+ * helper queues work items (pfl; pfm for the second queue a forced refresh uses), sets the step
+ * total (pfh), reports a message under a table's id (pfr) and waits until the queue is idle (pfp).
+ */
+#nullable disable
+
+public sealed class ExportContext
+{
+    /// <summary>Queues a work item on the source/target queue.</summary>
+    public Action<WorkItem2> pfl;
+
+    /// <summary>Queues a work item on the second queue (forced refresh).</summary>
+    public Action<WorkItem2> pfm;
+
+    /// <summary>Sets the number of steps the notifier counts.</summary>
+    public Action<int> pfh;
+
+    /// <summary>Reports a message under a table's id (null: the run as a whole).</summary>
+    public Action<int?, string> pfr;
+
+    /// <summary>Completes when every queued work item has been carried out.</summary>
+    public Func<Task> pfp;
+}
