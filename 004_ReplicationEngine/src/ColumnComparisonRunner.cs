@@ -40,10 +40,10 @@ internal static class ColumnComparisonRunner
             var mapping = new ColumnMapping(
                 (QualifiedNameModel)table.GetSourceName(),
                 sourceColumn.Name,
-                ((ColumnDataTypeDef)sourceColumn.DataType).ColumnType,
+                sourceColumn.DataType.ColumnType,
                 (QualifiedNameModel)table.GetTargetName(),
                 targetColumn.Name,
-                ((ColumnDataTypeDef)targetColumn.DataType).ColumnType,
+                targetColumn.DataType.ColumnType,
                 table.TargetWhereResolved);
 
             Action<WorkItemState> onExportItem = job.OnExportItem;

@@ -27,7 +27,7 @@ public static class ConnectionChecks
 			var database = Creator.NewDatabase(FixConnInfo(j.ConnInfos[i]));
 			// The alias comes from TableNames at the same index, so TableNames must be at least as
 			// long as ConnInfos.
-			database.Name = database.Name with { DatabaseAlias = j.TableNames[i] };
+			database.Name = database.Name.WithDatabaseAlias(j.TableNames[i]);
 			database.ParentServer.Connection.CommandTimeoutSeconds = num;
 			database.DryRun = s.GetAllowNull();
 			LogDbInfo(database, dest: false, pw);

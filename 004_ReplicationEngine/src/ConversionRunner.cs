@@ -16,7 +16,7 @@ public static class ConversionRunner
 		ResultTuple outcome = ResultTuple.Success;
 
 		GoogleCloudStorage.Cleanup ();
-		Result finish = await database.ConversionFinish (databases, conversionInfo.Label (), reporter.CancellationToken);
+		Result finish = await database.ConversionFinish (databases, conversionInfo.Label, reporter.CancellationToken);
 
 		if (!finish)
 			reporter.InfoLogger (null, finish.Message);

@@ -37,7 +37,7 @@ public sealed class DataTypeMapper
         _mappings.Clear();
         if (mappings.HasContent())
         {
-            foreach (KeyValuePair<string, string> item in mappings.ToInvariantDictionary(true))
+            foreach (KeyValuePair<string, string> item in Meta.Helper.ToInvariantDictionary(mappings, true))
             {
                 _mappings.AddRange(ParseMapping(item.Key, item.Value));
             }

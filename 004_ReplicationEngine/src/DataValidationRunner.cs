@@ -96,12 +96,12 @@ internal static class DataValidationRunner
       ReplicationSpec trueItem = new ReplicationSpec(DataValidation.TableHash);
       trueItem.SetEnabled(true);
       trueItem.SourceName = record.GetSourceName();
-      trueItem.SetTargetName(record.GetTargetName() with { FilePath = filePath });
+      trueItem.SetTargetName(record.GetTargetName().WithFilePath(filePath));
       // Tables with cut-off columns are filtered by the prepared source filter instead of the
       // plain source WHERE clause.
       trueItem.Label = record.HasCutOffColumns() ? record.SourceFilterPrepared : record.SourceWhereClause;
       trueItem.SetColumnTypes(primaryKeyValues
-        .Select(mapping => ((ColumnDataTypeDef)mapping.SourceColumn2.DataType).ColumnType)
+        .Select(mapping => mapping.SourceColumn2.DataType.ColumnType)
         .ToArray());
       trueItem.SetColumnNames(primaryKeyValues
         .Select(mapping => mapping.GetColumnName())
@@ -119,10 +119,10 @@ internal static class DataValidationRunner
       ReplicationSpec falseItem = new ReplicationSpec(DataValidation.TableHash);
       falseItem.SetEnabled(false);
       falseItem.SourceName = record.GetSourceName();
-      falseItem.SetTargetName(record.GetTargetName() with { FilePath = filePath });
+      falseItem.SetTargetName(record.GetTargetName().WithFilePath(filePath));
       falseItem.Label = record.TargetWhereClause;
       falseItem.SetColumnTypes(primaryKeyValues
-        .Select(mapping => ((ColumnDataTypeDef)mapping.TargetColumn2.DataType).ColumnType)
+        .Select(mapping => mapping.TargetColumn2.DataType.ColumnType)
         .ToArray());
       falseItem.SetColumnNames(primaryKeyValues
         .Select(mapping => mapping.GetDataType())
@@ -155,13 +155,13 @@ internal static class DataValidationRunner
       ReplicationSpec trueItem = new ReplicationSpec(DataValidation.RecordCount);
       trueItem.SetEnabled(true);
       trueItem.SourceName = record.GetSourceName();
-      trueItem.SetTargetName(record.GetTargetName() with { FilePath = filePath });
+      trueItem.SetTargetName(record.GetTargetName().WithFilePath(filePath));
       trueItem.Label = record.HasCutOffColumns() ? record.SourceFilterPrepared : record.SourceWhereClause;
 
       ReplicationSpec falseItem = new ReplicationSpec(DataValidation.RecordCount);
       falseItem.SetEnabled(false);
       falseItem.SourceName = record.GetSourceName();
-      falseItem.SetTargetName(record.GetTargetName() with { FilePath = filePath });
+      falseItem.SetTargetName(record.GetTargetName().WithFilePath(filePath));
       falseItem.Label = record.SourceWhereClause;
 
       AddWorkItems(options, trueItem, falseItem, record, targetDatabase);

@@ -111,8 +111,7 @@ public sealed class DiffFileWriter : IDisposable {
                 filename = sliceIndex + ResourceStrings.GetString(-1948802126);
                 break;
             default:
-                SpanHelpers.ThrowSwitchException(_direction);
-                break;
+                throw new ArgumentOutOfRangeException(nameof(_direction), _direction, null);
         }
         // Keys and data get the same stem here and are told apart only by the _keys and _data
         // endings added later.

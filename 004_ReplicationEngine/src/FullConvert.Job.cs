@@ -40,10 +40,10 @@ internal static class MappingRunner
             var mapping = new ColumnMapping(
                 (QualifiedNameModel)link.GetSourceName(),
                 sourceColumn.Name,
-                ((ColumnDataTypeDef)sourceColumn.DataType).ColumnType,
+                sourceColumn.DataType.ColumnType,
                 (QualifiedNameModel)link.GetTargetName(),
                 targetColumn.Name,
-                ((ColumnDataTypeDef)targetColumn.DataType).ColumnType,
+                targetColumn.DataType.ColumnType,
                 link.TargetWhereResolved);
 
             var onExportItem = context.OnExportItem;

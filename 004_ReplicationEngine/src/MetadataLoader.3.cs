@@ -224,7 +224,7 @@ public sealed partial class MetadataLoader {
 
 					if (t.UsesFileStreaming()) {
 						var dataType = c.TargetColumn2?.DataType;
-						if (dataType != null && ((ColumnDataTypeDef)dataType).ColumnType != ColumnType.Unknown) {
+						if (dataType != null && dataType.ColumnType != ColumnType.Unknown) {
 							c.SourceColumn2.DataTypeEventual = c.SourceColumn2.DataType;
 						}
 					}

@@ -82,7 +82,7 @@ public sealed partial class MetadataLoader {
                 ColumnDefinition column = table.FindColumnByName(text);
                 // If any key column is not numeric, both lists are cleared, so the table gets no
                 // preparation. A table with no key columns also ends with empty lists.
-                if (!((ColumnDataTypeDef)column.SourceColumn2.DataType).ColumnType.IsNumber()) {
+                if (!column.SourceColumn2.DataType.ColumnType.IsNumber()) {
                     list2.Clear();
                     list3.Clear();
                     break;

@@ -182,7 +182,7 @@ public sealed partial class MetadataLoader
 	/// Creates the constraints one at a time, in list order, and awaits each before building the
 	/// next. A pair whose foreign-key info comes back null is skipped silently.
 	/// </summary>
-	private async Task CreateForeignKeysAsync(List<(ReplicationTable Table, global::ForeignKeyDefinition Definition)> pairs)
+	private async Task ProcessForeignKeysAsync(List<(ReplicationTable Table, global::ForeignKeyDefinition Definition)> pairs)
 	{
 		foreach (var (table, definition) in pairs)
 		{

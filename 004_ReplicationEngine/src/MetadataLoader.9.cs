@@ -406,7 +406,7 @@ public sealed partial class MetadataLoader
             // The constraint name takes the parent from the source table's GetTargetName() name, then is
             // sanitized, cased per the options, and parsed with the target's name-comparison mode,
             // in that order.
-            var targetName = fkConstraint.Name with { Parent = sourceTable.GetTargetName()?.Parent };
+            var targetName = fkConstraint.Name.WithParent(sourceTable.GetTargetName()?.Parent);
             targetName = parent.GetDatabase().Sanitized(targetName);
             targetName = parent.GetDatabase().ApplyCasing(targetName, parent.replicationOptions.GetIdentifierCasing());
             targetName = Meta.QualifiedName.ParsedCaseSensitivity(targetName, parent.GetDatabase().NameComparisonMode);

@@ -330,7 +330,7 @@ public sealed partial class MetadataLoader
         return ResultTuple.Success;
     }
 
-    private async Task CreateForeignKeysAsync(List<(ReplicationTable, ForeignKeyDefinition)> foreignKeys)
+    private async Task ApplyForeignKeysAsync(List<(ReplicationTable, ForeignKeyDefinition)> foreignKeys)
     {
         // On single-worker engines and on the engine type tested here, keys are created strictly
         // one at a time. The queue is drained after every key that yields a work item.

@@ -23,29 +23,29 @@ public sealed record class PartitionSpec {
     Definition=partitioning.Definition;
     switch(partitioning) {
       case DatePartitioning date:
-        Kind=PartitioningType.DateBoundaries;
+        Kind=PartitioningType.Date;
         Date=new DatePartitionSpec(date);
       break;
       case ExplicitIntegralPartitioning expl:
-        Kind=PartitioningType.ExplicitIntegralBoundaries;
+        Kind=PartitioningType.ExplicitNumeric;
         Integral=new IntegralPartitionSpec(expl);
       break;
       case ExplicitDecimalPartitioning expl:
-        Kind=PartitioningType.ExplicitIntegralBoundaries;
+        Kind=PartitioningType.ExplicitDecimal;
         Decimal=new DecimalPartitionSpec(expl);
       break;
       case SlicedNumericPartitioning expl:
-        Kind=PartitioningType.SlicedNumericBoundaries;
+        Kind=PartitioningType.SlicedNumeric;
         Sliced=new SlicedPartitionSpec(expl);
       break;
       case ExplicitStringPartitioning expl:
-        Kind=PartitioningType.ExplicitStringBoundaries;
+        Kind=PartitioningType.ExplicitString;
         StringSpec=new StringPartitionSpec(expl);
       break;
       // Any other descriptor type keeps its Definition but gets no nested spec, so callers should
       // check Kind before reading one.
       default:
-        Kind=PartitioningType.__None;
+        Kind=PartitioningType.None;
       break;
     }
   }

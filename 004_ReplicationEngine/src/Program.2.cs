@@ -317,7 +317,7 @@ public sealed class Program
                 Table table = source.FindTable(job.GetSourceName());
                 // An existing job stays enabled only if its table is still found in the source and
                 // it is selected.
-                job.SetEnabled(table != null && (loadAllTables || ShouldHaveTable(job.GetSourceName())));
+                job.SetIsSelected(table != null && (loadAllTables || ShouldHaveTable(job.GetSourceName())));
             }
 
             foreach (Table table in source.Tables)

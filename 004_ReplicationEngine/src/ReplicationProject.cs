@@ -225,7 +225,7 @@ public partial class ReplicationProject : ProjectFile, IToReport
         // The alias is cleaned first and then written into the database name, so every table
         // loaded from this source carries the same alias.
         alias = SanitizeDatabaseAlias(alias);
-        source.Name = source.Name with { DatabaseAlias = alias };
+        source.Name = source.Name.WithDatabaseAlias(alias);
         // Dictionary.Add throws on a duplicate alias. By then the database name has already been
         // changed.
         _sources.Add(alias, source);
@@ -237,7 +237,7 @@ public partial class ReplicationProject : ProjectFile, IToReport
     public async Task AttachDatabaseAsync(string? alias, IDatabase source)
     {
         alias = SanitizeDatabaseAlias(alias);
-        source.Name = source.Name with { DatabaseAlias = alias };
+        source.Name = source.Name.WithDatabaseAlias(alias);
         _sources.Add(alias, source);
         // Schemas and tables are fetched on a worker thread before LoadTables reads db.Tables.
         await FetchSource(source);
@@ -249,7 +249,7 @@ public partial class ReplicationProject : ProjectFile, IToReport
     {
         // Unlike AddDatabase, the alias is not cleaned and no tables are added to the project. A
         // null alias is kept as null in the name but is stored under the empty key.
-        source.Name = source.Name with { DatabaseAlias = alias };
+        source.Name = source.Name.WithDatabaseAlias(alias);
         _sources.Add(alias ?? string.Empty, source);
         await FetchSource(source);
     }
@@ -306,7 +306,7 @@ public partial class ReplicationProject : ProjectFile, IToReport
         // to compare table lists.
         if (reload)
         {
-            source.Name = source.Name with { DatabaseAlias = alias };
+            source.Name = source.Name.WithDatabaseAlias(alias);
             _sources[alias] = source;
             await FetchSource(source);
         }
@@ -370,10 +370,10 @@ public partial class ReplicationProject : ProjectFile, IToReport
         // The tables are captured before their aliases change, because GetTablesByAlias matches on
         // the old alias.
         var tables = GetTablesByAlias(origAlias);
-        db.Name = db.Name with { DatabaseAlias = newAlias };
+        db.Name = db.Name.WithDatabaseAlias(newAlias);
         foreach (var tbl in tables)
         {
-            tbl.SetSourceName(tbl.GetSourceName() with { DatabaseAlias = newAlias });
+            tbl.SetSourceName(tbl.GetSourceName().WithDatabaseAlias(newAlias));
         }
         // The key is swapped by removing and then adding. Add throws if newAlias is already in
         // use, and at that point the old entry is already gone.
@@ -487,7 +487,7 @@ public partial class ReplicationProject : ProjectFile, IToReport
         // finds the old entry through the lowercase index. The old mapping is removed, renamed to
         // dbo.ORDERS and re-added, and newTable is discarded.
         if (Tables.TryGetValue(newTable.GetSourceName(), out var existingTable) ||
-            nameComparisonMode == IdentifierComparisonMode.CaseInsensitive && TablesByLowerName.TryGetValue(keyLowerCased, out existingTable))
+            nameComparisonMode == IdentifierComparisonMode.AlwaysInsensitive && TablesByLowerName.TryGetValue(keyLowerCased, out existingTable))
         {
             var s = $"{ResourceStrings.GetString(-1948782029)}{newTable.GetSourceName()}{ResourceStrings.GetString(-1948809089)}";
             Helper.DebugLog(ResourceStrings.GetString(-1948800903), s, null);
@@ -599,7 +599,7 @@ public partial class ReplicationProject : ProjectFile, IToReport
 
             s.FillDbConnInfos();
             var db = Creator.NewDatabase(s);
-            db.Name = db.Name with { DatabaseAlias = s.Alias };
+            db.Name = db.Name.WithDatabaseAlias(s.Alias);
             // Dictionary.Add throws if two sources share an alias.
             _sources.Add(s.Alias, db);
         }

@@ -291,7 +291,7 @@ public sealed class ReplicationProject3 : ReplicationProject
                         // and the project continues to load without it.
                         try
                         {
-                            project.AddConnection(ConnInfo.ReadOldXml(node: node, overridden: projectOverride));
+                            project.AddConnection(ConnInfo.ReadOldXml(node, projectOverride, false));
                         }
                         catch
                         {
@@ -314,7 +314,7 @@ public sealed class ReplicationProject3 : ReplicationProject
                             }
                             else if (childName == ResourceStrings.GetString(-1948804334))
                             {
-                                var info = ConnInfo.ReadOldXml(node: child, overridden: projectOverride);
+                                var info = ConnInfo.ReadOldXml(child, projectOverride, false);
                                 var database = NewDatabase(info);
                                 // A registration failure skips only that one database; the other
                                 // connection children are still processed.
@@ -333,7 +333,7 @@ public sealed class ReplicationProject3 : ReplicationProject
                     {
                         // Read with destination set. This call has no try block, so a failure here
                         // reaches the outer catch and aborts the whole open.
-                        var info = ConnInfo.ReadOldXml(node: node, overridden: projectOverride, destination: true);
+                        var info = ConnInfo.ReadOldXml(node, projectOverride, true);
                         project.AddTargetConnection(info);
                     }
                     else if (nodeName == ResourceStrings.GetString(-1948804099))
@@ -577,12 +577,11 @@ public sealed class ReplicationProject3 : ReplicationProject
             }
             else
             {
-                // The with expression copies the record before Parent is set, so the parsed entry
-                // in tableNames is left unchanged.
-                name = value with { };
-                // The parent becomes the upper-cased source username. For example, table Orders
-                // with username app becomes APP.Orders; with no username the parent stays null.
-                name.Parent = project.ConnectionInfo.Username?.ToUpperInvariant();
+                // WithParent copies the name before Parent is set, so the parsed entry in
+                // tableNames is left unchanged. The parent becomes the upper-cased source
+                // username. For example, table Orders with username app becomes APP.Orders; with
+                // no username the parent stays null.
+                name = value?.WithParent(project.ConnectionInfo.Username?.ToUpperInvariant());
             }
 
             var qualifiedTableName = name;
@@ -820,9 +819,9 @@ public sealed class ReplicationProject3 : ReplicationProject
                 FirstRowColumns = GetChildText(node, ResourceStrings.GetString(-1948803990)) == ResourceStrings.GetString(-1948804068),
                 ExcelVersion = HasChild(node, ResourceStrings.GetString(-1948805006))
                     ? GetChildInt(node, ResourceStrings.GetString(-1948805006)) == 2007
-                        ? ExcelVersion.v2007
-                        : ExcelVersion.v2003
-                    : ExcelVersion.v2007
+                        ? ExcelVersion.Xlsx
+                        : ExcelVersion.Xls
+                    : ExcelVersion.Xlsx
             };
         }
         else if (connectionType == ResourceStrings.GetString(-1948803215) || connectionType == ResourceStrings.GetString(-1948803232))
@@ -889,8 +888,8 @@ public sealed class ReplicationProject3 : ReplicationProject
                     ? OracleConnectionType.Basic
                     : OracleConnectionType.TNS,
                 OracleSidMode = GetChildText(node, ResourceStrings.GetString(-1948803671)) == ResourceStrings.GetString(-1948803350)
-                    ? OracleServiceSidMode.SID
-                    : OracleServiceSidMode.Service_Name
+                    ? OracleServiceSidMode.Sid
+                    : OracleServiceSidMode.ServiceName
             };
         }
         else if (connectionType == ResourceStrings.GetString(-1948803287))
@@ -915,23 +914,19 @@ public sealed class ReplicationProject3 : ReplicationProject
         }
         else if (connectionType == ResourceStrings.GetString(-1948803271))
         {
-            // Built by copying and then setting properties one at a time, which gives the same
-            // result as the with initialisers in the other branches.
-            var copy = info with { };
-            copy.Type = EngineType.SqlAzure;
-            copy.Server = GetChildText(node, ResourceStrings.GetString(-1948804076));
-            copy.Database = GetChildText(node, ResourceStrings.GetString(-1948804087));
-            copy.Username = GetChildText(node, ResourceStrings.GetString(-1948804040));
-            copy.Password = GetChildText(node, ResourceStrings.GetString(-1948803965));
             var authentication = GetChildText(node, ResourceStrings.GetString(-1948803755));
             // Either of two resource values selects Standard authentication, and any other text,
             // including an empty string, selects Windows.
-            copy.SqlServerAuthenticationType =
-                (authentication == ResourceStrings.GetString(-1948803350) || authentication == ResourceStrings.GetString(-1948804068))
-                    ? SqlServerAuthenticationType.Standard
-                    : SqlServerAuthenticationType.Windows;
-            copy.Port = GetChildInt(node, ResourceStrings.GetString(-1948804049));
-            info = copy;
+            info = info with
+            {
+                Type = EngineType.SqlAzure,
+                Server = GetChildText(node, ResourceStrings.GetString(-1948804076)),
+                Database = GetChildText(node, ResourceStrings.GetString(-1948804087)),
+                Username = GetChildText(node, ResourceStrings.GetString(-1948804040)),
+                Password = GetChildText(node, ResourceStrings.GetString(-1948803965)),
+                SqlServerAuthenticationType = (authentication == ResourceStrings.GetString(-1948803350) || authentication == ResourceStrings.GetString(-1948804068)) ? SqlServerAuthenticationType.SqlServer : SqlServerAuthenticationType.Windows,
+                Port = GetChildInt(node, ResourceStrings.GetString(-1948804049))
+            };
         }
         else if (connectionType == ResourceStrings.GetString(-1948803847))
         {
@@ -944,19 +939,17 @@ public sealed class ReplicationProject3 : ReplicationProject
         }
         else if (connectionType == ResourceStrings.GetString(-1948803896))
         {
-            var copy = info with { };
-            copy.Type = EngineType.SQLServer;
-            copy.Server = GetChildText(node, ResourceStrings.GetString(-1948804076));
-            copy.Database = GetChildText(node, ResourceStrings.GetString(-1948804087));
-            copy.Username = GetChildText(node, ResourceStrings.GetString(-1948804040));
-            copy.Password = GetChildText(node, ResourceStrings.GetString(-1948803965));
             var authentication = GetChildText(node, ResourceStrings.GetString(-1948803755));
-            copy.SqlServerAuthenticationType =
-                (authentication == ResourceStrings.GetString(-1948803350) || authentication == ResourceStrings.GetString(-1948804068))
-                    ? SqlServerAuthenticationType.Standard
-                    : SqlServerAuthenticationType.Windows;
-            copy.Port = GetChildInt(node, ResourceStrings.GetString(-1948804049));
-            info = copy;
+            info = info with
+            {
+                Type = EngineType.SQLServer,
+                Server = GetChildText(node, ResourceStrings.GetString(-1948804076)),
+                Database = GetChildText(node, ResourceStrings.GetString(-1948804087)),
+                Username = GetChildText(node, ResourceStrings.GetString(-1948804040)),
+                Password = GetChildText(node, ResourceStrings.GetString(-1948803965)),
+                SqlServerAuthenticationType = (authentication == ResourceStrings.GetString(-1948803350) || authentication == ResourceStrings.GetString(-1948804068)) ? SqlServerAuthenticationType.SqlServer : SqlServerAuthenticationType.Windows,
+                Port = GetChildInt(node, ResourceStrings.GetString(-1948804049))
+            };
         }
         else if (connectionType == ResourceStrings.GetString(-1948803098))
         {
@@ -1041,7 +1034,7 @@ public sealed class ReplicationProject3 : ReplicationProject
             {
                 try
                 {
-                    project.AddConnection(ConnInfo.ReadOldXml(node: node, overridden: projectOverride));
+                    project.AddConnection(ConnInfo.ReadOldXml(node, projectOverride, false));
                 }
                 catch
                 {
@@ -1052,7 +1045,7 @@ public sealed class ReplicationProject3 : ReplicationProject
             {
                 try
                 {
-                    project.AddTargetConnection(ConnInfo.ReadOldXml(node: node, overridden: projectOverride, destination: true));
+                    project.AddTargetConnection(ConnInfo.ReadOldXml(node, projectOverride, true));
                 }
                 catch
                 {
@@ -1137,7 +1130,7 @@ public sealed class ReplicationProject3 : ReplicationProject
             {
                 try
                 {
-                    project.AddConnection(ConnInfo.ReadOldXml(node: node, overridden: projectOverride));
+                    project.AddConnection(ConnInfo.ReadOldXml(node, projectOverride, false));
                 }
                 catch
                 {
@@ -1148,7 +1141,7 @@ public sealed class ReplicationProject3 : ReplicationProject
             {
                 try
                 {
-                    project.AddTargetConnection(ConnInfo.ReadOldXml(node: node, overridden: projectOverride, destination: true));
+                    project.AddTargetConnection(ConnInfo.ReadOldXml(node, projectOverride, true));
                 }
                 catch
                 {

@@ -66,7 +66,7 @@ public static class ReplicationQueries
             // by its own column's type.
             return columns
                 .Select((column, index) => database.SqlExpressionColumnStringContent(column, types[index], false, isSorted))
-                .Where((column, index) => database.IsColumnTypeSortable(((ColumnDataTypeDef)types[index]).ColumnType))
+                .Where((column, index) => database.IsColumnTypeSortable(types[index].ColumnType))
                 .ToArray();
         }
     }

@@ -573,20 +573,20 @@ public class ReplicationSettings
 			}
 			else if (name == ResourceStrings.GetString(-1948791585))
 			{
-				// Two casing texts map to UpperCase and LowerCase; any other text gives Preserve.
+				// Two casing texts map to Uppercase and Lowercase; any other text gives Unchanged.
 				string casing = subNode.InnerText;
 
 				if (casing == ResourceStrings.GetString(-1948791746))
 				{
-					Options.GetCasingMode().Value = CasingMode.UpperCase;
+					Options.GetCasingMode().Value = CasingMode.Uppercase;
 				}
 				else if (casing == ResourceStrings.GetString(-1948791762))
 				{
-					Options.GetCasingMode().Value = CasingMode.LowerCase;
+					Options.GetCasingMode().Value = CasingMode.Lowercase;
 				}
 				else
 				{
-					Options.GetCasingMode().Value = CasingMode.Preserve;
+					Options.GetCasingMode().Value = CasingMode.Unchanged;
 				}
 			}
 			else if (name == ResourceStrings.GetString(-1948791584))

@@ -27,26 +27,26 @@ public sealed record ReplicationSpec : IEquatable<ReplicationSpec>
     private string[] columnNames = [];
     private string[] ignoredColumns = [];
     /// <summary>
-    /// Only the validation setting comes from the constructor. SourceName must be given in the
-    /// object initializer, and all the other values are set afterwards.
+    /// Only the validation setting comes from the constructor; all the other values are set
+    /// afterwards.
     /// </summary>
     public ReplicationSpec(DataValidation dataValidation) => this.dataValidation = dataValidation;
     public DataValidation GetDataValidation() => dataValidation;
     public void SetDataValidation(DataValidation a) => dataValidation = a;
     public bool GetEnabled() => enabled;
     public void SetEnabled(bool a) => enabled = a;
-    public required QualifiedName SourceName { get; init; }
+    public QualifiedName SourceName { get; set; }
     public QualifiedName GetTargetName() => targetName;
     public void SetTargetName(QualifiedName a) => targetName = a;
-    public string Label { get; init; }
+    public string Label { get; set; }
     public ColumnType[] GetColumnTypes() => columnTypes;
     public void SetColumnTypes(ColumnType[] a) => columnTypes = a;
     public string[] GetColumnNames() => columnNames;
     public void SetColumnNames(string[] a) => columnNames = a;
     public string[] GetIgnoredColumns() => ignoredColumns;
     public void SetIgnoredColumns(string[] a) => ignoredColumns = a;
-    public LoaderColumnMappingSet ColumnMappings { get; init; }
-    public ValueComparisonOptions ComparisonOptions { get; init; }
+    public LoaderColumnMappingSet ColumnMappings { get; set; }
+    public ValueComparisonOptions ComparisonOptions { get; set; }
 
     public override string ToString()
     {

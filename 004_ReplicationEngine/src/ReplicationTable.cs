@@ -960,7 +960,7 @@ public sealed partial class ReplicationTable {
     // schemas or is Fabric, with a default schema set.
     if (mapped.HasParent() && target.Engine.Type.IsOracleEngine() && !target.SchemaExists(mapped.Parent) ||
       !mapped.HasParent() && (target.Engine.SupportsSchemas || target.Engine.Type == EngineType.FabricWarehouse) && target.DefaultSchema.HasContent())
-      mapped = mapped with { Parent = target.DefaultSchema };
+      mapped = mapped.WithParent(target.DefaultSchema);
 
     mapped = target.Sanitized(mapped, -1);
     mapped = target.ApplyCasing(mapped, settings.GetCasingMode());
@@ -1615,7 +1615,7 @@ public sealed partial class ReplicationTable {
 
   private void ProcessConversion(ref ReplicationState state, ref TableLookupState lookup) {
     // The source name takes the file path found on the actual source table.
-    SetSourceName(GetSourceName() with { FilePath = lookup.SourceTable.Name.FilePath });
+    SetSourceName(GetSourceName().WithFilePath(lookup.SourceTable.Name.FilePath));
     ResolveKeys(lookup.SourceTable);
 
     ColumnProcessingState columnState;
@@ -1841,7 +1841,7 @@ public sealed partial class ReplicationTable {
               // A user type in the source default schema moves to the target default schema; other
               // schemas are kept.
               if (userTypeName is not null && userTypeName.Parent.EqualsSimple(state.Source.DefaultSchema))
-                userTypeName = userTypeName with { Parent = state.Target.DefaultSchema };
+                userTypeName = userTypeName.WithParent(state.Target.DefaultSchema);
 
               column.TargetColumn2.DataType.UserTypeName = userTypeName;
               column.SetUserTypeName(userTypeName);

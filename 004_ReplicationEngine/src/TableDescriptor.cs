@@ -22,7 +22,7 @@ public sealed class TableDescriptor : IEquatable<TableDescriptor> {
     private QualifiedName _tableName;
     private int _startIndex;
     private int _endIndex;
-    private readonly string _alias;
+    private string _alias;
     private bool _included;
     private string _filter;
 

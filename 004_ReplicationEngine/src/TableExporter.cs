@@ -190,7 +190,7 @@ public static class TableExporter {
 			transformReader.IsTrial = job.IsIncremental;
 			transformReader.WhitelistedOffsets = job.GetPartitionIds();
 
-			if (targetDb.Info.StorageExternalConnInfo.StorageType != StorageType.Local) {
+			if (targetDb.Info.StorageExternalConnInfo.StorageType != StorageType.LocalStorage) {
 				var bin = new ExternalFileWriter(targetDb.Info, job.TargetName, reporter.ReserveFileSequenceAsync);
 				transformReader.ExtractBlob = bin.WriteObject;
 			}

@@ -84,7 +84,7 @@ public class TableReplicationPlan
     public LicenseRecord CutOff{get;init;} = new();
     public bool IngestionCodeUseCustom{get;set;}
     public string IngestionCodeCustom{get;set;}
-    public ReplicationEngine.Options.DataValidation DataValidation{get;set;} = null;
+    public ReplicationEngine.Options.DataValidation DataValidation{get;set;} = default;
 }
 public record StorageTarget
 {

@@ -573,7 +573,7 @@ internal static class UserDataTypeMigrator
 			// Example: if the first database's default schema is src, the cased name src.T and the
 			// current database's default schema dst give dst.T. Any other parent, such as other.T,
 			// is kept as it is.
-			typeName = typeName with { Parent = executor.CurrentDatabase.DefaultSchema };
+			typeName = typeName.WithParent(executor.CurrentDatabase.DefaultSchema);
 		}
 
 		// Both scripts are built before anything runs, so a type that cannot be created is never

@@ -658,9 +658,9 @@ public class Loader : global::System.IAsyncDisposable
     /// </summary>
     private void ProcessRowDirectHierarchical()
     {
-        this.directDataWriterHierarchical.WriteHierarchy(this.reader.CurrentHierarchy.Token, this.reader.CurrentHierarchy.ElementName, this.reader.CurrentHierarchy.Value, this.reader.CurrentHierarchy.IsNullElement);
+        this.directDataWriterHierarchical.WriteHierarchy(this.reader.CurrentHierarchy.state, this.reader.CurrentHierarchy.hierarchyName, this.reader.CurrentHierarchy.value, this.reader.CurrentHierarchy.isArray);
 
-        if (this.reader.CurrentHierarchy.Token == HierarchyToken.BeginElement)
+        if (this.reader.CurrentHierarchy.state == HierarchyToken.BeginElement)
         {
             this._status.RecordsProcessed++;
         }
