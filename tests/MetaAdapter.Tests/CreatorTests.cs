@@ -24,9 +24,26 @@ public sealed class CreatorTests
     [InlineData(EngineType.FileMaker)]
     [InlineData(EngineType.Progress)]
     [InlineData(EngineType.QuickBooks)]
+    [InlineData(EngineType.SQLServer)]
+    [InlineData(EngineType.SqlAzure)]
+    [InlineData(EngineType.Aps)]
+    [InlineData(EngineType.LocalDb)]
+    [InlineData(EngineType.Firebird)]
+    [InlineData(EngineType.Interbase)]
+    [InlineData(EngineType.DB2Luw)]
+    [InlineData(EngineType.DB2zOS)]
+    [InlineData(EngineType.SybaseAsa)]
+    [InlineData(EngineType.SybaseAse)]
+    [InlineData(EngineType.SybaseIq)]
+    [InlineData(EngineType.Oracle)]
+    [InlineData(EngineType.Vertica)]
+    [InlineData(EngineType.VerticaOdbc)]
+    [InlineData(EngineType.Ingres)]
+    [InlineData(EngineType.Excel)]
     public void NewDatabase_makes_the_adapter_of_an_engine_that_cannot_run_here(EngineType engine)
     {
-        var db = Creator.NewDatabase(engine);
+        // The DB2 adapters pick their default schema from the user name, so the profile names one.
+        var db = Creator.NewDatabase(new ConnInfo(engine) { Username = "tester" });
         Assert.NotNull(db);
         Assert.Equal(engine, db.Engine.Type);
     }

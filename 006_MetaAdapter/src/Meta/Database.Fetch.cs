@@ -64,6 +64,47 @@ namespace Meta
             return FkInfos.ToArray();
         }
 
+        /// <summary>
+        /// Lists the indexes that a catalog query returns into IndexInfos: one entry per
+        /// TABLE_SCHEM, TABLE_NAME and INDEX_NAME, however many column rows an index has.
+        /// </summary>
+        protected TableIndexInfo[] FetchAllIndexes(string sql)
+        {
+            IndexInfos.Clear();
+            using var rdr = GetReader(sql);
+            while (rdr.Read())
+            {
+                var info = new TableIndexInfo(new QualifiedName(TrimmedField(rdr, "TABLE_SCHEM"), TrimmedField(rdr, "TABLE_NAME")), TrimmedField(rdr, "INDEX_NAME"));
+                if (!IndexInfos.Contains(info)) IndexInfos.Add(info);
+            }
+            return IndexInfos.ToArray();
+        }
+
+        /// <summary>
+        /// Lists the foreign keys that a catalog query returns into FkInfos: CONSTRAINT_NAME on
+        /// TABLE_SCHEM.TABLE_NAME, referring to REFTABSCHEMA.REFTABNAME.
+        /// </summary>
+        protected TableFkInfo[] FetchAllForeignKeys(string sql)
+        {
+            FkInfos.Clear();
+            using var rdr = GetReader(sql);
+            while (rdr.Read())
+            {
+                var info = new TableFkInfo(new QualifiedName(TrimmedField(rdr, "CONSTRAINT_NAME")),
+                    new QualifiedName(TrimmedField(rdr, "TABLE_SCHEM"), TrimmedField(rdr, "TABLE_NAME")),
+                    new QualifiedName(TrimmedField(rdr, "REFTABSCHEMA"), TrimmedField(rdr, "REFTABNAME")));
+                if (!FkInfos.Contains(info)) FkInfos.Add(info);
+            }
+            return FkInfos.ToArray();
+        }
+
+        /// <summary>The trimmed text of a named column of the current row; null when the value is null.</summary>
+        private static string? TrimmedField(IDataReader rdr, string name)
+        {
+            var value = rdr[name];
+            return value is DBNull ? null : value.ToString()?.Trim();
+        }
+
         /// <summary>Fetches one table's columns, indexes and constraints, for FetchTableDetailsAsync.</summary>
         protected virtual Task FetchTableColumnMetadata(Table table) => Task.Run(() =>
         {
@@ -79,6 +120,11 @@ namespace Meta
         protected void IndexesClear(QualifiedName? tableNameFilter = null)
         {
             foreach (var table in TablesFiltered(tableNameFilter)) table.ClearIndexes();
+        }
+
+        protected void ColumnsClear(QualifiedName? tableNameFilter = null)
+        {
+            foreach (var table in TablesFiltered(tableNameFilter)) table.ClearColumns();
         }
 
         protected void ConstraintsClear(QualifiedName? tableNameFilter = null)
@@ -142,6 +188,42 @@ namespace Meta
 
         public virtual Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(QualifiedName[]? tableNames = null) =>
             Task.FromResult((false, Array.Empty<TableSizeInformation>()));
+
+        /// <summary>
+        /// Reads the sizes that a catalog query returns, one row per table: the schema
+        /// (table_schem or creator), the name (table_name or name), the record count (record_count
+        /// or row_count) and the bytes (storage_length or data_length). A failing query gives
+        /// (false, []) unless throwOnError is set, so a caller can try another query.
+        /// </summary>
+        protected async Task<(bool Success, TableSizeInformation[] Sizes)> GetApproximateTableSizesAsync(string sql, bool throwOnError)
+        {
+            try
+            {
+                var sizes = new List<TableSizeInformation>();
+                using var rdr = await GetReaderAsync(sql);
+                var columns = Enumerable.Range(0, rdr.FieldCount).Select(i => rdr.GetName(i)).ToArray();
+                int Ordinal(params string[] names) =>
+                    Array.FindIndex(columns, c => names.Any(n => string.Equals(c, n, StringComparison.OrdinalIgnoreCase)));
+                int schema = Ordinal("table_schem", "creator"), name = Ordinal("table_name", "name");
+                int records = Ordinal("record_count", "row_count"), bytes = Ordinal("storage_length", "data_length");
+                long? Number(int ordinal) => ordinal < 0 || rdr.IsDBNull(ordinal) ? null : Convert.ToInt64(rdr.GetValue(ordinal));
+                while (rdr.Read())
+                {
+                    sizes.Add(new TableSizeInformation
+                    {
+                        Name = new QualifiedName(schema < 0 || rdr.IsDBNull(schema) ? null : rdr.GetValue(schema).ToString()?.Trim(),
+                            rdr.GetValue(name).ToString()?.Trim()),
+                        RecordCount = Number(records),
+                        Bytes = Number(bytes),
+                    });
+                }
+                return (true, sizes.ToArray());
+            }
+            catch (Exception) when (!throwOnError)
+            {
+                return (false, Array.Empty<TableSizeInformation>());
+            }
+        }
 
         public virtual async Task<long> GetTableRecordCountAsync(QualifiedName tableName, string? whereClause = null, int timeout = 30)
         {

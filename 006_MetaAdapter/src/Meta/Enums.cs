@@ -139,6 +139,7 @@ public enum ColumnType
 	SERIAL_MSACCESS, LONG_raw_mssql, NVARCHAR_MAX_sybase, NROWTEXT_advantage, ZONEDDATETIME_advantage, ZONEDTIME_advantage, SOUNDEX_advantage,
 	CISTRING, GeometryCollection_clickhouse, Enum16_clickhouse, MULTILINESTRING, SERIAL8_informix,
 	VARCHAR_MAX_sybase, NCHAR_sybase, NVARCHAR_sybase,
+	Currency_fireb, CHARACTER,
 }
 
 /// <summary>

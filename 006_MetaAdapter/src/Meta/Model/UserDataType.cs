@@ -41,6 +41,9 @@ namespace Meta.Model
 			_nullable = isNullable;
 		}
 
+		/// <summary>True for a collection type (an Oracle VARRAY), whose ArrayElementDataType gives the element.</summary>
+		public bool IsCollection { get; init; }
+
 		private readonly QualifiedName _name;
 		public QualifiedName Name
 		{

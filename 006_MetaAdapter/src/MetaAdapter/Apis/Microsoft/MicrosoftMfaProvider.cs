@@ -43,7 +43,7 @@ public class MicrosoftMfaProvider : SqlAuthenticationProvider
         }
 
         var authResult = await MicrosoftInteractiveAuth
-            .AcquireTokenAsync(publicClientApplication, [scope], parameters.UserId, cancellationToken: cts.Token)
+            .AcquireTokenAsync(publicClientApplication, [scope], parameters.UserId, claims: null, cts.Token)
             .ConfigureAwait(false);
 
         return new SqlAuthenticationToken(authResult.AccessToken, authResult.ExpiresOn);

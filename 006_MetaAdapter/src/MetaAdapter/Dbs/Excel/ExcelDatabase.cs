@@ -39,10 +39,7 @@ public class ExcelDatabase : Meta.Database
 	public ExcelDatabase(ConnInfo info) : this(new ExcelServer(info), info.Database)
 	{
 		Info = info;
-		_fileDataOptions = new FileDataOptions(
-				readRowFromColumns: info.FirstRowColumns,
-				autoInfer: info.FileDataInferring
-			);
+		_fileDataOptions = new FileDataOptions(info.FirstRowColumns, info.FileDataInferring);
 	}
 		
 	/// <summary>
@@ -157,9 +154,7 @@ public class ExcelDatabase : Meta.Database
 
 		foreach (var sheet in sheets)
 		{
-			var qualifiedName = name.Clone();
-			qualifiedName.Parent = name.Name;
-			qualifiedName.Name = sheet;
+			var qualifiedName = new QualifiedName(name.Name, sheet);
 			AddTable(qualifiedName);
 		}
 	}
@@ -200,8 +195,7 @@ public class ExcelDatabase : Meta.Database
 				}
 				else
 				{
-					name = tableName.Clone();
-					name.Name = sheetName;
+					name = new QualifiedName(tableName.Parent, sheetName);
 				}
 				var item = new TableSizeInformation() { Name = name, RecordCount = count };
 				result.Add(item);
@@ -233,8 +227,7 @@ public class ExcelDatabase : Meta.Database
 			}
 			else
 			{
-				name = table.Name.Clone();
-				name.Name = sheet;
+				name = new QualifiedName(table.Name.Parent, sheet);
 			}
 			table = FindTable(name) ?? AddTable(name);
 

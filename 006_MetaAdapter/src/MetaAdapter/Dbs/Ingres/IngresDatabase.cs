@@ -245,7 +245,7 @@ public class IngresDatabase : Meta.Database, IDatabaseList
             var columnName = dr[Field.INDEX_COLUMN_NAME].ToString().Trim();
             // Only an exact match with Field.SORT_ORDER_ASC gives ascending; any other text, blank
             // included, gives descending.
-            index.AddColumn(columnName, dr[Field.COLUMN_SORT_ORDER].ToString().Trim() == Field.SORT_ORDER_ASC ? Meta.Model.Index.IndexDirection.ASC : Meta.Model.Index.IndexDirection.DESC);
+            index.AddColumn(columnName, dr[Field.COLUMN_SORT_ORDER].ToString().Trim() == Field.SORT_ORDER_ASC ? Meta.Model.Index.IndexDirection.Ascending : Meta.Model.Index.IndexDirection.Descending);
         }
 
         // This fallback runs only when neither earlier pass produced a primary index, and it uses
@@ -269,7 +269,7 @@ public class IngresDatabase : Meta.Database, IDatabaseList
                 var index = table.FindIndex(pkIndexName) ?? table.AddIndex(pkIndexName);
                 index.Type = IndexType.Primary;
                 var columnName = drpk2[Field.INDEX_COLUMN_NAME].ToString().Trim();
-                index.AddColumn(columnName, drpk2[Field.COLUMN_SORT_ORDER].ToString().Trim() == Field.SORT_ORDER_ASC ? Meta.Model.Index.IndexDirection.ASC : Meta.Model.Index.IndexDirection.DESC);
+                index.AddColumn(columnName, drpk2[Field.COLUMN_SORT_ORDER].ToString().Trim() == Field.SORT_ORDER_ASC ? Meta.Model.Index.IndexDirection.Ascending : Meta.Model.Index.IndexDirection.Descending);
             }
         }
     }

@@ -23,6 +23,7 @@ using Meta.Interfaces;
 using Meta.Model;
 using Util;
 using Index = Meta.Model.Index;
+using Constraint = Meta.Model.Constraint;
 
 namespace MetaAdapter.Dbs.InterBase;
 
@@ -111,7 +112,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
          // A null relation name is skipped before the string cast, which would otherwise throw.
          if (rdr[0] is DBNull) continue;
          // Catalog names can carry trailing blanks, so they are trimmed before lookup by name.
-         var table = AddTable((((string)rdr[0]).Trim(), false));
+         var table = AddTable(new QualifiedName(((string)rdr[0]).Trim(), false));
          table.Comment = rdr[1].ToString()?.TrimEnd();
       }
    }
@@ -222,7 +223,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
       // Base-field names starting with RDB$ are not kept as a user type; a name such as D_AMOUNT
       // is kept.
       if (sUserType != null && !sUserType.StartsWithSimple("RDB$")) {
-         column.DataType.UserTypeName = (sUserType, false);
+         column.DataType.UserTypeName = new QualifiedName(sUserType, false);
       }
 
       // The first row supplies the dimension count and the bounds of one dimension. With
@@ -330,7 +331,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
       while (rdr.Read()) {
          IndexInfos.Add(new TableIndexInfo {
             IndexName = rdr["RDB$INDEX_NAME"].ToString()?.TrimEnd(),
-            TableName = (rdr["RDB$RELATION_NAME"].ToString()?.TrimEnd(), false)
+            TableName = new QualifiedName(rdr["RDB$RELATION_NAME"].ToString()?.TrimEnd(), false)
          });
       }
 
@@ -462,7 +463,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
       var sbCols = new StringBuilder();
       for (var c = 0; c < index.Columns.Length; c++) {
          if (c > 0) sbCols.Append(", ");
-         sbCols.Append($"{Expanded((index.Columns[c].Name, false))}");
+         sbCols.Append($"{Expanded(new QualifiedName(index.Columns[c].Name, false))}");
          if (index.Columns[c].SortDirection == Index.IndexDirection.Descending) sbCols.Append(" DESC");
       }
 
@@ -493,7 +494,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
          var tabName = Util.Helper.AsString(rd["RDB$RELATION_NAME"]).Trim();
          // The trigger is added before its table is looked up. When the table isn't found, it
          // stays in the list with only its name and the current time set.
-         var trigger = AddTrigger((trgName, false), DateTime.Now, DateTime.Now);
+         var trigger = AddTrigger(new QualifiedName(trgName, false), DateTime.Now, DateTime.Now);
          var prevTable = FindTable(tabName);
          if (prevTable is null) continue;
          trigger.TableName = prevTable.Name;
@@ -768,7 +769,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
       while (rd.Read()) {
          var spName = Util.Helper.AsString(rd["RDB$PROCEDURE_NAME"]).Trim();
          var spSource = Util.Helper.AsString(rd["RDB$PROCEDURE_SOURCE"]).Trim();
-         var sp = AddProcedure((spName, false));
+         var sp = AddProcedure(new QualifiedName(spName, false));
 
          sp.Definition = CreateProcedureDdl(sp, spSource);
       }
@@ -1009,7 +1010,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
       Meta.Model.View? prevView = null;
       while (rdr.Read()) {
          var viewName = Util.Helper.AsString(rdr["RDB$RELATION_NAME"]).Trim();
-         var view = FindView((viewName, false));
+         var view = FindView(new QualifiedName(viewName, false));
          // Because ClearViews ran first and each view is added once, a failed lookup marks the
          // first row of a new view; the previous view is finished with the columns collected so
          // far.
@@ -1019,7 +1020,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
             }
 
             cols.Clear();
-            view = new Meta.Model.View((viewName, false)) {
+            view = new Meta.Model.View(new QualifiedName(viewName, false)) {
                Source = Util.Helper.AsString(rdr["RDB$VIEW_SOURCE"]).Trim()
             };
             AddView(view);
@@ -1083,7 +1084,7 @@ public abstract partial class BaseIbProviderDatabase : ParsingDatabase, IDatabas
          // BY VALUE is appended only in this branch and only for the ByValue mechanism.
          var retType = func.Parameters(0).StrType;
          def.AppendLine(
-            $"RETURNS {retType}{FuncParamCharset(func, 0)}{(func.Mechanism == FunctionMechanism.ByValue ? " BY VALUE" : string.Empty)}");
+            $"RETURNS {retType}{FuncParamCharset(func, 0)}{(func.Mechanism == (int)FunctionMechanism.ByValue ? " BY VALUE" : string.Empty)}");
       }
 
       def.AppendLine($"ENTRY_POINT '{func.EntryPoint}';");

@@ -14,6 +14,9 @@ using Meta.Model;
 
 public class InterbaseColumn(string colName, IEngine engine) : TableColumn(colName, engine)
 {
+    /// <summary>The NOT NULL clause, with the blank that separates it from the part before.</summary>
+    const string paddedNotNull = " NOT NULL";
+
     public override string Ddl(IDatabase db, bool transformDefault)
     {
         if (!string.IsNullOrEmpty(ComputeExpression)) {

@@ -6,6 +6,7 @@
 using MetaAdapter.Dbs.SqlServer;
 using Meta;
 using Meta.Interfaces;
+using Meta.Model;
 
 namespace MetaAdapter.Dbs.LocalDb;
 

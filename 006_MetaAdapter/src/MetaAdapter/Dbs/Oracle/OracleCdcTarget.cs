@@ -7,7 +7,7 @@ using System.Text;using Meta.Cdc;
 using Meta.Interfaces;
 namespace MetaAdapter.Dbs.Oracle;
 
-public class OracleCdcTarget(IDatabase db, CdcTargetTableInfo[] tableInfos) : CdcTargetAnsi(db, tableInfos)
+public partial class OracleCdcTarget(IDatabase db, CdcTargetTableInfo[] tableInfos) : CdcTargetAnsi(db, tableInfos)
 {
 	protected override string statementDelimiter => StringResolver.GetString(1332330969);
 	protected override void ScriptFinalize(StringBuilder script)

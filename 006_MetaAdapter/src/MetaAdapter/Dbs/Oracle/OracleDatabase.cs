@@ -307,7 +307,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             // travels with the type into columns that use it.
             int varrayMaxSize = Convert.ToInt32(row["UPPER_BOUND"]);
             string? elementType = (string?)row["ELEM_TYPE_NAME"];
-            var userDataType = new UserDataType(new(owner, typeName), type: ColumnType.ARRAY, precision: varrayMaxSize, scale: 0, isCollection: true);
+            var userDataType = new UserDataType(new(owner, typeName), ColumnType.ARRAY, varrayMaxSize, 0, isNullable: false) { IsCollection = true };
 
             // A throwaway column is used only to run the Oracle type-name parser on the element
             // type name; its name and engine are not used further.
@@ -751,7 +751,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             // all_ind_columns name.
             int storedCollatedColumnId = row["collated_column_id"].ToNullableInteger() ?? -1;
 
-            tableIndexColumns.Add(new(colName, columnPosition, descending, indexOwner, indexName, tableOwner, tableName, storedCollatedColumnId));
+            tableIndexColumns.Add((colName, columnPosition, descending, indexOwner, indexName, tableOwner, tableName, storedCollatedColumnId));
         });
 
         if (useDictObj.HasFlag(UseDictionaryObject.AllTabColumns))

@@ -2020,7 +2020,7 @@ namespace MetaAdapter.Dbs.SqlServer
                     trigger.Definition = AsString(reader["definition"]);
                     trigger.IsDisabled = Convert.ToInt32(reader["is_disabled"]) == 1;
                     trigger.IsForReplication = Convert.ToInt32(reader["is_not_for_replication"]) == 0;
-                    trigger.TriggerTime = Convert.ToInt32(reader["is_instead_of_trigger"]) == 1 ? Model.TriggerTime.InsteadOf : Model.TriggerTime.After;
+                    trigger.TriggerTime = Convert.ToInt32(reader["is_instead_of_trigger"]) == 1 ? Model.TriggerTime.InsteadOf : Model.TriggerTime.AfterStatement;
                     trigger.EnableAction((string)reader["action2"]);
                 }
             }
@@ -2119,7 +2119,7 @@ namespace MetaAdapter.Dbs.SqlServer
         public Meta.Rule AddRule(string pName, string pSchema, DateTime pCreate, DateTime pModify)
         {
             Meta.Rule thisRule = new Meta.Rule(pName, pSchema, pCreate, pModify);
-            pRules.Add(thisRule.Name, thisRule);
+            pRules.Add(thisRule.Name.ToString(), thisRule);
             return thisRule;
         }
 
@@ -2152,7 +2152,7 @@ namespace MetaAdapter.Dbs.SqlServer
         public Meta.Model.Synonym AddSynonym(string pName, string pSchema, string pBaseName, DateTime pCreate, DateTime pModify, string ddl)
         {
             Meta.Model.Synonym thisSyn = new Meta.Model.Synonym(pName, pSchema, pBaseName, pCreate, pModify, ddl);
-            pSyn.Add(thisSyn.Name, thisSyn);
+            pSyn.Add(thisSyn.Name.ToString(), thisSyn);
             return thisSyn;
         }
         public Meta.DBAssembly AddAssembly(string pName, string pFile, string pPermission, DateTime pCreate, DateTime pModify)

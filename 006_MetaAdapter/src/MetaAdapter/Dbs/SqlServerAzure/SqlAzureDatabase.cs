@@ -380,7 +380,7 @@ public partial class SqlAzureDatabase : SqlDatabase
     {
         MetadataFetched = false;
         callback?.Invoke(new MetadataFetchStatus(this, MetadataFetchStage.Table));
-        FetchTables();
+        FetchTables(includeViews: false);
         callback?.Invoke(new MetadataFetchStatus(this, MetadataFetchStage.Schema));
         FetchSchemas();
         callback?.Invoke(new MetadataFetchStatus(this, MetadataFetchStage.UserDataType));

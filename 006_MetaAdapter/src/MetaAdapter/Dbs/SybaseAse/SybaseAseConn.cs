@@ -51,11 +51,10 @@ namespace MetaAdapter.Dbs.SybaseAse
                 Username = ConnectionInfo.Username,
                 Password = ConnectionInfo.Password,
                 Port = port,
-                Database = ConnectionInfo.Database
+                Database = ConnectionInfo.Database,
+                // A charset with no content becomes iso_1, the same default the string overload uses.
+                Charset = ConnectionInfo.Charset.HasContent() ? ConnectionInfo.Charset : "iso_1"
             };
-
-            // A charset with no content becomes iso_1, the same default the string overload uses.
-            info.Charset = ConnectionInfo.Charset.HasContent() ? ConnectionInfo.Charset : "iso_1";
 
             return SybaseAseConn.GetConnectionString(info);
         }

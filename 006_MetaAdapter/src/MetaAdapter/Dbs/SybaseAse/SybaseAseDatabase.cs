@@ -230,7 +230,7 @@ public class SybaseAseDatabase(Server parentServer, string name) : Database(pare
                             where 
                                 t.sysstat & 7 in (3,7) 
                               and u.uid = t.uid
-                              {GetTableFilterSql(tableNames, condition: "and", column: "t.name /* AND u.name */")}  
+                              {(GetTableFilterSql(tableNames, "t.name") is { } tableFilter ? "and " + tableFilter : "")}  
                               and s.id = t.id
                               and s.indid in (0, 1)
                             group by TableName
@@ -347,7 +347,7 @@ public class SybaseAseDatabase(Server parentServer, string name) : Database(pare
                         INNER JOIN syscolumns sc ON sc.name = c.COLUMN_NAME
                     WHERE 1 = 1
                       AND t.TABLE_TYPE IN ({(includeViews ? "'TABLE', 'VIEW'" : "'TABLE'")})
-                      {filterSchemaTable?.SqlCondition(Engine, "and", column: "TABLE_CATALOG:TABLE_NAME") ?? ""}
+                      {(filterSchemaTable == null ? "" : "and " + filterSchemaTable.SqlCondition(Engine, "TABLE_CATALOG", "TABLE_NAME"))}
                     ORDER BY 
                         c.TABLE_NAME, c.ORDINAL_POSITION 
                     """;
@@ -404,7 +404,7 @@ public class SybaseAseDatabase(Server parentServer, string name) : Database(pare
             column.ParseTypeName(fDataType);
 
             // This figures out what to do when the type_name tells us nothing
-            if (column.DataType.ColumnType == ColumnType.UNKNOWN && fDataType.EndsWithSimple("(255)"))
+            if (column.DataType.ColumnType == ColumnType.Unknown && fDataType.EndsWithSimple("(255)"))
                 column.ParseTypeName(fDataType.RemoveLast(1));
 
             // A missing scale is stored as -1.
@@ -492,7 +492,7 @@ public class SybaseAseDatabase(Server parentServer, string name) : Database(pare
                          SYS.IQ_TABLE st ON t.TABLE_NAME = st.TABLE_NAME
                     where 
                         1 = 1 
-                        {filterSchemaTable?.SqlCondition(Engine, "and", column: "TABLE_CATALOG:TABLE_NAME") ?? ""}
+                        {(filterSchemaTable == null ? "" : "and " + filterSchemaTable.SqlCondition(Engine, "TABLE_CATALOG", "TABLE_NAME"))}
                         AND t.TABLE_TYPE IN ('TABLE', 'VIEW') 
                     order by 
                         CATALOG_NAME,
@@ -597,7 +597,7 @@ public class SybaseAseDatabase(Server parentServer, string name) : Database(pare
                         JOIN SYS.IQ_FOREIGN_KEY sk
                   left join 
                       SYS.IQ_COLUMN c ON si.COLUMN_ID = c.COLUMN_ID
-                {filterSchemaTable?.SqlCondition(Engine, "where", column: "so.TABLE_CATALOG:so.TABLE_NAME") ?? ""}
+                {(filterSchemaTable == null ? "" : "where " + filterSchemaTable.SqlCondition(Engine, "so.TABLE_CATALOG", "so.TABLE_NAME"))}
                 """;
     }
 

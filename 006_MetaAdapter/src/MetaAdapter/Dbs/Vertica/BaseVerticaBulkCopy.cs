@@ -82,7 +82,7 @@ public abstract class BaseVerticaBulkCopy : IDisposable
             var row = new object?[columns.Length];
             rdr.GetValues(row);
             TransformValues(columns, row);
-            await writer.WriteRow(row);
+            await writer.WriteRow(row, 0);
 
             count++;
             // The count spans all chunks, so with notifyAfter 1000 the callback receives 1000,

@@ -120,7 +120,7 @@ public class VerticaOdbcDatabase : OdbcDatabase
 
         // Known VARCHAR and NVARCHAR precision is halved, e.g. 200 becomes 100; -1 is left as is
         // and is tested below.
-        if (t.Precision != -1 && t.ColumnType.In(ColumnType.VARCHAR, ColumnType.NVARCHAR))
+        if (t.Precision != -1 && t.ColumnType is ColumnType.VARCHAR or ColumnType.NVARCHAR)
             t.Precision /= 2;
 
         if (scale != DBNull.Value)

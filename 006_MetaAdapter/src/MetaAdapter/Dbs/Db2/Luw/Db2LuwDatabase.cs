@@ -347,7 +347,7 @@ ORDER BY C.TABSCHEMA, C.TABNAME, C.COLNO";
 			QualifiedName tableName2 = new QualifiedName(schemaName, tableName);
 			// A column is added only when SetTableForFetch reports a usable table; rows for other
 			// tables are ignored.
-			if (SetTableForFetch(tableName2, ref table))
+			if (SetTableForFetch(tableName2, ref table, nameof(FetchTableColumns)))
 			{
 				Db2Column column = (Db2Column)table.AddColumn(columnName);
 				ApplyColumnDetails(r, column);
@@ -416,8 +416,8 @@ ORDER BY C.TABSCHEMA, C.TABNAME, C.COLNO";
 		else
 		{
 			// Unset partitioning information.
-			Table table = FindTable(tableNameFilter);
-			table?.PartitioningClear();
+			Table filteredTable = FindTable(tableNameFilter);
+			filteredTable?.PartitioningClear();
 		}
 
 		// "WHERE 1 = 1" gives TableFilter's fragment something to attach to. Ordering by SEQNO
@@ -506,7 +506,7 @@ ORDER BY P.TABSCHEMA, P.TABNAME, P.SEQNO";
 					prostgresPartDescriptor.Clear();
 					// An unknown table or column returns with part left null, so the remaining
 					// rows of that table are skipped by the null check below.
-					if (!TryGetTable(schemaName, tableName, out table))
+					if (!TryGetTable(schemaName, tableName, out table, nameof(FetchPartitioning)))
 						return;
 
 					if (!TryGetColumn(table, keyColumnNames, out TableColumn mycol))

@@ -9,6 +9,8 @@
 using System.Data;
 using Meta;
 using Meta.Model;
+using Meta.Extensions;
+using Meta.Interfaces;
 
 namespace MetaAdapter.Dbs.Db2.zOs;
 
@@ -118,7 +120,7 @@ public class Db2zOsDatabase : Db2Database
 			TableFilter(tableNameFilter, StringResolver.GetString(1332224341), StringResolver.GetString(1332224359)) +
 			StringResolver.GetString(1332235238);
 
-		SchemaReader r = null;
+		Table r = null;
 
 		// Every ordinal starts at -1 and is filled in by MapColumnOrdinals. ReadColumnRecord
 		// depends on that mapping having run before any row is read.
@@ -326,7 +328,7 @@ public class Db2zOsDatabase : Db2Database
 	void FetchVersion()
 	{
 		// Only the value of the result tuple is used, and a null value leaves product null.
-		string product = ExecuteScalarSafe(StringResolver.GetString(1332225433)).value.ToNullableString();
+		string product = ExecuteScalarSafe(StringResolver.GetString(1332225433)).Item2.ToNullableString();
 
 		// NativeVersion keeps the raw product string, while Version receives the reshaped one.
 		ParentServer.NativeVersion = product;

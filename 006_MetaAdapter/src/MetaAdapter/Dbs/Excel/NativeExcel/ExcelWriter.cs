@@ -36,7 +36,7 @@ public class ExcelWriter : Meta.Interfaces.IDirectDataWriter, IAsyncDisposable
         // The table name is sanitized for use as a file name and placed under info.Database; the
         // next line appends the version's extension.
         this.fileName        = Path.Combine(info.Database, Util.Helpers.FileHelper.SanitizeFilename(tableName.ToString()));
-        this.fileName        = this.GetFileName() + (info.ExcelVersion == ExcelVersion.v97_2003 ? StringResolver.GetString(1332226467) : StringResolver.GetString(1332226487));
+        this.fileName        = this.GetFileName() + (info.ExcelVersion == ExcelVersion.Xls ? StringResolver.GetString(1332226467) : StringResolver.GetString(1332226487));
         CreateWorkbook();
 
         void CreateWorkbook()
