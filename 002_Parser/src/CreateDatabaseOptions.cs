@@ -1,0 +1,13 @@
+/*
+ * One option of a CREATE DATABASE statement (AThydra1StatementImpl.Hints, AlterStatementParser.5.cs ParseDatabaseOption).
+ */
+using Parser.Base;
+
+internal sealed class CreateDatabaseOptions : AstNode
+{
+    public CreateDatabaseOptions(TextRange textRange) : base(textRange)
+    {
+    }
+
+    public override string NodeName => nameof(CreateDatabaseOptions);
+}
