@@ -262,7 +262,7 @@ internal sealed class CreateTableStatement6 : Parser.TSQL.Base.Ast.Statement, IC
                                                                                                                   foreignKey.SecondOption.ReferencedTable,
                                                                                                                   true),
                                                                             [],
-                                                                            foreignKey.SecondOption.ForeignKeyColumns,
+                                                                            foreignKey.SecondOption.Columns,
                                                                             foreignKey.SecondOption.ReferencedColumns)
                                         ], AlterTableType.Constraint)]);
                         var ktype  = ConstraintType.ForeignKey;

@@ -257,7 +257,7 @@ internal sealed class CreateTableStatement7 : Statement, ICreateTable, IObjectDe
                                 // The foreign-key statement has no ConstraintEntry list; the
                                 // referenced table, ReferencedColumns and ForeignKeyColumns all
                                 // come from SecondOption and are passed in that order.
-                                string tor = StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(this.TableName!, [ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(AlterTableConstraintType.ForeignKey, fk.Expression?.ObjectIdentifier, fk.SecondOption.ReferencedTableName, true), Array.Empty<ConstraintEntry>(), fk.SecondOption.ReferencedColumns, fk.SecondOption.ForeignKeyColumns)], AlterTableType.Constraint)));
+                                string tor = StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(this.TableName!, [ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(AlterTableConstraintType.ForeignKey, fk.Expression?.ObjectIdentifier, fk.SecondOption.ReferencedTable, true), Array.Empty<ConstraintEntry>(), fk.SecondOption.ReferencedColumns, fk.SecondOption.Columns)], AlterTableType.Constraint)));
                                 list.Add((tor, Meta.Model.ConstraintType.ForeignKey));
                                 break;
                             case TableConstraintType.PrimaryKey:
@@ -376,7 +376,7 @@ internal sealed class CreateTableStatement7 : Statement, ICreateTable, IObjectDe
                                 // and ReferencedColumns come from SecondOption, ReferencedTable
                                 // comes from its table name, and PrimaryKeyColumns comes from the
                                 // constraint's own Columns entries.
-                                TableDescriptor dc = new TableDescriptor { ForeignKeyColumns = fk.SecondOption.ForeignKeyColumns.Select(a => a.FullName2.AsQualified()).ToArray(), ReferencedColumns = fk.SecondOption.ReferencedColumns.Select(a => a.FullName2.AsQualified()).ToArray(), ReferencedTable = fk.SecondOption.ReferencedTableName.FullName2.AsQualified(), PrimaryKeyColumns = item.Options.Columns.Select(a => a.Constraint.FullName2.AsQualified()).ToArray(), UniqueColumns = [], Type = Meta.Model.ConstraintType.ForeignKey };
+                                TableDescriptor dc = new TableDescriptor { ForeignKeyColumns = fk.SecondOption.Columns.Select(a => a.FullName2.AsQualified()).ToArray(), ReferencedColumns = fk.SecondOption.ReferencedColumns.Select(a => a.FullName2.AsQualified()).ToArray(), ReferencedTable = fk.SecondOption.ReferencedTable.FullName2.AsQualified(), PrimaryKeyColumns = item.Options.Columns.Select(a => a.Constraint.FullName2.AsQualified()).ToArray(), UniqueColumns = [], Type = Meta.Model.ConstraintType.ForeignKey };
                                 result.Add(dc);
                                 break;
                             case TableConstraintType.PrimaryKey:

@@ -528,7 +528,7 @@ sealed class CreateTableStatement4 : Parser.TSQL.Base.Ast.Statement, ICreateTabl
                                 // A foreign key carries no constraint entries. Its column lists
                                 // come from fk.Arguments and are passed as reference columns, then
                                 // foreign-key columns, together with the referenced table name.
-                                var foreignDdl = StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(Name, new ConstraintNode2[] { ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(AlterTableConstraintType.ForeignKey, fk.Expression?.ObjectIdentifier, fk.Arguments.TableName, true), Array.Empty<ConstraintEntry>(), fk.Arguments.ReferenceColumns, fk.Arguments.ForeignKeyColumns) }, AlterTableType.Constraint)));
+                                var foreignDdl = StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(Name, new ConstraintNode2[] { ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(AlterTableConstraintType.ForeignKey, fk.Expression?.ObjectIdentifier, fk.Arguments.ReferencedTable, true), Array.Empty<ConstraintEntry>(), fk.Arguments.ReferencedColumns, fk.Arguments.Columns) }, AlterTableType.Constraint)));
                                 results.Add((foreignDdl, ConstraintType.ForeignKey));
                                 break;
 
@@ -625,9 +625,9 @@ sealed class CreateTableStatement4 : Parser.TSQL.Base.Ast.Statement, ICreateTabl
                                 // table is taken from the foreign key's arguments.
                                 var fkDesc = new TableDescriptor
                                 {
-                                    ForeignKeyColumns = fk.Arguments.ForeignKeyColumns.Select(a => a.FullName2.AsQualified()).ToArray(),
-                                    ReferencedColumns = fk.Arguments.ReferenceColumns.Select(a => a.FullName2.AsQualified()).ToArray(),
-                                    ReferencedTable = fk.Arguments.TableName.FullName2.AsQualified(),
+                                    ForeignKeyColumns = fk.Arguments.Columns.Select(a => a.FullName2.AsQualified()).ToArray(),
+                                    ReferencedColumns = fk.Arguments.ReferencedColumns.Select(a => a.FullName2.AsQualified()).ToArray(),
+                                    ReferencedTable = fk.Arguments.ReferencedTable.FullName2.AsQualified(),
                                     PrimaryKeyColumns = x.Columns.Select(a => a.Constraint.FullName2.AsQualified()).ToArray(),
                                     UniqueColumns = Array.Empty<QualifiedName>(),
                                     Type = ConstraintType.ForeignKey
