@@ -87,7 +87,7 @@ internal sealed class AlterTableStatement2 : Statement
         {
             case AlterTableItemType.AddColumn:
                 // The new column definition is read from the item's Index member.
-                var column = alterTableItem.Index.AsOmniColumnDefinition();
+                var column = alterTableItem.Index.BuildColumnDefinition();
                 return new Omni.Ast.AlterTableItem(alterTableItem.TextRange)
                 {
                     Column = column

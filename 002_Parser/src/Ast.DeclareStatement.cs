@@ -48,7 +48,7 @@ internal sealed class DeclareStatement : Parser.Db2.Ast.Statement
 			case DeclareKind.Cursor    : return new Omni.Ast.DeclareCursor(TextRange)
 			{
 				Name  = Names.Count > 0 ? Names[0].ToOmniIdentifier() : null,
-				Query = ((object)CursorQuery as SubquerySelectStatement2)?.Query.ToOmni()
+				Query = ((object)CursorQuery as SubquerySelectStatement2)?.Query.BuildSubquery()
 			};
 			case DeclareKind.Condition : return new Omni.Ast.DeclareException(TextRange)
 			{

@@ -214,14 +214,14 @@ internal sealed class FramePair : Parser.Base.AstNode
 
 	/// <summary>
 	/// Builds a frame with an empty text range and sets both bounds from separate
-	/// NumericLiteral.ahra(1) calls. Because the bounds go through the setters, this frame becomes
+	/// NumericLiteral.FromValue(1) calls. Because the bounds go through the setters, this frame becomes
 	/// the parent of each one.
 	/// </summary>
 	internal static FramePair CreateDefault()
 	{
 		FramePair result = new FramePair(Parser.Base.TextRange.Empty);
-		result.UpperBound = NumericLiteral.ahra(1);
-		result.LowerBound = NumericLiteral.ahra(1);
+		result.UpperBound = NumericLiteral.FromValue(1);
+		result.LowerBound = NumericLiteral.FromValue(1);
 		return result;
 	}
 

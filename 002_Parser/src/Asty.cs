@@ -666,6 +666,22 @@ internal sealed class ForeignKeyNode : Parser.Base.AstNode
         }
     }
 
+    /// <summary>
+    /// The Omni foreign key: the local columns, and the referenced table and columns. The
+    /// referential actions are not carried over.
+    /// </summary>
+    internal Parser.Omni.Ast.ForeignKey AsOmniForeignKey()
+        => new Parser.Omni.Ast.ForeignKey(TextRange)
+        {
+            NotForReplication = false,
+            Columns = Columns.Select(x => x.ToOmniIdentifier()).ToArray(),
+            References = ReferencedTable == null ? null : new Parser.Omni.Ast.ReferencesClause(ReferencedTable.TextRange)
+            {
+                ReferencedTable = ReferencedTable.ReferencedTable?.ToOmniFullName(),
+                ReferencedColumns = ReferencedTable.Columns.Select(x => x.ToOmniIdentifier()).ToArray()
+            }
+        };
+
     public override string NodeName => StringResolver.GetString(-322513720);
 
     /// <summary>

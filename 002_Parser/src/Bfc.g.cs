@@ -13,7 +13,7 @@ internal sealed class ReturnStatementNode2 : OldBase.Statement
     internal Parser.Omni.Ast.Return ToOmniReturn()
     {
         var ret = new Parser.Omni.Ast.Return(TextRange);
-        ret.Value = Body is SubquerySelectStatement2 md ? md.Query.MapForOmniNode() : ReturnValue?.AsOmniExpression();
+        ret.Value = Body is SubquerySelectStatement2 md ? md.Query.BuildSubquery() : ReturnValue?.AsOmniExpression();
         return ret;
     }
 

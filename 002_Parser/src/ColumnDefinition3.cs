@@ -12,7 +12,6 @@ using System.Runtime.CompilerServices;
 using Parser.Base;
 using Parser.Teradata.Ast;
 using Omni = Parser.Omni;
-using Teradata = Parser.Teradata;
 
 internal sealed class ColumnDefinition3 : AstNode
 {
@@ -20,13 +19,13 @@ internal sealed class ColumnDefinition3 : AstNode
     /// The enum fields start at their types' zero value, and each one changes only through its own
     /// setter.
     /// </summary>
-    private Teradata.ValueKeyword _valueKeyword;
-    private Teradata.ColumnAttributeType _attributeType;
-    private Teradata.GeneratedType _generatedType;
-    private Teradata.DefaultType _defaultType;
-    private Teradata.ColumnConstraintType _constraintType;
-    private Teradata.TemporalQualifierKind _temporalQualifier;
-    private Teradata.TemporalDim _temporalDim;
+    private Parser.Teradata.ValueKeyword _valueKeyword;
+    private Parser.Teradata.ColumnAttributeType _attributeType;
+    private Parser.Teradata.GeneratedType _generatedType;
+    private Parser.Teradata.DefaultType _defaultType;
+    private Parser.Teradata.ColumnConstraintType _constraintType;
+    private Parser.Teradata.TemporalQualifierKind _temporalQualifier;
+    private Parser.Teradata.TemporalDim _temporalDim;
     private OwnedList<Expression>? _options;
     private OwnedList<SequenceOptions2>? _constraints;
     private StringLiteral2? _dataType;
@@ -60,37 +59,37 @@ internal sealed class ColumnDefinition3 : AstNode
         // example, an attribute type of Title yields a Comment attribute with no text attached.
         return AttributeType() switch
         {
-            Teradata.ColumnAttributeType.CaseSpecific => new Omni.Ast.ColumnAttribute(TextRange)
+            Parser.Teradata.ColumnAttributeType.CaseSpecific => new Omni.Ast.ColumnAttribute(TextRange)
             {
                 Type = Omni.ColumnAttributeType.CaseSensitive
             },
-            Teradata.ColumnAttributeType.NotCaseSpecific => new Omni.Ast.ColumnAttribute(TextRange)
+            Parser.Teradata.ColumnAttributeType.NotCaseSpecific => new Omni.Ast.ColumnAttribute(TextRange)
             {
                 Type = Omni.ColumnAttributeType.CaseInsensitive
             },
-            Teradata.ColumnAttributeType.Format => new Omni.Ast.ColumnAttribute(TextRange)
+            Parser.Teradata.ColumnAttributeType.Format => new Omni.Ast.ColumnAttribute(TextRange)
             {
                 Type = Omni.ColumnAttributeType.ColumnFormat
             },
-            Teradata.ColumnAttributeType.Title => new Omni.Ast.ColumnAttribute(TextRange)
+            Parser.Teradata.ColumnAttributeType.Title => new Omni.Ast.ColumnAttribute(TextRange)
             {
                 Type = Omni.ColumnAttributeType.Comment
             },
-            Teradata.ColumnAttributeType.Default => new Omni.Ast.ColumnAttribute(TextRange)
+            Parser.Teradata.ColumnAttributeType.Default => new Omni.Ast.ColumnAttribute(TextRange)
             {
                 Type = Omni.ColumnAttributeType.Default,
                 DefaultExpression = DefaultExpression!.AsOmniExpression()
             },
-            Teradata.ColumnAttributeType.CharacterSet => new Omni.Ast.ColumnAttribute(TextRange)
+            Parser.Teradata.ColumnAttributeType.CharacterSet => new Omni.Ast.ColumnAttribute(TextRange)
             {
                 Type = Omni.ColumnAttributeType.CharacterSet,
                 CharacterSet = CharacterSetName!.ToOmniIdentifier()
             },
-            Teradata.ColumnAttributeType.NoCompress => new Omni.Ast.ColumnAttribute(TextRange)
+            Parser.Teradata.ColumnAttributeType.NoCompress => new Omni.Ast.ColumnAttribute(TextRange)
             {
                 Type = Omni.ColumnAttributeType.NoCompress
             },
-            Teradata.ColumnAttributeType.Compress => new Omni.Ast.ColumnAttribute(TextRange)
+            Parser.Teradata.ColumnAttributeType.Compress => new Omni.Ast.ColumnAttribute(TextRange)
             {
                 Type = Omni.ColumnAttributeType.Compress
             },
@@ -116,38 +115,38 @@ internal sealed class ColumnDefinition3 : AstNode
         // called.
         return AttributeType() switch
         {
-            Teradata.ColumnAttributeType.Default => new Omni.Ast.ColumnConstraint(TextRange)
+            Parser.Teradata.ColumnAttributeType.Default => new Omni.Ast.ColumnConstraint(TextRange)
             {
                 Name = ConstraintName?.ToOmniIdentifier(),
                 Type = Omni.ColumnConstraintType.Default,
                 Default = DefaultExpression!.AsOmniExpression()
             },
-            Teradata.ColumnAttributeType.NotNull => new Omni.Ast.ColumnConstraint(TextRange)
+            Parser.Teradata.ColumnAttributeType.NotNull => new Omni.Ast.ColumnConstraint(TextRange)
             {
                 Type = Omni.ColumnConstraintType.Nullability,
                 NotNull = true
             },
-            Teradata.ColumnAttributeType.Null => new Omni.Ast.ColumnConstraint(TextRange)
+            Parser.Teradata.ColumnAttributeType.Null => new Omni.Ast.ColumnConstraint(TextRange)
             {
                 Type = Omni.ColumnConstraintType.Nullability,
                 NotNull = false
             },
-            Teradata.ColumnAttributeType.Constraint => ConstraintType() switch
+            Parser.Teradata.ColumnAttributeType.Constraint => ConstraintType() switch
             {
-                Teradata.ColumnConstraintType.Unique => new Omni.Ast.ColumnConstraint(TextRange)
+                Parser.Teradata.ColumnConstraintType.Unique => new Omni.Ast.ColumnConstraint(TextRange)
                 {
                     Type = Omni.ColumnConstraintType.Unique
                 },
-                Teradata.ColumnConstraintType.PrimaryKey => new Omni.Ast.ColumnConstraint(TextRange)
+                Parser.Teradata.ColumnConstraintType.PrimaryKey => new Omni.Ast.ColumnConstraint(TextRange)
                 {
                     Type = Omni.ColumnConstraintType.PrimaryKey
                 },
-                Teradata.ColumnConstraintType.Check => new Omni.Ast.ColumnConstraint(TextRange)
+                Parser.Teradata.ColumnConstraintType.Check => new Omni.Ast.ColumnConstraint(TextRange)
                 {
                     Type = Omni.ColumnConstraintType.Check,
                     CheckExpression = CheckExpression!.AsOmniExpression()
                 },
-                Teradata.ColumnConstraintType.Referential => new Omni.Ast.ColumnConstraint(TextRange)
+                Parser.Teradata.ColumnConstraintType.Referential => new Omni.Ast.ColumnConstraint(TextRange)
                 {
                     Type = Omni.ColumnConstraintType.Referential,
                     References = new Omni.Ast.ColumnReferencesClause(ReferencesClause!.TextRange)
@@ -168,12 +167,12 @@ internal sealed class ColumnDefinition3 : AstNode
     /// plain stored values. They are read and written through these accessor pairs, and neither
     /// conversion method consults them.
     /// </summary>
-    internal Teradata.ValueKeyword ValueKeyword()
+    internal Parser.Teradata.ValueKeyword ValueKeyword()
     {
         return _valueKeyword;
     }
 
-    internal void SetValueKeyword(Teradata.ValueKeyword value)
+    internal void SetValueKeyword(Parser.Teradata.ValueKeyword value)
     {
         _valueKeyword = value;
     }
@@ -183,32 +182,32 @@ internal sealed class ColumnDefinition3 : AstNode
     /// example, NotNull converts only through ToOmniColumnConstraint and throws in
     /// ToOmniColumnAttribute.
     /// </summary>
-    internal Teradata.ColumnAttributeType AttributeType()
+    internal Parser.Teradata.ColumnAttributeType AttributeType()
     {
         return _attributeType;
     }
 
-    internal void SetAttributeType(Teradata.ColumnAttributeType value)
+    internal void SetAttributeType(Parser.Teradata.ColumnAttributeType value)
     {
         _attributeType = value;
     }
 
-    internal Teradata.GeneratedType GeneratedType()
+    internal Parser.Teradata.GeneratedType GeneratedType()
     {
         return _generatedType;
     }
 
-    internal void SetGeneratedType(Teradata.GeneratedType value)
+    internal void SetGeneratedType(Parser.Teradata.GeneratedType value)
     {
         _generatedType = value;
     }
 
-    internal Teradata.DefaultType DefaultType()
+    internal Parser.Teradata.DefaultType DefaultType()
     {
         return _defaultType;
     }
 
-    internal void SetDefaultType(Teradata.DefaultType value)
+    internal void SetDefaultType(Parser.Teradata.DefaultType value)
     {
         _defaultType = value;
     }
@@ -217,32 +216,32 @@ internal sealed class ColumnDefinition3 : AstNode
     /// Consulted only when AttributeType is Constraint, to choose among Unique, PrimaryKey, Check
     /// and Referential.
     /// </summary>
-    internal Teradata.ColumnConstraintType ConstraintType()
+    internal Parser.Teradata.ColumnConstraintType ConstraintType()
     {
         return _constraintType;
     }
 
-    internal void SetConstraintType(Teradata.ColumnConstraintType value)
+    internal void SetConstraintType(Parser.Teradata.ColumnConstraintType value)
     {
         _constraintType = value;
     }
 
-    internal Teradata.TemporalQualifierKind TemporalQualifier()
+    internal Parser.Teradata.TemporalQualifierKind TemporalQualifier()
     {
         return _temporalQualifier;
     }
 
-    internal void SetTemporalQualifier(Teradata.TemporalQualifierKind value)
+    internal void SetTemporalQualifier(Parser.Teradata.TemporalQualifierKind value)
     {
         _temporalQualifier = value;
     }
 
-    internal Teradata.TemporalDim TemporalDim()
+    internal Parser.Teradata.TemporalDim TemporalDim()
     {
         return _temporalDim;
     }
 
-    internal void SetTemporalDim(Teradata.TemporalDim value)
+    internal void SetTemporalDim(Parser.Teradata.TemporalDim value)
     {
         _temporalDim = value;
     }

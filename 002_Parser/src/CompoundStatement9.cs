@@ -37,7 +37,10 @@ internal sealed class CompoundStatement9 : Statement, ILabelableStatement
       {
          Statements = Statements.Select(a => a.AsOmniStatement())
                                 .Where(a => a is not null)
-                                .ToArray()
+                                .ToArray(),
+         Declare = null,
+         CatchStatements = null,
+         ExceptionHandler = null
       };
 
       if (Label is not null)

@@ -34,8 +34,8 @@ internal sealed class DataTypeNode : AstNode
         return new Omni.Ast.DataTypeDefinition(TextRange)
         {
             Type = ConvertDb2DataTypeToOmniType(GetDataType()),
-            Precision = Precision?.ToOmni(),
-            Scale = Scale?.ToOmni()
+            Precision = (Omni.Ast.IntegerLiteral?)Precision?.AsOmniExpression(),
+            Scale = Scale?.AsOmniExpression()
         };
     }
 

@@ -1322,7 +1322,7 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
                             result = rollbackStatement;
                             break;
                         case TokenId.Savepoint:
-                            SavepointStatement savepointStatement;
+                            Parser.TSQL.Base.SavepointStatement savepointStatement;
                             if (!ParseSavepointStatement(out savepointStatement))
                             {
                                 return false;

@@ -1435,7 +1435,7 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
     {
         // GetLookAheadToken(1) is the token just after the current one; it is not consumed.
         var lookAheadTokenId = (TokenId)GetLookAheadToken(1).Id;
-        return tokenIds.Any(lookAheadTokenId.Equals);
+        return tokenIds.Any(id => id == lookAheadTokenId);
     }
 
     private bool NextTokenIn(FrozenSet<string>.AlternateLookup<ReadOnlySpan<char>> frozenSet)

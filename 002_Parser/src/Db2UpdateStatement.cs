@@ -44,7 +44,7 @@ internal sealed class Db2UpdateStatement : Parser.Db2.Ast.Statement
 		{
 			Table = Table is null ? null : new NameWithDescendants( Table.TextRange )
 			{
-				Name = Table.TableName.ToOmniName()
+				Name = Table.TableName.ToOmniFullName()
 			},
 			AliasTableName = Table?.Alias?.ToOmniIdentifier(),
 			SetAssignments = new SetClause( TextRange )

@@ -1,6 +1,7 @@
 /*
  * The FROM clause of a Db2 query: its table references in order.
  */
+using System.Linq;
 using Parser.Base;
 using Parser.Db2;
 
@@ -14,6 +15,19 @@ internal sealed class FromClause2 : AstNode
 
     [Child]
     internal OwnedList<TableReferenceNode3> TableReferences => _tableReferences ??= new OwnedList<TableReferenceNode3>(this);
+
+    /// <summary>
+    /// The Omni FROM clause: one table-reference item per reference, in order.
+    /// </summary>
+    internal Parser.Omni.Ast.FromClause ToOmniFromClause()
+        => new Parser.Omni.Ast.FromClause(TextRange)
+        {
+            Items = TableReferences.Select(item => new Parser.Omni.Ast.FromClauseItem(item.TextRange)
+            {
+                Type = Parser.Omni.FromClauseItemType.TableReference,
+                TableReference = item.ToOmniTableReference(),
+            }).ToArray()
+        };
 
     public override string NodeName => nameof(FromClause2);
 

@@ -36,15 +36,15 @@ internal sealed class FullSelectNode : AstNode
         // member set. The chosen child is dereferenced without a null check.
         var res = new Subquery(TextRange)
                   {
-                      Type       = GetQueryType() == FullSelectType.ParenthesizedFullselect ? SubqueryType.Nested : SubqueryType.Simple,
+                      Type       = GetQueryType() == FullSelectType.ParenthesizedFullselect ? SubqueryType.ParenthesizedSubquery : SubqueryType.QueryBlock,
                       QueryBlock = GetQueryType() == FullSelectType.Subselect ? QueryBlock.ToOmniQueryBlock() : null,
-                      InnerSubquery = GetQueryType() == FullSelectType.ParenthesizedFullselect ? ParenthesizedFullSelect.BuildSubquery() : null
+                      InnerSubquery = GetQueryType() == FullSelectType.ParenthesizedFullselect ? ParenthesizedFullSelect.BuildSubquery() : null,
+                      OrderBy = OrderByClause?.ToOrderByClause()
                   };
 
         // JoinedQueries creates an empty list on first access, so a select with no joined queries
         // gets an empty array, not null.
         res.JoinedQueries = JoinedQueries.Select(a => a.ToJoinedQueryBlock()).ToArray();
-        res.OrderBy = OrderByClause?.ToOrderByClause();
         // A RowLimitingClause is created only when an offset or a fetch was parsed; if only one is
         // present, the other limit stays null.
         if (OffsetClause is not null || FetchClause is not null)

@@ -184,7 +184,7 @@ internal sealed class FullyQualifiedNameNode : SqlExpression, Parser.Base.Interf
 
    internal void ResolveObject(ResolvedKind kind, ContextType contextType)
    {
-      ObjectIdentifier.RegisterContext(kind, contextType);
+      ObjectIdentifier.AssignInfo(new Parser.Base.Binding.ContextInfo(ObjectIdentifier, kind, contextType));
    }
 
    public override string ToString()

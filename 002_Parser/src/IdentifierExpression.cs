@@ -54,7 +54,7 @@ internal class IdentifierExpression : Parser.Db2.Ast.Expression, IIdentifier, IN
     internal static IdentifierExpression ParseCurrent(BaseSemantic semantic)
         => ParseRange(semantic, semantic.Token.TextRange);
 
-    internal static IdentifierExpression ParseAt(Db2SemanticParser parentNode, int startOffset, int endOffset)
+    internal static IdentifierExpression ParseAt(BaseSemantic parentNode, int startOffset, int endOffset)
         => ParseRange(parentNode, new TextRange(startOffset, endOffset));
 
     /// <summary>

@@ -29,7 +29,7 @@ internal sealed class LockStatement(TextRange range) : Parser.Db2.Ast.Statement(
                 new Parser.Omni.Ast.LockItem(TextRange)
                 {
                     Table = Table.ToOmniFullName(),
-                    LockType = GetLockMode() == LockTableMode.Exclusive ? Parser.Omni.TableLockType.Exclusive : Parser.Omni.TableLockType.Share
+                    LockType = GetLockMode() == LockTableMode.Exclusive ? Parser.Omni.TableLockType.Write : Parser.Omni.TableLockType.Read
                 }
             ]
         };

@@ -67,7 +67,7 @@ internal sealed class TableReferenceNode3 : AstNode
                   DerivedTable = new Omni.Ast.DerivedTable(DerivedTable!.TextRange)
                   {
                       Type = Omni.DerivedTableType.Subquery,
-                      Subquery = ((SubquerySelectStatement2)DerivedTable.First!).Query!.ToOmniQuery(),
+                      Subquery = ((SubquerySelectStatement2)DerivedTable.First!).Query!.BuildSubquery(),
                       Alias = DerivedTable.Third is not null
                           ? new Omni.Ast.Alias(DerivedTable.Third.TextRange)
                           {

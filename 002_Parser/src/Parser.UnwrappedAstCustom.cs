@@ -91,9 +91,6 @@ internal sealed class CommentStatement : Parser.Db2.Ast.Statement
     /// </summary>
     internal Parser.Omni.Ast.Comment ToOmniComment()
     {
-        var node = new Parser.Omni.Ast.Comment(TextRange);
-        // The comment text comes from the Alias literal, not from Identifier.
-        node.CommentLiteral = Alias.ToOmniStringLiteral();
         // One-to-one translation of each listed enum member. Kinds shared across dialects map to
         // the member of the same name, for example Column to Column. Kinds with no shared
         // counterpart map to a member with the Db2Only suffix, for example Mask to MaskDb2Only.
@@ -148,9 +145,12 @@ internal sealed class CommentStatement : Parser.Db2.Ast.Statement
             Parser.Db2.CommentType.XsrObject => Parser.Omni.CommentType.XsrObjectDb2Only,
             _ => throw new ArgumentOutOfRangeException("Comment", GetCommentType(), null)
         };
-        // If the switch throws, the partly filled node is dropped and never returned.
-        node.Type = t;
-        return node;
+        // The comment text comes from the Alias literal, not from Identifier.
+        return new Parser.Omni.Ast.Comment(TextRange)
+        {
+            CommentLiteral = Alias.ToOmniStringLiteral(),
+            Type = t
+        };
     }
 
     /// <summary>

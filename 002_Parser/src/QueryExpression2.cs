@@ -28,6 +28,15 @@ internal sealed class QueryExpression2 : AstNode
         set { _inner4 = value; value?.SetParentNode(this); }
     }
 
+    /// <summary>
+    /// The select items that are qualified names, in written order: those of the query
+    /// specification, or of the inner query expression of a parenthesized query.
+    /// </summary>
+    internal IEnumerable<FullyQualifiedNameNode> GetSelectItems()
+        => Inner4 != null
+            ? Inner4.GetSelectItems()
+            : Query?.SelectClause?.Nodes.Select(node => node.Value).OfType<FullyQualifiedNameNode>() ?? [];
+
     public override string NodeName => nameof(QueryExpression2);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)

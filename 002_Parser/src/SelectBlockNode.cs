@@ -146,7 +146,7 @@ internal sealed class SelectBlockNode : Parser.Base.AstNode
 		// that keeps the target's own text range.
 		queryBlock.Into = ((Into == null) ? null : new Parser.Omni.Ast.IntoClause(Into.TextRange)
 		{
-			Expressions = ImmutableArray.Create(Into.AsOmniExpression())
+			Expressions = new[] { Into.AsOmniExpression() }
 		});
 		return queryBlock;
 	}

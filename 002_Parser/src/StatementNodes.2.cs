@@ -1363,7 +1363,7 @@ internal sealed class DeleteStatement2 : Parser.Db2.Ast.Statement
             // The name node takes Target's own range, and its name comes from converting
             // Target.TableName.
             table = new Parser.Omni.Ast.NameWithDescendants(Target.TextRange);
-            table.Name = Target.TableName.ToOmniName();
+            table.Name = Target.TableName.ToOmniFullName();
         }
         delete.Table = table;
         // The null-conditional chain yields null when either Target or its Alias is missing, so an

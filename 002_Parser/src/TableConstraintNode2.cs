@@ -1,6 +1,7 @@
 /*
  * A Db2 table constraint: its kind, the optional constraint name, the key columns of a PRIMARY KEY or UNIQUE, the condition of a CHECK, the columns and reference of a FOREIGN KEY, and the constraint options.
  */
+using System.Linq;
 using Parser.Base;
 using Parser.Db2;
 
@@ -67,6 +68,34 @@ internal sealed class TableConstraintNode2 : AstNode
             value?.SetParentNode(this);
         }
     }
+
+    /// <summary>
+    /// The Omni constraint of this kind: key columns for PRIMARY KEY and UNIQUE, the first
+    /// condition of a CHECK, the columns and reference of a FOREIGN KEY. Other kinds throw.
+    /// </summary>
+    internal Parser.Omni.Ast.TableConstraint ToOmniConstraint()
+        => GetConstraintType() switch
+        {
+            TableConstraintType.PrimaryKey or TableConstraintType.Unique => new Parser.Omni.Ast.TableConstraint(TextRange)
+            {
+                Name = Name?.ToOmniIdentifier(),
+                Type = GetConstraintType() == TableConstraintType.PrimaryKey ? Parser.Omni.TableConstraintType.PrimaryKey : Parser.Omni.TableConstraintType.Unique,
+                KeyColumns = KeyColumns.Select(x => new Parser.Omni.Ast.DescendableExpression(x.TextRange) { Expressions = new Parser.Omni.Ast.Expression[] { x.ToOmniIdentifier() } }).ToArray()
+            },
+            TableConstraintType.Check => new Parser.Omni.Ast.TableConstraint(TextRange)
+            {
+                Name = Name?.ToOmniIdentifier(),
+                Type = Parser.Omni.TableConstraintType.Check,
+                CheckExpression = CheckCondition?.Values.FirstOrDefault()?.AsOmniExpression()
+            },
+            TableConstraintType.ForeignKey => new Parser.Omni.Ast.TableConstraint(TextRange)
+            {
+                Name = Name?.ToOmniIdentifier(),
+                Type = Parser.Omni.TableConstraintType.ForeignKey,
+                ForeignKey = ColumnsAndReference.AsOmniForeignKey()
+            },
+            _ => throw new NotImplementedException()
+        };
 
     public override string NodeName => nameof(TableConstraintNode2);
 

@@ -47,10 +47,10 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             // Each part is read by the IdentifierNode overload of ParseObjectName and then placed
             // into the qualified node.
             if (!ParseObjectName(out first)) return false;
-            // A BuiltIn token that is not followed by OpenParen acts as the separator after the
+            // A Dot that is not followed by OpenParen acts as the separator after the
             // first part. When OpenParen follows, the token is left for the caller and the name
             // keeps a single part.
-            if (IsCurrentToken(TokenId.BuiltIn) && !IsNextToken(TokenId.OpenParen))
+            if (IsCurrentToken(TokenId.Dot) && !IsNextToken(TokenId.OpenParen))
             {
                 Advance();
                 ReadOnlySpan<byte> partStart = GetQualifiedPartStartSet();
@@ -69,7 +69,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                     {
                         // A Multiplication token is taken as the all-columns marker and stored as
                         // a part whose name is the token's text.
-                        if (!ExpectToken(TokenId.ParseTree_AllColumnsId)) return false;
+                        if (!ExpectToken(TokenId.Multiplication)) return false;
                         string text = TokenText;
                         second = new IdentifierNode(text, Token.TextRange);
                     }
@@ -88,7 +88,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                     }
                     else if (PeekTokenKind() == TokenId.Multiplication)
                     {
-                        if (!ExpectToken(TokenId.ParseTree_AllColumnsId)) return false;
+                        if (!ExpectToken(TokenId.Multiplication)) return false;
                         string text = TokenText;
                         third = new IdentifierNode(text, Token.TextRange);
                     }
@@ -106,7 +106,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                     }
                     else if (PeekTokenKind() == TokenId.Multiplication)
                     {
-                        if (!ExpectToken(TokenId.ParseTree_AllColumnsId)) return false;
+                        if (!ExpectToken(TokenId.Multiplication)) return false;
                         string text = TokenText;
                         fourth = new IdentifierNode(text, Token.TextRange);
                     }
@@ -118,7 +118,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
         {
             // A bare asterisk with no qualifier becomes the only part and is later mapped to the
             // object name.
-            if (!ExpectToken(TokenId.ParseTree_AllColumnsId)) return false;
+            if (!ExpectToken(TokenId.Multiplication)) return false;
             string text = TokenText;
             first = new IdentifierNode(text, Token.TextRange);
         }

@@ -1104,7 +1104,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		if (!ExpectToken(TokenId.Between))
 			return false;
 
-		if (!ParseSelectItem(out Parser.Teradata.Ast.Expression t2))
+		if (!ParseAdditiveExpression(out Parser.Teradata.Ast.Expression t2))
 			return false;
 		a.Argument4 = t2;
 
@@ -1112,7 +1112,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		{
 			Advance();
 
-			if (!ParseSelectItem(out Parser.Teradata.Ast.Expression t3))
+			if (!ParseAdditiveExpression(out Parser.Teradata.Ast.Expression t3))
 				return false;
 			a.Argument2 = t3;
 		}
@@ -1134,14 +1134,14 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		{
 			Advance();
 
-			if (!ParseSelectItem(out e1))
+			if (!ParseAdditiveExpression(out e1))
 				return false;
 
 			if (PeekTokenKind() == TokenId.And)
 			{
 				Advance();
 
-				if (!ParseSelectItem(out e2))
+				if (!ParseAdditiveExpression(out e2))
 					return false;
 			}
 

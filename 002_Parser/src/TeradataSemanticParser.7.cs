@@ -957,13 +957,13 @@ private bool ParseFromItem(out TeradataExpressionBase result)   {
   return true;
 }
 /// <summary>
-/// A Multiply token becomes an IdentifierNode that takes its text from StringResolver and its range
+/// A Multiplication token (*) becomes an IdentifierNode that takes its text from StringResolver and its range
 /// from that single token. Anything else must pass the table 06 test or one of the start checks,
 /// and is then parsed as a possibly aliased expression.
 /// </summary>
 private bool ParseSelectItem(out Expression result)  {
   result = null;
-  if (PeekTokenKind() == TokenId.Multiply)  {
+  if (PeekTokenKind() == TokenId.Multiplication)  {
     Advance();
     result = new IdentifierNode(StringResolver.GetString(-322505900), Token.TextRange);
   }

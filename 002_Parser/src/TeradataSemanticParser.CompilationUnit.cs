@@ -25,7 +25,9 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             }
 
             var start = Offset;
-            if (ParseStatement(out Parser.Teradata.Ast.Statement statement))
+            // A script's statements are SQL statements (ParseStatement2); the routine statements
+            // of ParseStatement stand inside a procedure's BEGIN ... END.
+            if (ParseStatement2(out Parser.Teradata.Ast.Statement statement))
             {
                 FlushErrors(a, ref errorStart, ref errorEnd);
                 if (statement != null)

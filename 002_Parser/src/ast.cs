@@ -885,7 +885,7 @@ internal sealed class BracketedIdentifier2 : SimpleName
 
     public BracketedIdentifier2(string contents, Parser.Base.TextRange lcoaltr) : this(lcoaltr)
     {
-        this.SetName(contents);
+        this.Name = contents;
     }
 
     public override string NodeName => StringResolver.GetString(-322552292);

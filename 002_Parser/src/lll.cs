@@ -885,7 +885,7 @@ internal sealed class SetStatement2 : Parser.Db2.Ast.Statement
         var first = Assignments.FirstOrDefault();
         return new Parser.Omni.Ast.AssignmentStatement(TextRange)
         {
-            Target = first?.Target?.bdfi?.ToOmniFullName(),
+            Target = first?.Target?.Name?.ToOmniFullName(),
             Expression = first?.Value?.AsOmniExpression(),
         };
     }

@@ -32,8 +32,8 @@ internal static class ColumnComparisonRunner
 
         void EnqueueComparison(ReplicationTable table)
         {
-            TableColumn sourceColumn = table.VersioningColumn.Source;
-            TableColumn targetColumn = table.VersioningColumn.Target;
+            TableColumn sourceColumn = table.VersioningColumn.SourceColumn2;
+            TableColumn targetColumn = table.VersioningColumn.TargetColumn2;
 
             // Both data types must be ColumnDataTypeDef or the casts throw; the mapping also
             // carries the resolved target filter.

@@ -16,7 +16,7 @@ internal static class DataComparisonRunner {
         ReplicationTable[] tables, ExportOptions context) {
         foreach (ReplicationTable table in tables) {
             // A missing record count sets the total to 0.
-            table.GetProgressCounters().GetDiffProgress().RecordsTotal = table.GetTableSettings().Records.GetValueOrDefault();
+            table.GetProgressCounters().GetResult().RecordsTotal = table.GetTableSettings().Records.GetValueOrDefault();
         }
         WorkItemState[] sourceRows = (await context.Source.ListWorkItemsAsync(
             new[] { WorkItemType.LoadTableData, WorkItemType.StreamDataIntoRemoteStorage })).ToArray();

@@ -5,10 +5,37 @@
  * new values and set the added count.
  */
 using ReplicationEngine.Diff;
+using Util;
 using Util.Extensions;
 
 public static class DataDiffRunner
 {
+    /// <summary>
+    /// Merges the slice files that the comparison of a table wrote into its folder: the deleted
+    /// rows into one sorted file and the added rows into another, counting both on the task's
+    /// statistics, which then go to the writer.
+    /// </summary>
+    public static async Task<ResultTuple> RunDataDiffAsync(WorkItemExecutor executor, ComparisonTask task, NameOptions options, ChangeWriter writer)
+    {
+        var metadata = new DiffTableMetadata
+        {
+            TableName = (MetaAdapter.Base.Model.QualifiedNameModel)task.SourceTable,
+            ColumnNames = task.ColumnMappings.GetSourceColumnNames(),
+            SourceColumnTypes = task.ColumnMappings.GetSourceTypes(),
+            TargetColumnTypes = task.ColumnMappings.GetTargetTypes(),
+            KeyOffsets = task.GetSourceColumnIndexes(),
+            Stats = task.Runner,
+            ComparisonOptions = task.ComparisonOptions
+        };
+        var directory = new DirectoryInfo(task.Filter);
+        var comparer = new RowComparer(metadata);
+        var tableName = task.SourceTable.ToString();
+        MergeDiffFiles(DiffMode.Deleted, directory, task.Filter, tableName, metadata, comparer, executor.GetCancellationToken());
+        MergeDiffFiles(DiffMode.Added, directory, task.Filter, tableName, metadata, comparer, executor.GetCancellationToken());
+        await writer.WriteSummaryAsync(task.Runner);
+        return ResultTuple.Success;
+    }
+
     private static void MergeDiffFiles(DiffMode mode, DirectoryInfo directory, string filter, string tableName, DiffTableMetadata metadata, RowComparer comparer, CancellationToken cancellationToken)
     {
         using var writer = new DataReaderDiff(filter, metadata, false, ResourceStrings.GetString(-1948843590), mode);

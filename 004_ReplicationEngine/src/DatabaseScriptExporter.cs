@@ -94,7 +94,7 @@ internal static class DatabaseScriptExporter
 						case Table or View:
 							{
 								// match the script info to the db object
-								ReplicationTable? scriptInfo = mappings.FirstOrDefault(fd => fd.ObjName() == dbObj.Name.WithDatabaseAlias(database.Name.DatabaseAlias));
+								ReplicationTable? scriptInfo = mappings.FirstOrDefault(fd => fd.GetSourceName() == dbObj.Name.WithDatabaseAlias(database.Name.DatabaseAlias));
 								if (scriptInfo == null)
 								{
 									continue;
@@ -102,7 +102,7 @@ internal static class DatabaseScriptExporter
 
 								// the script definition interpolated
 								dbObj.DefinitionMapped = scriptInfo
-									.Interpolate(targetDatabase, null);
+									.GetSourceSchema(targetDatabase, scriptInfo.GetTargetName());
 								continue;
 							}
 						case Schema s:

@@ -22,10 +22,10 @@ internal sealed class DateRangeSyncer
         ChangeWriter writer)
     {
         var db = executor.CurrentDatabase;
-        var targetTable = db.Expanded((QualifiedName)mapping.TargetTable());
-        var targetColumn = db.Expanded(mapping.TargetColumn());
+        var targetTable = db.Expanded((QualifiedName)mapping.TargetTable);
+        var targetColumn = db.Expanded(mapping.TargetColumn);
         // Without an alias this is null and adds nothing to the interpolated query.
-        var alias = mapping.Alias().HasContent() ? ResourceStrings.GetString(-1948792741) + mapping.Alias() : null;
+        var alias = mapping.Alias.HasContent() ? ResourceStrings.GetString(-1948792741) + mapping.Alias : null;
 
         var query = $"{ResourceStrings.GetString(-1948840428)}{targetColumn}{ResourceStrings.GetString(-1948840442)}{targetTable}{alias}{db.Engine.StatementDelimiter}";
 
@@ -39,17 +39,17 @@ internal sealed class DateRangeSyncer
                 maxValue = reader[0].ToNullableDateTime();
         }
 
-        var targetValue = db.Engine.SqlValue(new SimpleDataType(new ColumnDataType(db.Engine.Type, mapping.TargetType()), default(ColumnType)), false, maxValue);
+        var targetValue = db.Engine.SqlValue(new SimpleDataType(new ColumnDataType(db.Engine.Type, mapping.TargetType), default(ColumnType)), false, maxValue);
         var targetAssignment = targetColumn + ResourceStrings.GetString(-1948798415) + targetValue;
 
-        var sourceDb = executor.GetDatabaseFor((QualifiedName)mapping.SourceTable());
-        // The source side also expands mapping.TargetColumn(), so both assignments name the same
+        var sourceDb = executor.GetDatabaseFor((QualifiedName)mapping.SourceTable);
+        // The source side also expands mapping.TargetColumn, so both assignments name the same
         // column, each quoted for its own database.
-        var sourceColumn = sourceDb.Expanded(mapping.TargetColumn());
-        var sourceValue = sourceDb.Engine.SqlValue(new SimpleDataType(new ColumnDataType(sourceDb.Engine.Type, mapping.SourceType()), default(ColumnType)), false, maxValue);
+        var sourceColumn = sourceDb.Expanded(mapping.TargetColumn);
+        var sourceValue = sourceDb.Engine.SqlValue(new SimpleDataType(new ColumnDataType(sourceDb.Engine.Type, mapping.SourceType), default(ColumnType)), false, maxValue);
         var sourceAssignment = sourceColumn + ResourceStrings.GetString(-1948798415) + sourceValue;
 
-        await writer.WriteTableReferenceAsync(new TableReference3(mapping.SourceTable(), sourceAssignment, targetAssignment)).ConfigureAwait(false);
+        await writer.WriteTableReferenceAsync(new TableReference3(mapping.SourceTable, sourceAssignment, targetAssignment)).ConfigureAwait(false);
 
         return ResultTuple.Success;
     }

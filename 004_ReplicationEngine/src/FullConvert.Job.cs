@@ -33,8 +33,8 @@ internal static class MappingRunner
 
         void QueueCompareItem(ReplicationTable link)
         {
-            var sourceColumn = link.VersioningColumn.Source;
-            var targetColumn = link.VersioningColumn.Target;
+            var sourceColumn = link.VersioningColumn.SourceColumn2;
+            var targetColumn = link.VersioningColumn.TargetColumn2;
             // Pairs the source name, column name and column type with the target's, and passes the
             // resolved target filter last.
             var mapping = new ColumnMapping(

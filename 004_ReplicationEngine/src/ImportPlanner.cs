@@ -34,21 +34,21 @@ public static class ImportPlanner
 
             // Per-slice tables are queued on every call. The name is recorded before the item is
             // built, so if a later step throws, that table is still skipped on later calls.
-            if (!importItem.IsIngestionPerSlice())
+            if (!importItem.IsSlicedIngest())
             {
                 if (importItem.GetStorageTemperature() == StorageTemperature.Warehouse)
                 {
-                    if (createdStagingTables.Contains(importItem.GetFinalTableName()))
+                    if (createdStagingTables.Contains(importItem.GetTargetName()))
                         return Task.CompletedTask;
                     else
-                        createdStagingTables.Add(importItem.GetFinalTableName());
+                        createdStagingTables.Add(importItem.GetTargetName());
                 }
                 else
                 {
-                    if (createdTables.Contains(importItem.GetFinalTableName()))
+                    if (createdTables.Contains(importItem.GetTargetName()))
                         return Task.CompletedTask;
                     else
-                        createdTables.Add(importItem.GetFinalTableName());
+                        createdTables.Add(importItem.GetTargetName());
                 }
 
                 // Clears the mappings and re-adds them from ColumnMappingsArray, so the item's
@@ -71,8 +71,8 @@ public static class ImportPlanner
             // differ, for example 5 selected against 4 computed.
             var importDataSettings = new DataImportSettings
             {
-                TableNameSource = importItem.GetFinalTableName(),
-                TableNameTarget = importItem.GetFinalTableNameTarget(),
+                TableNameSource = importItem.GetTargetName(),
+                TableNameTarget = importItem.GetTargetName(),
 
                 Columns = [.. tableColumns.Select(tb => (ColumnModel)tb)],
 
@@ -91,7 +91,7 @@ public static class ImportPlanner
                 IdentityInsert = hasIdentity,
                 IngestionCodeCustom = importItem.IsIngestionCodeCustom() ? importItem.IngestionCodeCustom : null,
 
-                IsIngestionPerSlice = importItem.IsIngestionPerSlice(),
+                IsIngestionPerSlice = importItem.IsSlicedIngest(),
                 FileName = filename
             };
 
@@ -105,7 +105,7 @@ public static class ImportPlanner
             var workItem = new WorkItemState();
             workItem.SetWorkItemType(WorkItemType.ImportData);
             workItem.SetImportDataInfo(command);
-            workItem.SetSourceSlice(importItem.GetPart());
+            workItem.SetSourceSlice(importItem.GetRunId());
 
             tableUpdate.OnVerifyItem.Invoke(workItem);
 
@@ -114,7 +114,7 @@ public static class ImportPlanner
         catch (Exception ex)
         {
             // Errors are logged and never rethrown, and a completed task is always returned.
-            tableUpdate.ErrorLogger.Invoke(importItem?.GetPart(), "Error initiating import", ex);
+            tableUpdate.ErrorLogger.Invoke(importItem?.GetRunId(), "Error initiating import", ex);
         }
 
         return Task.CompletedTask;

@@ -110,7 +110,7 @@ public sealed partial class MetadataLoader
         {
             // A table qualifies only when data copying is set and either the loader is Cold or the
             // table still has remaining progress counters.
-            return table.GetDataCopying() != default && (this.Loader.GetTemperature() == StorageTemperature.Cold || table.GetProgressCounters().HasRemaining());
+            return table.GetDataCopying() != default && (this.Loader.GetTemperature() == StorageTemperature.Cold || table.GetProgressCounters().GetResult().RecordsProcessed < table.GetProgressCounters().GetResult().RecordsTotal);
         }
 
         internal async Task ExportTablesAsync(IEnumerable<ReplicationTable> tables, bool useSingleWorker)
@@ -135,7 +135,7 @@ public sealed partial class MetadataLoader
                     List<Meta.Model.TableColumn> computedColumns = table.GetComputedColumns().ToList();
                     // A computed column with no type or type None makes the whole table be
                     // skipped.
-                    if (computedColumns.Any((Meta.Model.TableColumn a) => a?.DataType?.ColumnType == null || a.DataType.ColumnType.GetValueOrDefault() == ColumnType.Unknown))
+                    if (computedColumns.Any((Meta.Model.TableColumn a) => a?.DataType?.ColumnType == null || a.DataType.ColumnType == ColumnType.Unknown))
                     {
                         this.Loader.LogFailure(table.GetRunId(), $"Table '{table.GetSourceName()}' has unknown column types, skipping table.", null);
                         continue;
@@ -182,7 +182,7 @@ public sealed partial class MetadataLoader
             {
                 return;
             }
-            if (!table.HasSelfReferencingKeys() || table.GetLoadMode() == LoadMode.IGNORE || table.GetKeyColumnNames().Length == 0)
+            if (!table.HasSelfReferencingKeys() || table.GetLoadMode() == LoadMode.IGNORE || table.GetSourceComparisonKey().Length == 0)
             {
                 return;
             }
@@ -191,7 +191,7 @@ public sealed partial class MetadataLoader
             HashSet<string> names = (from fk in array
                                      where fk.IsSelfReferencing
                                      from sc in fk.SourceColumns
-                                     select sc.Name).ToHashSet();
+                                     select sc).ToHashSet();
             if (names.Count > 0)
             {
                 this.Progress += 2;
@@ -215,15 +215,15 @@ public sealed partial class MetadataLoader
                     }
                     // For a NOT NULL column, the first foreign key that lists it is used to pair
                     // source and target columns.
-                    global::ForeignKeyDefinition relation = array.FirstOrDefault((global::ForeignKeyDefinition x) => x.SourceColumns.Any((sc) => sc.Name == column.Name));
+                    global::ForeignKeyDefinition relation = array.FirstOrDefault((global::ForeignKeyDefinition x) => x.SourceColumns.Any((sc) => sc == column.Name));
                     if (relation == null)
                     {
                         continue;
                     }
                     for (int keyIndex = 0; keyIndex < relation.SourceColumns.Length; keyIndex++)
                     {
-                        Meta.Model.TableColumn sourceColumn = nonComputedColumns.FirstOrDefault((Meta.Model.TableColumn tc) => tc.Name == relation.SourceColumns[keyIndex].Name);
-                        Meta.Model.TableColumn foreignColumn = nonComputedColumns.FirstOrDefault((Meta.Model.TableColumn tc) => tc.Name == relation.TargetColumns[keyIndex].Name);
+                        Meta.Model.TableColumn sourceColumn = nonComputedColumns.FirstOrDefault((Meta.Model.TableColumn tc) => tc.Name == relation.SourceColumns[keyIndex]);
+                        Meta.Model.TableColumn foreignColumn = nonComputedColumns.FirstOrDefault((Meta.Model.TableColumn tc) => tc.Name == relation.TargetColumns[keyIndex]);
                         if (sourceColumn != null && foreignColumn != null)
                         {
                             int index1 = nonComputedColumns.IndexOf(sourceColumn);
@@ -248,7 +248,7 @@ public sealed partial class MetadataLoader
                 return;
             }
             ReplicationTable[] tables = this.Tables
-                .Where((ReplicationTable a) => a.HasSelfReferencingKeys() && a.GetLoadMode() != LoadMode.IGNORE && a.GetKeyColumnNames().Length != 0)
+                .Where((ReplicationTable a) => a.HasSelfReferencingKeys() && a.GetLoadMode() != LoadMode.IGNORE && a.GetSourceComparisonKey().Length != 0)
                 .OrderBy((ReplicationTable a) => a.GetSourceName())
                 .ToArray();
             if (tables.Length == 0)
@@ -265,7 +265,7 @@ public sealed partial class MetadataLoader
                     binding.Column = mapping;
                     // A mapping becomes nullable when its source column is a key column or is
                     // referenced by a looping foreign key.
-                    binding.Column.SetIsNullable(table.GetKeyColumnNames().Contains(binding.Column.SourceColumn2.Name) || loopingKeys.Any(binding.ReferencesColumn));
+                    binding.Column.SetIsNullable(table.GetSourceComparisonKey().Contains(binding.Column.SourceColumn2.Name) || loopingKeys.Any(binding.ReferencesColumn));
                 }
             }
             // The comparison, the Copying progress report and the data compare run in this order,
@@ -298,7 +298,7 @@ public sealed partial class MetadataLoader
             // Partitioned means more than one partition. Slices exist only when partitioned
             // loading is enabled and the table's partitioning descriptor has a non-default type.
             wc.IsPartitioned = wc.Table.GetPartitionCount() > 1;
-            if (this.Loader.replicationOptions.UsePartitionedLoading())
+            if (this.Loader.replicationOptions.GetPartitionedIngest())
             {
                 Meta.Partitioning.IPartitioningDescriptor descriptor = wc.TableModel?.Partitioning?.Descriptor;
                 wc.HasSlices = descriptor != null && descriptor.Type != default;

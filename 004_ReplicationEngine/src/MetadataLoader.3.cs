@@ -79,7 +79,7 @@ public sealed partial class MetadataLoader {
 
 		foreach (var (locTab, locInd) in indicesOrdered) {
 			var tableDatabase = GetDatabaseForTable(locTab);
-			var quotedName    = GetDatabase().ApplyCasing(locInd.TargetName, tableDatabase.IsCaseSensitiveIdentifier(locInd.Name), replicationOptions.GetIdentifierCasing());
+			var quotedName    = GetDatabase().ApplyCasing(locInd.TargetName, tableDatabase.IsCaseSensitiveIdentifier(locInd.Name), replicationOptions.GetCasingMode());
 
 			locInd.CustomizedTargetColumns = locInd.CustomizedTargetColumns.Select(spec => ApplyDatabaseCasing(spec, tableDatabase)).ToArray();
 
@@ -193,7 +193,7 @@ public sealed partial class MetadataLoader {
 		// Tables whose database is an export database that should export are left out.
 		tables = tables.Where(t => !(GetDatabaseForTable(t) is IExportDatabase exportDb && exportDb.ShouldExport));
 
-		ReplicationTable[] allTablesExportable = tables.OrderBy(GetQualifiedName).ToArray();
+		ReplicationTable[] allTablesExportable = tables.OrderBy(DelegateCache.Instance.GetTableIdentityName).ToArray();
 
 		if (allTablesExportable.Length == 0) {
 			return ResultTuple.Success;
@@ -222,7 +222,7 @@ public sealed partial class MetadataLoader {
 				if (c.SourceColumn2 != null) {
 					c.SourceColumn2.EventualFinalType = finalType;
 
-					if (t.UsesFileStreaming()) {
+					if (GetDatabase().UsesFileStreaming) {
 						var dataType = c.TargetColumn2?.DataType;
 						if (dataType != null && dataType.ColumnType != ColumnType.Unknown) {
 							c.SourceColumn2.DataTypeEventual = c.SourceColumn2.DataType;
@@ -240,7 +240,7 @@ public sealed partial class MetadataLoader {
 		// keep the real values.
 		foreach (var plan in tablePlans) {
 			plan.Table.SetTableCreation(TableCreation.Recreate);
-			plan.Table.SetNeedsSkipping(false);
+			plan.Table.SetIsSelected(true);
 		}
 
 		foreach (var t in allTablesExportable) {
@@ -251,11 +251,11 @@ public sealed partial class MetadataLoader {
 		// imaging folder for the staging run.
 		TableCreation opt_tc          = replicationOptions.GetTableCreation();
 		DataCopying   opt_icm         = replicationOptions.GetDataCopying();
-		string        opt_Imaging_Dst = replicationOptions.GetImagingFolder();
+		string        opt_Imaging_Dst = replicationOptions.GetTempPath();
 
-		((OptionValue<TableCreation>)replicationOptions.Options.TableCreationOption()).Value = TableCreation.Recreate;
-		((OptionValue<DataCopying>)replicationOptions.Options.DataCopyingOption()).Value     = DataCopying.Everything;
-		((OptionValue<string>)replicationOptions.Options.ImagingFolderOption()).Value        = string.Empty;
+		replicationOptions.SetTableCreation(TableCreation.Recreate);
+		replicationOptions.SetDataCopying(DataCopying.Everything);
+		replicationOptions.SetTempPath(string.Empty);
 
 		// First pass: all tables are created in the temporary database.
 		await ProcessTablesAsync(tempDb, metaContext.GetTables().ToArray(), allTablesExportable, true);
@@ -287,19 +287,19 @@ public sealed partial class MetadataLoader {
 
 		// Restores the name, progress status, skip flag and creation mode captured before staging.
 		foreach (var plan in tablePlans) {
-			plan.Table.SetName(plan.Name);
+			plan.Table.SetTargetName(plan.Name);
 			plan.Table.GetProgressCounters().SetStatus(plan.Status);
-			plan.Table.SetNeedsSkipping(plan.NeedsSkipping);
+			plan.Table.SetIsSelected(!plan.NeedsSkipping);
 			plan.Table.SetTableCreation(plan.Mode);
 		}
 
-		((OptionValue<TableCreation>)replicationOptions.Options.TableCreationOption()).Value = opt_tc;
-		((OptionValue<DataCopying>)replicationOptions.Options.DataCopyingOption()).Value     = opt_icm;
-		((OptionValue<string>)replicationOptions.Options.ImagingFolderOption()).Value        = opt_Imaging_Dst;
+		replicationOptions.SetTableCreation(opt_tc);
+		replicationOptions.SetDataCopying(opt_icm);
+		replicationOptions.SetTempPath(opt_Imaging_Dst);
 
 		// Foreign keys are created once the options are back to the user's values and before the
 		// real tables are built.
-		await CreateForeignKeysAsync2();
+		await SyncForeignKeysAsync();
 
 		// Mappings are rebuilt from the captured columns, so the second pass starts from the
 		// pre-staging definitions.

@@ -102,7 +102,7 @@ public sealed partial class MetadataLoader
             // its schemas are read, because the tables will be created.
             var targetSection = Owner.replicationOptions.GetTableCreation() == TableCreation.ExpectExisting
                 ? MetadataSection.Target
-                : MetadataSection.TargetSchemas;
+                : MetadataSection.TargetBasic;
             EnqueueMetadataWork(TargetRequest, targetSection, null);
             return Owner.FinishPendingWorkAsync();
         }
@@ -218,7 +218,7 @@ public sealed partial class MetadataLoader
 
         internal Task ReadDatabaseMetadataAsync(IDatabase database)
         {
-            return Owner.metaContext.ReadMetadataAsync(database.Name.DatabaseAlias, database, false);
+            return Owner.metaContext.ReplaceDatabaseAsync(database.Name.DatabaseAlias, database, false);
         }
 
         /// <summary>
@@ -728,7 +728,7 @@ public sealed partial class MetadataLoader
 
         internal bool IsTableFlaggedItem(ReplicationTable table)
         {
-            return table.GetIsFlagged();
+            return table.IsManuallyMapped();
         }
 
         internal bool HasCopyMode(ReplicationTable table)
@@ -764,12 +764,12 @@ public sealed partial class MetadataLoader
 
         internal bool IsDirtyTable(ReplicationTable table)
         {
-            return table.GetIsDirty();
+            return table.GetTableCreation() != TableCreation.ExpectExisting;
         }
 
         internal bool IsTrackedTable(ReplicationTable table)
         {
-            return table.GetIsTracked();
+            return table.IsSelected();
         }
 
         /// <summary>
@@ -793,13 +793,13 @@ public sealed partial class MetadataLoader
         internal bool IsTrackedLoadedTable(ReplicationTable table)
         {
             // A table with no progress counters counts as not loaded rather than throwing.
-            return table.GetIsTracked() && (table.GetProgressCounters()?.GetIsLoaded() ?? false);
+            return table.IsSelected() && (table.GetProgressCounters()?.IsSuccessful() ?? false);
         }
 
         internal bool IsCreatedLoadedTable(ReplicationTable table)
         {
             // Requires the table to be dirty and its progress counters to report loaded.
-            return table.GetIsDirty() && table.GetProgressCounters().GetIsLoaded();
+            return table.GetTableCreation() != TableCreation.ExpectExisting && table.GetProgressCounters().IsSuccessful();
         }
 
         internal bool IsNotPrimaryUniqueIndex(IndexDefinition index)
@@ -911,7 +911,7 @@ public sealed partial class MetadataLoader
         /// </summary>
         internal bool HasLoadedFlagColumnsItem(ReplicationTable table)
         {
-            if (table.GetProgressCounters().GetIsLoaded())
+            if (table.GetProgressCounters().IsSuccessful())
                 return table.GetSelectedColumns().Any(HasFlagColumn ??= new Func<ColumnDefinition, bool>(Instance.HasFlagColumnItem));
             return false;
         }
@@ -939,14 +939,14 @@ public sealed partial class MetadataLoader
 
         internal bool IsMultiRowTableItem(ReplicationTable table)
         {
-            // Null and excluded tables are rejected, and so are tables with 0 or 1 rows, because
-            // the count must exceed 1.
-            return table != null && !table.GetIsExcluded() && table.GetRowCount() > 1;
+            // Null and excluded tables are rejected, and so are tables with 0 or 1 partitions,
+            // because the count must exceed 1.
+            return table != null && table.IsSelected() && table.GetPartitionCount() > 1;
         }
 
         internal int GetRowCountItem(ReplicationTable table)
         {
-            return table.GetRowCount();
+            return (int)table.GetTableSettings().Records.GetValueOrDefault();
         }
 
         internal string GetColumnNameText(ColumnDefinition column)

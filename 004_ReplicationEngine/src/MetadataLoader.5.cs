@@ -35,7 +35,7 @@ public sealed partial class MetadataLoader {
                 var database = GetDatabaseForTable(table);
                 var sourceAlias = table.GetSourceName().DatabaseAlias;
                 switch (database.ApproximateTableSizesCapability) {
-                    case ApproximateTableSizesMode.FetchSingle: {
+                    case ApproximateTableSizesMode.SingleTable: {
                             // The check is short-circuited, so a non-Access table is never added
                             // to the set and is never skipped here.
                             if (database.Engine.Type == EngineType.Access && !tables.Add(table.GetSourceName().FilePath)) {
@@ -44,7 +44,7 @@ public sealed partial class MetadataLoader {
                             EnqueueSourceAndTargetWork(CreateApproximateSizesItem(sourceAlias, new[] { table.GetSourceName() }));
                             break;
                         }
-                    case ApproximateTableSizesMode.IndividualBatches:
+                    case ApproximateTableSizesMode.AllTables:
                         if (aliases.Add(sourceAlias)) {
                             // Gathers every mapped table on the same alias. For example, tables
                             // A.x, A.y and B.z produce two requests: [A.x, A.y] when A.x is
@@ -62,13 +62,13 @@ public sealed partial class MetadataLoader {
             foreach (var database in databases) {
                 var limits = database.ApproximateTableSizesCapability;
                 switch (limits) {
-                    case ApproximateTableSizesMode.FetchSingle: {
+                    case ApproximateTableSizesMode.SingleTable: {
                             QualifiedName[] tableNames;
                             // With GetProceduresEnabled, only tables mapped to this database are
                             // sized. Without it, every table name the database reports is sized.
                             if (replicationOptions.GetProceduresEnabled()) {
-                                tableNames = GetTables().Where(alias => alias.MappedDatabase == database)
-                                    .Select(t => t.GetName()).ToArray();
+                                tableNames = GetTables().Where(alias => alias.GetSourceName().DatabaseAlias == database.Name.DatabaseAlias)
+                                    .Select(t => t.GetSourceName()).ToArray();
                             }
                             else {
                                 tableNames = database.TableNames.ToArray();
@@ -89,11 +89,11 @@ public sealed partial class MetadataLoader {
                             }
                             break;
                         }
-                    case ApproximateTableSizesMode.IndividualBatches: {
+                    case ApproximateTableSizesMode.AllTables: {
                             QualifiedName[] tableNames;
                             if (replicationOptions.GetProceduresEnabled()) {
-                                tableNames = GetTables().Where(alias => alias.MappedDatabase == database)
-                                    .Select(t => t.GetName()).ToArray();
+                                tableNames = GetTables().Where(alias => alias.GetSourceName().DatabaseAlias == database.Name.DatabaseAlias)
+                                    .Select(t => t.GetSourceName()).ToArray();
                             }
                             else {
                                 // With GetProceduresEnabled off, an empty name array is sent for
@@ -148,7 +148,7 @@ public sealed partial class MetadataLoader {
             Stages.Add(ProgressStage.Mapping);
             Stages.Add(ProgressStage.Deduplicating);
             Stages.Add(ProgressStage.ConversionPrepare);
-            if (Owner.GetTables().Any(table => table.RecordLimit != null) || providersOnly) {
+            if (Owner.GetTables().Any(table => table.IsSelected()) || providersOnly) {
                 // Archival engines never get the schema-creation or table-dropping stages.
                 if (!EngineTypeExtensions.IsArchival(Owner.GetEngine())) {
                     if (Owner.GetEngine().SupportsSchemas) {
@@ -163,7 +163,7 @@ public sealed partial class MetadataLoader {
             Stages.Add(ProgressStage.CreatingTables);
             var destination = Owner.GetDatabase();
             if (destination is { SupportsTableCreation: true, IsRelational: true }) {
-                if (Owner.GetTables().Any(table => table.RecordLimit != null) || providersOnly) {
+                if (Owner.GetTables().Any(table => table.IsSelected()) || providersOnly) {
                     Stages.Add(ProgressStage.TruncatingTables);
                 }
             }
@@ -175,7 +175,7 @@ public sealed partial class MetadataLoader {
             if (doStorageCleanup) {
                 Stages.Add(ProgressStage.StorageCleanupBeforeLoad);
             }
-            if (Owner.GetTables().Any(table => table.RecordLimit != null) || providersOnly) {
+            if (Owner.GetTables().Any(table => table.IsSelected()) || providersOnly) {
                 if (Owner.GetTables().Any(table => table.GetDataCopying() == DataCopying.Delta)) {
                     Stages.Add(ProgressStage.DeltaCopyPreparation);
                 }
@@ -223,7 +223,7 @@ public sealed partial class MetadataLoader {
                 Stages.Add(ProgressStage.CreatingSequences);
             }
             if (Owner.GetDatabase().SupportsForeignKeys) {
-                if (Owner.GetTables().Any(table => table.CreateForeignKeys) || providersOnly) {
+                if (Owner.GetTables().Any(table => table.GetCreateForeignKeys()) || providersOnly) {
                     Stages.Add(ProgressStage.CreatingForeignKeys);
                 }
             }
@@ -240,7 +240,7 @@ public sealed partial class MetadataLoader {
             }
             if (!Owner.replicationOptions.GetMailerCertCheck()) {
                 // The export stage precedes loading only if some source database has a LocalFile.
-                if (Owner.GetSourceDatabases().Any(db => db.LocalFile != null)) {
+                if (Owner.GetSourceDatabases().Any(db => db.Engine.Type.ToEngineKind() == EngineKind.FileBased)) {
                     Stages.Add(ProgressStage.ExportData);
                 }
                 // A data-warehouse target that cannot use single inserts gets TransferData. Every

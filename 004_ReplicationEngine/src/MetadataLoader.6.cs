@@ -78,7 +78,7 @@ public sealed partial class MetadataLoader {
         foreach (ReplicationTable table in array) {
             List<string> list2 = new List<string>();
             List<string> list3 = new List<string>();
-            foreach (string text in table.GetKeyColumnNames()) {
+            foreach (string text in table.GetSourceComparisonKey()) {
                 ColumnDefinition column = table.FindColumnByName(text);
                 // If any key column is not numeric, both lists are cleared, so the table gets no
                 // preparation. A table with no key columns also ends with empty lists.
@@ -210,15 +210,15 @@ public sealed partial class MetadataLoader {
             await batch.PrepareTablesAsync();
         }
         // After the copy, each table's load position is recorded and the temperature is reset to
-        // 0.
+        // Cold, the plain load.
         ReadOnlySpanExtensions.ForEach<ReplicationTable>(batch.Tables, CopyLoadPosition);
-        SetTemperature((StorageTemperature)0);
+        SetTemperature(StorageTemperature.Cold);
         return ResultTuple.Success;
     }
 
     private async Task<ResultTuple> ApplyCutOffFiltersAsync()
     {
-        SetTemperature((StorageTemperature)2);
+        SetTemperature(StorageTemperature.Hot);
         foreach (ReplicationTable table in GetTables())
         {
             // Every table first gets its effective filter reset to the current resolved filter and
@@ -230,7 +230,7 @@ public sealed partial class MetadataLoader {
         foreach (ReplicationTable table in GetTables().Where(HasSourceAndTarget))
         {
             IDatabase database = GetDatabaseForTable(table);
-            table.SetStorageTemperature((StorageTemperature)2);
+            table.SetStorageTemperature(StorageTemperature.Hot);
             string column = database.Expanded(table.CutOffColumnName);
             // Quotes are stripped. A parsable date becomes an engine-aware date literal; any other
             // value is wrapped on both sides in the same resource string.

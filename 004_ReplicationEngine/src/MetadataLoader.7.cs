@@ -123,7 +123,7 @@ public sealed partial class MetadataLoader
     {
         var context = new FkContext();
         context.Planner = this;
-        var tables = GetTables().Where(DelegateCache.Instance.IsRecreateTable2).ToArray();
+        var tables = GetTables().Where(DelegateCache.Instance.IsRecreateMode).ToArray();
         // With no recreate tables, the method returns before the dispatcher maximum is touched.
         if (tables.IsEmpty())
             return ResultTuple.Success;
@@ -197,8 +197,8 @@ public sealed partial class MetadataLoader
         // Only non-null, included tables whose progress counters report ready are kept, and only
         // their source names are used from here on.
         var tables = GetTables()
-            .Where(a => a != null && a.IsIncluded() && a.GetProgressCounters()?.IsTableReady() == true)
-            .Select(DelegateCache.Instance.GetSourceName)
+            .Where(a => a != null && a.IsSelected() && a.GetProgressCounters()?.IsTableReady() == true)
+            .Select(DelegateCache.Instance.GetTableIdentityName)
             .ToArray();
         messageDispatcher.IncreaseMaximum(tables.Length);
 
@@ -250,7 +250,7 @@ public sealed partial class MetadataLoader
         /// </summary>
         internal IndexDefinition.IndexColumnSpec ApplyDatabaseCasing(IndexDefinition.IndexColumnSpec column) =>
             new IndexDefinition.IndexColumnSpec(
-                Context.Owner.GetDatabase().ApplyCasing(column.Name, Database.IsCaseSensitiveIdentifier(column.Name), Context.Owner.replicationOptions.GetIdentifierCasing()),
+                Context.Owner.GetDatabase().ApplyCasing(column.Name, Database.IsCaseSensitiveIdentifier(column.Name), Context.Owner.replicationOptions.GetCasingMode()),
                 column.SortDirection
             );
     }
@@ -366,7 +366,7 @@ public sealed partial class MetadataLoader
         internal string[] ReadSliceKeys(int slice, TransferStatistics statistics, string where)
         {
             var combinedWhere = IsPartitioned
-                ? Meta.Database.CombineWhere(Table.SourceWhereResolved, Table.GetPartitionWheres()[slice - 1])
+                ? Meta.Database.CombineWhere(Table.SourceWhereResolved, Table.GetPartitionWhereExpressions()[slice - 1])
                 : Table.SourceWhereResolved;
             combinedWhere = Meta.Database.CombineWhere(where, combinedWhere);
             var builder = new PartitionedWhereBuilder(
@@ -374,8 +374,8 @@ public sealed partial class MetadataLoader
                 Table,
                 combinedWhere,
                 statistics.BytesTotal,
-                Context.Loader.replicationOptions.GetRemoteStorageAvailable(),
-                Context.Loader.replicationOptions.GetLowerCaseTableNames(),
+                Context.Loader.replicationOptions.GetSlicePartitionMegabytes(),
+                Context.Loader.replicationOptions.GetTimeoutSeconds(),
                 Context.Loader.LogInfo
             );
             return builder.GetPartitionFilters(true, null);
@@ -399,7 +399,7 @@ public sealed partial class MetadataLoader
             {
                 var targetNames = Context.Tables
                     .Where(a => a.GetTargetName() == Table.GetTargetName())
-                    .Select(DelegateCache.Instance.GetQualifiedTableName)
+                    .Select(DelegateCache.Instance.GetTableIdentityName)
                     .OrderBy(DelegateCache.Instance.GetShortName)
                     .ToArray();
                 // When fewer than two batch tables share this target, the index is 0. Otherwise it
@@ -418,7 +418,7 @@ public sealed partial class MetadataLoader
                     connection = importer.GetIntermediateConnInfo(Context.Loader.GetDatabase().Info, pathInfix);
                     // Verified is true only when the importer can ingest per slice and the table
                     // is external.
-                    verified = importer.CanIngestPerSlice(Context.Loader.GetDatabase()) && Table.IsExternal();
+                    verified = importer.CanIngestPerSlice(Context.Loader.GetDatabase()) && Table.IsSlicedIngest();
                 }
 
                 var request = new LoadRequest2

@@ -39,15 +39,15 @@ public sealed partial class MetadataLoader
 
 				try
 				{
-					var sourceDatabase = Owner.metaContext.GetDatabaseByAlias(group.Table.GetSourceName().DatabaseAlias);
+					var sourceDatabase = Owner.GetDatabaseByAlias(group.Table.GetSourceName().DatabaseAlias);
 					var columnMapping = new LoaderColumnMappingSet(group.Table.GetNonComputedColumns(), group.Table.GetComputedColumns());
-					var columnNames = group.Table.GetRequestedColumnNames().Where(columnMapping.ContainsSource).ToArray();
+					var columnNames = group.Table.GetSelectedColumnNames().ToArray().Where(columnMapping.ContainsSource).ToArray();
 
 					// Requested columns with no source mapping are dropped and named in an info
 					// log; the table is still processed.
-					if (columnNames.Length < group.Table.GetRequestedColumnNames().Length)
+					if (columnNames.Length < group.Table.GetSelectedColumnNames().ToArray().Length)
 					{
-						Owner.LogInfo(group.Table.GetId(), ResourceStrings.GetString(-1948794917) + string.Join(ResourceStrings.GetString(-1948796590), group.Table.GetRequestedColumnNames().Except(columnNames)) + ResourceStrings.GetString(-1948794892));
+						Owner.LogInfo(group.Table.GetRunId(), ResourceStrings.GetString(-1948794917) + string.Join(ResourceStrings.GetString(-1948796590), group.Table.GetSelectedColumnNames().ToArray().Except(columnNames)) + ResourceStrings.GetString(-1948794892));
 					}
 
 					// An empty selection falls back to every mapped source column rather than
@@ -90,7 +90,7 @@ public sealed partial class MetadataLoader
 						{
 							SourceName = group.Table.GetSourceName(),
 							TargetName = group.Table.GetTargetName(),
-							CustomComparisonKey = Owner.metaContext.GetComparisonKey(),
+							CustomComparisonKey = group.Table.IsUsingCustomComparisonKey() ? string.Join(",", group.Table.GetSourceComparisonKey()) : null,
 							FilterType = ReplicationRunner.CommandFilterType.All,
 							ColumnMappings = columnMapping,
 							ComparisonOptions = Options,
@@ -126,7 +126,7 @@ public sealed partial class MetadataLoader
 					// A failure anywhere in a table's setup is logged against that table, and the
 					// loop continues with the next table. Slices already queued for that table
 					// stay queued.
-					Owner.LogFailure(group.Table.GetId(), e.Message + ResourceStrings.GetString(-1948795007), null);
+					Owner.LogFailure(group.Table.GetRunId(), e.Message + ResourceStrings.GetString(-1948795007), null);
 				}
 			}
 		}
@@ -201,8 +201,8 @@ public sealed partial class MetadataLoader
 				Columns = columns,
 				FkTableName = (QualifiedNameModel)factory.ForeignKey.GetParentSchema(),
 				PkTableName = (QualifiedNameModel)factory.ForeignKey.GetChildTable(),
-				UpdateAction = factory.ForeignKey.GetOnDeleteAction(),
-				DeleteAction = factory.ForeignKey.GetOnUpdateAction()
+				UpdateAction = factory.ForeignKey.GetOnUpdateAction(),
+				DeleteAction = factory.ForeignKey.GetOnDeleteAction()
 			};
 
 			await GetDatabase().ConstraintCreate(model);
@@ -349,7 +349,7 @@ public sealed partial class MetadataLoader
 		{
 			if (column.TargetColumn2?.DataType?.IsUnknown ?? true)
 			{
-				if (Owner.replicationOptions.SkipComputedColumns())
+				if (!Owner.replicationOptions.GetComputedColumnsEnabled())
 				{
 					return !(column.TargetColumn2?.IsComputed ?? false);
 				}
@@ -536,7 +536,7 @@ public sealed partial class MetadataLoader
 						message = $"{ResourceStrings.GetString(-1948795316)}{table.GetTargetName()}{ResourceStrings.GetString(-1948805368)}";
 					}
 
-					Owner.LogFailure(table.GetId(), message, null);
+					Owner.LogFailure(table.GetRunId(), message, null);
 				}
 			}
 		}

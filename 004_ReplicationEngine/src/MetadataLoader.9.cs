@@ -231,8 +231,8 @@ public sealed partial class MetadataLoader
                             // subtype Unique, logged once for each nullable column.
                             if (!database.SupportsNullablePrimaryKey && !target.GetNotNull())
                             {
-                                item.Type = Meta.Model.IndexType.NonClusteredOrConstraint;
-                                item.SubType = Meta.Model.IndexSubType.Unique;
+                                item.Type = Meta.Model.IndexType.Unique;
+                                item.SubType = Meta.Model.IndexSubType.NonClustered;
                                 parent.LogInfo(q.GetRunId(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795120)}{item.Name}{ResourceStrings.GetString(-1948795075)}{q.GetSourceName()}{ResourceStrings.GetString(-1948795096)}");
 
                             }
@@ -266,7 +266,7 @@ public sealed partial class MetadataLoader
         {
             // The index is given no column names, so BuildIndex sees zero columns; its
             // ClusteredColumnStore subtype is what lets it pass the empty-column check.
-            var ccsindex = new Meta.Model.Index(ResourceStrings.GetString(-1948795727) + q.GetSourceName().ToIdentifierString(), q.GetSourceName(), Meta.Model.IndexType.Clustered) { SubType = Meta.Model.IndexSubType.ClusteredColumnStore };
+            var ccsindex = new Meta.Model.Index(ResourceStrings.GetString(-1948795727) + q.GetSourceName().ToIdentifierString(), q.GetSourceName(), Meta.Model.IndexType.Index) { SubType = Meta.Model.IndexSubType.ClusteredColumnStore };
             var result = BuildIndex(q, ccsindex);
             if (result is not null)
                 q.AddIndex(result);
@@ -287,7 +287,7 @@ public sealed partial class MetadataLoader
 
             // If any source column has no target column, the whole index is dropped; an empty
             // column list passes this check, because Any on an empty array is false.
-            if (targetColumns.Any(DelegateCache.Instance.IsNullColumn2))
+            if (targetColumns.Any(DelegateCache.Instance.IsNullColumnItem))
             {
                 parent.LogInfo(q.GetRunId(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795740)}{sourceIndex.Name}{ResourceStrings.GetString(-1948795075)}{q.GetSourceName()}{ResourceStrings.GetString(-1948795828)}{Util.Helper.CommaSeparatedArray(sourceIndex.ColumnNames)}{ResourceStrings.GetString(-1948805368)}");
                 return null;
@@ -313,7 +313,7 @@ public sealed partial class MetadataLoader
                 string indexType = sourceIndex.Type.IsPrimary() ? ResourceStrings.GetString(-1948795879) : ResourceStrings.GetString(-1948795804);
                 // Each non-indexable column is named once in the message, even if it appears more
                 // than once.
-                var convertedList = string.Join(ResourceStrings.GetString(-1948807396), targetColumns.Where(context.IsNotIndexable).Select(DelegateCache.Instance.GetColumnAlias2).Distinct());
+                var convertedList = string.Join(ResourceStrings.GetString(-1948807396), targetColumns.Where(context.IsNotIndexable).Select(DelegateCache.Instance.GetColumnInfoText).Distinct());
                 if (parent.metaContext.GetOptions().GetIndexesEnabled())
                     parent.LogInfo(q.GetRunId(), $"{ResourceStrings.GetString(-1948795045)}{ResourceStrings.GetString(-1948795889)}{indexType}{ResourceStrings.GetString(-1948795847)}{sourceIndex.Name}{ResourceStrings.GetString(-1948795075)}{q.GetSourceName()}{ResourceStrings.GetString(-1948796590)}{convertedList.Capitalize()}{ResourceStrings.GetString(-1948795863)}");
                 return null;
@@ -331,7 +331,7 @@ public sealed partial class MetadataLoader
             bool noColumnsConverted = targetIncludeColumnsToConvert.Length == 0;
             // With no usable columns the index is dropped, unless it is a ClusteredColumnStore or
             // PrimaryXml index, which are built with empty column lists.
-            if (noColumnsConverted && sourceIndex.SubType != Meta.Model.IndexSubType.ClusteredColumnStore && sourceIndex.SubType != Meta.Model.IndexSubType.PrimaryXml)
+            if (noColumnsConverted && sourceIndex.SubType != Meta.Model.IndexSubType.ClusteredColumnStore && sourceIndex.SubType != Meta.Model.IndexSubType.Xml)
             {
                 return null;
             }
@@ -408,17 +408,17 @@ public sealed partial class MetadataLoader
             // in that order.
             var targetName = fkConstraint.Name.WithParent(sourceTable.GetTargetName()?.Parent);
             targetName = parent.GetDatabase().Sanitized(targetName);
-            targetName = parent.GetDatabase().ApplyCasing(targetName, parent.replicationOptions.GetIdentifierCasing());
+            targetName = parent.GetDatabase().ApplyCasing(targetName, parent.replicationOptions.GetCasingMode());
             targetName = Meta.QualifiedName.ParsedCaseSensitivity(targetName, parent.GetDatabase().NameComparisonMode);
             var sourceColumns = fkConstraint.Columns.Select(context.FindColumn).ToArray();
             var sourceForeignColumns = fkConstraint.ForeignColumns.Select(context.FindOtherColumn).ToArray();
 
             // Any unmapped column on either side drops the whole key, so no key is ever built with
             // fewer columns than the constraint has.
-            if (sourceColumns.Any(DelegateCache.Instance.IsNullEntry))
+            if (sourceColumns.Any(DelegateCache.Instance.IsNullColumnItem))
                 return null;
 
-            if (sourceForeignColumns.Any(DelegateCache.Instance.IsNullItem))
+            if (sourceForeignColumns.Any(DelegateCache.Instance.IsNullColumnItem))
                 return null;
 
             // The foreign table name is given the source table's database alias so it matches the
@@ -429,10 +429,10 @@ public sealed partial class MetadataLoader
                 TargetName = targetName,
                 ForeignTableName = sourceForeignTableName,
                 TargetForeignTableName = targetForeignTable.GetTargetName(),
-                SourceColumns = sourceColumns.Select(DelegateCache.Instance.GetColumnNameText2).ToArray(),
-                SourceForeignColumns = sourceForeignColumns.Select(DelegateCache.Instance.GetOriginalName).ToArray(),
+                SourceColumns = sourceColumns.Select(DelegateCache.Instance.GetColumnNameText).ToArray(),
+                SourceForeignColumns = sourceForeignColumns.Select(DelegateCache.Instance.GetColumnNameText).ToArray(),
                 TargetColumns = sourceColumns.Select(e => e.GetDataType()).ToArray(),
-                TargetForeignColumns = sourceForeignColumns.Select(DelegateCache.Instance.GetLobKey).ToArray(),
+                TargetForeignColumns = sourceForeignColumns.Select(DelegateCache.Instance.GetColumnInfoText).ToArray(),
                 TargetForeignKeyUpdateAction = fkConstraint.UpdateAction,
                 TargetForeignKeyDeleteAction = fkConstraint.DeleteAction,
                 IsSelfReferencing = fkConstraint.IsSelfReferencing()

@@ -58,7 +58,10 @@ public sealed partial class MetadataLoader
     private string currentLabel;
     private ProgressStage currentStage;
     private ProgressStage previousStage;
-    private StorageTemperature temperature;
+    /// <summary>
+    /// Cold is the plain load of whole tables; the cut-off stages move it for their part.
+    /// </summary>
+    private StorageTemperature temperature = StorageTemperature.Cold;
     private ulong transferredBytes;
 
     public MetadataLoader(int workerId, ReplicationOptions2 options, ReplicationProject project, ReplicationOperation operation,
@@ -281,7 +284,7 @@ public sealed partial class MetadataLoader
         ProgressStage.ReadingMetadata => LoadMetadataAsync(),
         ProgressStage.ReadingTargetMetadata => ReadTargetMetadataAsync(),
         ProgressStage.TableRecordCount => InitializeTableCountsAsync(),
-        ProgressStage.Mapping => CreateTables(),
+        ProgressStage.Mapping => ProcessTablesAsync(GetDatabase(), GetTables(), null, false),
         ProgressStage.Deduplicating => RunDeduplicatedPlanAsync(),
         ProgressStage.ConversionPrepare => ExecuteEngineSpecificWork(),
         ProgressStage.CreatingSchemas => CreateSchemasForWorkItemsAsync(),
@@ -327,6 +330,7 @@ public sealed partial class MetadataLoader
         };
         var workItem = new WorkItemState();
         workItem.SetWorkItemType(WorkItemType.Connect);
+        workItem.Connection = GetPendingBatch();
         workItem.SetTableMap(tableMap);
         DispatchWork(workItem);
         await FinishPendingWorkAsync();
@@ -337,6 +341,7 @@ public sealed partial class MetadataLoader
     {
         var workItem = new WorkItemState();
         workItem.SetWorkItemType(WorkItemType.Disconnect);
+        workItem.Connection = GetPendingBatch();
         DispatchWork(workItem);
         await FinishPendingWorkAsync();
         return ResultTuple.Success;

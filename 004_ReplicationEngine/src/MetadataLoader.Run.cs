@@ -180,7 +180,7 @@ public sealed partial class MetadataLoader
                 // than two slices and a positive maximum is set; otherwise FileRowLimit keeps its
                 // default.
                 if (databaseOptions.IsCompressed
-                    && table.GetProgressCounters().GetSliceInfo().Slices < 2
+                    && table.GetProgressCounters().GetResult().Slices < 2
                     && replicationOptions.GetMaxRows() > 0)
                 {
                     writerInfo.FileRowLimit = replicationOptions.GetMaxRows();
@@ -346,7 +346,7 @@ public sealed partial class MetadataLoader
         var deduplicator = new Meta.Deduplicator.QualifiedNameDeduplicator(
             GetEngine().MaxTableNameLength, GetDatabase().NameComparisonMode, replicationOptions.GetCasingMode());
         ReplicationTable[] allTables = metaContext.GetSelectedTables().ToArray();
-        ReplicationTable[] tablesToRename = allTables.Where(DelegateCache.Instance.ShouldRecreate).ToArray();
+        ReplicationTable[] tablesToRename = allTables.Where(DelegateCache.Instance.IsRecreateMode).ToArray();
 
         // Existing names are collected before any renaming, so new names are checked against
         // everything already in the target.

@@ -122,7 +122,7 @@ public sealed partial class MetadataLoader
         {
             // Partitions are dropped only when the database supports them, the table is not null
             // and not excluded, and it has more than one partition.
-            if (Planner.GetDatabase().SupportsPartitions && table != null && !table.IsPartitionExcluded() && table.GetPartitionCount() > 1)
+            if (Planner.GetDatabase().SupportsPartitions && table != null && !table.IsPartitioningSourceOnly() && table.GetPartitionCount() > 1)
             {
                 for (int partition = 1; partition <= table.GetPartitionCount(); partition++)
                 {
@@ -155,20 +155,20 @@ public sealed partial class MetadataLoader
         // This takes the schemas of tables whose TempTable is null. A null schema is kept here and
         // replaced by the target default below.
         IEnumerable<string> createSchemasTask = GetTables()
-            .Where(r => r.TempTable.IsNull())
-            .Select(b => b.Name.Schema)
+            .Where(r => r.GetTableCreation() != ReplicationEngine.Options.TableCreation.ExpectExisting)
+            .Select(b => b.GetTargetName().Parent)
             .Distinct();
 
         IEnumerable<string> schemaNames;
         // When user data types migrate, their schemas are added as well. The source default schema
         // is left out, and the rest are cased with the target's naming rules.
-        if (replicationOptions.MigratesUserDataTypes())
+        if (replicationOptions.GetUserDataTypesEnabled())
         {
             schemaNames = GetSourceDatabases()
-                .SelectMany(a => a.GetUserDataTypes())
-                .Select(c => c.SchemaName)
+                .SelectMany(a => a.UserDataTypes)
+                .Select(c => c.Name.Parent)
                 .Where(s => !s.EqualsSimple(defaultSchema))
-                .Select(s => database.ApplyCasing(s, false, replicationOptions.GetNameCasing()))
+                .Select(s => database.ApplyCasing(s, false, replicationOptions.GetCasingMode()))
                 .Distinct();
         }
         else
@@ -305,7 +305,7 @@ public sealed partial class MetadataLoader
         runContext.Databases = metaContext.GetDatabases();
 
         // Parsed state is cleared on every database before any metadata is queued.
-        ReadOnlySpanExtensions.ForEach<IDatabase>(runContext.Databases, db => db.ClearParsing());
+        ReadOnlySpanExtensions.ForEach<IDatabase>(runContext.Databases, db => (db as IParsingDatabase)?.ClearAll());
 
         // If table loading is skipped, all metadata and tables are read only when not preloaded,
         // and table metadata is queued with true either way. Otherwise source metadata, tables,
@@ -399,7 +399,7 @@ public sealed partial class MetadataLoader
             // statistics and to both comparison stat objects, so all of them carry the same id.
             table.ConfigureForOperation(Planner.metaContext.GetProjectType(), Planner.GetOperation(), Planner.replicationOptions);
             table.SetRunId(runId);
-            table.GetProgressCounters().GetStatistics().IdRunTable = runId;
+            table.GetProgressCounters().GetResult().IdRunTable = runId;
             table.GetComparisonStats().IdRunTable = runId;
             table.GetComparisonStatsBackup().IdRunTable = runId;
             runId++;
@@ -483,6 +483,11 @@ public sealed partial class MetadataLoader
     private sealed class StringHolder
     {
         public string Value;
+
+        /// <summary>
+        /// An index that starts with the held column.
+        /// </summary>
+        internal bool MatchesIndex(IndexDefinition index) => index.CustomizedColumns.FirstOrDefault()?.Name == Value;
     }
 
     private sealed class ExternalProcessRunner

@@ -248,11 +248,11 @@ public sealed class MetadataSource
         LogInitialize(Project().GetOptions());
         // Sorted by GetIndex. TableAt, progress_stage and import_job index this array by position,
         // so they rely on a table's position matching the index that its jobs and records carry.
-        tables = loader.GetTables().OrderBy(a => a.GetIndex()).ToArray();
+        tables = loader.GetTables().OrderBy(a => a.GetRunId()).ToArray();
         tableNames = Tables().Select(a => a.GetSourceName()).ToArray();
         // Dictionary.Add throws on a repeated key, so two project tables with the same qualified
         // name stop construction.
-        foreach (var table in Tables()) TableIndexes().Add(table.GetSourceName(), table.GetIndex());
+        foreach (var table in Tables()) TableIndexes().Add(table.GetSourceName(), table.GetRunId());
     }
 
     /// <summary>
@@ -608,9 +608,9 @@ public sealed class MetadataSource
         // A complete snapshot goes to the target database, and any other is looked up by the
         // database name it carries. Each section replaces its part of the model rather than
         // merging into it.
-        Database database = snapshot.GetIsComplete()
+        Database database = (Database)(snapshot.GetIsComplete()
             ? Project().GetTargetDatabase()
-            : Project().GetDatabase(snapshot.GetDatabaseName());
+            : Project().GetDatabase(snapshot.GetDatabaseName()));
         switch (snapshot.GetSection())
         {
             case MetadataSection.Schemas:
@@ -1468,7 +1468,7 @@ public sealed class MetadataSource
                     break;
                 case ReplicationProjectType.Replication:
                 {
-                    detail.Add(ResourceStrings.GetString(-1948796734), table.GetRunTime());
+                    detail.Add(ResourceStrings.GetString(-1948796734), table.GetComparisonStats().TimeTotalSec);
 
                     var import_statistics = table.GetComparisonStats();
                     detail.Add(ResourceStrings.GetString(-1948796162), import_statistics.TimeTotalSec);

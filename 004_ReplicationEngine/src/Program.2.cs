@@ -40,11 +40,11 @@ using Helper = Util.Helper;
 public sealed class Program
 {
     /// <summary>
-    /// Parsed command-line overrides, filled by IsValidArguments in PrepareArguments and read by
+    /// Parsed command-line overrides, filled by ParseCommandLine in PrepareArguments and read by
     /// every later step, including CreateConnInfo and the project loader.
     /// </summary>
-    private static readonly ProjectOverrideSettings _arguments = new();
-    private static ReplicationProject3 _project;
+    internal static ProjectOverrideSettings _arguments = new();
+    internal static ReplicationProject3 _project;
     /// <summary>
     /// Set only when the coordinator reports failure; it decides both the exit code and whether an
     /// OnlyIfError mailer sends.
@@ -205,7 +205,7 @@ public sealed class Program
     }
 
     // Loads the project, or creates it from the overrides. Returns true if load succeeded.
-    private static bool LoadProject()
+    internal static bool LoadProject()
     {
         // Whether this path exists selects a cold start (build the project from overrides) or a
         // warm start (open the file).
@@ -290,7 +290,7 @@ public sealed class Program
         _arguments.Apply(_project);
     }
 
-    private static void OverrideTablesCallback()
+    internal static void OverrideTablesCallback()
     {
         // Tables are always resolved against the first database of the project.
         IDatabase source = _project.GetFirstDatabase();
@@ -427,7 +427,7 @@ public sealed class Program
         }
     }
 
-    private static void SendEmail(string status)
+    internal static void SendEmail(string status)
     {
         ReplicationSettings settings = _project.GetOptions();
 
@@ -474,7 +474,7 @@ public sealed class Program
     }
 
     // Sets logging paths for the project based on command‑line overrides.
-    private static void OverrideProject(ReplicationProject p)
+    internal static void OverrideProject(ReplicationProject p)
     {
         // Captured once, so every overridden log path is resolved with the same timestamp and
         // saving strategy.

@@ -185,7 +185,7 @@ public sealed class ProjectRunReport : IToReport, IEquatable<ProjectRunReport>
         SetTotalTableCount(tables.Length);
         // Counts tables for which IsCreatable holds, which is not the same filter as the two
         // TableCreation counts that follow.
-        SetDataTableCount(tables.Count(t => t.IsCreatable()));
+        SetDataTableCount(tables.Count(t => t.GetTableCreation() != ReplicationEngine.Options.TableCreation.ExpectExisting));
         SetCreateTableCount(tables.Count(t => t.GetTableCreation() == TableCreation.Recreate));
         SetExpectExistingCount(tables.Count(t => t.GetTableCreation() == TableCreation.ExpectExisting));
 
@@ -620,7 +620,7 @@ public sealed class ProjectRunReport : IToReport, IEquatable<ProjectRunReport>
 
         // Operation, label, outcome, error count and start time are always present, even when the
         // count is zero.
-        rv.AddRange([
+        rv.AddRange<string, string>([
             new(ResourceStrings.GetString(-1948782714), GetOperation().ToEnumMember()),
             new(ResourceStrings.GetString(-1948782666), ProjectLabel),
             new(ResourceStrings.GetString(-1948782687), GetRunOutcome().ToEnumMember()),
@@ -789,7 +789,7 @@ public sealed class ProjectRunReport : IToReport, IEquatable<ProjectRunReport>
         GetRecordsByTable().AddRange(records.OrderBy(r => r.Key));
         // Only tables for which HasCounts holds are named, so the list can be shorter than the
         // selected tables.
-        SetTableNames(tables.Where(t => t.HasCounts()).Select(t => t.GetName()).ToList());
+        SetTableNames(tables.Where(t => t.GetTableSettings().Records.HasValue).Select(t => t.GetSourceName()).ToList());
 
         // Chooses the outcome: cancellation wins over failure, failure is split by the stage it
         // happened in, and otherwise the error dictionary decides.

@@ -26,7 +26,7 @@ public static class RecordCountJobs {
                 } else {
                     // Partitions are numbered from 1, while filters are indexed from 0.
                     for (int partition = 1; partition <= table.GetPartitionCount(); partition++) {
-                        Enqueue(table, table.GetPartitionFilters()[partition - 1], partition);
+                        Enqueue(table, table.GetPartitionWhereExpressions()[partition - 1], partition);
                     }
                 }
             }

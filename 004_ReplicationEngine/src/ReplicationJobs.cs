@@ -70,9 +70,9 @@ public static class ReplicationJobs
 
                 // A table with a breakdown and a slice column compares only that column; any other
                 // table compares all its external column names.
-                var allSourceColumns = sourceLog.HasReplicationBreakdown() && sourceLog.SliceColumn.HasContent()
+                var allSourceColumns = sourceLog.IsSlicedIngest() && sourceLog.SliceColumn.HasContent()
                     ? new[] { sourceLog.SliceColumn }
-                    : sourceLog.SourceExternalTableColumnNames();
+                    : sourceLog.GetSelectedColumnNames().ToArray();
 
                 // Unmapped columns are dropped and logged; if none remain, all mapped source
                 // columns are used.
@@ -184,12 +184,12 @@ public static class ReplicationJobs
     {
         if (database.Engine.Type.IsPostgresEngine() && database.MajorVersion >= 12)
         {
-            var (result, obj) = await database.ExecuteScalarSafeAsync("SELECT CURRENT_SETTING('max_parallel_workers_per_gather')::INT", timeoutInSeconds: 30);
+            var (result, obj) = await database.ExecuteScalarSafeAsync("SELECT CURRENT_SETTING('max_parallel_workers_per_gather')::INT", timeout: 30);
             var maxWorkers = obj.ToNullableInteger();
 
             if (maxWorkers is null or < 1)
             {
-                _ = await database.ExecuteSqlSafeAsync("SET max_parallel_workers_per_gather = 2;", timeoutInSeconds: 30);
+                _ = await database.ExecuteSqlSafeAsync("SET max_parallel_workers_per_gather = 2;", timeout: 30);
             }
         }
     }

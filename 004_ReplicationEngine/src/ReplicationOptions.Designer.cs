@@ -22,7 +22,7 @@ public sealed class ReplicationOptions : Util.Options.Model.Options
 	public readonly Util.Options.Model.OptionsSection MailSection = new Util.Options.Model.OptionsSection(ResourceStrings.GetString(-1948794147), true);
 	public readonly Util.Options.Model.OptionsSection LoggingSection = new Util.Options.Model.OptionsSection(ResourceStrings.GetString(-1948794168), true);
 
-	private readonly Util.Options.Options.EnumOption<Util.ReplicationProjectType> projectType = new Util.Options.Options.EnumOption<Util.ReplicationProjectType>(ResourceStrings.GetString(-1948790834), ResourceStrings.GetString(-1948794122), Util.ReplicationProjectType.Database);
+	private readonly Util.Options.Options.EnumOption<Util.ReplicationProjectType> projectType = new Util.Options.Options.EnumOption<Util.ReplicationProjectType>(ResourceStrings.GetString(-1948790834), ResourceStrings.GetString(-1948794122), Util.ReplicationProjectType.Conversion);
 	private readonly Util.Options.Options.EnumOption<ReplicationEngine.Options.TableCreation> tableCreation = new Util.Options.Options.EnumOption<ReplicationEngine.Options.TableCreation>(ResourceStrings.GetString(-1948792462), ResourceStrings.GetString(-1948794143), ReplicationEngine.Options.TableCreation.Recreate, null, new[] { ResourceStrings.GetString(-1948794226) });
 	private readonly Util.Options.Options.EnumOption<ReplicationEngine.Options.DataCopying> dataCopying = new Util.Options.Options.EnumOption<ReplicationEngine.Options.DataCopying>(ResourceStrings.GetString(-1948792546), ResourceStrings.GetString(-1948794186), ReplicationEngine.Options.DataCopying.Everything, null, new[] { ResourceStrings.GetString(-1948794207) });
 	private readonly Util.Options.Options.BoolOption autoCommit = new Util.Options.Options.BoolOption(ResourceStrings.GetString(-1948794289), ResourceStrings.GetString(-1948794249), false);
@@ -60,7 +60,7 @@ public sealed class ReplicationOptions : Util.Options.Model.Options
 	private Util.Options.Options.StringOption defaultSuffix = new Util.Options.Options.StringOption(ResourceStrings.GetString(-1948787760), ResourceStrings.GetString(-1948787774), null, ResourceStrings.GetString(-1948787731));
 	private readonly Util.Options.Options.IntOption retryCount = new Util.Options.Options.IntOption(ResourceStrings.GetString(-1948787806), ResourceStrings.GetString(-1948787895), 0, 0, int.MaxValue, ResourceStrings.GetString(-1948787868));
 	private readonly Util.Options.Options.IntOption parallelism = new Util.Options.Options.IntOption(ResourceStrings.GetString(-1948787961), ResourceStrings.GetString(-1948787915), 0, 0, int.MaxValue, ResourceStrings.GetString(-1948788514));
-	private readonly Util.Options.Options.EnumOption<Meta.CasingMode> casingMode = new Util.Options.Options.EnumOption<Meta.CasingMode>(ResourceStrings.GetString(-1948788578), ResourceStrings.GetString(-1948788589), Meta.CasingMode.Verbatim);
+	private readonly Util.Options.Options.EnumOption<Meta.CasingMode> casingMode = new Util.Options.Options.EnumOption<Meta.CasingMode>(ResourceStrings.GetString(-1948788578), ResourceStrings.GetString(-1948788589), Meta.CasingMode.Unchanged);
 	private readonly Util.Options.Options.MemoOption headerNotes = new Util.Options.Options.MemoOption(ResourceStrings.GetString(-1948788547), ResourceStrings.GetString(-1948788561));
 	private readonly Util.Options.Options.MemoOption footerNotes = new Util.Options.Options.MemoOption(ResourceStrings.GetString(-1948788655), ResourceStrings.GetString(-1948788669));
 	private readonly Util.Options.Options.BoolOption includeNullable = new Util.Options.Options.BoolOption(ResourceStrings.GetString(-1948788635), ResourceStrings.GetString(-1948788728), false, ResourceStrings.GetString(-1948788687));
@@ -77,7 +77,7 @@ public sealed class ReplicationOptions : Util.Options.Model.Options
 	private readonly Util.Options.Options.MemoOption setupNotes = new Util.Options.Options.MemoOption(ResourceStrings.GetString(-1948787523), ResourceStrings.GetString(-1948787539));
 	private readonly Util.Options.Options.MemoOption cleanupNotes = new Util.Options.Options.MemoOption(ResourceStrings.GetString(-1948787624), ResourceStrings.GetString(-1948787634));
 	private readonly Util.Options.Options.MemoOption runNotes = new Util.Options.Options.MemoOption(ResourceStrings.GetString(-1948787585), ResourceStrings.GetString(-1948786981));
-	private static readonly LogSavingStrategy DefaultLogSavingStrategy = Helper.AppName == AppName.Batch ? LogSavingStrategy.IndividualFile : LogSavingStrategy.SameFolder;
+	private static readonly LogSavingStrategy DefaultLogSavingStrategy = Helper.AppName == AppName.Batch ? LogSavingStrategy.TimestampedFiles : LogSavingStrategy.Overwrite;
 	private readonly Util.Options.Options.EnumOption<LogSavingStrategy> logSaving = new Util.Options.Options.EnumOption<LogSavingStrategy>(ResourceStrings.GetString(-1948787607), ResourceStrings.GetString(-1948787685), DefaultLogSavingStrategy);
 	private readonly Util.Options.Options.ButtonOption runButton = new Util.Options.Options.ButtonOption(ResourceStrings.GetString(-1948787706), ResourceStrings.GetString(-1948787665));
 	private readonly Util.Options.Options.ButtonOption cancelButton = new Util.Options.Options.ButtonOption(ResourceStrings.GetString(-1948787244), ResourceStrings.GetString(-1948787262));
@@ -523,6 +523,36 @@ public sealed class ReplicationOptions : Util.Options.Model.Options
 	{
 		return resetButton;
 	}
+
+	// Options that only HiddenOptionsPage names (it hides them); this options set has none of their meaning otherwise.
+	private readonly Util.Options.Options.BoolOption sync = new Util.Options.Options.BoolOption(nameof(sync), nameof(sync)) { Visible = false };
+	public Util.Options.Options.BoolOption GetSync() => sync;
+	private readonly Util.Options.Options.BoolOption comparisonOptions = new Util.Options.Options.BoolOption(nameof(comparisonOptions), nameof(comparisonOptions)) { Visible = false };
+	public Util.Options.Options.BoolOption GetComparisonOptions() => comparisonOptions;
+	private readonly Util.Options.Options.BoolOption fullTableSync = new Util.Options.Options.BoolOption(nameof(fullTableSync), nameof(fullTableSync)) { Visible = false };
+	public Util.Options.Options.BoolOption GetFullTableSync() => fullTableSync;
+	private readonly Util.Options.Options.BoolOption disableMissingIndexes = new Util.Options.Options.BoolOption(nameof(disableMissingIndexes), nameof(disableMissingIndexes)) { Visible = false };
+	public Util.Options.Options.BoolOption GetDisableMissingIndexes() => disableMissingIndexes;
+	private readonly Util.Options.Options.BoolOption stopOnError = new Util.Options.Options.BoolOption(nameof(stopOnError), nameof(stopOnError)) { Visible = false };
+	public Util.Options.Options.BoolOption GetStopOnError() => stopOnError;
+	private readonly Util.Options.Options.BoolOption sourceConnectionRetries = new Util.Options.Options.BoolOption(nameof(sourceConnectionRetries), nameof(sourceConnectionRetries)) { Visible = false };
+	public Util.Options.Options.BoolOption GetSourceConnectionRetries() => sourceConnectionRetries;
+	private readonly Util.Options.Options.BoolOption orderedDestinationIndexSets = new Util.Options.Options.BoolOption(nameof(orderedDestinationIndexSets), nameof(orderedDestinationIndexSets)) { Visible = false };
+	public Util.Options.Options.BoolOption GetOrderedDestinationIndexSets() => orderedDestinationIndexSets;
+	private readonly Util.Options.Options.BoolOption indexFileImportIterations = new Util.Options.Options.BoolOption(nameof(indexFileImportIterations), nameof(indexFileImportIterations)) { Visible = false };
+	public Util.Options.Options.BoolOption GetIndexFileImportIterations() => indexFileImportIterations;
+	private readonly Util.Options.Options.BoolOption createDatabase = new Util.Options.Options.BoolOption(nameof(createDatabase), nameof(createDatabase)) { Visible = false };
+	public Util.Options.Options.BoolOption GetCreateDatabase() => createDatabase;
+	private readonly Util.Options.Options.BoolOption deleteMissingIndexes = new Util.Options.Options.BoolOption(nameof(deleteMissingIndexes), nameof(deleteMissingIndexes)) { Visible = false };
+	public Util.Options.Options.BoolOption GetDeleteMissingIndexes() => deleteMissingIndexes;
+	private readonly Util.Options.Options.BoolOption deleteMissingForeignKeys = new Util.Options.Options.BoolOption(nameof(deleteMissingForeignKeys), nameof(deleteMissingForeignKeys)) { Visible = false };
+	public Util.Options.Options.BoolOption GetDeleteMissingForeignKeys() => deleteMissingForeignKeys;
+	private readonly Util.Options.Options.BoolOption deleteDefaultConstraints = new Util.Options.Options.BoolOption(nameof(deleteDefaultConstraints), nameof(deleteDefaultConstraints)) { Visible = false };
+	public Util.Options.Options.BoolOption GetDeleteDefaultConstraints() => deleteDefaultConstraints;
+	private readonly Util.Options.Options.BoolOption fileFolderFilter = new Util.Options.Options.BoolOption(nameof(fileFolderFilter), nameof(fileFolderFilter)) { Visible = false };
+	public Util.Options.Options.BoolOption GetFileFolderFilter() => fileFolderFilter;
+	private readonly Util.Options.Options.BoolOption fileDatabaseFilter = new Util.Options.Options.BoolOption(nameof(fileDatabaseFilter), nameof(fileDatabaseFilter)) { Visible = false };
+	public Util.Options.Options.BoolOption GetFileDatabaseFilter() => fileDatabaseFilter;
 
 	public ReplicationOptions(Util.ReplicationProjectType initialProjectType)
 	{

@@ -579,7 +579,7 @@ public partial class ReplicationProject : ProjectFile, IToReport
         }
 
         // Core settings
-        GetOptions().SetProjectType(dto.Type == ReplicationProjectType.Unknown ? ReplicationProjectType.Conversion : dto.Type);
+        GetOptions().SetProjectType(dto.Type == default(ReplicationProjectType) ? ReplicationProjectType.Conversion : dto.Type);
         
         SetDescription(dto.Description);
 

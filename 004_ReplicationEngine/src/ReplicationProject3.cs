@@ -258,7 +258,7 @@ public sealed class ReplicationProject3 : ReplicationProject
                         // Text that cannot be parsed falls back to SchemaAndOrTransfer. The type
                         // is stored on the current options, which the options element below
                         // replaces.
-                        project.GetOptions().SetProjectType(node.InnerText.ToEnum(ReplicationProjectType.SchemaAndOrTransfer));
+                        project.GetOptions().SetProjectType(node.InnerText.ToEnum(ReplicationProjectType.Conversion));
                         // A CsvToDb project is refused, leaving project null, unless the caller
                         // forces the load.
                         if (project.GetProjectType() == ReplicationProjectType.CsvToDb && !forceLoad)
@@ -992,7 +992,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         ReplicationProject3 newProject = new();
         newProject.SetFilePath(filePath);
         // Projects read here are always typed DbToDb.
-        newProject.SetOptions(new ReplicationSettings(ReplicationProjectType.DbToDb));
+        newProject.SetOptions(new ReplicationSettings(ReplicationProjectType.Conversion));
         var project = newProject;
 
         foreach (XmlNode node in nodes)
@@ -1083,7 +1083,7 @@ public sealed class ReplicationProject3 : ReplicationProject
     {
         ReplicationProject3 newProject = new();
         newProject.SetFilePath(filePath);
-        newProject.SetOptions(new ReplicationSettings(ReplicationProjectType.DbToDb));
+        newProject.SetOptions(new ReplicationSettings(ReplicationProjectType.Conversion));
         var project = newProject;
 
         foreach (XmlNode node in nodes)
@@ -1182,7 +1182,7 @@ public sealed class ReplicationProject3 : ReplicationProject
 
         // The table is constructed with a fixed resource name, and SetIsManuallyMapped is set to true before any
         // child is read so that a later child can change it.
-        ReplicationTable newTable = new(ReplicationProjectType.DbToDb, new QualifiedName(ResourceStrings.GetString(-1948806584), false));
+        ReplicationTable newTable = new(ReplicationProjectType.Conversion, new QualifiedName(ResourceStrings.GetString(-1948806584), false));
         newTable.SetIsManuallyMapped(true);
         var table = newTable;
 

@@ -72,6 +72,31 @@ public static class ReplicationQueries
     }
 
     /// <summary>
+    /// Compares one slice of a table. Source and target rows are read with the same column list,
+    /// each filtered by the slice's condition (Label on the source, Alias on the target) and
+    /// ordered by the comparison key, and the diff between them is written into the task's
+    /// folder.
+    /// </summary>
+    public static async Task<ResultTuple> RunDiffAsync(WorkItemExecutor executor, ComparisonTask task, NameOptions options, ChangeWriter writer)
+    {
+        IDatabase sourceDatabase = executor.GetDatabaseFor(task.SourceTable);
+        IDatabase targetDatabase = executor.CurrentDatabase;
+        int[] keyOffsets = task.GetSourceColumnIndexes();
+        string sourceQuery = BuildSelectQuery(task.SourceTable, task.SourceColumns, task.ColumnMappings.GetSourceColumnNames(),
+            task.ColumnMappings.GetSourceDataTypes(sourceDatabase.Engine.Type), keyOffsets, task.Label, sourceDatabase, true, false);
+        string targetQuery = BuildSelectQuery(task.TargetTable, task.TargetColumns, task.ColumnMappings.GetTargetColumnNames(),
+            task.ColumnMappings.GetTargetDataTypes(targetDatabase.Engine.Type), keyOffsets, task.Alias, targetDatabase, true, false);
+
+        using var sourceRows = await sourceDatabase.GetReaderAsync(sourceQuery, options.GetMaxLength(), null, executor.GetCancellationToken());
+        using var targetRows = await targetDatabase.GetReaderAsync(targetQuery, options.GetMaxLength(), null, executor.GetCancellationToken());
+        using var sourceReader = new TransformingReader(sourceRows, task.ColumnMappings, sourceDatabase, targetDatabase, executor.LogMessage);
+        var targetTable = targetDatabase.FindTable(task.TargetTable);
+        var targetColumns = task.ColumnMappings.GetTargetColumnNames().Select(name => targetTable.Columns.First(column => column.Name == name)).ToArray();
+        using var targetReader = new TransformingReader(targetRows, targetColumns, targetDatabase);
+        return await RunDiffCoreAsync(executor, task, sourceReader, targetReader, writer);
+    }
+
+    /// <summary>
     /// The comparison runs synchronously on the calling thread, and the only await is the timer
     /// disposal. Diff problems are logged rather than thrown, so the result is always Success. An
     /// exception from Compare propagates and skips the final statistics update.

@@ -27,7 +27,7 @@ using Util.Extensions;
 using Util.Options.Model;
 using Helper = Util.Helper;
 
-public class ReplicationSettings
+public partial class ReplicationSettings
 {
 	/// <summary>
 	/// Owns the option set that every getter and setter below goes through; it is created once in
@@ -99,7 +99,7 @@ public class ReplicationSettings
 
 			if (targetType.IsFabricEngine())
 			{
-				SetCasingMode(CasingMode.UpperCaseStrict);
+				SetCasingMode(CasingMode.Uppercase);
 			}
 
 			if (targetType == EngineType.Synapse)
@@ -651,6 +651,9 @@ public class ReplicationSettings
 	public DataCopying GetDataCopying() => Options.GetDataCopying().Value;
 
 	public void SetDataCopying(DataCopying value) => Options.GetDataCopying().Value = value;
+
+	/// <summary>The telemetry's join type: how a run of this project type brings source rows to the target, which is its data copying.</summary>
+	public string GetJoinType(ReplicationProjectType type) => GetDataCopying().ToEnumMember();
 
 	public bool GetPreserveData() => Options.GetAutoCommit().Value;
 

@@ -150,7 +150,7 @@ public sealed partial class ReplicationTable {
     // Content conversion always reports true. For other project types the final return is reached
     // only when the table is not manually mapped and the settings expect an existing table or copy
     // deltas.
-    if (projectType != ReplicationProjectType.ContentConversion) {
+    if (projectType != ReplicationProjectType.CsvToDb) {
       // This branch applies when the table is manually mapped, or when the settings neither expect
       // an existing table nor copy deltas. It then yields true only for a manually mapped table
       // whose own mode is ExpectExisting or whose project copies deltas. Example: a table that is
@@ -226,7 +226,7 @@ public sealed partial class ReplicationTable {
     set => cutOffHotValue = value;
   }
 
-  private Meta.FileStorage.StorageTemperature storageTemperature;
+  private Meta.FileStorage.StorageTemperature storageTemperature = Meta.FileStorage.StorageTemperature.Cold;
 
   public Meta.FileStorage.StorageTemperature GetStorageTemperature() => storageTemperature;
 
@@ -405,6 +405,31 @@ public sealed partial class ReplicationTable {
       return SynapseTableIndexingType.ColumnStore;
 
     return SynapseTableIndexingType.Heap;
+  }
+
+  /// <summary>
+  /// The table-storage clause of the Synapse family (heap, clustered columnstore, or a clustered
+  /// index on the key columns); other engines take none.
+  /// </summary>
+  private string BuildIndexingClause(IDatabase database, SynapseTableIndexingType indexingType) {
+    if (database.Engine.Type is not (EngineType.Synapse or EngineType.SynapseDw or EngineType.Aps))
+      return null;
+    return indexingType switch {
+      SynapseTableIndexingType.Heap => "HEAP",
+      SynapseTableIndexingType.ColumnStore => "CLUSTERED COLUMNSTORE INDEX",
+      SynapseTableIndexingType.Index when keyColumns.Count > 0 => $"CLUSTERED INDEX ({keyColumns.Select(database.Expanded).Join(", ")})",
+      _ => null
+    };
+  }
+
+  /// <summary>
+  /// The CREATE TABLE statement that the partition analyzers read: the selected target columns
+  /// (or the given column list) followed by the generated table options.
+  /// </summary>
+  private string BuildTableOptionsDdl(IDatabase database, string columnsDdl) {
+    columnsDdl ??= GetSelectedColumns().Where(static column => column.TargetColumn2 != null)
+      .Select(column => column.TargetColumn2.Ddl(database)).Join("," + Environment.NewLine);
+    return $"CREATE TABLE {database.Expanded(GetTargetName())} ({Environment.NewLine}{columnsDdl} ){Environment.NewLine}{GeneratedDdl}";
   }
 
   /// <summary>
@@ -795,7 +820,7 @@ public sealed partial class ReplicationTable {
         targetType.ColumnType = ColumnType.I4;
         column.SetTypeName(targetType.TypeName);
         return;
-      case EngineType.Deltalake:
+      case EngineType.Databricks:
         // Delta Lake always uses BigInt for identity columns.
         if (targetType.ColumnType != ColumnType.I8) {
           targetType.ColumnType = ColumnType.I8;
@@ -864,9 +889,9 @@ public sealed partial class ReplicationTable {
     column.TargetColumn2.Comment = column.GetComment();
     // The stored default text is parsed by the target engine, and an engine-specific result is
     // downgraded to DefaultEngineValue.
-    column.TargetColumn2.Default = (IDefaultValue)((IUnderstandsDefaultValue)database.Engine).ParseDefaultValue(column.DefaultValue, column.TargetColumn2.DataType.ColumnType);
-    if (column.TargetColumn2.Default.Type == DefaultValueType.EngineSpecificValue)
-      column.TargetColumn2.Default.Type = DefaultValueType.DefaultEngineValue;
+    column.TargetColumn2.Default = (IDefaultValue)database.Engine.ParseDefaultValue(column.DefaultValue, column.TargetColumn2.DataType.ColumnType);
+    if (column.TargetColumn2.Default.Type == DefaultValueType.LiteralString)
+      column.TargetColumn2.Default.Type = DefaultValueType.LiteralString;
   }
 
   #endregion
@@ -1141,7 +1166,7 @@ public sealed partial class ReplicationTable {
   public string GetSliceColumnOrDefault(Table sourceTable) =>
     SliceColumn.HasContent() ? SliceColumn
     : GetTableSettings().DistributionPolicy.HasContent() && GetTableSettings().HashDistributionColumns?.Any() == true ? GetTableSettings().HashDistributionColumns[0]
-    : sourceTable?.GetIndexSlicingColumn();
+    : sourceTable?.GetColumnsInFirstPrimaryOrUniqueKeyOrIncrementing().FirstOrDefault();
 
   private bool slicedIngest;
 
@@ -1279,7 +1304,7 @@ public sealed partial class ReplicationTable {
 
     QualifiedName sourceName = QualifiedName.SqlServerParse(attributes[ResourceStrings.GetString(-1948804622)]?.InnerText);
 
-    ReplicationTable table = new ReplicationTable(ReplicationProjectType.ContentConversion, sourceName);
+    ReplicationTable table = new ReplicationTable(ReplicationProjectType.CsvToDb, sourceName);
     table.SetIsSelected(Convert.ToBoolean(attributes[ResourceStrings.GetString(-1948799804)]?.InnerText));
     // Unmatched element names are skipped; the comparison key element is still read for older
     // files.
@@ -1347,7 +1372,7 @@ public sealed partial class ReplicationTable {
     else if (selected.Any(column => column.IsUserDefined() && column.GetNotNull() && column.DefaultValue.IsNullOrWhiteSpace())) {
       error = ResourceStrings.GetString(-1948778580);
     }
-    else if (GetProjectType() == ReplicationProjectType.Transfer && VersioningColumn == null) {
+    else if (GetProjectType() == ReplicationProjectType.ReplicationByRowVersion && VersioningColumn == null) {
       error = ResourceStrings.GetString(-1948778630);
     }
     else if (GetTableCreation() == TableCreation.Recreate && engineType.IsMySqlEngine()) {
@@ -1702,7 +1727,7 @@ public sealed partial class ReplicationTable {
     int position = 0;
     // When the target keeps content in external storage, binary columns are replaced by reference
     // columns below.
-    bool storesExternally = state.Target.Info.StorageExternalConnInfo.StorageType != Meta.Conn.StorageConnType.None;
+    bool storesExternally = state.Target.Info.StorageExternalConnInfo.StorageType != Meta.StorageType.None;
     IExportDatabase exportDatabase = state.Source as IExportDatabase;
     bool shouldExport = exportDatabase?.ShouldExport ?? false;
     foreach (TableColumn sourceColumn in lookup.SourceTable.Columns) {
@@ -1715,7 +1740,7 @@ public sealed partial class ReplicationTable {
           // Selection keeps earlier choices. With case-insensitive unique source names, a
           // case-insensitive match also counts.
           bool isSelected = selectedNames.Count == 0 || selectedNames.Contains(columnName) ||
-            state.Source.NameComparisonMode == IdentifierComparisonMode.CaseInsensitiveWithUniqueNames && columnName.EqualsAnySimple(selectedNames);
+            state.Source.NameComparisonMode == IdentifierComparisonMode.AlwaysInsensitive && columnName.EqualsAnySimple(selectedNames);
 
           ColumnDefinition newColumn = new(columnName);
           newColumn.SetColumnKind(CustomizedColumnType.Mapped);
@@ -1811,7 +1836,7 @@ public sealed partial class ReplicationTable {
             column.TargetColumn2.Incrementing = column.GetIncrementing();
             columnState.IdentityAssigned = columnState.IdentityAssigned | (
                (state.Target.Engine.Type.IsSqlServerEngine() ||
-               state.Target.Engine.Type == EngineType.Deltalake) &&
+               state.Target.Engine.Type == EngineType.Databricks) &&
                column.GetIncrementing());
 
             column.TargetColumn2.IncrementingSeed = sourceColumn.IncrementingSeed;
@@ -1921,24 +1946,24 @@ public sealed partial class ReplicationTable {
             if (!column.GetIncrementing()) {
               // Create default on target from the source column default.
               if (state.Settings.GetIdentityInsert() && sourceColumn.Default != null) {
-                column.TargetColumn2.Default = (IDefaultValue)((IUnderstandsDefaultValue)state.Target.Engine).ParseDefaultValue(sourceColumn.Default.LiteralString, column.TargetColumn2.DataType.ColumnType);
+                column.TargetColumn2.Default = (IDefaultValue)state.Target.Engine.ParseDefaultValue(sourceColumn.Default.LiteralString, column.TargetColumn2.DataType.ColumnType);
 
                 // Check if the default value is known on the target
                 bool resolved = defaults.TryResolve(sourceColumn.Default.LiteralString, out string defaultValue);
                 // A default the map does not know is retried with the target engine's own
                 // rendering. A resolved default is then marked on the target as an engine value.
                 if (!resolved) {
-                  string engineDefault = ((IUnderstandsDefaultValue)state.Target.Engine).DefaultValueString(sourceColumn.Default, dataType.ColumnType);
+                  string engineDefault = state.Target.Engine.DefaultValueString(sourceColumn.Default, dataType.ColumnType);
                   resolved = defaults.TryResolve(engineDefault, out defaultValue);
                 }
 
                 column.DefaultValue = defaultValue;
                 if (resolved && column.TargetColumn2.Default != null)
-                  column.TargetColumn2.Default.Type = DefaultValueType.DefaultEngineValue;
+                  column.TargetColumn2.Default.Type = DefaultValueType.LiteralString;
               }
 
               // Workaround for MySQL sometimes requiring a length specification
-              if (column.TargetColumn2.Default is not { Type: DefaultValueType.DefaultEngineValue } && state.Target.Engine.Type.IsMySqlEngine() &&
+              if (column.TargetColumn2.Default is not { Type: DefaultValueType.LiteralString } && state.Target.Engine.Type.IsMySqlEngine() &&
                 state.Target.VersionAtLeast(ResourceStrings.GetString(-1948779272)) && column.DefaultValue.HasContent() &&
                 dataType.ColumnType == ColumnType.GUID && column.GetPrecision() > 0)
                 column.DefaultValue += $"{ResourceStrings.GetString(-1948807403)}{column.GetPrecision()}{ResourceStrings.GetString(-1948807411)}";
@@ -2040,7 +2065,7 @@ public sealed partial class ReplicationTable {
           column.TargetColumn2.Incrementing = !columnState.IdentityAssigned && column.GetIncrementing();
           columnState.IdentityAssigned = columnState.IdentityAssigned | (
             (state.Target.Engine.Type.IsSqlServerEngine() ||
-            state.Target.Engine.Type == EngineType.Deltalake) &&
+            state.Target.Engine.Type == EngineType.Databricks) &&
             column.GetIncrementing());
 
           column.TargetColumn2.ParseTypeName(column.GetTypeName());
@@ -2055,10 +2080,10 @@ public sealed partial class ReplicationTable {
           column.TargetColumn2.DataType.Scale = column.GetScale();
           column.TargetColumn2.Comment = column.GetComment();
 
-          column.TargetColumn2.Default = (IDefaultValue)((IUnderstandsDefaultValue)state.Target.Engine).ParseDefaultValue(column.DefaultValue, column.TargetColumn2.DataType.ColumnType);
+          column.TargetColumn2.Default = (IDefaultValue)state.Target.Engine.ParseDefaultValue(column.DefaultValue, column.TargetColumn2.DataType.ColumnType);
 
-          if (column.TargetColumn2.Default.Type == DefaultValueType.EngineSpecificValue)
-            column.TargetColumn2.Default.Type = DefaultValueType.DefaultEngineValue;
+          if (column.TargetColumn2.Default.Type == DefaultValueType.LiteralString)
+            column.TargetColumn2.Default.Type = DefaultValueType.LiteralString;
 
           if (GetUseComputeExpressions()) {
             column.TargetColumn2.IsComputed = sourceColumn.IsComputed;
@@ -2127,7 +2152,7 @@ public sealed partial class ReplicationTable {
           // Comparison key columns are always selected so they stay available to the comparison.
           // Case-insensitive matching applies when source names are case-insensitive and unique.
           bool isSelected = selectedNames.Count == 0 || selectedNames.Contains(columnName) || GetSourceComparisonKey().Contains(columnName) ||
-            (state.Source.NameComparisonMode == IdentifierComparisonMode.CaseInsensitiveWithUniqueNames) &&
+            (state.Source.NameComparisonMode == IdentifierComparisonMode.AlwaysInsensitive) &&
             ((columnName.EqualsAnySimple(selectedNames) || columnName.EqualsAnySimple(GetSourceComparisonKey())));
 
           ColumnDefinition newColumn = new(columnName);

@@ -53,9 +53,9 @@ internal static class ScriptTasks
 			{
 				var formatOptions = new SqlFormatOptions
 				{
-					IsPrimary = isPrimary,
-					Script = scriptText,
-					Description = ResourceStrings.GetString(-1948841433)
+					IsEnabled = isPrimary,
+					Format = scriptText,
+					FallbackFormat = ResourceStrings.GetString(-1948841433)
 								  + (isPrimary ? ResourceStrings.GetString(-1948841013) : ResourceStrings.GetString(-1948805062))
 								  + ResourceStrings.GetString(-1948840968)
 				};

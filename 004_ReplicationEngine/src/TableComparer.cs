@@ -30,7 +30,7 @@ internal static class TableComparer
 
             var Item = new WorkItemState();
             Item.SetWorkItemType(WorkItemType.DataValidationCompare);
-            Item.SetSourceSlice(Source.GetSourceSlice());
+            Item.SetSourceSlice(Source.GetRunId());
             Item.DataValidation = TmpSourceTable;
 
             Params.OnExportItem(Item);

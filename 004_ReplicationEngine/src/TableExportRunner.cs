@@ -32,7 +32,7 @@ internal sealed class TableExportRunner
 						.Select(c => (ColumnModel)c)
 						.ToArray();
 				var wi = new TableSnapshot(
-					entity.GetStorageName(),
+					entity.GetTargetName(),
 					columnsFromRecords,
 					columnsToRecords,
 					ExportTime,

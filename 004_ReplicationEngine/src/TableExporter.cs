@@ -74,7 +74,7 @@ public static class TableExporter {
 
 				// The upload task reads fileBuffer while CopyRowsAsync fills the pipe, so both
 				// sides run concurrently.
-				var (storageTask, fileStore, sharePointFolderPath) = storage.SetWriteStream(filePath, fileBuffer, Helper.MbitToBytes(job.GetSampleRate()));
+				var (storageTask, fileStore, sharePointFolderPath) = storage.SetWriteStream(filePath, fileBuffer, (int)Helper.MbitToBytes(job.GetSampleRate()));
 
 				var fillComplete = true;
 				bool complete;

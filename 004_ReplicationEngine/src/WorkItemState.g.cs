@@ -17,7 +17,7 @@ public sealed class WorkItemState : IEquatable<WorkItemState>
     int batchSize;
     int priority;
     ReplicationEngine.WorkItems.WorkItemType workItemType;
-    readonly NameOptions connection;
+    NameOptions connection;
     ConnInfoSet tableMap;
     EmptyRecord columnMap;
     SqlFormatOptions foreignKeyInfo;
@@ -41,11 +41,11 @@ public sealed class WorkItemState : IEquatable<WorkItemState>
     QualifiedNamePair2 truncateTableInfo;
     TableReference tableSizeEstimator;
     TableSnapshot exportDataInfo;
-    readonly QualifiedNameMapping cleanupLoad;
-    readonly StorageTarget schemaSettings;
-    readonly ReplicationSpec dataValidation;
-    readonly ColumnMapping extras;
-    readonly DdlStatement ddlFetch;
+    QualifiedNameMapping cleanupLoad;
+    StorageTarget schemaSettings;
+    ReplicationSpec dataValidation;
+    ColumnMapping extras;
+    DdlStatement ddlFetch;
 
     protected WorkItemState(WorkItemState original)
     {

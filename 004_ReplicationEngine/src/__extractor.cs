@@ -325,27 +325,27 @@ public sealed class HiddenOptionsPage : ReplicationSettings {
         // The base runs first, so these assignments come last and stay in effect after it sets
         // visibility.
         base.UpdateVisibility();
-        Options.Sync().Visible = false;
-        Options.ComparisonOptions().Visible = false;
-        Options.FullTableSync().Visible = false;
-        Options.DisableMissingIndexes().Visible = false;
-        Options.CommandBatchSize().Visible = false;
-        Options.CommandTimeout().Visible = false;
-        Options.StopOnError().Visible = false;
-        Options.DestinationConnectionRetries().Visible = false;
-        Options.SourceConnectionRetries().Visible = false;
-        Options.OrderedDestinationIndexSets().Visible = false;
-        Options.IndexFileImportIterations().Visible = false;
-        Options.CreateDatabase().Visible = false;
-        Options.CreateTables().Visible = false;
-        Options.CreateMissingIndexes().Visible = false;
-        Options.DeleteMissingIndexes().Visible = false;
-        Options.CreateMissingForeignKeys().Visible = false;
-        Options.DeleteMissingForeignKeys().Visible = false;
-        Options.CreateDefaultConstraints().Visible = false;
-        Options.DeleteDefaultConstraints().Visible = false;
-        Options.FileFolderFilter().Visible = false;
-        Options.FileDatabaseFilter().Visible = false;
+        Options.GetSync().Visible = false;
+        Options.GetComparisonOptions().Visible = false;
+        Options.GetFullTableSync().Visible = false;
+        Options.GetDisableMissingIndexes().Visible = false;
+        Options.GetBatchSize().Visible = false;
+        Options.GetCommandTimeout().Visible = false;
+        Options.GetStopOnError().Visible = false;
+        Options.GetRetryCount().Visible = false;
+        Options.GetSourceConnectionRetries().Visible = false;
+        Options.GetOrderedDestinationIndexSets().Visible = false;
+        Options.GetIndexFileImportIterations().Visible = false;
+        Options.GetCreateDatabase().Visible = false;
+        Options.GetTableCreation().Visible = false;
+        Options.GetIndexes().Visible = false;
+        Options.GetDeleteMissingIndexes().Visible = false;
+        Options.GetForeignKeys().Visible = false;
+        Options.GetDeleteMissingForeignKeys().Visible = false;
+        Options.GetCopyDefaults().Visible = false;
+        Options.GetDeleteDefaultConstraints().Visible = false;
+        Options.GetFileFolderFilter().Visible = false;
+        Options.GetFileDatabaseFilter().Visible = false;
     }
 }
 

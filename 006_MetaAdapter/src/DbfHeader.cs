@@ -117,6 +117,12 @@ internal sealed class DbfHeader
 	}
 
 	/// <summary>
+	/// Added (issue 5): Visual FoxPro tables keep a memo's block number as a 4-byte integer; the
+	/// others as 10 ASCII digits.
+	/// </summary>
+	internal bool IsBinaryMemoFile() => HasExtendedHeader();
+
+	/// <summary>
 	/// A language byte missing from the map yields 0 instead of throwing.
 	/// </summary>
 	internal int GetCodePage()

@@ -41,4 +41,10 @@ public enum LogSavingStrategy
     /// </summary>
     [EnumMember(Value = nameof(Append)), Display(Name = "Append", Description = "Use the exact file name and path, and append to existing files.")]
     Append = 4,
+
+    /// <summary>
+    /// Save the log as a script.
+    /// </summary>
+    [EnumMember(Value = nameof(Script)), Display(Name = "Script", Description = "Save the log as a script.")]
+    Script = 5,
 }

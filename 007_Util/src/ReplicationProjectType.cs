@@ -32,5 +32,25 @@ public enum ReplicationProjectType
     [EnumMember(Value = nameof(ReplicationByRowVersion))]
     [Description("Replication by row version")]
     [Display(Name = "Replication by row version")]
-    ReplicationByRowVersion = 4
+    ReplicationByRowVersion = 4,
+
+    [EnumMember(Value = nameof(Bi))]
+    [Description("Bidirectional replication")]
+    [Display(Name = "Bidirectional replication")]
+    Bi = 5,
+
+    [EnumMember(Value = nameof(CsvToDb))]
+    [Description(nameof(CsvToDb))]
+    [Display(Name = nameof(CsvToDb))]
+    CsvToDb = 6,
+
+    [EnumMember(Value = nameof(Custom))]
+    [Description(nameof(Custom))]
+    [Display(Name = nameof(Custom))]
+    Custom = 7,
+
+    [EnumMember(Value = nameof(DataComparison))]
+    [Description("Data comparison")]
+    [Display(Name = "Data comparison")]
+    DataComparison = 8
 }

@@ -156,3 +156,37 @@ public abstract class BootstrapperBase
         return windowManager.ShowWindowAsync(IoC.GetInstance(viewModelType, null), null, settings);
     }
 }
+
+/// <summary>
+/// Caliburn's Message.Attach in its short form: a button or menu item whose Attach names a method
+/// calls that parameterless method on its DataContext when clicked. It serves elements that the
+/// view binder does not reach (nested controls, data templates, windows opened directly).
+/// </summary>
+public static class Message
+{
+    public static readonly DependencyProperty AttachProperty = DependencyProperty.RegisterAttached(
+        "Attach", typeof(string), typeof(Message), new PropertyMetadata(null, OnAttachChanged));
+
+    public static string GetAttach(DependencyObject d) => (string)d.GetValue(AttachProperty);
+
+    public static void SetAttach(DependencyObject d, string value) => d.SetValue(AttachProperty, value);
+
+    private static void OnAttachChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+    {
+        if (e.OldValue != null) return;
+        void Invoke(object sender, RoutedEventArgs _)
+        {
+            var target = ((FrameworkElement)sender).DataContext;
+            target?.GetType().GetMethod(GetAttach((DependencyObject)sender), BindingFlags.Instance | BindingFlags.Public, Type.EmptyTypes)?.Invoke(target, null);
+        }
+        switch (d)
+        {
+            case ButtonBase button:
+                button.Click += Invoke;
+                break;
+            case MenuItem item:
+                item.Click += Invoke;
+                break;
+        }
+    }
+}

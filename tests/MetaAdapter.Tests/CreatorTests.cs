@@ -40,6 +40,7 @@ public sealed class CreatorTests
     [InlineData(EngineType.VerticaOdbc)]
     [InlineData(EngineType.Ingres)]
     [InlineData(EngineType.Excel)]
+    [InlineData(EngineType.Netezza)]
     public void NewDatabase_makes_the_adapter_of_an_engine_that_cannot_run_here(EngineType engine)
     {
         // The DB2 adapters pick their default schema from the user name, so the profile names one.

@@ -76,4 +76,23 @@ public sealed class MariaDbJobsTests : IDisposable
         Assert.Equal(2L, loader.RecordsCopied);
         Assert.Equal(3L, await db.GetTableRecordCountAsync(parent.Name));
     }
+
+    [Fact]
+    public void Creates_a_foreign_key_from_its_statement()
+    {
+        var db = Connect();
+        db.FetchTables(false);
+        var child = db.FindTable($"{_prefix}_child");
+        db.FetchAllConstraintsAtOnce();
+        var fk = Assert.Single(child.ForeignKeys);
+        fk.DeleteAction = Meta.Model.ForeignKeyAction.Cascade;
+        Exec($"alter table {_prefix}_child drop foreign key fk_{_prefix}");
+
+        db.ExecuteSql(db.ForeignKeySql(child.Name, fk)[0]);
+
+        using var conn = new MySqlConnection(Admin);
+        conn.Open();
+        using var cmd = new MySqlCommand($"select delete_rule from information_schema.referential_constraints where constraint_schema = 'fc_test' and constraint_name = 'fk_{_prefix}'", conn);
+        Assert.Equal("CASCADE", cmd.ExecuteScalar());
+    }
 }

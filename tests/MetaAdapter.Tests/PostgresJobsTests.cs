@@ -115,4 +115,15 @@ public sealed class PostgresJobsTests : IDisposable
 
         Assert.Equal(4L, await db.GetTableRecordCountAsync(parent.Name));
     }
+
+    [Fact]
+    public void Escaped_text_survives_a_server_whose_backslashes_escape()
+    {
+        // PostgresDatabase picks Backslash when standard_conforming_strings is off
+        var engine = new Meta.Databases.Postgres.PostgresEngine { EscapeMode = Util.QuoteEscape.Backslash };
+        using var conn = new NpgsqlConnection(Admin);
+        conn.Open();
+        using var cmd = new NpgsqlCommand($"set standard_conforming_strings = off; select {engine.SqlValue(new SimpleDataType(ColumnType.VARCHAR), false, @"it's a \ b")}", conn);
+        Assert.Equal(@"it's a \ b", cmd.ExecuteScalar());
+    }
 }

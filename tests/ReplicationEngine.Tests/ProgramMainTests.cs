@@ -8,11 +8,11 @@ using Xunit;
 namespace ReplicationEngine.Tests;
 
 /// <summary>
-/// The console program's start, run through Program.Main. Main keeps its parsed arguments in a
-/// static field, as a program that runs once per process does, so the three runs go in one test in
-/// the order a user would meet them: a missing argument, a switch without its value, then a
+/// The console program's start, run through Program.Main. The three runs go in one test in the
+/// order a user would meet them: a missing argument, a switch without its value, then a
 /// well-formed command line on a machine with no licence while the licence server refuses.
 /// </summary>
+[Collection("Program")]
 public class ProgramMainTests
 {
     [Fact]
@@ -44,6 +44,8 @@ public class ProgramMainTests
 
     private static (int Code, string Output) RunMain(params string[] args)
     {
+        // Each run starts as a new process would, with nothing parsed yet.
+        Program._arguments = new ProjectOverrideSettings();
         var previous = Console.Out;
         var output = new StringWriter();
         Console.SetOut(output);

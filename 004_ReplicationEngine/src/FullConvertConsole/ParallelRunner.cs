@@ -1,5 +1,5 @@
 /*
- * Runs one SQL text on the executor's current database alone when source.lqn is set, or otherwise
+ * Runs one SQL text on the executor's current database alone when source.IsEnabled is set, or otherwise
  * on every database the executor lists, all at once. Each run logs its own failure through the
  * executor without stopping the others. The method returns Success once every task has ended, and
  * Task.WhenAll rethrows any exception a task throws.
@@ -17,15 +17,15 @@ public static class ParallelRunner
     {
         List<Task> tasks = [];
 
-        if (source.lqn)
+        if (source.IsEnabled)
         {
-            tasks.Add(ExecuteSqlAsync(source.lqo, service.CurrentDatabase, options.GetMaxLength(), service));
+            tasks.Add(ExecuteSqlAsync(source.Format, service.CurrentDatabase, options.GetMaxLength(), service));
         }
         else
         {
             foreach (var database in service.GetDatabases())
             {
-                tasks.Add(ExecuteSqlAsync(source.lqo, database, options.GetMaxLength(), service));
+                tasks.Add(ExecuteSqlAsync(source.Format, database, options.GetMaxLength(), service));
             }
         }
 

@@ -335,6 +335,21 @@ public static partial class RowHashing {
 		return false;
 	}
 
+	/// <summary>
+	/// Strings hash as EqComparer compares them: trailing whitespace dropped, CRLF as LF, null
+	/// characters dropped when the options say so, and an empty string as null when they say so.
+	/// </summary>
+	private static void WriteStringValue(BinaryWriter writer, string s, ValueComparisonOptions opts) {
+		if (s.Length == 0 && opts.EmptyStringsSameAsNulls) {
+			writer.Write(_nullValueBytes);
+			return;
+		}
+		var text = s.TrimEnd().Replace("\r\n", "\n");
+		if (opts.IgnoreNullCharacter)
+			text = text.Replace("\0", string.Empty);
+		writer.Write(text);
+	}
+
 	[MethodImpl(MethodImplOptions.AggressiveInlining)]
 	private static void WriteGuid(BinaryWriter writer, Guid guid) {
 		// TryWriteBytes always fills all 16 bytes here, so its result is not checked, and the

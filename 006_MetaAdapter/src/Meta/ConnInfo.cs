@@ -531,6 +531,11 @@ public partial record ConnInfo : IToReport
    [ToReport]
    [ToJson(IgnoreConditional = true)]
    public DbfTargetVersionType DbfTargetVersion { get; init; }
+
+   /// <summary>Added (issue 5): the file name pattern of a DBF folder's tables.</summary>
+   [ToReport(false,false)]
+   [ToJson(IgnoreConditional = true)]
+   public string DbfSearchPattern { get; init; } = "*.dbf";
    /// <summary>
    /// Reads the stored dBase version text. Only the two TOML constants are accepted, and anything
    /// else throws SwitchExpressionException.

@@ -533,34 +533,34 @@ namespace Meta
         /// Returns statements ordered from the most complete form to the plain one. With both
         /// actions set it gives 4: both, update only, delete only, and plain. With one action it
         /// gives that action plus plain, and with neither only plain. Each statement starts with
-        /// the same ALTER TABLE prefix.
+        /// the same ALTER TABLE ... ADD prefix.
         /// </summary>
         public virtual string[] ForeignKeySql(QualifiedName tableName, Constraint constraint)
         {
-            var goOneLiner = $"ALTER TABLE {Expanded(tableName)} ";
+            var goOneLiner = $"ALTER TABLE {Expanded(tableName)} ADD ";
             var list       = new List<string>();
 
             if (constraint.UpdateAction != ForeignKeyAction.NoAction && constraint.DeleteAction != ForeignKeyAction.NoAction)
             {
-                list.Add(goOneLiner + constraint.Ddl(this, true));
+                list.Add(goOneLiner + constraint.Ddl(this, true).Trim().TrimEnd(','));
                 // SQL Server allows for cascade update and cascade delete independently
-                list.Add(goOneLiner + constraint.Ddl(this, true, false));
-                list.Add(goOneLiner + constraint.Ddl(this, false, true));
-                list.Add(goOneLiner + constraint.Ddl(this));
+                list.Add(goOneLiner + constraint.Ddl(this, true, false).Trim().TrimEnd(','));
+                list.Add(goOneLiner + constraint.Ddl(this, false, true).Trim().TrimEnd(','));
+                list.Add(goOneLiner + constraint.Ddl(this, false).Trim().TrimEnd(','));
             }
             else if (constraint.UpdateAction != ForeignKeyAction.NoAction)
             {
-                list.Add(goOneLiner + constraint.Ddl(this, true, false));
-                list.Add(goOneLiner + constraint.Ddl(this));
+                list.Add(goOneLiner + constraint.Ddl(this, true, false).Trim().TrimEnd(','));
+                list.Add(goOneLiner + constraint.Ddl(this, false).Trim().TrimEnd(','));
             }
             else if (constraint.DeleteAction != ForeignKeyAction.NoAction)
             {
-                list.Add(goOneLiner + constraint.Ddl(this, false, true));
-                list.Add(goOneLiner + constraint.Ddl(this));
+                list.Add(goOneLiner + constraint.Ddl(this, false, true).Trim().TrimEnd(','));
+                list.Add(goOneLiner + constraint.Ddl(this, false).Trim().TrimEnd(','));
             }
             else
             {
-                list.Add(goOneLiner + constraint.Ddl(this));
+                list.Add(goOneLiner + constraint.Ddl(this, false).Trim().TrimEnd(','));
             }
 
             return list.ToArray();

@@ -97,7 +97,11 @@ public enum ConnectionSide
 	Source,
 	[Description("Target")]
 	[System.Xml.Serialization.XmlEnum("target")]
-	Target
+	Target,
+	// Added: a database's own storage, checked apart from either side.
+	[Description("Backup")]
+	[System.Xml.Serialization.XmlEnum("backup")]
+	Backup
 }
 
 public enum AdvantageConnectionType

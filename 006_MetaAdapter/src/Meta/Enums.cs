@@ -335,7 +335,22 @@ public enum EngineType
 	MySqlConnector,
 	ArkcaseBackup,
 	DataFlex,
-	SAPHana
+	SAPHana,
+	// Added: the engines that 004 names (document, lake, file and column stores, a JDBC destination).
+	MongoDB,
+	CosmosDB,
+	Deltalake,
+	Cassandra,
+	ClickHouse,
+	Infobright,
+	JsonLines,
+	Orc,
+	Xml,
+	Yaml,
+	JDBCDestination,
+	// Added: the engines that 003 names (a MySQL-compatible server, the FoxPro database container).
+	TiDb,
+	FoxPro
 }
 
 /// <summary>

@@ -1,6 +1,7 @@
 /*
  * One token of a lexed script: the lexer's token id and the source range it covers. NullValue
- * (id -1, empty range) stands for "no token", before the first and past the last one.
+ * (id 0, each dialect's LexicalStart sentinel that no lexer yields, and an empty range) stands for
+ * "no token", before the first and past the last one; as id 0 it indexes the parsers' token tables.
  */
 namespace Parser.Base;
 
@@ -15,7 +16,7 @@ public readonly struct Token
         this._textRange = new TextRange(startOffset, endOffset);
     }
 
-    public static Token NullValue { get; } = new(-1, 0, 0);
+    public static Token NullValue { get; } = new(0, 0, 0);
 
     public TextRange TextRange => this._textRange;
 

@@ -17,7 +17,7 @@ namespace Parser.Db2
 		public override char	OpeningDelimiter	=> '"';
 		public override char	ClosingDelimiter	=> '"';
 		public override int		MaxIdentifierLength	=> 255;
-		public override EngineType Type				=> EngineType.IBM_DB2;
+		public override EngineType Type				=> EngineType.DB2Luw;
 		public override bool SupportsSchemas		=> true;
 		
 		/// <summary>

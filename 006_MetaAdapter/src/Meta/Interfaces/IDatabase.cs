@@ -352,6 +352,8 @@ public interface IDatabase : IConnValidation, IAsyncDisposable
   Task<IDataReader> GetCursorReader(object cursorValue, int timeout = 30);
 
   IBulkLoader NewBulkLoader(BulkLoaderSettings settings);
+  IDirectDataWriter GetDirectTableWriter(ConnInfo info, QualifiedName tableName, LoaderColumnInfo[] columns, DirectTableWriterInfo writerInfo, string tableCommentSql);
+  IDirectDataWriter GetDirectTableWriter(ConnInfo info, System.IO.Stream writeStream, System.Text.Encoding encoding, LoaderColumnInfo[] columns, EngineType? targetEngine = null);
 
   // Utility
   string Expanded(string value);

@@ -32,8 +32,6 @@ public interface IEngine : IUnderstandsDefaultValue
     FrozenSet<ColumnType> NonIndexableTypes { get; }
     QuoteEscape? EscapeMode { get; set; }
 
-    DefaultValue ParseDefaultValue(string value, ColumnType columnType);
-    string DefaultValueString(IDefaultValue defaultValue, ColumnType columnType);
     ColumnDataType SanitizedDataType(ColumnDataType dataType, DatabaseAttributes? attributes = null);
     ColumnDataType ColumnDefaultMapping(ColumnDataType dataType, DatabaseAttributes? attributes = null);
     bool Indexable(ColumnType type);
@@ -51,6 +49,8 @@ public interface IEngine : IUnderstandsDefaultValue
 /// <summary>An engine that turns default values into its own text; handed to DefaultValue.</summary>
 public interface IUnderstandsDefaultValue
 {
+    DefaultValue ParseDefaultValue(string value, ColumnType columnType);
+    string DefaultValueString(IDefaultValue defaultValue, ColumnType columnType);
 }
 
 }

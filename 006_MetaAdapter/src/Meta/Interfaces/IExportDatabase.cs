@@ -14,6 +14,8 @@ namespace Meta.Interfaces;
 public interface IExportDatabase
 {
   bool ShouldExport { get; }
+  /// <summary>The storage the tables are exported to.</summary>
+  StorageConnInfo ExportInfo { get; }
   Task<ResultTuple> ExportTable(QualifiedName tableName, QualifiedName tableNameTarget, IEnumerable<TableColumn> columns, DateTime timestamp, StorageTemperature temperature, string? wherePart);
 
   /// <summary>

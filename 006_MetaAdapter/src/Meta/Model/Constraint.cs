@@ -232,11 +232,12 @@ namespace Meta.Model
 
 		public static string StrForeignKeyAction(ForeignKeyActionType actionType, ForeignKeyAction action)
 		{
-			return (actionType switch
+			// NoAction adds no clause, so no bare ON UPDATE / ON DELETE is left behind.
+			return action == ForeignKeyAction.NoAction ? string.Empty : (actionType switch
 			{
 				ForeignKeyActionType.None => string.Empty,
-				ForeignKeyActionType.Delete => nameof(DeleteAction) + " ",
-				ForeignKeyActionType.Update => nameof(UpdateAction) + " ",
+				ForeignKeyActionType.Delete => "ON DELETE",
+				ForeignKeyActionType.Update => "ON UPDATE",
 			}) + " " + StrForeignKeyAction(action);
 		}
 
@@ -321,7 +322,7 @@ namespace Meta.Model
 					var fgnCols = string.Join(", ", ForeignColumns.Select(db.Expanded));
 					var updAction = updateAction ? " " + Constraint.StrForeignKeyAction(Constraint.ForeignKeyActionType.Update, UpdateAction) : null;
 					var delAction = deleteAction ? " " + Constraint.StrForeignKeyAction(Constraint.ForeignKeyActionType.Delete, DeleteAction) : null;
-					return $"    Constraint {db.Expanded(Name)} Foreign Key ({columns}) References {db.Expanded(ForeignTableName)} ({fgnCols}),{updAction}{delAction}";
+					return $"    Constraint {db.Expanded(Name)} Foreign Key ({columns}) References {db.Expanded(ForeignTableName)} ({fgnCols}){updAction}{delAction},";
 				case ConstraintType.Check:
 					return $"    Constraint {db.Expanded(Name)} Check ({Definition}),";
 				case ConstraintType.Default:

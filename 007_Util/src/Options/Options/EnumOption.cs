@@ -22,6 +22,21 @@ public class EnumOption<T> : OptionValue<T>
 		_items = Enum.GetValues(typeof(T)).Cast<T>().ToArray();
 	}
 
+	/// <summary>An option over all members of T, also read under its former names.</summary>
+	public EnumOption(string name,
+		string caption,
+		T defaultValue,
+		string? description,
+		string[] oldNames) : base(name,
+		caption,
+		defaultValue,
+		description,
+		null,
+		oldNames) {
+		_value = defaultValue;
+		_items = Enum.GetValues(typeof(T)).Cast<T>().ToArray();
+	}
+
 	protected override string ToValueString(T item) => (item ?? _value).ToEnumMember();
 
 	protected override T FromValueString(string? item) =>

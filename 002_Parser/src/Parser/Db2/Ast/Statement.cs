@@ -51,7 +51,7 @@ public abstract class Statement : AstNode, Base.Interfaces.Ast.IStatement
                 RenameStatement o => o.BuildRenameTable(),
                 CommitTransactionStatement o => o.ToOmniCommit(),
                 RollbackTranStatement o => o.CreateOmniRollback(),
-                SavepointStatement o => o.CreateOmniSavepoint(),
+                Parser.TSQL.Base.SavepointStatement o => o.CreateOmniSavepoint(),
                 LockStatement o => o.ToOmniLock(),
                 CompoundStatement9 o => o.AsOmniBlock(),
                 DbIfStatement o => o.ToOmniIfStatement(),

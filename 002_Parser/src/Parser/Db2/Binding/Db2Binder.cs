@@ -28,7 +28,7 @@ public sealed partial class Db2Binder : BaseBinder
 	/// Builds a fresh binding context with a new DB2 semantic engine and ANSI identifier
 	/// comparison.
 	/// </summary>
-	public Db2Binder() : this(new DB2BindingContext(new Db2SemanticSqlEngine (), IdentifierComparisonMode.ANSI))
+	public Db2Binder() : this(new DB2BindingContext(new Db2SemanticSqlEngine (), IdentifierComparisonMode.UppercasedInsensitive))
 	{
 	
 	}

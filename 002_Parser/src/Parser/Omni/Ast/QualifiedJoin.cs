@@ -9,7 +9,7 @@ public sealed class QualifiedJoin(TextRange textRange) : AstNode(textRange)
 {
     public TableJoinType JoinType { get; init; }
 
-    public TableJoinHintType Hint { get; init; }
+    public TableJoinHintType? Hint { get; init; }
 
     [Child] public TableReference? Left { get; init { field = value; value?.SetParentNode(this); } }
 

@@ -179,7 +179,7 @@ public sealed class TeradataBinder : BaseBinder
     /// </summary>
     private static ScopedContextManager CreateMasterContext()
     {
-        var context = new ScopedContextManager(new TeradataSemanticSqlEngine(), IdentifierComparisonMode.None);
+        var context = new ScopedContextManager(new TeradataSemanticSqlEngine(), IdentifierComparisonMode.AlwaysInsensitive);
 
         // Add base Teradata object definitions
         var objectDefinitions = new List<ContextInfo>();

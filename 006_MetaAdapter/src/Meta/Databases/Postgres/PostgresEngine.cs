@@ -87,15 +87,15 @@ public class PostgresEngine() : BaseEngine
 	}
 	/// <summary>
 	/// Null stays null, and NUL characters are removed in every mode. The default mode doubles
-	/// single quotes, so "it's" becomes "it''s". Both also doubles backslashes, and Backslash
-	/// doubles backslashes only.
+	/// single quotes, so "it's" becomes "it''s". Backslash (the mode PostgresDatabase sets when
+	/// standard_conforming_strings is off) and Both also double backslashes.
 	/// </summary>
 	[return: System.Diagnostics.CodeAnalysis.NotNullIfNotNull(nameof(value))]
 	public override string Escape(string value) => value switch
 	{
 		null => null, _ => (EscapeMode switch
 		{
-			Util.QuoteEscape.Backslash => value.Replace("\0", string.Empty).Replace(@"\", @"\\"),
+			Util.QuoteEscape.Backslash => value.Replace("\0", string.Empty).Replace("'", "''").Replace(@"\", @"\\"),
 			Util.QuoteEscape.Both => value.Replace("\0", string.Empty).Replace("'", "''").Replace(@"\", @"\\"),
 			_ => value.Replace("\0", string.Empty).Replace("'", "''")
 		})

@@ -113,6 +113,11 @@ public interface IDataImporter
 	protected string[] GetWarmTableScripts(IDatabase db, DataImportSettings settings);
 
 	/// <summary>
+	/// The connection of the intermediate files that the import reads, under the target's storage; pathInfix names the character-set variant.
+	/// </summary>
+	public ConnInfo GetIntermediateConnInfo(ConnInfo targetInfo, string pathInfix);
+
+	/// <summary>
 	/// Some importer require single script for all source (EX : bigquery)
 	/// </summary>
 	/// <param name="db"></param>

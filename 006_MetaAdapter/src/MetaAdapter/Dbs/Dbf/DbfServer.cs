@@ -4,6 +4,7 @@
  * in the same resolved delimiter on both sides.
  */
 using Meta;
+using Meta.Engines;
 namespace MetaAdapter.Dbs.Dbf;
 
 public class DbfServer : Server

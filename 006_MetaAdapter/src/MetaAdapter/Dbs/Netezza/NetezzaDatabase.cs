@@ -27,7 +27,7 @@ namespace MetaAdapter.Dbs.Netezza;
 /// callers read all metadata in one pass, use multi-column distribution and ask for sizes of all
 /// tables.
 /// </summary>
-public class NetezzaDatabase : OdbcDatabase
+public partial class NetezzaDatabase : OdbcDatabase
 {
 	public NetezzaDatabase(Server parentServer, string name) : base(parentServer, name) { }
 
@@ -172,8 +172,8 @@ public class NetezzaDatabase : OdbcDatabase
 			var schemaName = (string)reader[SchemaName];
 			var tableName = (string)reader[TableName];
 
-			var recordCount = ToNullableLong(reader[@"reltuples"]);
-			var bytes = ToNullableLong(reader[@"bytes"]);
+			var recordCount = reader[@"reltuples"].ToNullableLong();
+			var bytes = reader[@"bytes"].ToNullableLong();
 
 			list.Add(new TableSizeInformation
 				{
@@ -268,7 +268,7 @@ public class NetezzaDatabase : OdbcDatabase
 			{
 			var schemaName = (string)reader[SchemaName];
 			var tableName = (string)reader[TableName];
-			var seqNum = ToInteger(reader[@"seqnum"]);
+			var seqNum = reader[@"seqnum"].ToInteger();
 			var distributionKey = (string)reader[@"distkey"];
 
 			// A row whose seqnum is 1 starts a new key list. Each row then appends its key and
@@ -340,7 +340,7 @@ public class NetezzaDatabase : OdbcDatabase
 			{
 			var schemaName = (string)reader[SchemaName];
 			var tableName = (string)reader[TableName];
-			int ordinalPosition = ToInteger(reader[@"attnum"]);	//https://www.postgresql.org/docs/9.3/catalog-pg-attribute.html
+			int ordinalPosition = reader[@"attnum"].ToInteger();	//https://www.postgresql.org/docs/9.3/catalog-pg-attribute.html
 			var columnName = (string)reader[@"attname"];
 			// The SQL counts a column as nullable only when it is neither declared not null nor
 			// used for distribution.
@@ -348,9 +348,9 @@ public class NetezzaDatabase : OdbcDatabase
 
 			var description = ((object)reader[@"description"]).ToNullableString();
 			var defaultValue = ((object)reader[@"adsrc"]).ToNullableString();
-			int dataTypePackedRepresentation = ToInteger(reader[@"typname"]);
-			var dataTypePrecision = ToNullableInteger(reader[@"atttypmod"]);
-			var dataTypeScale = ToNullableInteger(reader[@"attlen"]);
+			int dataTypePackedRepresentation = reader[@"typname"].ToInteger();
+			var dataTypePrecision = reader[@"atttypmod"].ToNullableInteger();
+			var dataTypeScale = reader[@"attlen"].ToNullableInteger();
 
 			// Rows for tables that FetchTables did not register are skipped without adding a
 			// column.
@@ -557,7 +557,7 @@ public class NetezzaDatabase : OdbcDatabase
 			var schemaName = (string)reader[SchemaName];
 			var tableName = (string)reader[TableName];
 			var name = (string)reader[@"constraint_name"];
-			int ordinalPosition = ToInteger(reader[@"key_seq"]);
+			int ordinalPosition = reader[@"key_seq"].ToInteger();
 			var columnName = (string)reader[@"column_name"];
 
 			var refSchemaName = (string)reader[@"referenced_schema_name"];

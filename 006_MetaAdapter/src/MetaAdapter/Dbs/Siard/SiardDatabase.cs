@@ -85,6 +85,9 @@ public class SiardDatabase(SiardServer parentServer, string name) : Meta.Databas
     //  For XML documents it is possible that the encoding is not explicitly indicated, for example in an XML declaration. However Unicode indicates that when a BOM is given and no encoding indicated then the encoding of the BOM applies, i.e. options UTF-8 or UTF-16.
     public static Encoding TextEncoding => Encoding.UTF8;
 
+    /// <summary>Added (issue 5): the SIARD type of a column whose lob files hold raw bytes (SiardColumnXml).</summary>
+    public const string BlobXmlDataType = "binary large object";
+
     /// <summary>
     /// Both the flag set by Connect and the file must be present, so deleting the archive reports
     /// disconnected even without a call to Disconnect.

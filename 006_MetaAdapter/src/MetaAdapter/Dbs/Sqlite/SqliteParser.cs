@@ -192,17 +192,17 @@ namespace MetaAdapter.Dbs.Sqlite
             // as both delimiters.
             if (value.StartsWith('"'))
             {
-                return Helper.WithoutDelimiters(value, '"', '"');
+                return Util.Helper.WithoutDelimiters(value, '"', '"');
             }
 
             // When the token matches one of two resolved opening strings, the following tokens are
             // joined with no separator. Joining stops at a token matching one of two closing
             // strings, and that closing token is skipped. The opening token itself is not part of
             // the result.
-            if (Helper.StrEqAnyI(value, new[] { StringResolver.GetString(1332332580), StringResolver.GetString(1332330370) }))
+            if (Util.Helper.StrEqAnyI(value, new[] { StringResolver.GetString(1332332580), StringResolver.GetString(1332330370) }))
             {
                 var result = string.Empty;
-                while (!Helper.StrEqAnyI(CurrentText(), new[] { StringResolver.GetString(1332332604), StringResolver.GetString(1332330370) }))
+                while (!Util.Helper.StrEqAnyI(CurrentText(), new[] { StringResolver.GetString(1332332604), StringResolver.GetString(1332330370) }))
                 {
                     result += CurrentText();
                     Advance(1);
@@ -476,7 +476,7 @@ namespace MetaAdapter.Dbs.Sqlite
             var columnType = ReadValue();
             // A column with no type is followed directly by a separator or closing token. Retreat
             // puts that token back, and a fixed resolved type name is used instead.
-            if (Helper.StrEqAnyI(columnType, new[] { StringResolver.GetString(1332343647), StringResolver.GetString(1332333949) }))
+            if (Util.Helper.StrEqAnyI(columnType, new[] { StringResolver.GetString(1332343647), StringResolver.GetString(1332333949) }))
             {
                 Retreat();
                 columnType = StringResolver.GetString(1332276831);

@@ -197,7 +197,7 @@ public sealed class DbfReader : BaseReader, IDataReader
                 {
                     // A descriptor with this name gets no DbfField, and its length is not added to
                     // the running offset.
-                    if (GetHeader().GetFields5()[i].Name == StringResolver.GetString(1332226717))
+                    if (GetHeader().GetFields5()[i].FieldName == StringResolver.GetString(1332226717))
                     {
                         continue;
                     }
@@ -207,7 +207,7 @@ public sealed class DbfReader : BaseReader, IDataReader
                     if (field.DataType.Type == ColumnType.Unknown)
                     {
                         TelemetrySvc.Send(new DataTypeUnknownEvent(BaseEngine.CodeFromType(EngineType.DBF),
-                            GetHeader().GetFields5()[i].Type.ToString(), StringResolver.GetString(1332227034)));
+                            GetHeader().GetFields5()[i].TypeCode.ToString(), StringResolver.GetString(1332227034)));
                     }
 
                     break;
@@ -441,7 +441,7 @@ public sealed class DbfReader : BaseReader, IDataReader
     {
         // Reads at the shared reader's current position, so records come back one after another.
         // The result tells whether a record was loaded.
-        return dbf.Record.Read(GetReader());
+        return dbf.Record.ReadRecord(GetReader());
     }
 
     public override string GetDataTypeName(int i)

@@ -78,7 +78,7 @@ namespace MetaAdapter.Dbs.Dbf.NativeDbf
 
 			// _filePosition counts every record consumed, deleted or not, so the loop stops at the
 			// true end even when the last rows are deleted.
-			while (_filePosition < _dbfBase.GetHeader().NumRecords)
+			while (_filePosition < _dbfBase.GetHeader().RecordCount)
 			{
 				// Reading the whole record, including the leading flag byte, leaves the stream on
 				// the next record boundary even for skipped rows.

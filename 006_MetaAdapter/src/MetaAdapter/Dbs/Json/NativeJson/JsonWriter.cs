@@ -1,7 +1,8 @@
 /*
- * Added (issue 5): writes one table's rows as JSON Lines, one object a line keyed by column name,
- * into a file of the storage, as JsonDatabase hands it out for direct loads. GetFileName is where
- * the file goes, which JsonDatabase also reports as the table's path.
+ * Added (issue 5): writes one table's rows as a JSON array, one object a line keyed by column name,
+ * into a file of the storage, as JsonDatabase hands it out for direct loads; JsonReader reads the
+ * file as one document, a root array giving one record an element. GetFileName is where the file
+ * goes, which JsonDatabase also reports as the table's path.
  */
 using System.IO;
 using System.Text.Json;
@@ -18,6 +19,8 @@ public sealed class JsonWriter : IDirectDataWriter
     private readonly Stream _stream;
     private readonly Utf8JsonWriter _writer;
     private readonly LoaderColumnInfo[] _columns;
+    private long _rows;
+    private bool _finished;
 
     public JsonWriter(IStorage storage, QualifiedName tableName, LoaderColumnInfo[] columns)
     {
@@ -27,10 +30,11 @@ public sealed class JsonWriter : IDirectDataWriter
     }
 
     public static string GetFileName(IStorage storage, QualifiedName tableName) =>
-        Path.Combine(storage.StoragePath, FileHelper.SanitizeFilename($"{tableName}") + ".jsonl");
+        Path.Combine(storage.StoragePath, FileHelper.SanitizeFilename($"{tableName}") + ".json");
 
     public ValueTask WriteRow(object?[] values, long bytesRead)
     {
+        _stream.WriteByte((byte)(_rows++ == 0 ? '[' : ','));
         _writer.WriteStartObject();
         for (var i = 0; i < _columns.Length; i++)
         {
@@ -39,7 +43,7 @@ public sealed class JsonWriter : IDirectDataWriter
         }
         _writer.WriteEndObject();
         _writer.Flush();
-        // Each line is a value of its own, so the writer starts afresh after the line break.
+        // Each object is a value of its own to the writer, so it starts afresh after the line break.
         _stream.WriteByte((byte)'\n');
         _writer.Reset(_stream);
         return ValueTask.CompletedTask;
@@ -47,6 +51,13 @@ public sealed class JsonWriter : IDirectDataWriter
 
     public async ValueTask Finish()
     {
+        if (_finished)
+            return;
+        _finished = true;
+        // An empty table is an empty array.
+        if (_rows == 0)
+            _stream.WriteByte((byte)'[');
+        _stream.WriteByte((byte)']');
         await _writer.FlushAsync();
         await _stream.FlushAsync();
     }

@@ -86,7 +86,7 @@ public sealed class SiardDatabaseReader : IDisposable
         // A table matches when its name equals tableName.Name and the name of its enclosing Schema
         // equals tableName.Parent. For example, table orders under schema sales with rows 42
         // yields 42; a missing rows element or no matching table yields 0.
-        return Meta.Elements(xmlNs + "Schemas").Elements(xmlNs + "Schema").Elements(xmlNs + "Tables").Elements(xmlNs +  "Table")
+        return Meta.Elements(xmlNs + "schemas").Elements(xmlNs + "schema").Elements(xmlNs + "tables").Elements(xmlNs + "table")
             .Where(w =>w.Element(xmlNs + "name")?.Value == tableName.Name &&
                        w.Parent?.Parent?.Element(xmlNs + "name")?.Value == tableName.Parent)
             .Select(s => Convert.ToInt64(s.Element(xmlNs + "rows")?.Value ?? "0")).FirstOrDefault();

@@ -187,7 +187,7 @@ public sealed class SiardTableReader : BaseReader
         if (pkInfo != null)
         {
             result = new Index(pkInfo.primaryKeyName, _tableName, IndexType.Primary);
-            pkInfo.columns.ForEach(result.AddColumn);
+            Array.ForEach(pkInfo.columns, column => result.AddColumn(column));
         }
 
         return result;
@@ -228,7 +228,7 @@ public sealed class SiardTableReader : BaseReader
         foreach (var candidateKey in candidateKeys)
         {
             var index = new Index(candidateKey.candidateKeyName, _tableName, IndexType.Unique);
-            candidateKey.columnNames.ForEach(index.AddColumn);
+            Array.ForEach(candidateKey.columnNames, column => index.AddColumn(column));
             results.Add(index);
         }
 

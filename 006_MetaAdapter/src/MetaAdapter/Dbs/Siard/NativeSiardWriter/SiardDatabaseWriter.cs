@@ -15,6 +15,7 @@ using System.Xml;
 using System.Xml.Linq;
 
 using Meta.Databases.Siard;
+using MetaAdapter.Properties;
 
 using Util.Extensions;
 

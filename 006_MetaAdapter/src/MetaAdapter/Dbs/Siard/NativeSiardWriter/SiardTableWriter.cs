@@ -1,8 +1,9 @@
 /*
  * Streams one table's rows into a SIARD table XML file and, on Finish, writes its matching .xsd
  * from an embedded template. The constructor clears and recreates the table folder under
- * siard/content, opens both writers and starts the open table element. Each WriteRow serialises
- * one row element and stores a large value either inline or as a separate file with an MD5 digest.
+ * _siard/content, in the work folder that SiardDatabaseWriter zips, opens both writers and starts
+ * the open table element. Each WriteRow serialises one row element and stores a large value
+ * either inline or as a separate file with an MD5 digest.
  * Finish or DisposeAsync then adds closing comments, writes the schema and disposes the writers,
  * which closes the table element. Row values must line up by position with Columns.
  */
@@ -23,7 +24,7 @@ namespace MetaAdapter.Dbs.Siard.NativeSiardWriter;
 
 public sealed class SiardTableWriter : IDirectDataWriter
 {
-    private const string SIARD = "siard";
+    private const string SIARD = "_siard";
     private const string CONTENT = "content";
     private const string fileExt = ".bin";
     private const string xmlExt = ".xml";
@@ -62,7 +63,7 @@ public sealed class SiardTableWriter : IDirectDataWriter
         string dir = Path.GetDirectoryName(writerOptions.DbFile)!;
 
         // Example: SchemaFolder schema0 and TableFolder table3 give baseFolder schema0/table3 and
-        // root <DbFile dir>/siard/content/schema0/table3.
+        // root <DbFile dir>/_siard/content/schema0/table3.
         baseFolder = Path.Combine(writerOptions.SchemaFolder, writerOptions.TableFolder);
         string root = Path.Combine(dir, SIARD, CONTENT, baseFolder);
         // baseFolder must already be set here, because CheckAndTransformLobFolder appends it to
@@ -299,7 +300,7 @@ public sealed class SiardTableWriter : IDirectDataWriter
     /// <summary>
     /// Resolves where external LOB files go. An absolute LobFolder is used as is, one starting with
     /// "./" is resolved against the directory of DbFile, other values for which HasContent holds go
-    /// under siard, and the rest go under siard/content; baseFolder is then appended.
+    /// under _siard, and the rest go under _siard/content; baseFolder is then appended.
     /// </summary>
     private string CheckAndTransformLobFolder()
     {

@@ -1,0 +1,47 @@
+using Meta;
+using Meta.Loader;
+using Xunit;
+
+namespace MetaAdapter.Tests;
+
+/// <summary>The DBF engine on a folder the test makes: a table written by its direct writer and read back.</summary>
+public sealed class DbfJobsTests : IDisposable
+{
+    private readonly string _folder = Directory.CreateTempSubdirectory("meta_dbf").FullName;
+
+    public void Dispose() => Directory.Delete(_folder, true);
+
+    [Theory]
+    [InlineData(DbfTargetVersionType.dBase3)]
+    [InlineData(DbfTargetVersionType.VisualFoxPro)]
+    public async Task Writes_a_table_and_reads_it_back(DbfTargetVersionType version)
+    {
+        var info = new ConnInfo(EngineType.DBF) { Database = _folder, DbfTargetVersion = version };
+        var db = Creator.NewDatabase(info);
+        db.Connect();
+        var columns = new[]
+        {
+            new LoaderColumnInfo { Name = "id", DataType = new SimpleDataType(ColumnType.DECIMAL) { Precision = 6 } },
+            new LoaderColumnInfo { Name = "name", DataType = new SimpleDataType(ColumnType.VARCHAR) { Precision = 20 } },
+            new LoaderColumnInfo { Name = "note", DataType = new SimpleDataType(ColumnType.TEXT) { Precision = version == DbfTargetVersionType.VisualFoxPro ? 4 : 10 } }
+        };
+        await using (var writer = db.GetDirectTableWriter(info, new QualifiedName("people", false), columns, null, null))
+        {
+            await writer.WriteRow([1, "Ann", "first"], 0);
+            await writer.WriteRow([2, "Bob", null], 0);
+        }
+
+        db.FetchTables(false);
+        var table = Assert.Single(db.Tables);
+        Assert.Equal("people", table.Name.Name);
+        db.FetchSingleTableColumns(table, false);
+        Assert.Equal(["id", "name", "note"], table.Columns.Select(c => c.Name));
+        Assert.Equal(2, await db.GetTableRecordCountAsync(table.Name, null));
+
+        using var reader = db.GetTableReader(table.Name, ["id", "name", "note"], ["id", "name", "note"], null);
+        var rows = new List<string>();
+        // a dBase 3 memo fills its 512-byte block with blanks before the end marker
+        while (reader.Read()) rows.Add($"{reader.GetValue(0)}:{reader.GetValue(1)}:{reader.GetValue(2)?.ToString().TrimEnd()}");
+        Assert.Equal(["1:Ann:first", "2:Bob:"], rows);
+    }
+}

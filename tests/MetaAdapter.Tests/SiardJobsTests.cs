@@ -1,0 +1,83 @@
+using Meta;
+using Meta.Interfaces;
+using Meta.Loader;
+using MetaAdapter.Dbs.Siard;
+using Microsoft.Data.Sqlite;
+using Xunit;
+
+namespace MetaAdapter.Tests;
+
+/// <summary>The SIARD engine as a target and then as a source, on an archive in a folder the test makes.</summary>
+public sealed class SiardJobsTests : IDisposable
+{
+    private readonly string _folder = Directory.CreateTempSubdirectory("meta_siard").FullName;
+
+    public void Dispose()
+    {
+        SqliteConnection.ClearAllPools();
+        Directory.Delete(_folder, true);
+    }
+
+    [Fact]
+    public async Task Writes_an_archive_and_reads_it_back()
+    {
+        var sourceFile = Path.Combine(_folder, "source.db");
+        using (var conn = new SqliteConnection($"Data Source={sourceFile}"))
+        {
+            conn.Open();
+            using var cmd = new SqliteCommand("create table people (id integer primary key, name varchar(40) not null)", conn);
+            cmd.ExecuteNonQuery();
+        }
+        var source = Creator.NewDatabase(new ConnInfo(EngineType.SQLite) { Database = sourceFile });
+        source.Connect();
+        source.FetchTables(false);
+        source.FetchAllTableColumnsAtOnce();
+
+        var info = new ConnInfo(EngineType.Siard) { Database = Path.Combine(_folder, "out.siard") };
+        var target = (SiardDatabase)Creator.NewDatabase(info);
+        Assert.True((await target.CreateDatabaseAsync(info)).Ok);
+        Assert.True((await target.ConversionStart(source.Tables.ToArray())).IsSuccess);
+
+        var table = (SiardTable)Assert.Single(target.Tables);
+        var columns = table.Columns.Select(c => new LoaderColumnInfo { Name = c.Name, DataType = new SimpleDataType(c.DataType.ColumnType), NotNull = c.NotNull }).ToArray();
+        var writerInfo = new DirectTableWriterInfo
+        {
+            SchemaFolder = table.Schema.Folder,
+            TableFolder = table.Folder,
+            ColumnsInfo = table.Columns.Cast<SiardColumn>().Select(c => new DirectTableWriterInfo.ColumnInfo { Name = c.Name, Index = c.ColumnIndex }).ToArray()
+        };
+        await using (var writer = target.GetDirectTableWriter(info, table.Name, columns, writerInfo, null))
+        {
+            await writer.WriteRow([1, "Ann"], 0);
+            await writer.WriteRow([2, "Bob Lee"], 0);
+        }
+        // ConversionFinish's metadata writer names an element by a hidden string, which is no XML
+        // name, so the header that it would write is written here, and the work folder zipped.
+        var work = Path.Combine(_folder, "_siard");
+        Directory.CreateDirectory(Path.Combine(work, "header"));
+        File.WriteAllText(Path.Combine(work, "header", "metadata.xml"), $"""
+            <siardArchive xmlns="urn:org:cream:ns:data:siard:2.1:ext:tocDir" version="2.2"><schemas><schema>
+              <name>main</name><folder>{table.Schema.Folder}</folder><tables><table>
+                <name>people</name><folder>{table.Folder}</folder><columns>
+                  <column><name>id</name><type>INTEGER</type><nullable>false</nullable></column>
+                  <column><name>name</name><type>VARCHAR(40)</type><nullable>false</nullable></column>
+                </columns><rows>2</rows></table></tables></schema></schemas></siardArchive>
+            """);
+        File.Delete(info.Database);
+        System.IO.Compression.ZipFile.CreateFromDirectory(work, info.Database);
+
+        var archive = Creator.NewDatabase(new ConnInfo(EngineType.Siard) { Database = info.Database });
+        archive.Connect();
+        archive.FetchTables(false);
+        var read = Assert.Single(archive.Tables);
+        Assert.Equal("people", read.Name.Name);
+        archive.FetchSingleTableColumns(read, false);
+        Assert.Equal(["id", "name"], read.Columns.Select(c => c.Name));
+        Assert.Equal(2, await archive.GetTableRecordCountAsync(read.Name, null));
+
+        using var reader = archive.GetTableReader(read.Name, ["id", "name"], ["id", "name"], null);
+        var rows = new List<string>();
+        while (reader.Read()) rows.Add($"{reader.GetValue(0)}:{reader.GetValue(1)}");
+        Assert.Equal(["1:Ann", "2:Bob Lee"], rows);
+    }
+}

@@ -1,0 +1,88 @@
+using System;
+using System.Linq;
+using Meta.Partitioning.Descriptors;
+using Xunit;
+
+namespace Parser.Tests;
+
+public class TeradataTests
+{
+    [Fact]
+    public void ParseScript_gives_a_statement_per_query_insert_and_delete()
+    {
+        const string sql = "SELECT t.a, u.b FROM db1.t1 AS t INNER JOIN db1.t2 u ON t.id = u.id WHERE t.a > 1;\n"
+                         + "INSERT INTO db1.t1 (id, name) VALUES (1, 'x');\n"
+                         + "DELETE FROM db1.t1 WHERE id = 2;";
+
+        var unit = Parser.Teradata.Api.ParseScript(sql);
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal(
+            new[] { typeof(SubquerySelectStatement), typeof(TeradataInsertStatement), typeof(DeleteStatement3) },
+            unit.Statements.Select(s => s.GetType()).ToArray());
+    }
+
+    [Fact]
+    public void ReEmit_prints_the_parsed_statements_back()
+    {
+        const string sql = "sel a from t1 t join t2 on t.id = t2.id;insert into db1.t1 (id, name) values (1, 'x');"
+                         + "update db1.t1 set name = 'y' where id = 1; drop table db1.t1;";
+
+        var script = Parser.Teradata.Api.ReEmit(sql);
+
+        Assert.Equal(
+            "SELECT a FROM t1 AS t INNER JOIN t2 ON t.id = t2.id;\n"
+            + "INSERT INTO db1.t1 (id, name) VALUES (1, 'x');\n"
+            + "UPDATE db1.t1 SET name = 'y' WHERE id = 1;\n"
+            + "DROP TABLE db1.t1;",
+            script);
+    }
+
+    [Fact]
+    public void AnalyzePartitions_reads_range_partitioning_by_date_and_by_number()
+    {
+        var byDate = Parser.Teradata.Analyzer.Partitions.AnalyzePartitions(
+            "CREATE TABLE db1.sales (id INTEGER, d DATE) PRIMARY INDEX (id) "
+            + "PARTITION BY RANGE_N(d BETWEEN DATE '2020-01-01' AND DATE '2020-06-30' EACH INTERVAL '1' MONTH);");
+        var byNumber = Parser.Teradata.Analyzer.Partitions.AnalyzePartitions(
+            "CREATE TABLE db1.sales (id INTEGER) PRIMARY INDEX (id) PARTITION BY RANGE_N(id BETWEEN 1 AND 100 EACH 10);");
+
+        var date = Assert.IsType<DatePartitioning>(byDate);
+        Assert.Equal("d", date.ColumnName);
+        Assert.Equal(Enumerable.Range(1, 6).Select(m => new DateTime(2020, m, 1)), date.Boundaries);
+        var number = Assert.IsType<SlicedNumericPartitioning>(byNumber);
+        Assert.Equal(("id", 1L, 100L, 10L), (number.ColumnName, number.From, number.To, number.Slice));
+    }
+
+    [Fact]
+    public void AnalyzePartitions_without_a_partition_clause_gives_no_partitioning()
+    {
+        var result = Parser.Teradata.Analyzer.Partitions.AnalyzePartitions("CREATE TABLE db1.t1 (id INTEGER) PRIMARY INDEX (id);");
+
+        Assert.IsType<NoPartitioning>(result);
+    }
+
+    [Fact]
+    public void Malformed_script_gives_the_syntax_error_range_and_keeps_the_good_statements()
+    {
+        const string sql = "DROP TABLE db1.t1; CREATE TABLE db1.t2 (id INTEGER";
+
+        var unit = Parser.Teradata.Api.ParseScript(sql);
+
+        Assert.IsType<DropStatementNode>(Assert.Single(unit.Statements));
+        var error = Assert.Single(unit.SyntaxErrors);
+        Assert.Equal(sql.IndexOf("CREATE", StringComparison.Ordinal), error.Offset);
+        Assert.Equal(sql.Length, error.EndOffset);
+    }
+
+    // The last statement of a script needs no semicolon: the parser's look-ahead past the last
+    // token must read as "no token" in its token tables.
+    [Fact]
+    public void Statement_without_a_closing_semicolon_parses_to_the_end_of_the_script()
+    {
+        var unit = Parser.Teradata.Api.ParseScript("SELECT a FROM t1 t JOIN t2 ON t.id = t2.id");
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.IsType<SubquerySelectStatement>(Assert.Single(unit.Statements));
+    }
+}

@@ -1,0 +1,135 @@
+using Meta;
+using Meta.Interfaces;
+using MetaAdapter;
+using MySqlConnector;
+using Npgsql;
+using Util;
+using Xunit;
+
+namespace ReplicationEngine.Tests;
+
+/// <summary>
+/// The engine's jobs, started behind the licence check as PLAN.md says: a ReplicationProject3 with
+/// its settings and a ReplicationOptions2 go to a ReplicationCoordinator, whose status task runs
+/// the stages. PostgreSQL and MariaDB are the servers .ci/run starts; every test uses names of its
+/// own.
+/// </summary>
+public sealed class EngineJobTests : IDisposable
+{
+    private const string PgServer = "Host=127.0.0.1;Port=5432;Username=postgres;Password=postgres;Database=fc_test";
+    private const string MariaServer = "Server=127.0.0.1;Port=3306;User ID=fc;Password=fc;Database=fc_test";
+
+    private readonly string _id = "h4e" + Guid.NewGuid().ToString("N")[..8];
+    private readonly List<string> _cleanup = [];
+
+    public void Dispose()
+    {
+        foreach (var sql in _cleanup)
+        {
+            try
+            {
+                if (sql.StartsWith("pg:")) PgExec(sql[3..]);
+                else MariaExec(sql);
+            }
+            catch
+            {
+                // cleanup of a test that failed half-way
+            }
+        }
+    }
+
+    private static void PgExec(string sql)
+    {
+        using var conn = new NpgsqlConnection(PgServer);
+        conn.Open();
+        using var cmd = new NpgsqlCommand(sql, conn);
+        cmd.ExecuteNonQuery();
+    }
+
+    private static void MariaExec(string sql)
+    {
+        using var conn = new MySqlConnection(MariaServer);
+        conn.Open();
+        using var cmd = new MySqlCommand(sql, conn);
+        cmd.ExecuteNonQuery();
+    }
+
+    private static object MariaScalar(string sql)
+    {
+        using var conn = new MySqlConnection(MariaServer);
+        conn.Open();
+        using var cmd = new MySqlCommand(sql, conn);
+        return cmd.ExecuteScalar();
+    }
+
+    private static IDatabase Open(ConnInfo info)
+    {
+        info.FillDbConnInfos();
+        return Creator.NewDatabase(info);
+    }
+
+    private static IDatabase Postgres() => Open(new ConnInfo(EngineType.Postgres)
+        { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" });
+
+    private static IDatabase MariaDb(string database) => Open(new ConnInfo(EngineType.MariaDB)
+        { Server = "127.0.0.1", Port = 3306, Username = "fc", Password = "fc", Database = database });
+
+    private static ReplicationProject3 NewProject(ReplicationProjectType type, IDatabase source, IDatabase target, params QualifiedName[] tables)
+    {
+        var project = new ReplicationProject3();
+        project.SetOptions(new ReplicationSettings(type));
+        // One worker per table is plenty; the default of 128 workers opens 128 connections.
+        project.GetOptions().SetParallelism(2);
+        project.AddSourceAndTarget(source, target);
+        project.AddQualifiedNames(tables, true, IdentifierComparisonMode.AlwaysInsensitive);
+        return project;
+    }
+
+    private static Task<ResultTuple> RunAsync(ReplicationProject3 project, ReplicationOperation operation, params QualifiedName[] tables)
+    {
+        // As Program.StartReplication builds them.
+        var options = new ReplicationOptions2
+        {
+            Application = AppName.FullConvert,
+            Label = nameof(EngineJobTests),
+            IncludeSchemaModification = true,
+            PageSize = project.GetOptions().GetBatchSize(),
+            Filter = new NameOptions { IsRequired = project.GetOptions().GetLogEnabled() },
+            TableSelection = TableSelection.Selected,
+            UseTimestampForTmpTables = true,
+        };
+        return new ReplicationCoordinator(project, operation, options, CancellationToken.None).GetStatusAsync();
+    }
+
+    [Fact]
+    public async Task Conversion_PostgresToMariaDb_CopiesSchemaRowsIndexesAndForeignKeys()
+    {
+        // The PostgreSQL schema has no counterpart on MariaDB: the tables land in the target's
+        // database, so their names carry the test's id.
+        var schema = _id;
+        string customer = $"{_id}_customer", orders = $"{_id}_orders";
+        _cleanup.Add($"pg:drop schema if exists {schema} cascade");
+        _cleanup.Add($"drop table if exists {orders}");
+        _cleanup.Add($"drop table if exists {customer}");
+        PgExec($"""
+            create schema {schema};
+            create table {schema}.{customer} (id integer primary key, name varchar(40) not null, joined date);
+            create table {schema}.{orders} (id integer primary key, customer_id integer not null references {schema}.{customer} (id), amount numeric(10,2));
+            create index ix_{_id}_amount on {schema}.{orders} (amount);
+            insert into {schema}.{customer} values (1, 'Ann', '2020-01-02'), (2, 'Bob', null), (3, 'Cy', '2021-03-04');
+            insert into {schema}.{orders} values (10, 1, 12.50), (11, 1, 3.25), (12, 3, 100.00);
+            """);
+        QualifiedName[] tables = [new(schema, customer), new(schema, orders)];
+
+        var project = NewProject(ReplicationProjectType.Conversion, Postgres(), MariaDb("fc_test"), tables);
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Equal(3L, Convert.ToInt64(MariaScalar($"select count(*) from {customer}")));
+        Assert.Equal(115.75m, Convert.ToDecimal(MariaScalar($"select sum(amount) from {orders}")));
+        Assert.Equal(1L, Convert.ToInt64(MariaScalar(
+            $"select count(*) from information_schema.referential_constraints where constraint_schema = 'fc_test' and table_name = '{orders}' and referenced_table_name = '{customer}'")));
+        Assert.True(Convert.ToInt64(MariaScalar(
+            $"select count(*) from information_schema.statistics where table_schema = 'fc_test' and table_name = '{orders}' and column_name = 'amount'")) > 0);
+    }
+}
