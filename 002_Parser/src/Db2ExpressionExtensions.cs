@@ -49,14 +49,14 @@ internal static class Db2ExpressionExtensions
         /// Reads Name rather than AsString from each identifier.
         /// </summary>
         internal static string[] ToColumnNames(this System.Collections.Generic.IEnumerable<IdentifierExpression> column) => column.Select(static a => a.Name).ToArray();
-        internal static string[] ToSelectNames(this SelectBlockNode column) => column.GroupBy.Items.Select(static a => a.Expression).ToValueStrings();
+        internal static string[] ToSelectNames(this SelectBlockNode column) => column.GroupBy.GroupByItemList.Select(static a => a.Expression).ToValueStrings();
         internal static string[] ToFromNames(this FullSelectNode column) => column.OrderByClause.Items.Select(static a => a.Expression).ToValueStrings();
 
         /// <summary>
         /// Only a single-name reference passes. The table is null when the reference has no Table
         /// part, while the schema is always read through AsString.
         /// </summary>
-        internal static (string schema, string table) ToTableNamePair(this TableReferenceNode3 table) => table.GetReferenceType() == DB.TableReferenceType.SingleName ? (table.SingleName.Schema.AsString, table.SingleName.Table?.Identifier.Name) : throw new Exception("COMPLEX JOIN OPERATIONS NOT SUPPORTED. Not a table.");
+        internal static (string schema, string table) ToTableNamePair(this TableReferenceNode3 table) => table.GetReferenceType() == DB.TableReferenceType.SingleName ? (table.SingleName.ConstraintSpec.Schema.AsString, table.SingleName.ConstraintSpec.Object?.Name) : throw new Exception("COMPLEX JOIN OPERATIONS NOT SUPPORTED. Not a table.");
         /// <summary>
         /// The alias is null when the column has no AliasName.
         /// </summary>

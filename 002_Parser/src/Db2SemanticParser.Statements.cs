@@ -988,4 +988,870 @@ internal sealed partial class Db2SemanticParser
         statement.EndOffset = Token.EndOffset;
         return true;
     }
+
+    // ---------------------------------------------------------------- table clauses
+
+    /// <summary>FOREIGN KEY (column, ...) references-clause</summary>
+    private bool ParseForeignKey(out ForeignKeyNode foreignKey)
+    {
+        foreignKey = new ForeignKeyNode(LookAheadToken.TextRange);
+        if (!ConsumeToken(TokenId.Foreign) || !ConsumeToken(TokenId.Key))
+            return false;
+        if (!ParseIdentifierList(foreignKey.Columns))
+            return false;
+        if (CurrentTokenId() != TokenId.References || !ParseReferencesClause(out ReferenceConstraint references))
+            return false;
+        foreignKey.ReferencedTable = references;
+        foreignKey.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// One ALTER TABLE action: ADD [COLUMN] column-definition; ADD [CONSTRAINT name] {PRIMARY KEY
+    /// (columns) | UNIQUE (columns) | FOREIGN KEY ... | CHECK (...)}; DROP {COLUMN name | PRIMARY
+    /// KEY | CONSTRAINT name | FOREIGN KEY name | UNIQUE name | CHECK name}; VOLATILE | NOT VOLATILE.
+    /// </summary>
+    private bool ParseAlterTableItem(out AlterTableItemNode item)
+    {
+        item = new AlterTableItemNode(LookAheadToken.TextRange);
+        if (ConsumeToken(TokenId.Add))
+        {
+            QualifiedName2? constraintName = null;
+            if (ConsumeToken(TokenId.Constraint) && !ParseQualifiedName(out constraintName))
+                return false;
+            item.Fallback = constraintName;
+            switch (CurrentTokenId())
+            {
+                case TokenId.Primary:
+                    Advance();
+                    if (!ConsumeToken(TokenId.Key) || !ParseIdentifierList(item.Columns))
+                        return false;
+                    item.SetItemType(AlterTableItemType.AddPrimaryKey);
+                    break;
+                case TokenId.Unique:
+                    Advance();
+                    if (!ParseIdentifierList(item.Constraints))
+                        return false;
+                    item.SetItemType(AlterTableItemType.AddUnique);
+                    break;
+                case TokenId.Foreign:
+                    if (!ParseForeignKey(out ForeignKeyNode foreignKey))
+                        return false;
+                    item.Definition = foreignKey;
+                    item.SetItemType(AlterTableItemType.AddForeignKey);
+                    break;
+                case TokenId.Check:
+                    Advance();
+                    if (!ParseCheckConstraint(out CheckConstraint2 check))
+                        return false;
+                    item.Owner = check;
+                    item.SetItemType(AlterTableItemType.AddCheck);
+                    break;
+                default:
+                    if (constraintName is not null)
+                        return false;
+                    ConsumeToken(TokenId.Column);
+                    if (!ParseNicknameDefinition(out ColumnDefinitionNode8 column))
+                        return false;
+                    item.Index = column;
+                    item.SetItemType(AlterTableItemType.AddColumn);
+                    break;
+            }
+        }
+        else if (ConsumeToken(TokenId.Drop))
+        {
+            switch (CurrentTokenId())
+            {
+                case TokenId.Primary:
+                    Advance();
+                    if (!ConsumeToken(TokenId.Key))
+                        return false;
+                    item.SetItemType(AlterTableItemType.DropPrimaryKey);
+                    break;
+                case TokenId.Column:
+                    Advance();
+                    if (!ParseIdentifier(out IdentifierExpression column))
+                        return false;
+                    item.Column = column;
+                    item.SetItemType(AlterTableItemType.DropColumn);
+                    break;
+                default:
+                    AlterTableItemType kind = CurrentTokenId() switch
+                    {
+                        TokenId.Constraint => AlterTableItemType.DropConstraint,
+                        TokenId.Foreign => AlterTableItemType.DropForeignKey,
+                        TokenId.Unique => AlterTableItemType.DropUnique,
+                        TokenId.Check => AlterTableItemType.DropCheck,
+                        _ => AlterTableItemType.Invalid,
+                    };
+                    if (kind == AlterTableItemType.Invalid)
+                        return false;
+                    Advance();
+                    if (kind == AlterTableItemType.DropForeignKey)
+                        ConsumeToken(TokenId.Key);
+                    if (!ParseQualifiedName(out QualifiedName2 name))
+                        return false;
+                    item.Fallback = name;
+                    item.SetItemType(kind);
+                    break;
+            }
+        }
+        else if (ConsumeToken(TokenId.Volatile))
+        {
+            ConsumeToken(TokenId.Cardinality);
+            item.SetItemType(AlterTableItemType.Volatile);
+        }
+        else if (ConsumeToken(TokenId.Not))
+        {
+            if (!ConsumeToken(TokenId.Volatile))
+                return false;
+            ConsumeToken(TokenId.Cardinality);
+            item.SetItemType(AlterTableItemType.NotVolatile);
+        }
+        else
+            return false;
+        item.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>ENFORCED | NOT ENFORCED [[NOT] TRUSTED] | {ENABLE | DISABLE} QUERY OPTIMIZATION</summary>
+    private bool ParseAlterationItem(out ConstraintAlterationItem item)
+    {
+        item = new ConstraintAlterationItem(LookAheadToken.TextRange);
+        if (ConsumeToken(TokenId.Enforced))
+            item.SetItemType(ConstraintAlterationItemType.Enforced);
+        else if (ConsumeToken(TokenId.Not))
+        {
+            if (!ConsumeToken(TokenId.Enforced))
+                return false;
+            if (ConsumeToken(TokenId.Trusted))
+                item.SetItemType(ConstraintAlterationItemType.NotEnforcedTrusted);
+            else if (CurrentTokenId() == TokenId.Not && NextTokenIn(new[] { TokenId.Trusted }))
+            {
+                Advance();
+                Advance();
+                item.SetItemType(ConstraintAlterationItemType.NotEnforcedNotTrusted);
+            }
+            else
+                item.SetItemType(ConstraintAlterationItemType.NotEnforced);
+        }
+        else if (ConsumeToken(TokenId.Trusted))
+            item.SetItemType(ConstraintAlterationItemType.NotEnforcedTrusted);
+        else if (CurrentTokenId() is TokenId.Enable or TokenId.Disable)
+        {
+            bool enable = CurrentTokenId() == TokenId.Enable;
+            Advance();
+            if (!ConsumeToken(TokenId.Query) || !ConsumeToken(TokenId.Optimization))
+                return false;
+            item.SetItemType(enable ? ConstraintAlterationItemType.EnableQueryOptimization : ConstraintAlterationItemType.DisableQueryOptimization);
+        }
+        else
+            return false;
+        item.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// One column option: NOT NULL; [CONSTRAINT name] {PRIMARY KEY | UNIQUE | CHECK (condition) |
+    /// references-clause}; DEFAULT [value]; INLINE LENGTH n; IMPLICITLY HIDDEN; COMPRESS SYSTEM DEFAULT.
+    /// </summary>
+    private bool ParseColumnOption(out ColumnConstraintNode2 option)
+    {
+        option = new ColumnConstraintNode2(LookAheadToken.TextRange);
+        if (ConsumeToken(TokenId.Constraint))
+        {
+            if (!ParseIdentifier(out IdentifierExpression constraintName))
+                return false;
+            option.ConstraintName = constraintName;
+        }
+        switch (CurrentTokenId())
+        {
+            case TokenId.Not:
+                Advance();
+                if (!ConsumeToken(TokenId.Null))
+                    return false;
+                option.SetNotNull(true);
+                option.SetOptionType(ColumnOptionType.Nullability);
+                break;
+            case TokenId.Null:
+                Advance();
+                option.SetOptionType(ColumnOptionType.Nullability);
+                break;
+            case TokenId.Primary:
+                Advance();
+                if (!ConsumeToken(TokenId.Key))
+                    return false;
+                option.SetOptionType(ColumnOptionType.PrimaryKeyConstraint);
+                break;
+            case TokenId.Unique:
+                Advance();
+                option.SetOptionType(ColumnOptionType.UniqueConstraint);
+                break;
+            case TokenId.Check:
+                Advance();
+                if (!ParseCheckConstraint(out CheckConstraint2 check))
+                    return false;
+                option.Check = check;
+                option.SetOptionType(ColumnOptionType.CheckConstraint);
+                break;
+            case TokenId.References:
+                if (!ParseReferencesClause(out ReferenceConstraint references))
+                    return false;
+                option.ReferencesClause = references;
+                option.SetOptionType(ColumnOptionType.ReferencesConstraint);
+                break;
+            case TokenId.With:
+            case TokenId.Default:
+                if (ConsumeToken(TokenId.With) && CurrentTokenId() != TokenId.Default)
+                    return false;
+                var holder = new ExpressionHolder(LookAheadToken.TextRange);
+                Advance(); // DEFAULT
+                if (IsExpressionStart())
+                {
+                    if (!ParseOrExpression(out Expression value))
+                        return false;
+                    holder.Operand = value;
+                }
+                holder.EndOffset = Token.EndOffset;
+                option.DefaultValue = holder;
+                option.SetOptionType(ColumnOptionType.Default);
+                break;
+            case TokenId.Inline:
+                Advance();
+                if (!ConsumeToken(TokenId.Length) || !ParsePrimaryExpression(out Expression length))
+                    return false;
+                option.Expression = length;
+                option.SetOptionType(ColumnOptionType.InlineLength);
+                break;
+            case TokenId.Implicitly:
+                Advance();
+                if (!ConsumeToken(TokenId.Hidden))
+                    return false;
+                option.SetOptionType(ColumnOptionType.ImplicitlyHidden);
+                break;
+            case TokenId.Compress:
+                Advance();
+                if (!ConsumeToken(TokenId.System) || !ConsumeToken(TokenId.Default))
+                    return false;
+                option.SetOptionType(ColumnOptionType.CompressSystemDefault);
+                break;
+            default:
+                return false;
+        }
+        option.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// The range partitioning of a table: (partition-key {, partition-key}) (partition-element
+    /// {, partition-element}), each element being [PARTITION name] boundary-spec [IN tablespace ...].
+    /// </summary>
+    private bool ParseChildList(out ChildListNode2 elements)
+    {
+        elements = new ChildListNode2(LookAheadToken.TextRange);
+        if (!ConsumeToken(TokenId.OpenParen))
+            return false;
+        do
+        {
+            if (!ParseSortKey(out OrderByItem3 key))
+                return false;
+            elements.Elements.Add(key);
+        }
+        while (ConsumeToken(TokenId.Comma));
+        if (!ConsumeToken(TokenId.CloseParen) || !ConsumeToken(TokenId.OpenParen))
+            return false;
+        do
+        {
+            var element = new ComplexExpressionNode(LookAheadToken.TextRange);
+            if (ConsumeToken(TokenId.Partition) || ConsumeToken(TokenId.Part))
+            {
+                if (!ParseIdentifier(out IdentifierExpression name))
+                    return false;
+                element.Source = name;
+            }
+            if (!ParseBoundarySpec(out PairNode6 spec))
+                return false;
+            element.Target = spec;
+            if (CurrentTokenId() == TokenId.In)
+            {
+                if (!ParseStorageClause(out AstFallbackNode storage))
+                    return false;
+                element.Fallback = storage;
+            }
+            element.EndOffset = Token.EndOffset;
+            elements.Attributes.Add(element);
+        }
+        while (ConsumeToken(TokenId.Comma));
+        if (!ConsumeToken(TokenId.CloseParen))
+            return false;
+        elements.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>WITH RESTRICT ON DROP</summary>
+    private bool ParseWithRestrictOnDrop(out PlaceholderNode9 clause)
+    {
+        clause = new PlaceholderNode9(LookAheadToken.TextRange);
+        if (!ConsumeToken(TokenId.With) || !ConsumeToken(TokenId.Restrict) || !ConsumeToken(TokenId.On) || !ConsumeToken(TokenId.Drop))
+            return false;
+        clause.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>NOT LOGGED INITIALLY</summary>
+    private bool ParseLoggedClause(out SimpleNode2 clause)
+    {
+        clause = new SimpleNode2(LookAheadToken.TextRange);
+        if (!ConsumeToken(TokenId.Not) || !ConsumeToken(TokenId.Logged) || !ConsumeToken(TokenId.Initially))
+            return false;
+        clause.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>name [(column, ...)] AS (fullselect)</summary>
+    private bool ParseCommonTableExpression(out CteNode cte)
+    {
+        cte = new CteNode(LookAheadToken.TextRange);
+        if (!ParseIdentifier(out IdentifierExpression name))
+            return false;
+        cte.Name = name;
+        if (CurrentTokenId() == TokenId.OpenParen && !ParseIdentifierList(cte.Columns))
+            return false;
+        if (!ConsumeToken(TokenId.As) || !ConsumeToken(TokenId.OpenParen))
+            return false;
+        if (!ParseFullSelect(out FullSelectNode query))
+            return false;
+        cte.Query = query;
+        if (!ConsumeToken(TokenId.CloseParen))
+            return false;
+        cte.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>A table name, the operand of a table expression.</summary>
+    private bool ParseWrapperNode(out WrapperNode node)
+    {
+        node = new WrapperNode(LookAheadToken.TextRange);
+        if (!ParseQualifiedName(out QualifiedName2 name))
+            return false;
+        node.Operand = name;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>[NOT] name</summary>
+    private bool ParseNegatableExpression(out NegatableExpression expression)
+    {
+        expression = new NegatableExpression(LookAheadToken.TextRange);
+        if (ConsumeToken(TokenId.Not))
+            expression.SetNegated(true);
+        if (!ParseIdentifier(out IdentifierExpression name))
+            return false;
+        expression.Expression = name;
+        expression.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>A key: a name or a parenthesized list of names.</summary>
+    private bool ParseKeyItem(out DualListNode item)
+    {
+        item = new DualListNode(LookAheadToken.TextRange);
+        if (CurrentTokenId() == TokenId.OpenParen)
+        {
+            if (!ParseIdentifierList(item.FirstList))
+                return false;
+        }
+        else
+        {
+            if (!ParseIdentifier(out IdentifierExpression name))
+                return false;
+            item.FirstList.Add(name);
+        }
+        item.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>table-name [ANALYZE_TABLE (IMPLEMENTATION 'name')]</summary>
+    private bool ParseAnalyzeTableClause(out OperandPairNode clause)
+    {
+        clause = new OperandPairNode(LookAheadToken.TextRange);
+        if (!ParseQualifiedName(out QualifiedName2 name))
+            return false;
+        clause.Left = name;
+        if (ConsumeToken(TokenId.Analyze_Table))
+        {
+            if (!ConsumeToken(TokenId.OpenParen) || !ConsumeToken(TokenId.Implementation))
+                return false;
+            var implementation = new WrappedNode(LookAheadToken.TextRange);
+            if (!ParseStringLiteralNode(out StringLiteralNode literal))
+                return false;
+            implementation.Inner = literal;
+            clause.Right = implementation;
+            if (!ConsumeToken(TokenId.CloseParen))
+                return false;
+        }
+        clause.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>{FINAL | NEW | OLD} TABLE (insert, update or delete statement)</summary>
+    private bool ParseDataChangeTableReference(out StatementWithContextNode reference)
+    {
+        reference = new StatementWithContextNode(LookAheadToken.TextRange);
+        Advance(); // FINAL, NEW or OLD
+        if (!ConsumeToken(TokenId.Table) || !ConsumeToken(TokenId.OpenParen))
+            return false;
+        if (!ParseStatement(out Statement _))
+            return false;
+        if (!ConsumeToken(TokenId.CloseParen))
+            return false;
+        reference.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // ---------------------------------------------------------------- index, routine and type clauses
+
+    /// <summary>expression [ASC | DESC | RANDOM] | BUSINESS_TIME WITHOUT OVERLAPS</summary>
+    private bool ParseIndexItem(out IndexItem item)
+    {
+        item = new IndexItem(LookAheadToken.TextRange);
+        if (CurrentTokenId() == TokenId.Business_Time && NextTokenIn(new[] { TokenId.Without }))
+        {
+            Advance();
+            Advance();
+            if (!ConsumeToken(TokenId.Overlaps))
+                return false;
+            item.SetItemType(IndexItemType.BusinessTimeWithoutOverlaps);
+        }
+        else
+        {
+            if (!ParseOrExpression(out Expression key))
+                return false;
+            item.KeyExpression = key;
+            item.SetItemType(IndexItemType.Expression);
+            if (ConsumeToken(TokenId.Asc))
+                item.SetOrdering(IndexColumnOrderingType.Ascending);
+            else if (ConsumeToken(TokenId.Desc))
+                item.SetOrdering(IndexColumnOrderingType.Descending);
+            else if (ConsumeToken(TokenId.Random))
+                item.SetOrdering(IndexColumnOrderingType.Random);
+        }
+        item.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// One index option: IN name; SPECIFICATION ONLY; INCLUDE (columns); [NOT] CLUSTER; PCTFREE n;
+    /// MINPCTUSED n; {ALLOW | DISALLOW} REVERSE SCANS; PAGE SPLIT {SYMMETRIC | HIGH | LOW};
+    /// COLLECT [SAMPLED] [DETAILED] STATISTICS; COMPRESS {YES | NO}. The option is recorded by its
+    /// range.
+    /// </summary>
+    private bool ParseIndexOption(out IndexOptions option)
+    {
+        option = new IndexOptions(LookAheadToken.TextRange);
+        switch (CurrentTokenId())
+        {
+            case TokenId.In:
+                Advance();
+                if (!ParseIdentifier(out IdentifierExpression _))
+                    return false;
+                break;
+            case TokenId.Specification:
+                Advance();
+                if (!ConsumeToken(TokenId.Only))
+                    return false;
+                break;
+            case TokenId.Include:
+                Advance();
+                if (!ParseIdentifierList(new OwnedList<IdentifierExpression>(option)))
+                    return false;
+                break;
+            case TokenId.Not:
+                Advance();
+                if (!ConsumeToken(TokenId.Cluster))
+                    return false;
+                break;
+            case TokenId.Cluster:
+                Advance();
+                break;
+            case TokenId.Pctfree:
+            case TokenId.Minpctused:
+                Advance();
+                if (!ParsePrimaryExpression(out Expression _))
+                    return false;
+                break;
+            case TokenId.Allow:
+            case TokenId.Disallow:
+                Advance();
+                if (!ConsumeToken(TokenId.Reverse) || !ConsumeToken(TokenId.Scans))
+                    return false;
+                break;
+            case TokenId.Page:
+                Advance();
+                if (!ConsumeToken(TokenId.Split))
+                    return false;
+                if (!ConsumeToken(TokenId.Symmetric) && !ConsumeToken(TokenId.High) && !ConsumeToken(TokenId.Low))
+                    return false;
+                break;
+            case TokenId.Collect:
+                Advance();
+                ConsumeToken(TokenId.Sampled);
+                ConsumeToken(TokenId.Detailed);
+                if (!ConsumeToken(TokenId.Statistics))
+                    return false;
+                break;
+            case TokenId.Compress:
+                Advance();
+                if (!ConsumeToken(TokenId.Yes) && !ConsumeToken(TokenId.No))
+                    return false;
+                break;
+            default:
+                return false;
+        }
+        option.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>The routine characteristics that are fixed keyword sequences.</summary>
+    private static readonly (TokenId[] Words, RoutineCharacteristicType Type)[] RoutineCharacteristicWords =
+    [
+        ([TokenId.Language, TokenId.Sql], RoutineCharacteristicType.LanguageSql),
+        ([TokenId.Language, TokenId.C], RoutineCharacteristicType.LanguageC),
+        ([TokenId.Language, TokenId.Java], RoutineCharacteristicType.LanguageJava),
+        ([TokenId.Language, TokenId.Ole], RoutineCharacteristicType.LanguageOle),
+        ([TokenId.Language, TokenId.Cobol], RoutineCharacteristicType.LanguageCobol),
+        ([TokenId.Language, TokenId.Clr], RoutineCharacteristicType.LanguageClr),
+        ([TokenId.Parameter, TokenId.Style, TokenId.Sql], RoutineCharacteristicType.ParameterStyleSql),
+        ([TokenId.Parameter, TokenId.Style, TokenId.Db2general], RoutineCharacteristicType.ParameterStyleDb2General),
+        ([TokenId.Parameter, TokenId.Style, TokenId.Java], RoutineCharacteristicType.ParameterStyleJava),
+        ([TokenId.Parameter, TokenId.Style, TokenId.General, TokenId.With, TokenId.Nulls], RoutineCharacteristicType.ParameterStyleGeneralWithNulls),
+        ([TokenId.Parameter, TokenId.Style, TokenId.General], RoutineCharacteristicType.ParameterStyleGeneral),
+        ([TokenId.Not, TokenId.Deterministic], RoutineCharacteristicType.NotDeterministic),
+        ([TokenId.Deterministic], RoutineCharacteristicType.Deterministic),
+        ([TokenId.No, TokenId.External, TokenId.Action], RoutineCharacteristicType.NoExternalAction),
+        ([TokenId.External, TokenId.Action], RoutineCharacteristicType.ExternalAction),
+        ([TokenId.No, TokenId.Sql], RoutineCharacteristicType.NoSql),
+        ([TokenId.Contains, TokenId.Sql], RoutineCharacteristicType.ContainsSql),
+        ([TokenId.Reads, TokenId.Sql, TokenId.Data], RoutineCharacteristicType.ReadsSqlData),
+        ([TokenId.Modifies, TokenId.Sql, TokenId.Data], RoutineCharacteristicType.ModifiesSqlData),
+        ([TokenId.Called, TokenId.On, TokenId.Null, TokenId.Input], RoutineCharacteristicType.CalledOnNullInput),
+        ([TokenId.Returns, TokenId.Null, TokenId.On, TokenId.Null, TokenId.Input], RoutineCharacteristicType.ReturnsNullOnNullInput),
+        ([TokenId.Not, TokenId.Fenced, TokenId.Not, TokenId.Threadsafe], RoutineCharacteristicType.NotFencedNotThreadsafe),
+        ([TokenId.Not, TokenId.Fenced, TokenId.Threadsafe], RoutineCharacteristicType.NotFencedThreadsafe),
+        ([TokenId.Not, TokenId.Fenced], RoutineCharacteristicType.NotFenced),
+        ([TokenId.Fenced, TokenId.Not, TokenId.Threadsafe], RoutineCharacteristicType.FencedNotThreadsafe),
+        ([TokenId.Fenced, TokenId.Threadsafe], RoutineCharacteristicType.FencedThreadsafe),
+        ([TokenId.Fenced], RoutineCharacteristicType.Fenced),
+        ([TokenId.No, TokenId.Final, TokenId.Call], RoutineCharacteristicType.NoFinalCall),
+        ([TokenId.Final, TokenId.Call], RoutineCharacteristicType.FinalCall),
+        ([TokenId.No, TokenId.Scratchpad], RoutineCharacteristicType.NoScratchpad),
+        ([TokenId.Scratchpad], RoutineCharacteristicType.Scratchpad),
+        ([TokenId.No, TokenId.Dbinfo], RoutineCharacteristicType.NoDbInfo),
+        ([TokenId.Dbinfo], RoutineCharacteristicType.DbInfo),
+        ([TokenId.Allow, TokenId.Parallel], RoutineCharacteristicType.AllowParallel),
+        ([TokenId.Disallow, TokenId.Parallel], RoutineCharacteristicType.DisallowParallel),
+        ([TokenId.Inherit, TokenId.Special, TokenId.Registers], RoutineCharacteristicType.InheritSpecialRegisters),
+        ([TokenId.Program, TokenId.Type, TokenId.Sub], RoutineCharacteristicType.ProgramTypeSub),
+        ([TokenId.Program, TokenId.Type, TokenId.Main], RoutineCharacteristicType.ProgramTypeMain),
+        ([TokenId.Autonomous], RoutineCharacteristicType.Autonomous),
+        ([TokenId.Not, TokenId.Secured], RoutineCharacteristicType.NotSecured),
+        ([TokenId.Secured], RoutineCharacteristicType.Secured),
+        ([TokenId.New, TokenId.Savepoint, TokenId.Level], RoutineCharacteristicType.NewSavepointLevel),
+        ([TokenId.Old, TokenId.Savepoint, TokenId.Level], RoutineCharacteristicType.OldSavepointLevel),
+    ];
+
+    /// <summary>
+    /// One routine characteristic: a keyword sequence of RoutineCharacteristicWords, SPECIFIC name,
+    /// EXTERNAL NAME 'name', DYNAMIC RESULT SETS n, or PARAMETER CCSID {ASCII | UNICODE}.
+    /// </summary>
+    private bool ParseRoutineCharacteristic(out RoutineCharacteristicClause clause)
+    {
+        clause = new RoutineCharacteristicClause(LookAheadToken.TextRange);
+        foreach (var (words, type) in RoutineCharacteristicWords)
+        {
+            if (!LookAheadSequence(words))
+                continue;
+            for (int i = 0; i < words.Length; i++)
+                Advance();
+            clause.SetCharacteristicType(type);
+            clause.EndOffset = Token.EndOffset;
+            return true;
+        }
+        if (ConsumeToken(TokenId.Specific))
+        {
+            if (!ParseQualifiedName(out QualifiedName2 name))
+                return false;
+            clause.Label = name;
+            clause.SetCharacteristicType(RoutineCharacteristicType.Specific);
+        }
+        else if (ConsumeToken(TokenId.External))
+        {
+            if (!IsNonReservedWord() || !ParseIdentifier(out IdentifierExpression _))
+                return false; // NAME
+            if (!ParsePrimaryExpression(out Expression externalName))
+                return false;
+            clause.Expression = externalName;
+            clause.SetCharacteristicType(RoutineCharacteristicType.ExternalName);
+        }
+        else if (ConsumeToken(TokenId.Dynamic))
+        {
+            if (!ConsumeToken(TokenId.Result) || !ConsumeToken(TokenId.Sets) || !ParsePrimaryExpression(out Expression count))
+                return false;
+            clause.Expression = count;
+            clause.SetCharacteristicType(RoutineCharacteristicType.DynamicResultSets);
+        }
+        else if (CurrentTokenId() == TokenId.Parameter && NextTokenIn(new[] { TokenId.Ccsid }))
+        {
+            Advance();
+            if (!ParseCcsidClause(out CcsidNode ccsid))
+                return false;
+            clause.Name = ccsid;
+            clause.SetCharacteristicType(RoutineCharacteristicType.ParameterCcsid);
+        }
+        else
+            return false;
+        clause.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// One user-defined type option: [NOT] INSTANTIABLE; [NOT] FINAL; WITHOUT COMPARISONS; INLINE
+    /// LENGTH n; MODE DB2SQL; WITH FUNCTION ACCESS; REF USING type; CAST (SOURCE AS REF) WITH name;
+    /// CAST (REF AS SOURCE) WITH name.
+    /// </summary>
+    private bool ParseTypeMember(out TypeMember member)
+    {
+        member = new TypeMember(LookAheadToken.TextRange);
+        if (ConsumeToken(TokenId.Not))
+        {
+            if (ConsumeToken(TokenId.Instantiable))
+                member.SetTypeOption(TypeOption.NotInstantiable);
+            else if (ConsumeToken(TokenId.Final))
+                member.SetTypeOption(TypeOption.NotFinal);
+            else
+                return false;
+        }
+        else if (ConsumeToken(TokenId.Instantiable))
+            member.SetTypeOption(TypeOption.Instantiable);
+        else if (ConsumeToken(TokenId.Final))
+            member.SetTypeOption(TypeOption.Final);
+        else if (ConsumeToken(TokenId.Without))
+        {
+            if (!ConsumeToken(TokenId.Comparisons))
+                return false;
+            member.SetTypeOption(TypeOption.WithoutComparisons);
+        }
+        else if (ConsumeToken(TokenId.Inline))
+        {
+            if (!ConsumeToken(TokenId.Length) || !ParsePrimaryExpression(out Expression _))
+                return false;
+            member.SetTypeOption(TypeOption.InlineLength);
+        }
+        else if (ConsumeToken(TokenId.Mode))
+        {
+            if (!ConsumeToken(TokenId.Db2sql))
+                return false;
+            member.SetTypeOption(TypeOption.ModeDb2Sql);
+        }
+        else if (ConsumeToken(TokenId.With))
+        {
+            if (!ConsumeToken(TokenId.Function) || !ConsumeToken(TokenId.Access))
+                return false;
+            member.SetTypeOption(TypeOption.WithFunctionAccess);
+        }
+        else if (ConsumeToken(TokenId.Ref))
+        {
+            if (!ConsumeToken(TokenId.Using) || !ParseDataType(out DataTypeNode type))
+                return false;
+            member.Modifier = type;
+            member.SetTypeOption(TypeOption.RefUsing);
+        }
+        else if (ConsumeToken(TokenId.Cast))
+        {
+            if (!ConsumeToken(TokenId.OpenParen))
+                return false;
+            bool sourceFirst = ConsumeToken(TokenId.Source);
+            if (!sourceFirst && !ConsumeToken(TokenId.Ref))
+                return false;
+            if (!ConsumeToken(TokenId.As) || !ConsumeToken(sourceFirst ? TokenId.Ref : TokenId.Source) || !ConsumeToken(TokenId.CloseParen))
+                return false;
+            if (!ConsumeToken(TokenId.With) || !ParseQualifiedName(out QualifiedName2 function))
+                return false;
+            member.Left = function;
+            member.SetTypeOption(sourceFirst ? TypeOption.CastSourceAsRef : TypeOption.CastRefAsSource);
+        }
+        else
+            return false;
+        member.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// [OVERRIDING] METHOD name ([parameter type {, parameter type}]) RETURNS type {routine
+    /// characteristic}
+    /// </summary>
+    private bool ParseMethodSpecification(out FlaggedQuery method)
+    {
+        method = new FlaggedQuery(LookAheadToken.TextRange);
+        if (ConsumeToken(TokenId.Overriding))
+            method.SetAll(true);
+        if (!ConsumeToken(TokenId.Method) || !ParseIdentifier(out IdentifierExpression name))
+            return false;
+        method.Source = name;
+        if (!ConsumeToken(TokenId.OpenParen))
+            return false;
+        if (CurrentTokenId() != TokenId.CloseParen)
+        {
+            do
+            {
+                var parameter = new ChildPairNode(LookAheadToken.TextRange);
+                if (!ParseIdentifier(out IdentifierExpression parameterName) || !ParseDataType(out DataTypeNode parameterType))
+                    return false;
+                parameter.Left = parameterName;
+                parameter.Right = parameterType;
+                parameter.EndOffset = Token.EndOffset;
+                method.Columns.Add(parameter);
+            }
+            while (ConsumeToken(TokenId.Comma));
+        }
+        if (!ConsumeToken(TokenId.CloseParen) || !ConsumeToken(TokenId.Returns) || !ParseDataType(out DataTypeNode returnType))
+            return false;
+        method.Limit = returnType;
+        while (RoutineCharacteristicStartTokens[(int)LookAheadToken.Id] != 0)
+        {
+            if (!ParseRoutineCharacteristic(out RoutineCharacteristicClause characteristic))
+                return false;
+            method.Orders.Add(characteristic);
+        }
+        method.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // ---------------------------------------------------------------- MERGE and query options
+
+    /// <summary>
+    /// WHEN [NOT] MATCHED [AND condition] THEN {UPDATE SET column = value, ... | DELETE | INSERT
+    /// [(column, ...)] VALUES (value, ...)}
+    /// </summary>
+    private bool ParseMergeWhenClause(out MergeWhenNode clause)
+    {
+        clause = new MergeWhenNode(LookAheadToken.TextRange);
+        if (!ConsumeToken(TokenId.When))
+            return false;
+        ConsumeToken(TokenId.Not);
+        if (!ConsumeToken(TokenId.Matched))
+            return false;
+        if (ConsumeToken(TokenId.And))
+        {
+            if (!ParseOrExpression(out Expression condition))
+                return false;
+            clause.Condition = condition;
+        }
+        if (!ConsumeToken(TokenId.Then))
+            return false;
+        if (ConsumeToken(TokenId.Update))
+        {
+            clause.SetActionType(MergeActionType.Update);
+            if (!ConsumeToken(TokenId.Set))
+                return false;
+            do
+            {
+                var item = new SetClauseNode(LookAheadToken.TextRange);
+                if (!ParseQualifiedName(out QualifiedName2 target))
+                    return false;
+                item.SingleTarget = target;
+                if (!ConsumeToken(TokenId.Equality) || !ParseDefaultOrExpression(out Expression value))
+                    return false;
+                item.SingleExpression = value;
+                item.EndOffset = Token.EndOffset;
+                clause.UpdateItems.Add(item);
+            }
+            while (ConsumeToken(TokenId.Comma));
+        }
+        else if (ConsumeToken(TokenId.Delete))
+            clause.SetActionType(MergeActionType.Delete);
+        else if (ConsumeToken(TokenId.Insert))
+        {
+            clause.SetActionType(MergeActionType.Insert);
+            if (CurrentTokenId() == TokenId.OpenParen && !ParseIdentifierList(clause.InsertItems))
+                return false;
+            var values = new ValuesClauseNode(LookAheadToken.TextRange);
+            if (!ConsumeToken(TokenId.Values) || !ConsumeToken(TokenId.OpenParen))
+                return false;
+            var row = new ExpressionListNode4(LookAheadToken.TextRange);
+            do
+            {
+                if (!ParseDefaultOrExpression(out Expression value))
+                    return false;
+                row.Expressions.Add(value);
+            }
+            while (ConsumeToken(TokenId.Comma));
+            if (!ConsumeToken(TokenId.CloseParen))
+                return false;
+            row.EndOffset = Token.EndOffset;
+            values.Rows.Add(row);
+            values.EndOffset = Token.EndOffset;
+            clause.Values = values;
+        }
+        else
+            return false;
+        clause.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>USE AND KEEP {SHARE | UPDATE | EXCLUSIVE} LOCKS</summary>
+    private bool ParseUseAndKeepLocksClause(out LockTableNode clause)
+    {
+        clause = new LockTableNode(LookAheadToken.TextRange);
+        if (!ConsumeToken(TokenId.Use) || !ConsumeToken(TokenId.And) || !ConsumeToken(TokenId.Keep))
+            return false;
+        if (ConsumeToken(TokenId.Share))
+            clause.SetLockType(LocksType.Share);
+        else if (ConsumeToken(TokenId.Update))
+            clause.SetLockType(LocksType.Update);
+        else if (ConsumeToken(TokenId.Exclusive))
+            clause.SetLockType(LocksType.Exclusive);
+        else
+            return false;
+        if (!ConsumeToken(TokenId.Locks))
+            return false;
+        clause.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// RETURN DATA UNTIL FEDERATED SQLSTATE [VALUE] 'state' [SQLCODE code {, code}] {, ...}: each
+    /// condition is a list whose Head is the state and whose Items are the codes.
+    /// </summary>
+    private bool ParseReturnDataOption(out ItemListNode9 option)
+    {
+        option = new ItemListNode9(LookAheadToken.TextRange);
+        if (!ConsumeToken(TokenId.Return) || !ConsumeToken(TokenId.Data) || !ConsumeToken(TokenId.Until))
+            return false;
+        do
+        {
+            var condition = new ExpressionListNode(LookAheadToken.TextRange);
+            if (!ConsumeToken(TokenId.Federated) || !ConsumeToken(TokenId.Sqlstate))
+                return false;
+            ConsumeToken(TokenId.Value);
+            if (!ParsePrimaryExpression(out Expression state))
+                return false;
+            condition.Head = state;
+            if (ConsumeToken(TokenId.Sqlcode))
+            {
+                do
+                {
+                    if (!ParsePrimaryExpression(out Expression code))
+                        return false;
+                    condition.Items.Add(code);
+                }
+                while (CurrentTokenId() == TokenId.Comma && !NextTokenIn(new[] { TokenId.Federated }) && ConsumeToken(TokenId.Comma));
+            }
+            condition.EndOffset = Token.EndOffset;
+            option.Items.Add(condition);
+        }
+        while (ConsumeToken(TokenId.Comma));
+        option.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

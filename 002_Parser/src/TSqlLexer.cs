@@ -15,8 +15,14 @@ using System.Collections.Frozen;
 using System.Linq;
 using System.Runtime.CompilerServices;
 
-internal sealed class TSqlLexer : BaseLexer
+internal class TSqlLexer : BaseLexer
 {
+	/// <summary>
+	/// The keyword lookup that ParseLetter consults: KeywordMap's here. The lexers of the other
+	/// T-SQL dialects (TSqlLexer2 and those derived from it) take TSqlKeywordTable's.
+	/// </summary>
+	private protected virtual FrozenDictionary<string, TokenId>.AlternateLookup<ReadOnlySpan<char>> KeywordLookup => KeywordMap.SpanKeywordLookup;
+
 	/// <summary>
 	/// When true, a double quote opens a string literal parsed like '...'. When false, it opens a
 	/// quoted identifier, scanned with the same doubled-delimiter escape rule as [...]. Only
@@ -518,7 +524,7 @@ internal sealed class TSqlLexer : BaseLexer
 		}
 
 		// Only words not found in the keyword lookup are typed by their first character.
-		if ( KeywordMap.SpanKeywordLookup.TryGetValue( value, out var movedKeyword ) )
+		if ( KeywordLookup.TryGetValue( value, out var movedKeyword ) )
 			return movedKeyword;
 
 		// @name is a local variable, #name a temp object and $name a dollar identifier; everything

@@ -142,7 +142,7 @@ public sealed partial class MetadataLoader
                     }
                     // The mode is chosen by the main database from the column types. Normalization
                     // and the hierarchical check below can then override it.
-                    table.SetLoadMode(this.Loader.GetDatabase().OptimalLoadMode(table.GetColumnDataTypes()));
+                    table.SetLoadMode(ToLoaderMode(this.Loader.GetDatabase().OptimalLoadMode(table.GetColumnDataTypes())));
                     if (this.NormalizeLoadModes)
                     {
                         LoadMode loadMode = table.GetLoadMode();

@@ -495,7 +495,7 @@ public sealed partial class MetadataLoader
                 SourceTable = source,
                 TargetTable = Table.GetTargetName(),
                 TempTableName = args.Name,
-                LoadBehavior = Mode,
+                LoadBehavior = ToLoaderMode(Mode),
                 ColumnMappings = new LoaderColumnMappingSet(SourceColumns, TargetColumns),
                 KeyColumns = ColumnNames,
                 Log = statistics,

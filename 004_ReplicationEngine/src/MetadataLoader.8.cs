@@ -56,7 +56,7 @@ public sealed partial class MetadataLoader
 
 					var targetTable = Owner.metaContext.GetTargetDatabase().FindTable(group.Table.GetTargetName());
 					var targetColumns = targetTable.Columns.Where(group.IsColumnInTable).ToArray();
-					var loadMode = Owner.GetDatabase().OptimalLoadMode(targetColumns.Where(DelegateCache.Instance.IsNotComputed).Select(DelegateCache.Instance.GetColumnDataType2));
+					var loadMode = ToLoaderMode(Owner.GetDatabase().OptimalLoadMode(targetColumns.Where(DelegateCache.Instance.IsNotComputed).Select(DelegateCache.Instance.GetColumnDataType2)));
 
 					// A Postgres source whose writable columns include a special type overrides
 					// the computed optimal mode with row-by-row loading.
@@ -90,7 +90,7 @@ public sealed partial class MetadataLoader
 						{
 							SourceName = group.Table.GetSourceName(),
 							TargetName = group.Table.GetTargetName(),
-							CustomComparisonKey = group.Table.IsUsingCustomComparisonKey() ? string.Join(",", group.Table.GetSourceComparisonKey()) : null,
+							CustomComparisonKey = Owner.metaContext.GetTempProjectFile(),
 							FilterType = ReplicationRunner.CommandFilterType.All,
 							ColumnMappings = columnMapping,
 							ComparisonOptions = Options,

@@ -37,6 +37,24 @@ public sealed partial class MetadataLoader
         return RunCoreAsync();
     }
 
+    /// <summary>
+    /// The engines choose among their own load modes (IDatabase.OptimalLoadMode); the loader knows
+    /// the same ways of writing rows by its own names: a bulk copy, one or many rows per INSERT
+    /// ... VALUES, rows joined by SELECT ... UNION ALL, parameter-bound rows, or one statement per
+    /// row. A table's own copy settings (COPY, BULK_INSERT) ask for the bulk copy. Modes the
+    /// loader knows already pass unchanged.
+    /// </summary>
+    private static LoadMode ToLoaderMode(LoadMode mode) => mode switch
+    {
+        LoadMode.Bulk or LoadMode.BulkCopy or LoadMode.BulkInsert or LoadMode.COPY or LoadMode.BULK_INSERT => LoadMode.Copy,
+        LoadMode.SingleRowValues => LoadMode.InsertCopy,
+        LoadMode.MultiRowValues => LoadMode.InsertMultizoneCopy,
+        LoadMode.MultiRowSelect => LoadMode.Query,
+        LoadMode.SingleRowVarBinding => LoadMode.DifferentialCopy,
+        LoadMode.MultiInsertBlock => LoadMode.Script,
+        _ => mode,
+    };
+
     private IndexDefinition.IndexColumnSpec ApplyDatabaseCasing(IndexDefinition.IndexColumnSpec spec, IDatabase tableDatabase) =>
         new(GetDatabase().ApplyCasing(spec.Name, tableDatabase.IsCaseSensitiveIdentifier(spec.Name), replicationOptions.GetCasingMode()), spec.SortDirection);
 

@@ -156,7 +156,7 @@ public sealed partial class MetadataLoader
         // replaced by the target default below.
         IEnumerable<string> createSchemasTask = GetTables()
             .Where(r => r.GetTableCreation() != ReplicationEngine.Options.TableCreation.ExpectExisting)
-            .Select(b => b.GetTargetName().Parent)
+            .Select(b => b.GetTargetName()?.Parent)
             .Distinct();
 
         IEnumerable<string> schemaNames;

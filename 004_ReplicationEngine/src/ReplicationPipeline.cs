@@ -1,8 +1,9 @@
 /*
  * Added (issue 9): the handler of WorkItemType.CreateIndex. MetadataLoader renders an index's
- * statements into the definition's Columns (and its target name into Filter); they run in order on
- * the current database and stop at the first failure. Each statement goes to LogRecordCount first;
- * with options.GetAllowEmpty() they are only logged, as in the other statement handlers.
+ * statements into the definition's Columns (and its target name into Filter): the full form first,
+ * then its ANSI variant and forms with fewer columns. They are tried in order on the current
+ * database until one succeeds, as BatchExecutor does with the forms of a foreign key. Each
+ * statement goes to LogRecordCount first; with options.GetAllowEmpty() the first is only logged.
  */
 using System.Threading.Tasks;
 using Util;
@@ -17,15 +18,15 @@ public static class ReplicationPipeline
         {
             executor.LogRecordCount(statement, 0, 0);
             if (options.GetAllowEmpty())
-                continue;
+                break;
 
             result = await db.ExecuteSqlSafeAsync(statement, options.GetMaxLength());
-            if (result.Failed)
-            {
-                executor.LogMessage($"{index.GetFilter()}: {result.ErrorMessage}", null);
+            if (result.Ok)
                 break;
-            }
         }
+
+        if (result.Failed)
+            executor.LogMessage($"{index.GetFilter()}: {result.ErrorMessage}", null);
 
         return result;
     }

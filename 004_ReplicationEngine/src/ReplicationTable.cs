@@ -307,7 +307,9 @@ public sealed partial class ReplicationTable {
       return engineType switch {
         EngineType.DB2Luw => Parser.Db2.Analyzer.Partitions.AnalyzePartitions(ddl),
         EngineType.Teradata => Parser.Teradata.Analyzer.Partitions.AnalyzePartitions(ddl),
-        EngineType.Synapse => Parser.TSQL.Synapse.Analyzer.Partitions.AnalyzePartitions(ddl),
+        // Synapse's analyzer (Parser.TSQL.Synapse.Analyzer.Partitions) waits on 002's T-SQL parser (issue 7):
+        // until it is built, Synapse tables report unknown partitioning, as a failed analysis does.
+        // EngineType.Synapse => Parser.TSQL.Synapse.Analyzer.Partitions.AnalyzePartitions(ddl),
         _ => null
       };
     }

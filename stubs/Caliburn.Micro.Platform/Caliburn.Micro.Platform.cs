@@ -177,7 +177,7 @@ public static class Message
         void Invoke(object sender, RoutedEventArgs _)
         {
             var target = ((FrameworkElement)sender).DataContext;
-            target?.GetType().GetMethod(GetAttach((DependencyObject)sender), BindingFlags.Instance | BindingFlags.Public, Type.EmptyTypes)?.Invoke(target, null);
+            target?.GetType().GetMethod(GetAttach((DependencyObject)sender), BindingFlags.Instance | BindingFlags.Static | BindingFlags.Public, Type.EmptyTypes)?.Invoke(target, null);
         }
         switch (d)
         {

@@ -40,4 +40,26 @@ public class LexerTests
             },
             ids);
     }
+
+    // The SQL Server, Synapse and Fabric Warehouse lexers take their keywords from the table built
+    // from the T-SQL TokenId names; a GO at the start of a line is the batch separator.
+    [Fact]
+    public void SqlServer_lexer_gives_keyword_identifier_and_batch_separator_tokens()
+    {
+        var lexer = new TSqlLexer2("select a, [b c] FROM dbo.t1 WHERE x = N'y' -- note\nGO", false);
+
+        var ids = lexer.Tokens.Select(t => (Parser.TSQL.Base.TokenId)t.Id).ToArray();
+
+        Assert.Equal(
+            new[]
+            {
+                Parser.TSQL.Base.TokenId.Select, Parser.TSQL.Base.TokenId.Identifier, Parser.TSQL.Base.TokenId.Comma,
+                Parser.TSQL.Base.TokenId.BracketedIdentifier, Parser.TSQL.Base.TokenId.From, Parser.TSQL.Base.TokenId.Identifier,
+                Parser.TSQL.Base.TokenId.Dot, Parser.TSQL.Base.TokenId.Identifier, Parser.TSQL.Base.TokenId.Where,
+                Parser.TSQL.Base.TokenId.Identifier, Parser.TSQL.Base.TokenId.Equality, Parser.TSQL.Base.TokenId.StringLiteral,
+                Parser.TSQL.Base.TokenId.Go,
+            },
+            ids);
+        Assert.Equal("[b c]", lexer.GetText(lexer.Tokens[3]));
+    }
 }

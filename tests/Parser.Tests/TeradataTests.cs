@@ -25,13 +25,15 @@ public class TeradataTests
     [Fact]
     public void ReEmit_prints_the_parsed_statements_back()
     {
-        const string sql = "sel a from t1 t join t2 on t.id = t2.id;insert into db1.t1 (id, name) values (1, 'x');"
+        const string sql = "create multiset table db1.t1 (id integer not null, amount decimal(10,2) default 0) unique primary index (id);"
+                         + "sel a from t1 t join t2 on t.id = t2.id;insert into db1.t1 (id, name) values (1, 'x');"
                          + "update db1.t1 set name = 'y' where id = 1; drop table db1.t1;";
 
         var script = Parser.Teradata.Api.ReEmit(sql);
 
         Assert.Equal(
-            "SELECT a FROM t1 AS t INNER JOIN t2 ON t.id = t2.id;\n"
+            "CREATE MULTISET TABLE db1.t1 (id INT NOT NULL, amount NUMERIC(10, 2) DEFAULT 0) UNIQUE PRIMARY INDEX (id);\n"
+            + "SELECT a FROM t1 AS t INNER JOIN t2 ON t.id = t2.id;\n"
             + "INSERT INTO db1.t1 (id, name) VALUES (1, 'x');\n"
             + "UPDATE db1.t1 SET name = 'y' WHERE id = 1;\n"
             + "DROP TABLE db1.t1;",

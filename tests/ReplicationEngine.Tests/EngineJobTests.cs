@@ -1,6 +1,7 @@
 using Meta;
 using Meta.Interfaces;
 using MetaAdapter;
+using Microsoft.Data.Sqlite;
 using MySqlConnector;
 using Npgsql;
 using Util;
@@ -21,9 +22,12 @@ public sealed class EngineJobTests : IDisposable
 
     private readonly string _id = "h4e" + Guid.NewGuid().ToString("N")[..8];
     private readonly List<string> _cleanup = [];
+    private readonly string _dir = Directory.CreateTempSubdirectory("h4e_").FullName;
 
     public void Dispose()
     {
+        SqliteConnection.ClearAllPools();
+        Directory.Delete(_dir, true);
         foreach (var sql in _cleanup)
         {
             try
@@ -54,6 +58,24 @@ public sealed class EngineJobTests : IDisposable
         cmd.ExecuteNonQuery();
     }
 
+    private static object PgScalar(string sql)
+    {
+        using var conn = new NpgsqlConnection(PgServer);
+        conn.Open();
+        using var cmd = new NpgsqlCommand(sql, conn);
+        return cmd.ExecuteScalar();
+    }
+
+    private string SqliteFile(string sql)
+    {
+        var file = Path.Combine(_dir, _id + ".db");
+        using var conn = new SqliteConnection($"Data Source={file}");
+        conn.Open();
+        using var cmd = new SqliteCommand(sql, conn);
+        cmd.ExecuteNonQuery();
+        return file;
+    }
+
     private static object MariaScalar(string sql)
     {
         using var conn = new MySqlConnection(MariaServer);
@@ -71,6 +93,8 @@ public sealed class EngineJobTests : IDisposable
     private static IDatabase Postgres() => Open(new ConnInfo(EngineType.Postgres)
         { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" });
 
+    private static IDatabase Sqlite(string file) => Open(new ConnInfo(EngineType.SQLite) { Database = file });
+
     private static IDatabase MariaDb(string database) => Open(new ConnInfo(EngineType.MariaDB)
         { Server = "127.0.0.1", Port = 3306, Username = "fc", Password = "fc", Database = database });
 
@@ -85,7 +109,10 @@ public sealed class EngineJobTests : IDisposable
         return project;
     }
 
-    private static Task<ResultTuple> RunAsync(ReplicationProject3 project, ReplicationOperation operation, params QualifiedName[] tables)
+    private static Task<ResultTuple> RunAsync(ReplicationProject3 project, ReplicationOperation operation, params QualifiedName[] tables) =>
+        NewCoordinator(project, operation).GetStatusAsync();
+
+    private static ReplicationCoordinator NewCoordinator(ReplicationProject3 project, ReplicationOperation operation)
     {
         // As Program.StartReplication builds them.
         var options = new ReplicationOptions2
@@ -98,7 +125,7 @@ public sealed class EngineJobTests : IDisposable
             TableSelection = TableSelection.Selected,
             UseTimestampForTmpTables = true,
         };
-        return new ReplicationCoordinator(project, operation, options, CancellationToken.None).GetStatusAsync();
+        return new ReplicationCoordinator(project, operation, options, CancellationToken.None);
     }
 
     [Fact]
@@ -131,5 +158,52 @@ public sealed class EngineJobTests : IDisposable
             $"select count(*) from information_schema.referential_constraints where constraint_schema = 'fc_test' and table_name = '{orders}' and referenced_table_name = '{customer}'")));
         Assert.True(Convert.ToInt64(MariaScalar(
             $"select count(*) from information_schema.statistics where table_schema = 'fc_test' and table_name = '{orders}' and column_name = 'amount'")) > 0);
+    }
+
+    [Fact]
+    public async Task Conversion_SqliteToPostgres_CopiesTablesRowsAndIndexes()
+    {
+        string parent = $"{_id}_parent", child = $"{_id}_child";
+        _cleanup.Add($"pg:drop table if exists public.{child}");
+        _cleanup.Add($"pg:drop table if exists public.{parent}");
+        var file = SqliteFile($"""
+            create table {parent} (id integer primary key, title text not null, price real);
+            create table {child} (id integer primary key, parent_id integer not null references {parent} (id), note text);
+            create index ix_{_id}_note on {child} (note);
+            insert into {parent} values (1, 'one', 1.5), (2, 'two', null);
+            insert into {child} values (1, 1, 'a'), (2, 1, 'b'), (3, 2, null);
+            """);
+        QualifiedName[] tables = [new(parent), new(child)];
+
+        var project = NewProject(ReplicationProjectType.Conversion, Sqlite(file), Postgres(), tables);
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Equal(2L, Convert.ToInt64(PgScalar($"select count(*) from public.{parent}")));
+        Assert.Equal(3L, Convert.ToInt64(PgScalar($"select count(*) from public.{child} where parent_id in (1, 2)")));
+        Assert.Equal(1L, Convert.ToInt64(PgScalar($"select count(*) from pg_indexes where tablename = '{child}' and indexdef like '%(note)%'")));
+    }
+
+    [Fact]
+    public async Task Replication_TableMissingOnTheTarget_IsReportedAndTheOthersAreCopied()
+    {
+        string present = $"{_id}_present", missing = $"{_id}_missing";
+        _cleanup.Add($"pg:drop table if exists public.{present}");
+        PgExec($"create table public.{present} (id integer primary key, name varchar(20))");
+        var file = SqliteFile($"""
+            create table {present} (id integer primary key, name text);
+            create table {missing} (id integer primary key);
+            insert into {present} values (1, 'x'), (2, 'y');
+            insert into {missing} values (1);
+            """);
+        QualifiedName[] tables = [new(present), new(missing)];
+
+        var project = NewProject(ReplicationProjectType.Replication, Sqlite(file), Postgres(), tables);
+        var coordinator = NewCoordinator(project, ReplicationOperation.DataReplication);
+        await coordinator.GetStatusAsync();
+
+        Assert.Equal(2L, Convert.ToInt64(PgScalar($"select count(*) from public.{present}")));
+        Assert.Equal(0L, Convert.ToInt64(PgScalar($"select count(*) from information_schema.tables where table_name = '{missing}'")));
+        Assert.Contains(coordinator.GetStatusLog().TableErrors().Keys, name => name.Name == missing);
     }
 }

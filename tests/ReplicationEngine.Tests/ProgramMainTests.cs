@@ -10,7 +10,7 @@ namespace ReplicationEngine.Tests;
 /// <summary>
 /// The console program's start, run through Program.Main. The three runs go in one test in the
 /// order a user would meet them: a missing argument, a switch without its value, then a
-/// well-formed command line on a machine with no licence while the licence server refuses.
+/// well-formed command line with an activation code on a machine with no licence.
 /// </summary>
 [Collection("Program")]
 public class ProgramMainTests
@@ -26,7 +26,8 @@ public class ProgramMainTests
         Assert.Equal((int)ReturnCode.InvalidArguments, malformed);
         Assert.Contains("Use the FullConvert GUI to configure this project.", malformedOutput);
 
-        // The licence server is a setting, pointed here at a listener on this machine that refuses.
+        // The licence server is a setting, pointed here at a listener on this machine that refuses. (On
+        // Linux activation stops earlier: the machine key needs WMI, so no request is sent.)
         using var server = new TcpListener(IPAddress.Loopback, 0);
         server.Start();
         var refusing = RefuseLicenceRequestsAsync(server);

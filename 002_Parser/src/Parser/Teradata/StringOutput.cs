@@ -2,7 +2,7 @@
  * Prints a Teradata syntax tree back as SQL text, for Api.ReEmit and for the native-statement
  * fallback of Statement.AsOmniStatement. Keywords are spelled from the names of the TokenId members
  * (upper-cased), as the keyword table is built from them. The statements and expressions that the
- * parser's query, DML and DROP rules build are printed; any other node type raises
+ * parser's query, DML, DROP and CREATE TABLE rules build are printed; any other node type raises
  * NotImplementedException naming that type, which BaseStringOutput.Script hands on to the caller.
  */
 using System.Linq;
@@ -125,8 +125,122 @@ internal sealed class StringOutput : BaseStringOutput
                 Out(" ");
                 PrintQuery(view.Select);
                 break;
+            case CreateTableStatement5 table when table.TableName is not null:
+                PrintCreateTable(table);
+                break;
             default:
                 throw new NotImplementedException(statement.GetType().Name);
+        }
+    }
+
+    /// <summary>
+    /// CREATE [SET | MULTISET] [VOLATILE] TABLE name (column type [NOT NULL | NULL | DEFAULT value],
+    /// ...) [UNIQUE] PRIMARY INDEX (columns) | NO PRIMARY INDEX. The column items and the primary,
+    /// unique and no-primary index options are printed; any other item or option raises
+    /// NotImplementedException naming it.
+    /// </summary>
+    private void PrintCreateTable(CreateTableStatement5 table)
+    {
+        KwSpace(TokenId.Create);
+        if (table.GetTableType() == TableType.Set)
+            KwSpace(TokenId.Set);
+        else if (table.GetTableType() == TableType.Multiset)
+            KwSpace(TokenId.Multiset);
+        if (table.GetIsVolatile())
+            KwSpace(TokenId.Volatile);
+        KwSpace(TokenId.Table);
+        PrintExpression(table.TableName);
+        Out(" (");
+        var first = true;
+        foreach (var item in table.Items)
+        {
+            if (item.GetItemType() != TableItemType.Column || item.Column?.ColumnName is null || item.Column.DataType is null)
+                throw new NotImplementedException(nameof(ColumnReference2) + " " + item.GetItemType());
+            if (!first)
+                Out(", ");
+            first = false;
+            PrintExpression(item.Column.ColumnName);
+            Out(" ");
+            PrintDataType(item.Column.DataType);
+            foreach (var attribute in item.Column.Constraints)
+            {
+                switch (attribute.AttributeType())
+                {
+                    case ColumnAttributeType.NotNull: SpaceKw(TokenId.Not); SpaceKw(TokenId.Null); break;
+                    case ColumnAttributeType.Null: SpaceKw(TokenId.Null); break;
+                    case ColumnAttributeType.Default when attribute.DefaultExpression is not null:
+                        SpaceKw(TokenId.Default);
+                        Out(" ");
+                        PrintExpression(attribute.DefaultExpression);
+                        break;
+                    case var other: throw new NotImplementedException(nameof(ColumnAttributeType) + " " + other);
+                }
+            }
+        }
+        Out(")");
+        foreach (var index in table.IndexOptions)
+        {
+            switch (index.GetOptionType())
+            {
+                case TableIndexOptionType.NoPrimaryIndex:
+                    SpaceKw(TokenId.No); SpaceKw(TokenId.Primary); SpaceKw(TokenId.Index);
+                    continue;
+                case TableIndexOptionType.UniqueIndex:
+                    SpaceKw(TokenId.Unique); SpaceKw(TokenId.Primary); SpaceKw(TokenId.Index);
+                    break;
+                case TableIndexOptionType.PrimaryIndex:
+                    SpaceKw(TokenId.Primary); SpaceKw(TokenId.Index);
+                    break;
+                case var other:
+                    throw new NotImplementedException(nameof(TableIndexOptionType) + " " + other);
+            }
+            Out(" (");
+            PrintList(index.Columns);
+            Out(")");
+        }
+    }
+
+    /// <summary>
+    /// A data type by its DataType name (upper-cased), with its length or precision and scale in
+    /// parentheses. Interval, period and user-defined types raise NotImplementedException.
+    /// </summary>
+    private void PrintDataType(DataTypeNode2 type)
+    {
+        var kind = type.GetDataType();
+        switch (kind)
+        {
+            case DataType.Interval or DataType.Period or DataType.UserDefined or DataType.Invalid:
+                throw new NotImplementedException(nameof(DataType) + " " + kind);
+            case DataType.TimeTz:
+                Out("TIME");
+                break;
+            case DataType.TimestampTz:
+                Out("TIMESTAMP");
+                break;
+            default:
+                Out(kind.ToString().ToUpperInvariant());
+                break;
+        }
+        if (type.Length is not null)
+        {
+            Out("(");
+            PrintExpression(type.Length);
+            Out(")");
+        }
+        else if (type.Precision is not null)
+        {
+            Out("(");
+            PrintExpression(type.Precision);
+            if (type.Scale is not null)
+            {
+                Out(", ");
+                PrintExpression(type.Scale);
+            }
+            Out(")");
+        }
+        if (kind is DataType.TimeTz or DataType.TimestampTz)
+        {
+            SpaceKw(TokenId.With); SpaceKw(TokenId.Time); SpaceKw(TokenId.Zone);
         }
     }
 

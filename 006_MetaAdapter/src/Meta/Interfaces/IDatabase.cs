@@ -354,6 +354,7 @@ public interface IDatabase : IConnValidation, IAsyncDisposable
   IBulkLoader NewBulkLoader(BulkLoaderSettings settings);
   IDirectDataWriter GetDirectTableWriter(ConnInfo info, QualifiedName tableName, LoaderColumnInfo[] columns, DirectTableWriterInfo writerInfo, string tableCommentSql);
   IDirectDataWriter GetDirectTableWriter(ConnInfo info, System.IO.Stream writeStream, System.Text.Encoding encoding, LoaderColumnInfo[] columns, EngineType? targetEngine = null);
+  Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string started, string succeeded)>? callback = null);
 
   // Utility
   string Expanded(string value);

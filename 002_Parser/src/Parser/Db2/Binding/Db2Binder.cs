@@ -38,7 +38,7 @@ public sealed partial class Db2Binder : BaseBinder
 		Context = context;
 		// When the context carries no scope, a root scope with no parent and no owner is created,
 		// so lookups always have a starting scope.
-		Scope = Context.Scope ?? new Scope(parent: null, ownerNode: null, Engine);
+		Scope = Context.Scope ?? new Scope(parent: null, belongsTo: null, Engine);
 	}
 
 	/// <summary>
@@ -50,8 +50,8 @@ public sealed partial class Db2Binder : BaseBinder
 	{
 
 		var tableInfo = DeclareObjectAndEnterScope(
-			fqn : table.TableName,
-			owner: table,
+			nameDeclaration: table.TableName,
+			declaration: table,
 			type: ContextType.Table
 		);
 	
@@ -81,9 +81,9 @@ public sealed partial class Db2Binder : BaseBinder
 	private static ContextInfo CreateColumnFromColumnDefinition(ContextInfo? parent, ColumnDefinitionNode8 column)
 	{
 		ContextInfo symbol = new ContextInfo(
-			nameNode: column.ColumnName,
-			type: Parser.Base.ResolvedKind.Column,
-			contextType: ContextType.Column
+			node: column.ColumnName,
+			resolvedAs: Parser.Base.ResolvedKind.Column,
+			type: ContextType.Column
 		);
 
 		parent?.AddItem(symbol);
@@ -103,8 +103,8 @@ public sealed partial class Db2Binder : BaseBinder
 	{
 		// Only registers the type name; the returned symbol is not kept.
 		DeclareObjectAndEnterScope(
-			fqn: statement.Name,
-			owner: statement,
+			nameDeclaration: statement.Name,
+			declaration: statement,
 			type: ContextType.Type
 		);
 	}
@@ -171,7 +171,7 @@ public sealed partial class Db2Binder : BaseBinder
 			case TableConstraintType.Unique:
 				break;
 			case TableConstraintType.ForeignKey:
-				var parent = FindObjectStrict(s.ColumnsAndReference.Reference.ReferencedTable, s);
+				var parent = FindObjectStrict(s.ColumnsAndReference.ReferencedTable.ReferencedTable, s);
 				// When the referenced table can't be found, neither column list is bound.
 				if (parent != null)
 				{
@@ -188,7 +188,7 @@ public sealed partial class Db2Binder : BaseBinder
 						}
 					}
 					
-					foreach (var parentColumn in s.ColumnsAndReference.Reference.Columns)
+					foreach (var parentColumn in s.ColumnsAndReference.ReferencedTable.Columns)
 					{
 						var column = parent.FindItem(parentColumn.Name);
 						if (column != null)
@@ -200,7 +200,7 @@ public sealed partial class Db2Binder : BaseBinder
 				break;
 			case TableConstraintType.Check:
 				
-				BindExpressions(s.CheckCondition.Conditions);
+				BindExpressions(s.CheckCondition.Values);
 				break;
 			default:
 				throw new ArgumentOutOfRangeException();
@@ -225,10 +225,10 @@ public sealed partial class Db2Binder : BaseBinder
 				BindColumnReferenceConstraint(co.ReferencesClause);
 				break;
 			case ColumnOptionType.CheckConstraint:
-				BindExpressions(co.Check.Conditions);
+				BindExpressions(co.Check.Values);
 				break;
 			case ColumnOptionType.Default:
-				BindExpression(co.DefaultValue.Value);
+				BindExpression(co.DefaultValue.Operand);
 				break;
 			case ColumnOptionType.ColumnSecured:
 			case ColumnOptionType.CompressSystemDefault:
@@ -311,7 +311,7 @@ public sealed partial class Db2Binder : BaseBinder
 				BindExpression(not.Operand);
 				break;
 			case ChildWrapperNode wrapper:
-				BindChildWrapper(wrapper);
+				BindFullSelect(wrapper.Child);
 				break;
 			case SearchedCaseNode searchedCase:
 				BindSearchedCase(searchedCase);
@@ -538,7 +538,7 @@ public sealed partial class Db2Binder : BaseBinder
 			case Db2UpdateStatement upd:
 				if (upd.Table != null)
 				{
-					BindColumn(upd.Table.Name);
+					BindColumn(upd.Table.TableName);
 				}
 
 				BindFullSelect(upd.From);
@@ -552,14 +552,14 @@ public sealed partial class Db2Binder : BaseBinder
 			case DeleteStatement2 del:
 				if (del.Target != null)
 				{
-					BindColumn(del.Target.Name);
+					BindColumn(del.Target.TableName);
 				}
 
 				BindFullSelect(del.From);
 				BindWhere(del.Where);
 				break;
 			case MergeStatement4 merge:
-				BindColumn(merge.TargetTable?.Name);
+				BindColumn(merge.TargetTable?.TableName);
 				BindTableReference(merge.SourceTable);
 				BindExpression(merge.MergeCondition);
 				foreach (var when in merge.MatchClauses)
@@ -571,8 +571,7 @@ public sealed partial class Db2Binder : BaseBinder
 					}
 
 					BindValues(when.Values);
-					BindExpression(when.SearchCondition);
-					BindExpression(when.Alias);
+					BindExpression(when.Condition);
 				}
 
 				break;
@@ -1044,7 +1043,7 @@ public sealed partial class Db2Binder : BaseBinder
 
 		if (block.GroupBy != null)
 		{
-			foreach (var item in block.GroupBy.Items)
+			foreach (var item in block.GroupBy.GroupByItemList)
 			{
 				BindExpression(item.Expression);
 			}
@@ -1052,7 +1051,7 @@ public sealed partial class Db2Binder : BaseBinder
 
 		BindExpression(block.Having);
 
-		foreach (var column in block.SelectList.Columns)
+		foreach (var column in block.SelectList.Items)
 		{
 			BindSelectColumn(column, ContextType.ColumnAlias);
 		}
@@ -1096,7 +1095,7 @@ public sealed partial class Db2Binder : BaseBinder
 			return;
 		}
 
-		foreach (var table in from.Tables)
+		foreach (var table in from.TableReferences)
 		{
 			BindTableReference(table);
 		}
@@ -1257,9 +1256,9 @@ public sealed partial class Db2Binder : BaseBinder
 		}
 
 		new ContextInfo(
-			nameNode: a,
-			type: Parser.Base.ResolvedKind.Keyword,
-			contextType: ContextType.QualifiedColumn
+			node: a,
+			resolvedAs: Parser.Base.ResolvedKind.Keyword,
+			type: ContextType.QualifiedColumn
 		);
 		return true;
 	}
