@@ -1401,8 +1401,9 @@ internal sealed partial class Db2SemanticParser
         Advance(); // FINAL, NEW or OLD
         if (!ConsumeToken(TokenId.Table) || !ConsumeToken(TokenId.OpenParen))
             return false;
-        if (!ParseStatement(out Statement _))
+        if (!ParseStatement(out Statement statement))
             return false;
+        reference.Statement = statement;
         if (!ConsumeToken(TokenId.CloseParen))
             return false;
         reference.EndOffset = Token.EndOffset;

@@ -11,7 +11,7 @@ using Parser.Base;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
 
-sealed partial class TSQLClauseParser(BaseLexer lexer) : TSQLSemanticLookahead(lexer)
+sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(lexer)
 {
 	/// <summary>
 	/// Static, so every parser instance shares this one array.

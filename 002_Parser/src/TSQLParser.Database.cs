@@ -14,7 +14,7 @@ using Parser.TSQL.Base;
 /// <summary>
 /// CREATE TABLE / CREATE USER / DECLARE CURSOR parser methods.
 /// </summary>
-internal sealed partial class TSQLClauseParser : TSQLSemanticLookahead
+internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 {
     // ===== CREATE TABLE =====
 

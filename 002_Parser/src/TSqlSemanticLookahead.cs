@@ -86,17 +86,17 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
     ];
 
     /// <summary>
-    /// Each pattern is zero to five Plus ids followed by Left, and a collected id list must equal
+    /// Each pattern is zero to five Addition ids followed by Left, and a collected id list must equal
     /// one of them exactly in length and order.
     /// </summary>
     private static readonly TokenId[][] TypeSpecPatterns =
     [
         [Left],
-        [Plus, Left],
-        [Plus, Plus, Left],
-        [Plus, Plus, Plus, Left],
-        [Plus, Plus, Plus, Plus, Left],
-        [Plus, Plus, Plus, Plus, Plus, Left]
+        [Addition, Left],
+        [Addition, Addition, Left],
+        [Addition, Addition, Addition, Left],
+        [Addition, Addition, Addition, Addition, Left],
+        [Addition, Addition, Addition, Addition, Addition, Left]
     ];
 
     #region Enriched lookahead matchers
@@ -121,7 +121,7 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
     /// </summary>
     internal bool AheadIsRankingFunctionCall()
         => AheadAnyOf(RankingFunctionNames) && AheadTwoIs(OpenParen)
-                            || AheadIsTokenSequence(Bitwise_Not)
+                            || AheadIsTokenSequence(BitwiseNot)
                             || AheadIsTokenSequence(IsNull, Is, Parser.TSQL.Base.TokenId.TableOrViewName);
 
     /// <summary>
@@ -414,9 +414,9 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
 
         // TryMatchQualifiedCall produces the token it matched; an Invalid id, or one that
         // IsReservedOrValueFunction rejects, keeps this an expression start.
-        if (TryMatchQualifiedCall([LocalVar, OpenParen], out var token))
+        if (TryGetTokenAfterQualifiedName(out var token, [LocalVar, OpenParen]))
         {
-            return token.Id == (short) Invalid || !IsReservedOrValueFunction(token);
+            return token.Id == (short) Parser.TSQL.Base.TokenId.Invalid || !IsReservedOrValueFunction(token);
         }
 
         // Reached only when the qualified-call test fails; a qualified name followed by
@@ -451,15 +451,15 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
             return false;
         }
 
-        return GetLookAheadTokenId(1) == (short) Assign;
+        return GetLookAheadTokenId(1) == (short) Equality;
     }
 
     /// <summary>
-    /// A local variable immediately followed by Assign; compound operators are left to
+    /// A local variable immediately followed by Equality (=); compound operators are left to
     /// AheadIsCompoundAssignment.
     /// </summary>
     protected bool AheadIsLocalVariableAssign()
-        => IsToken(LookAheadToken, LocalVar) && GetLookAheadTokenId(1) == (short) Assign;
+        => IsToken(LookAheadToken, LocalVar) && GetLookAheadTokenId(1) == (short) Equality;
 
     /// <summary>
     /// A local variable followed by one of the listed operator ids; Equality is in the list along
@@ -620,8 +620,8 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
 
     /// <summary>
     /// Gathers ids at offsets 0 to maxOffset until the terminator and returns those before it, or
-    /// null if it never appears. Terminator at offset 0 gives an empty array; Plus Plus Left
-    /// OpenParen gives [Plus, Plus, Left].
+    /// null if it never appears. Terminator at offset 0 gives an empty array; Addition Addition Left
+    /// OpenParen gives [Addition, Addition, Left].
     /// </summary>
     private TokenId[]? CollectTokenIdsUntil(TokenId terminator, int maxOffset)
     {
@@ -694,7 +694,7 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
 
     /// <summary>
     /// The first collected id must equal first; the rest, once that id is skipped, must match a
-    /// pattern, so first Plus Left ( passes.
+    /// pattern, so first Addition Left ( passes.
     /// </summary>
     internal bool AheadIsTypeSpecOf(TokenId first)
     {
@@ -833,7 +833,7 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
     /// Linear membership test, suited to the short inline arrays used here.
     /// </summary>
     private static bool ContainsId(TokenId id, TokenId[] ids)
-        => Array.IndexOf(ids, id) >= 0;
+        => System.Array.IndexOf(ids, id) >= 0;
 
     /// <summary>
     /// This single-token overload does not check IsAtEnd and compares only the lookahead kind.
@@ -921,7 +921,7 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
     /// Only the lookahead token's id is tested.
     /// </summary>
     protected bool AheadIsAnyOf(TokenId[] ids)
-        => Array.IndexOf(ids, (TokenId) LookAheadToken.Id) >= 0;
+        => System.Array.IndexOf(ids, (TokenId) LookAheadToken.Id) >= 0;
 
     /// <summary>
     /// Needs both of the first two tokens valid before the second one's kind is compared.

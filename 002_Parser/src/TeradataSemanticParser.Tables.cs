@@ -114,7 +114,9 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
     private static readonly byte[] theFetchOrientationTable = TokenTable([TokenId.Next, TokenId.First]);
     private static readonly byte[] theNumberStartTable = TokenTable(
         [TokenId.Subtraction, TokenId.Addition, TokenId.IntegerLiteral, TokenId.RealLiteral]);
-    private static readonly byte[] theNameOrKeywordStartTable = TokenTable(NameStart);
+    // The start of a name in an expression, the set IsAliasStart tests: a leading Dot, and a bare
+    // * (as in COUNT(*)), which ParseObjectName reads as a one-part name.
+    private static readonly byte[] theNameOrKeywordStartTable = TokenTable(NameStart, [TokenId.Dot, TokenId.Multiplication]);
     private static readonly byte[] theIndexOptionStartTable = TokenTable(
         [TokenId.Primary, TokenId.Unique, TokenId.Index, TokenId.No, TokenId.Partition]);
     private static readonly byte[] theUserObjectStartTable = TokenTable([TokenId.User, TokenId.Database, TokenId.Role]);

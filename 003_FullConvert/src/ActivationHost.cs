@@ -4,7 +4,7 @@
  */
 using ReactiveUI;
 
-public interface ActivationHost
+public interface ActivationHost : IBrowserViewModel
 {
     AppSettingsStore Settings { get; }
 
@@ -14,7 +14,7 @@ public interface ActivationHost
 
     void Back();
 
-    void OnActivation(bool fromAccount);
+    void UpdateLicense(bool calledFromAccount = true);
 
     void ShowCodeActivation(bool fromAccount = false);
 

@@ -13,6 +13,7 @@ using Microsoft.Win32;
 using Util;
 using Util.Extensions;
 using Util.Helpers;
+using Helper = Util.Helper;
 
 public static class AppHelpers
 {
@@ -76,7 +77,8 @@ public static class AppHelpers
     {
         var dialog = new InputBoxView();
             
-        var model = dialog.Model;
+        var model = dialog.Model = new InputBoxViewModel();
+        dialog.DataContext = model;
         model.Title = title;
         model.Description = description;
         model.Value = value;
@@ -93,12 +95,11 @@ public static class AppHelpers
 
     public static bool OpenFolder(ref string folderPath)
     {
-        var dialog = new FolderBrowserDialog();
-        dialog.__nbc6eea815f50e823824bcf29(folderPath);
+        var dialog = new OpenFolderDialog { InitialDirectory = folderPath };
         
-        if ( dialog.pbx(null, false).GetValueOrDefault() )
+        if ( dialog.ShowDialog().GetValueOrDefault() )
         {
-            folderPath = dialog.pbv();
+            folderPath = dialog.FolderName;
             
             return true;
         }
@@ -109,9 +110,9 @@ public static class AppHelpers
     
     public static void ApplyTheme(AppSettingsStore color)
     {
-        ActiproSoftware.Windows.Themes.ThemeManager.CurrentTheme = $"ExpressionDark{color.gko()}";
+        ActiproSoftware.Windows.Themes.ThemeManager.CurrentTheme = $"ExpressionDark{color.ConfigPathOrig}";
     
-        switch ( color.gkq() )
+        switch ( color.ConfigPathMod )
         {
             case "Blue" : AccentThemer.ApplyAccentTheme(AccentThemer.AccentType.Blue);   break;
             case "Green" : AccentThemer.ApplyAccentTheme(AccentThemer.AccentType.Green);  break;
@@ -190,7 +191,7 @@ public static class AppHelpers
 
         if ( database != null )
         {
-            ConnectionSide condition = isSource ? ConnectionSide.Source : ConnectionSide.Destination;
+            ConnectionSide condition = isSource ? ConnectionSide.Source : ConnectionSide.Target;
 
             return (ResultTuple)database.ValidateParameters(condition);
         }

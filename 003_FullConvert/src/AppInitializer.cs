@@ -28,7 +28,7 @@ public static class AppInitializer
 
         // The Resolving event fires only when default probing fails, and
         // AssemblyResolver.ResolveAssembly then handles that lookup.
-        AssemblyResolver.SetAdditionalDirectories([Meta.Engines.DotNetEngine.DotNetCoreOnlyFolder]);
+        AssemblyResolver.SetAdditionalDirectories(["Externals"]);
         AssemblyLoadContext.Default.Resolving += AssemblyResolver.ResolveAssembly;
 
         //needed for MySql UTF8MB4 encoding
@@ -36,13 +36,13 @@ public static class AppInitializer
 
         //app-specific folders must be created before Serilog
         FileHelper.SetupApplicationFolders();
-        // One AppInfo is passed to both the license manager and the user info service, so both see
+        // One AssemblyIdentity is passed to both the license manager and the user info service, so both see
         // the same app name and verify URL.
-        var slm = new AppInfo(RaftData.COM_DRABEVIA, Helper.AppName.DisplayName(), RaftData.VERIFY_URL);
+        var slm = new AssemblyIdentity(ResourceStrings.GetString(-1948804110), Helper.AppName.DisplayName(), ResourceStrings.GetString(-1948807005));
         LicenseGateway.Initialize(new LicenseManagerWindows(slm));
-        LicenseGateway.Initialize(new UserInfoService(slm));
+        LicenseGateway.Initialize(new FileLicenseCache(slm));
 
-        TelemetrySvc.SinksAddLogger(Path.Combine(FileHelper.AppDir, FileShared.DIR_CACHE, "log.txt"));
+        TelemetrySvc.SinksAddLogger(Path.Combine(FileHelper.AppDir, ResourceStrings.GetString(-1948807046), "log.txt"));
         TelemetrySvc.Send(new AppStartEvent());
 
         return CarefulCheck();

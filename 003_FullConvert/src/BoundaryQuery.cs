@@ -32,7 +32,7 @@ internal sealed class BoundaryQuery
         string quotedSqlStartValue = target.Engine.SqlValue(new SimpleDataType(new ColumnDataType(target.Engine.Type, spec.TargetKeyDataType), default(ColumnType)), false, start);
         string startConditionSql = quotedKeyColumnName + StringResources.GetString(-1029293077) + quotedSqlStartValue;
 
-        await writer.WriteAsync(new ObjectReference(spec.TargetTableName, startConditionSql, startCondition)).ConfigureAwait(false);
+        await writer.ApplyFilter(new ObjectReference(spec.TargetTableName, startConditionSql, startCondition)).ConfigureAwait(false);
         return ResultTuple.Success;
     }
 }

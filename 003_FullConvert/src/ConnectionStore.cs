@@ -8,6 +8,7 @@ using Meta;
 using Util;
 using Util.Crypto;
 using Util.Helpers;
+using Helper = Util.Helper;
 
 internal static class ConnectionStore
 {

@@ -29,6 +29,9 @@ public sealed class ConversionRequest
 
     public bool IsTrial { get; set; }
 
+    /// <summary>Whether the run keeps its results (a mapping preview from the table screen does not).</summary>
+    public bool StoreResults { get; set; } = true;
+
     public void SetAppName(AppName value) => appName = value;
 
     public AppName hub() => appName;

@@ -33,13 +33,13 @@ public sealed class CreationState
     }
 
     /// <summary>
-    /// True only for OriginalDesign or ReservedDesign; Invalid and every other status give false.
+    /// True only for Created or UsedExisting; Invalid and every other status give false.
     /// </summary>
     public bool OriginalOrReservedDesign()
     {
         ReplicationEngine.TableCreationStatus tableStatus = TableStatus();
-        return tableStatus == ReplicationEngine.TableCreationStatus.OriginalDesign ||
-               tableStatus == ReplicationEngine.TableCreationStatus.ReservedDesign;
+        return tableStatus == ReplicationEngine.TableCreationStatus.Created ||
+               tableStatus == ReplicationEngine.TableCreationStatus.UsedExisting;
     }
 
     /// <summary>

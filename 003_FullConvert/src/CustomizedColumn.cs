@@ -32,6 +32,9 @@ public sealed class CustomizedColumn
     /// <summary>The source column as first read from the source metadata.</summary>
     public TableColumn OriginalColumn { get; set; }
 
+    /// <summary>The column as the target table gets it, set when the table is mapped to the target.</summary>
+    public TableColumn TargetColumn { get; set; }
+
     public string TargetName { get; set; }
 
     public string TargetDataTypeName { get; set; }

@@ -9,6 +9,7 @@ using ReplicationEngine.WorkItems;
 using ReplicationEngine.WorkItems.Metadata;
 using Util;
 using Util.Extensions;
+using Helper = Util.Helper;
 
 internal static class DdlFetcher
 {

@@ -1,4 +1,7 @@
 /// <summary>
 /// A sealed record that adds no members to RecordBase.
 /// </summary>
-public sealed record DerivedRecord : RecordBase;
+public sealed class DerivedRecord : RecordBase
+{
+    public override DerivedRecord Clone() => (DerivedRecord)MemberwiseClone();
+}

@@ -3,7 +3,8 @@
  * ScriptRunner, RecordCounter, DdlFetcher, DatabaseConnector, ReplicationValidator, SanitizeTaskFactory,
  * DatabaseEngine.Objects, ComparisonRunner): the planner hands in its own members as delegates, so a
  * helper queues work items (pfl; pfm for the second queue a forced refresh uses), sets the step
- * total (pfh), reports a message under a table's id (pfr) and waits until the queue is idle (pfp).
+ * total (pfh), reports a message or an error under a table's id (pfr, pfq), queues imports (pfo) and
+ * waits until the queue is idle (pfp).
  */
 #nullable disable
 
@@ -14,6 +15,12 @@ public sealed class ExportContext
 
     /// <summary>Queues a work item on the second queue (forced refresh).</summary>
     public Action<WorkItem2> pfm;
+
+    /// <summary>Queues an import work item (ImportScheduler, once an export slice is written).</summary>
+    public Action<WorkItem2> pfo;
+
+    /// <summary>Reports an error with its exception under a table's id (null: the run as a whole).</summary>
+    public Action<int?, string, Exception> pfq;
 
     /// <summary>Sets the number of steps the notifier counts.</summary>
     public Action<int> pfh;

@@ -1,9 +1,9 @@
 /*
  * Tracks work items in three concurrent dictionaries keyed by each item's lju(), moving them from
  * pending to running on Start and from running to completed on Finish. Starting an item whose
- * ljz() is true first ensures a running ljy() item exists for its ljw() group, and finishing the
+ * IsGroupMember() is true first ensures a running IsGroupItem() item exists for its GetJobGroupId() group, and finishing the
  * last item of an idle group moves that group item to completed as well. Finish folds each item's
- * ljo() counts into base totals so RecordsProcessed and TotalBytesProcessed, which add live counts
+ * GetProgressStats() counts into base totals so RecordsProcessed and TotalBytesProcessed, which add live counts
  * from running items, keep them after the item leaves running. Reset clears everything for a new
  * run.
  */
@@ -28,7 +28,7 @@ public sealed class JobTracker
 	/// </summary>
 	private int peakRunning;
 	/// <summary>
-	/// Sums of ljo() counts from finished items, added by AccumulateTotals and zeroed by Reset.
+	/// Sums of GetProgressStats() counts from finished items, added by AccumulateTotals and zeroed by Reset.
 	/// </summary>
 	private long baseRecords;
 	private long baseBytes;
@@ -76,7 +76,7 @@ public sealed class JobTracker
 
 	public IEnumerable<WorkItem> GetCompleted()
 	{
-		return completed.Values.Where( a => a.ljz() );
+		return completed.Values.Where( a => a.IsGroupMember() );
 	}
 
 	public int TotalCount()
@@ -108,7 +108,7 @@ public sealed class JobTracker
 
 	public int ActiveUncancelledCount()
 	{
-		return GetRunning().Values.Count( a => !a.lka() );
+		return GetRunning().Values.Count( a => !a.IsGroupItem() );
 	}
 
 	public static WorkItem FindIn( int id, IReadOnlyDictionary<int, WorkItem> items )
@@ -133,13 +133,13 @@ public sealed class JobTracker
 		}
 
 		return GetRunning().Values.FirstOrDefault( delegate( WorkItem c ) {
-			if( !c.ljy() ) {
+			if( !c.IsGroupItem() ) {
 				return false;
 			}
 
-			var num = c.ljw();
+			var num = c.GetJobGroupId();
 			var num2 = id;
-			// Lifted equality: two nulls match, and a null ljw() never matches a key, even 0,
+			// Lifted equality: two nulls match, and a null GetJobGroupId() never matches a key, even 0,
 			// because HasValue differs.
 			return (num.GetValueOrDefault() == num2.GetValueOrDefault()) & (num.HasValue == num2.HasValue);
 		} );
@@ -151,10 +151,10 @@ public sealed class JobTracker
 			return null;
 		}
 
-		// GetCompletedByParent(null) returns every completed ljy() item; this then picks the first
-		// whose ljw() equals key.
+		// GetCompletedByParent(null) returns every completed IsGroupItem() item; this then picks the first
+		// whose GetJobGroupId() equals key.
 		return GetCompletedByParent( null ).FirstOrDefault( delegate( WorkItem c ) {
-			var num2 = c.ljw();
+			var num2 = c.GetJobGroupId();
 			var num3 = key;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} );
@@ -167,11 +167,11 @@ public sealed class JobTracker
 		}
 
 		return GetRunning().Values.FirstOrDefault( delegate( WorkItem c ) {
-			if( !c.ljz() ) {
+			if( !c.IsGroupMember() ) {
 				return false;
 			}
 
-			var num2 = c.ljw();
+			var num2 = c.GetJobGroupId();
 			var num3 = key;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} );
@@ -185,19 +185,19 @@ public sealed class JobTracker
 		}
 
 		return GetRunning().Values.Where( delegate( WorkItem c ) {
-			if( !c.ljz() ) {
+			if( !c.IsGroupMember() ) {
 				return false;
 			}
 
-			var num2 = c.ljw();
+			var num2 = c.GetJobGroupId();
 			var num3 = num;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} ).Union( completed.Values.Where( delegate( WorkItem c ) {
-			if( !c.ljz() ) {
+			if( !c.IsGroupMember() ) {
 				return false;
 			}
 
-			var num2 = c.ljw();
+			var num2 = c.GetJobGroupId();
 			var num3 = num;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} ) );
@@ -211,19 +211,19 @@ public sealed class JobTracker
 		}
 
 		return completed.Values.Count( delegate( WorkItem c ) {
-			if( !c.ljz() ) {
+			if( !c.IsGroupMember() ) {
 				return false;
 			}
 
-			var num2 = c.ljw();
+			var num2 = c.GetJobGroupId();
 			var num3 = num;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} ) + GetRunning().Values.Count( delegate( WorkItem c ) {
-			if( !c.ljz() ) {
+			if( !c.IsGroupMember() ) {
 				return false;
 			}
 
-			var num2 = c.ljw();
+			var num2 = c.GetJobGroupId();
 			var num3 = num;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} );
@@ -231,18 +231,18 @@ public sealed class JobTracker
 
 	public bool IsGroupIdle( int? key )
 	{
-		// A null key counts as idle; pending items match on ljw() alone, without the ljz() filter
+		// A null key counts as idle; pending items match on GetJobGroupId() alone, without the IsGroupMember() filter
 		// applied to running items.
 		return !key.HasValue || (!GetRunning().Values.Any( delegate( WorkItem c ) {
-			if( !c.ljz() ) {
+			if( !c.IsGroupMember() ) {
 				return false;
 			}
 
-			var num2 = c.ljw();
+			var num2 = c.GetJobGroupId();
 			var num3 = key;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} ) && !pending.Values.Any( delegate( WorkItem c ) {
-			var num2 = c.ljw();
+			var num2 = c.GetJobGroupId();
 			var num3 = key;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} ) );
@@ -255,29 +255,29 @@ public sealed class JobTracker
 		}
 
 		return !GetRunning().Values.Any( delegate( WorkItem c ) {
-			if( !c.ljz() ) {
+			if( !c.IsGroupMember() ) {
 				return false;
 			}
 
-			var num2 = c.ljv();
+			var num2 = c.GetTableIndex();
 			var num3 = key;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} ) && !pending.Values.Any( delegate( WorkItem c ) {
-			var num2 = c.ljv();
+			var num2 = c.GetTableIndex();
 			var num3 = key;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} );
 	}
 
 	/// <summary>
-	/// Keeps only completed ljy() items; a null parentId keeps all of them, otherwise ljv() must
+	/// Keeps only completed IsGroupItem() items; a null parentId keeps all of them, otherwise GetTableIndex() must
 	/// equal it.
 	/// </summary>
 	public IEnumerable<WorkItem> GetCompletedByParent( int? parentId )
 	{
 		var num = parentId;
 		return completed.Values.Where( delegate( WorkItem c ) {
-			if( !c.ljy() ) {
+			if( !c.IsGroupItem() ) {
 				return false;
 			}
 
@@ -285,7 +285,7 @@ public sealed class JobTracker
 				return true;
 			}
 
-			var num2 = c.ljv();
+			var num2 = c.GetTableIndex();
 			var num3 = num;
 			return (num2.GetValueOrDefault() == num3.GetValueOrDefault()) && (num2.HasValue == num3.HasValue);
 		} );
@@ -317,15 +317,15 @@ public sealed class JobTracker
 			return;
 		}
 
-		item.phi.Restart();
-		if( item.ljz() ) {
+		item.Timer.Restart();
+		if( item.IsGroupMember() ) {
 			// The group item is created before this item moves to running.
 			EnsureParentRunning( item );
 		}
 
 		pending.Remove( id );
 		GetRunning().AddOrUpdate( item );
-		var type = item.phh.Type;
+		var type = item.Definition.Type;
 		// Connect and Disconnect items do not raise the peak; for example, with 3 active
 		// uncancelled items and a peak of 2, the peak becomes 3.
 		if( type != WorkItemType.Connect && type != WorkItemType.Disconnect ) {
@@ -342,7 +342,7 @@ public sealed class JobTracker
 				return item;
 			}
 
-			item.phi.Stop();
+			item.Timer.Stop();
 			GetRunning().Remove( id );
 			completed.AddOrUpdate( item );
 			// Totals are added as the item leaves running, so RecordsProcessed neither drops nor
@@ -350,16 +350,16 @@ public sealed class JobTracker
 			AccumulateTotals( item );
 			// IsGroupIdle runs after this item has left running, so the item itself no longer
 			// keeps its group busy.
-			if( !item.ljz() || !IsGroupIdle( item.ljw() ) ) {
+			if( !item.IsGroupMember() || !IsGroupIdle( item.GetJobGroupId() ) ) {
 				return item;
 			}
 
-			var parent = FindFirstByParent( item.ljw() );
+			var parent = FindFirstByParent( item.GetJobGroupId() );
 			if( parent == null ) {
 				return item;
 			}
 
-			parent.phi.Stop();
+			parent.Timer.Stop();
 			GetRunning().Remove( parent.lju() );
 			completed.AddOrUpdate( parent );
 
@@ -404,23 +404,23 @@ public sealed class JobTracker
 	}
 
 	public long RecordsProcessed => GetBaseRecords() + GetRunning().Values
-		.Where( a => a != null && !a.lka() && a.phh is not null && a.phh.Type != WorkItemType.ImportData )
-		.Sum( a => a.ljo()?.RecordsProcessed ?? 0 );
+		.Where( a => a != null && !a.IsGroupItem() && a.Definition is not null && a.Definition.Type != WorkItemType.ImportData )
+		.Sum( a => a.GetProgressStats()?.RecordsProcessed ?? 0 );
 
 	public long TotalBytesProcessed()
 	{
-		return GetBaseBytes() + GetRunning().Values.Where( a => a != null && !a.lka() && a.phh is not null && a.phh.Type != WorkItemType.ImportData ).Sum( a => a.ljo()?.BytesProcessed ?? 0L );
+		return GetBaseBytes() + GetRunning().Values.Where( a => a != null && !a.IsGroupItem() && a.Definition is not null && a.Definition.Type != WorkItemType.ImportData ).Sum( a => a.GetProgressStats()?.BytesProcessed ?? 0L );
 	}
 
 	public IEnumerable<WorkItem> GetRunningByGroup( int groupId )
 	{
 		var num = groupId;
 		return GetRunning().Values.Where( delegate( WorkItem c ) {
-			if( c.lka() ) {
+			if( c.IsGroupItem() ) {
 				return false;
 			}
 
-			var num2 = c.phh.GetParentId();
+			var num2 = c.Definition.GetSourceId();
 			var num3 = num;
 			// An item whose parent id is null never matches, even when groupId is 0.
 			return num2.GetValueOrDefault() == num3 && num2.HasValue;
@@ -432,25 +432,25 @@ public sealed class JobTracker
 		lock( startLock ) {
 			// The check and the add below happen under startLock, so concurrent Starts in one
 			// group create only one group item.
-			if( FindFirstByParent( item.ljw() ) != null ) {
+			if( FindFirstByParent( item.GetJobGroupId() ) != null ) {
 				return;
 			}
 
-			var copy = Util.Extensions.ObjectExtensions.Clone( item.phh );
+			var copy = Util.Extensions.ObjectExtensions.Clone( item.Definition );
 			// The clone receives a random attempt value before the group WorkItem is built from
 			// it.
 			copy.SetAttempt( Random.Shared.Next() );
 			var parent = new WorkItem( copy, true );
-			parent.phi.Restart();
+			parent.Timer.Restart();
 			// The group item's RecordsTotal is taken from RecordsGroup.
-			parent.ljo().RecordsTotal = parent.ljo().RecordsGroup;
+			parent.GetProgressStats().RecordsTotal = parent.GetProgressStats().RecordsGroup;
 			GetRunning().AddOrUpdate( parent );
 		}
 	}
 
 	private void AccumulateTotals( WorkItem item )
 	{
-		var stats = item.ljo();
+		var stats = item.GetProgressStats();
 		if( stats == null ) {
 			return;
 		}

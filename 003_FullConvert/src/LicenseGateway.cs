@@ -1,3 +1,5 @@
+extern alias engine;
+
 /*
  * Static facade over one license service. Initialize stores the service and obtains a license, and
  * most later calls forward to it. Activation recording and deactivation also send telemetry
@@ -17,21 +19,60 @@ internal static class LicenseGateway
     /// Null until Initialize runs, so every member that forwards to the instance needs Initialize
     /// called first.
     /// </summary>
-    private static LicenseService service;
+    private static LicenseCache service;
 
-    internal static void Initialize(LicenseService licenseService)
+    internal static void Initialize(LicenseCache licenseService)
     {
         service = licenseService;
 
-        service.ObtainLicense();
+        service.LoadCachedLicense();
+        PublishLicenseState();
+    }
+
+    /// <summary>
+    /// The licence service (004's LicenseCache, through LicenseInfo.BuildActiveLicense) writes the
+    /// licence into the engine's AppState; the screens read this part's AppState, which holds the
+    /// same facts under other names. Copied after every call that loads, records or resets a licence.
+    /// </summary>
+    private static void PublishLicenseState()
+    {
+        AppState.SetIsLicensed(engine::AppState.IsLoaded());
+        AppState.SetIsRunning(engine::AppState.IsActive());
+        AppState.SetLicenseKey(engine::AppState.GetVersionText() ?? string.Empty);
+        AppState.SetLicenseOwner(engine::AppState.GetTitle() ?? string.Empty);
+        AppState.SetLicenseEmail(engine::AppState.GetSubtitle() ?? string.Empty);
+        AppState.SetProductEdition(engine::AppState.GetAuthorName() ?? string.Empty);
+        AppState.SetConnectionString(engine::AppState.GetConnectionText() ?? string.Empty);
+        AppState.SetLicenseIssued(engine::AppState.GetStartTime());
+        AppState.SetLicenseExpiry(engine::AppState.GetEndTime());
+        AppState.SetIsPremium(engine::AppState.IsBusy());
+        AppState.SetIsSupportActive(engine::AppState.GetEndTime().Date >= DateTime.Today);
     }
     
     /// <summary>
     /// LoadXmlDocument and ReadValue call static service members, so they work before Initialize.
     /// </summary>
-    internal static XmlDocument LoadXmlDocument(string path) => LicenseService.LoadXml(path);
+    internal static XmlDocument LoadXmlDocument(string path) => LicenseCache.ParseXml(path);
     
-    internal static string ReadValue(string key) => LicenseService.ReadValue(key);
+    internal static string ReadValue(string key) => LicenseCache.EncodePayload(key);
+
+    /// <summary>
+    /// Whether pasted text is a licence server's answer: it is one when the service's decoder reads
+    /// it as the licence document (offline and trial activation check the clipboard with this).
+    /// </summary>
+    internal static ResultTuple CheckServerResponse(string response)
+    {
+        try
+        {
+            return LicenseCache.ParseXml(response)?.DocumentElement is null
+                ? ResultTuple.Failure("The text is not a licence server answer.", "Activation")
+                : ResultTuple.Success;
+        }
+        catch (Exception ex)
+        {
+            return ResultTuple.Failure(ex, "The text is not a licence server answer.");
+        }
+    }
     
     internal static void RecordLicenseActivation(LicenseInfo info, bool isNew)
     {
@@ -42,26 +83,35 @@ internal static class LicenseGateway
         
         // The license is cached whether it is valid or not; only the telemetry event differs.
         service.CacheSave(info);
+        PublishLicenseState();
     }
     
-    internal static void ClearCache() => service.CacheDelete();
+    internal static void ClearCache()
+    {
+        service.CacheDelete();
+        PublishLicenseState();
+    }
 
-    internal static AppInfo GetCachedLicense() => service.GetCachedLicense();
+    internal static AssemblyIdentity GetCachedLicense() => service.GetHost();
 
-    internal static void ResetState() => service.ObtainLicense();
+    internal static void ResetState()
+    {
+        service.LoadCachedLicense();
+        PublishLicenseState();
+    }
 
     internal static Task<(bool success, ResultTuple r, LicenseInfo info)> ValidateLicenseAsync(string code, LicensingAction action) =>
-        service.ValidateLicense(code, action);
+        service.RunActionAsync(code, action);
 
-    internal static Task<LicenseInfo> FetchLicenseInfoAsync(string code) => service.CheckLicense(code);
+    internal static Task<LicenseInfo> FetchLicenseInfoAsync(string code) => service.RefreshLicenseAsync(code);
 
-    internal static Task<ResultTuple> ActivateLicenseAsync(string code) => service.ActivateLicense(code);
+    internal static Task<ResultTuple> ActivateLicenseAsync(string code) => service.ActivateAsync(code);
 
     internal static Task<ResultTuple> DeactivateLicenseAsync(string code)
     {
         // The event is sent before deactivation is attempted, so it goes out even when
         // deactivation fails.
         TelemetrySvc.Send(new LicenseDeactivateEvent(code));
-        return service.DeactivateLicense(code);
+        return service.DeactivateAsync(code);
     }
 }

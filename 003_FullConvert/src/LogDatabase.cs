@@ -74,10 +74,10 @@ public static class LogDatabase
                 // the same statement InsertEntry uses.
                 CommandParameter[] command = new CommandParameter[4]
                 {
-                    new CommandParameter(StringResources.GetString(-1029264583), DateTime.Now, ColumnType.DateTime),
-                    new CommandParameter(StringResources.GetString(-1029264599), value, ColumnType.NVarchar),
-                    new CommandParameter(StringResources.GetString(-1029264551), string.Empty, ColumnType.NVarchar),
-                    new CommandParameter(StringResources.GetString(-1029264563), string.Empty, ColumnType.NVarchar)
+                    new CommandParameter(StringResources.GetString(-1029264583), DateTime.Now, ColumnType.DATETIME),
+                    new CommandParameter(StringResources.GetString(-1029264599), value, ColumnType.NVARCHAR),
+                    new CommandParameter(StringResources.GetString(-1029264551), string.Empty, ColumnType.NVARCHAR),
+                    new CommandParameter(StringResources.GetString(-1029264563), string.Empty, ColumnType.NVARCHAR)
                 };
                 GetDatabase().ExecuteSql(StringResources.GetString(-1029264514), command);
             }
@@ -105,7 +105,7 @@ public static class LogDatabase
         {
             // Any read failure is logged, a reset statement runs, the table is ensured again, and
             // an empty array is returned instead of throwing; rows already read are discarded.
-            Helper.DebugLog(ex, null, StringResources.GetString(-1029264817));
+            Util.Helper.DebugLog(ex, null, StringResources.GetString(-1029264817));
             GetDatabase().ExecuteSql(StringResources.GetString(-1029264774));
             EnsureTable();
             return Array.Empty<HistoryEntry>();
@@ -127,10 +127,10 @@ public static class LogDatabase
         // The timestamp comes from hsl(); the other three values map to text columns.
         CommandParameter[] command = new CommandParameter[4]
         {
-            new CommandParameter(StringResources.GetString(-1029264583), a.hsl(), ColumnType.DateTime),
-            new CommandParameter(StringResources.GetString(-1029264599), a.Name, ColumnType.NVarchar),
-            new CommandParameter(StringResources.GetString(-1029264551), a.Type, ColumnType.NVarchar),
-            new CommandParameter(StringResources.GetString(-1029264563), a.Description, ColumnType.NVarchar)
+            new CommandParameter(StringResources.GetString(-1029264583), a.hsl(), ColumnType.DATETIME),
+            new CommandParameter(StringResources.GetString(-1029264599), a.Name, ColumnType.NVARCHAR),
+            new CommandParameter(StringResources.GetString(-1029264551), a.Type, ColumnType.NVARCHAR),
+            new CommandParameter(StringResources.GetString(-1029264563), a.Description, ColumnType.NVARCHAR)
         };
 
         GetDatabase().ExecuteSql(StringResources.GetString(-1029264514), command);

@@ -58,7 +58,7 @@ public partial class ReplicationOptionsViewModel {
 					SetRecreateTables(true);
 					break;
 				case ReplicationProjectType.Replication:
-				case ReplicationProjectType.CreateXmlRecipe:
+				case ReplicationProjectType.Custom:
 					TableCreation=TableCreation.ExpectExisting;
 					CreateIndexes=CreateForeignKeys=false;
 					SetUseExistingTables(false);

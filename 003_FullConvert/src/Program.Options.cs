@@ -45,12 +45,12 @@ public partial class ReplicationOptionsViewModel {
 		if(API!=null) {
 			var apiType=API.Engine.Type;
 			if(apiType.IsFabricEngine()) {
-				SetNameCasing(CasingMode.Auto);
+				SetNameCasing(CasingMode.Default);
 			}
-			if(apiType==Meta.EngineType.SQLDataWarehouseODBC) {
+			if(apiType==Meta.EngineType.SynapseDw) {
 				SetTableIndexing(TableIndexing.ClusteredColumnstoreIndex);
 			}
-			if(apiType==Meta.EngineType.MySql||apiType==Meta.EngineType.MariaDB) {
+			if(apiType==Meta.EngineType.MySQL||apiType==Meta.EngineType.MariaDB) {
 				SetSliceIngestion(false);
 			}
 		}
@@ -93,7 +93,7 @@ public partial class ReplicationOptionsViewModel {
 		bool replaceTryDelta=(TableCreation==TableCreation.Recreate);
 		// For MySql both choices are locked, and SyncCommonOptionsVisibility then pins them to
 		// Recreate and Everything for conversion projects.
-		if(APIType==Meta.EngineType.MySql) {
+		if(APIType==Meta.EngineType.MySQL) {
 			Model.TableCreation.Enabled=false;
 			Model.DataCopying.Enabled=false;
 		}
@@ -130,9 +130,9 @@ public partial class ReplicationOptionsViewModel {
 		Model.DataSection.Visible=hasConv;
 		Model.IndexSection.Visible=hasRep;
 		Model.SourceSection.Visible=hasRep;
-		// False only for CreateXmlRecipe projects, where the output prefix is shown and the
+		// False only for Custom projects, where the output prefix is shown and the
 		// options below are hidden.
-		var dbCreAllowed=!(GetProjectType()==ReplicationProjectType.CreateXmlRecipe);
+		var dbCreAllowed=!(GetProjectType()==ReplicationProjectType.Custom);
 		Model.OutputPrefixOption().Visible=!dbCreAllowed;
 		Model.SkipEmptyTablesOption().Visible=dbCreAllowed;
 		Model.SkipViewsOption().Visible=dbCreAllowed;
@@ -156,7 +156,7 @@ public partial class ReplicationOptionsViewModel {
 	}
 
 	protected virtual void SyncCommonOptionsVisibility() {
-		if(API.Engine.Type==Meta.EngineType.MySql&&GetProjectType()==ReplicationProjectType.Conversion){
+		if(API.Engine.Type==Meta.EngineType.MySQL&&GetProjectType()==ReplicationProjectType.Conversion){
 			TableCreation=TableCreation.Recreate;
 			DataCopying=DataCopying.Everything;
 		}

@@ -13,6 +13,7 @@ using Util;
 using Util.Email;
 using Util.Extensions;
 using Util.Options.Model;
+using Helper = Util.Helper;
 
 public partial class ReplicationOptionsViewModel {
 	/// <summary>
@@ -58,13 +59,13 @@ public partial class ReplicationOptionsViewModel {
 			} else if(name==StringResources.GetString(-1029296503)) {
 				var casing=prop.InnerText;
 				// Two recognised texts map to PascalCase and SnakeCase; any other text falls back
-				// to AsIs.
+				// to Unchanged.
 				if(casing==StringResources.GetString(-1029297810)) {
 					Model.NamingCaseOption().Value=CasingMode.PascalCase;
 				} else if(casing==StringResources.GetString(-1029297762)) {
 					Model.NamingCaseOption().Value=CasingMode.SnakeCase;
 				} else {
-					Model.NamingCaseOption().Value=CasingMode.AsIs;
+					Model.NamingCaseOption().Value=CasingMode.Unchanged;
 				}
 			} else if(name==StringResources.GetString(-1029296456)) {
 				// A true value means tables are recreated; false means existing tables are
@@ -198,7 +199,7 @@ public partial class ReplicationOptionsViewModel {
 
 	/// <summary>
 	/// This option and the following ones up to LogTimestampsOption, apart from
-	/// CopySequencesOption, are hidden by UpdateVisibility for CreateXmlRecipe projects.
+	/// CopySequencesOption, are hidden by UpdateVisibility for Custom projects.
 	/// </summary>
 	public bool GetIncludeViews() => Model.SkipEmptyTablesOption().Value;
 
@@ -217,7 +218,7 @@ public partial class ReplicationOptionsViewModel {
 	public void SetConnectionLabel(string val) => Model.OutputFolderOption().Value=val;
 
 	/// <summary>
-	/// OutputPrefixOption is visible only for CreateXmlRecipe projects.
+	/// OutputPrefixOption is visible only for Custom projects.
 	/// </summary>
 	public string GetSourceName() => Model.OutputPrefixOption().Value;
 
@@ -529,7 +530,7 @@ public partial class ReplicationOptionsViewModel {
 
 	/// <summary>
 	/// Reset to false by RefreshOnModelChange when the project type becomes Replication or
-	/// CreateXmlRecipe.
+	/// Custom.
 	/// </summary>
 	public bool GetUseExistingTables() => Model.NotifyOnSuccessOption().Value;
 

@@ -189,7 +189,7 @@ public sealed class ProjectOverrides : IProjectOverride
     /// <summary>
     /// Stays Failure_Only unless the log option is given.
     /// </summary>
-    private LogSavingStrategy _logSavingStrategy_ = LogSavingStrategy.Failure_Only;
+    private LogSavingStrategy _logSavingStrategy_ = default(LogSavingStrategy);
     
     public string? GetUserName() => _userName_;
     private void SetUserName(string userName) => _userName_ = userName;

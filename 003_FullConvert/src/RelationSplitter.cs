@@ -67,7 +67,7 @@ public sealed class RelationSplitter
                 // On the target side the name is mapped through the configuration to its target
                 // column, falling back to the pcc of a column configured with that target name. On
                 // the source side the name is looked up directly.
-                TableColumn column = (!isSource) ? table.FindColumn(config.FindColumnByName(columnName)?.TargetName) ?? config.FindColumnByTargetName(columnName)?.pcc : table.FindColumn(columnName);
+                TableColumn column = (!isSource) ? table.FindColumn(config.FindColumnByName(columnName)?.TargetName) ?? config.FindColumnByTargetName(columnName)?.TargetColumn : table.FindColumn(columnName);
                 if (column == null)
                 {
                     // With no matching column, an Int column of that name is created so the

@@ -39,10 +39,10 @@ public sealed class ReplicationHandler : ErrorReporter
         _switchProgressActionsAsync = handler;
     }
 
-    public Task HandleDelayAsync(DelayRequest e)
+    public override Task HandleDelayAsync(DelayRequest e)
     {
         // With no delay handler set, the call completes at once.
-        return GetTimeSpanHandler()?.Invoke(e.GetDelay()) ?? Task.CompletedTask;
+        return GetTimeSpanHandler()?.Invoke(e.GetElapsed()) ?? Task.CompletedTask;
     }
 
     public Func<ReplicationEngine.ProgressStage, ProgressStagePhase, ResultTuple?, TimeSpan, Task>? GetStageHandler()
@@ -124,8 +124,8 @@ public sealed class ReplicationHandler : ErrorReporter
     public async Task RunAndNotifyAsync(WorkItemOutcome e)
     {
         // The result callback only starts after the runner has finished handling the outcome.
-        await _dispatcher.HandleWorkItemAsync(e.GetSequence(), e.GetResult());
-        GetResultHandler()?.Invoke(e.GetSequence(), e.GetResult()).RunAndForget();
+        await _dispatcher.HandleWorkItemAsync(e.Sequence, e.Result);
+        GetResultHandler()?.Invoke(e.Sequence, e.Result).RunAndForget();
     }
 
     public Func<TransferStatus, Task>? ProgressHandler
@@ -206,7 +206,7 @@ public sealed class ReplicationHandler : ErrorReporter
 
     public Task NotifyTable(TableSizeSet e)
     {
-        _dispatcher.ApplyTableSizes(e.GetTableSizes());
+        _dispatcher.ApplyTableSizes(e.TableSizes);
         return Task.CompletedTask;
     }
 

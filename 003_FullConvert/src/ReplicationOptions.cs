@@ -14,6 +14,7 @@ using Util.Email;
 using Util.Extensions;
 using Util.Options.Model;
 using Util.Options.Options;
+using Helper = Util.Helper;
 
 /// <summary>
 /// Field initializers run before the constructor body, so every option instance exists by the time
@@ -24,13 +25,13 @@ public sealed class ReplicationOptions : Options
     /// <summary>
     /// Computed once, when the type is first used, from Helper.AppName. The _logRetention field
     /// uses it as its default, so every instance in one process starts with the same strategy.
-    /// Example: under AppName.DataReplicator the default is SavePerTask; under any other app name
-    /// it is GroupByFileName.
+    /// Example: under AppName.DataReplicator the default is TimestampedFiles; under any other app name
+    /// it is Overwrite.
     /// </summary>
     private static LogSavingStrategy LogSavingStrategyByDefault { get; } =
         Helper.AppName == AppName.DataReplicator
-            ? LogSavingStrategy.SavePerTask
-            : LogSavingStrategy.GroupByFileName;
+            ? LogSavingStrategy.TimestampedFiles
+            : LogSavingStrategy.Overwrite;
 
     #region sections
 
@@ -415,13 +416,13 @@ public sealed class ReplicationOptions : Options
     );
 
     /// <summary>
-    /// Starts at CasingMode.None. It is filed in NamingSection together with the scripts and the
+    /// Starts at CasingMode.Default. It is filed in NamingSection together with the scripts and the
     /// run switches.
     /// </summary>
     private readonly EnumOption<CasingMode> _namingCase = new(
         StringResources.GetString(-1029299604),
         StringResources.GetString(-1029299613),
-        CasingMode.None
+        CasingMode.Default
     );
 
     /// <summary>
@@ -584,41 +585,51 @@ public sealed class ReplicationOptions : Options
         StringResources.GetString(-1029301949),
         StringResources.GetString(-1029264221),
         null,
-        StringResources.GetString(-1029301902),
-        StringResources.GetString(-1029301874)
-    );
+        StringResources.GetString(-1029301902)
+    )
+    {
+        Filter = StringResources.GetString(-1029301874)
+    };
 
     private readonly FileOption _targetFile = new(
         StringResources.GetString(-1029264131),
         StringResources.GetString(-1029264142),
         null,
-        StringResources.GetString(-1029301902),
-        StringResources.GetString(-1029301763)
-    );
+        StringResources.GetString(-1029301902)
+    )
+    {
+        Filter = StringResources.GetString(-1029301763)
+    };
 
     private readonly FileOption _schemaFile = new(
         StringResources.GetString(-1029302247),
         StringResources.GetString(-1029302264),
         null,
-        StringResources.GetString(-1029301902),
-        StringResources.GetString(-1029302215)
-    );
+        StringResources.GetString(-1029301902)
+    )
+    {
+        Filter = StringResources.GetString(-1029302215)
+    };
 
     private readonly FileOption _scriptFile = new(
         StringResources.GetString(-1029264159),
         StringResources.GetString(-1029302185),
         null,
-        StringResources.GetString(-1029302199),
-        StringResources.GetString(-1029302136)
-    );
+        StringResources.GetString(-1029302199)
+    )
+    {
+        Filter = StringResources.GetString(-1029302136)
+    };
 
     private readonly FileOption _mappingFile = new(
         StringResources.GetString(-1029302073),
         StringResources.GetString(-1029302031),
         null,
-        StringResources.GetString(-1029302199),
-        StringResources.GetString(-1029302048)
-    );
+        StringResources.GetString(-1029302199)
+    )
+    {
+        Filter = StringResources.GetString(-1029302048)
+    };
 
     /// <summary>
     /// The last file option filed in ActionSection; the file options after it go into FileSection.
@@ -627,9 +638,11 @@ public sealed class ReplicationOptions : Options
         StringResources.GetString(-1029263524),
         StringResources.GetString(-1029263534),
         null,
-        StringResources.GetString(-1029301465),
-        StringResources.GetString(-1029301395)
-    );
+        StringResources.GetString(-1029301465)
+    )
+    {
+        Filter = StringResources.GetString(-1029301395)
+    };
 
     /// <summary>
     /// Off by default. It heads FileSection, before the log, certificate and report files.
@@ -694,7 +707,7 @@ public sealed class ReplicationOptions : Options
     private readonly EnumOption<MailerBehavior> _mailerMode = new(
         StringResources.GetString(-1029302931),
         StringResources.GetString(-1029302887),
-        MailerBehavior.Disable
+        MailerBehavior.Never
     );
 
     private readonly StringOption _smtpHost = new(

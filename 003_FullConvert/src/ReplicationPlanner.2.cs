@@ -90,7 +90,7 @@ public sealed partial class ReplicationPlanner
                     columns.Where(builder.IsNotIndexable).Select(DelegateCache.Instance.GetTargetDataTypeName).Distinct());
                 // The message appears only when index creation is enabled in the settings, but the
                 // index is rejected either way.
-                if (Owner.Catalog.GetSettings().CreateIndexes)
+                if (Owner.Catalog.GetProjectSettings().CreateIndexes)
                 {
                     Owner.ReportMessage(table.GetRetryCount(),
                         $"{StringResources.GetString(-1029292412)}{StringResources.GetString(-1029293576)}{kind}{StringResources.GetString(-1029293590)}{index.Name}{StringResources.GetString(-1029292306)}{table.Name}{StringResources.GetString(-1029272992)}{ExtensionsMethods.Capitalize(dataTypes)}{StringResources.GetString(-1029294054)}");
@@ -140,7 +140,7 @@ public sealed partial class ReplicationPlanner
             {
                 // A missing source table is reported only when foreign-key creation is enabled.
                 // Either way the method returns without touching the table's constraints.
-                var sourceTable = ResolveTable(table, StringResources.GetString(-1029293858), Owner.Catalog.GetSettings().CreateForeignKeys).Item2;
+                var sourceTable = ResolveTable(table, StringResources.GetString(-1029293858), Owner.Catalog.GetProjectSettings().CreateForeignKeys).Item2;
                 if (sourceTable is null)
                 {
                     return;
@@ -158,7 +158,7 @@ public sealed partial class ReplicationPlanner
             // Existing constraints are cleared first, so a repeated run rebuilds the list instead
             // of adding duplicates.
             table.ClearConstraints();
-            var databaseTables = Owner.Catalog.GetDatabaseTables(table.Name.DatabaseAlias);
+            var databaseTables = Owner.Catalog.GetTablesByAlias(table.Name.DatabaseAlias);
             foreach (var constraint in sourceTable.Constraints.Where(DelegateCache.Instance.IsTrustedCheckConstraint))
             {
                 var matcher = new ForeignKeyMatcher { constraint = constraint };
@@ -205,7 +205,7 @@ public sealed partial class ReplicationPlanner
             // The primary database then sanitizes it, applies the configured name casing, and
             // reparses it with its name comparison mode; each step works on the previous step's
             // result.
-            var targetName = constraint.Name with { Parent = table.TargetName?.Parent };
+            var targetName = constraint.Name.WithParent(table.TargetName?.Parent);
             targetName = Owner.GetPrimaryDatabase().Sanitized(targetName, -1);
             targetName = Owner.GetPrimaryDatabase().ApplyCasing(targetName, Owner.Options.GetNameCasing());
             targetName = QualifiedName.ParsedCaseSensitivity(targetName, Owner.GetPrimaryDatabase().NameComparisonMode);
@@ -262,7 +262,7 @@ public sealed partial class ReplicationPlanner
         // matches the tables processed. Tables without a single target name get a message instead
         // of a work item.
         var tables = GetTables().Where(DelegateCache.Instance.HasUsableIncrementingColumn).ToArray();
-        Notifier.SetItemCount(tables.Length);
+        Notifier.SetCounter(tables.Length);
         foreach (var table in tables)
         {
             var targetName = GetSingleTargetName(table);
@@ -307,12 +307,12 @@ public sealed partial class ReplicationPlanner
         // emptied and all importers cleaned up, so later stages keep the names recorded earlier.
         if (GetStage() == ProgressStage.Connecting)
         {
-            TempTableRegistry.PersistentTableNames.Clear();
-            TempTableRegistry.TemporaryTableNames.Clear();
+            ImportScheduler.PersistentTableNames.Clear();
+            ImportScheduler.TemporaryTableNames.Clear();
             await IDataImporter.CleanupAll(null);
         }
 
-        await Notifier.PublishStageAsync(new StageHolder(GetStage()));
+        await Notifier.OnStageStartAsync(new StageHolder(GetStage()));
     }
 
     private async Task<ResultTuple> RunStagesAsync()
@@ -323,7 +323,7 @@ public sealed partial class ReplicationPlanner
         {
             try
             {
-                var stages = await Notifier.InvokeAsync(GetProgressStages);
+                var stages = await Notifier.GetStagesAsync(GetProgressStages);
                 foreach (var stage in stages)
                 {
                     // Checked before each stage, so a cancellation or a failed stage stops later
@@ -380,7 +380,7 @@ public sealed partial class ReplicationPlanner
                     record.SetStageId((int)GetStage());
                     record.Message = ex.Message;
                     record.SetDetails(details);
-                    Notifier.PublishError(record);
+                    Notifier.OnSessionChanged(record);
                 }
             }
         }

@@ -41,7 +41,7 @@ public sealed partial class ReplicationPlanner
 			// Candidates are tables whose TableCreation is still default, except those whose
 			// creation status is FailedDropping.
 			TableReplicationConfig[] tables = GetTables()
-				.Where(table => table.TableCreation == default && table.Status.GetCreationStatus() != TableCreationStatus.FailedDropping)
+				.Where(table => table.TableCreation == default && table.Status.TableStatus() != TableCreationStatus.FailedDropping)
 				.ToArray();
 			TableReplicationConfig[] partitionedTables = GetTables()
 				.Where(DelegateCache.Instance.HasRemainingColumns)
@@ -51,7 +51,7 @@ public sealed partial class ReplicationPlanner
 			// partitioned table; e.g. 3 candidates and two partitioned tables counting 2 and 4
 			// give 9 steps.
 			int steps = tables.Length + partitionedTables.Sum(DelegateCache.Instance.CountColumns);
-			Notifier.SetTotalSteps(steps);
+			Notifier.SetCounter(steps);
 
 			foreach (TableReplicationConfig table in tables)
 			{
@@ -104,14 +104,14 @@ public sealed partial class ReplicationPlanner
 			// dropped.
 			IEnumerable<TableReplicationConfig> namedTables = names
 				.Where(name => name.Name.HasContent())
-				.Select<QualifiedName, TableReplicationConfig>(Catalog.GetTable)
+				.Select<QualifiedName, TableReplicationConfig>(Catalog.FindTable)
 				.Where(DelegateCache.Instance.IsMappingPresent);
 			// Names passing IsUnnamedWithParent expand to every table under the parent from
 			// GetParent, so one name can select a whole schema.
 			IEnumerable<TableReplicationConfig> schemaTables = names
 				.Where(DelegateCache.Instance.IsUnnamedWithParent)
 				.Select<QualifiedName, string>(DelegateCache.Instance.GetParent)
-				.SelectMany<string, TableReplicationConfig>(Catalog.GetSchemaTables);
+				.SelectMany<string, TableReplicationConfig>(Catalog.GetTablesBySchema);
 			// A table reached both by name and through its schema is kept once, deduplicated by
 			// table name.
 			SetTables(namedTables.Union(schemaTables)
@@ -136,7 +136,7 @@ public sealed partial class ReplicationPlanner
 		if (GetOperation() == ReplicationOperation.Recovery)
 		{
 			// The returned items decide which catalog tables stay in a recovery run.
-			IEnumerable<WorkItem2> pendingItems = await Notifier.GetPendingWorkItemsAsync(Array.Empty<WorkItemType>());
+			IEnumerable<WorkItem2> pendingItems = await Notifier.GetItemsAsync(Array.Empty<WorkItemType>());
 			context.Items = pendingItems.ToArray();
 			SetTables(Catalog.GetTables().Where(context.IsInItems).ToArray());
 		}
@@ -148,7 +148,7 @@ public sealed partial class ReplicationPlanner
 		ReplicationOperation operation = GetOperation();
 		if (operation != ReplicationOperation.FetchDdl && operation != ReplicationOperation.MetadataFetch)
 		{
-			await Notifier.RegisterTablesAsync(GetTables());
+			await Notifier.ApplyTablesAsync(GetTables());
 		}
 
 		// Each pending item takes as target id the retry count, equal to the run id, of the first
@@ -195,7 +195,7 @@ public sealed partial class ReplicationPlanner
 			// The retry count, the status run table and both stats objects all get the same id,
 			// which later keys messages and work items.
 			table.SetRetryCount(RunId);
-			table.Status.GetRunTable().IdRunTable = RunId;
+			table.Status.TableStatusResult().IdRunTable = RunId;
 			table.GetSourceStats().IdRunTable = RunId;
 			table.GetTargetStats().IdRunTable = RunId;
 			RunId++;
@@ -266,7 +266,7 @@ public sealed partial class ReplicationPlanner
 						sourceColumns = mapping.GetSourceColumnNames();
 					}
 
-					Table targetTable = Owner.Catalog.GetTargetSchema().FindTable(filter.Table.TargetName);
+					Table targetTable = Owner.Catalog.GetPrimaryDatabase().FindTable(filter.Table.TargetName);
 					TableColumn[] targetColumns = targetTable.Columns.Where(filter.ContainsColumn).ToArray();
 					// The load mode starts as the target's optimal choice for the data types of
 					// the stored target columns that pass the table's filter.
@@ -305,7 +305,7 @@ public sealed partial class ReplicationPlanner
 						var loadOptions = new TableLoadOptions();
 						loadOptions.SourceName = filter.Table.Name;
 						loadOptions.TargetName = filter.Table.TargetName;
-						loadOptions.ConfigName = Owner.Catalog.GetName();
+						loadOptions.ConfigName = Owner.Catalog.ResolveName();
 						loadOptions.SetCommandFilter(CommandFilters.CommandFilterType.All);
 						loadOptions.ColumnMappings = mapping;
 						loadOptions.ComparisonOptions = Options;

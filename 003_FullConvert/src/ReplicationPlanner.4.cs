@@ -48,7 +48,7 @@ public sealed partial class ReplicationPlanner
             List<(TableReplicationConfig Table, IndexDefinition3 Index)> list = new List<(TableReplicationConfig, IndexDefinition3)>();
             // Only tables already marked Created and with a non-zero DataCopying value contribute
             // indexes.
-            foreach (TableReplicationConfig item in GetTables().Where((TableReplicationConfig t) => t.Status.CurrentStatus == TableCreationStatus.Created).Where((TableReplicationConfig t) => t.DataCopying != 0))
+            foreach (TableReplicationConfig item in GetTables().Where((TableReplicationConfig t) => t.Status.TableStatus() == TableCreationStatus.Created).Where((TableReplicationConfig t) => t.DataCopying != 0))
             {
                 Meta.EngineType engineType = GetEngine().Type;
                 bool flag = engineType == Meta.EngineType.Redshift || engineType == Meta.EngineType.Snowflake;
@@ -75,7 +75,7 @@ public sealed partial class ReplicationPlanner
             }
             // The count reported here covers every collected index, including ones later skipped
             // for missing columns or produced no SQL.
-            Notifier.SetIndexCount(list.Count);
+            Notifier.SetCounter(list.Count);
             bool flag2;
             Meta.EngineType targetType = GetEngine().Type;
             // flag2 means "wait once before the first non-primary index". On SQL Server and Azure
@@ -148,7 +148,7 @@ public sealed partial class ReplicationPlanner
                     // produced by the loop, and nothing is queued for them.
                     if (GetEngineKind() == Meta.EngineType.DM && !index.Type.IsPrimary())
                     {
-                        Notifier.ReportProgress(new ProgressInfo
+                        Notifier.HandleRequestAsync(new ProgressInfo
                         {
                             ObjectName = table.Name,
                             Sql = indexSql
@@ -259,7 +259,7 @@ public sealed partial class ReplicationPlanner
 
             if (val.Table != null && level < 2)
             {
-                table.Status.SetStatus(TableCreationStatus.Created);
+                table.Status.SetTableStatus(TableCreationStatus.Created);
                 Owner.ReportMessage(table.GetRetryCount(), $"{StringResources.GetString(-1029293051)}{table.TargetName}{StringResources.GetString(-1029293007)}{val.Table.Name}{StringResources.GetString(-1029243285)}");
                 return false;
             }
@@ -451,7 +451,7 @@ public sealed partial class ReplicationPlanner
         /// </summary>
         internal void UpdateTableStatuses()
         {
-            foreach (TableReplicationConfig item in Owner.GetTables().Where((TableReplicationConfig t) => t.Status.CurrentStatus != TableCreationStatus.CreationFailed))
+            foreach (TableReplicationConfig item in Owner.GetTables().Where((TableReplicationConfig t) => t.Status.TableStatus() != TableCreationStatus.FailedCreating))
             {
                 if (Owner.GetCancellationToken().IsCancellationRequested)
                 {
@@ -515,7 +515,7 @@ public sealed partial class ReplicationPlanner
         /// </summary>
         internal bool ShouldCopyData(TableReplicationConfig table)
         {
-            return table.DataCopying != 0 && (Engine.GetTemperature() == StorageTemperature.Cold || table.Status.IsValid());
+            return table.DataCopying != 0 && (Engine.GetTemperature() == StorageTemperature.Cold || table.Status.OriginalOrReservedDesign());
         }
     }
 }

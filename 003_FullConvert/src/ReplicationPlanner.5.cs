@@ -78,7 +78,7 @@ public sealed partial class ReplicationPlanner
 		// BatchSize is the sum of GetColumnTotal over the chosen tables and also becomes the
 		// notifier total.
 		migrator.BatchSize = migrator.Tables.Sum(DelegateCache.Instance.GetColumnTotal);
-		Notifier.SetTotal(migrator.BatchSize);
+		Notifier.SetCounter(migrator.BatchSize);
 		migrator.ForceCopy = CanUseSingleInserts();
 		if (migrator.Tables.Any(DelegateCache.Instance.IsExpectingExisting))
 		{
@@ -113,7 +113,7 @@ public sealed partial class ReplicationPlanner
 		// The step returns early when the engine has no schemas or the primary database is not
 		// relational.
 		if (!GetEngine().SupportsSchemas || !GetPrimaryDatabase().IsRelational) return ResultTuple.Success;
-		context.database = Catalog.GetTargetModel();
+		context.database = Catalog.GetPrimaryDatabase();
 		context.tableName = GetDatabases()[0].DefaultSchema;
 		var dSchema = GetTables().Where(DelegateCache.Instance.ShouldQualifyTarget).Select(q => q.TargetName.Parent).Distinct();
 		// User data type schemas are gathered only when StoreUserDataTypes is on, filtered by
@@ -134,7 +134,7 @@ public sealed partial class ReplicationPlanner
 											.Where(context.SchemaMissing)
 											.Distinct()
 											.ToArray();
-		Notifier.SetTotal(sArr.Length);
+		Notifier.SetCounter(sArr.Length);
 		foreach (var name in sArr)
 		{
 			var ecn = new SchemaDefinition
@@ -181,7 +181,7 @@ public sealed partial class ReplicationPlanner
 		var dt = GetTables().Where(t => t.TableCreation == TableCreation.Recreate).ToArray();
 		// With no Recreate tables the step returns before setting any progress total.
 		if (dt.IsEmpty()) return ResultTuple.Success;
-		Notifier.SetTotal(dt.Length);
+		Notifier.SetCounter(dt.Length);
 		planner.foreignKeys = GetPrimaryDatabase().FkInfos;
 		// includeUnmatched is true for the Portable app or the SqlServerFile engine.
 		planner.includeUnmatched = Util.Helper.AppName == AppName.Portable ||
@@ -330,7 +330,7 @@ public sealed partial class ReplicationPlanner
 
 		internal Task EnsureDatabase(IDatabase database)
 		{
-			return Planner.Catalog.AddDatabaseAsync(database.Name.DatabaseAlias, database, false);
+			return Planner.Catalog.AddDatabaseAndLoadAsync(database.Name.DatabaseAlias, database, false);
 		}
 
 		internal void EnqueueMetadataRead(MetadataRequest request, MetadataSection section, QualifiedName tableName)
@@ -346,7 +346,7 @@ public sealed partial class ReplicationPlanner
 			// changed.
 			workItem.SetMetadata(request with { SetsSection = section, TableName = tableName });
 			WorkItemCount++;
-			Planner.Notifier.SetTotal(WorkItemCount);
+			Planner.Notifier.SetCounter(WorkItemCount);
 			Planner.EnqueueSourceTarget(workItem);
 		}
 	}

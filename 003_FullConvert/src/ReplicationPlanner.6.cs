@@ -30,7 +30,7 @@ public sealed partial class ReplicationPlanner
         {
             // Each database the catalog yields goes through EnsureDatabase, and that finishes
             // before any table lookup below runs.
-            await this.Planner.Catalog.glv().ForEachAsync(this.EnsureDatabase);
+            await this.Planner.Catalog.GetDatabases().ForEachAsync(this.EnsureDatabase);
 
             // The capacity is the current count because the filter can only keep or drop tables,
             // never add them.
@@ -39,7 +39,7 @@ public sealed partial class ReplicationPlanner
             // Keeps only the configured tables whose catalog lookup by name returns non-null. For
             // example, three configured tables with one missing from the catalog leave two.
             foreach(var table in this.Planner.GetTables())
-                if(this.Planner.Catalog.gmz(table.Name) != null)
+                if(this.Planner.Catalog.FindTable(table.Name) != null)
                     sourceTables.Add(item: table);
 
             // With ForceRead set, the filtered list is discarded. The planner keeps its previous
@@ -59,24 +59,24 @@ public sealed partial class ReplicationPlanner
                 {
                     foreach(var name in this.Planner.Plan.hur())
                     {
-                        var table = this.Planner.Catalog.gmz(name);
+                        var table = this.Planner.Catalog.FindTable(name);
 
                         if(table != null)
                             table.SetIsSelected(true);
                     }
 
-                    this.Planner.SetTables(this.Planner.Catalog.gmv().Where(predicate: a => a.GetIsSelected()).ToArray());
+                    this.Planner.SetTables(this.Planner.Catalog.GetTables().Where(predicate: a => a.GetIsSelected()).ToArray());
                 }
                 else
                 {
                     // Takes every catalog table and runs each one through SelectTableForLoad.
-                    this.Planner.SetTables(this.Planner.Catalog.gmv().ToArray());
+                    this.Planner.SetTables(this.Planner.Catalog.GetTables().ToArray());
                     this.Planner.GetTables().ForEach(DelegateCache.Instance.SelectTableForLoad);
                 }
             }
             // User did not explicitly add anything to whitelist - so add everything
             else if(!this.Planner.Plan.hut() && this.Planner.Plan.hup() != TableSelection.Selected)
-                this.Planner.SetTables(this.Planner.Catalog.gmv().ToArray());
+                this.Planner.SetTables(this.Planner.Catalog.GetTables().ToArray());
         }
     }
 
@@ -367,10 +367,10 @@ public sealed partial class ReplicationPlanner
         if(result.Failed && !this.GetCancellationToken().IsCancellationRequested)
         {
             var alert = new AlertMessage();
-            alert.fky(this.GetRunNumber());
+            alert.SetRunNumber(this.GetRunNumber());
             alert.Message = result.ErrorMessage;
 
-            this.Notifier.__n050dac0f754380e553d6f1fb(alert);
+            this.Notifier.OnWarningRaised(alert);
         }
 
         return cancelled ? ResultTuple.Success : result;
@@ -419,7 +419,7 @@ public sealed partial class ReplicationPlanner
 
         // Quickly prepare tables for delta copy
         var deltaTables = this.GetTables()
-            .Where(predicate: a => a.DataCopying == DataCopying.Delta && a.Status.gjr() == TableCreationStatus.UsedExisting && a.GetComparisonKey().Length != 0)
+            .Where(predicate: a => a.DataCopying == DataCopying.Delta && a.Status.TableStatus() == TableCreationStatus.UsedExisting && a.GetComparisonKey().Length != 0)
             .ToArray();
         // Except is deferred, but it runs over the array captured here, so non-delta tables pass
         // through unchanged.

@@ -20,7 +20,7 @@ public sealed partial class ReplicationPlanner {
 
     // This must run before the next line assigns Options. Otherwise the total would never be set.
     // The total always counts every table from GetTables, even when a narrower list was passed in.
-    if (context.Options == null) Notifier.SetTotal(GetTables().Length);
+    if (context.Options == null) Notifier.SetCounter(GetTables().Length);
 
     if (context.Options == null) context.Options = (DataComparisonOptions)Catalog.CurrentDataComparison();
 

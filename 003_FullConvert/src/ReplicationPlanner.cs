@@ -74,7 +74,7 @@ public sealed partial class ReplicationPlanner
             .ToArray();
         // The sub-task count includes tables that are later skipped for lacking a single target
         // name.
-        this.Notifier.InitializeSubTasks(tables.Length);
+        this.Notifier.SetCounter(tables.Length);
         foreach (TableReplicationConfig table in tables)
         {
             string sequenceName = GetSingleTargetName(table);
@@ -117,7 +117,7 @@ public sealed partial class ReplicationPlanner
             .Select(DelegateCache.Instance.GetMappingTargetName)
             .ToArray();
         // One sub-task per name, covering both batches below.
-        this.Notifier.InitializeSubTasks(names.Length);
+        this.Notifier.SetCounter(names.Length);
         // Names that pass AllForeignKeysSatisfied form the first batch, which is queued without
         // per-item waits. The rest are sorted with GetReferencingTables, reversed, and run one at
         // a time, so they finish in exactly that reversed order.
@@ -143,7 +143,7 @@ public sealed partial class ReplicationPlanner
         {
             return ResultTuple.Success;
         }
-        this.Notifier.InitializeSubTasks(tables.Length);
+        this.Notifier.SetCounter(tables.Length);
         // The charset is the first resource value unless some database reports a non-empty charset
         // that differs from it, in which case the second resource value is used.
         string charset = this.GetDatabases().Any(
@@ -161,7 +161,7 @@ public sealed partial class ReplicationPlanner
         // before anything below changes them. The restore step and the name lookups after the
         // first pass read from this snapshot.
         TableSnapshot[] tableStates = tables.Select<TableReplicationConfig, TableSnapshot>(
-                a => (a, a.TargetName, a.ManuallyMapped, a.Status.GetResult(), a.TableCreation, a.GetColumns().ToImmutableArray()))
+                a => (a, a.TargetName, a.ManuallyMapped, a.Status.TableStatus(), a.TableCreation, a.GetColumns().ToImmutableArray()))
             .ToArray();
         foreach (TableReplicationConfig table in tables)
         {
@@ -205,7 +205,7 @@ public sealed partial class ReplicationPlanner
         ((OptionValue<string>)this.Options.Model.GetTableFilterOption()).Value = string.Empty;
         // The first pass targets the intermediate database, with the whole catalog as context and
         // only the selected tables as work.
-        await this.ReplicateTablesAsync(database, this.Catalog.GetAllTables().ToArray(), tables, true);
+        await this.ReplicateTablesAsync(database, this.Catalog.GetTables().ToArray(), tables, true);
         foreach (TableReplicationConfig table in tables)
         {
             NameMatcher matcher = new NameMatcher();
@@ -243,7 +243,7 @@ public sealed partial class ReplicationPlanner
                 // Restores target name, status, mapping flag and creation mode from the snapshot,
                 // undoing whatever the first pass and ResetToRecreate changed.
                 a.Table.TargetName = a.TargetName;
-                a.Table.Status.SetResult(a.Status);
+                a.Table.Status.SetTableStatus(a.Status);
                 a.Table.ManuallyMapped = a.ManuallyMapped;
                 a.Table.TableCreation = a.TableCreation;
             });
@@ -254,7 +254,7 @@ public sealed partial class ReplicationPlanner
         // primary database, then RestoreTargetName.
         await this.RunPostProcessAsync();
         ReadOnlySpanExtensions.ForEach<TableSnapshot>(tableStates, DelegateCache.Instance.ApplyColumnTargets);
-        await this.ReplicateTablesAsync(this.GetPrimaryDatabase(), this.Catalog.GetAllTables().ToArray(), tables, true);
+        await this.ReplicateTablesAsync(this.GetPrimaryDatabase(), this.Catalog.GetTables().ToArray(), tables, true);
         ReadOnlySpanExtensions.ForEach<TableSnapshot>(tableStates, DelegateCache.Instance.RestoreTargetName);
         // Disconnect is reached only when every earlier await completes without throwing.
         database.Disconnect();
@@ -340,7 +340,7 @@ public sealed partial class ReplicationPlanner
         public TableReplicationConfig[] Tables;
         public IDatabase Database;
         public ReplicationPlanner Owner;
-        public AppSettings Settings;
+        public ConversionRequest Settings;
 
         internal void ApplyTableScope(TableReplicationConfig table)
         {
@@ -358,7 +358,7 @@ public sealed partial class ReplicationPlanner
                 if (this.Database.FindTableExisting(table.TargetName, table.Name.Parent) is null
                     && table.TableCreation == TableCreation.ExpectExisting)
                 {
-                    table.Status.SetResult(TableCreationStatus.FailedFindingExisting);
+                    table.Status.SetTableStatus(TableCreationStatus.FailedFindingExisting);
                 }
                 // ResolveTable's first item is the source database. When it is null, the table is
                 // left unmapped.
@@ -385,7 +385,7 @@ public sealed partial class ReplicationPlanner
                 Meta.Model.Table sourceTable = this.ResolveTable(
                         table,
                         StringResources.GetString(-1029292412),
-                        this.Owner.Catalog.GetSettings().CreateIndexes)
+                        this.Owner.Catalog.GetProjectSettings().CreateIndexes)
                     .Item2;
                 if (sourceTable is null)
                 {

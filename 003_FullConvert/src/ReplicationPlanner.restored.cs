@@ -156,7 +156,7 @@ public sealed partial class ReplicationPlanner
 
             // Analysis runs first, then progress is reported, and only then is the data compared.
             await LoadOrchestrator.AnalyzeTablesAsync(Engine.Catalog, sortedTables, Engine.GetContext(), false, DefaultComparisonOptions);
-            await Engine.Notifier.ReportAsync(new ProgressReport(ProgressStage.Copying, ResultTuple.Success, TimeSpan.Zero));
+            await Engine.Notifier.OnStageEndAsync(new ProgressReport(ProgressStage.Copying, ResultTuple.Success, TimeSpan.Zero));
             await Engine.CompareDataAsync(sortedTables, DefaultComparisonOptions);
 
             foreach (var table in sortedTables)
@@ -293,7 +293,7 @@ public sealed partial class ReplicationPlanner
                     // This must run before LoadTables, because it edits the column and expression
                     // lists and raises BatchSize.
                     MergeKeyColumns(table, targetColumns, sourceColumns, expressions);
-                    Engine.Notifier.SetStepCount(BatchSize);
+                    Engine.Notifier.SetCounter(BatchSize);
                     LoadTables(table, sourceColumns, targetColumns, table.LoadMode, expressions.ToArray());
 
                     // In single-worker mode the engine drains before the next table, so tables
@@ -332,7 +332,7 @@ public sealed partial class ReplicationPlanner
         // The read is queued and then awaited to idle; the result is Success whether or not the
         // read finds anything.
         EnqueueSourceTarget(work);
-        Notifier.SetStepCount(1);
+        Notifier.SetCounter(1);
 
         await WaitForIdleAsync();
 
@@ -357,7 +357,7 @@ public sealed partial class ReplicationPlanner
 
         var pending = GetPendingForeignKeys();
         // One progress step is set for each pending foreign key.
-        Notifier.SetStepCount(pending.Count);
+        Notifier.SetCounter(pending.Count);
 
         // Archival engines apply the pending keys; all others restore them.
         if (GetEngine().IsArchival())

@@ -19,6 +19,7 @@ using Util;
 using Util.Extensions;
 using Util.Helpers;
 using Util.Json.Converters;
+using Helper = Util.Helper;
 
 /// <summary>
 /// Файл проекта
@@ -135,7 +136,7 @@ public sealed class ReplicationProject : ReplicationProject3
 				else if (nodeName == StringResources.GetString(-1029257471))
 				{
 					project.GetProjectSettings().SetProjectType(node.InnerText.ToEnum<ReplicationProjectType>());
-					if (project.Type == ReplicationProjectType.StandardTables && !allowEmpty)
+					if (project.Type == ReplicationProjectType.CsvToDb && !allowEmpty)
 					{
 						project = null;
 					}
@@ -224,7 +225,7 @@ public sealed class ReplicationProject : ReplicationProject3
 			emptyProject.SetProjectUuid(Guid.Empty);
 			project = emptyProject;
 
-			string content = await SpectralCoreProject.FromFile(filePath, pkgHelper);
+			string content = await DravaTecProject.FromFile(filePath, pkgHelper);
 
 			if (content.IsNullOrWhiteSpace()) throw new Exception(StringResources.GetString(-1029260330));
 			if (content.StartsWithSimple('<'))
@@ -316,7 +317,7 @@ public sealed class ReplicationProject : ReplicationProject3
 	{
 		ReplicationProject project = new();
 		project.SetFallbackName(fileName);
-		project.SetProjectSettings(new ReplicationOptionsViewModel(ReplicationProjectType.StandardTables));
+		project.SetProjectSettings(new ReplicationOptionsViewModel(ReplicationProjectType.CsvToDb));
 		ReplicationProject res = project;
 
 		string xnn;
@@ -376,10 +377,9 @@ public sealed class ReplicationProject : ReplicationProject3
 			}
 			else
 			{
-				rawName = qualifiedName with {};
-				rawName.Parent = res.FirstConnectionInfo.Username?.ToUpperInvariant();
+				rawName = qualifiedName.WithParent(res.FirstConnectionInfo.Username?.ToUpperInvariant());
 			}
-			TableReplicationConfig item = new(ReplicationProjectType.StandardTables, rawName);
+			TableReplicationConfig item = new(ReplicationProjectType.CsvToDb, rawName);
 			item.SetIsSelected(true);
 			res.AddTable(item, res.GetFirstDatabase().NameComparisonMode);
 		}
@@ -391,7 +391,7 @@ public sealed class ReplicationProject : ReplicationProject3
 	{
 		ReplicationProject project = new();
 		project.SetFallbackName(fileName);
-		project.SetProjectSettings(new ReplicationOptionsViewModel(ReplicationProjectType.StandardTables));
+		project.SetProjectSettings(new ReplicationOptionsViewModel(ReplicationProjectType.CsvToDb));
 		ReplicationProject res = project;
 
 		string xnn;
@@ -432,7 +432,7 @@ public sealed class ReplicationProject : ReplicationProject3
 					QualifiedName b = new QualifiedName(
 						first.Attributes?[StringResources.GetString(-1029260552)].Value,
 						first.Attributes?[StringResources.GetString(-1029260561)].Value);
-					TableReplicationConfig replicateTable = new TableReplicationConfig(ReplicationProjectType.StandardTables, b);
+					TableReplicationConfig replicateTable = new TableReplicationConfig(ReplicationProjectType.CsvToDb, b);
 					replicateTable.SetIsSelected(p.BoolAttribute(StringResources.GetString(-1029260576)));
 
 					if (p.BoolAttribute(StringResources.GetString(-1029262054)))
@@ -451,7 +451,7 @@ public sealed class ReplicationProject : ReplicationProject3
 						replicateTable.CreateIndexes = !fourth.BoolAttribute(StringResources.GetString(-1029261965));
 						replicateTable.CreateForeignKeys = !fourth.BoolAttribute(StringResources.GetString(-1029261924));
 
-						replicateTable.TableCreation = d ? TableCreation.CreateNew : TableCreation.AlreadyExists;
+						replicateTable.TableCreation = d ? TableCreation.Recreate : TableCreation.ExpectExisting;
 
 						if (c == StringResources.GetString(-1029261903))
 						{
@@ -549,9 +549,9 @@ public sealed class ReplicationProject : ReplicationProject3
 				FirstRowColumns = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261710)) == StringResources.GetString(-1029261724),
 				ExcelVersion = XmlNodeHasChildElementWithName(el, StringResources.GetString(-1029260689))
 					? XmlNodeFindChildNameValueToInt32(el, StringResources.GetString(-1029260689)) == 2007
-						? ExcelVersion.Excel2007
-						: ExcelVersion.Excel97
-					: ExcelVersion.Excel2007,
+						? ExcelVersion.Xlsx
+						: ExcelVersion.Xls
+					: ExcelVersion.Xlsx,
 			};
 		}
 		else if (connType == StringResources.GetString(-1029261445) || connType == StringResources.GetString(-1029261464))
@@ -647,7 +647,7 @@ public sealed class ReplicationProject : ReplicationProject3
 			string authentication;
 			info = info with
 			{
-				Type = connType == StringResources.GetString(-1029261437) ? EngineType.SQLServer : EngineType.Sybase,
+				Type = connType == StringResources.GetString(-1029261437) ? EngineType.SQLServer : EngineType.SybaseAse,
 				Server = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261668)),
 				Database = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261677)),
 				Username = XmlNodeFindChildNameValue(el, StringResources.GetString(-1029261696)),

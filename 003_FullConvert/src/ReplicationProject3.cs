@@ -152,7 +152,7 @@ public partial class ReplicationProject3(
   public void AssignPrimaryDatabase(ConnInfo info)
   {
     // Builds a new database object from the connection info and replaces any previous target.
-    this.AssignPrimaryDatabase(info.NewDatabase());
+    this.AssignPrimaryDatabase(Creator.NewDatabase(info));
   }
 
   #endregion
@@ -164,7 +164,7 @@ public partial class ReplicationProject3(
   /// Starts as a ReplicationEngine project; the Type property reads and writes through this object,
   /// so SetProjectSettings with another object also changes Type.
   /// </summary>
-  private ReplicationOptionsViewModel projectSettings = new(ReplicationProjectType.ReplicationEngine);
+  private ReplicationOptionsViewModel projectSettings = new(ReplicationProjectType.Conversion);
 
   public ReplicationProjectType Type
   {
@@ -235,7 +235,7 @@ public partial class ReplicationProject3(
   {
     alias = SanitizeAlias(alias);
 
-    database.Name = database.Name with { DatabaseAlias = alias };
+    database.Name = database.Name.WithDatabaseAlias(alias);
 
     this.databases.Add(alias, database);
 
@@ -247,7 +247,7 @@ public partial class ReplicationProject3(
   {
     alias = SanitizeAlias(alias);
 
-    database.Name = database.Name with { DatabaseAlias = alias };
+    database.Name = database.Name.WithDatabaseAlias(alias);
 
     this.databases.Add(alias, database);
 
@@ -264,7 +264,7 @@ public partial class ReplicationProject3(
   /// </summary>
   public async Task AddDatabaseAsync(string? alias, IDatabase database)
   {
-    database.Name = database.Name with { DatabaseAlias = alias };
+    database.Name = database.Name.WithDatabaseAlias(alias);
 
     this.databases.Add(alias ?? string.Empty, database);
 
@@ -340,7 +340,7 @@ public partial class ReplicationProject3(
     // below runs against it.
     if (save)
     {
-      database.Name = database.Name with { DatabaseAlias = alias };
+      database.Name = database.Name.WithDatabaseAlias(alias);
 
       // The indexer overwrites any database already under this alias instead of throwing as Add
       // would.
@@ -414,18 +414,18 @@ public partial class ReplicationProject3(
   /// database is moved to the new key, and then every table of that alias is mapped to the target
   /// again.
   /// </summary>
-  public void RenameDatabaseAlias(string? oldAlias, string? newAlias, AppSettings settings)
+  public void RenameDatabaseAlias(string? oldAlias, string? newAlias, ConversionRequest settings)
   {
     oldAlias = oldAlias.HasContent() ? oldAlias : string.Empty;
 
     var db = GetDatabase(oldAlias);
     var tables = GetTablesByAlias(oldAlias);
 
-    db.Name = db.Name with { DatabaseAlias = newAlias };
+    db.Name = db.Name.WithDatabaseAlias(newAlias);
 
     foreach (var t in tables)
     {
-      t.Name = t.Name with { DatabaseAlias = newAlias };
+      t.Name = t.Name.WithDatabaseAlias(newAlias);
     }
 
     this.databases.Remove(oldAlias!);
@@ -553,7 +553,7 @@ public partial class ReplicationProject3(
     // comparison only an exact name match counts as a conflict.
     var lowerName = table.Name.Lowercased();
     
-    if (this.tablesByName.TryGetValue(table.Name, out var t) || ((comparisonMode == IdentifierComparisonMode.CaseInsensitive) && this.tablesByLowercaseName.TryGetValue(lowerName, out t)))
+    if (this.tablesByName.TryGetValue(table.Name, out var t) || ((comparisonMode == IdentifierComparisonMode.AlwaysInsensitive) && this.tablesByLowercaseName.TryGetValue(lowerName, out t)))
     {
       DebugLog("AddTable()", $"Name conflict detected for table {table.Name}.", null);
       
@@ -582,7 +582,7 @@ public partial class ReplicationProject3(
   {
     foreach (QualifiedName tableName in Tables)
     {
-      var newTable = new TableReplicationConfig(ReplicationProjectType.ReplicationEngine, tableName);
+      var newTable = new TableReplicationConfig(ReplicationProjectType.Conversion, tableName);
       newTable.SetIsSelected(selected);
       this.AddTable(newTable, comparisonMode);
     }
@@ -645,7 +645,7 @@ public partial class ReplicationProject3(
 
   protected byte[] EncryptModel(string? app, string? version, byte[] key)
   {
-    return Util.Crypto.Crypto.Encryptor.Encrypt(this.SerializeModelBytes(app, version), key);
+    return Util.Crypto.Encryptor.Encrypt(this.SerializeModelBytes(app, version), key);
   }
 
   /// <summary>
@@ -664,7 +664,7 @@ public partial class ReplicationProject3(
     }
 
     // An Undefined type in the file is loaded as ReplicationEngine.
-    this.GetProjectSettings().SetProjectType(projectData.Type == ReplicationProjectType.Undefined ? ReplicationProjectType.ReplicationEngine : projectData.Type);
+    this.GetProjectSettings().SetProjectType(projectData.Type == default(ReplicationProjectType) ? ReplicationProjectType.Conversion : projectData.Type);
 
     this.Description = projectData.Description;
 
@@ -688,8 +688,8 @@ public partial class ReplicationProject3(
 
       dbInfo.FillDbConnInfos();
 
-      var db_ = ((ConnInfo)dbInfo).NewDatabase();
-      db_.Name = db_.Name with { DatabaseAlias = dbInfo.Alias };
+      var db_ = Creator.NewDatabase((ConnInfo)dbInfo);
+      db_.Name = db_.Name.WithDatabaseAlias(dbInfo.Alias);
 
       // Duplicate aliases in the file make Dictionary.Add throw ArgumentException.
       this.databases.Add(dbInfo.Alias, db_);
@@ -697,7 +697,7 @@ public partial class ReplicationProject3(
 
     projectData.Target.FillDbConnInfos();
 
-    this.SetPrimaryDatabase(projectData.Target.NewDatabase());
+    this.SetPrimaryDatabase(Creator.NewDatabase(projectData.Target));
 
     // Tables are cleared only after the databases are rebuilt, since each loaded table needs its
     // database's comparison mode.

@@ -21,6 +21,7 @@ using Util.Helpers;
 using Util.Json;
 using Util.Telemetry;
 using Util.Telemetry.Events;
+using Helper = Util.Helper;
 
 /// <summary>
 /// Every field is exposed through a getter and setter or a property, and no member validates the
@@ -77,7 +78,7 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 	private long failedRecords;
 	private long comparedRecords;
 	/// <summary>
-	/// Target-side per-table statistics, filled by ApplyResults only for AdditionalDdl and Rollback
+	/// Target-side per-table statistics, filled by ApplyResults only for ReplicateAndValidate and SyncAndValidate
 	/// operations of replication projects.
 	/// </summary>
 	private TableStats[] writeTableStats = [];
@@ -138,7 +139,7 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 		SetProjectUuid(project.GetProjectUuid());
 		SetConnectionLabel(project.BuildEngineSummary());
 		SetOperation(operation);
-		SetIsIncremental(project.GetProjectSettings().IsIncremental());
+		SetIsIncremental(project.GetProjectSettings().DataCopying == ReplicationEngine.Options.DataCopying.Delta);
 		// SequenceNumber takes the same value as runId, and nothing else in this class changes it
 		// afterwards.
 		SetSequenceNumber(runId);
@@ -152,7 +153,7 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 		TargetDescription = project.GetPrimaryDatabase().Description;
 		// The label is looked up by project type, so SetProjectType has to run before this line or
 		// the label would be built for the default type.
-		ProjectLabel = project.GetProjectSettings().GetLabel(GetProjectType());
+		ProjectLabel = GetProjectType().Description();
 		// Materialized once, so the three Count calls and the Where below all work on the same
 		// snapshot of the selection.
 		var tables      = project.SelectedTables.ToArray();
@@ -177,7 +178,7 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 		// FileHelper.TempDirApp.
 		if (GetOperation() == ReplicationEngine.ReplicationOperation.FetchDdl)
 		{
-			SetDdlFilePath(StringExtensions.HasContent(project.GetProjectSettings().GetScriptFile()) ? project.GetProjectSettings().GetScriptFile() : Path.Combine(FileHelper.TempDirApp, StringResources.GetString(-1029305301)));
+			SetDdlFilePath(StringExtensions.HasContent(project.GetProjectSettings().Model.ScriptFileOption().Value) ? project.GetProjectSettings().Model.ScriptFileOption().Value : Path.Combine(FileHelper.TempDirApp, StringResources.GetString(-1029305301)));
 		}
 	}
 
@@ -328,8 +329,8 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 
 	/// <summary>
 	/// LoadTime divides the read-side rates for replication projects and supplies the timing entry
-	/// for data-validation operations. WriteTime divides the write rates for AdditionalDdl and
-	/// Rollback and supplies the timing entry for replication operations.
+	/// for data-validation operations. WriteTime divides the write rates for ReplicateAndValidate and
+	/// SyncAndValidate and supplies the timing entry for replication operations.
 	/// </summary>
 	public TimeSpan GetLoadTime() => loadTime;
 	public void SetLoadTime(TimeSpan value) => loadTime = value;
@@ -489,7 +490,7 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 		else if (OperationKind.HasReplication(GetOperation()))
 		{
 			// Replication reports the write-side added, changed, deleted and failed counts.
-			// ApplyResults derives these only for AdditionalDdl and Rollback, so for other
+			// ApplyResults derives these only for ReplicateAndValidate and SyncAndValidate, so for other
 			// replication operations they hold whatever the setters left, 0 by default.
 			r.Add(StringResources.GetString(-1029304565), GetWriteTime().TotalSeconds.ToReport(2));
 			r.AddIfNotZero(StringResources.GetString(-1029304520), GetEqualRecords())
@@ -560,7 +561,7 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 	{
 		TelemetrySvc.SetupContextProject(GetProjectId(), GetProjectUuid(), GetRunId(), GetRunUuid());
 		var report = ToReportDictionaryCore();
-		TelemetrySvc.Send(TelemetryEventType.ToolSummary, report);
+		TelemetrySvc.Send(TelemetryEventType.Analytics, report);
 	}
 	/// <summary>
 	/// Sends a RunFinishEvent that carries project type, engine codes and descriptions, start and
@@ -712,7 +713,7 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 			{
 				// Only tables whose status has a transfer status contribute, and their processed
 				// records and bytes are summed from this array.
-				SetConversionResults(tables.Where(o => o.Status.GetTransferStatus() is not null).Select(o => o.Status.GetTransferStatus()!).ToArray());
+				SetConversionResults(tables.Where(o => o.Status.TableStatusResult() is not null).Select(o => o.Status.TableStatusResult()!).ToArray());
 				RecordsProcessed = GetConversionResults().Sum(o => o.RecordsProcessed);
 				BytesProcessed   = GetConversionResults().Sum(o => o.BytesProcessed);
 				// Each rate is the quotient from MathSimple.Div, rounded up by Math.Ceiling and
@@ -748,7 +749,7 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 
 				// Write-side figures are derived only for these two operations; for every other
 				// operation they keep their earlier values.
-				if (GetOperation() is ReplicationEngine.ReplicationOperation.AdditionalDdl or ReplicationEngine.ReplicationOperation.Rollback)
+				if (GetOperation() is ReplicationEngine.ReplicationOperation.ReplicateAndValidate or ReplicationEngine.ReplicationOperation.SyncAndValidate)
 				{
 					// Copies each table's source EqualRecords onto its target stats object,
 					// changing the TableStats instances the tables hold, before the write

@@ -231,7 +231,7 @@ public sealed class ReplicationRunner
             request.SetProjectState(GetProject().GetAuxiliaryState().ToJson(null));
             request.SetElapsed(stopwatch.Elapsed);
 
-            await _errorReporter.SubmitRunAsync(request);
+            await _errorReporter.HandleDelayAsync(request);
 
             return result;
         }
@@ -680,7 +680,7 @@ public sealed class ReplicationRunner
             TableReplicationConfig? config = GetProject().FindTable(name);
             if (config != null)
             {
-                LoadAmount options = config.GetTableOptions();
+                TableStatistics options = config.GetTableOptions();
                 // The distribution description is recorded only in the FullConvert application.
                 if (Helper.AppName == AppName.FullConvert)
                 {
@@ -769,7 +769,7 @@ public sealed class ReplicationRunner
     {
         // The table is looked up without a null check, so the name must belong to a configured
         // table.
-        GetProject().FindTable(name).Status.SetCreationStatus(status);
+        GetProject().FindTable(name).Status.SetTableStatus(status);
 
         return Task.CompletedTask;
     }
@@ -1271,7 +1271,7 @@ public sealed class ReplicationRunner
             lr.AppendLine($"{StringResources.GetString(-1029291568)}{Helper.PluralizeN(value.GetDeletedRecords(), StringResources.GetString(-1029267861))}");
             lr.AppendLine(StringResources.GetString(-1029291719));
 
-            if (GetOperation() is ReplicationOperation.Sync or ReplicationOperation.Resync)
+            if (GetOperation() is ReplicationOperation.SyncAndValidate or ReplicationOperation.ReplicateAndValidate)
             {
                 lr.AppendLine($"{StringResources.GetString(-1029291583)}{Helper.PluralizeN(value.GetWriteTouchedRecords(), StringResources.GetString(-1029267861))}{StringResources.GetString(-1029269621)}{Helper.Pluralize((long)tableCount, StringResources.GetString(-1029261199))}");
                 lr.AppendLine($"{StringResources.GetString(-1029291604)}{Helper.PluralizeN(value.GetWriteAddedRecords(), StringResources.GetString(-1029267861))}");
@@ -1377,7 +1377,7 @@ public sealed class ReplicationRunner
             dictionary.Add(StringResources.GetString(-1029291506), value.GetDeletedRecords());
 
             // Write-side fields appear only for Sync and Resync operations.
-            if (GetOperation() is ReplicationOperation.Sync or ReplicationOperation.Resync)
+            if (GetOperation() is ReplicationOperation.SyncAndValidate or ReplicationOperation.ReplicateAndValidate)
             {
                 dictionary.Add(StringResources.GetString(-1029291468), value.GetWriteTime().TotalSeconds);
                 dictionary.Add(StringResources.GetString(-1029291425), value.GetWriteRecordsPerSecond());
@@ -1410,7 +1410,7 @@ public sealed class ReplicationRunner
 
             // A table with no transfer status is reported with the zero values of a new
             // TransferStatus.
-            TransferStatus status = source.Status.GetTransferStatus() ?? new TransferStatus();
+            TransferStatus status = source.Status.TableStatusResult() ?? new TransferStatus();
             // The success flag is true when no error messages were filed under this table's name.
             var tableEntry = new Dictionary<string, object?>
             {
@@ -1452,7 +1452,7 @@ public sealed class ReplicationRunner
                     tableEntry.Add(StringResources.GetString(-1029291506), sourceStats.DeletedRecords);
                     tableEntry.Add(StringResources.GetString(-1029292690), sourceStats.FailedRecords);
 
-                    if (GetOperation() is ReplicationOperation.Sync or ReplicationOperation.Resync)
+                    if (GetOperation() is ReplicationOperation.SyncAndValidate or ReplicationOperation.ReplicateAndValidate)
                     {
                         TableStats targetStats = source.GetTargetStats();
                         long touchedRecords = targetStats.GetTotalRecords();
@@ -1658,16 +1658,16 @@ public sealed class ReplicationRunner
             {
                 case WorkItems.WorkItemType.ExportData or WorkItems.WorkItemType.LoadTableData
                                                         or WorkItems.WorkItemType.StreamDataIntoRemoteStorage:
-                    state.Status.GetTransferStatus().RecordsProcessed = 0;
-                    state.Status.GetTransferStatus().BytesProcessed = 0;
-                    state.Status.GetTransferStatus().TimeTotalMs = 0;
-                    state.Status.GetTransferStatus().TimeCopyToRemoteMs = 0;
+                    state.Status.TableStatusResult().RecordsProcessed = 0;
+                    state.Status.TableStatusResult().BytesProcessed = 0;
+                    state.Status.TableStatusResult().TimeTotalMs = 0;
+                    state.Status.TableStatusResult().TimeCopyToRemoteMs = 0;
 
                     continue;
 
                 // Import items reset only their insert-from-remote time.
                 case WorkItems.WorkItemType.ImportData:
-                    state.Status.GetTransferStatus().TimeInsertFromRemoteMs = 0;
+                    state.Status.TableStatusResult().TimeInsertFromRemoteMs = 0;
 
                     continue;
             }
@@ -1689,11 +1689,11 @@ public sealed class ReplicationRunner
                 case WorkItems.WorkItemType.ExportData or WorkItems.WorkItemType.LoadTableData
                                                         or WorkItems.WorkItemType.StreamDataIntoRemoteStorage:
                     ProgressStats status = x.GetProgressStats()!;
-                    state.Status.GetTransferStatus().RecordsProcessed += status.RecordsProcessed;
-                    state.Status.GetTransferStatus().BytesProcessed += status.BytesProcessed;
-                    state.Status.GetTransferStatus().TimeTotalMs += status.TimeTotalMs;
+                    state.Status.TableStatusResult().RecordsProcessed += status.RecordsProcessed;
+                    state.Status.TableStatusResult().BytesProcessed += status.BytesProcessed;
+                    state.Status.TableStatusResult().TimeTotalMs += status.TimeTotalMs;
                     // Copy-to-remote time is taken from the item's own timer.
-                    state.Status.GetTransferStatus().TimeCopyToRemoteMs += x.Timer.ElapsedMilliseconds;
+                    state.Status.TableStatusResult().TimeCopyToRemoteMs += x.Timer.ElapsedMilliseconds;
 
                     // When the target table is not in the primary database model, only the config
                     // is updated.
@@ -1704,13 +1704,13 @@ public sealed class ReplicationRunner
 
                     // The model table takes the running sum, so after the last slice it holds the
                     // table's full totals.
-                    table.Records = state.Status.GetTransferStatus().RecordsProcessed;
-                    table.Bytes = state.Status.GetTransferStatus().BytesProcessed;
+                    table.Records = state.Status.TableStatusResult().RecordsProcessed;
+                    table.Bytes = state.Status.TableStatusResult().BytesProcessed;
 
                     continue;
 
                 case WorkItems.WorkItemType.ImportData:
-                    state.Status.GetTransferStatus().TimeInsertFromRemoteMs += x.Timer.ElapsedMilliseconds;
+                    state.Status.TableStatusResult().TimeInsertFromRemoteMs += x.Timer.ElapsedMilliseconds;
 
                     continue;
             }

@@ -87,7 +87,7 @@ internal static class ReplicationValidator
         {
             // First throws InvalidOperationException if no database carries the table's alias.
             IDatabase sourceDatabase = databases.First(db => db.Name.DatabaseAlias == table.Name.DatabaseAlias);
-            Meta.Loader.LoaderColumnMappingSet mappingSet = new Meta.Loader.LoaderColumnMappingSet((IEnumerable<Meta.Model.TableColumn>) table.GetSourceColumnsOfSelected(), (IEnumerable<Meta.Model.TableColumn>) table.GetTargetColumnsOfSelected());
+            Meta.Loader.LoaderColumnMappingSet mappingSet = new Meta.Loader.LoaderColumnMappingSet((IEnumerable<Meta.Model.TableColumn>) table.GetSourceColumnsOfSelected(), (IEnumerable<Meta.Model.TableColumn>) table.GetTargetTableColumns());
             // Columns lacking an original or source column are dropped, and both sides build their
             // lists from this same array, so the lists have equal length and order.
             CustomizedColumn[] columns = table.GetActiveColumns()

@@ -24,7 +24,7 @@ public static class TableCreator {
 
         itemThread.hiy(sourceTableNameN, 0, 0);
         if (result.Failed) {
-            await reporter.__n546d9bebce5e4c545d949b36(new TableCreationInfo(meteTable.hgy(), TableCreationStatus.FailedTruncating));
+            await reporter.OnTableCreated(new TableCreationInfo(meteTable.hgy(), TableCreationStatus.FailedTruncating));
             result = Util.ResultTuple.Failure($"{StringResources.GetString(-1029182541)}{meteTable.hha()}{StringResources.GetString(-1029181845)}{result.ErrorMessage}{StringResources.GetString(-1029243285)}", StringResources.GetString(-1029181857));
         }
 

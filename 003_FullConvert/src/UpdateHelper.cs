@@ -2,7 +2,7 @@
  * Builds vendor web addresses from resource strings plus license and app-state values and opens
  * them. It also resolves per-license file paths under the local application data folder, reads and
  * writes those files as UTF-8 text or XML, and fetches the latest-version JSON into VersionInfo.
- * Every local path is built from LicenseGateway.GetCachedLicense().Name, so file access depends on
+ * Every local path is built from LicenseGateway.GetCachedLicense().GetAssemblyName(), so file access depends on
  * a cached license being available. VersionInfo is an immutable value type whose equality and hash
  * cover only its two JSON fields.
  */
@@ -37,7 +37,7 @@ public static class UpdateHelper
 		// The license Name, a resource string and fileName are joined into one string before
 		// Path.Combine, so all callers of ReadLocalText and WriteLocalText share this location
 		// rule.
-		return Path.Combine( GetFolderPath( SpecialFolder.LocalApplicationData ), string.Concat( LicenseGateway.GetCachedLicense().Name, StringResources.GetString( -1029262457 ), fileName ) );
+		return Path.Combine( GetFolderPath( SpecialFolder.LocalApplicationData ), string.Concat( LicenseGateway.GetCachedLicense().GetAssemblyName(), StringResources.GetString( -1029262457 ), fileName ) );
 	}
 
 	public static string ReadLocalText( string fileName )
@@ -89,12 +89,12 @@ public static class UpdateHelper
 
 	public static void OpenAppHomePage()
 	{
-		Helper.Www( StringResources.GetString( -1029287174 ) + LicenseGateway.GetCachedLicense().App + StringResources.GetString( -1029288682 ) );
+		Helper.Www( StringResources.GetString( -1029287174 ) + LicenseGateway.GetCachedLicense().GetCompany() + StringResources.GetString( -1029288682 ) );
 	}
 
 	public static void OpenAppDocsPage()
 	{
-		Helper.Www( StringResources.GetString( -1029287174 ) + LicenseGateway.GetCachedLicense().App + StringResources.GetString( -1029288643 ) );
+		Helper.Www( StringResources.GetString( -1029287174 ) + LicenseGateway.GetCachedLicense().GetCompany() + StringResources.GetString( -1029288643 ) );
 	}
 
 	public static void OpenHomePage()
@@ -109,7 +109,7 @@ public static class UpdateHelper
 
 	public static void OpenAppReport()
 	{
-		Helper.Www( StringResources.GetString( -1029273880 ) + StringResources.GetString( -1029272348 ) + LicenseGateway.GetCachedLicense().App + StringResources.GetString( -1029288561 ) + AppState.LicenseKey() );
+		Helper.Www( StringResources.GetString( -1029273880 ) + StringResources.GetString( -1029272348 ) + LicenseGateway.GetCachedLicense().GetCompany() + StringResources.GetString( -1029288561 ) + AppState.LicenseKey() );
 	}
 
 	public static void OpenVersionPage()

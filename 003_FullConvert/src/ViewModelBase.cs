@@ -14,6 +14,12 @@ public class ViewModelBase : NotifyingModel
         this.RaisePropertyChanged(propertyName);
     }
 
+    /// <summary>Caliburn's form that names the property by a lambda, such as () => Info.</summary>
+    protected void NotifyOfPropertyChange<TProperty>(System.Linq.Expressions.Expression<Func<TProperty>> property)
+    {
+        this.RaisePropertyChanged(((System.Linq.Expressions.MemberExpression)property.Body).Member.Name);
+    }
+
     protected void OnPropertyChanged([CallerMemberName] string propertyName = null)
     {
         this.RaisePropertyChanged(propertyName);

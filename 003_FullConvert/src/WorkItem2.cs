@@ -7,15 +7,24 @@
  */
 #nullable disable
 
+using System.Text.Json.Serialization;
+
 using Meta;
 using ReplicationEngine.WorkItems;
 
 public sealed class WorkItem2
 {
-    private int sourceId;
-    private int targetId;
+    // Kept by the JSON copy that JobTracker makes of a slice for its group item.
+    [JsonInclude]
+    private int? sourceId;
+    [JsonInclude]
+    private int? targetId;
+    [JsonInclude]
     private int attempt;
     private int generation;
+    private int partition;
+    private bool hasData;
+    private string path;
     private ImportSettingsRecord import;
     private MetadataRequest metadata;
     private ComparisonInfo comparison;
@@ -46,15 +55,15 @@ public sealed class WorkItem2
 
     public CleanupInfo Cleanup { get; set; }
 
-    public void SetSourceId(int value) => sourceId = value;
+    /// <summary>The job group (the sliced table's run) the item reports under; null outside a group.</summary>
+    public void SetSourceId(int? value) => sourceId = value;
 
-    public void SetSourceId(int? value) => sourceId = value.GetValueOrDefault();
+    public int? GetSourceId() => sourceId;
 
-    public int GetSourceId() => sourceId;
+    /// <summary>The index of the table the item works on; null for items of no table.</summary>
+    public void SetTargetId(int? value) => targetId = value;
 
-    public void SetTargetId(int value) => targetId = value;
-
-    public int GetTargetId() => targetId;
+    public int? GetTargetId() => targetId;
 
     public void SetAttempt(int value) => attempt = value;
 
@@ -127,6 +136,20 @@ public sealed class WorkItem2
     /// <summary>The name of the table the payload is about, or null when the payload names none.</summary>
     public QualifiedName GetQualifiedName() =>
         synchronization?.SourceName ?? tableLoad?.TableName ?? metadata?.TableName ?? Validation?.TableName;
+
+    /// <summary>The partition an export item read; its import runs for the same partition.</summary>
+    public void SetPartition(int value) => partition = value;
+
+    public int GetPartition() => partition;
+
+    /// <summary>Whether the export wrote any rows, and the files it wrote them to.</summary>
+    public void SetHasData(bool value) => hasData = value;
+
+    public bool HasData() => hasData;
+
+    public void SetPath(string value) => path = value;
+
+    public string GetPath() => path;
 
     public WorkItem2 Clone() => (WorkItem2)MemberwiseClone();
 }

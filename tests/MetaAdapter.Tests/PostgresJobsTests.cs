@@ -20,7 +20,7 @@ public sealed class PostgresJobsTests : IDisposable
     {
         Exec($"""
             create schema {_schema};
-            create table {_schema}.parent (id int primary key, name varchar(40) not null);
+            create table {_schema}.parent (id int primary key, name varchar(40) not null default 'x');
             create table {_schema}.child (id bigint primary key, parent_id int references {_schema}.parent(id), amount numeric(10,2));
             create index ix_child_amount on {_schema}.child (amount);
             create sequence {_schema}.counter start 5;
@@ -79,6 +79,8 @@ public sealed class PostgresJobsTests : IDisposable
         var fk = Assert.Single(child.ForeignKeys);
         Assert.Equal("parent", fk.ForeignTableName.Name);
         Assert.Contains(db.Sequences, s => s.Name.Name == "counter");
+        // a text column has no numeric scale: its default is still read
+        Assert.True(db.FindTable(new QualifiedName(_schema, "parent")).FindColumn("name").Default is { Empty: false });
     }
 
     [Fact]

@@ -10,7 +10,7 @@ public class TeradataTests
     [Fact]
     public void ParseScript_gives_a_statement_per_query_insert_and_delete()
     {
-        const string sql = "SELECT t.a, u.b FROM db1.t1 AS t INNER JOIN db1.t2 u ON t.id = u.id WHERE t.a > 1;\n"
+        const string sql = "SELECT t.a, COUNT(*) FROM db1.t1 AS t INNER JOIN db1.t2 u ON t.id = u.id WHERE t.a > 1 GROUP BY t.a;\n"
                          + "INSERT INTO db1.t1 (id, name) VALUES (1, 'x');\n"
                          + "DELETE FROM db1.t1 WHERE id = 2;";
 

@@ -27,6 +27,9 @@ namespace Meta;
 /// </summary>
 public abstract class BaseEngine : IEngine, IUnderstandsDefaultValue
 {
+    /// <summary>Added: the extension of a new local database file (an SQLite target), as its name gives it.</summary>
+    public const string FileExtensionLdb = ".ldb";
+
     /// <summary>
     /// Single source for every static lookup below; each entry pairs an engine type with its
     /// connection-string code and display name. GetInfo, CodeFromType and NameFromType take the

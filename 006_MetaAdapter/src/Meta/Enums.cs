@@ -348,9 +348,24 @@ public enum EngineType
 	Xml,
 	Yaml,
 	JDBCDestination,
-	// Added: the engines that 003 names (a MySQL-compatible server, the FoxPro database container).
+	// Added: the engines that 003 names (a MySQL-compatible server, the FoxPro database container,
+	// a PostgreSQL-wire server, an embedded analytics file).
 	TiDb,
-	FoxPro
+	FoxPro,
+	YugabyteDB,
+	Duckdb,
+	// Added: the connection kinds that 003's connection panels name (client-library MySQL/MariaDB,
+	// text and fixed-width files, SAP NetWeaver, data lake, OLE DB and A2A sources, Firebird 3).
+	MySqlClient,
+	MariadbClient,
+	Optane,
+	Text,
+	Fixed,
+	SapNw,
+	DataLake,
+	OslOleDb,
+	A2A,
+	Firebird3
 }
 
 /// <summary>

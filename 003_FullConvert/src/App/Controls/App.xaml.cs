@@ -52,7 +52,7 @@ public sealed class App : BootstrapperBase
 
   protected override IEnumerable<object?> GetAllInstances(Type service) => _container.GetAllInstances(service);
 
-  protected override void BuildUp(object instance) => _ = _container.BuildUp(instance);
+  protected override void BuildUp(object instance) => _container.BuildUp(instance);
 
   protected override void OnStartup(object sender, StartupEventArgs e)
   {

@@ -110,8 +110,8 @@ namespace App.Controls
             {
                 switch (ev.PropertyName)
                 {
-                    case nameof(AppState.experience):
-                    case nameof(AppState.free):
+                    // the one flag AppState announces (SetIsRunning); the premium flag is read on each update
+                    case "isRunning":
                         UpdateVisibility();
                         break;
                 }
@@ -120,7 +120,7 @@ namespace App.Controls
 
         private static void OnClick(object sender, RoutedEventArgs ev)
         {
-            Helper.Www(SpectralCoreLink.UpgradeLink(AppState.ConnectionString()));
+            UpdateHelper.OpenVersionPage();
         }
 
         public override void OnApplyTemplate()

@@ -5,7 +5,7 @@
  * profile returned with the request is kept in a field because decoding needs it, so a request
  * must be prepared in this instance before a response can be applied. Each operation starts a
  * waiting state on the host, ends it in a finally block, and then reports success through
- * OnActivation once Activated is set.
+ * UpdateLicense once Activated is set.
  */
 using System.IO;
 using System.Reactive.Linq;
@@ -68,7 +68,7 @@ public partial class ActivateCodeViewModel : ViewModelBase
     /// Stays null until a request has been saved or copied in this instance, and ApplyResponse
     /// refuses to decode a response without it.
     /// </summary>
-    private DatabaseProfile? requestHardwareInfo;
+    private ReplicationRequest2? requestHardwareInfo;
 
     /// <summary>
     /// Resets the progress flags so each visit to the manual path starts unchecked, then asks the
@@ -95,7 +95,7 @@ public partial class ActivateCodeViewModel : ViewModelBase
         try
         {
             application.Waiting.Start(MessagesString.CreatingInstallationRequest);
-            var (request, hardwareInfo) = await ActivationRequests.GetInstallationRequest(ActivationCode);
+            var (request, hardwareInfo) = await MachineInfoCollector.ComputeMachineKeyAsync(ActivationCode);
             requestHardwareInfo = hardwareInfo;
             return request;
         }
@@ -204,7 +204,7 @@ public partial class ActivateCodeViewModel : ViewModelBase
     {
         // The response is checked before the waiting state starts, so this early return needs no
         // cleanup.
-        if (!LicenseInfo.CheckServerResponse(serverResponse).Ok)
+        if (!LicenseGateway.CheckServerResponse(serverResponse).Ok)
         {
             AppHelpers.ShowMessage(MessagesString.LicenseResponseBadOrCorruptSeeKnowledgeBase);
             return;
@@ -222,7 +222,7 @@ public partial class ActivateCodeViewModel : ViewModelBase
             }
 
             var license = new LicenseInfo();
-            license.DecodeServerResponse(requestHardwareInfo, serverResponse);
+            license.DecodeServerResponse(serverResponse);
             // The activation is recorded before validity is checked, so a response that decodes to
             // an invalid license is recorded too.
             LicenseGateway.RecordLicenseActivation(license, true);
@@ -241,9 +241,9 @@ public partial class ActivateCodeViewModel : ViewModelBase
         finally
         {
             application.EndWaitingTo(this);
-            // OnActivation runs only after the waiting state has ended, so the host never receives
+            // UpdateLicense runs only after the waiting state has ended, so the host never receives
             // it while the busy indicator is still showing.
-            if (Activated) application.OnActivation(CalledFromAccount);
+            if (Activated) application.UpdateLicense(CalledFromAccount);
         }
     }
 
@@ -295,7 +295,7 @@ public partial class ActivateCodeViewModel : ViewModelBase
                         Helper.Www(ACTIVATION_URL);
                     }
 
-                    if (Problem.StartsWithSimple(LicenseInfo.CONST_SERVERREPORTEDLICENSEPROBLEM))
+                    if (Problem.StartsWithSimple(MessagesString.ServerReportedLicenseProblem))
                     {
                         var msg = $"{MessagesString.ServerReportedLicenseErrorContactSupport}";
                         await application.Waiting.ShowErrorAsync(msg);
@@ -321,7 +321,7 @@ public partial class ActivateCodeViewModel : ViewModelBase
         finally
         {
             application.EndWaitingTo(this);
-            if (Activated) application.OnActivation(CalledFromAccount);
+            if (Activated) application.UpdateLicense(CalledFromAccount);
         }
     }
 

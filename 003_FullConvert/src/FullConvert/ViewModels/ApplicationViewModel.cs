@@ -45,7 +45,7 @@ public class ApplicationViewModel : NotifyingModel, IApplicationShell, Activatio
     private string _title = string.Empty;
     public ApplicationViewModel()
     {
-        Settings.Load();
+        Settings.ReadOptions();
         waiting = new(this);
         Wizard = new(this);
         Overview = new(this);
@@ -275,7 +275,7 @@ public class ApplicationViewModel : NotifyingModel, IApplicationShell, Activatio
     public StringBuilder GetTaskParameters(ScheduleOptions options)
     {
         StringBuilder taskParameters = new();
-        if (options.LogSavingStrategy != LogSavingStrategy.OnlyFullErrors)
+        if (options.LogSavingStrategy != default(LogSavingStrategy))
             taskParameters.Append($" -lg:{options.LogSavingStrategy.ToEnumMember()}");
         if (options.ProjectSources.HasContent())
             taskParameters.Append($" -src:\"{options.ProjectSources}\"");
@@ -459,7 +459,7 @@ public class ApplicationViewModel : NotifyingModel, IApplicationShell, Activatio
         }
         catch (Exception p_err)
         {
-            TelemetrySvc.Send(TelemetryEventType.OpenProject, p_err, "ApplicationViewModel.OpenProjectAsync");
+            TelemetrySvc.Send(TelemetryEventType.ProjectOpen, p_err, "ApplicationViewModel.OpenProjectAsync");
             result = ResultTuple.Failure($"There was an error when opening project file: {fileName}", p_err, "Open Project Error");
         }
         await Waiting.CheckResult(result);
@@ -500,7 +500,7 @@ public class ApplicationViewModel : NotifyingModel, IApplicationShell, Activatio
     }
     internal void PushProjectToRecents()
     {
-        if (Project.Type == ReplicationProjectType.None)
+        if (Project.Type == default(ReplicationProjectType))
         {
             Project.GetProjectSettings().SetProjectType(ReplicationProjectType.Conversion);
         }
@@ -542,7 +542,7 @@ public class ApplicationViewModel : NotifyingModel, IApplicationShell, Activatio
             }
             return Overview.RebuildProject(options.HasTableCreationChanged(), options.HasTrackedChanges());
         });
-        var savingViewModel = new SavingViewModel(this, "Project Options", optionsView, DravaTecLink.ProjectOptionsDocumentation);
+        var savingViewModel = new SavingViewModel(this, "Project Options", optionsView);
         ShowScreen(savingViewModel);
     }
 }

@@ -3,7 +3,7 @@
  * labels, chart series and timing, and, for the active table, three paged grids of deleted, added
  * and changed rows. Rebuild takes the run results and counts tables and records, while
  * RebuildDataDiff turns the record counts into labels and the record chart. ShowActiveTableDiff
- * runs RefreshDiffGrid on a worker thread. RefreshDiffGrid opens one DiffReader per mode on the
+ * runs RefreshDiffGrid on a worker thread. RefreshDiffGrid opens one DiffDataReader per mode on the
  * project's temp file, builds grid columns through the UI dispatcher, and hands each reader to a
  * PagedList. The changed-row reader is shared with SetupColumnVisibility, which scans it for
  * columns that differ and then rewinds it. UnloadData empties the bound lists and disposes all
@@ -19,6 +19,7 @@ using System.Windows.Controls;
 using System.Windows.Data;
 using System.Windows.Threading;
 using ActiproSoftware.Windows.Controls.DataGrid;
+using DynamicData;
 using Util;
 using Util.Extensions;
 using FullConvert.Views.RviewDiff;
@@ -33,9 +34,9 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
     /// them, and the paged lists read rows through them, so they must stay open while a grid is
     /// bound.
     /// </summary>
-    private DiffReader diffReaderDeleted;
-    private DiffReader diffReaderAdded;
-    private DiffReader diffReaderChanged;
+    private DiffDataReader diffReaderDeleted;
+    private DiffDataReader diffReaderAdded;
+    private DiffDataReader diffReaderChanged;
     /// <summary>
     /// Changed-grid column indexes not yet seen to differ. SetupColumnVisibility removes an index
     /// as soon as a row differs there, then empties the list, so a later toggle does not rescan.
@@ -368,22 +369,22 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
         var slice = table.GetSourceStats().Slices > 1 ? 1 : 0;
 
         var connStr = _project.GetProjectTempFile();
-        diffReaderDeleted = new DiffReader(connStr, table.Name, slice, DiffMode.Deleted);
-        diffReaderAdded = new DiffReader(connStr, table.Name, slice, DiffMode.Added);
-        diffReaderChanged = new DiffReader(connStr, table.Name, slice, DiffMode.Changed);
+        diffReaderDeleted = new DiffDataReader(connStr, table.Name, slice, DiffMode.Deleted);
+        diffReaderAdded = new DiffDataReader(connStr, table.Name, slice, DiffMode.Added);
+        diffReaderChanged = new DiffDataReader(connStr, table.Name, slice, DiffMode.Changed);
 
         // Column names come only from the deleted reader's metadata, and all three grids get those
         // columns by position.
-        var metadata = diffReaderDeleted.CreateMetadata();
+        var metadata = diffReaderDeleted.GetMetadata();
 
         // The counts use N0 formatting, so 12345 shows as 12,345 under an en-US culture.
-        HeaderDeleted = @$"msg__deleted_rows ({diffReaderDeleted.RecordCount:N0} $)";
-        HeaderAdded = @$"msg__added_rows ({diffReaderAdded.RecordCount:N0} $)";
-        HeaderChanged = @$"msg__changed_rows ({diffReaderChanged.RecordCount:N0} $)";
+        HeaderDeleted = @$"msg__deleted_rows ({diffReaderDeleted.GetTotalRows():N0} $)";
+        HeaderAdded = @$"msg__added_rows ({diffReaderAdded.GetTotalRows():N0} $)";
+        HeaderChanged = @$"msg__changed_rows ({diffReaderChanged.GetTotalRows():N0} $)";
 
-        SetupGrid(DiffTableControl.TableGridDeleted, DiffMode.Deleted, diffReaderDeleted.RecordCount);
-        SetupGrid(DiffTableControl.TableGridAdded, DiffMode.Added, diffReaderAdded.RecordCount);
-        SetupGrid(DiffTableControl.TableGridChanged, DiffMode.Changed, diffReaderChanged.RecordCount);
+        SetupGrid(DiffTableControl.TableGridDeleted, DiffMode.Deleted, diffReaderDeleted.GetTotalRows());
+        SetupGrid(DiffTableControl.TableGridAdded, DiffMode.Added, diffReaderAdded.GetTotalRows());
+        SetupGrid(DiffTableControl.TableGridChanged, DiffMode.Changed, diffReaderChanged.GetTotalRows());
 
         // Every column of the changed reader starts as a candidate, and the visible list starts
         // empty, so the scan decides visibility again for each table.
@@ -403,7 +404,7 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
 
         // Runs on the UI thread because grid columns belong to the dispatcher. Columns are always
         // cleared first, so an empty result leaves an empty grid rather than the previous table's
-        // columns. Column i binds to Columns[i].Value, so it shows field i of each row model.
+        // columns. Column i binds to Values[i], the row model's cell i, which the cell template shows.
         void SetupGrid(ThemedDataGrid grid, DiffMode diffMode, long recordCount) =>
             Application.Current.Dispatcher.Invoke(() =>
             {
@@ -420,7 +421,7 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
                     var column = new TemplateBoundColumn()
                     {
                         Header = metadata.ColumnNames[i],
-                        Binding = new Binding($"Columns[{i}].Value")
+                        Binding = new Binding($"Values[{i}]")
                     };
                     column.SetCellTemplate(dataTemplate);
                     // Every column starts visible; SetupColumnVisibility later collapses unchanged
@@ -470,10 +471,10 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
             return;
         }
 
-        var diffTableReader = diffReaderChanged.CreateTableReader();
-        var comparer = diffReaderChanged.CreateMetadata().ComparisonOptions;
+        var diffTableReader = diffReaderChanged.GetBuffer();
+        var comparer = diffReaderChanged.GetMetadata().ComparisonOptions;
 
-        diffReaderChanged.SetAbsolute(0);
+        diffReaderChanged.SkipTo(0);
         while (diffReaderChanged.Read() && changeColumnsToCheck.Count > 0)
             for (var i = changeColumnsToCheck.Count - 1; i >= 0; i--)
             {
@@ -482,8 +483,8 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
                 var userType = columnType;
 
                 if (!ReplicationEngine.EqComparer.CompareValue(
-                        diffTableReader.OriginalValues[index],
-                        diffTableReader.ModifiedValues[index],
+                        diffTableReader.OtherValues[index],
+                        diffTableReader.CurrentValues[index],
                         columnType, userType, comparer))
                 {
                     changeColumnsVisible.Add(index);
@@ -496,7 +497,7 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
         changeColumnsToCheck.Clear();
 
         // Rewinds the shared reader after the scan has moved it forward.
-        diffReaderChanged.SetAbsolute(0);
+        diffReaderChanged.SkipTo(0);
 
         // Hides every column and then shows only the differing ones, all through the dispatcher
         // because the grid belongs to the UI thread.

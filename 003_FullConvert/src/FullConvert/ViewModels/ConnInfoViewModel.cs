@@ -11,6 +11,7 @@
 namespace FullConvert.ViewModels;
 
 using System.Collections.Immutable;
+using System.IO;
 using System.Reactive.Linq;
 using System.Runtime.CompilerServices;
 using Meta;
@@ -204,11 +205,11 @@ public class ConnInfoViewModel : ViewModelBase
                 // shows the user field only, and Active Directory Interactive shows both. Every
                 // other authentication type hides both.
                 ShouldShowSqlAzureUser = x is SqlServerAuthenticationType.Default or
-                    SqlServerAuthenticationType.SqlAzureActiveDirectoryIntegrated or
-                    SqlServerAuthenticationType.SqlAzureActiveDirectoryInteractive;
+                    SqlServerAuthenticationType.AadIntegrated or
+                    SqlServerAuthenticationType.AadInteractive;
 
                 ShouldShowSqlAzurePassword = x is SqlServerAuthenticationType.Default or
-                    SqlServerAuthenticationType.SqlAzureActiveDirectoryInteractive;
+                    SqlServerAuthenticationType.AadInteractive;
             });
 
         // Combines engine and side into one stream. After the skipped first emission, IsDbfTarget
@@ -457,7 +458,7 @@ public class ConnInfoViewModel : ViewModelBase
 
         const string filter = "All files (*.*)|*.*";
 
-        if (!FileDialogHelper.OpenFile(ref selected, filter)) return;
+        if (!AppHelpers.OpenFile(ref selected, filter)) return;
 
         SslCertificate = selected;
     }
@@ -471,7 +472,7 @@ public class ConnInfoViewModel : ViewModelBase
 
         const string filter = "All files (*.*)|*.*";
 
-        if (!FileDialogHelper.OpenFile(ref selected, filter)) return;
+        if (!AppHelpers.OpenFile(ref selected, filter)) return;
 
         SslKey = selected;
     }
@@ -605,7 +606,7 @@ public class ConnInfoViewModel : ViewModelBase
 
         const string filter = "All files (*.*)|*.*";
 
-        if (!FileDialogHelper.OpenFile(ref selected, filter)) return;
+        if (!AppHelpers.OpenFile(ref selected, filter)) return;
 
         SshKeyFile = selected;
     }
@@ -1148,11 +1149,11 @@ public class ConnInfoViewModel : ViewModelBase
     /// </summary>
     public void StorageTypeSetup()
     {
-        IsStorageLocalVisible = StorageType == StorageType.Local;
+        IsStorageLocalVisible = StorageType == StorageType.LocalStorage;
 
-        IsStorageAzureVisible = StorageType != StorageType.Local;
+        IsStorageAzureVisible = StorageType != StorageType.LocalStorage;
 
-        IsStorageAzureAdlsVisible = StorageType == StorageType.AzureDataLakeGen2;
+        IsStorageAzureAdlsVisible = StorageType == StorageType.AzureDataLakeStorageGen2;
     }
 
     public ObservableList<StorageCompressionType> StorageCompressions { get; }
@@ -1609,7 +1610,7 @@ public class ConnInfoViewModel : ViewModelBase
 
         const string filter = "All files (*.*)|*.*";
 
-        if (!FileDialogHelper.OpenFile(ref selected, filter)) return;
+        if (!AppHelpers.OpenFile(ref selected, filter)) return;
 
         ClientLibrary = selected;
     }
@@ -1627,7 +1628,7 @@ public class ConnInfoViewModel : ViewModelBase
         {
             case EngineType.Access:
             {
-                if (FileDialogHelper.OpenFile(ref selected, "Microsoft Access Database |*.mdb;*.accdb"))
+                if (AppHelpers.OpenFile(ref selected, "Microsoft Access Database |*.mdb;*.accdb"))
                 {
                     Database = selected;
                 }
@@ -1635,7 +1636,7 @@ public class ConnInfoViewModel : ViewModelBase
             }
             case EngineType.CSV:
             {
-                if (FileDialogHelper.OpenFile(ref selected, "Comma Separated Value |*.csv"))
+                if (AppHelpers.OpenFile(ref selected, "Comma Separated Value |*.csv"))
                 {
                     Database = selected;
                 }
@@ -1643,7 +1644,7 @@ public class ConnInfoViewModel : ViewModelBase
             }
             case EngineType.DBF:
             {
-                if (FileDialogHelper.OpenFile(ref selected, "dBase Files |*.dbf"))
+                if (AppHelpers.OpenFile(ref selected, "dBase Files |*.dbf"))
                 {
                     Database = selected;
                 }
@@ -1653,7 +1654,7 @@ public class ConnInfoViewModel : ViewModelBase
             {
                 // The "*.xls*" pattern already matches .xlsx files; the second pattern adds
                 // nothing beyond it.
-                if (FileDialogHelper.OpenFile(ref selected, "Excel Files |*.xls*;*.xlsx"))
+                if (AppHelpers.OpenFile(ref selected, "Excel Files |*.xls*;*.xlsx"))
                 {
                     Database = selected;
                 }
@@ -1661,7 +1662,7 @@ public class ConnInfoViewModel : ViewModelBase
             }
             case EngineType.Firebird:
             {
-                if (FileDialogHelper.OpenFile(ref selected, "Firebird Database |*.fdb"))
+                if (AppHelpers.OpenFile(ref selected, "Firebird Database |*.fdb"))
                 {
                     Database = selected;
                 }
@@ -1669,7 +1670,7 @@ public class ConnInfoViewModel : ViewModelBase
             }
             case EngineType.FoxPro:
             {
-                if (FileDialogHelper.OpenFile(ref selected, "FoxPro Database (*.dbc) |*.dbc"))
+                if (AppHelpers.OpenFile(ref selected, "FoxPro Database (*.dbc) |*.dbc"))
                 {
                     Database = selected;
                 }
@@ -1677,7 +1678,7 @@ public class ConnInfoViewModel : ViewModelBase
             }
             case EngineType.SQLite:
             {
-                if (FileDialogHelper.OpenFile(ref selected, "SQLite Database |*.sqlite3;*.sqlite"))
+                if (AppHelpers.OpenFile(ref selected, "SQLite Database |*.sqlite3;*.sqlite"))
                 {
                     Database = selected;
                 }
@@ -1685,7 +1686,7 @@ public class ConnInfoViewModel : ViewModelBase
             }
             default:
             {
-                if (FileDialogHelper.OpenFile(ref selected, "All Files (*.*)|*.*"))
+                if (AppHelpers.OpenFile(ref selected, "All Files (*.*)|*.*"))
                 {
                     Database = selected;
                 }
@@ -1704,7 +1705,7 @@ public class ConnInfoViewModel : ViewModelBase
 
         const string filter = "Microsoft Access Database *.mdb;*.accdb";
 
-        if (!FileDialogHelper.OpenFile(ref selected, filter)) return;
+        if (!AppHelpers.OpenFile(ref selected, filter)) return;
 
         SystemDatabase = selected;
     }
@@ -1717,7 +1718,7 @@ public class ConnInfoViewModel : ViewModelBase
     {
         var selected = Database?.Length > 0 ? Database : Directory.GetCurrentDirectory();
 
-        if (FileDialogHelper.OpenFolder(ref selected)) Database = selected;
+        if (AppHelpers.OpenFolder(ref selected)) Database = selected;
     }
 
     /// <summary>
@@ -1809,7 +1810,9 @@ public class ConnInfoViewModel : ViewModelBase
     /// </summary>
     public ConnInfo Info
     {
-        get => new()
+        get
+        {
+            var info = new ConnInfo()
         {
             AccessSysDatabase = SystemDatabase,
             AccessSysPassword = SystemPassword,
@@ -1865,16 +1868,20 @@ public class ConnInfoViewModel : ViewModelBase
                 StorageType = StorageType,
                 StorageFormat = StorageFormat,
                 StorageCompression =  StorageCompression,
-                StagingFolder = StorageType == StorageType.Local ? Database : StagingFolder,
+                StagingFolder = StorageType == StorageType.LocalStorage ? Database : StagingFolder,
                 ImportPathStructure = AzurePathStructure,
                 DataHandling = DataHandling,
                 AmazonS3ConnInfo = AmazonS3ConnInfo,
                 AzureConnInfo = AzureConnInfo,
             }
-        }.FillDbConnInfos() with
-        {
-            PostgresConnInfo = PostgresInfo
         };
+            // FillDbConnInfos fills the instance in place (it returns nothing), then the with-copy sets PostgresConnInfo.
+            info.FillDbConnInfos();
+            return info with
+            {
+                PostgresConnInfo = PostgresInfo
+            };
+        }
     }
 
     /// <summary>

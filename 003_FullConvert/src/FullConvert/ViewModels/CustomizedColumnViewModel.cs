@@ -113,10 +113,10 @@ namespace FullConvert.ViewModels
                 // passes. Scale applies only to the Precision format.
                 HasPrecision = dataType != null && (dataType.Format is not DataTypeSizeFormat.Optional
                     || (ParentTable.Caller.TargetDatabase.Engine.Type.IsMySqlEngine()
-                        && dataType.ColumnType is ColumnType.Set && ParentTable.Caller.TargetDatabase.VersionAtLeast("base64_encode")));
+                        && dataType.ColumnType is ColumnType.SET_mysql && ParentTable.Caller.TargetDatabase.VersionAtLeast("base64_encode")));
                 HasScale = dataType != null && dataType.Format is DataTypeSizeFormat.Precision;
 
-                TargetIsArray = dataType?.ColumnType is ColumnType.Array;
+                TargetIsArray = dataType?.ColumnType is ColumnType.ARRAY;
             });
 
             // Watches the property chain, so it fires both when ParentTable changes and when its

@@ -215,6 +215,39 @@ public partial class DatabaseBrowserViewModel : NotifyingModel, IBrowserViewMode
 			.Subscribe();
 	}
 
+	/// <summary>
+	/// Loads the active table's rows into Data through the engine's table reader (columns quoted by
+	/// Expanded, as the engine's own readers do), at most PreviewRowLimit of them. The connection is
+	/// closed and the wait ends whether or not the read succeeded.
+	/// </summary>
+	async Task FetchTableDataAsync()
+	{
+		const int PreviewRowLimit = 1000;
+		var table = await FetchTableMetadata(ActiveTable.Name);
+		if (table is null) return;
+		Waiting.Start("Loading data");
+		try
+		{
+			db.TryConnect();
+			var columns = table.Columns.Select(c => c.Name).ToArray();
+			using var reader = await db.GetTableReaderAsync(table.Name, columns, columns.Select(db.Expanded));
+			var data = new DataTable();
+			for (var i = 0; i < reader.FieldCount; i++) data.Columns.Add(reader.GetName(i), typeof(object));
+			var values = new object[reader.FieldCount];
+			while (data.Rows.Count < PreviewRowLimit && reader.Read())
+			{
+				reader.GetValues(values);
+				data.Rows.Add(values);
+			}
+			Data = data;
+		}
+		finally
+		{
+			db.Disconnect();
+			EndWaitingTo(this);
+		}
+	}
+
 	bool TryOpenFileDirectly()
 	{
 		try

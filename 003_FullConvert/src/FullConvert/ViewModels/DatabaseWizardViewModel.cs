@@ -26,7 +26,7 @@ public class DatabaseWizardViewModel : WizardViewModel
 	public override async Task NextPage()
 	{
 		var engineSelect = CurrentPage.Control.DataContext as EngineSelectionViewModel;
-		var validation = await CurrentPage.PageValidation();
+		var validation = await CurrentPage.CommitAndRunNextAsync();
 
 		if (validation.Failed)
 		{
@@ -40,7 +40,7 @@ public class DatabaseWizardViewModel : WizardViewModel
 			return;
 		}
 
-		// On the last page the index stays put, but Preview and DetermineHasNextPrior still run.
+		// On the last page the index stays put, but InvokePageHandler and DetermineHasNextPrior still run.
 		if (CurrentPageIndex < Pages.Count - 1)
 		{
 			CurrentPageIndex += 1;
@@ -49,7 +49,7 @@ public class DatabaseWizardViewModel : WizardViewModel
 				engineSelect.HasFixAction = false;
 			}
 		}
-		CurrentPage.Preview();
+		CurrentPage.InvokePageHandler();
 		DetermineHasNextPrior();
 	}
 }

@@ -10,30 +10,30 @@ namespace FullConvert.ViewModels;
 
 public class DiffRowViewModelProvider : PageSource<DiffRowViewModel>
 {
-	private DiffReader reader;
+	private DiffDataReader reader;
 	DiffMode mode;
-	private readonly ColumnValueCache diffRow;
+	private readonly RowSerializer diffRow;
 	private readonly ValueComparisonOptions options;
 
-	public DiffRowViewModelProvider(DiffReader reader, DiffMode mode)
+	public DiffRowViewModelProvider(DiffDataReader reader, DiffMode mode)
 	{
 		this.reader = reader;
 		this.mode = mode;
-		diffRow = this.reader.GetDiffRow();
-		options = this.reader.GetConfig().ComparisonOptions;
+		diffRow = this.reader.GetBuffer();
+		options = this.reader.GetMetadata().ComparisonOptions;
 	}
 
-	public int FetchCount() => (int)reader.RecordCount;
+	public int FetchCount() => (int)reader.GetTotalRows();
 
 	/// <summary>
-	/// Returns fewer rows than count when the reader runs out. In changed mode ValuesAdded is
-	/// passed as A and ValuesDeleted as B, both compared with the same column type. Other modes
+	/// Returns fewer rows than count when the reader runs out. In changed mode the current values are
+	/// passed as A and the other values as B, both compared with the same column type. Other modes
 	/// give rows with no values.
 	/// </summary>
 	public IList<DiffRowViewModel> FetchRange(int startIndex, int count)
 	{
 		var entries = new List<DiffRowViewModel>(count);
-		reader.ResetTo(startIndex);
+		reader.SkipTo(startIndex);
 
 		for (int i = 0; i < count; i++)
 		{
@@ -48,10 +48,10 @@ public class DiffRowViewModelProvider : PageSource<DiffRowViewModel>
 				switch (mode)
 				{
 					case DiffMode.Deleted:
-					row.AddValue(new DiffRowValueViewModel(mode, diffRow.ValuesDeleted[c]));
+					row.AddValue(new DiffRowValueViewModel(mode, diffRow.OtherValues[c]));
 					continue;
 					case DiffMode.Added:
-					row.AddValue(new DiffRowValueViewModel(mode, diffRow.ValuesAdded[c]));
+					row.AddValue(new DiffRowValueViewModel(mode, diffRow.CurrentValues[c]));
 					continue;
 					case DiffMode.Changed:
 					break;
@@ -59,7 +59,7 @@ public class DiffRowViewModelProvider : PageSource<DiffRowViewModel>
 					continue;
 				}
 				var type = diffRow.GetColumnTypes()[c];
-				row.AddValue(new DiffRowValueViewModel(diffRow.ValuesAdded[c], diffRow.ValuesDeleted[c], 
+				row.AddValue(new DiffRowValueViewModel(diffRow.CurrentValues[c], diffRow.OtherValues[c], 
 					type, type, options));
 			}
 			entries.Add(row);

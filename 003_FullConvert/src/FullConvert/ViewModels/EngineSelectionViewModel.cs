@@ -20,8 +20,8 @@ using FullConvert.ViewModels.Connections;
 using Meta;
 using Util;
 using Util.Extensions;
+using Helper = Util.Helper;
 using static System.Windows.DataFormats;
-using Constants = FullConvert.Util.Constants;
 
 namespace FullConvert.ViewModels;
 
@@ -358,10 +358,9 @@ public class EngineSelectionViewModel : NotifyingModel
 	}
 
 	/// <summary>
-	/// Posts the architecture, the context, the engine's code and the message to the
-	/// technical-activation URL, with the activation code appended. Only the Replace and AddAction
-	/// states show a fix link and swap in the service's message. Other states keep the original
-	/// message but still store the reply in HelpInfo.
+	/// Asks the engine-information service about the error. Only an answer with a link shows a fix
+	/// link and swaps in the service's message; others keep the original message but still store
+	/// the reply in HelpInfo.
 	/// </summary>
 	public async Task ReachForHelpAsync(string errorMessage, string activationCode, string context)
 	{
@@ -370,29 +369,16 @@ public class EngineSelectionViewModel : NotifyingModel
 			ErrorMessage = errorMessage;
 			HasFixAction = false;
 			
-			var info = BaseEngine.GetInfo(ActiveEngine);
-
-			var architecture = Environment.Is64BitProcess ? "64" : "32";
-
-			var data = new Dictionary<string, string>
-			{
-				[Constants.Api.Headers.UserArch] = architecture,
-				[Constants.Api.Headers.ActivationContext] = context,
-				[Constants.Api.Headers.DatabaseCode] = info.Code,
-				[Constants.Api.Headers.TechInfo] = ErrorMessage,
-			};
-
-			var url = $"{Constants.Api.Urls.TechnicalActivation}{activationCode}";
-			var response = await Helper.PostJsonAsync<ConnectionHelpInfo>(url, data);
+			// The engine-information service gets the bitness, the context, the engine's code and the
+			// message, at its address with the activation code appended (EngineInfoLoader, which also
+			// keeps the raw error as OriginalTechInfo).
+			var response = await EngineInfoLoader.LoadEngineInfoAsync(ActiveEngine, errorMessage, activationCode, context);
 
 			HelpInfo = response;
-			// ErrorMessage may be replaced below, so the raw error is kept here.
-			HelpInfo.OriginalTechInfo = errorMessage;
-			
-			var state = response.ActionState();
 
-			if (state == Constants.ActionStates.Replace 
-				|| state == Constants.ActionStates.AddAction)
+			// The service offers a fix when its answer carries a link (as ConnectionHelpViewModel's
+			// HasFixUrl reads it).
+			if (response.Url.HasContent())
 			{
 				HasFixAction = true;
 				FixUrl = response.Url;

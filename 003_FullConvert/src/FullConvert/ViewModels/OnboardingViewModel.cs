@@ -76,12 +76,12 @@ namespace FullConvert.ViewModels
             // Each flag is true only on an exact match, so a stored theme or accent that matches
             // none leaves every flag false. These flags are set only here; UseTheme and UseAccent
             // do not update them.
-            IsDarkTheme = Settings.GetTheme() == StringResources.GetString(-1029263748);
-            IsLightTheme = Settings.GetTheme() == StringResources.GetString(-1029263759);
-            IsBlueAccent = Settings.GetAccent() == "Blue";
-            IsGreenAccent = Settings.GetAccent() == "Green";
-            IsOrangeAccent = Settings.GetAccent() == "Orange";
-            IsPurpleAccent = Settings.GetAccent() == "Purple";
+            IsDarkTheme = Settings.ConfigPathOrig == StringResources.GetString(-1029263748);
+            IsLightTheme = Settings.ConfigPathOrig == StringResources.GetString(-1029263759);
+            IsBlueAccent = Settings.ConfigPathMod == "Blue";
+            IsGreenAccent = Settings.ConfigPathMod == "Green";
+            IsOrangeAccent = Settings.ConfigPathMod == "Orange";
+            IsPurpleAccent = Settings.ConfigPathMod == "Purple";
         }
 
         /// <summary>
@@ -197,7 +197,7 @@ namespace FullConvert.ViewModels
             // Welcome is added before Trial whenever both apply, so the order of these checks, not
             // the enum values, sets the page order; no licence set and a running trial give
             // [Welcome, Trial].
-            if (!AppSettingsStore.IsLicenseSet()) pages.Add(OnboardingPage.Welcome);
+            if (!AppSettingsStore.OptionsFileExists()) pages.Add(OnboardingPage.Welcome);
 
             if (AppState.IsRunning()) pages.Add(OnboardingPage.Trial);
 
@@ -514,11 +514,11 @@ namespace FullConvert.ViewModels
         {
             if (isDark)
             {
-                App.Settings.SetDarkTheme();
+                App.Settings.ConfigPathOrig = StringResources.GetString(-1029263748);
             }
             else
             {
-                App.Settings.SetLightTheme();
+                App.Settings.ConfigPathOrig = StringResources.GetString(-1029263759);
             }
             App.Settings.Save();
         }
@@ -529,7 +529,7 @@ namespace FullConvert.ViewModels
         /// </summary>
         private void UseAccent(string color)
         {
-            App.Settings.SetAccent(color);
+            App.Settings.ConfigPathMod = color;
             App.Settings.Save();
         }
 

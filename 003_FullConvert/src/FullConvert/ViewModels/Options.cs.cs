@@ -17,6 +17,7 @@ using System.Windows.Data;
 using System.Windows.Documents;
 using ActiproSoftware.Windows.Controls.Editors;
 using App.Controls;
+using App.Widgets;
 using Util;
 using Util.Extensions;
 using Util.Options.Model;

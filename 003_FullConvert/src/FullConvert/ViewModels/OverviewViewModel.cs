@@ -25,6 +25,7 @@ using ReplicationEngine.Options;
 using Util;
 using Util.Extensions;
 using Util.Telemetry;
+using Helper = Util.Helper;
 
 namespace FullConvert.ViewModels;
 
@@ -415,7 +416,7 @@ public class OverviewViewModel : NotifyingModel, IViewModel
             // Local remap without contacting the databases. Each table is mapped in parallel
             // first. Foreign-key types are applied in a second pass, which starts only after every
             // table is mapped, and each table gets a snapshot array of all tables.
-            var settings = new AppSettings();
+            var settings = new ConversionRequest();
             settings.SetParallelScanner(false);
             settings.IsTrial = AppState.IsRunning();
             Parallel.ForEach(project.GetTables(), x =>
@@ -476,7 +477,7 @@ public class OverviewViewModel : NotifyingModel, IViewModel
             // SetTablesSelected receives null when no explicit list was given.
             request.SetTableSelection(ProjectOptions.FetchMetaOnlyForSelectedTables
                 ? ReplicationEngine.TableSelection.Selected
-                : ReplicationEngine.TableSelection.Full);
+                : ReplicationEngine.TableSelection.All);
             request.SetTablesSelected(tableToProcess);
             request.SetParallelScanner(true);
 
@@ -805,9 +806,9 @@ public class OverviewViewModel : NotifyingModel, IViewModel
 
     #region web links
 
-    public void WebDocumentation() => Helper.Www(SpectralCoreLink.TroubleshootingMappings);
+    public void WebDocumentation() => UpdateHelper.OpenAppDocsPage();
 
-    public void WebSupport() => Helper.Www(SpectralCoreLink.ContactSupport);
+    public void WebSupport() => UpdateHelper.OpenHomePage();
 
     #endregion web links
 }

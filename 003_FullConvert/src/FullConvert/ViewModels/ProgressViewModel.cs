@@ -26,6 +26,7 @@ using Util;
 using Util.Email;
 using Util.Extensions;
 using Util.Helpers;
+using Helper = Util.Helper;
 
 namespace FullConvert.ViewModels;
 
@@ -37,6 +38,11 @@ namespace FullConvert.ViewModels;
 public class ProgressViewModel : NotifyingModel
 {
     readonly ApplicationViewModel main;
+
+    public ProgressViewModel(ApplicationViewModel main)
+    {
+        this.main = main;
+    }
 
     /// <summary>
     /// Reads through main on every access, so callbacks always see whatever project main currently
@@ -1149,9 +1155,9 @@ public class ProgressViewModel : NotifyingModel
     private static void SendEmailNotification(ReplicationProject project, string summary)
     {
         var settings = project.GetProjectSettings();
-        if (settings.GetMailerBehavior() == MailerBehavior.DoNothing)
+        if (settings.GetMailerBehavior() == MailerBehavior.Never)
             return;
-        if (!project.GetAuxiliaryState().HasErrors && settings.GetMailerBehavior() == MailerBehavior.SendEmailOnlyOnError)
+        if (!project.GetAuxiliaryState().HasErrors && settings.GetMailerBehavior() == MailerBehavior.OnError)
             return;
 
         var subject = AppState.BuildLabel() + Resources.Email_FinishProcessingNotification;

@@ -16,6 +16,9 @@ using System.Runtime.CompilerServices;
 using System.Windows;
 using DynamicData.Binding;
 using ReactiveUI;
+using Util;
+using Util.Extensions;
+using Helper = Util.Helper;
 
 namespace FullConvert.ViewModels;
 
@@ -58,7 +61,7 @@ public class ProjectTableViewModel : NotifyingModel
 			.Subscribe(x => SelectedAndInvalid = x);
 
 		// For other project types the four visibilities keep their Collapsed default.
-		if (ProjectType is Shared.ReplicationProjectType.ReplicationInstallation)
+		if (ProjectType is Util.ReplicationProjectType.Replication)
 		{
 			this
 				.WhenValueChanged(x => x.EqualRecords)

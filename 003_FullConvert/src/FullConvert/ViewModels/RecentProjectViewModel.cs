@@ -50,9 +50,9 @@ namespace FullConvert.ViewModels
             // extension .fc, a name such as C:\Work\Sales.fc becomes Sales, while a name with any
             // other ending is shown whole.
             Caption = item.Name.EndsWithSimple(projectFileExtension) ? Path.GetFileNameWithoutExtension(item.Name) : item.Name;
-            // Only the Multiple type gets the dataset icon; every other type falls back to the
+            // Only the Conversion type (dataset to dataset) gets the dataset icon; every other type falls back to the
             // table icon.
-            Icon = type == ReplicationProjectType.Multiple ? "/Assets/datasetToDataset.png" : "/Assets/tableToTable.png";
+            Icon = type == ReplicationProjectType.Conversion ? "/Assets/datasetToDataset.png" : "/Assets/tableToTable.png";
             // The parts are joined without separators, so a search string can match across the
             // boundary between Caption and Description.
             FilterText = Caption + Description + TypeDescription;

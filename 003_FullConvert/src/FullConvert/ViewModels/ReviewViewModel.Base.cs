@@ -1410,7 +1410,7 @@ public abstract class BaseReviewViewModel : NotifyingModel
                 BytesProcessed = stats.BytesProcessed;
                 BytesRead      = stats.BytesProcessed;
 
-                sizeWithUnit = ByteUnitSize1(BytesProcessed);
+                sizeWithUnit = ByteUnitSize(BytesProcessed);
 
                 BytesProcessedAmount     = sizeWithUnit.Item1;
                 BytesProcessedAmountUnit = sizeWithUnit.Item2;

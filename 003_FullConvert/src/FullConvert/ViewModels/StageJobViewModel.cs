@@ -14,6 +14,7 @@ using ReactiveUI;
 using ReplicationEngine.WorkItems;
 using Util;
 using Util.Extensions;
+using Helper = Util.Helper;
 
 namespace FullConvert.ViewModels
 {

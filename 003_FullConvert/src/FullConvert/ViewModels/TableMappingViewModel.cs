@@ -141,7 +141,7 @@ public class TableMappingViewModel : NotifyingModel
         // table is rebuilt first, so that the target columns are known during mapping.
         if (Table.TableCreation == TableCreation.ExpectExisting)
             if (targetMetaTable is not null && !targetMetaTable.ColumnsFetched)
-                await Caller.RebuildMetadataAsync([Table.Name], forceRebuild: false, copyAutoTablesOnly: true);
+                await Caller.RebuildMetadataAsync([Table.Name], false, true);
         Table.MapToTarget (Caller.ProjectType, Caller.ProjectOptions, Caller.SourceDatabase, Caller.TargetDatabase,
                           new ()
                           {
@@ -984,7 +984,7 @@ public class TableMappingViewModel : NotifyingModel
 		// size check.
 		if (!IsMatchingExisting && Caller.TargetDatabase.Engine.Type.IsMySqlEngine())
 		{
-			var engine = EngineTypeExtensions.CreateEngine (MySqlEngine.EngineType);
+			var engine = EngineTypeExtensions.CreateEngine (EngineType.MySQL);
 			var column = MetaAdapter.Creator.NewColumn (engine, "DefaultColumnNameDummy");
 			var errorText = MySqlEngine.ValidateRowSize (columns.Select (x => new SimpleDataType (column.ParseTypeName (x.TargetDataTypeName))
 			                                        {

@@ -31,7 +31,7 @@ public class WelcomeViewModel : NotifyingModel
         _main = main;
         RecentProjects = new RecentsViewModel(OpenRecentAsync, _main.ProjectFileExtension);
 
-        if (_main.Settings.CheckUpdates)
+        if (_main.Settings.ConfigIvSaveResult)
         {
             CheckForUpdates().RunAndForget();
         }
@@ -91,7 +91,7 @@ public class WelcomeViewModel : NotifyingModel
 
     public async Task OpenRecentAsync(HistoryEntry item)
     {
-        OpenStatus status = await _main.OpenProjectAsync(item.Name, mess => _main.Waiting.Message = mess);
+        ResultTuple status = await _main.OpenProjectAsync(item.Name, mess => _main.Waiting.Message = mess);
         if (status.Failed)
         {
             RecentProjects.Remove(item);
@@ -253,7 +253,7 @@ public class WelcomeViewModel : NotifyingModel
         {
             if (UpdateAvailable)
             {
-                if (_main.Settings.AutomaticDownload)
+                if (_main.Settings.ConfigIvSaveMismatches)
                     await DownloadUpdate().ConfigureAwait(false);
             }
         }

@@ -16,6 +16,8 @@ public partial class ContentDialogView : Window
     {
         InitializeComponent();
     }
+
+    private ContentDialogViewModel Model => (ContentDialogViewModel)DataContext;
    
     private void ContentDialogView_OnLoaded(object sender, RoutedEventArgs e)
     {

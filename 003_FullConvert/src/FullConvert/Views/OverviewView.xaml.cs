@@ -34,7 +34,7 @@ public partial class OverviewView {
     private void MapTable_Click(object sender, RoutedEventArgs e) {
         if (((IconToggleButton3)sender).DataContext is ProjectTableViewModel { } table) {
             // Only the clicked row's table is passed.
-            Model.MultiTableSelection([table]).RunAndForget();
+            Model.MultiTableSelection([table], null).RunAndForget();
         }
     }
 

@@ -2206,9 +2206,21 @@ namespace Parser.TSQL.Base
         /// </summary>
         NonReservedKeywordEnd,
         /// <summary>
-        /// KeywordEnd takes 1955, the highest value in the enum, for 1956 members in all. It bounds
-        /// both keyword sub-bands from above, and nothing follows it.
+        /// KeywordEnd takes 1955. It bounds both keyword sub-bands from above; only the kinds
+        /// below, which no keyword table produces, follow it.
         /// </summary>
         KeywordEnd,
+        // Kinds the T-SQL lookahead (TSqlSemanticLookahead) names and no lexer table yields. They
+        // stand after KeywordEnd so that every numbered member above keeps its value.
+        Extract,
+        Literal,
+        Patindex,
+        Position,
+        Solid,
+        Trumpet,
+        IsNull,
+        ColumnSet,
+        TableOrViewName,
+        TableOrViewNameOrRpcProcedureOrFunction,
     }
 }

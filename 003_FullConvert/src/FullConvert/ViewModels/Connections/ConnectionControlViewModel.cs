@@ -151,7 +151,7 @@ namespace FullConvert.ViewModels.Connections
                 case EngineType.CSV:
                     WhatToShow = csv.Value;
                     break;
-                case EngineType.Db2:
+                case EngineType.DB2Luw:
                 case EngineType.OLEDB:
                 case EngineType.Ansi:
                     WhatToShow = db2.Value;
@@ -162,14 +162,14 @@ namespace FullConvert.ViewModels.Connections
                     WhatToShow = postgres.Value;
                     break;
                 case EngineType.Firebird:
-                case EngineType.Vfp:
+                case EngineType.FoxPro:
                 case EngineType.MySQL:
                 case EngineType.MySqlClient:
                 case EngineType.MariaDB:
                 case EngineType.MariadbClient:
                 case EngineType.Optane:
                 case EngineType.NuoDb:
-                case EngineType.SqlAzureSynapse:
+                case EngineType.Synapse:
                 case EngineType.Teradata:
                     WhatToShow = relational.Value;
                     break;
@@ -243,10 +243,10 @@ namespace FullConvert.ViewModels.Connections
                     break;
             }
 
-            // IsX86 and IsX64 come from the statically imported Helper. For example, a 32-bit
+            // IsX64 comes from the statically imported Helper (a process that is not 64-bit is x86). For example, a 32-bit
             // process with an engine limited to x64 sets the first flag, which makes
             // CanShowConnection false.
-            IsX86AndEngineLimitedToX64 = IsX86 && engine.IsLimitedToX64();
+            IsX86AndEngineLimitedToX64 = !IsX64 && engine.IsLimitedToX64();
             IsX64AndEngineLimitedToX86 = IsX64 && engine.IsLimitedToX86();
 
             // HasEngine is false both for None and for any engine that landed on the

@@ -176,7 +176,7 @@ namespace FullConvert.ViewModels.Connections
             {
                 // Exceptions from any step, including the callback, are sent to telemetry and
                 // shown as an error instead of propagating.
-                TelemetrySvc.Send(TelemetryEventType.Exception, e, "ConnectionTest");
+                TelemetrySvc.Send(TelemetryEventType.ConnError, e, "ConnectionTest");
                 await _waiting.ShowErrorAsync(e.Message);
             }
             finally

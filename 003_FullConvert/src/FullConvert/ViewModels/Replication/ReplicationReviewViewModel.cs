@@ -57,9 +57,7 @@ namespace FullConvert.ViewModels.Replication
                 base.DeletedRecordsAmount = chage.GetWriteDeletedRecords();
             }
 
-            // Started without being awaited, so Rebuild returns before the difference rebuild
-            // finishes.
-            _ = RebuildDataDiff();
+            RebuildDataDiff();
         }
 
         /// <summary>

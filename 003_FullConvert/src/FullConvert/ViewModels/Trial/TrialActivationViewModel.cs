@@ -30,7 +30,7 @@ public class TrialActivationViewModel: ViewModelBase {
     private string _email;
     private bool   _emailOptIn = true;
     
-    private DatabaseProfile requestHardwareInfo;
+    private ReplicationRequest2 requestHardwareInfo;
     private string requestText;
 
     public TrialActivationViewModel(ApplicationViewModel main) {
@@ -95,13 +95,13 @@ public class TrialActivationViewModel: ViewModelBase {
     /// </summary>
     private void ApplyResponse(string serverResponse) {
         if (requestHardwareInfo == null) return;
-        if (LicenseInfo.CheckServerResponse(serverResponse).Failed)
+        if (LicenseGateway.CheckServerResponse(serverResponse).Failed)
             return;
 
         var license = new LicenseInfo();
         try {
             App.Waiting.Start(StringResources.GetString(-1029267312));
-            license.DecodeServerResponse(requestHardwareInfo, serverResponse);
+            license.DecodeServerResponse(serverResponse);
             LicenseGateway.RecordLicenseActivation(license, false);
             if(license.IsValidToRun) {
                 LicenseGateway.ResetState();
@@ -114,8 +114,18 @@ public class TrialActivationViewModel: ViewModelBase {
 
             // only active when license was properly applied
             if(license.IsValidToRun)
-                App.OnActivation(false);
+                App.UpdateLicense(false);
         }
+    }
+    /// <summary>
+    /// Starts the trial sign-up (Enter in the name and e-mail boxes): builds the machine-bound
+    /// installation request, which has no activation code yet, keeps it and its hardware profile
+    /// for ApplyResponse, and opens the licensing page with it.
+    /// </summary>
+    public async Task StartTrial() {
+        if (!IsTrialEnabled) return;
+        (requestText, requestHardwareInfo) = await MachineInfoCollector.ComputeMachineKeyAsync(string.Empty);
+        OpenBrowser();
     }
     public void OpenBrowser() {
         Helper.Www(StringResources.GetString(-1029273880)

@@ -29,6 +29,7 @@ using Meta.ConnInfos;
 using Meta.FileStorage;
 using Util.Telemetry;
 using Util.Telemetry.Events;
+using Helper = Util.Helper;
 
 namespace FullConvert.ViewModels.Wizard
 {
@@ -525,7 +526,7 @@ namespace FullConvert.ViewModels.Wizard
                 // count is 1.
                 int maxWorkerThreads = AppState.IsPremium() && ParallelWorkers ? Math.Max(1, Math.Min(16, Environment.ProcessorCount - 1)) : 1;
 
-                OptionHidingProject projectInfo = new OptionHidingProject(projectType)
+                ReplicationOptionsViewModel projectInfo = new ReplicationOptionsViewModel(projectType)
                 {
                     FetchMetaOnlyForSelectedTables = FetchMetaOnlyForSelectedTables,
                     NeverCountRecords = NeverCountRecords
@@ -552,7 +553,7 @@ namespace FullConvert.ViewModels.Wizard
             }
             catch (Exception ex)
             {
-                TelemetrySvc.Send(TelemetryEventType.Error, ex, TelemetryEventType.WizardFinish.ToEnumMember());
+                TelemetrySvc.Send(TelemetryEventType.AppError, ex, TelemetryEventType.WizFinish.ToEnumMember());
                 Helper.DebugLog(ex, null, Strings.UnableToGenerateProject);
             }
 

@@ -1139,7 +1139,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 			// are null, and scale is numeric_scale. So varchar(50) gives 50, and numeric(10,2)
 			// gives precision 10 and scale 2.
 			typ.Precision = record["max_length"].ToNullableInteger() ?? 0;
-			typ.Scale = record["numeric_scale"].ToInteger();
+			typ.Scale = record["numeric_scale"].ToNullableInteger() ?? 0;
 
 			// Date and time types use datetime_precision instead, with -1 when the server reports
 			// none.
