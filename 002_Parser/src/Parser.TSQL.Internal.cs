@@ -35,7 +35,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 // '=' must follow or the option fails.
                 Advance( ); // eat it
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 QuotedStringLiteral location;
@@ -54,7 +54,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             {
                 Advance( ); // eat it
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 QuotedStringLiteral connectionOption;
@@ -87,7 +87,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             {
                 Advance( ); // eat it
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 SimpleName credential;
@@ -106,7 +106,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             {
                 Advance( ); // eat it
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 OnOffOptionNode pushdown;
@@ -124,7 +124,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             {
                 Advance( ); // eat it
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 SimpleName type;
@@ -206,7 +206,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             {
                 Advance( ); // eat it
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 QuotedStringLiteral dataCompression;
@@ -224,7 +224,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             {
                 Advance( ); // eat it
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 SimpleName formatType;
@@ -687,7 +687,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 // which option was being read.
                 option.SetLoginType( Parser.TSQL.Base.CreateLoginType.Password );
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 // hashed_password Hashed | 'password'
@@ -748,7 +748,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
                 option.SetLoginType( Parser.TSQL.Base.CreateLoginType.Sid );
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 SqlExpression sid;
@@ -769,7 +769,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
                 option.SetLoginType( Parser.TSQL.Base.CreateLoginType.DefaultDatabase );
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 SqlExpression database;
@@ -788,7 +788,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
                 option.SetLoginType( Parser.TSQL.Base.CreateLoginType.DefaultLanguage );
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 SqlExpression language;
@@ -807,7 +807,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
                 option.SetLoginType( Parser.TSQL.Base.CreateLoginType.CheckExpiration );
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 OnOffOptionNode checkExpiration;
@@ -828,7 +828,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
                 option.SetLoginType( Parser.TSQL.Base.CreateLoginType.CheckPolicy );
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 OnOffOptionNode checkPolicy;
@@ -847,7 +847,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
                 option.SetLoginType( Parser.TSQL.Base.CreateLoginType.Credential );
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 SimpleName credential;
@@ -977,7 +977,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
                 option.SetOptionType( Parser.TSQL.Base.CreateLoginWindowsOptionType.DefaultDatabase );
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 SimpleName database;
@@ -998,7 +998,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
                 option.SetOptionType( Parser.TSQL.Base.CreateLoginWindowsOptionType.DefaultLanguage );
 
-                if ( ! TryConsumeToken( TokenId.Eq ) )
+                if ( ! TryConsumeToken( TokenId.Equality ) )
                     return false;
 
                 SimpleName language;

@@ -381,7 +381,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 result.SetSinglePartitionOption(SinglePartitionRebuildOptionType.SortInTempdb);
                 // The option type is already set when '=' is checked, so a failure here leaves a
                 // node naming the option but holding no value.
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 OnOffOptionNode optionOnOff;
@@ -393,7 +393,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Online:
                 Advance();
                 result.SetSinglePartitionOption(SinglePartitionRebuildOptionType.Online);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 // ONLINE accepts OFF, a bare ON, or ON followed by a parenthesized option; for OFF
@@ -428,7 +428,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Resumable:
                 Advance();
                 result.SetSinglePartitionOption(SinglePartitionRebuildOptionType.Resumable);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 OnOffOptionNode optionOnOff2;
@@ -440,7 +440,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Max_Duration:
                 Advance();
                 result.SetSinglePartitionOption(SinglePartitionRebuildOptionType.MaxDuration);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 SqlExpression maxDuration;
@@ -459,7 +459,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Maxdop:
                 Advance();
                 result.SetSinglePartitionOption(SinglePartitionRebuildOptionType.Maxdop);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 NumericLiteral numericLiteral;
@@ -473,7 +473,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Data_Compression:
                 Advance();
                 result.SetSinglePartitionOption(SinglePartitionRebuildOptionType.DataCompression);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 // Exactly one of the five compression keywords must follow; anything else fails
@@ -507,7 +507,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Xml_Compression:
                 Advance();
                 result.SetSinglePartitionOption(SinglePartitionRebuildOptionType.XmlCompression);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 OnOffOptionNode optionOnOff3;

@@ -986,7 +986,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
         // Every form must end with a closing curly bracket. For "{ ts 'value' }" the type is
         // TimeStamp and the string is the right operand.
-        if (!TryConsumeToken(TokenId.CloseCurleyBracket))
+        if (!TryConsumeToken(TokenId.CloseBrace))
         {
             return false;
         }

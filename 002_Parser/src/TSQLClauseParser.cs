@@ -34,7 +34,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 
 		ret.Left = name;
 
-		if (!TryConsumeToken(TokenId.EqualsToken))
+		if (!TryConsumeToken(TokenId.Equality))
 			return false;
 
 		if (!ParseOrExpression(out var value))
@@ -745,7 +745,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 				// The item type is recorded before the '=' is checked, so a node returned with
 				// false still shows which option was being read.
 				ret.SetItemType(AlterApplicationRoleItemType.Name);
-				if (!TryConsumeToken(TokenId.EqualsToken))
+				if (!TryConsumeToken(TokenId.Equality))
 					return false;
 
 				if (!ParseObjectNameToken(out var newName))
@@ -758,7 +758,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 				Advance();
 
 				ret.SetItemType(AlterApplicationRoleItemType.Password);
-				if (!TryConsumeToken(TokenId.EqualsToken))
+				if (!TryConsumeToken(TokenId.Equality))
 					return false;
 
 				if (!ParseStringOperand(out var newPass))
@@ -772,7 +772,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 				Advance();
 
 				ret.SetItemType(AlterApplicationRoleItemType.DefaultSchema);
-				if (!TryConsumeToken(TokenId.EqualsToken))
+				if (!TryConsumeToken(TokenId.Equality))
 					return false;
 
 				if (!ParseObjectNameToken(out var defSchema))
@@ -867,7 +867,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 				Advance();
 
 				ret.SetPriorityItemType(AlterBrokerPriorityItemType.ContractName);
-				if (!TryConsumeToken(TokenId.EqualsToken))
+				if (!TryConsumeToken(TokenId.Equality))
 					return false;
 
 				// The identifier test runs before the ANY test, so a contract name is tried first.
@@ -891,7 +891,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 				Advance();
 
 				ret.SetPriorityItemType(AlterBrokerPriorityItemType.LocalServiceName);
-				if (!TryConsumeToken(TokenId.EqualsToken))
+				if (!TryConsumeToken(TokenId.Equality))
 					return false;
 
 				if (AheadIsIdentifier())
@@ -914,7 +914,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 				Advance();
 
 				ret.SetPriorityItemType(AlterBrokerPriorityItemType.RemoteServiceName);
-				if (!TryConsumeToken(TokenId.EqualsToken))
+				if (!TryConsumeToken(TokenId.Equality))
 					return false;
 
 				// Unlike the local service name, the remote service name must be a string literal,
@@ -944,7 +944,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 				Advance();
 
 				ret.SetPriorityItemType(AlterBrokerPriorityItemType.PriorityLevel);
-				if (!TryConsumeToken(TokenId.EqualsToken))
+				if (!TryConsumeToken(TokenId.Equality))
 					return false;
 
 				switch (GetLookAheadTokenKind())
@@ -1009,7 +1009,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 				// failure at '=' still leaves FromFile recorded.
 				ret.SetProviderType(AlterCryptographicProviderType.FromFile);
 
-				if (!TryConsumeToken(TokenId.EqualsToken))
+				if (!TryConsumeToken(TokenId.Equality))
 					return false;
 
 				if (!ParseStringOperand(out var path))
@@ -1127,7 +1127,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 							case TokenId.Name:
 							{
 								Advance();
-								if (!TryConsumeToken(TokenId.EqualsToken))
+								if (!TryConsumeToken(TokenId.Equality))
 									return false;
 
 								if (!ParseObjectNameToken(out var name))
@@ -1160,7 +1160,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 							Advance();
 							ret.SetAlterType(AlterDatabaseType.ModifyName);
 
-							if (!TryConsumeToken(TokenId.EqualsToken))
+							if (!TryConsumeToken(TokenId.Equality))
 								return false;
 
 							if (!ParseObjectNameToken(out var newDbName))

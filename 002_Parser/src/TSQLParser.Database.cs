@@ -386,14 +386,14 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Default_Schema:
                 Advance();
                 ast.SetCreateUserOptionType(CreateUserOptionType.DefaultSchema);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseObjectNameToken(out var schema)) return false;
                 ast.Principal = schema;
                 break;
             case TokenId.Default_Language:
                 Advance();
                 ast.SetCreateUserOptionType(CreateUserOptionType.DefaultLanguage);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // DEFAULT_LANGUAGE accepts the LCID or NONE keyword, or an identifier name. Only
                 // the name form stores a value node; the other two set just the language type.
                 switch (GetLookAheadTokenKind())
@@ -417,7 +417,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Sid:
                 Advance();
                 ast.SetCreateUserOptionType(CreateUserOptionType.Sid);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // SID only accepts a string literal token. PASSWORD below goes through
                 // ParseStringOperand instead.
                 if (!ParseStringLiteralToken(out var sid)) return false;
@@ -426,7 +426,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Allow_Encrypted_Value_Modifications:
                 Advance();
                 ast.SetCreateUserOptionType(CreateUserOptionType.AllowEncryptedValueModifications);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // The value is parsed by ParseOnOffOption after the equals sign.
                 if (!ParseOnOffOption(out var onOff)) return false;
                 ast.Options = onOff;
@@ -434,7 +434,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Password:
                 Advance();
                 ast.SetCreateUserOptionType(CreateUserOptionType.Password);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out var password)) return false;
                 ast.Role = password;
                 break;
@@ -616,14 +616,14 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Directory_Name:
                 Advance();
                 ast.SetOptionType(DatabaseFilestreamOptionType.DirectoryName);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out var directoryName)) return false;
                 ast.OptionValue = directoryName;
                 break;
             case TokenId.Non_Transacted_Access:
                 Advance();
                 ast.SetOptionType(DatabaseFilestreamOptionType.NonTransactedAccess);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // NON_TRANSACTED_ACCESS accepts only OFF, READ_ONLY or FULL. The value is
                 // consumed, and no value node is set.
                 switch (GetLookAheadTokenKind())
@@ -685,13 +685,13 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             // for both options.
             case TokenId.Filter_Column:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseObjectNameToken(out var filterColumn)) return false;
                 ast.StartNode = filterColumn;
                 break;
             case TokenId.Retention_Period:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // RETENTION_PERIOD accepts INFINITE or an integer literal followed by a unit.
                 switch (GetLookAheadTokenKind())
                 {

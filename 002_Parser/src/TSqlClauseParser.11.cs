@@ -106,7 +106,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 {
                     Advance();
                     options.SetGenerateNewKeysDateOptionsType(GenerateNewKeysDateOptionsType.StartDate);
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                         return false;
                     QuotedStringLiteral startDate;
                     if (!ParseStringOperand(out startDate))
@@ -118,7 +118,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 {
                     Advance();
                     options.SetGenerateNewKeysDateOptionsType(GenerateNewKeysDateOptionsType.ExpiryDate);
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                         return false;
                     QuotedStringLiteral expiryDate;
                     if (!ParseStringOperand(out expiryDate))
@@ -1314,7 +1314,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         options = new BlockNode2(LookAheadToken.TextRange);
         Advance();
 
-        if (!TryConsumeToken(TokenId.EqualsSign))
+        if (!TryConsumeToken(TokenId.Equality))
             return false;
 
         FullyQualifiedNameNode viewName;
@@ -1376,7 +1376,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 return false;
         }
 
-        if (!TryConsumeToken(TokenId.EqualsSign))
+        if (!TryConsumeToken(TokenId.Equality))
             return false;
 
         FullyQualifiedNameNode columnName;

@@ -209,7 +209,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 				node.SetHintType(QueryHintType.MaxGrantPercent);
 				// Unlike MAXDOP and MAXRECURSION, the grant-percent hints need an '=' and take a
 				// full expression rather than a single numeric token.
-				if (!TryConsumeToken(TokenId.Equal)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				SqlExpression maxGrantPercent;
 				if (!ParseOrExpression(out maxGrantPercent)) return false;
 				node.Offset = maxGrantPercent;
@@ -219,7 +219,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			{
 				Advance();
 				node.SetHintType(QueryHintType.MinGrantPercent);
-				if (!TryConsumeToken(TokenId.Equal)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				SqlExpression minGrantPercent;
 				if (!ParseOrExpression(out minGrantPercent)) return false;
 				node.Limit = minGrantPercent;
@@ -430,7 +430,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 		{
 			Advance();
 			node.SetOptionType(QueryOptionType.Label);
-			if (!TryConsumeToken(TokenId.Equal)) return false;
+			if (!TryConsumeToken(TokenId.Equality)) return false;
 			QuotedStringLiteral label;
 			if (!ParseStringOperand(out label)) return false;
 			node.FirstChild = label;
@@ -463,7 +463,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	{
 		node = new ParenthesizedNode3(LookAheadToken.TextRange);
 		Advance();
-		if (!TryConsumeToken(TokenId.Equal)) return false;
+		if (!TryConsumeToken(TokenId.Equality)) return false;
 		SqlExpression inner;
 		if (!ParseOrExpression(out inner)) return false;
 		node.Inner = inner;
@@ -569,7 +569,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			{
 				Advance();
 				node.SetActivationItemType(QueueSettingActivationItemType.Status);
-				if (!TryConsumeToken(TokenId.Equal)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				OnOffOptionNode state;
 				if (!ParseOnOffOption(out state)) return false;
 				node.SecondOperand = state;
@@ -579,7 +579,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			{
 				Advance();
 				node.SetActivationItemType(QueueSettingActivationItemType.ProcedureName);
-				if (!TryConsumeToken(TokenId.Equal)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				FullyQualifiedNameNode procedureName;
 				if (!ParseColumnReference(out procedureName)) return false;
 				node.ThirdOperand = procedureName;
@@ -589,7 +589,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			{
 				Advance();
 				node.SetActivationItemType(QueueSettingActivationItemType.MaxQueueReaders);
-				if (!TryConsumeToken(TokenId.Equal)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				SqlExpression maxQueueReaders;
 				if (!ParseOrExpression(out maxQueueReaders)) return false;
 				node.FirstOperand = maxQueueReaders;
@@ -819,7 +819,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	{
 		node = new SingleChildNode5(LookAheadToken.TextRange);
 		Advance();
-		if (!TryConsumeToken(TokenId.Equal)) return false;
+		if (!TryConsumeToken(TokenId.Equality)) return false;
 		SimpleName operand;
 		if (!ParseVariableOrIdentifier(out operand)) return false;
 		node.Operand = operand;
@@ -1009,7 +1009,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			{
 				Advance();
 				node.SetOptionType(ReorganizeIndexOptionType.CompressAllRowGroups);
-				if (!TryConsumeToken(TokenId.Equal)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				OnOffOptionNode compressAllRowGroups;
 				if (!ParseOnOffOption(out compressAllRowGroups)) return false;
 				node.PrimaryValue = compressAllRowGroups;
@@ -1019,7 +1019,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			{
 				Advance();
 				node.SetOptionType(ReorganizeIndexOptionType.LobCompaction);
-				if (!TryConsumeToken(TokenId.Equal)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				OnOffOptionNode lobCompaction;
 				if (!ParseOnOffOption(out lobCompaction)) return false;
 				node.SecondaryValue = lobCompaction;
@@ -1183,7 +1183,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			{
 				Advance();
 				node.SetResumableOption(ResumableIndexOptionType.MaxDop);
-				if (!TryConsumeToken(TokenId.Equal)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				NumericLiteral maxDop;
 				if (!ParseIdentifierToken(out maxDop)) return false;
 				node.Options = maxDop;
@@ -1193,7 +1193,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			{
 				Advance();
 				node.SetResumableOption(ResumableIndexOptionType.MaxDuration);
-				if (!TryConsumeToken(TokenId.Equal)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				SqlExpression maxDuration;
 				if (!ParseOrExpression(out maxDuration)) return false;
 				node.Body = maxDuration;

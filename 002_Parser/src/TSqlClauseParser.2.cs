@@ -65,7 +65,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Filepath:
                 Advance();
                 opt.SetOptionType(AlterServerAuditFileOptionType.FilePath);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -80,7 +80,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Maxsize:
                 Advance();
                 opt.SetOptionType(AlterServerAuditFileOptionType.MaxSize);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -106,7 +106,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Max_Rollover_Files:
                 Advance();
                 opt.SetOptionType(AlterServerAuditFileOptionType.MaxRolloverFiles);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -134,7 +134,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Max_Files:
                 Advance();
                 opt.SetOptionType(AlterServerAuditFileOptionType.MaxFiles);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -149,7 +149,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Reserve_Disk_Space:
                 Advance();
                 opt.SetOptionType(AlterServerAuditFileOptionType.ReserveDiskSpace);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -295,7 +295,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     return false;
                 }
                 opt.SetItemType(AlterServerAuditItemType.ModifyName);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -409,7 +409,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     return false;
                 }
                 stmt.SetRoleType(AlterServerRoleType.WithName);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -529,7 +529,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 case TokenId.New_Account:
                     Advance();
                     stmt.SetKeyAction(AlterServiceMasterKeyType.WithNewAccount);
-                    if (!TryConsumeToken(TokenId.EqualTo))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -545,7 +545,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     if (GetLookAheadTokenKind() == TokenId.New_Password)
                     {
                         Advance();
-                        if (!TryConsumeToken(TokenId.EqualTo))
+                        if (!TryConsumeToken(TokenId.Equality))
                         {
                             return false;
                         }
@@ -559,7 +559,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 case TokenId.Old_Account:
                     Advance();
                     stmt.SetKeyAction(AlterServiceMasterKeyType.WithOldAccount);
-                    if (!TryConsumeToken(TokenId.EqualTo))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -573,7 +573,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     if (GetLookAheadTokenKind() == TokenId.Old_Password)
                     {
                         Advance();
-                        if (!TryConsumeToken(TokenId.EqualTo))
+                        if (!TryConsumeToken(TokenId.Equality))
                         {
                             return false;
                         }
@@ -914,7 +914,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Name:
                 Advance();
                 stmt.SetUserItemType(AlterUserItemType.Name);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -929,7 +929,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Default_Schema:
                 Advance();
                 stmt.SetUserItemType(AlterUserItemType.DefaultSchema);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -962,7 +962,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Login:
                 Advance();
                 stmt.SetUserItemType(AlterUserItemType.Login);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -979,7 +979,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Password:
                 Advance();
                 stmt.SetUserItemType(AlterUserItemType.Password);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -995,7 +995,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 if (GetLookAheadTokenKind() == TokenId.Old_Password)
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualTo))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1012,7 +1012,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Default_Language:
                 Advance();
                 stmt.SetUserItemType(AlterUserItemType.DefaultLanguage);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1042,7 +1042,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Allow_Encrypted_Value_Modifications:
                 Advance();
                 stmt.SetUserItemType(AlterUserItemType.AllowEncryptedValueModifications);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1155,7 +1155,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Importance:
                 Advance();
                 a.SetItemType(AlterWorkloadGroupItemType.Importance);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1171,7 +1171,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Request_Max_Memory_Grant_Percent:
                 Advance();
                 a.SetItemType(AlterWorkloadGroupItemType.RequestMaxMemoryGrantPercent);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1184,7 +1184,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Request_Max_Cpu_Time_Sec:
                 Advance();
                 a.SetItemType(AlterWorkloadGroupItemType.RequestMaxCpuTimeSec);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1197,7 +1197,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Request_Memory_Grant_Timeout_Sec:
                 Advance();
                 a.SetItemType(AlterWorkloadGroupItemType.RequestMemoryGrantTimeoutSec);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1210,7 +1210,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Max_Dop:
                 Advance();
                 a.SetItemType(AlterWorkloadGroupItemType.MaxDop);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1223,7 +1223,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Group_Max_Requests:
                 Advance();
                 a.SetItemType(AlterWorkloadGroupItemType.GroupMaxRequests);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1258,7 +1258,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Permission_Set:
                 Advance();
                 opt.SetOptionType(AssemblyOptionType.PermissionSet);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 // Any of the three permission keywords is accepted and consumed in the same way.
                 // Any other token fails after PERMISSION_SET and the equals sign have been
@@ -1281,7 +1281,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Visibility:
                 Advance();
                 opt.SetOptionType(AssemblyOptionType.Visibility);
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 if (!ParseOnOffOption(out OnOffOptionNode OnOrOff))
                     return false;
@@ -1314,7 +1314,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         {
             case TokenId.Algorithm:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 switch (GetLookAheadTokenKind())
                 {
@@ -1339,7 +1339,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 break;
             case TokenId.Provider_Key_Name:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 if (!ParseStringOperand(out QuotedStringLiteral ProviderKeyName))
                     return false;
@@ -1347,7 +1347,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 break;
             case TokenId.Creation_Disposition:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 // Only the two listed disposition keywords are accepted. Any other token returns
                 // false after the equals sign has been consumed.

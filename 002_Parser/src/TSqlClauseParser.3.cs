@@ -37,7 +37,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
                 u.SetOptionType(BulkInsertOptionType.BatchSize);
                 // The '=' is required for every valued option; "BATCHSIZE 100" fails here with the
                 // keyword already consumed.
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // Numeric settings accept any expression parsed from the OR level down, not only a
                 // literal.
                 if (!ParseOrExpression(out SqlExpression uLit)) return false;
@@ -52,7 +52,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Codepage: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.CodePage);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // String-valued options such as CODEPAGE accept only a quoted string literal, so
                 // an expression or variable fails here.
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
@@ -62,7 +62,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Datafiletype: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.DataFileType);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
                 u.LastRow = uLit;
                 break;
@@ -70,7 +70,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Data_Source: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.DataSource);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
                 u.BatchSize = uLit;
                 break;
@@ -78,7 +78,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Errorfile: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.ErrorFile);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
                 u.KeepNulls = uLit;
                 break;
@@ -86,7 +86,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Errorfile_Data_Source: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.ErrorFileDataSource);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
                 u.MaxErrors = uLit;
                 break;
@@ -94,7 +94,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Firstrow: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.FirstRow);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseOrExpression(out SqlExpression uLit)) return false;
                 u.DataFile = uLit;
                 break;
@@ -107,7 +107,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Formatfile_Data_Source: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.FormatFileDataSource);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
                 u.BatchSize = uLit;
                 break;
@@ -125,7 +125,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Kilobytes_Per_Batch: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.KilobytesPerBatch);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseOrExpression(out SqlExpression uLit)) return false;
                 u.FormatFile = uLit;
                 break;
@@ -133,7 +133,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Lastrow: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.LastRow);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseOrExpression(out SqlExpression uLit)) return false;
                 u.FieldTerminator = uLit;
                 break;
@@ -141,7 +141,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Maxerrors: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.MaxErrors);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseOrExpression(out SqlExpression uLit)) return false;
                 u.RowTerminator = uLit;
                 break;
@@ -164,13 +164,13 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
                     if (!ParseSortSpecification(out ConstraintEntry tqTail)) return false;
                     u.Options.Add(tqTail);
                 }
-                if (!TryConsumeToken(TokenId.ClosedParen)) return false;
+                if (!TryConsumeToken(TokenId.CloseParen)) return false;
                 break;
             }
         case TokenId.Rows_Per_Batch: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.RowsPerBatch);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseOrExpression(out SqlExpression uLit)) return false;
                 u.CodePage = uLit;
                 break;
@@ -183,7 +183,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Format: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.Format);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
                 u.FireTriggers = uLit;
                 break;
@@ -191,7 +191,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Fieldquote: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.FieldQuote);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
                 u.KeepIdentity = uLit;
                 break;
@@ -199,7 +199,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Formatfile: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.FormatFile);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
                 u.TableLock = uLit;
                 break;
@@ -207,7 +207,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Fieldterminator: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.FieldTerminator);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
                 u.CheckConstraints = uLit;
                 break;
@@ -215,7 +215,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         case TokenId.Rowterminator: {
                 Advance();
                 u.SetOptionType(BulkInsertOptionType.RowTerminator);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringOperand(out QuotedStringLiteral uLit)) return false;
                 u.OrderHint = uLit;
                 break;
@@ -246,7 +246,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         if (!TryConsumeToken(TokenId.Of)) return false;
         if (!ParseDataType(out DataTypeReference nqTail)) return false;
         m.Value = nqTail;
-        if (!TryConsumeToken(TokenId.ClosedParen)) return false;
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
 
         m.EndOffset = Token.EndOffset;
         return true;
@@ -266,7 +266,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         switch (r0) {
         case TokenId.Auto_Cleanup: {
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // The table is indexed by the lookahead token's id; a zero entry rejects that
                 // token without consuming it.
                 if (0 == aync[(int)LookAheadToken.Id]) return false;
@@ -275,7 +275,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
             }
         case TokenId.Change_Retention: {
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseIdentifierToken(out NumericLiteral eLit)) return false;
                 k.Child = eLit;
                 if (0 == aylb[(int)LookAheadToken.Id]) return false;
@@ -329,7 +329,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
             p.Fifth = aaf;
         }
 
-        if (!TryConsumeToken(TokenId.ClosedParen)) return false;
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
 
         p.EndOffset = Token.EndOffset;
         return true;
@@ -488,7 +488,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
                             if (!ParseSortSpecification(out ConstraintEntry aLitTail)) return false;
                             e.Options.Add(aLitTail);
                         }
-                        if (!TryConsumeToken(TokenId.ClosedParen)) return false;
+                        if (!TryConsumeToken(TokenId.CloseParen)) return false;
                         break;
                     }
                 case TokenId.Columnstore: {
@@ -513,7 +513,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
                                 if (!ParseObjectNameToken(out SimpleName hLitTail)) return false;
                                 e.Columns.Add(hLitTail);
                             }
-                            if (!TryConsumeToken(TokenId.ClosedParen)) return false;
+                            if (!TryConsumeToken(TokenId.CloseParen)) return false;
                         }
                         break;
                     }
@@ -631,7 +631,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
                 if (!ParseOrExpression(out SqlExpression nrTail)) return false;
                 d.axpd.Add(nrTail);
             }
-            if (!TryConsumeToken(TokenId.ClosedParen)) return false;
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
         } else if (!AheadIsTokenSequence(TokenId.OpenParen)) {
             if (!ParseOrExpression(out SqlExpression nr)) return false;
             d.axpd.Add(nr);
@@ -794,7 +794,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
                 Advance();
                 if (!ParseAdditiveExpression(out SqlExpression aLit)) return false;
                 e = aLit;
-                if (!TryConsumeToken(TokenId.ClosedParen)) return false;
+                if (!TryConsumeToken(TokenId.CloseParen)) return false;
                 e = new DelegatingExpression(new(
                     subStart, Token.EndOffset)) { Inner6 = e };
             } else if (AheadIsIdentifier()) {
@@ -1019,7 +1019,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
                     Advance();
                     if (!ParseAdditiveExpression(out SqlExpression aLit)) return false;
                     d = aLit;
-                    if (!TryConsumeToken(TokenId.ClosedParen)) return false;
+                    if (!TryConsumeToken(TokenId.CloseParen)) return false;
                     // As in ParsePrimaryExpression, the wrapper's range runs from subStart at '('
                     // to the closing ')', so it covers both parentheses.
                     d = new DelegatingExpression(new(

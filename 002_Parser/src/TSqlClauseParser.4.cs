@@ -1379,7 +1379,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 // The sub-item type is set before the equals sign is checked, so a value that
                 // fails later still carries its type in the returned node.
                 value.SetSubItemType(CreateColumnEncryptionKeySubItemType.ColumnMasterKey);
-                if (!TryConsumeToken(TokenId.EqualSymbol))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1393,7 +1393,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Algorithm:
                 Advance();
                 value.SetSubItemType(CreateColumnEncryptionKeySubItemType.ColumnMasterKeAlgorithm);
-                if (!TryConsumeToken(TokenId.EqualSymbol))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1407,7 +1407,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Encrypted_Value:
                 Advance();
                 value.SetSubItemType(CreateColumnEncryptionKeySubItemType.EncryptedValue);
-                if (!TryConsumeToken(TokenId.EqualSymbol))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1564,7 +1564,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Maxsize:
                 Advance();
                 option.SetOptionType(SynapseDatabaseOptionType.MaxSize);
-                if (!TryConsumeToken(TokenId.EqualSymbol))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1584,7 +1584,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Edition:
                 Advance();
                 option.SetOptionType(SynapseDatabaseOptionType.Edition);
-                if (!TryConsumeToken(TokenId.EqualSymbol))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1598,7 +1598,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Service_Objective:
                 Advance();
                 option.SetOptionType(SynapseDatabaseOptionType.ServiceObjective);
-                if (!TryConsumeToken(TokenId.EqualSymbol))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1683,7 +1683,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         if (GetLookAheadTokenKind() == TokenId.State)
         {
             Advance();
-            if (!TryConsumeToken(TokenId.EqualSymbol))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }

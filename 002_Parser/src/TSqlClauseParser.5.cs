@@ -324,7 +324,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                     }
 
                                     // The closing bracket is required; "varchar(10" fails here.
-                                    if (!TryConsumeToken(TokenId.ClosingParen))
+                                    if (!TryConsumeToken(TokenId.CloseParen))
                                     {
                                         return false;
                                     }
@@ -379,7 +379,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                             }
                                     }
 
-                                    if (!TryConsumeToken(TokenId.ClosingParen))
+                                    if (!TryConsumeToken(TokenId.CloseParen))
                                     {
                                         return false;
                                     }
@@ -439,7 +439,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                             }
                                     }
 
-                                    if (!TryConsumeToken(TokenId.ClosingParen))
+                                    if (!TryConsumeToken(TokenId.CloseParen))
                                     {
                                         return false;
                                     }
@@ -604,7 +604,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                 }
                         }
 
-                        if (!TryConsumeToken(TokenId.ClosingParen))
+                        if (!TryConsumeToken(TokenId.CloseParen))
                         {
                             return false;
                         }
@@ -642,7 +642,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                 }
                         }
 
-                        if (!TryConsumeToken(TokenId.ClosingParen))
+                        if (!TryConsumeToken(TokenId.CloseParen))
                         {
                             return false;
                         }
@@ -680,7 +680,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                 }
                         }
 
-                        if (!TryConsumeToken(TokenId.ClosingParen))
+                        if (!TryConsumeToken(TokenId.CloseParen))
                         {
                             return false;
                         }
@@ -755,7 +755,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                         }
                                 }
 
-                                if (!TryConsumeToken(TokenId.ClosingParen))
+                                if (!TryConsumeToken(TokenId.CloseParen))
                                 {
                                     return false;
                                 }
@@ -805,7 +805,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     dataType.SecondChild = scale;
                 }
 
-                if (!TryConsumeToken(TokenId.ClosingParen))
+                if (!TryConsumeToken(TokenId.CloseParen))
                 {
                     return false;
                 }
@@ -1023,7 +1023,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 }
             }
 
-            if (!TryConsumeToken(TokenId.ClosingParen))
+            if (!TryConsumeToken(TokenId.CloseParen))
             {
                 return false;
             }

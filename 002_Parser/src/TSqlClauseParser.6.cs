@@ -227,7 +227,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			base.Advance();
 			// Maxdop needs the equals sign: Maxdop 4 without it fails after Maxdop was already
 			// consumed.
-			if (!this.TryConsumeToken(TokenId.EqualsSign))
+			if (!this.TryConsumeToken(TokenId.Equality))
 			{
 				return false;
 			}
@@ -269,7 +269,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			{
 				base.Advance();
 				// Only a literal integer passes here, so (db, @n) or (db, 1+1) fails.
-				if (!this.TryConsumeToken(TokenId.LiteralInteger))
+				if (!this.TryConsumeToken(TokenId.IntegerLiteral))
 				{
 					return false;
 				}
@@ -331,7 +331,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 		case TokenId.Maxdop:
 		{
 			base.Advance();
-			if (!this.TryConsumeToken(TokenId.EqualsSign))
+			if (!this.TryConsumeToken(TokenId.Equality))
 			{
 				return false;
 			}
@@ -524,7 +524,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 		case TokenId.Maxdop:
 		{
 			base.Advance();
-			if (!this.TryConsumeToken(TokenId.EqualsSign))
+			if (!this.TryConsumeToken(TokenId.Equality))
 			{
 				return false;
 			}
@@ -1068,7 +1068,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			if (this.GetLookAheadTokenKind() == TokenId.With)
 			{
 				base.Advance();
-				if (!this.TryConsumeToken(TokenId.LocalVariable))
+				if (!this.TryConsumeToken(TokenId.LocalVar))
 				{
 					return false;
 				}

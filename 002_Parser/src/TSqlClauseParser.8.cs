@@ -593,7 +593,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 // The option type is recorded before '=' is checked, so a node returned with false
                 // may already carry its type.
                 value.SetOption( DropClusteredConstraintOptionType.MaxDop );
-                if( !TryConsumeToken( TokenId.Equal ) ) return false;
+                if( !TryConsumeToken( TokenId.Equality ) ) return false;
 
                 // The MAXDOP value is parsed as a full expression and kept in Constraint, whereas
                 // the index variant below reads a single token.
@@ -606,7 +606,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 Advance();
 
                 value.SetOption( DropClusteredConstraintOptionType.Online );
-                if( !TryConsumeToken( TokenId.Equal ) ) return false;
+                if( !TryConsumeToken( TokenId.Equality ) ) return false;
 
                 // The on/off value is kept in Index.
                 if( !ParseOnOffOption( out var updatableOptionsStateOptionValue ) ) return false;
@@ -676,7 +676,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
                 value.SetOptionType( DropClusteredIndexOptionType.MaxDop );
 
-                if( !TryConsumeToken( TokenId.Equal ) ) return false;
+                if( !TryConsumeToken( TokenId.Equality ) ) return false;
 
                 // MAXDOP takes a single token through ParseIdentifierToken into Limit, rather than
                 // an expression.
@@ -690,7 +690,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 Advance();
 
                 value.SetOptionType( DropClusteredIndexOptionType.Online );
-                if( !TryConsumeToken( TokenId.Equal ) ) return false;
+                if( !TryConsumeToken( TokenId.Equality ) ) return false;
 
                 if( !ParseOnOffOption( out var updatableOptionStateOptionValue ) ) return false;
 

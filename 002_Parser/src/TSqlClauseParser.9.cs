@@ -606,7 +606,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 				node.SetMechanismType(EncryptingMechanismType.Password);
 				// The mechanism type is set before the equals sign and the literal are checked, so
 				// a failed parse still leaves the type on the node.
-				if (!TryConsumeToken(TokenId.Equal))
+				if (!TryConsumeToken(TokenId.Equality))
 					return false;
 				QuotedStringLiteral cryptPassword;
 				if (!ParseStringOperand(out cryptPassword))
@@ -666,7 +666,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 		}
 		// Both option kinds end with the same "= name" tail, so it is parsed once after the
 		// switch.
-		if (!TryConsumeToken(TokenId.Equal))
+		if (!TryConsumeToken(TokenId.Equality))
 			return false;
 		if (!ParseObjectNameToken(out optionValue))
 			return false;
@@ -889,7 +889,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			case TokenId.Max_Memory:
 				{
 					Advance();
-					if (!TryConsumeToken(TokenId.Equal))
+					if (!TryConsumeToken(TokenId.Equality))
 						return false;
 					RealLiteral2 ssItem;
 					if (!ParseIdentifierToken(out ssItem))
@@ -904,7 +904,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			case TokenId.Event_Retention_Mode:
 				{
 					Advance();
-					if (!TryConsumeToken(TokenId.Equal))
+					if (!TryConsumeToken(TokenId.Equality))
 						return false;
 					switch (GetLookAheadTokenKind())
 					{
@@ -925,7 +925,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			case TokenId.Max_Dispatch_Latency:
 				{
 					Advance();
-					if (!TryConsumeToken(TokenId.Equal))
+					if (!TryConsumeToken(TokenId.Equality))
 						return false;
 					// Any token that can start an expression begins a numeric latency, which must
 					// be followed by SECONDS; "= 5 SECONDS" stores the expression 5 in Step.
@@ -956,7 +956,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			case TokenId.Max_Event_Size:
 				{
 					Advance();
-					if (!TryConsumeToken(TokenId.Equal))
+					if (!TryConsumeToken(TokenId.Equality))
 						return false;
 					RealLiteral2 meItem;
 					if (!ParseIdentifierToken(out meItem))
@@ -969,7 +969,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			case TokenId.Memory_Partition_Mode:
 				{
 					Advance();
-					if (!TryConsumeToken(TokenId.Equal))
+					if (!TryConsumeToken(TokenId.Equality))
 						return false;
 					switch (GetLookAheadTokenKind())
 					{
@@ -990,7 +990,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			case TokenId.Track_Causality:
 				{
 					Advance();
-					if (!TryConsumeToken(TokenId.Equal))
+					if (!TryConsumeToken(TokenId.Equality))
 						return false;
 					// TRACK_CAUSALITY shares Limit with STARTUP_STATE, and this method sets
 					// nothing else on the node that tells the two apart.
@@ -1003,7 +1003,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			case TokenId.Startup_State:
 			{
 				Advance();
-				if (!TryConsumeToken(TokenId.Equal))
+				if (!TryConsumeToken(TokenId.Equality))
 					return false;
 				OnOffOptionNode arOn;
 				if (!ParseOnOffOption(out arOn))
@@ -1073,7 +1073,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 			if (!ParseStringIdentifier(out variableName))
 				return false;
 			node.Right = variableName;
-			if (!TryConsumeToken(TokenId.Equal))
+			if (!TryConsumeToken(TokenId.Equality))
 				return false;
 		}
 		SqlExpression value;

@@ -1053,7 +1053,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
         // Any other token where END should be, such as one that ParseStatementList stopped on,
         // also fails the block.
-        if (!TryConsumeToken(TokenId.End_Token))
+        if (!TryConsumeToken(TokenId.End))
         {
             return false;
         }
@@ -1528,7 +1528,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         {
             Advance();
 
-            if (!TryConsumeToken(TokenId.LeftParenthesis))
+            if (!TryConsumeToken(TokenId.OpenParen))
             {
                 return false;
             }
@@ -1559,7 +1559,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
             // A missing closing parenthesis fails the whole statement even though every option was
             // read.
-            if (!TryConsumeToken(TokenId.RightParenthesis))
+            if (!TryConsumeToken(TokenId.CloseParen))
             {
                 return false;
             }

@@ -60,7 +60,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 										}
 								}
 
-								if (!this.TryConsumeToken(TokenId.Eq)) return false;
+								if (!this.TryConsumeToken(TokenId.Equality)) return false;
 
 								QuotedStringLiteral principalName;
 								if (!this.ParseStringOperand(out principalName)) return false;
@@ -124,7 +124,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 								if (!ParseStringIdentifier(out returnStatus)) return false;
 								result.Principal = returnStatus;
 							}
-							if (!this.TryConsumeToken(TokenId.Eq)) return false;
+							if (!this.TryConsumeToken(TokenId.Equality)) return false;
 						}
 
 						FullyQualifiedNameNode moduleName;
@@ -211,7 +211,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 									{
 										this.Advance();
 
-										if (!this.TryConsumeToken(TokenId.Eq)) return false;
+										if (!this.TryConsumeToken(TokenId.Equality)) return false;
 
 										QuotedStringLiteral userName;
 										if (!this.ParseStringOperand(out userName)) return false;
@@ -224,7 +224,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
 										this.Advance();
 
-										if (!this.TryConsumeToken(TokenId.Eq)) return false;
+										if (!this.TryConsumeToken(TokenId.Equality)) return false;
 
 										QuotedStringLiteral loginName;
 										if (!this.ParseStringOperand(out loginName)) return false;

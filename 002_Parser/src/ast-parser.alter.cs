@@ -39,7 +39,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                          // method returns false.
                          Advance();
                          item.SetItemType(Parser.TSQL.Base.AlterDatabaseFileSpecItemType.NewName);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -56,7 +56,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          item.SetItemType(Parser.TSQL.Base.AlterDatabaseFileSpecItemType.Filename);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -73,7 +73,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          item.SetItemType(Parser.TSQL.Base.AlterDatabaseFileSpecItemType.Size);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -105,7 +105,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          item.SetItemType(Parser.TSQL.Base.AlterDatabaseFileSpecItemType.MaxSize);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -152,7 +152,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          item.SetItemType(Parser.TSQL.Base.AlterDatabaseFileSpecItemType.FileGrowth);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -260,7 +260,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                          // MAXDOP accepts a general expression or the keyword PRIMARY. Its value
                          // goes to FirstPart in either case.
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.MaxDop);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -301,7 +301,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.LegacyCardinalityEstimation);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -338,7 +338,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.ParameterSniffing);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -372,7 +372,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.QueryOptimizerHotfixes);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -406,7 +406,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.IdentityCache);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -424,7 +424,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.InterleavedExecutionTvf);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -441,7 +441,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.BatchModeMemoryGrantFeedback);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -459,7 +459,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.BatchModeAdaptiveJoins);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -474,7 +474,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.TsqlScalarUdfInlining);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -490,7 +490,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.ElevateOnline);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -529,7 +529,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.ElevateResumable);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -567,7 +567,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.OptimizeForAdHocWorkloads);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -585,7 +585,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.XtpProcedureExecutionStatistics);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -600,7 +600,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.XtpQueryExecutionStatistics);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -615,7 +615,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.RowModeMemoryGrantFeedback);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -631,7 +631,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.MemoryGrantFeedbackPercentile);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -649,7 +649,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.MemoryGrantFeedbackPersistence);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -664,7 +664,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.BatchModeOnRowstore);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -681,7 +681,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.DeferredCompilationTv);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -696,7 +696,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.AcceleratedPlanForcing);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -711,7 +711,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.GlobalTemporaryTableAutoDrop);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -728,7 +728,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.LightweightQueryProfiling);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -743,7 +743,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.VerboseTruncationWarnings);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -758,7 +758,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.LastQueryPlanStats);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -774,7 +774,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.PausedResumableIndexAbortDurationMinutes);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -793,7 +793,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.IsolateSecurityPolicyCardinality);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -810,7 +810,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.ExecQueryStatsForScalarFunctions);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -825,7 +825,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.AsyncStatsUpdateWaitAtLowPriority);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -843,7 +843,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.OptimizedPlanForcing);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -858,7 +858,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.DopFeedback);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -873,7 +873,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.ParameterSensitivePlanOptimization);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -888,7 +888,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     {
                          Advance();
                          option.SetOptionType(Parser.TSQL.Base.ScopedConfigurationOptionType.LedgerDigestStorageEndpoint);
-                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                         if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                          {
                               return false;
                          }
@@ -1005,7 +1005,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
           if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.State)
           {
                Advance();
-               if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+               if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                {
                     return false;
                }
@@ -1140,7 +1140,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                case Parser.TSQL.Base.TokenId.Location:
                {
                     Advance();
-                    if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                    if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                     {
                          return false;
                     }
@@ -1154,7 +1154,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                case Parser.TSQL.Base.TokenId.Resource_Manager_Location:
                {
                     Advance();
-                    if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                    if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                     {
                          return false;
                     }
@@ -1168,7 +1168,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                case Parser.TSQL.Base.TokenId.Credential:
                {
                     Advance();
-                    if (!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+                    if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                     {
                          return false;
                     }
@@ -1318,7 +1318,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                Advance();
                // WITH must be followed by a left parenthesis, and the list inside must hold at
                // least one parameter.
-               if (!TryConsumeToken(Parser.TSQL.Base.TokenId.LeftParenthesis))
+               if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParen))
                {
                     return false;
                }
@@ -1340,7 +1340,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                }
                // A missing right parenthesis fails the clause even when every parameter before it
                // was valid.
-               if (!TryConsumeToken(Parser.TSQL.Base.TokenId.RightParenthesis))
+               if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen))
                {
                     return false;
                }

@@ -1,5 +1,3 @@
-extern alias engine;
-
 /*
  * Static facade over one license service. Initialize stores the service and obtains a license, and
  * most later calls forward to it. Activation recording and deactivation also send telemetry
@@ -8,6 +6,7 @@ extern alias engine;
 using System.Xml;
 using Util;
 using Util.DesktopLicensing;
+using Util.Extensions;
 using Util.Telemetry;
 using Util.Telemetry.Events;
 using static Util.Helper;
@@ -26,27 +25,39 @@ internal static class LicenseGateway
         service = licenseService;
 
         service.LoadCachedLicense();
-        PublishLicenseState();
+        PublishLicenseState(CachedLicense());
     }
 
     /// <summary>
-    /// The licence service (004's LicenseCache, through LicenseInfo.BuildActiveLicense) writes the
-    /// licence into the engine's AppState; the screens read this part's AppState, which holds the
-    /// same facts under other names. Copied after every call that loads, records or resets a licence.
+    /// The screens read this part's AppState. The licence service (004's LicenseCache) publishes a
+    /// loaded licence into the engine's AppState through LicenseInfo.BuildActiveLicense; the same
+    /// facts are copied here from the licence itself, read as BuildActiveLicense reads them. No
+    /// licence, or one that is not verified and valid to run, leaves the program unlicensed.
     /// </summary>
-    private static void PublishLicenseState()
+    private static void PublishLicenseState(LicenseInfo info)
     {
-        AppState.SetIsLicensed(engine::AppState.IsLoaded());
-        AppState.SetIsRunning(engine::AppState.IsActive());
-        AppState.SetLicenseKey(engine::AppState.GetVersionText() ?? string.Empty);
-        AppState.SetLicenseOwner(engine::AppState.GetTitle() ?? string.Empty);
-        AppState.SetLicenseEmail(engine::AppState.GetSubtitle() ?? string.Empty);
-        AppState.SetProductEdition(engine::AppState.GetAuthorName() ?? string.Empty);
-        AppState.SetConnectionString(engine::AppState.GetConnectionText() ?? string.Empty);
-        AppState.SetLicenseIssued(engine::AppState.GetStartTime());
-        AppState.SetLicenseExpiry(engine::AppState.GetEndTime());
-        AppState.SetIsPremium(engine::AppState.IsBusy());
-        AppState.SetIsSupportActive(engine::AppState.GetEndTime().Date >= DateTime.Today);
+        AppState.SetIsLicensed(info is { Verified: true, IsValidToRun: true });
+        AppState.SetIsRunning(info?.IsTrial ?? false);
+        AppState.SetLicenseKey(info?.ActivationCode ?? string.Empty);
+        AppState.SetLicenseOwner(info?.Licensee ?? string.Empty);
+        AppState.SetLicenseEmail(info?.LicenseeEmail ?? string.Empty);
+        AppState.SetProductEdition(info?.LicenseName ?? string.Empty);
+        AppState.SetConnectionString((info?.LicenseName ?? string.Empty).Replace(ResourceStrings.GetString(-1948806353), string.Empty));
+        AppState.SetLicenseIssued(info?.Expires ?? default);
+        AppState.SetLicenseExpiry(info?.Maintenance ?? default);
+        AppState.SetIsSupportActive(info is not null && info.Maintenance.Date >= DateTime.Today);
+        string[] skuParts = (info?.Sku ?? string.Empty).Split('-');
+        AppState.SetIsPremium(skuParts.Length >= 2 && skuParts[1] == ResourceStrings.GetString(-1948829056));
+    }
+
+    /// <summary>The licence the service keeps in its cache, decoded; null when nothing is cached.</summary>
+    private static LicenseInfo CachedLicense()
+    {
+        string cache = service.CacheFetch();
+        if (!cache.HasContent()) return null;
+        var info = new LicenseInfo();
+        info.DecodeServerResponse(cache);
+        return info;
     }
     
     /// <summary>
@@ -83,13 +94,13 @@ internal static class LicenseGateway
         
         // The license is cached whether it is valid or not; only the telemetry event differs.
         service.CacheSave(info);
-        PublishLicenseState();
+        PublishLicenseState(info);
     }
     
     internal static void ClearCache()
     {
         service.CacheDelete();
-        PublishLicenseState();
+        PublishLicenseState(null);
     }
 
     internal static AssemblyIdentity GetCachedLicense() => service.GetHost();
@@ -97,7 +108,7 @@ internal static class LicenseGateway
     internal static void ResetState()
     {
         service.LoadCachedLicense();
-        PublishLicenseState();
+        PublishLicenseState(CachedLicense());
     }
 
     internal static Task<(bool success, ResultTuple r, LicenseInfo info)> ValidateLicenseAsync(string code, LicensingAction action) =>

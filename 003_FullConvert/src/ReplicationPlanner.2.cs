@@ -23,6 +23,7 @@ using Util.Extensions;
 using Util.Telemetry;
 using Util.Telemetry.Events;
 using Index = Meta.Model.Index;
+using Helper = Util.Helper;
 
 public sealed partial class ReplicationPlanner
 {

@@ -25,6 +25,7 @@ using ReplicationEngine.WorkItems.Metadata;
 using Util;
 using Util.Extensions;
 using MappingExtensions = Meta.MappingExtensions;
+using Helper = Util.Helper;
 
 public sealed partial class ReplicationPlanner
 {
@@ -105,11 +106,11 @@ public sealed partial class ReplicationPlanner
                 var database = GetTableDatabase(table);
                 // The casing mode from Options is applied to the index name, using the case
                 // sensitivity that the table's database reports for the source index name.
-                string indexName = GetPrimaryDatabase().ApplyCasing(index.TargetName, database.IsCaseSensitiveIdentifier(index.Name), Options.GetCasingMode());
+                string indexName = GetPrimaryDatabase().ApplyCasing(index.TargetName, database.IsCaseSensitiveIdentifier(index.Name), Options.GetNameCasing());
                 // Each customized target column gets cased, and its Name is replaced by the target
                 // name of the matching selected column, looked up by source name. That Name
                 // becomes null when no selected column matches.
-                index.CustomizedTargetColumns = index.CustomizedTargetColumns.Select((i) => i with { TargetName = GetPrimaryDatabase().ApplyCasing(i.TargetName, i.Case, Options.GetCasingMode()), Name = table.GetSelectedColumns().GetFullColumnInfoByName(i.Name, null, new CsiPair(i.Case, Options.GetCasingMode()))?.TargetName }).ToArray();
+                index.CustomizedTargetColumns = index.CustomizedTargetColumns.Select((i) => i with { TargetName = GetPrimaryDatabase().ApplyCasing(i.TargetName, i.Case, Options.GetNameCasing()), Name = table.GetSelectedColumns().GetFullColumnInfoByName(i.Name, null, new CsiPair(i.Case, Options.GetNameCasing()))?.TargetName }).ToArray();
                 // If any index column cannot be resolved against the table, the index is only
                 // written to the debug log and skipped.
                 if (index.CustomizedColumns.Select((i) => i.FindColumn(this, table)).Any((CustomizedColumn c) => c == null))
@@ -281,7 +282,7 @@ public sealed partial class ReplicationPlanner
                 // left out of this list.
                 string[] array = (from CustomizedColumn x in table.GetSelectedColumns()
                                   where x.SourceColumn?.DataType?.IsUnknown ?? true
-                                  where !Owner.Options.SkipComputedColumns() || !(x.SourceColumn?.IsComputed ?? false)
+                                  where Owner.Options.GetCopyComputedColumns() || !(x.SourceColumn?.IsComputed ?? false)
                                   select x.Name).ToArray();
                 if (array.Length != 0)
                 {
@@ -323,7 +324,7 @@ public sealed partial class ReplicationPlanner
         {
             if (a.SourceColumn?.DataType?.IsUnknown ?? true)
             {
-                if (Owner.Options.SkipComputedColumns())
+                if (!Owner.Options.GetCopyComputedColumns())
                 {
                     return !(a.SourceColumn?.IsComputed ?? false);
                 }

@@ -118,7 +118,7 @@ public sealed partial class ReplicationPlanner
 		var dSchema = GetTables().Where(DelegateCache.Instance.ShouldQualifyTarget).Select(q => q.TargetName.Parent).Distinct();
 		// User data type schemas are gathered only when StoreUserDataTypes is on, filtered by
 		// IsOtherName and cased by ApplyTableCasing.
-		var aSchema = !Options.StoreUserDataTypes()
+		var aSchema = !Options.GetCopyUserTypes()
 									? Array.Empty<string>()
 									: GetDatabases().SelectMany(a => a.UserDataTypes)
 													.Select(a => a.Name.Parent)

@@ -45,7 +45,7 @@ public sealed partial class ReplicationPlanner {
       Completion = new TaskCompletionSource();
       // The queue is copied to an array before Clear, so the handler keeps its items after the
       // queue is emptied.
-      await RunSettings.HandleWorkerError(System.Linq.Enumerable.ToArray(WorkerQueue));
+      await RunSettings.BatchHandler(System.Linq.Enumerable.ToArray(WorkerQueue));
       WorkerQueue.Clear();
       await Completion.Task;
     }

@@ -25,7 +25,8 @@ using ReplicationEngine.WorkItems;
 using Util;
 using Util.Extensions;
 using Util.Options.Model;
-using TableSnapshot = (TableReplicationConfig Table, Meta.QualifiedName TargetName, bool ManuallyMapped, ReplicationEngine.TableCreationStatus Status, ReplicationEngine.Options.TableCreation TableCreation, System.Collections.Immutable.ImmutableArray<CustomizedColumn> Columns);
+using TableStateSnapshot = (TableReplicationConfig Table, Meta.QualifiedName TargetName, bool ManuallyMapped, ReplicationEngine.TableCreationStatus Status, ReplicationEngine.Options.TableCreation TableCreation, System.Collections.Immutable.ImmutableArray<CustomizedColumn> Columns);
+using Helper = Util.Helper;
 
 public sealed partial class ReplicationPlanner
 {
@@ -160,7 +161,7 @@ public sealed partial class ReplicationPlanner
         // Captures each table's target name, mapping flag, status, creation mode and column list
         // before anything below changes them. The restore step and the name lookups after the
         // first pass read from this snapshot.
-        TableSnapshot[] tableStates = tables.Select<TableReplicationConfig, TableSnapshot>(
+        TableStateSnapshot[] tableStates = tables.Select<TableReplicationConfig, TableStateSnapshot>(
                 a => (a, a.TargetName, a.ManuallyMapped, a.Status.TableStatus(), a.TableCreation, a.GetColumns().ToImmutableArray()))
             .ToArray();
         foreach (TableReplicationConfig table in tables)
@@ -193,7 +194,7 @@ public sealed partial class ReplicationPlanner
         }
         // ResetToRecreate runs on the snapshot entries before CacheColumns runs on the live
         // tables.
-        ReadOnlySpanExtensions.ForEach<TableSnapshot>(tableStates, DelegateCache.Instance.ResetToRecreate);
+        ReadOnlySpanExtensions.ForEach<TableStateSnapshot>(tableStates, DelegateCache.Instance.ResetToRecreate);
         ReadOnlySpanExtensions.ForEach<TableReplicationConfig>(tables, DelegateCache.Instance.CacheColumns);
         // The three option values are saved here and written back after the first pass. Meanwhile
         // the overrides force recreate, copy everything and an empty table filter.
@@ -236,7 +237,7 @@ public sealed partial class ReplicationPlanner
                 }
             }
         }
-        ReadOnlySpanExtensions.ForEach<TableSnapshot>(
+        ReadOnlySpanExtensions.ForEach<TableStateSnapshot>(
             tableStates,
             a =>
             {
@@ -253,9 +254,9 @@ public sealed partial class ReplicationPlanner
         // The sequence is post-processing, then ApplyColumnTargets, then the second pass into the
         // primary database, then RestoreTargetName.
         await this.RunPostProcessAsync();
-        ReadOnlySpanExtensions.ForEach<TableSnapshot>(tableStates, DelegateCache.Instance.ApplyColumnTargets);
+        ReadOnlySpanExtensions.ForEach<TableStateSnapshot>(tableStates, DelegateCache.Instance.ApplyColumnTargets);
         await this.ReplicateTablesAsync(this.GetPrimaryDatabase(), this.Catalog.GetTables().ToArray(), tables, true);
-        ReadOnlySpanExtensions.ForEach<TableSnapshot>(tableStates, DelegateCache.Instance.RestoreTargetName);
+        ReadOnlySpanExtensions.ForEach<TableStateSnapshot>(tableStates, DelegateCache.Instance.RestoreTargetName);
         // Disconnect is reached only when every earlier await completes without throwing.
         database.Disconnect();
         return ResultTuple.Success;

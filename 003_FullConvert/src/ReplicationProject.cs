@@ -75,7 +75,7 @@ public sealed class ReplicationProject : ReplicationProject3
 	protected async Task ApplyProjectAsync(ReplicationProject2 projectDto)
 	{
 		await ApplyModelAsync(projectDto);
-		SetProjectSettings(new OptionHidingProject(Type));
+		SetProjectSettings(new ReplicationOptionsViewModel(Type));
 		ReplicationOptionsViewModel.ApplyOptionData(GetProjectSettings(), projectDto.Options);
 		GetDatabases()[0].Info.StorageConnInfo.StorageCompression = StorageCompressionType.None;
 		GetPrimaryDatabase().Info.StorageConnInfo.StorageCompression = StorageCompressionType.None;
@@ -147,7 +147,7 @@ public sealed class ReplicationProject : ReplicationProject3
 				}
 				else if (nodeName == StringResources.GetString(-1029261106))
 				{
-					project.SetProjectSettings(new OptionHidingProject(project.Type));
+					project.SetProjectSettings(new ReplicationOptionsViewModel(project.Type));
 					project.GetProjectSettings().Model.ReadXml(node, projectOverride);
 					project.GetProjectSettings().SetSchemaMapping((projectOverride?.SchemaMappingOverridden ?? false)
 						? projectOverride.SchemaMapping

@@ -77,6 +77,15 @@ public sealed partial class MetadataLoader
         this.cancellationToken = cancellationToken;
         defaultComparisonOptions = replicationOptions;
         tables = project.GetTables().ToArray();
+        // A table's run id is its position: MetadataSource files each table's records and errors
+        // under it.
+        for (int i = 0; i < tables.Length; i++)
+        {
+            tables[i].SetRunId(i);
+            tables[i].GetProgressCounters().GetResult().IdRunTable = i;
+            tables[i].GetComparisonStats().IdRunTable = i;
+            tables[i].GetComparisonStatsBackup().IdRunTable = i;
+        }
         startTime = DateTime.Now;
         runStopwatch.Start();
     }
@@ -180,25 +189,27 @@ public sealed partial class MetadataLoader
 
     /// <summary>
     /// Hands every queued item to the workers and waits until each one handed on so far has
-    /// finished.
+    /// finished. A finished item can queue a follow-up (a comparison its merge step), so the queue
+    /// is looked at again while the count is not yet back to zero.
     /// </summary>
     private async Task FinishPendingWorkAsync()
     {
-        if (connectivityQueue.IsEmpty && Volatile.Read(ref pendingWorkCount) == 0)
-            return;
+        while (true)
+        {
+            // A new completion source is made before anything is handed on, so a signal cannot be
+            // missed; the count can already be zero when the dispatch returns.
+            pendingWorkCompletion = new TaskCompletionSource(TaskCreationOptions.RunContinuationsAsynchronously);
+            var items = connectivityQueue.ToArray();
+            connectivityQueue.Clear();
+            if (items.Length > 0)
+                await dispatcher.ConnectivityOpened.Invoke(items);
 
-        // A new completion source is made before anything is handed on, so a signal cannot be
-        // missed; the count can already be zero when the dispatch returns.
-        pendingWorkCompletion = new TaskCompletionSource(TaskCreationOptions.RunContinuationsAsynchronously);
-        var items = connectivityQueue.ToArray();
-        connectivityQueue.Clear();
-        if (items.Length > 0)
-            await dispatcher.ConnectivityOpened.Invoke(items);
+            if (Volatile.Read(ref pendingWorkCount) == 0 && connectivityQueue.IsEmpty)
+                return;
 
-        if (Volatile.Read(ref pendingWorkCount) == 0)
-            pendingWorkCompletion.TrySetResult();
-
-        await pendingWorkCompletion.Task.WaitAsync(GetCancellationToken());
+            await Task.WhenAny(pendingWorkCompletion.Task, Task.Delay(100, GetCancellationToken()));
+            GetCancellationToken().ThrowIfCancellationRequested();
+        }
     }
 
     /// <summary>
@@ -258,10 +269,16 @@ public sealed partial class MetadataLoader
 
         switch (GetOperation())
         {
-            case ReplicationOperation.MetadataFetch or ReplicationOperation.FetchDdl:
+            case ReplicationOperation.MetadataFetch:
+                break;
+            case ReplicationOperation.FetchDdl:
+                builder.Stages.Add(ProgressStage.FetchingDdl);
                 break;
             case ReplicationOperation.DataComparison or ReplicationOperation.ComparisonByRowVersion
-                or ReplicationOperation.RowVersionComparison:
+                or ReplicationOperation.RowVersionComparison or ReplicationOperation.DataReplication
+                or ReplicationOperation.ComparedDiffReplication or ReplicationOperation.ReplicationByRowVersion
+                or ReplicationOperation.RowVersionReplication or ReplicationOperation.BiReplication
+                or ReplicationOperation.ReplicateAndValidate or ReplicationOperation.SyncAndValidate:
                 builder.AddCompareStages();
                 builder.AddValidationStages();
                 break;
@@ -302,6 +319,9 @@ public sealed partial class MetadataLoader
         ProgressStage.CreatingForeignKeys => SyncForeignKeysAsync(),
         ProgressStage.ConversionCleanup => CreateResetIdentityCountersWorkItemsAsync(),
         ProgressStage.CompareData => CompareAllTablesAsync(),
+        ProgressStage.FetchingDdl => DdlFetcher.FetchAllDdlAsync(GetSourceDatabases(), GetActionContext()),
+        ProgressStage.DataValidationFetch => DataValidationRunner.RunComparisonAsync(metaContext, GetTables(), GetActionContext()),
+        ProgressStage.DataValidationCompare => TableComparer.CompareTablesAsync(GetDatabase(), GetTables(), GetActionContext()),
         _ => ResultTuple.SuccessTask,
     };
 
@@ -361,9 +381,16 @@ public sealed partial class MetadataLoader
         return ResultTuple.Success;
     }
 
+    /// <summary>
+    /// Compares the tables into diff files in the project's working folder; replication runs then
+    /// apply those differences to the target, comparison runs keep them.
+    /// </summary>
     private async Task<ResultTuple> CompareAllTablesAsync()
     {
-        await CompareDataAsync(GetTables(), defaultComparisonOptions);
+        await ReplicationJobs.RunComparisonAsync(metaContext, GetTables(), GetActionContext(), false, defaultComparisonOptions);
+        if (GetOperation() is not (ReplicationOperation.DataComparison or ReplicationOperation.ComparisonByRowVersion
+            or ReplicationOperation.RowVersionComparison))
+            await CompareDataAsync(GetTables(), defaultComparisonOptions);
         return ResultTuple.Success;
     }
 

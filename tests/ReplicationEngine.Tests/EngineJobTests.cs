@@ -152,6 +152,8 @@ public sealed class EngineJobTests : IDisposable
         var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
 
         Assert.True(result.Ok, result.ErrorMessage);
+        // The record-count stage reads the source's table sizes from PostgreSQL's statistics.
+        Assert.All(project.GetTables(), table => Assert.True(table.GetTableSettings().Bytes > 0));
         Assert.Equal(3L, Convert.ToInt64(MariaScalar($"select count(*) from {customer}")));
         Assert.Equal(115.75m, Convert.ToDecimal(MariaScalar($"select sum(amount) from {orders}")));
         Assert.Equal(1L, Convert.ToInt64(MariaScalar(
@@ -199,11 +201,74 @@ public sealed class EngineJobTests : IDisposable
         QualifiedName[] tables = [new(present), new(missing)];
 
         var project = NewProject(ReplicationProjectType.Replication, Sqlite(file), Postgres(), tables);
-        var coordinator = NewCoordinator(project, ReplicationOperation.DataReplication);
+        var coordinator = NewCoordinator(project, ReplicationOperation.Conversion);
         await coordinator.GetStatusAsync();
 
         Assert.Equal(2L, Convert.ToInt64(PgScalar($"select count(*) from public.{present}")));
         Assert.Equal(0L, Convert.ToInt64(PgScalar($"select count(*) from information_schema.tables where table_name = '{missing}'")));
         Assert.Contains(coordinator.GetStatusLog().TableErrors().Keys, name => name.Name == missing);
+    }
+
+    [Fact]
+    public async Task Validation_RecordCounts_AreFetchedFromSourceAndTarget()
+    {
+        string table = $"{_id}_items";
+        _cleanup.Add($"pg:drop table if exists public.{table}");
+        var file = SqliteFile($"create table {table} (id integer primary key, name text); insert into {table} values (1, 'a'), (2, 'b'), (3, 'c');");
+        QualifiedName[] tables = [new(table)];
+        var project = NewProject(ReplicationProjectType.Conversion, Sqlite(file), Postgres(), tables);
+        // The project's setting adds the validation stages; each table carries its own mode.
+        project.GetOptions().SetDataValidation(Options.DataValidation.RecordCount);
+        foreach (var replicationTable in project.GetTables())
+            replicationTable.SetDataValidation(Options.DataValidation.RecordCount);
+
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        var counts = Assert.Single(project.GetExtraInfo().GetRecordsByTable(), entry => entry.Key.Name == table).Value;
+        Assert.Equal([3L, 3L], counts);
+    }
+
+    [Fact]
+    public async Task FetchDdl_ReadsTheViewDefinitions()
+    {
+        // A source without a database alias stands for the worker's own connection, the target:
+        // the definitions are read there and kept on the project's target database.
+        var schema = _id;
+        _cleanup.Add($"pg:drop schema if exists {schema} cascade");
+        PgExec($"create schema {schema}; create table {schema}.t (id integer primary key); create view {schema}.v_{_id} as select id from {schema}.t where id > 1;");
+        QualifiedName[] tables = [new(schema, "t")];
+        var project = NewProject(ReplicationProjectType.Conversion, Postgres(), Postgres(), tables);
+
+        var result = await RunAsync(project, ReplicationOperation.FetchDdl, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        var view = Assert.Single(((IParsingDatabase)project.GetTargetDatabase()).Views, v => v.Name.Name == $"v_{_id}");
+        Assert.Contains("id > 1", view.Definition);
+    }
+
+    [Fact]
+    public async Task Conversion_KeepsTheDeleteActionOfAForeignKeyApartFromItsUpdateAction()
+    {
+        var schema = _id;
+        string parent = $"{_id}_p", child = $"{_id}_c";
+        _cleanup.Add($"pg:drop schema if exists {schema} cascade");
+        _cleanup.Add($"drop table if exists {child}");
+        _cleanup.Add($"drop table if exists {parent}");
+        PgExec($"""
+            create schema {schema};
+            create table {schema}.{parent} (id integer primary key);
+            create table {schema}.{child} (id integer primary key, parent_id integer references {schema}.{parent} (id) on delete cascade on update no action);
+            insert into {schema}.{parent} values (1);
+            insert into {schema}.{child} values (1, 1);
+            """);
+        QualifiedName[] tables = [new(schema, parent), new(schema, child)];
+        var project = NewProject(ReplicationProjectType.Conversion, Postgres(), MariaDb("fc_test"), tables);
+
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Equal("CASCADE", MariaScalar($"select delete_rule from information_schema.referential_constraints where constraint_schema = 'fc_test' and table_name = '{child}'"));
+        Assert.NotEqual("CASCADE", MariaScalar($"select update_rule from information_schema.referential_constraints where constraint_schema = 'fc_test' and table_name = '{child}'"));
     }
 }

@@ -22,8 +22,6 @@ namespace ReplicationEngine.WorkItems.Metadata
         Source = 13,
         SourceBasic = 14,
         Target = 15,
-        TargetBasic = 16,
-        // Added (issue 9): only the target's schemas, when its tables are to be created.
-        TargetSchemas = 17
+        TargetBasic = 16
     }
 }
