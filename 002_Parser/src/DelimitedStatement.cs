@@ -64,9 +64,9 @@ internal sealed class DelimitedStatement : Parser.TSQL.Base.Ast.Statement
 	{
 		return new DelimitedStatement(Parser.Base.TextRange.Empty)
 		{
-			Open = NumericLiteral.FromInteger(openValue),
+			Open = NumericLiteral.FromValue(openValue),
 			Body = new QuotedStringLiteral(StringResolver.GetString(-322503847) + identifier + StringResolver.GetString(-322503847), Parser.Base.TextRange.Empty),
-			Close = NumericLiteral.FromInteger(closeValue)
+			Close = NumericLiteral.FromValue(closeValue)
 		};
 	}
 

@@ -789,7 +789,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Key_Source:
                 Advance();
                 key.SetKeyOptionType(SymmetricKeyOptionType.KeySource);
-                if (!TryConsumeToken(TokenId.Equals))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 if (!ParseStringOperand(out QuotedStringLiteral keySource))
                     return false;
@@ -798,7 +798,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Algorithm:
                 Advance();
                 key.SetKeyOptionType(SymmetricKeyOptionType.Algorithm);
-                if (!TryConsumeToken(TokenId.Equals))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 // ALGORITHM is read by its own parser and stored in KeyName.
@@ -809,7 +809,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Identity_Value:
                 Advance();
                 key.SetKeyOptionType(SymmetricKeyOptionType.IdentityValue);
-                if (!TryConsumeToken(TokenId.Equals))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 if (!ParseStringOperand(out QuotedStringLiteral identityValue))
                     return false;
@@ -818,7 +818,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.Provider_Key_Name:
                 Advance();
                 key.SetKeyOptionType(SymmetricKeyOptionType.ProviderKeyName);
-                if (!TryConsumeToken(TokenId.Equals))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 if (!ParseStringOperand(out QuotedStringLiteral providerKeyName))
                     return false;
@@ -826,7 +826,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 break;
             case TokenId.Creation_Disposition:
                 Advance();
-                if (!TryConsumeToken(TokenId.Equals))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 // CREATION_DISPOSITION accepts only CREATE_NEW or OPEN_EXISTING after '='; any
                 // other token fails.
@@ -951,7 +951,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         {
             case TokenId.Data_Consistency_Check:
                 Advance();
-                if (!TryConsumeToken(TokenId.Equals))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 if (!ParseOnOffOption(out OnOffOptionNode consistencyCheck))
                     return false;
@@ -959,7 +959,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 break;
             case TokenId.History_Retention_Period:
                 Advance();
-                if (!TryConsumeToken(TokenId.Equals))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 switch (GetLookAheadTokenKind())
                 {
@@ -1018,7 +1018,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 break;
             case TokenId.History_Table:
                 Advance();
-                if (!TryConsumeToken(TokenId.Equals))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 // The table name is read by ParseColumnReference, and the call fails if that does
                 // not parse.
@@ -1045,7 +1045,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
     {
         systemVersioning = new ItemListNode7(LookAheadToken.TextRange);
         Advance();
-        if (!TryConsumeToken(TokenId.Equals))
+        if (!TryConsumeToken(TokenId.Equality))
             return false;
         switch (GetLookAheadTokenKind())
         {

@@ -1,14 +1,18 @@
 /*
  * The body of a query expression (QueryExpressionNode.Body): a query specification in Query, or,
- * for a parenthesized query, the inner query expression in Inner4.
+ * for a parenthesized query, the inner query expression in Inner4 with an optional trailing
+ * clause in OrderBy; the joined clauses that follow are in Clauses. The printers write it where an
+ * expression stands, so it is an expression node.
  */
 using Parser.Base;
 using Parser.TSQL.Base.Ast;
 
-internal sealed class QueryExpression2 : AstNode
+internal sealed class QueryExpression2 : TypedNodeBase
 {
     private QuerySpecification _query;
     private QueryExpression2 _inner4;
+    private QueryOptionsNode _orderBy;
+    private OwnedList<JoinClause2> _clauses;
 
     public QueryExpression2(TextRange textRange) : base(textRange)
     {
@@ -28,6 +32,16 @@ internal sealed class QueryExpression2 : AstNode
         set { _inner4 = value; value?.SetParentNode(this); }
     }
 
+    [Child]
+    internal QueryOptionsNode OrderBy
+    {
+        get => _orderBy;
+        set { _orderBy = value; value?.SetParentNode(this); }
+    }
+
+    [Child]
+    internal OwnedList<JoinClause2> Clauses => _clauses ??= new OwnedList<JoinClause2>(this);
+
     /// <summary>
     /// The select items that are qualified names, in written order: those of the query
     /// specification, or of the inner query expression of a parenthesized query.
@@ -45,6 +59,11 @@ internal sealed class QueryExpression2 : AstNode
             visitor.Visit(Query);
         if (Inner4 != null)
             visitor.Visit(Inner4);
+        if (OrderBy != null)
+            visitor.Visit(OrderBy);
+        if (_clauses != null)
+            foreach (var clause in _clauses)
+                if (clause != null) visitor.Visit(clause);
         base.AcceptChildren(ref visitor);
     }
 }

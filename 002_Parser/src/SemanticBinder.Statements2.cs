@@ -77,7 +77,7 @@ internal sealed partial class TSqlClauseParser
             // consumed.
             if (aylm[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
             {
-                if (!ParseColumnReference(out var tableName))
+                if (!ParseColumnReference(out FullyQualifiedNameNode tableName))
                 {
                     return false;
                 }
@@ -348,7 +348,7 @@ internal sealed partial class TSqlClauseParser
         Parser.Base.Token startToken = LookAheadToken;
         result = new ConstraintEntry(startToken.TextRange);
 
-        if (!ParseColumnReference(out var columnRef))
+        if (!ParseColumnReference(out FullyQualifiedNameNode columnRef))
         {
             return false;
         }
@@ -422,7 +422,7 @@ internal sealed partial class TSqlClauseParser
             }
             else if (aylm[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
             {
-                if (!ParseColumnReference(out var columnRef))
+                if (!ParseColumnReference(out FullyQualifiedNameNode columnRef))
                 {
                     return false;
                 }

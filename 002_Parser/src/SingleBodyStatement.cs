@@ -1,12 +1,12 @@
 /*
- * Base of the statement-like nodes that carry one optional window body (an OVER clause, a
- * FourPartNode): the printers write it after the keyword and its empty parentheses. The setter
- * parents the body to this node, and traversal visits it before the base statement's children.
+ * Base of the expression nodes that carry one optional window body (an OVER clause, a
+ * FourPartNode): the printers write it after the keyword and its empty parentheses, and match
+ * the derived nodes where an expression stands. The setter parents the body to this node, and
+ * traversal visits it before the base children.
  */
 using Parser.Base;
-using Parser.TSQL.Base.Ast;
 
-internal abstract class SingleBodyStatement : Statement
+internal abstract class SingleBodyStatement : TypedNodeBase
 {
     private FourPartNode _body;
 

@@ -1,7 +1,7 @@
 /*
- * The T-SQL nodes DeclareVariableStatement and CreateTableStatement4, moved out of SybaseAstStatement.cs as
- * they stood there: they need the T-SQL printer and AstConverter (issue 7), while the Teradata and
- * other nodes of that file do not.
+ * The T-SQL node CreateTableStatement4, moved out of SybaseAstStatement.cs as it stood there: it
+ * needs the Sybase printer (issue 7), while the Teradata and other nodes of that file do not.
+ * DeclareVariableStatement, moved out with it, now stands in DeclareVariableStatement.cs.
  */
 using System;
 using System.Collections.Generic;
@@ -15,88 +15,6 @@ using Util;
 using Meta;
 using Meta.Model;
 using Meta.Seeder;
-
-/// <summary>
-/// Variable declaration node: a declare type, an optional target name and value block, and a list
-/// of declared type nodes.
-/// </summary>
-sealed class DeclareVariableStatement : IdentifiedStatement
-{
-    DeclareType declareType;
-
-    OwnedList<DeclaredTypeNode> declarations;
-
-    SimpleName target;
-
-    /// <summary>
-    /// The setter's implicit value parameter shadows this field, so the Value accessors must reach
-    /// it through this.
-    /// </summary>
-    StatementBlock6 value;
-
-    public DeclareVariableStatement(TextRange textRange) : base(textRange) { }
-
-    internal DeclareType GetDeclareType()
-    {
-        return declareType;
-    }
-
-    internal void SetDeclareType(DeclareType declareType)
-    {
-        this.declareType = declareType;
-    }
-
-    [Child]
-    internal SimpleName Target
-    {
-        get { return target; }
-        set { target = value; value?.SetParentNode(this); }
-    }
-
-    [Child]
-    internal StatementBlock6 Value
-    {
-        get { return this.value; }
-        // this.value is the field and value is the incoming node. Without the prefix the parameter
-        // would be assigned to itself and the child never stored.
-        set { this.value = value; value?.SetParentNode(this); }
-    }
-
-    [Child]
-    internal OwnedList<DeclaredTypeNode> Declarations => declarations ??= new OwnedList<DeclaredTypeNode>(this);
-
-    public override string NodeName => StringResolver.GetString(-322556418);
-    /// <summary>
-    /// Visits the target, then the value block, then each non-null declaration, before the base
-    /// children.
-    /// </summary>
-    public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
-    {
-
-        if (Target != null)
-        {
-            visitor.Visit(Target);
-        }
-
-        if (Value != null)
-        {
-            visitor.Visit(Value);
-        }
-
-        if (Declarations != null)
-        {
-            foreach (var item in Declarations)
-            {
-                if (item != null)
-                {
-                    visitor.Visit(item);
-                }
-            }
-        }
-
-        base.AcceptChildren(ref visitor);
-    }
-}
 
 /// <summary>
 /// Table creation node. Column definitions and table-level constraints share the Columns list and

@@ -27,7 +27,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         bool parseAsSelect = false;
 
         Advance();
-        if (!ParseColumnReference(out var tableName)) return false;
+        if (!ParseColumnReference(out FullyQualifiedNameNode tableName)) return false;
         ast.TableName = tableName;
         // Standard is the default type. It changes to Select only once AS has been consumed
         // further down.

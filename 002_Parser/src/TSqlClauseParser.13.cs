@@ -54,7 +54,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
         // The referenced table is parsed as a column reference, so it may be a multi-part name
         // such as dbo.Orders.
-        if (!ParseColumnReference(out var referencedTable))
+        if (!ParseColumnReference(out FullyQualifiedNameNode referencedTable))
             return false;
         constraint.ReferencedTable = referencedTable;
 
@@ -475,7 +475,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         reference = new NamedObjectReference(LookAheadToken.TextRange);
 
         // The table or view name is read as a column reference, so multi-part names are accepted.
-        if (!ParseColumnReference(out var name))
+        if (!ParseColumnReference(out FullyQualifiedNameNode name))
             return false;
         reference.Name = name;
 

@@ -519,7 +519,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         // when both would match.
         if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
         {
-            if (!ParseColumnReference(out var target)) return false;
+            if (!ParseColumnReference(out FullyQualifiedNameNode target)) return false;
             result.FromClause = target;
         }
         else if (RowsetFunctionStartTokens[(int)LookAheadToken.Id] != 0)
@@ -691,12 +691,12 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         }
         else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
         {
-            if (!ParseColumnReference(out var trigger)) return false;
+            if (!ParseColumnReference(out FullyQualifiedNameNode trigger)) return false;
             result.Statements.Add(trigger);
             while (GetLookAheadTokenKind() == TokenId.Comma)
             {
                 Advance();
-                if (!ParseColumnReference(out var nextTrigger)) return false;
+                if (!ParseColumnReference(out FullyQualifiedNameNode nextTrigger)) return false;
                 result.Statements.Add(nextTrigger);
             }
         }
@@ -711,7 +711,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         // name-start table and AheadIsIdentifier reject them.
         if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
         {
-            if (!ParseColumnReference(out var objectName)) return false;
+            if (!ParseColumnReference(out FullyQualifiedNameNode objectName)) return false;
             result.Body = objectName;
             result.SetTriggerOnType(TriggerOnType.Object);
         }
@@ -810,7 +810,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         result = new DistributionNode2(LookAheadToken.TextRange);
         Advance(); // Distribution
 
-        if (!TryConsumeToken(TokenId.Equals)) return false;
+        if (!TryConsumeToken(TokenId.Equality)) return false;
         var keywordId = GetLookAheadTokenKind();
         switch (keywordId)
         {

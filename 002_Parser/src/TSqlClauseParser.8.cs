@@ -518,7 +518,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
         // Only one name is read, so a comma after it is not consumed here and is left for the
         // caller.
-        if( !ParseColumnReference( out var schemaObjectName ) ) return false;
+        if( !ParseColumnReference( out FullyQualifiedNameNode schemaObjectName ) ) return false;
 
         value.Child = schemaObjectName;
 
@@ -941,7 +941,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             value.SetIsEnabled( true );
         }
 
-        if( !ParseColumnReference( out var name ) ) return false;
+        if( !ParseColumnReference( out FullyQualifiedNameNode name ) ) return false;
 
         value.Target = name;
 
@@ -966,14 +966,14 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             value.SetFlag( true );
         }
 
-        if( !ParseColumnReference( out var objectName ) ) return false;
+        if( !ParseColumnReference( out FullyQualifiedNameNode objectName ) ) return false;
 
         value.Items.Add( objectName );
         while( GetLookAheadTokenKind() == TokenId.Comma )
         {
             Advance();
 
-            if( !ParseColumnReference( out var next ) ) return false;
+            if( !ParseColumnReference( out FullyQualifiedNameNode next ) ) return false;
 
             value.Items.Add( next );
         }
@@ -1007,7 +1007,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         value = new DropEventNotificationStatement( token.TextRange );
         Advance();
 
-        if( !ParseColumnReference( out var value2 ) ) return false;
+        if( !ParseColumnReference( out FullyQualifiedNameNode value2 ) ) return false;
 
         value.Events.Add( value2 );
 
@@ -1015,7 +1015,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         {
             Advance();
 
-            if( !ParseColumnReference( out var next ) ) return false;
+            if( !ParseColumnReference( out FullyQualifiedNameNode next ) ) return false;
 
             value.Events.Add( next );
         }
@@ -1154,7 +1154,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         value = new SingleChildStatement( LookAheadToken.TextRange );
         Advance();
 
-        if( !ParseColumnReference( out var value2 ) ) return false;
+        if( !ParseColumnReference( out FullyQualifiedNameNode value2 ) ) return false;
 
         value.Inner = value2;
 
@@ -1186,7 +1186,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         Advance();
         if( !TryConsumeToken( TokenId.On ) ) return false;
 
-        if( !ParseColumnReference( out var onName ) ) return false;
+        if( !ParseColumnReference( out FullyQualifiedNameNode onName ) ) return false;
 
         value.Body = onName;
 
@@ -1225,14 +1225,14 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             value.SetEnabled( true );
         }
 
-        if( !ParseColumnReference( out var firstSchemaObjectName ) ) return false;
+        if( !ParseColumnReference( out FullyQualifiedNameNode firstSchemaObjectName ) ) return false;
 
         value.Statements.Add( firstSchemaObjectName );
 
         while( GetLookAheadTokenKind() == TokenId.Comma )
         {
             Advance();
-            if( !ParseColumnReference( out var nextSchemaObjectName ) ) return false;
+            if( !ParseColumnReference( out FullyQualifiedNameNode nextSchemaObjectName ) ) return false;
 
             value.Statements.Add( nextSchemaObjectName );
         }
@@ -1284,14 +1284,14 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
     private bool ParseDropIndexClause( out RangeNode value )
     {
         value = new RangeNode( LookAheadToken.TextRange );
-        if( !ParseColumnReference( out var indexName ) ) return false;
+        if( !ParseColumnReference( out FullyQualifiedNameNode indexName ) ) return false;
 
         value.Start = indexName;
 
         if( GetLookAheadTokenKind() == TokenId.On )
         {
             Advance();
-            if( !ParseColumnReference( out var objectName ) ) return false;
+            if( !ParseColumnReference( out FullyQualifiedNameNode objectName ) ) return false;
 
             value.End = objectName;
 
@@ -1415,14 +1415,14 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
             value.SetDistinct( true );
         }
-        if( !ParseColumnReference( out var schemaObjectName ) ) return false;
+        if( !ParseColumnReference( out FullyQualifiedNameNode schemaObjectName ) ) return false;
 
         value.Items.Add( schemaObjectName );
         while( GetLookAheadTokenKind() == TokenId.Comma )
         {
             Advance();
 
-            if( !ParseColumnReference( out var next ) ) return false;
+            if( !ParseColumnReference( out FullyQualifiedNameNode next ) ) return false;
 
             value.Items.Add( next );
         }

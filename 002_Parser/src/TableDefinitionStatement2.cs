@@ -12,7 +12,7 @@ internal sealed class TableDefinitionStatement2 : Statement
     private FullyQualifiedNameNode _tableOptions;
     private OwnedList<SimpleName> _columns;
     private WhereClause2 _tableComment;
-    private OwnedList<PlaceholderNode4> _indexes;
+    private OwnedList<StatisticsNode> _indexes;
 
     public TableDefinitionStatement2(TextRange textRange) : base(textRange)
     {
@@ -43,7 +43,7 @@ internal sealed class TableDefinitionStatement2 : Statement
     }
 
     [Child]
-    internal OwnedList<PlaceholderNode4> Indexes => _indexes ??= new OwnedList<PlaceholderNode4>(this);
+    internal OwnedList<StatisticsNode> Indexes => _indexes ??= new OwnedList<StatisticsNode>(this);
 
     public override string NodeName => nameof(TableDefinitionStatement2);
 

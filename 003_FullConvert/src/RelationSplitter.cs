@@ -73,7 +73,7 @@ public sealed class RelationSplitter
                     // With no matching column, an Int column of that name is created so the
                     // numeric split is used.
                     column = MetaAdapter.Creator.NewColumn(database.Engine, columnName);
-                    column.DataType = new ColumnDataType(database.Engine.Type, new SimpleDataType(ColumnType.Int));
+                    column.DataType = new ColumnDataType(database.Engine.Type, new SimpleDataType(ColumnType.I4));
                 }
                 ColumnType type = column.DataType.ColumnType;
                 if (type.IsNumber())

@@ -38,7 +38,7 @@ public sealed partial class ReplicationPlanner
         {
             var index = new Index(StringResources.GetString(-1029293726) + table.Name.ToIdentifierString(), table.Name, IndexType.Primary)
             {
-                SubType = IndexSubType.Replication
+                SubType = IndexSubType.ClusteredColumnStore
             };
             var definition = BuildIndex(table, index);
             if (definition != null)
@@ -113,7 +113,7 @@ public sealed partial class ReplicationPlanner
             if (indexable.Length == 0)
             {
                 var subType = index.SubType;
-                if (subType != IndexSubType.Replication && subType != IndexSubType.FullText)
+                if (subType != IndexSubType.ClusteredColumnStore && subType != IndexSubType.FullText)
                 {
                     return null;
                 }

@@ -86,7 +86,7 @@ public sealed partial class ReplicationPlanner
 		return ResultTuple.Success;
 	}
 
-	private async Task PrepareTablesAsync(bool attachAll, QualifiedName[] names, TableSelection selection)
+	internal async Task PrepareTablesAsync(bool attachAll, QualifiedName[] names, TableSelection selection)
 	{
 		var context = new TableRunContext();
 		context.Owner = this;
@@ -277,7 +277,7 @@ public sealed partial class ReplicationPlanner
 					if (sourceDatabase.Engine.Type.IsPostgresEngine())
 					{
 						// Any active array column on such a source forces Insert.
-						if (filter.Table.GetActiveColumns().Any(column => ((ColumnDataTypeDef)column.OriginalColumn.DataType).ColumnType == ColumnType.Array))
+						if (filter.Table.GetActiveColumns().Any(column => column.OriginalColumn.DataType.ColumnType == ColumnType.ARRAY))
 						{
 							loadMode = LoadMode.Insert;
 						}
@@ -302,30 +302,32 @@ public sealed partial class ReplicationPlanner
 						TableStats sliceStats = ObjectExtensions.Clone(stats);
 						sliceStats.Slice = slice;
 
-						var loadOptions = new TableLoadOptions();
-						loadOptions.SourceName = filter.Table.Name;
-						loadOptions.TargetName = filter.Table.TargetName;
-						loadOptions.ConfigName = Owner.Catalog.ResolveName();
+						var loadOptions = new TableLoadOptions
+						{
+							SourceName = filter.Table.Name,
+							TargetName = filter.Table.TargetName,
+							ConfigName = Owner.Catalog.ResolveName(),
+							ColumnMappings = mapping,
+							ComparisonOptions = Options,
+							SelectedColumns = sourceColumns,
+							ExcludedColumns = sourceColumns.Select<string, string>(mapping.GetTargetNameOf).ToArray(),
+							ExtraColumns = targetTable.Indexes
+								.Where(DelegateCache.Instance.IsUniqueIndex)
+								.Select<Meta.Model.Index, string>(DelegateCache.Instance.GetIndexName)
+								.ToArray(),
+							LoadMode = loadMode,
+							Policy = sliceStats,
+							// SkipLoadScripts leaves both the pre-load and the post-load SQL unset.
+							StagingTable = Owner.Options.SkipLoadScripts()
+								? null
+								: Owner.GetPrimaryDatabase().SqlToRunBeforeLoad(filter.Table.TargetName, filter.Table.GetTargetTableColumns()),
+							ErrorTable = Owner.Options.SkipLoadScripts()
+								? null
+								: Owner.GetPrimaryDatabase().SqlToRunAfterLoad(filter.Table.TargetName, filter.Table.GetTargetTableColumns())
+						};
 						loadOptions.SetCommandFilter(CommandFilters.CommandFilterType.All);
-						loadOptions.ColumnMappings = mapping;
-						loadOptions.ComparisonOptions = Options;
-						loadOptions.SelectedColumns = sourceColumns;
-						loadOptions.ExcludedColumns = sourceColumns.Select<string, string>(mapping.GetTargetNameOf).ToArray();
-						loadOptions.ExtraColumns = targetTable.Indexes
-							.Where(DelegateCache.Instance.IsUniqueIndex)
-							.Select<Meta.Model.Index, string>(DelegateCache.Instance.GetIndexName)
-							.ToArray();
-						loadOptions.LoadMode = loadMode;
 						loadOptions.SetClearBeforeLoad(Owner.Options.TruncateBeforeLoad());
 						loadOptions.SetUseBulkCopy(Owner.Plan.IsTrial);
-						loadOptions.Policy = sliceStats;
-						// SkipLoadScripts leaves both the pre-load and the post-load SQL unset.
-						loadOptions.StagingTable = Owner.Options.SkipLoadScripts()
-							? null
-							: Owner.GetPrimaryDatabase().SqlToRunBeforeLoad(filter.Table.TargetName, filter.Table.GetTargetTableColumns());
-						loadOptions.ErrorTable = Owner.Options.SkipLoadScripts()
-							? null
-							: Owner.GetPrimaryDatabase().SqlToRunAfterLoad(filter.Table.TargetName, filter.Table.GetTargetTableColumns());
 
 						var workItem = new WorkItem2 { Type = WorkItemType.SynchronizeData };
 						workItem.SetSourceId(sliceStats.IdJobGroup);

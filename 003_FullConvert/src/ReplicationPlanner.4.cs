@@ -52,7 +52,7 @@ public sealed partial class ReplicationPlanner
             foreach (TableReplicationConfig item in GetTables().Where((TableReplicationConfig t) => t.Status.TableStatus() == TableCreationStatus.Created).Where((TableReplicationConfig t) => t.DataCopying != 0))
             {
                 Meta.EngineType engineType = GetEngine().Type;
-                bool flag = engineType == Meta.EngineType.Redshift || engineType == Meta.EngineType.Snowflake;
+                bool flag = engineType == Meta.EngineType.RedShift || engineType == Meta.EngineType.Snowflake;
                 // Redshift, Snowflake and Vertica targets keep only NonUnique indexes. Every other
                 // engine keeps all index types at this point.
                 IEnumerable<(TableReplicationConfig, IndexDefinition3)> val = (flag || Meta.EngineTypeExtensions.IsVerticaEngine(GetEngine().Type) ? (from i in item.GetIndexes()
@@ -82,7 +82,7 @@ public sealed partial class ReplicationPlanner
             // flag2 means "wait once before the first non-primary index". On SQL Server and Azure
             // SQL it is always set. Elsewhere it is set only if some collected index has the
             // Primary subtype.
-            if (targetType != Meta.EngineType.SqlServer && targetType != Meta.EngineType.AzureSql)
+            if (targetType != Meta.EngineType.SQLServer && targetType != Meta.EngineType.SqlAzure)
             {
                 flag2 = list.Any((a) => a.Index.SubType == Meta.Model.IndexSubType.Primary);
             }
@@ -466,17 +466,17 @@ public sealed partial class ReplicationPlanner
                     // A mapped table is only marked Existing when nothing may or need be created.
                     // That covers script-only runs, a table that already exists, a target without
                     // table creation, and archival engines. Otherwise it is marked Create.
-                    status.SetStatus((Owner.Options.IsScriptOnly() || table is not null || !Owner.GetPrimaryDatabase().SupportsTableCreation || Meta.EngineTypeExtensions.IsArchival(Owner.GetEngine())) ? TableCreationStatus.Existing : TableCreationStatus.Create);
+                    status.SetTableStatus((Owner.Options.IsScriptOnly() || table is not null || !Owner.GetPrimaryDatabase().SupportsTableCreation || Meta.EngineTypeExtensions.IsArchival(Owner.GetEngine())) ? TableCreationStatus.UsedExisting : TableCreationStatus.Create);
                 }
                 else
                 {
                     // An unmapped table becomes CreateUnmapped only when creation is possible,
                     // CanCreateTables is set, and the table does not yet exist. Otherwise it
                     // becomes NotMapped.
-                    status.SetStatus((Owner.Options.IsScriptOnly() || !Owner.GetPrimaryDatabase().SupportsTableCreation || Meta.EngineTypeExtensions.IsArchival(Owner.GetEngine()) || !CanCreateTables || table is not null) ? TableCreationStatus.NotMapped : TableCreationStatus.CreateUnmapped);
+                    status.SetTableStatus((Owner.Options.IsScriptOnly() || !Owner.GetPrimaryDatabase().SupportsTableCreation || Meta.EngineTypeExtensions.IsArchival(Owner.GetEngine()) || !CanCreateTables || table is not null) ? TableCreationStatus.NotMapped : TableCreationStatus.CreateUnmapped);
                 }
 
-                if (!status.IsValid())
+                if (!status.OriginalOrReservedDesign())
                 {
                     string text;
                     if (!flag)

@@ -225,7 +225,7 @@ public sealed partial class ReplicationPlanner
             // Truncation applies only to relational databases that create tables, and only when
             // some table skips DDL or the table set is empty.
             if(database is { SupportsTableCreation: true, IsRelational: true } &&
-               (this.Owner.GetTables().Any(predicate: a => a.GetSkipDdl()) || tablesNotPresent)
+               (this.Owner.GetTables().Any(predicate: a => a.TableCreation == TableCreation.ExpectExisting) || tablesNotPresent)
               )
                 this.Stages.Add(item: ProgressStage.TruncatingTables);
 
@@ -432,7 +432,7 @@ public sealed partial class ReplicationPlanner
 
             foreach(var primaryKey in table.GetComparisonKey())
             {
-                var column = table.FindColumnByNameOrTarget(primaryKey);
+                var column = table.FindColumnByName(primaryKey) ?? table.FindColumnByTargetName(primaryKey);
 
                 if(column.OriginalColumn.DataType.ColumnType.IsNumber())
                 {

@@ -22,12 +22,12 @@ public sealed partial class ReplicationPlanner {
     // The total always counts every table from GetTables, even when a narrower list was passed in.
     if (context.Options == null) Notifier.SetCounter(GetTables().Length);
 
-    if (context.Options == null) context.Options = (DataComparisonOptions)Catalog.CurrentDataComparison();
+    if (context.Options == null) context.Options = DefaultComparisonOptions;
 
-    // A table with no Metrics or no RowCount sorts as long.MaxValue, so it comes before every
+    // A table with no row count sorts as long.MaxValue, so it comes before every
     // measured table.
     var tablesOrdered = metaInfos
-      .OrderByDescending(o => o.Metrics?.RowCount ?? long.MaxValue)
+      .OrderByDescending(o => o.GetTableOptions().Records ?? long.MaxValue)
       .ToArray();
 
     var (laterTables, firstTables) = SplitTablesByDependency(tablesOrdered, GetPrimaryDatabase().FkInfos);

@@ -10,6 +10,7 @@
 
 using System;
 using System.Collections.Concurrent;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.Linq;
 using System.Threading;
@@ -18,6 +19,7 @@ using System.Threading.Tasks;
 using Meta;
 using Meta.FileStorage;
 using Meta.Interfaces;
+using Meta.Model;
 
 using ReplicationEngine;
 
@@ -37,7 +39,7 @@ public sealed partial class ReplicationPlanner
     private TableReplicationConfig[] tables;
     private ExecutionOptions storage;
     private string currentLabel;
-    private int offset;
+    private ulong offset;
     private ProgressStage stage;
     private ProgressStage previousStage;
     private StorageTemperature temperature;
@@ -119,7 +121,7 @@ public sealed partial class ReplicationPlanner
 
     public void SetCurrentLabel(string value) => currentLabel = value;
 
-    public void SetOffset(int value) => offset = value;
+    public void SetOffset(ulong value) => offset = value;
 
     public ProgressStage GetStage() => stage;
 
@@ -185,6 +187,155 @@ public sealed partial class ReplicationPlanner
         record.SetStageId((int)GetStage());
         Notifier.OnMessageLogged(record);
     }
+
+    /// <summary>
+    /// The figures a table's transfer starts from: its run index, its slices (a table read in more
+    /// than one slice is a job group of its own) and the rows this run takes.
+    /// </summary>
+    private static TableStats BuildTableStats(TableReplicationConfig table) => new()
+    {
+        IdRunTable = table.GetRetryCount(),
+        IdJobGroup = table.GetSliceCount() > 1 ? table.GetRetryCount() : null,
+        Slices = Math.Max(1, table.GetSliceCount()),
+        RecordsTotal = table.GetTableOptions().RecordsRun ?? table.GetTableOptions().Records ?? 0
+    };
+
+    /// <summary>
+    /// Splits the tables for a load into an existing target: the tables that a foreign key of the
+    /// target links (Leading, ordered so that a referenced table comes before the tables that
+    /// reference it; tables in a cycle keep their order) and the others (Remaining), which need no
+    /// order.
+    /// </summary>
+    private static (TableReplicationConfig[] Remaining, TableReplicationConfig[] Leading) SplitTablesByDependency(
+        TableReplicationConfig[] tables, List<TableFkInfo> fkInfos)
+    {
+        var keys = fkInfos ?? [];
+        bool IsLinked(TableReplicationConfig table) =>
+            keys.Any(fk => Equals(fk.TableName, table.TargetName) || Equals(fk.ForeignTableName, table.TargetName));
+
+        var pending = tables.Where(IsLinked).ToList();
+        var leading = new List<TableReplicationConfig>(pending.Count);
+        while (pending.Count > 0)
+        {
+            // Next come the tables whose referenced tables are all placed already (or outside the set).
+            var ready = pending.Where(table => keys
+                    .Where(fk => Equals(fk.TableName, table.TargetName) && !Equals(fk.ForeignTableName, table.TargetName))
+                    .All(fk => !pending.Any(other => Equals(other.TargetName, fk.ForeignTableName))))
+                .ToList();
+            if (ready.Count == 0)
+            {
+                ready = pending;
+            }
+
+            leading.AddRange(ready);
+            pending = pending.Except(ready).ToList();
+        }
+
+        return (tables.Where(table => !IsLinked(table)).ToArray(), leading.ToArray());
+    }
+
+    /// <summary>The target name of the table's one incrementing column; null with none or several.</summary>
+    private static string GetSingleTargetName(TableReplicationConfig table)
+    {
+        var incrementing = table.GetActiveColumns().Where(static c => c.TargetIncrementing).ToArray();
+        return incrementing.Length == 1 ? incrementing[0].TargetName : null;
+    }
+
+    /// <summary>The run's table that becomes the given target table.</summary>
+    private TableReplicationConfig FindSelectedTable(QualifiedName targetName) =>
+        GetTables().FirstOrDefault(table => Equals(table.TargetName, targetName));
+
+    private IEnumerable<TableReplicationConfig> GetTablesToExport() => GetTables();
+
+    private bool CanUseSingleInserts() => Options.GetSingleInserts();
+
+    /// <summary>No other table of the target references this one through a foreign key.</summary>
+    private bool AllForeignKeysSatisfied(QualifiedName name) =>
+        !GetPrimaryDatabase().FkInfos.Any(fk => Equals(fk.ForeignTableName, name) && !Equals(fk.TableName, name));
+
+    /// <summary>The target tables whose foreign keys reference this one.</summary>
+    private IEnumerable<QualifiedName> GetReferencingTables(QualifiedName name) =>
+        GetPrimaryDatabase().FkInfos.Where(fk => Equals(fk.ForeignTableName, name) && !Equals(fk.TableName, name)).Select(static fk => fk.TableName);
+
+    /// <summary>
+    /// The foreign key of the table as the target creates it: on the table's target, named by the
+    /// constraint's target name, referencing the foreign table's target columns.
+    /// </summary>
+    private static ForeignKeyDefinition BuildForeignKey(TableReplicationConfig table, ColumnMapping mapping)
+    {
+        if (mapping?.TargetForeignTableName is null || mapping.TargetColumns.Length == 0)
+        {
+            return null;
+        }
+
+        var foreignKey = new ForeignKeyDefinition();
+        foreignKey.SetReferencedTable(table.TargetName);
+        foreignKey.SetChildTable(mapping.TargetForeignTableName);
+        foreignKey.SetChildAlias(mapping.TargetName);
+        foreignKey.SetParentColumns(mapping.TargetColumns);
+        foreignKey.SetReferencedColumns(mapping.TargetForeignColumns);
+        foreignKey.SetOnDeleteAction(mapping.TargetForeignKeyDeleteAction);
+        foreignKey.SetOnUpdateAction(mapping.TargetForeignKeyUpdateAction);
+        return foreignKey;
+    }
+
+    /// <summary>The foreign keys of the run's tables that are to be created on their targets.</summary>
+    private List<(TableReplicationConfig, ColumnMapping)> GetPendingForeignKeys() =>
+        GetTables()
+            .Where(static table => table.CreateForeignKeys && table.Status.OriginalOrReservedDesign())
+            .SelectMany(static table => table.GetConstraints().Select(constraint => (table, constraint)))
+            .ToList();
+
+    /// <summary>Queues the creation of one foreign key; null when none can be built for it.</summary>
+    private WorkItem2 CreateForeignKeyItem((TableReplicationConfig Table, ColumnMapping Mapping) foreignKey)
+    {
+        ForeignKeyDefinition definition = BuildForeignKey(foreignKey.Table, foreignKey.Mapping);
+        if (definition is null)
+        {
+            return null;
+        }
+
+        var item = new WorkItem2 { Type = ReplicationEngine.WorkItems.WorkItemType.CreateForeignKey, Context = GetStorage() };
+        item.SetTargetId(foreignKey.Table.GetRetryCount());
+        item.SetForeignKey(definition);
+        EnqueueSourceTarget(item);
+        return item;
+    }
+
+    /// <summary>A key that cascades deletes or updates: the next one waits until it exists.</summary>
+    private bool HasCascadingForeignKey(WorkItem2 item) =>
+        item.GetForeignKey() is { } key && (key.GetOnDeleteAction() == ForeignKeyAction.Cascade || key.GetOnUpdateAction() == ForeignKeyAction.Cascade);
+
+    /// <summary>
+    /// Groups the foreign keys by their table's depth: keys of tables that reference no other table
+    /// with pending keys come first, then the keys of the tables that reference those, and so on;
+    /// tables in a cycle go to the last level.
+    /// </summary>
+    private static IEnumerable<List<(TableReplicationConfig, ColumnMapping)>> GroupForeignKeysByDependencyLevel(List<(TableReplicationConfig, ColumnMapping)> foreignKeys)
+    {
+        var pending = foreignKeys.ToList();
+        while (pending.Count > 0)
+        {
+            var level = pending
+                .Where(key => !pending.Any(other => !ReferenceEquals(other.Item1, key.Item1) && Equals(other.Item1.Name, key.Item2.ForeignTableName)))
+                .ToList();
+            if (level.Count == 0)
+            {
+                level = pending;
+            }
+
+            yield return level;
+            pending = pending.Except(level).ToList();
+        }
+    }
+
+    /// <summary>The comparison a run makes: rows added, changed and deleted, with the target's data in the diff files.</summary>
+    private static ReplicationEngine.Options.DataComparisonOptions DefaultComparisonOptions => new()
+    {
+        DetectInserts = true,
+        DetectUpdates = true,
+        DetectDeletes = true
+    };
 
     /// <summary>Runs the stages of the operation.</summary>
     public async Task<ResultTuple> ExecuteAsync()

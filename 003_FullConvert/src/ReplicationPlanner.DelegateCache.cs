@@ -118,7 +118,8 @@ public sealed partial class ReplicationPlanner
 
         internal bool IsIndexNotExcluded(Meta.Model.Index index) => !index.FullText;
 
-        internal bool IsTrustedCheckConstraint(Constraint constraint) => constraint.Type == ConstraintType.Check && constraint.Trusted && !constraint.Disabled;
+        /// <summary>A foreign key that is enabled on the source: the ones carried to the target.</summary>
+        internal bool IsTrustedCheckConstraint(Constraint constraint) => constraint.Type == ConstraintType.ForeignKey && !constraint.Disabled;
 
         internal bool IsSelfReferencingKey(ColumnMapping foreignKey) => foreignKey.IsSelfReferencing;
 

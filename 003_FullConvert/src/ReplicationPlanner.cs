@@ -450,7 +450,7 @@ public sealed partial class ReplicationPlanner
                             else if (!this.Database.SupportsNullablePrimaryKey && !column.TargetNotNull)
                             {
                                 index.Type = IndexType.Unique;
-                                index.SubType = IndexSubType.UniqueIndex;
+                                index.SubType = IndexSubType.NonClustered;
                                 this.Owner.ReportMessage(
                                     table.GetRetryCount(),
                                     $"{StringResources.GetString(-1029292412)}{StringResources.GetString(-1029292349)}{index.Name}{StringResources.GetString(-1029292306)}{table.Name}{StringResources.GetString(-1029293797)}");

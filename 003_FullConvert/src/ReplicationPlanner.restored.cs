@@ -157,7 +157,7 @@ public sealed partial class ReplicationPlanner
             // Analysis runs first, then progress is reported, and only then is the data compared.
             await LoadOrchestrator.AnalyzeTablesAsync(Engine.Catalog, sortedTables, Engine.GetContext(), false, DefaultComparisonOptions);
             await Engine.Notifier.OnStageEndAsync(new ProgressReport(ProgressStage.Copying, ResultTuple.Success, TimeSpan.Zero));
-            await Engine.CompareDataAsync(sortedTables, DefaultComparisonOptions);
+            await Engine.CleanupTableFkAsync(DefaultComparisonOptions, sortedTables);
 
             foreach (var table in sortedTables)
             {
@@ -362,11 +362,11 @@ public sealed partial class ReplicationPlanner
         // Archival engines apply the pending keys; all others restore them.
         if (GetEngine().IsArchival())
         {
-            await ApplyForeignKeysAsync(pending);
+            await CreateForeignKeysAsync(pending);
         }
         else
         {
-            await RestoreForeignKeysAsync(pending);
+            await ProcessTablesAsync(pending);
         }
 
         return ResultTuple.Success;
@@ -396,8 +396,8 @@ public sealed partial class ReplicationPlanner
                 Columns = columns,
                 FkTableName = (QualifiedNameModel)builder.ForeignKeyInfo.GetReferencedTable(),
                 PkTableName = (QualifiedNameModel)builder.ForeignKeyInfo.GetChildTable(),
-                UpdateAction = builder.ForeignKeyInfo.GetOnDeleteAction(),
-                DeleteAction = builder.ForeignKeyInfo.GetOnUpdateAction()
+                UpdateAction = builder.ForeignKeyInfo.GetOnUpdateAction(),
+                DeleteAction = builder.ForeignKeyInfo.GetOnDeleteAction()
             };
 
             // Each constraint is awaited before the next one is created, so constraints are

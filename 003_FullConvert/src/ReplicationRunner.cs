@@ -1548,7 +1548,7 @@ public sealed class ReplicationRunner
     public Task StartTableSelection(TableSelection selection, Meta.QualifiedName[] names, bool replicated)
     {
         // Delegates selection to the planner.
-        return _planner.RunSelectionAsync(selection, names, replicated);
+        return _planner.PrepareTablesAsync(replicated, names, selection);
     }
 
     /// <summary>

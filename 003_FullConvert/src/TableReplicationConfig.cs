@@ -77,6 +77,9 @@ public sealed partial class TableReplicationConfig
 
     public string SourceWhereClause { get; set; }
 
+    /// <summary>The source clause a run reads with before the cut-off narrows it (set by the planner).</summary>
+    public string ActiveWhereClause { get; set; }
+
     public string TargetWhereClause { get; set; }
 
     public string CustomTableOptions { get; set; }
@@ -184,6 +187,21 @@ public sealed partial class TableReplicationConfig
 
     public bool HasColumns() => columns.Count > 0;
 
+    public IEnumerable<ColumnDataType> GetTargetDataTypes() => GetTargetTableColumns().Select(static c => c.DataType);
+
+    public string GetResolvedSourceName() => Name?.ToString();
+
+    public string GetResolvedTargetName() => TargetName?.ToString();
+
+    /// <summary>Without a key of the user's own, the source table's primary or unique key compares the rows.</summary>
+    public void ResolveComparisonKeys(Table sourceTable)
+    {
+        if (!UsingCustomComparisonKey && sourceTable is not null)
+        {
+            SetComparisonKey(sourceTable.GetColumnsInFirstPrimaryOrUniqueKeyOrIncrementing());
+        }
+    }
+
     /// <summary>The versioning column's source and target pair, or null without one.</summary>
     public LoaderColumnMapping VersioningColumn
     {
@@ -221,6 +239,10 @@ public sealed partial class TableReplicationConfig
     #region Slices, partitions and cut-off
 
     public int GetSliceCount() => sliceCount;
+
+    /// <summary>The column the table is sliced by: the one set by the user, else its first key column.</summary>
+    public string ResolveSliceColumn(Table table) =>
+        SliceColumn.HasContent() ? SliceColumn : table?.GetColumnsInFirstPrimaryOrUniqueKeyOrIncrementing().FirstOrDefault();
 
     public void SetSliceCount(int value) => sliceCount = Math.Max(value, 0);
 

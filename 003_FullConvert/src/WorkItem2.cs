@@ -33,6 +33,7 @@ public sealed class WorkItem2
     private SchemaDefinition schema;
     private TableDefinition table;
     private IndexDefinition2 index;
+    private ForeignKeyDefinition foreignKey;
     private ObjectIdentity sequence;
     private NameMapping truncation;
     private DeltaCopyInfo deltaCopy;
@@ -100,6 +101,11 @@ public sealed class WorkItem2
     public TableDefinition GetTable() => table;
 
     public void SetIndex(IndexDefinition2 value) => index = value;
+
+    /// <summary>The foreign key a CreateForeignKey item creates.</summary>
+    public void SetForeignKey(ForeignKeyDefinition value) => foreignKey = value;
+
+    public ForeignKeyDefinition GetForeignKey() => foreignKey;
 
     public IndexDefinition2 GetIndex() => index;
 

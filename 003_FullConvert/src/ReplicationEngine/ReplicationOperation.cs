@@ -111,5 +111,14 @@ namespace ReplicationEngine
         [EnumMember(Value="row_version_replicate")]
         [Description("Row version replication")]
         RowVersionReplication = 39,
+
+        // Added (issue 11): runs that only trace the planner's table dependencies or the schema; they open no log files.
+        [EnumMember(Value="debug_dependencies")]
+        [Description("Debug dependencies")]
+        DebugDependencies = 91,
+
+        [EnumMember(Value="debug_schema")]
+        [Description("Debug schema")]
+        DebugSchema = 92,
     }
 }

@@ -365,7 +365,9 @@ public enum EngineType
 	DataLake,
 	OslOleDb,
 	A2A,
-	Firebird3
+	Firebird3,
+	// Added: the Dameng (DM) database that 003's planner names.
+	DM
 }
 
 /// <summary>

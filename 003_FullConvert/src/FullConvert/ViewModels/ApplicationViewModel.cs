@@ -208,7 +208,7 @@ public class ApplicationViewModel : NotifyingModel, IApplicationShell, Activatio
     private async Task SendTestEmail()
     {
         Waiting.Start("Sending a test e-mail ...");
-        var r = await Mailer.SendAsync(Project.GetProjectSettings(), $"{AppState.BuildLabel()} Test Mail", "Test");
+        ResultTuple r = await Mailer.SendAsync(Project.GetProjectSettings(), $"{AppState.BuildLabel()} Test Mail", "Test");
         if (r.Ok)
             await Waiting.ShowSuccessAsync("Test e-mail has been sent.\nPlease check your inbox!");
         else
@@ -469,7 +469,7 @@ public class ApplicationViewModel : NotifyingModel, IApplicationShell, Activatio
     }
     async Task<ResultTuple> OpenProjectImpl(string fileName, Action<string> callback)
     {
-        var project = await ReplicationProject.LoadFromFileAsync(fileName);
+        var project = await ReplicationProject.OpenProjectAsync(fileName, false, null);
         Project = project;
 
         foreach (var source in Project.GetDatabases())

@@ -163,7 +163,7 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
     /// when all tables are requested.
     /// </summary>
     protected override bool CreatePredicate(ProjectTableViewModel table) =>
-        IsShowingAllTables || table.ComparisonStatus?.GetTotalRecordsAffected() > 0;
+        IsShowingAllTables || table.ComparisonStatus?.GetDifferencesTotal() > 0;
     
     /// <summary>
     /// Refreshing Tables reapplies CreatePredicate to every row after the flag flips.
@@ -195,7 +195,7 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
         var compareAbleTables = Tables.Items.Where(x => x.Selected).ToArray();
         var compareTables = Tables.Items.Where(x => x is not null && !x.HasRunErrors && x.ComparisonStatus != null).ToArray();
         
-        EqualTableAmount = compareTables.Count(x => x.ComparisonStatus.GetTotalRecordsAffected() == 0);
+        EqualTableAmount = compareTables.Count(x => x.ComparisonStatus.GetDifferencesTotal() == 0);
         InequalTableAmount = compareTables.Length - EqualTableAmount;
         ErroredTableAmount = compareAbleTables.Length - compareTables.Length;
 

@@ -887,18 +887,18 @@ public class ProgressViewModel : NotifyingModel
         if (item is null)
             return Task.CompletedTask;
 
-        var model = new StageJobViewModel(item.Job.GetId(), item.Job.Type, item.Job.GetTitle(), item.Job.GetPriority(), item.Job.GetPartition());
+        var model = new StageJobViewModel(item.Definition.GetId(), item.Definition.Type, item.Definition.GetTitle(), item.Definition.GetPriority(), item.Definition.GetPartition());
         // Only the two data-moving item types carry a slice and a record total; every other type
         // starts with the model's defaults.
-        switch (item.Job.Type)
+        switch (item.Definition.Type)
         {
             case WorkItemType.LoadTableData:
-                var table = item.Job.GetLoadTableData();
+                var table = item.Definition.GetLoadTableData();
                 model.Chunk = table.Status.Slice;
                 model.RecordsTotal = table.Status.RecordsTotal;
                 break;
             case WorkItemType.StreamDataIntoRemoteStorage:
-                var copyData = item.Job.GetRemoteStream();
+                var copyData = item.Definition.GetRemoteStream();
                 model.Chunk = copyData.Status.Slice;
                 model.RecordsTotal = copyData.Status.RecordsTotal;
                 break;

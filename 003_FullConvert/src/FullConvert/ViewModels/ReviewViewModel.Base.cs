@@ -1415,7 +1415,7 @@ public abstract class BaseReviewViewModel : NotifyingModel
                 BytesProcessedAmount     = sizeWithUnit.Item1;
                 BytesProcessedAmountUnit = sizeWithUnit.Item2;
 
-                sizeWithUnit = ByteUnitSize1(Math.Round(Div(BytesProcessed, timeSeconds)));
+                sizeWithUnit = ByteUnitSize(Math.Round(Div(BytesProcessed, timeSeconds)));
 
                 BytesThroughput     = sizeWithUnit.Item1;
                 BytesThroughputUnit = sizeWithUnit.Item2;

@@ -147,7 +147,7 @@ public class TableMappingViewModel : NotifyingModel
                           {
                               StoreResults = false, IsTrial = AppState.IsRunning()
                           });
-        var otherTables = Caller.Project.AllTables()
+        var otherTables = Caller.Project.GetTables()
                                 .ToArray();
         // Given every table in the project, not only this one.
         Table.ApplyForeignKeyTypes (otherTables);

@@ -889,7 +889,7 @@ public partial class StringOutput : Parser.Base.BaseStringOutput
 			Space();
 			WriteIdentifier(statement.Option);
 		}
-		if (statement.GetWithMark())
+		if (statement.WithOverride)
 		{
 			KeywordSpaceBefore(StringResolver.GetString(-322471826));
 			if (statement.Value != null)

@@ -864,7 +864,7 @@ namespace Parser.TSQL.Synapse
 			{
 				case ClusteringTableOptionType.ClusteredIndex:
 					Keyword(StringResolver.GetString(-322568391));
-					PrintCommaSeparatedList(option.Options, WriteConstraintEntry, true);
+					PrintCommaSeparatedList(option.Options, PrintConstraintEntry, true);
 					break;
 				case ClusteringTableOptionType.ColumnsIndexOrder:
 					Keyword(StringResolver.GetString(-322568413));
@@ -1392,12 +1392,12 @@ namespace Parser.TSQL.Synapse
 
 			if (node.Options.Count > 0)
 			{
-				this.PrintCommaSeparatedList(node.Options, WriteConstraintEntry, true);
+				this.PrintCommaSeparatedList(node.Options, PrintConstraintEntry, true);
 			}
 		}
 
 		/// <summary>
-		/// Key-column kinds and the spatial kind list KeyColumns through WriteConstraintEntry. The
+		/// Key-column kinds and the spatial kind list KeyColumns through PrintConstraintEntry. The
 		/// two columnstore kinds list IncludeColumns as identifiers. Clustered columnstore and
 		/// nonclustered hash write no columns. An index type not listed here writes nothing and
 		/// throws nothing.
@@ -1417,7 +1417,7 @@ namespace Parser.TSQL.Synapse
 				case IndexType.Unique:
 				case IndexType.Clustered:
 				case IndexType.NonClustered:
-					PrintCommaSeparatedList(index.KeyColumns, WriteConstraintEntry, true);
+					PrintCommaSeparatedList(index.KeyColumns, PrintConstraintEntry, true);
 					break;
 				case IndexType.Columnstore:
 				case IndexType.NonClusteredColumnstore:
@@ -1427,7 +1427,7 @@ namespace Parser.TSQL.Synapse
 				case IndexType.NonClusteredHash:
 					break;
 				case IndexType.Spatial:
-					PrintCommaSeparatedList(index.KeyColumns, WriteConstraintEntry, true);
+					PrintCommaSeparatedList(index.KeyColumns, PrintConstraintEntry, true);
 					break;
 			}
 		}
@@ -1598,20 +1598,20 @@ namespace Parser.TSQL.Synapse
 				Space();
 				KeywordSpace(StringResolver.GetString(-322443997));
 
-				// Increment is written only together with a seed. For example, Seed 1 and
-				// Increment 1 give the keyword and then 1 and 1 in parentheses, separated by
-				// CommaSpace. A seed alone gives one value, and with no seed only the keyword is
-				// written.
-				if (column.Extra.Seed != null)
+				// The increment (UpperBound) is written only together with a seed (LowerBound).
+				// For example, seed 1 and increment 1 give the keyword and then 1 and 1 in
+				// parentheses, separated by CommaSpace. A seed alone gives one value, and with no
+				// seed only the keyword is written.
+				if (column.Extra.LowerBound != null)
 				{
 					PrintOpenParenthesis();
 
-					WriteExpression(column.Extra.Seed);
+					WriteExpression(column.Extra.LowerBound);
 
-					if (column.Extra.Increment != null)
+					if (column.Extra.UpperBound != null)
 					{
 						CommaSpace();
-						WriteExpression(column.Extra.Increment);
+						WriteExpression(column.Extra.UpperBound);
 					}
 
 					PrintCloseParenthesis();

@@ -427,8 +427,8 @@ namespace Parser.TSQL.Synapse
         /// <summary>
         /// The switch has no default branch, so a percentile type other than the two handled writes
         /// no leading keyword and carries on without throwing. Value is always written in
-        /// parentheses. The ordering part goes through avqi. The second keyword and its parentheses
-        /// are always written, and they stay empty when Partition is null.
+        /// parentheses. The ordering column goes through PrintConstraintEntry. The second keyword
+        /// and its parentheses are always written, and they stay empty when Partition is null.
         /// </summary>
         private void WritePercentileFunction(PercentileFunction a)
         {
@@ -450,7 +450,7 @@ namespace Parser.TSQL.Synapse
             WriteIndentStart();
             KeywordSpace(StringResolver.GetString(-322481178));
             PrintOpenParenthesis();
-            avqi(a.Order);
+            PrintConstraintEntry(a.Order);
             PrintCloseParenthesis();
             NewLine();
             KeywordSpace(StringResolver.GetString(-322481387));

@@ -236,7 +236,7 @@ namespace Parser.TSQL.Synapse
       IncreaseIndent();
       // Select elements are separated by a comma and a new line at the raised indent level. The
       // indent is lowered straight after, so the clauses below start at the outer level.
-      PrintCommaNewLineSeparatedList(a.SelectClause.SelectElements, WriteColumnDefinition, false);
+      PrintCommaNewLineSeparatedList(a.SelectClause.Nodes, WriteColumnDefinition, false);
       DecreaseIndent();
       if (a.WhereClause != null)
       {
@@ -312,10 +312,10 @@ namespace Parser.TSQL.Synapse
             PrintTrimToRememberedPosition();
           }
 
-          // GroupByWith.None writes nothing. Cube and Rollup write the same resolved keyword that
+          // GroupByWith.Invalid (no WITH option) writes nothing. Cube and Rollup write the same resolved keyword that
           // PrintTableNameAlias uses before its hint list, followed by their own keyword. Any
           // other value throws.
-          if (a.GetWithOption() != GroupByWith.None)
+          if (a.GetWithOption() != GroupByWith.Invalid)
           {
             Space();
             KeywordSpace(StringResolver.GetString(-322467341));
@@ -736,14 +736,14 @@ namespace Parser.TSQL.Synapse
         WriteIdentifier(a.Alias);
       }
 
-      if (a.Database == null || a.Database.Hints.Count <= 0)
+      if (a.Database == null || a.Database.Elements.Count <= 0)
         return;
       Space();
       KeywordSpace(StringResolver.GetString(-322467341));
       PrintOpenParenthesis();
       // Every hint gets a list separator after it, and the single trim call before the closing
       // parenthesis handles the last one.
-      foreach (var item in a.Database.Hints)
+      foreach (var item in a.Database.Elements)
       {
         PrintTableHint(item);
         ListCommaSpace();

@@ -119,7 +119,7 @@ namespace Parser.TSQL.Synapse
                     WriteAlterFunction(alterFunctionStatement);
                     break;
                 case TriggerStatement2 alterTriggerStatement:
-                    PrintAlterTrigger(alterTriggerStatement);
+                    PrintTriggerStatement(alterTriggerStatement);
                     break;
                 case FlaggedStatement5 alterViewStatement:
                     PrintAlterViewStatement(alterViewStatement);
@@ -196,7 +196,7 @@ namespace Parser.TSQL.Synapse
                     PrintPrintStatement(printStatement);
                     break;
                 case PrivilegeStatement3 privilegeStatement:
-                    PrintPrivilegeStatement(privilegeStatement);
+                    PrintPrivilegeStatement3(privilegeStatement);
                     break;
                 case GrantStatement3 grantStatement:
                     PrintGrantStatement(grantStatement);

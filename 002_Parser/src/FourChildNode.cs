@@ -1,0 +1,55 @@
+/*
+ * The thresholds of a query-store statistics filter: four numbers, in written order.
+ */
+using Parser.Base;
+
+internal sealed class FourChildNode : AstNode
+{
+    private RealLiteral2 _firstOperand;
+    private RealLiteral2 _secondOperand;
+    private RealLiteral2 _thirdOperand;
+    private RealLiteral2 _fourthOperand;
+
+    public FourChildNode(TextRange textRange) : base(textRange)
+    {
+    }
+
+    [Child]
+    internal RealLiteral2 FirstOperand
+    {
+        get => _firstOperand;
+        set { _firstOperand = value; value?.SetParentNode(this); }
+    }
+
+    [Child]
+    internal RealLiteral2 SecondOperand
+    {
+        get => _secondOperand;
+        set { _secondOperand = value; value?.SetParentNode(this); }
+    }
+
+    [Child]
+    internal RealLiteral2 ThirdOperand
+    {
+        get => _thirdOperand;
+        set { _thirdOperand = value; value?.SetParentNode(this); }
+    }
+
+    [Child]
+    internal RealLiteral2 FourthOperand
+    {
+        get => _fourthOperand;
+        set { _fourthOperand = value; value?.SetParentNode(this); }
+    }
+
+    public override string NodeName => nameof(FourChildNode);
+
+    public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
+    {
+        if (FirstOperand != null) visitor.Visit(FirstOperand);
+        if (SecondOperand != null) visitor.Visit(SecondOperand);
+        if (ThirdOperand != null) visitor.Visit(ThirdOperand);
+        if (FourthOperand != null) visitor.Visit(FourthOperand);
+        base.AcceptChildren(ref visitor);
+    }
+}
