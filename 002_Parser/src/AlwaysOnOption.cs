@@ -6,9 +6,9 @@ using Parser.Base;
 
 internal sealed class AlwaysOnOption : AstNode
 {
-    private RealLiteral2 _failureConditionLevel;
-    private RealLiteral2 _healthCheckTimeout;
-    private RealLiteral2 _requiredSynchronizedSecondaries;
+    private NumericLiteral _failureConditionLevel;
+    private NumericLiteral _healthCheckTimeout;
+    private NumericLiteral _requiredSynchronizedSecondaries;
     private OnOffOptionNode _dbFailover;
 
     public AlwaysOnOption(TextRange textRange) : base(textRange)
@@ -16,21 +16,21 @@ internal sealed class AlwaysOnOption : AstNode
     }
 
     [Child]
-    internal RealLiteral2 FailureConditionLevel
+    internal NumericLiteral FailureConditionLevel
     {
         get => _failureConditionLevel;
         set { _failureConditionLevel = value; value?.SetParentNode(this); }
     }
 
     [Child]
-    internal RealLiteral2 HealthCheckTimeout
+    internal NumericLiteral HealthCheckTimeout
     {
         get => _healthCheckTimeout;
         set { _healthCheckTimeout = value; value?.SetParentNode(this); }
     }
 
     [Child]
-    internal RealLiteral2 RequiredSynchronizedSecondaries
+    internal NumericLiteral RequiredSynchronizedSecondaries
     {
         get => _requiredSynchronizedSecondaries;
         set { _requiredSynchronizedSecondaries = value; value?.SetParentNode(this); }

@@ -5,38 +5,38 @@ using Parser.Base;
 
 internal sealed class FourChildNode : AstNode
 {
-    private RealLiteral2 _firstOperand;
-    private RealLiteral2 _secondOperand;
-    private RealLiteral2 _thirdOperand;
-    private RealLiteral2 _fourthOperand;
+    private NumericLiteral _firstOperand;
+    private NumericLiteral _secondOperand;
+    private NumericLiteral _thirdOperand;
+    private NumericLiteral _fourthOperand;
 
     public FourChildNode(TextRange textRange) : base(textRange)
     {
     }
 
     [Child]
-    internal RealLiteral2 FirstOperand
+    internal NumericLiteral FirstOperand
     {
         get => _firstOperand;
         set { _firstOperand = value; value?.SetParentNode(this); }
     }
 
     [Child]
-    internal RealLiteral2 SecondOperand
+    internal NumericLiteral SecondOperand
     {
         get => _secondOperand;
         set { _secondOperand = value; value?.SetParentNode(this); }
     }
 
     [Child]
-    internal RealLiteral2 ThirdOperand
+    internal NumericLiteral ThirdOperand
     {
         get => _thirdOperand;
         set { _thirdOperand = value; value?.SetParentNode(this); }
     }
 
     [Child]
-    internal RealLiteral2 FourthOperand
+    internal NumericLiteral FourthOperand
     {
         get => _fourthOperand;
         set { _fourthOperand = value; value?.SetParentNode(this); }

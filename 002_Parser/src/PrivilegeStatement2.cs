@@ -4,9 +4,10 @@
  * name in ObjectName and the object in SecurableClass), the principals and WITH GRANT OPTION.
  */
 using Parser.Base;
+using Parser.TSQL.Base.Ast;
 using Parser.TSQL.Base;
 
-internal sealed class PrivilegeStatement2 : AstNode
+internal sealed class PrivilegeStatement2 : Statement
 {
     private PrivilegesType _privilegesType;
     private OwnedList<PermissionNode> _permissions;

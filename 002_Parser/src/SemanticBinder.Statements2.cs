@@ -1175,7 +1175,7 @@ internal sealed partial class TSqlClauseParser
                 {
                     return false;
                 }
-                if (!ParseIdentifierToken(out var threshold))
+                if (!ParseIdentifierToken(out NumericLiteral threshold))
                 {
                     return false;
                 }
@@ -1200,7 +1200,7 @@ internal sealed partial class TSqlClauseParser
                 {
                     return false;
                 }
-                if (!ParseIdentifierToken(out var execCount))
+                if (!ParseIdentifierToken(out NumericLiteral execCount))
                 {
                     return false;
                 }
@@ -1214,7 +1214,7 @@ internal sealed partial class TSqlClauseParser
                 {
                     return false;
                 }
-                if (!ParseIdentifierToken(out var compileCpu))
+                if (!ParseIdentifierToken(out NumericLiteral compileCpu))
                 {
                     return false;
                 }
@@ -1228,7 +1228,7 @@ internal sealed partial class TSqlClauseParser
                 {
                     return false;
                 }
-                if (!ParseIdentifierToken(out var execCpu))
+                if (!ParseIdentifierToken(out NumericLiteral execCpu))
                 {
                     return false;
                 }

@@ -953,7 +953,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 					// holds the token as written, not a converted number.
 					case TokenId.IntegerLiteral:
 					{
-						if (!ParseIdentifierToken(out var priority))
+						if (!ParseIdentifierToken(out NumericLiteral priority))
 							return false;
 
 						ret.PriorityOption = priority;
@@ -1362,7 +1362,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 								case TokenId.After:
 								{
 									Advance();
-									if (!ParseIdentifierToken(out var timeout))
+									if (!ParseIdentifierToken(out NumericLiteral timeout))
 										return false;
 
 									ret.TerminationOption = timeout;

@@ -701,7 +701,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     case TokenId.IntegerLiteral:
                         // The integer literal token is read through ParseIdentifierToken and kept
                         // as EndNode.
-                        if (!ParseIdentifierToken(out var period)) return false;
+                        if (!ParseIdentifierToken(out NumericLiteral period)) return false;
                         ast.EndNode = period;
                         // A unit must follow the number, or the rule fails. Singular and plural
                         // forms are kept as separate enum values. For example, "6 MONTHS" gives

@@ -711,7 +711,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         }
         else if (kind == TokenId.Openxml)
         {
-            if (!ParseOpenRowset(out var openXml))
+            if (!ParseOpenRowset(out MultiPartNode openXml))
                 return false;
             source.UnpivotClause = openXml;
             source.SetSourceType(TableSourceType.OpenXml);
@@ -813,7 +813,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             switch (GetLookAheadTokenKind())
             {
                 case TokenId.Pivot:
-                    if (!ParseAliasedItem(out var pivot))
+                    if (!ParseAliasedItem(out ThreePartNode2 pivot))
                         return false;
                     pivot.Source = source;
                     // The wrapper reuses the range of the source it wraps. The EndOffset set after
@@ -837,7 +837,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     // whole parse with false.
                     if (JoinFirstTokens[(int)LookAheadToken.Id] == 0)
                         return false;
-                    if (!ParseJoinClause(out var join))
+                    if (!ParseJoinClause(out TableJoinNode2 join))
                         return false;
                     // The right operand is parsed by a recursive call, which runs this same loop.
                     // Any operators that the loop accepts after the right operand therefore attach

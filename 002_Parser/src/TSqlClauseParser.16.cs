@@ -162,7 +162,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         // expression branch runs.
         if (AheadTwoIs(TokenId.To))
         {
-            if (!ParseBetweenPredicate(out var valueRange))
+            if (!ParseBetweenPredicate(out TwoOperandNode2 valueRange))
             {
                 return false;
             }
@@ -1513,7 +1513,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 // FAILURE_CONDITION_LEVEL, HEALTH_CHECK_TIMEOUT and
                 // REQUIRED_SYNCHRONIZED_SECONDARIES_TO_COMMIT all read their value with
                 // ParseIdentifierToken, each into its own property.
-                if (!ParseIdentifierToken(out var failureConditionLevel))
+                if (!ParseIdentifierToken(out NumericLiteral failureConditionLevel))
                 {
                     return false;
                 }
@@ -1527,7 +1527,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 {
                     return false;
                 }
-                if (!ParseIdentifierToken(out var healthCheckTimeout))
+                if (!ParseIdentifierToken(out NumericLiteral healthCheckTimeout))
                 {
                     return false;
                 }
@@ -1606,7 +1606,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 {
                     return false;
                 }
-                if (!ParseIdentifierToken(out var requiredSynchronizedSecondaries))
+                if (!ParseIdentifierToken(out NumericLiteral requiredSynchronizedSecondaries))
                 {
                     return false;
                 }

@@ -408,7 +408,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     switch( tokenId )
                     {
                         case TokenId.Statistics:
-                            if( ParseExpressionList( out var dropStatisticsStatement ) ) value = dropStatisticsStatement;
+                            if( ParseExpressionList( out ItemListStatement dropStatisticsStatement ) ) value = dropStatisticsStatement;
                             else
                                 return false;
                             break;
@@ -680,7 +680,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
                 // MAXDOP takes a single token through ParseIdentifierToken into Limit, rather than
                 // an expression.
-                if( !ParseIdentifierToken( out var value2 ) ) return false;
+                if( !ParseIdentifierToken( out NumericLiteral value2 ) ) return false;
 
 
                 value.Limit = value2;

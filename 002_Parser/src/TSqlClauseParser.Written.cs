@@ -10,9 +10,9 @@ internal sealed partial class TSqlClauseParser
 {
     /// <summary>
     /// Parses PARTITION ( column RANGE [ LEFT | RIGHT ] FOR VALUES ( value [, ...] ) ), the
-    /// lookahead being PARTITION. The column goes to Boundary and each boundary value, a full
-    /// expression, to Values in written order. RANGE without LEFT or RIGHT records Left, the T-SQL
-    /// default. An empty value list is accepted.
+    /// lookahead being PARTITION. The column (brackets removed) goes to Boundary and each boundary
+    /// value, a full expression, to Values in written order. RANGE without LEFT or RIGHT records
+    /// Left, the T-SQL default. An empty value list is accepted.
     /// </summary>
     private bool ParsePartitionOption(out PartitionRangeNode2 option)
     {
@@ -20,7 +20,7 @@ internal sealed partial class TSqlClauseParser
         Advance(); // PARTITION
 
         if (!TryConsumeToken(TokenId.OpenParen)) return false;
-        if (!ParseIdentifier(out var column)) return false;
+        if (!ParseObjectNameToken(out var column)) return false;
         option.Boundary = column;
 
         if (!TryConsumeToken(TokenId.Range)) return false;
@@ -59,7 +59,7 @@ internal sealed partial class TSqlClauseParser
 
     /// <summary>
     /// Parses LOCATION = name (such as USER_DB), the lookahead being LOCATION; the name is
-    /// returned as written.
+    /// returned with any brackets removed.
     /// </summary>
     private bool ParseLocationOption(out SimpleName location)
     {
@@ -67,6 +67,6 @@ internal sealed partial class TSqlClauseParser
         Advance(); // LOCATION
 
         if (!TryConsumeToken(TokenId.Equality)) return false;
-        return ParseIdentifier(out location);
+        return ParseObjectNameToken(out location);
     }
 }

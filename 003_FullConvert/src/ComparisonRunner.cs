@@ -16,15 +16,14 @@ internal static class ComparisonRunner
 			var sourceColumn = mapping.VersioningColumn.Source;
 			var targetColumn = mapping.VersioningColumn.Target;
 
-			// Both column data types must be ColumnDataTypeDef. Any other type throws
-			// InvalidCastException, which ends scheduling for the remaining mappings.
+			// The key types are the versioning column's types as the loader sees them.
 			var table = new BoundarySpec(
 				mapping.Name,
 				sourceColumn.Name,
-				((ColumnDataTypeDef)sourceColumn.DataType).ColumnType,
+				sourceColumn.DataType.Type,
 				mapping.TargetName,
 				targetColumn.Name,
-				((ColumnDataTypeDef)targetColumn.DataType).ColumnType,
+				targetColumn.DataType.Type,
 				mapping.MergedTargetWhere
 			);
 
@@ -35,7 +34,7 @@ internal static class ComparisonRunner
 		}
 
 		// The pending count is raised by the full number of mappings before any item is submitted.
-		context.PendingWork.Add(mappings.Length);
+		context.pfh(mappings.Length);
 
 		foreach (var mapping in mappings) {
 			Schedule(mapping);

@@ -51,7 +51,7 @@ public sealed class IndexDefinition3(string name, IndexType type, IndexSubType s
     /// </summary>
     public IndexColumn[] ToIndexColumns() => CustomizedTargetColumns.Select(x => (IndexColumn)x).ToArray();
 
-    public sealed class ColumnSpec
+    public sealed record ColumnSpec
     {
         private string name;
         private IndexDirection sortDirection;
@@ -69,6 +69,15 @@ public sealed class IndexDefinition3(string name, IndexType type, IndexSubType s
             get => name;
             set => name = value;
         }
+
+        /// <summary>The column's name on the target, cased for the target engine; its name until set.</summary>
+        [JsonIgnore]
+        public string TargetName { get => targetName ?? Name; init => targetName = value; }
+        private string targetName;
+
+        /// <summary>Whether the source reports the column's name as case-sensitive.</summary>
+        [JsonIgnore]
+        public bool Case { get; init; }
 
         public IndexDirection SortDirection
         {

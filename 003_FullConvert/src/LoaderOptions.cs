@@ -52,7 +52,7 @@ public sealed class LoaderOptions : IEquatable<LoaderOptions>
         isStrict = value;
     }
 
-    public required Meta.QualifiedName TableName { get; init; }
+    public Meta.QualifiedName TableName { get; set; }
 
     private Meta.QualifiedName keyName;
     public Meta.QualifiedName GetKeyName()
@@ -65,7 +65,7 @@ public sealed class LoaderOptions : IEquatable<LoaderOptions>
         keyName = value;
     }
 
-    public string FilterExpression { get; init; }
+    public string FilterExpression { get; set; }
 
     private Meta.ColumnType[] columnTypes = [];
     public Meta.ColumnType[] GetColumnTypes()
@@ -100,9 +100,9 @@ public sealed class LoaderOptions : IEquatable<LoaderOptions>
         ignoredColumns = value;
     }
 
-    public Meta.Loader.LoaderColumnMappingSet MappingSet { get; init; }
+    public Meta.Loader.LoaderColumnMappingSet MappingSet { get; set; }
 
-    public ReplicationEngine.Options.ValueComparisonOptions ComparisonOptions { get; init; }
+    public ReplicationEngine.Options.ValueComparisonOptions ComparisonOptions { get; set; }
 
     public override string ToString()
     {

@@ -24,7 +24,6 @@ using ReplicationEngine.WorkItems;
 using ReplicationEngine.WorkItems.Metadata;
 using Util;
 using Util.Extensions;
-using MappingExtensions = Meta.MappingExtensions;
 using Helper = Util.Helper;
 
 public sealed partial class ReplicationPlanner
@@ -55,7 +54,7 @@ public sealed partial class ReplicationPlanner
                 bool flag = engineType == Meta.EngineType.RedShift || engineType == Meta.EngineType.Snowflake;
                 // Redshift, Snowflake and Vertica targets keep only NonUnique indexes. Every other
                 // engine keeps all index types at this point.
-                IEnumerable<(TableReplicationConfig, IndexDefinition3)> val = (flag || Meta.EngineTypeExtensions.IsVerticaEngine(GetEngine().Type) ? (from i in item.GetIndexes()
+                IEnumerable<(TableReplicationConfig Table, IndexDefinition3 Index)> val = (flag || Meta.EngineTypeExtensions.IsVerticaEngine(GetEngine().Type) ? (from i in item.GetIndexes()
                                                                                                                                                        where i.Type == Meta.Model.IndexType.NonUnique
                                                                                                                                                        select (Table: item, Index: i)) : item.GetIndexes().Select((IndexDefinition3 i) => (Table: item, Index: i)));
                 if (GetEngineKind() == Meta.EngineType.DM)
@@ -84,7 +83,7 @@ public sealed partial class ReplicationPlanner
             // Primary subtype.
             if (targetType != Meta.EngineType.SQLServer && targetType != Meta.EngineType.SqlAzure)
             {
-                flag2 = list.Any((a) => a.Index.SubType == Meta.Model.IndexSubType.Primary);
+                flag2 = list.Any((a) => a.Index.Type == Meta.Model.IndexType.Primary);
             }
             else
             {
@@ -110,10 +109,10 @@ public sealed partial class ReplicationPlanner
                 // Each customized target column gets cased, and its Name is replaced by the target
                 // name of the matching selected column, looked up by source name. That Name
                 // becomes null when no selected column matches.
-                index.CustomizedTargetColumns = index.CustomizedTargetColumns.Select((i) => i with { TargetName = GetPrimaryDatabase().ApplyCasing(i.TargetName, i.Case, Options.GetNameCasing()), Name = table.GetSelectedColumns().GetFullColumnInfoByName(i.Name, null, new CsiPair(i.Case, Options.GetNameCasing()))?.TargetName }).ToArray();
+                index.CustomizedTargetColumns = index.CustomizedTargetColumns.Select((i) => i with { TargetName = GetPrimaryDatabase().ApplyCasing(i.TargetName, i.Case, Options.GetNameCasing()), Name = table.GetSelectedColumns().FirstOrDefault(c => c.Name == i.Name)?.TargetName }).ToArray();
                 // If any index column cannot be resolved against the table, the index is only
                 // written to the debug log and skipped.
-                if (index.CustomizedColumns.Select((i) => i.FindColumn(this, table)).Any((CustomizedColumn c) => c == null))
+                if (index.CustomizedColumns.Select(new ColumnLookup { Owner = this, Table = table }.FindColumn).Any((CustomizedColumn c) => c == null))
                 {
                     Helper.DebugLog(StringResources.GetString(-1029293310), $"{StringResources.GetString(-1029293258)}{index.Name}{StringResources.GetString(-1029292306)}{table.Name}{StringResources.GetString(-1029293217)}{index.CustomizedColumns?.CommaSeparatedArray()}{StringResources.GetString(-1029293194)}", null);
                 }
@@ -379,11 +378,8 @@ public sealed partial class ReplicationPlanner
                     TableDefinition fileDefinition = new TableDefinition { Type = CreateTableType.InitializeFile };
                     fileDefinition.SetFullName(table.Name);
                     fileDefinition.SetTargetFullName(name);
-                    fileDefinition.SetColumns(table.GetSelectedColumns().Select(MappingExtensions.ToTableColumn).Select((c) => new LoaderColumnInfo(c)).ToArray());
-                    MappingRule fileRule = new MappingRule();
-                    fileRule.SetSourceName(table.Name);
-                    fileRule.SetTargetName(name);
-                    fileRule.SetLabel(table.GetTableComment());
+                    fileDefinition.SetColumns(table.GetSelectedColumns().Select(static c => c.TargetColumn).Select((c) => new LoaderColumnInfo(c)).ToArray());
+                    MappingRule fileRule = new MappingRule { SourceName = table.Name, TargetName = name, Label = table.GetTableComment() };
                     fileDefinition.SetMappingRule(fileRule);
                     return fileDefinition;
                 }
@@ -394,9 +390,8 @@ public sealed partial class ReplicationPlanner
                                                   where l.GetComment().HasContent()
                                                   select l)
                 {
-                    TableMapping2 val = new TableMapping2();
+                    TableMapping2 val = new TableMapping2 { TargetName = item.TargetName };
                     val.SetName(item.Name);
-                    val.TargetName = item.TargetName;
                     val.SetDescription(Owner.GetPrimaryDatabase().ColumnCommentSql(name, item.TargetName, item.GetComment()));
                     TableMapping2 val2 = val;
                     list.Add(val2);
@@ -412,12 +407,8 @@ public sealed partial class ReplicationPlanner
                 definition.SetResolvedSourceName(table.GetResolvedSourceName());
                 definition.SetResolvedTargetName(table.GetResolvedTargetName());
                 definition.SetDistributionDdl(table.DistributionDdl);
-                definition.ColumnMappings = table.ColumnMappings.ToArray();
-                MappingRule rule = new MappingRule();
-                rule.SetSourceName(table.Name);
-                rule.SetTargetName(name);
-                rule.SetLabel(text);
-                rule.SetColumns(list.ToArray());
+                definition.ColumnMappings = table.GetConstraints();
+                MappingRule rule = new MappingRule { SourceName = table.Name, TargetName = name, Label = text, Columns = list.ToArray() };
                 definition.SetMappingRule(rule);
                 return definition;
             }

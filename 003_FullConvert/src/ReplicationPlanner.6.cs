@@ -300,7 +300,7 @@ public sealed partial class ReplicationPlanner
 
             // Bulk import is chosen only for data-warehouse engines that cannot use single
             // inserts.
-            this.Stages.Add(item: this.Owner.GetEngine().IsDataWarehouse && !this.Owner.CanUseSingleInserts() ? ProgressStage.ImportDataBulk : ProgressStage.ImportData);
+            this.Stages.Add(item: this.Owner.GetEngine().IsDataWarehouse && !this.Owner.CanUseSingleInserts() ? ProgressStage.TransferData : ProgressStage.Copying);
         }
 
         internal void PlanCompareStages()
@@ -321,7 +321,7 @@ public sealed partial class ReplicationPlanner
         {
             // Both validation stages are added together or not at all, and only when a comparison
             // method is set and neither the existing-tables nor the anonymous option is on.
-            if(this.Owner.Options.GetDataValidation() != DataComparisonMethod.None)
+            if(this.Owner.Options.GetDataValidation() != DataValidation.None)
                 if(this.Owner.Options is { } options && !options.GetUseExistingTables() && !options.GetAllowAnonymous())
                 {
                     this.Stages.Add(item: ProgressStage.DataValidationFetch);

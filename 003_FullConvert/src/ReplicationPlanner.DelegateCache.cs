@@ -138,6 +138,17 @@ public sealed partial class ReplicationPlanner
 
         internal void RestoreTargetName(TableStateSnapshot snapshot) => snapshot.Table.TargetName = snapshot.TargetName;
 
+        /// <summary>For the second pass the columns keep the names they got in the intermediate table.</summary>
+        internal void ApplyColumnTargets(TableStateSnapshot snapshot) =>
+            snapshot.Columns.Where(static c => c.SourceColumn != null).ToList().ForEach(static c => c.TargetName = c.SourceColumn.Name);
+
+        /// <summary>After the hot/warm copy a table returns to cold storage and to its filter without the cut-off.</summary>
+        internal void CopyPendingBuffer(TableReplicationConfig table)
+        {
+            table.SetStorageTemperature(Meta.FileStorage.StorageTemperature.Cold);
+            table.MergedSourceWhere = table.ActiveWhereClause;
+        }
+
         #endregion
     }
 }

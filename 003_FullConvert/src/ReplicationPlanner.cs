@@ -200,10 +200,10 @@ public sealed partial class ReplicationPlanner
         // the overrides force recreate, copy everything and an empty table filter.
         TableCreation savedTableCreation = this.Options.TableCreation;
         DataCopying savedDataCopying = this.Options.DataCopying;
-        string savedFilter = this.Options.GetTableFilter();
+        string savedFilter = this.Options.GetFilterText();
         ((OptionValue<TableCreation>)this.Options.Model.TableCreation).Value = TableCreation.Recreate;
         ((OptionValue<DataCopying>)this.Options.Model.DataCopying).Value = DataCopying.Everything;
-        ((OptionValue<string>)this.Options.Model.GetTableFilterOption()).Value = string.Empty;
+        ((OptionValue<string>)this.Options.Model.ThreadPrefixOption()).Value = string.Empty;
         // The first pass targets the intermediate database, with the whole catalog as context and
         // only the selected tables as work.
         await this.ReplicateTablesAsync(database, this.Catalog.GetTables().ToArray(), tables, true);
@@ -250,7 +250,7 @@ public sealed partial class ReplicationPlanner
             });
         ((OptionValue<TableCreation>)this.Options.Model.TableCreation).Value = savedTableCreation;
         ((OptionValue<DataCopying>)this.Options.Model.DataCopying).Value = savedDataCopying;
-        ((OptionValue<string>)this.Options.Model.GetTableFilterOption()).Value = savedFilter;
+        ((OptionValue<string>)this.Options.Model.ThreadPrefixOption()).Value = savedFilter;
         // The sequence is post-processing, then ApplyColumnTargets, then the second pass into the
         // primary database, then RestoreTargetName.
         await this.RunPostProcessAsync();

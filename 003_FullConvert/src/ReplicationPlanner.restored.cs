@@ -193,7 +193,7 @@ public sealed partial class ReplicationPlanner
             planner.isPartitioned = planner.table.GetPartitionCount() > 1;
             // Slicing applies only when the option is on and the table has a partitioning
             // descriptor with a non-default type.
-            planner.isSliced = Engine.Options.UsePartitionSlicing()
+            planner.isSliced = Engine.Options.GetPartitionedCopy()
                                && planner.partitionTable?.Partitioning?.Descriptor is { } descriptor
                                && descriptor.Type != default;
 

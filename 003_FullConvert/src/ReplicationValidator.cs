@@ -27,8 +27,7 @@ internal static class ReplicationValidator
     {
         // The total is two steps per input table, counted before filtering, so skipped tables
         // still count toward it.
-        context.Progress.SetTotal(tables.Length * 2);
-        await context.Progress.StartAsync();
+        context.pfh(tables.Length * 2);
         IDatabase[] databases = project.GetDatabases();
         IDatabase database = project.GetPrimaryDatabase();
         ReplicationOptionsViewModel options = project.GetProjectSettings();
@@ -57,20 +56,14 @@ internal static class ReplicationValidator
             source.TableName = table.Name;
             // The key name is a copy of the target name with FilePath replaced by the table's file
             // path, or by an empty string when the database is not file based.
-            source.SetKeyName(table.TargetName with
-            {
-                FilePath = tablePath
-            });
+            source.SetKeyName(table.TargetName.WithFilePath(tablePath));
             // With a cut-off hot range the source is narrowed by the partition filter, while the
             // target below keeps the plain source filter.
             source.FilterExpression = table.HasCutOffHotRange() ? table.PartitionSourceWhere : table.SourceWhereClause;
             LoaderOptions target = new LoaderOptions(DataValidation.RecordCount);
             target.SetIsStrict(false);
             target.TableName = table.Name;
-            target.SetKeyName(table.TargetName with
-            {
-                FilePath = tablePath
-            });
+            target.SetKeyName(table.TargetName.WithFilePath(tablePath));
             target.FilterExpression = table.SourceWhereClause;
             QueueFetchWorkItems(context, source, target, table, database);
         }
@@ -97,15 +90,12 @@ internal static class ReplicationValidator
             LoaderOptions source = new LoaderOptions(DataValidation.TableHash);
             source.SetIsStrict(true);
             source.TableName = table.Name;
-            source.SetKeyName(table.TargetName with
-            {
-                FilePath = tablePath
-            });
+            source.SetKeyName(table.TargetName.WithFilePath(tablePath));
             source.FilterExpression = table.HasCutOffHotRange() ? table.PartitionSourceWhere : table.SourceWhereClause;
             // Source types come from the original column and target types from the source column,
             // with names taken from Name and TargetName respectively; index i on both sides
             // describes the same column.
-            source.SetColumnTypes(columns.Select(column => ((ColumnDataTypeDef) column.OriginalColumn.DataType).ColumnType).ToArray());
+            source.SetColumnTypes(columns.Select(column => column.OriginalColumn.DataType.ColumnType).ToArray());
             source.SetKeyColumns(columns.Select(column => column.Name).ToArray());
             // Each side's database builds the per-column expression from its own column name, type
             // and nullability.
@@ -115,12 +105,9 @@ internal static class ReplicationValidator
             LoaderOptions target = new LoaderOptions(DataValidation.TableHash);
             target.SetIsStrict(false);
             target.TableName = table.Name;
-            target.SetKeyName(table.TargetName with
-            {
-                FilePath = tablePath
-            });
+            target.SetKeyName(table.TargetName.WithFilePath(tablePath));
             target.FilterExpression = table.TargetWhereClause;
-            target.SetColumnTypes(columns.Select(column => ((ColumnDataTypeDef) column.SourceColumn.DataType).ColumnType).ToArray());
+            target.SetColumnTypes(columns.Select(column => column.SourceColumn.DataType.ColumnType).ToArray());
             target.SetKeyColumns(columns.Select(column => column.TargetName).ToArray());
             target.SetIgnoredColumns(columns.Select(column => targetDatabase.SqlExpressionColumnStringContent(column.TargetName, column.SourceColumn.DataType, column.TargetNotNull, false)).ToArray());
             target.MappingSet = mappingSet;
@@ -148,12 +135,12 @@ internal static class ReplicationValidator
         context.pfl(targetFetch);
         if (!table.HasCutOffWarmRange())
             return;
-        // Only Snowflake, Synapse and TSql engines yield an external table name; any other engine
+        // Only Snowflake, Synapse and SQL Server (T-SQL) engines yield an external table name; any other engine
         // throws here, after the main pair is already queued.
         QualifiedName externalTableName = database.Engine.Type switch
         {
             EngineType.Snowflake => SnowflakeEngine.GetExternalTableName(target.TableName),
-            EngineType.Synapse or EngineType.TSql => SynapseEngine.ExternalTable_GetName(target.TableName, default(DateTime?)),
+            EngineType.Synapse or EngineType.SQLServer => SynapseEngine.ExternalTable_GetName(target.TableName, default(DateTime?)),
             _ => throw new SwitchExpressionException(database.Engine.Type)
         };
         // The clones keep every other option; the source copy reads the external table through the

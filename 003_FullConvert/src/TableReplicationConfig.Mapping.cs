@@ -72,12 +72,7 @@ public sealed partial class TableReplicationConfig
 
             if (!ManuallyMapped)
             {
-                QualifiedName name = target.ApplyCasing(target.Sanitized(Name.WithoutDatabaseAlias()), options.GetNameCasing());
-                if (!name.HasParent() && target.DefaultSchema.HasContent())
-                {
-                    name = name.WithParent(target.DefaultSchema);
-                }
-                TargetName = name;
+                TargetName = ResolveTargetName(Name, source, target, options, true);
             }
 
             Table targetTable = targetExists ? target.FindTableExisting(TargetName, Name.Parent) : null;
@@ -202,6 +197,34 @@ public sealed partial class TableReplicationConfig
     }
 
     /// <summary>A target column built from the stored target settings of a column.</summary>
+    /// <summary>
+    /// The name a source table gets on the target: sanitized and cased for the target engine, and
+    /// (with withSchema) placed in the target's default schema when it names no schema.
+    /// </summary>
+    public static QualifiedName ResolveTargetName(QualifiedName sourceName, IDatabase source, IDatabase target, ReplicationOptionsViewModel options, bool withSchema)
+    {
+        QualifiedName name = target.ApplyCasing(target.Sanitized(sourceName.WithoutDatabaseAlias()), options.GetNameCasing());
+        if (withSchema && !name.HasParent() && target.DefaultSchema.HasContent())
+        {
+            name = name.WithParent(target.DefaultSchema);
+        }
+        return name;
+    }
+
+    /// <summary>The CREATE TABLE statement of the table's target columns under the given name.</summary>
+    public string BuildCreateTableSql(IDatabase target, QualifiedName name)
+    {
+        Table table = target.NewTable(name);
+        table.AddColumn(GetTargetTableColumns());
+        return table.GetSql(target, true);
+    }
+
+    /// <summary>A table is mapped once its selected columns have target columns.</summary>
+    public bool IsMappingAllowed(ReplicationProjectType projectType, ReplicationOptionsViewModel options) => GetTargetTableColumns().Length > 0;
+
+    /// <summary>What the source reader selects for each selected column: its name, expanded for the source engine.</summary>
+    public IEnumerable<string> GetSourceColumnExpressions(IDatabase source) => GetSourceTableColumns().Select(c => source.Expanded(c.Name));
+
     private static TableColumn NewTargetColumn(CustomizedColumn column, IDatabase target)
     {
         TableColumn targetColumn = Creator.NewColumn(target.Engine, column.TargetName ?? column.Name);

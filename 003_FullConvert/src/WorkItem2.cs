@@ -137,6 +137,8 @@ public sealed class WorkItem2
 
     public CountRequest GetRecordCount() => recordCount;
 
+    public void SetTableLoad(LoadTableDataItem value) => tableLoad = value;
+
     public LoadTableDataItem GetTableLoad() => tableLoad;
 
     /// <summary>The name of the table the payload is about, or null when the payload names none.</summary>

@@ -57,6 +57,8 @@ public sealed class TableDefinition
     public void SetResolvedSourceName(string value) => resolvedSourceName = value;
     public void SetResolvedTargetName(string value) => resolvedTargetName = value;
     public void SetDistributionDdl(string value) => distributionDdl = value;
+    /// <summary>The table's constraints (its foreign keys), kept with the definition.</summary>
+    public ColumnMapping[] ColumnMappings { get; set; }
 }
 
 /// <summary>An index to create on the target: the table, the index name, its statements and columns.</summary>
@@ -76,6 +78,8 @@ public sealed class IndexDefinition2
     public void SetElementSql(string[] value) => elementSql = value;
     public void SetIndexColumns(string[] value) => indexColumns = value;
     public string[] GetIndexColumns() => indexColumns;
+    public string GetIndexName() => indexName;
+    public QualifiedName GetTargetObjectName() => targetObjectName;
 }
 
 /// <summary>Source and target name of a table to truncate or create (TableCreator reads them as hha and hgy).</summary>
@@ -163,6 +167,14 @@ public sealed class LoadTableDataItem
     public QualifiedName TableName { get; set; }
     public QualifiedName StagingTableName { get; set; }
     public string SourceTableCondition { get; set; }
+    /// <summary>The load itself (issue 11, set by the planner's slice planner): the source table, its
+    /// columns and column expressions, the target columns, the load mode and the slice's progress.</summary>
+    public QualifiedName SourceName { get; set; }
+    public TableColumn[] SourceColumns { get; set; }
+    public TableColumn[] TargetColumns { get; set; }
+    public string[] Expressions { get; set; }
+    public LoadMode LoadMode { get; set; }
+    public TransferStatus Status { get; set; }
 }
 
 /// <summary>The cleanup after a table load: the table, its staging table, and the filter of the rows (MainWindowViewModel reads hhu and pel).</summary>

@@ -77,15 +77,6 @@ public sealed partial class MetadataLoader
         this.cancellationToken = cancellationToken;
         defaultComparisonOptions = replicationOptions;
         tables = project.GetTables().ToArray();
-        // A table's run id is its position: MetadataSource files each table's records and errors
-        // under it.
-        for (int i = 0; i < tables.Length; i++)
-        {
-            tables[i].SetRunId(i);
-            tables[i].GetProgressCounters().GetResult().IdRunTable = i;
-            tables[i].GetComparisonStats().IdRunTable = i;
-            tables[i].GetComparisonStatsBackup().IdRunTable = i;
-        }
         startTime = DateTime.Now;
         runStopwatch.Start();
     }
@@ -97,7 +88,31 @@ public sealed partial class MetadataLoader
         return source;
     }
 
-    public Task<ResultTuple> RunCoreAsync() => RunPipelineAsync();
+    /// <summary>
+    /// The run's tables come from the options' selection; ReplicateTablesStateMachine applies the
+    /// project's settings to each and gives it its run id (the position under which MetadataSource
+    /// files its records and errors) before the stage list, which reads those settings, is built.
+    /// </summary>
+    public async Task<ResultTuple> RunCoreAsync()
+    {
+        await ReplicateTablesAsync(false, databaseOptions.QualifiedNames, databaseOptions.TableSelection);
+        return await RunPipelineAsync();
+    }
+
+    private Task ReplicateTablesAsync(bool includeAllTables, Meta.QualifiedName[] tableNames, TableSelection selection)
+    {
+        var machine = new ReplicateTablesStateMachine
+        {
+            Builder = System.Runtime.CompilerServices.AsyncTaskMethodBuilder.Create(),
+            Owner = this,
+            IncludeAllTables = includeAllTables,
+            TableNames = tableNames,
+            Selection = selection,
+            State = -1,
+        };
+        machine.Builder.Start(ref machine);
+        return machine.Builder.Task;
+    }
 
     public int GetWorkerId() => workerId;
 

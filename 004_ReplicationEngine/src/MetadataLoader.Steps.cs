@@ -25,16 +25,10 @@ public sealed partial class MetadataLoader
     /// Runs the loader over the tables that the selection names: all tables, those given by name,
     /// or all the others.
     /// </summary>
-    public Task<ResultTuple> ExecuteAsync(TableSelection selection, QualifiedName[] tableNames, bool onlyOwnTransactions)
+    public async Task<ResultTuple> ExecuteAsync(TableSelection selection, QualifiedName[] tableNames, bool onlyOwnTransactions)
     {
-        var names = tableNames ?? [];
-        SetTables(selection switch
-        {
-            TableSelection.Selected => metaContext.GetTables().Where(table => names.Contains(table.GetSourceName())).ToArray(),
-            TableSelection.Unselected => metaContext.GetTables().Where(table => !names.Contains(table.GetSourceName())).ToArray(),
-            _ => metaContext.GetTables().ToArray(),
-        });
-        return RunCoreAsync();
+        await ReplicateTablesAsync(false, tableNames, selection);
+        return await RunPipelineAsync();
     }
 
     /// <summary>

@@ -71,7 +71,7 @@ public sealed partial class ReplicationTable {
   /// <summary>
   /// Defaults to Everything, and ParseTableFromXml keeps this default when its attribute is absent.
   /// Outside replication, ConfigureForOperation turns index and foreign-key creation off for
-  /// Everything and Nothing.
+  /// every mode but Everything and None.
   /// </summary>
   private DataCopying dataCopying = DataCopying.Everything;
 
@@ -1469,7 +1469,8 @@ public sealed partial class ReplicationTable {
     // operation starts from empty ones.
     if (operation is not (ReplicationOperation.ComparedDiffReplication or ReplicationOperation.Recovery))
       SetComparisonStats(new RecordStatistics());
-    SetStorageTemperature(default);
+    // The plain load's temperature, as the field starts (006's enum begins with Hot, not Cold).
+    SetStorageTemperature(Meta.FileStorage.StorageTemperature.Cold);
     // The partition count is taken before the expressions may be cleared below, so it reflects the
     // expressions held on entry.
     GetProgressCounters().GetResult().Partitions = GetPartitionCount();
@@ -1521,9 +1522,10 @@ public sealed partial class ReplicationTable {
         SetUseComputeExpressions(ProjectOptions.GetComputedColumnsEnabled());
       }
 
-      // Copy modes Everything and Nothing disable index and foreign-key creation and drop
-      // partition filters, manual mapping or not.
-      if (GetDataCopying() is DataCopying.Everything or DataCopying.None) {
+      // Copy modes other than Everything and None (those that keep the target's rows, as the
+      // settings' own rule has it) disable index and foreign-key creation and drop partition
+      // filters, manual mapping or not.
+      if (GetDataCopying() is not (DataCopying.Everything or DataCopying.None)) {
         SetCreateIndexes(false);
         SetCreateForeignKeys(false);
 

@@ -217,10 +217,8 @@ public sealed class EngineJobTests : IDisposable
         var file = SqliteFile($"create table {table} (id integer primary key, name text); insert into {table} values (1, 'a'), (2, 'b'), (3, 'c');");
         QualifiedName[] tables = [new(table)];
         var project = NewProject(ReplicationProjectType.Conversion, Sqlite(file), Postgres(), tables);
-        // The project's setting adds the validation stages; each table carries its own mode.
+        // The project's setting adds the validation stages and reaches each table as the run starts.
         project.GetOptions().SetDataValidation(Options.DataValidation.RecordCount);
-        foreach (var replicationTable in project.GetTables())
-            replicationTable.SetDataValidation(Options.DataValidation.RecordCount);
 
         var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
 

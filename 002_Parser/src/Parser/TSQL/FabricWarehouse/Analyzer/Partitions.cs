@@ -108,7 +108,7 @@ public static class Partitions
                 IEnumerable<decimal> decimals = collector.Clause.Values.Cast<RealLiteral2>().Select(v => v.AsDecimalFromDouble());
                 // The same Decimal column type is recorded whether the column is decimal, float or
                 // real.
-                SimpleDataType sdt = new(new ColumnDataType(EngineType.TSQL, ColumnType.Decimal), ColumnType.NotSpecified);
+                SimpleDataType sdt = new(new ColumnDataType(EngineType.TSQL, ColumnType.DECIMAL), ColumnType.Unknown);
                 ExplicitDecimalPartitioning decPart = new(partitionCol.Name.Name, decimals, sdt) { Definition = lexer.GetText(partitionTextRange), IsRight = collector.Clause.GetRangeType() == PartitionRangeType.Right };
                 return decPart;
             case DataType.Date or DataType.DateTime or DataType.DateTime2:
@@ -140,12 +140,12 @@ public static class Partitions
                 // The arms cover exactly the three types admitted by the enclosing case label.
                 ColumnType coltype = sqlType switch
                 {
-                    DataType.Date => ColumnType.Date,
-                    DataType.DateTime => ColumnType.DateTime,
-                    DataType.DateTime2 => ColumnType.DateTime2
+                    DataType.Date => ColumnType.DATE,
+                    DataType.DateTime => ColumnType.DATETIME,
+                    DataType.DateTime2 => ColumnType.DATETIME2_mssql
                 };
 
-                SimpleDataType sdtDt = new(new ColumnDataType(EngineType.TSQL, coltype), ColumnType.NotSpecified);
+                SimpleDataType sdtDt = new(new ColumnDataType(EngineType.TSQL, coltype), ColumnType.Unknown);
 
                 var res = new DatePartitioning(partitionCol.Name.Name, sdtDt, dts) { Definition = lexer.GetText(partitionTextRange), IsRight = collector.Clause.GetRangeType() == PartitionRangeType.Right};
                 return res;

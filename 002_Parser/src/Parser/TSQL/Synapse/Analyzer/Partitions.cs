@@ -86,7 +86,7 @@ public static class Partitions
         if (partitionOption.Values.Any(x => x is not RealLiteral2)) return partitioning;
         var explicitParts = partitionOption.Values.Cast<RealLiteral2>().Select(x => x.AsDecimalFromDouble());
         // The descriptor type is always Decimal, even when the column is declared Float or Real.
-        var decimalType = new SimpleDataType(new(EngineType.Synapse, ColumnType.Decimal), ColumnType.Unknown);
+        var decimalType = new SimpleDataType(new(EngineType.Synapse, ColumnType.DECIMAL), ColumnType.Unknown);
         return new ExplicitDecimalPartitioning(partitionColumnDef.Name.Name, explicitParts,
           decimalType)
         {
@@ -117,9 +117,9 @@ public static class Partitions
         // no default arm.
         var dataType = partitionColumnDef.DataType.GetDataType() switch
         {
-          DataType.Date => ColumnType.Date,
-          DataType.DateTime => ColumnType.DateTime,
-          DataType.DateTime2 => ColumnType.DateTime2
+          DataType.Date => ColumnType.DATE,
+          DataType.DateTime => ColumnType.DATETIME,
+          DataType.DateTime2 => ColumnType.DATETIME2_mssql
         };
 
         var type = new SimpleDataType(new(EngineType.Synapse, dataType), ColumnType.Unknown);
