@@ -13,8 +13,8 @@ public static class CounterIncrement
 {
     public static async Task<ResultTuple> IncrementCounterAsync(DataContext context, TableReference table, ExecutionOptions options)
     {
-        var columnName = context.pem.Expanded(table.gkf());
-        var tableName = context.pem.Expanded(table.gkd());
+        var columnName = context.pem.Expanded(table.Hash);
+        var tableName = context.pem.Expanded(table.InstanceName);
 
         var query = StringResources.GetString(-1029182447) + columnName + StringResources.GetString(-1029182461) + tableName;
 

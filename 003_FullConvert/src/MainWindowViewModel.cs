@@ -147,7 +147,7 @@ public static class DatabaseConnector2
         for (int i = 0; i < connectionTargets.SourceConnections.Length; i++)
         {
             IDatabase source = Creator.NewDatabase(WithFreeSshPort(connectionTargets.SourceConnections[i]));
-            source.Name = source.Name with { DatabaseAlias = connectionTargets.SourceAliases[i] };
+            source.Name = source.Name.WithDatabaseAlias(connectionTargets.SourceAliases[i]);
             source.ParentServer.Connection.CommandTimeoutSeconds = commandTimeout;
             source.DryRun = options.Verbose;
             StartLogging(source, false, context);
@@ -202,7 +202,7 @@ public static class DatabaseConnector2
     {
         if (info.UseSsh)
         {
-            info = info with { SshLocalForwardingPort = Helper.FreeTcpPort() };
+            info = info with { SshLocalForwardingPort = Util.Helper.FreeTcpPort() };
         }
         return info;
     }
@@ -214,7 +214,7 @@ public static class DatabaseConnector2
         // to context.hiz.
         database.Logger.Start(
             isTarget ? StringResources.GetString(-1029266640) : database.Name.AliasOrName,
-            ((string, string) entry) => context.hix(entry.Item1, StringResources.GetString(-1029181242) + entry.Item2 + StringResources.GetString(-1029262523) + Helper.Shortened(context.hja()) + StringResources.GetString(-1029243975)),
+            ((string, string) entry) => context.hix(entry.Item1, StringResources.GetString(-1029181242) + entry.Item2 + StringResources.GetString(-1029262523) + Util.Helper.Shortened(context.hja()) + StringResources.GetString(-1029243975)),
             (string line) => context.hiy(line, 0, 0),
             ((string, string) update) => context.hiz(update.Item1, update.Item2));
     }

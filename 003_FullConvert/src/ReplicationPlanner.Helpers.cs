@@ -43,8 +43,8 @@ public sealed partial class ReplicationPlanner
     /// <summary>Sequences are made only when a recreated table has an incrementing column.</summary>
     private bool NeedsRowLimit() => GetTables().Any(DelegateCache.Instance.HasCreatedIncrementingColumn);
 
-    /// <summary>A table whose database exports its data itself is left out of the intermediate copy.</summary>
-    private bool IsExcludedFromExport(TableReplicationConfig table) => GetTableDatabase(table) is not IExportDatabase { ShouldExport: true };
+    /// <summary>Only tables whose database exports their data go through the intermediate database.</summary>
+    private bool IsExcludedFromExport(TableReplicationConfig table) => GetTableDatabase(table) is IExportDatabase { ShouldExport: true };
 
     /// <summary>The first pass into the intermediate database is finished once its queued work is done.</summary>
     private System.Threading.Tasks.Task RunPostProcessAsync() => WaitForIdleAsync();

@@ -315,7 +315,7 @@ public sealed partial class MetadataLoader
         ProgressStage.Disconnecting => DisconnectWorkersAsync(),
         ProgressStage.ReadingMetadata => LoadMetadataAsync(),
         ProgressStage.ReadingTargetMetadata => ReadTargetMetadataAsync(),
-        ProgressStage.TableRecordCount => InitializeTableCountsAsync(),
+        ProgressStage.TableRecordCount => CountRecordsAsync(),
         ProgressStage.Mapping => ProcessTablesAsync(GetDatabase(), GetTables(), null, false),
         ProgressStage.Deduplicating => RunDeduplicatedPlanAsync(),
         ProgressStage.ConversionPrepare => ExecuteEngineSpecificWork(),
@@ -339,6 +339,16 @@ public sealed partial class MetadataLoader
         ProgressStage.DataValidationCompare => TableComparer.CompareTablesAsync(GetDatabase(), GetTables(), GetActionContext()),
         _ => ResultTuple.SuccessTask,
     };
+
+    /// <summary>
+    /// Counting records: the approximate table sizes first, then an exact count (RecordCountJobs)
+    /// of each table that those left without a count, or that is filtered or partitioned.
+    /// </summary>
+    private async Task<ResultTuple> CountRecordsAsync()
+    {
+        var result = await InitializeTableCountsAsync();
+        return result.Failed ? result : await RecordCountJobs.RunCountJobsAsync(GetTables(), GetPendingBatch(), GetActionContext());
+    }
 
     /// <summary>
     /// Reports the finished stage with its result and time.

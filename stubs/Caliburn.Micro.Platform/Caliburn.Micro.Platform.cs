@@ -8,6 +8,8 @@
 // ViewModelBinder applies the name conventions the views rely on: a ContentControl named after a
 // property shows that property's model through its located view, a button named after a method calls
 // it, and a TextBlock, TextBox or ToggleButton named after a property binds to it.
+// Message.Attach (short form) calls a named method of the element's DataContext on click, for elements the binder
+// does not reach (nested controls, data templates, windows opened directly).
 using System.Reflection;
 using System.Windows;
 using System.Windows.Controls;

@@ -228,6 +228,30 @@ public sealed class EngineJobTests : IDisposable
     }
 
     [Fact]
+    public async Task RecordCount_CountsTheRowsOfEachSourceTable()
+    {
+        // Tables never analysed have no size in PostgreSQL's statistics, so the counting stage
+        // counts their rows; copying None leaves the count as the stage found it.
+        var schema = _id;
+        _cleanup.Add($"pg:drop schema if exists {schema} cascade");
+        PgExec($"""
+            create schema {schema};
+            create table {schema}.a (id integer primary key);
+            create table {schema}.b (id integer primary key, note text);
+            insert into {schema}.a select generate_series(1, 3);
+            insert into {schema}.b select g, 'n' from generate_series(1, 5) g;
+            """);
+        QualifiedName[] tables = [new(schema, "a"), new(schema, "b")];
+        var project = NewProject(ReplicationProjectType.Conversion, Postgres(), Sqlite(Path.Combine(_dir, _id + "_t.db")), tables);
+        project.GetOptions().SetDataCopying(Options.DataCopying.None);
+
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Equal([3L, 5L], project.GetTables().OrderBy(table => table.GetSourceName().Name).Select(table => table.GetTableSettings().RecordsRun));
+    }
+
+    [Fact]
     public async Task FetchDdl_ReadsTheViewDefinitions()
     {
         // A source without a database alias stands for the worker's own connection, the target:

@@ -18,5 +18,8 @@ namespace ReplicationEngine
         SkippedMissing = 9,
         Partial = 10,
         NotCreated = 11,
+        // Added (issue 11, 003's planner): an unmapped table left as it is, or created without a mapping.
+        NotMapped = 12,
+        CreateUnmapped = 13,
     }
 }

@@ -61,7 +61,7 @@ namespace Meta.Model
     public enum IndexSubType
     {
         None, Invalid, Clustered, NonClustered, NonClusteredUnique, ClusteredColumnStore, NonClusteredColumnStore, CoveredColumnStore,
-        NonClusteredHash, Hash, Xml, Spatial, Rtree, BTree, Btree = BTree, Ascending, Descending, FullText, ColumnStore
+        NonClusteredHash, Hash, Xml, Spatial, Rtree, BTree, Btree = BTree, Ascending, Descending, FullText, ColumnStore, Filtered
     }
 
     public enum ConstraintType

@@ -1,0 +1,158 @@
+/*
+ * Added (issue 11): one worker of TableReplicator, written from its callers (TableReplicator, the
+ * work-item handlers in this part: DatabaseConnector2, SqlExecution, ShutdownHelper, TableCreator,
+ * BoundaryQuery, CounterIncrement). A Connect item gives the worker its own connections: the
+ * sources by alias (him) and the target (pem). hit carries out one WorkItem2 with the handler of its
+ * type and turns every outcome into a ResultTuple; the worker's log lines go to the run through the
+ * gateway (failures as alerts, statements and trace lines as progress lines).
+ */
+#nullable disable
+
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Runtime.CompilerServices;
+using System.Threading;
+using System.Threading.Tasks;
+
+using Meta;
+using Meta.Interfaces;
+
+using ReplicationEngine.WorkItems;
+
+using Util;
+
+public sealed class DataContext
+{
+    private readonly Guid id;
+    private readonly int index;
+    private readonly StoreGateway gateway;
+    private readonly CancellationToken token;
+    private readonly Dictionary<string, IDatabase> sources = [];
+    private bool active;
+    private bool logStatements;
+    private bool validate;
+
+    public DataContext(Guid id, int index, StoreGateway gateway, CancellationToken token)
+    {
+        this.id = id;
+        this.index = index;
+        this.gateway = gateway;
+        this.token = token;
+    }
+
+    /// <summary>The target database of the worker's connections.</summary>
+    public IDatabase pem;
+
+    /// <summary>The item the worker is carrying out; null between items.</summary>
+    public WorkItem2 pen;
+
+    /// <summary>The first source database.</summary>
+    public IDatabase SourceDatabase => sources.Values.FirstOrDefault();
+
+    /// <summary>The worker's id, which CompletionEvent reports.</summary>
+    public Guid hja() => id;
+
+    /// <summary>Marks the worker as taking items.</summary>
+    public void hje(bool value) => active = value;
+
+    /// <summary>Whether statements are written to the log (off for dry runs).</summary>
+    public void hji(bool value) => logStatements = value;
+
+    /// <summary>Whether the target is validated (checked by a connection).</summary>
+    public void hjk(bool value) => validate = value;
+
+    /// <summary>Keeps the worker's connections: the sources under their aliases, and the target.</summary>
+    public void him(IEnumerable<IDatabase> databases, IDatabase target)
+    {
+        sources.Clear();
+        foreach (IDatabase database in databases)
+        {
+            sources[database.Name.DatabaseAlias ?? string.Empty] = database;
+        }
+        pem = target;
+    }
+
+    public IEnumerable<IDatabase> hij() => sources.Values;
+
+    /// <summary>The database that holds a table: the source of its alias, else the target.</summary>
+    public IDatabase GetTargetDatabase(QualifiedName name) =>
+        name?.DatabaseAlias != null && sources.TryGetValue(name.DatabaseAlias, out IDatabase database) ? database : pem;
+
+    /// <summary>Lets running commands end before the connections close.</summary>
+    public Task hjl() => Task.CompletedTask;
+
+    /// <summary>A failure of the current item, with its stack trace.</summary>
+    public void hiv(string message, string stackTrace)
+    {
+        if (string.IsNullOrWhiteSpace(message) || token.IsCancellationRequested)
+        {
+            return;
+        }
+        var alert = new AlertMessage { Message = message };
+        alert.SetSourceName(Util.Helper.Shortened(id));
+        alert.SetTrace(stackTrace);
+        alert.SetTableIndex(pen?.GetTargetId());
+        alert.SetWorkItemId(pen?.GetAttempt());
+        gateway.OnConfigChanged(alert);
+    }
+
+    /// <summary>A trace line of a database's logger.</summary>
+    public void hix(string name, string message) => gateway.OnProgress(new ProgressInfo { Message = name, Details = message });
+
+    /// <summary>A statement the worker ran.</summary>
+    public void hiy(string sql, int sourceLevel, int targetLevel)
+    {
+        if (!logStatements)
+        {
+            return;
+        }
+        var line = new ProgressInfo { Sql = sql };
+        line.SetSourceLevel(sourceLevel);
+        line.SetTargetLevel(targetLevel);
+        gateway.OnProgress(line);
+    }
+
+    /// <summary>An update line of a database's logger.</summary>
+    public void hiz(string name, string message)
+    {
+        var line = new ProgressInfo { Message = name, Details = message };
+        line.SetIsHistory(true);
+        gateway.OnProgress(line);
+    }
+
+    /// <summary>Carries out one item; a handler's exception becomes a failure (a cancellation once the run is cancelled).</summary>
+    public async Task<ResultTuple> hit(WorkItem2 item)
+    {
+        pen = item;
+        ResultTuple result;
+        try
+        {
+            result = await (item.Type switch
+            {
+                WorkItemType.Connect => DatabaseConnector2.ConnectDatabasesAsync(this, item.GetSchedule(), item.Context ?? new ExecutionOptions { NeverCountRecords = false }),
+                WorkItemType.Disconnect => ShutdownHelper.ShutdownAsync(this),
+                WorkItemType.TruncateTable => TableCreator.CreateTableAsync(this, item.GetTruncation(), item.Context, gateway),
+                WorkItemType.CleanupDataLoad => SqlExecution.ExecuteRelationalSqlAsync(this, item.Cleanup, item.Context),
+                WorkItemType.CompareByRowVersion => BoundaryQuery.ComputeBoundariesAsync(this, item.Policy, item.Context, gateway),
+                WorkItemType.ResetIdentityCounters => CounterIncrement.IncrementCounterAsync(this, item.GetIdentityReset(), item.Context),
+                _ => throw new SwitchExpressionException(item.Type)
+            });
+        }
+        catch (Exception e)
+        {
+            result = token.IsCancellationRequested ? ResultTuple.Canceled : ResultTuple.Failure(e, item.Type.ToString());
+        }
+        finally
+        {
+            pen = null;
+        }
+
+        System.Console.Error.WriteLine($"DBG {item.Type} {result.Ok} {result.ErrorMessage}");
+        if (result is { Failed: true, Cancelled: false })
+        {
+            hiv(result.ErrorMessage, null);
+        }
+        return result;
+    }
+}
