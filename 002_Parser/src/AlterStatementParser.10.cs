@@ -712,13 +712,6 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         return ParseExpression(4, out expression);
     }
     /// <summary>
-    /// Reads additive and bitwise expressions, stopping at comparisons.
-    /// </summary>
-    bool ParseAdditiveExpression(out SqlExpression expression)
-    {
-        return ParseExpression(5, out expression);
-    }
-    /// <summary>
     /// Reads products, stopping at +, -, bitwise operators and anything weaker.
     /// </summary>
     bool ParseMultiplicativeExpression2(out SqlExpression expression)

@@ -17,7 +17,7 @@ using Parser.TSQL.Base.Ast;
 using TokenId = Parser.TSQL.Base.TokenId;
 using Statement = Parser.TSQL.Base.Ast.Statement;
 
-internal sealed partial class AlterStatementParser2 : TSQLSemanticLookahead
+internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 {
     /// <summary>
     /// Expects DROP as the look-ahead token. On success, statement holds the node built by the

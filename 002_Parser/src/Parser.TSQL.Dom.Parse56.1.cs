@@ -1,3 +1,4 @@
+using Parser.TSQL.Base;
 internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 {
     /// <summary>

@@ -130,7 +130,7 @@ public sealed class DataContext
         {
             result = await (item.Type switch
             {
-                WorkItemType.Connect => DatabaseConnector2.ConnectDatabasesAsync(this, item.GetSchedule(), item.Context ?? new ExecutionOptions { NeverCountRecords = false }),
+                WorkItemType.Connect => DatabaseConnector2.ConnectDatabasesAsync(this, item.GetSchedule(), item.Context),
                 WorkItemType.Disconnect => ShutdownHelper.ShutdownAsync(this),
                 WorkItemType.TruncateTable => TableCreator.CreateTableAsync(this, item.GetTruncation(), item.Context, gateway),
                 WorkItemType.CleanupDataLoad => SqlExecution.ExecuteRelationalSqlAsync(this, item.Cleanup, item.Context),
@@ -148,7 +148,6 @@ public sealed class DataContext
             pen = null;
         }
 
-        System.Console.Error.WriteLine($"DBG {item.Type} {result.Ok} {result.ErrorMessage}");
         if (result is { Failed: true, Cancelled: false })
         {
             hiv(result.ErrorMessage, null);

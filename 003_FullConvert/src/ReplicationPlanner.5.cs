@@ -183,9 +183,9 @@ public sealed partial class ReplicationPlanner
 		if (dt.IsEmpty()) return ResultTuple.Success;
 		Notifier.SetCounter(dt.Length);
 		planner.foreignKeys = GetPrimaryDatabase().FkInfos;
-		// includeUnmatched is true for the Portable app or the SqlServerFile engine.
+		// includeUnmatched is true for the Portable app or the LocalDb (SQL Server database file) engine.
 		planner.includeUnmatched = Util.Helper.AppName == AppName.Portable ||
-																							GetEngine().Type == EngineType.SqlServerFile;
+																							GetEngine().Type == EngineType.LocalDb;
 		var names = dt.Select(planner.ResolveTargetName)
 															.Where(DelegateCache.Instance.HasTargetName)
 															.ToArray();
@@ -305,9 +305,9 @@ public sealed partial class ReplicationPlanner
 			ISet<string> names, bool recreateMd)
 		{
 			if (db.CanReadAllMetadataAtOnce && !recreateMd) return;
-			// For Xtrf only one read is queued per file path; names is shared across the whole
+			// For Excel workbooks only one read is queued per file path; names is shared across the whole
 			// loop in QueueTableMetadata.
-			if (db.Engine.Type == EngineType.Xtrf && !names.Add(source.Name.FilePath)) return;
+			if (db.Engine.Type == EngineType.Excel && !names.Add(source.Name.FilePath)) return;
 			var p = new MetadataRequest
 			{
 				DatabaseName = db.Name.DatabaseAlias,

@@ -148,6 +148,8 @@ public sealed partial class ReplicationPlanner
     private void EnqueueSourceTarget(WorkItem2 item)
     {
         Interlocked.Increment(ref processedCount);
+        // Every item runs with the planner's execution options, also the ones the job helpers build.
+        item.Context ??= GetStorage();
         WorkerQueue.Enqueue((item, WorkerConnectivity.SourceAndTarget));
     }
 

@@ -11,7 +11,6 @@ using System.Collections.Immutable;
 using Parser.Base;
 using Parser.TSQL;
 using Parser.TSQL.Base;
-namespace Parser;
 
 internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 {

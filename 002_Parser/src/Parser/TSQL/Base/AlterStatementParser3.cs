@@ -8,7 +8,6 @@
  * only side effect is moving the token position.
  */
 using Parser.TSQL.Base;
-namespace Parser.TSQL.Base;
 internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 {
 	/// <summary>

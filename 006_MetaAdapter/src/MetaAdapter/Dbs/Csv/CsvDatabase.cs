@@ -96,6 +96,10 @@ public class CsvDatabase(Meta.Server parentServer, string? name = null) : BaseFi
 		return new CsvWriter(writeStream, columns, options);
 	}
 
+	// Added: the table's own file in the storage (GetTablePath), written as the stream overload writes.
+	public override IDirectDataWriter GetDirectTableWriter(ConnInfo info, QualifiedName tableName, LoaderColumnInfo[] columns, DirectTableWriterInfo writerInfo, string tableCommentSql)
+		=> GetDirectTableWriter(info, Storage.GetWriteStream(GetTablePath(tableName)), Encoding.UTF8, columns);
+
 	public override Table NewTable(QualifiedName name)
 	{
 		return new CsvTable(name, this);
