@@ -15,6 +15,7 @@ internal sealed class PartitionRebuildOptions(TextRange range) : AstNode(range)
     private OnOffOptionNode _maxDop;
     private SqlExpression _partitionNumber;
     private AstNode _sortInTempDb;
+    private OnOffOptionNode _resumable;
 
     internal SinglePartitionRebuildOptionType GetSinglePartitionOption() => _optionType;
 
@@ -64,6 +65,14 @@ internal sealed class PartitionRebuildOptions(TextRange range) : AstNode(range)
         set { _sortInTempDb = value; value?.SetParentNode(this); }
     }
 
+    /// <summary>The ON/OFF value of XML_COMPRESSION.</summary>
+    [Child]
+    internal OnOffOptionNode Resumable
+    {
+        get => _resumable;
+        set { _resumable = value; value?.SetParentNode(this); }
+    }
+
     public override string NodeName => nameof(PartitionRebuildOptions);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
@@ -78,6 +87,8 @@ internal sealed class PartitionRebuildOptions(TextRange range) : AstNode(range)
             visitor.Visit(PartitionNumber);
         if (SortInTempDb != null)
             visitor.Visit(SortInTempDb);
+        if (Resumable != null)
+            visitor.Visit(Resumable);
         base.AcceptChildren(ref visitor);
     }
 }

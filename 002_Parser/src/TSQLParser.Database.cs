@@ -258,11 +258,11 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
     // ===== CREATE USER =====
 
-    private bool ParseCreateUser(out CreateUserStatement ast)
+    private bool ParseCreateUser(out CreateUserTypeStatement ast)
     {
         // The CREATE USER keyword token is held in lookahead and consumed by the Advance below.
         var ft = LookAheadToken;
-        ast = new CreateUserStatement(ft.TextRange);
+        ast = new CreateUserTypeStatement(ft.TextRange);
 
         Advance();
         if (!ParseObjectNameToken(out var userName)) return false;

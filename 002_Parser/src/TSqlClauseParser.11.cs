@@ -535,7 +535,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             case TokenId.DollarIdentifier:
             default:
                 Advance();
-                name.SetName(TokenText);
+                name.Name = TokenText;
                 break;
         }
 

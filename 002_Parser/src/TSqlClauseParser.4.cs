@@ -674,7 +674,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             // AlterableStatement.
             if (statement is AlterableStatement alterableStatement)
             {
-                alterableStatement.SetIsReplace(isReplace);
+                alterableStatement.SetOrAlter(isReplace);
             }
         }
         else

@@ -860,4 +860,20 @@ internal sealed partial class TSqlClauseParser
         node.EndOffset = Token.EndOffset;
         return true;
     }
+
+    /// <summary>
+    /// A scalar expression is read as a full OR-level expression (AlterStatementParser2.ParseScalarExpression);
+    /// its end is moved to the last consumed token.
+    /// </summary>
+    private bool ParseScalarExpression(out SqlExpression output)
+    {
+        output = null;
+        if (!ParseOrExpression(out SqlExpression expression))
+        {
+            return false;
+        }
+        output = expression;
+        output.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

@@ -187,4 +187,13 @@ internal abstract partial class TSqlSemanticLookahead
             set[i] |= second[i];
         return set;
     }
+
+    /// <summary>DBCC SHRINKFILE / SHRINKDATABASE: the option after the target size (EMPTYFILE, NOTRUNCATE, TRUNCATEONLY).</summary>
+    protected static readonly byte[] ShrinkOptionTokens = TokenSet(TokenId.Emptyfile, TokenId.Notruncate, TokenId.Truncateonly);
+
+    /// <summary>KILL: the literal targets, a session id or a unit-of-work id string (other forms are tested apart).</summary>
+    protected static readonly byte[] KillTargetTokens = TokenSet(TokenId.IntegerLiteral, TokenId.StringLiteral, TokenId.LocalVar);
+
+    /// <summary>The style argument after a comma in a one-argument conversion function: a number.</summary>
+    protected static readonly byte[] StyleTokens = TokenSet(TokenId.IntegerLiteral);
 }
