@@ -876,4 +876,223 @@ internal sealed partial class TSqlClauseParser
         output.EndOffset = Token.EndOffset;
         return true;
     }
+
+    /// <summary>
+    /// (AlterStatementParser2.ParseSequenceOption.)
+    /// Reads one sequence option per call. The keyword sets the item kind, and any value expression
+    /// is stored in the field this code assigns for that kind. START requires WITH and INCREMENT
+    /// requires BY. RESTART takes an optional `WITH expr`, CACHE takes an optional value, and CYCLE
+    /// takes none.
+    /// </summary>
+    bool ParseSequenceOption(out SequenceOptions output)
+    {
+        output = new SequenceOptions(LookAheadToken.TextRange);
+        switch (GetLookAheadTokenKind())
+        {
+            case TokenId.Start:
+                Advance();
+                if (!TryConsumeToken(TokenId.With))
+                {
+                    return false;
+                }
+                output.SetItemKind(SequenceItemType.StartWith);
+                if (!ParseOrExpression(out var seq_start))
+                {
+                    return false;
+                }
+                output.Increment = seq_start;
+                break;
+            case TokenId.Restart:
+                Advance();
+                output.SetItemKind(SequenceItemType.Restart);
+                // A bare RESTART is complete; an expression is read only when WITH follows.
+                if (GetLookAheadTokenKind() == TokenId.With)
+                {
+                    Advance();
+                    if (!ParseOrExpression(out var seq_restart))
+                    {
+                        return false;
+                    }
+                    output.CacheSize = seq_restart;
+                }
+                break;
+            case TokenId.Increment:
+                Advance();
+                if (!TryConsumeToken(TokenId.By))
+                {
+                    return false;
+                }
+                output.SetItemKind(SequenceItemType.Increment);
+                if (!ParseOrExpression(out var seq_incr))
+                {
+                    return false;
+                }
+                output.StartValue = seq_incr;
+                break;
+            case TokenId.Minvalue:
+                Advance();
+                output.SetItemKind(SequenceItemType.MinValue);
+                if (!ParseOrExpression(out var seq_min))
+                {
+                    return false;
+                }
+                output.MaxValue = seq_min;
+                break;
+            case TokenId.Maxvalue:
+                Advance();
+                output.SetItemKind(SequenceItemType.MaxValue);
+                if (!ParseOrExpression(out var seq_max))
+                {
+                    return false;
+                }
+                output.MinValue = seq_max;
+                break;
+            case TokenId.Cycle:
+                Advance();
+                output.SetItemKind(SequenceItemType.Cycle);
+                break;
+            case TokenId.Cache:
+                Advance();
+                output.SetItemKind(SequenceItemType.Cache);
+                // CACHE alone is valid. A size is read only when the next token could begin an
+                // expression, using the same test as ParseColumnDefinition.
+                if (ExpressionStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
+                {
+                    if (!ParseOrExpression(out var seq_cache))
+                    {
+                        return false;
+                    }
+                    output.CycleOption = seq_cache;
+                }
+                break;
+            // NO combines with the keyword after it into a single kind. For example, `NO CYCLE`
+            // becomes NoCycle, while `NO INCREMENT` or a bare NO fails.
+            case TokenId.No:
+                {
+                    Advance();
+                    switch (GetLookAheadTokenKind())
+                    {
+                        case TokenId.Minvalue:
+                            Advance();
+                            output.SetItemKind(SequenceItemType.NoMinValue);
+                            break;
+                        case TokenId.Cache:
+                            Advance();
+                            output.SetItemKind(SequenceItemType.NoCache);
+                            break;
+                        case TokenId.Maxvalue:
+                            Advance();
+                            output.SetItemKind(SequenceItemType.NoMaxValue);
+                            break;
+                        case TokenId.Cycle:
+                            Advance();
+                            output.SetItemKind(SequenceItemType.NoCycle);
+                            break;
+                        default:
+                            return false;
+                    }
+                    break;
+                }
+            default:
+                return false;
+        }
+        output.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// (AlterStatementParser2.ParseGroupingSpecification.)
+    /// Parses CUBE(...) or ROLLUP(...) with one or more comma-separated expressions in Items. The
+    /// flag tells the two apart: it is set to true for ROLLUP and left as constructed for CUBE. For
+    /// example, `ROLLUP(a, b)` gives a flagged node with two Items.
+    /// </summary>
+    bool ParseGroupingSpecification(out FlaggedChildListNode output)
+    {
+        SqlExpression group_by_clause_expr;
+        Token start = LookAheadToken;
+        output = new FlaggedChildListNode(start.TextRange);
+        // The keyword is examined before it is consumed, so any other token fails with nothing
+        // consumed.
+        switch (GetLookAheadTokenKind())
+        {
+            case TokenId.Cube:
+                Advance();
+                break;
+            case TokenId.Rollup:
+                Advance();
+                output.SetFlag(true);
+                break;
+            default:
+                return false;
+        }
+        if (!TryConsumeToken(TokenId.OpenParen))
+        {
+            return false;
+        }
+        // At least one expression is required, so `CUBE()` fails here.
+        if (!ParseOrExpression(out group_by_clause_expr))
+        {
+            return false;
+        }
+        output.Items.Add(group_by_clause_expr);
+        // Each comma must be followed by another expression, so a trailing comma as in
+        // `ROLLUP(a,)` fails.
+        while (GetLookAheadTokenKind() == TokenId.Comma)
+        {
+            Advance();
+            if (!ParseOrExpression(out group_by_clause_expr))
+            {
+                return false;
+            }
+            output.Items.Add(group_by_clause_expr);
+        }
+        if (!TryConsumeToken(TokenId.CloseParen))
+        {
+            return false;
+        }
+        output.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+/// <summary>
+    /// (AlterStatementParser2.ParsePartitionByClause.)
+/// Requires BY after the skipped keyword and appends every expression that is returned. The call
+/// passes a List out argument, so it binds to a different ParseExpressionList overload than the
+/// StatementList one further down.
+/// </summary>
+bool ParsePartitionByClause(out ExpressionList2 ret) {
+  ret = new ExpressionList2(LookAheadToken.TextRange);
+  Advance();
+  if (!TryConsumeToken(TokenId.By)) return false;
+  List<SqlExpression> s1; if (!ParseExpressionList(out s1)) return false;
+  ret.Items.AddRange(s1);
+  ret.EndOffset = Token.EndOffset;
+  return true;
+}
+
+    /// <summary>
+    /// (AlterStatementParser2.ParseSelectElementList.)
+    /// Reads one or more select elements separated by commas into Nodes. The list ends at the first
+    /// token that is not a comma, and every comma must be followed by another element.
+    /// </summary>
+    bool ParseSelectElementList(out NodeListNode output)
+    {
+        output = new NodeListNode(LookAheadToken.TextRange);
+        if (!ParseSelectElement(out var new_col_spec))
+        {
+            return false;
+        }
+        output.Nodes.Add(new_col_spec);
+        while (GetLookAheadTokenKind() == TokenId.Comma)
+        {
+            Advance();
+            if (!ParseSelectElement(out new_col_spec))
+            {
+                return false;
+            }
+            output.Nodes.Add(new_col_spec);
+        }
+        output.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

@@ -196,4 +196,8 @@ internal abstract partial class TSqlSemanticLookahead
 
     /// <summary>The style argument after a comma in a one-argument conversion function: a number.</summary>
     protected static readonly byte[] StyleTokens = TokenSet(TokenId.IntegerLiteral);
+
+    /// <summary>CREATE / ALTER SEQUENCE: the words that open a sequence option (as ParseSequenceOption dispatches them).</summary>
+    protected static readonly byte[] SequenceOptionStartTokens = TokenSet(
+        TokenId.Start, TokenId.Restart, TokenId.Increment, TokenId.Minvalue, TokenId.Maxvalue, TokenId.Cycle, TokenId.Cache);
 }
