@@ -740,7 +740,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Field_Terminator:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -755,7 +755,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.String_Delimiter:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -771,7 +771,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.First_Row:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -786,7 +786,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Date_Format:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -802,7 +802,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Use_Type_Default:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -817,7 +817,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Encoding:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -832,7 +832,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Parser_Version:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -908,7 +908,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Content:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -923,7 +923,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.File_Name:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -940,7 +940,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Platform:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -955,7 +955,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Parameters:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -970,7 +970,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Environment_Variables:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1009,7 +1009,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     // The item type is set before the equals sign is checked, so a node returned
                     // on failure still records the keyword.
                     parameter.SetItemType(Parser.TSQL.Base.ExternalResourcePoolItemType.MaxCpuPercent);
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1027,7 +1027,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
                     parameter.SetItemType(Parser.TSQL.Base.ExternalResourcePoolItemType.MaxMemoryPercent);
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1043,7 +1043,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
                     parameter.SetItemType(Parser.TSQL.Base.ExternalResourcePoolItemType.MaxProcesses);
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }

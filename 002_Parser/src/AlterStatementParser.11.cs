@@ -107,7 +107,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 // '=' is required between keyword and value in every branch; without it the call
                 // fails with the keyword already consumed.
-                if (!TryConsumeToken(TokenId.EqualToRes))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -126,7 +126,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 node.SetOption(ExternalTableOptionType.FileFormat);
 
-                if (!TryConsumeToken(TokenId.EqualToRes))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -145,7 +145,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 node.SetOption(ExternalTableOptionType.Location);
 
-                if (!TryConsumeToken(TokenId.EqualToRes))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -267,7 +267,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Reject_Type:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualToRes))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -294,7 +294,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Reject_Value:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualToRes))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -314,7 +314,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Reject_Sample_Value:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualToRes))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -332,7 +332,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Rejected_Row_Location:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualToRes))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -528,7 +528,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.File:
                 Advance();
                 node.SetFileType(FileOrFilegroupType.File);
-                if (!TryConsumeToken(TokenId.EqualToRes))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -546,7 +546,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 node.SetFileType(FileOrFilegroupType.Filegroup);
 
-                if (!TryConsumeToken(TokenId.EqualToRes))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -577,7 +577,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
         Advance();
 
-        if (!TryConsumeToken(TokenId.EqualToRes))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -603,7 +603,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
         Advance();
 
-        if (!TryConsumeToken(TokenId.EqualToRes))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -629,7 +629,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
         Advance();
 
-        if (!TryConsumeToken(TokenId.EqualToRes))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -655,7 +655,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
         Advance();
 
-        if (!TryConsumeToken(TokenId.EqualToRes))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -681,7 +681,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
         Advance();
 
-        if (!TryConsumeToken(TokenId.EqualToRes))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -856,7 +856,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                         // as one Base64 directive.
                         case TokenId.Binary:
                             Advance();
-                            if (!TryConsumeToken(TokenId.BaseTerm))
+                            if (!TryConsumeToken(TokenId.Base64))
                             {
                                 return false;
                             }

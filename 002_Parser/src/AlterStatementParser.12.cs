@@ -124,7 +124,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
                     result.SetGenerateNewKeysDateOptionsType(GenerateNewKeysDateOptionsType.ExpiryDate);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -143,7 +143,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
                     result.SetGenerateNewKeysDateOptionsType(GenerateNewKeysDateOptionsType.StartDate);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1648,7 +1648,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         result = new BlockNode2(LookAheadToken.TextRange);
         Advance();
 
-        if (!TryConsumeToken(TokenId.Equal))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -1731,7 +1731,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 return false;
         }
 
-        if (!TryConsumeToken(TokenId.Equal))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }

@@ -170,7 +170,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Max_Grant_Percent:
                 Advance();
                 result.SetHintType(QueryHintType.MaxGrantPercent);
-                if (!TryConsumeToken(TokenId.EqualsOper))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 SqlExpression maxGrantPercent;
                 if (!ParseOrExpression(out maxGrantPercent))
@@ -180,7 +180,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Min_Grant_Percent:
                 Advance();
                 result.SetHintType(QueryHintType.MinGrantPercent);
-                if (!TryConsumeToken(TokenId.EqualsOper))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 SqlExpression minGrantPercent;
                 if (!ParseOrExpression(out minGrantPercent))
@@ -380,7 +380,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         {
             Advance();
             result.SetOptionType(QueryOptionType.Label);
-            if (!TryConsumeToken(TokenId.EqualsOper))
+            if (!TryConsumeToken(TokenId.Equality))
                 return false;
             QuotedStringLiteral labelValue;
             if (!ParseStringLiteral(out labelValue))
@@ -411,7 +411,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // expression, which is stored in Inner.
         result = new ParenthesizedNode3(LookAheadToken.TextRange);
         Advance();
-        if (!TryConsumeToken(TokenId.EqualsOper))
+        if (!TryConsumeToken(TokenId.Equality))
             return false;
         SqlExpression value;
         if (!ParseOrExpression(out value))
@@ -580,7 +580,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Max_Queue_Readers:
                 Advance();
                 result.SetActivationItemType(QueueSettingActivationItemType.MaxQueueReaders);
-                if (!TryConsumeToken(TokenId.EqualsOper))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 SqlExpression maxQueueReaders;
                 if (!ParseOrExpression(out maxQueueReaders))
@@ -590,7 +590,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Procedure_Name:
                 Advance();
                 result.SetActivationItemType(QueueSettingActivationItemType.ProcedureName);
-                if (!TryConsumeToken(TokenId.EqualsOper))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 FullyQualifiedNameNode procedureName;
                 if (!ParseMultiPartIdentifier(out procedureName))
@@ -600,7 +600,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Status:
                 Advance();
                 result.SetActivationItemType(QueueSettingActivationItemType.Status);
-                if (!TryConsumeToken(TokenId.EqualsOper))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 OnOffOptionNode statusOption;
                 if (!ParseOnOffOption(out statusOption))
@@ -792,7 +792,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // which is stored in Operand.
         result = new SingleChildNode5(LookAheadToken.TextRange);
         Advance();
-        if (!TryConsumeToken(TokenId.EqualsOper))
+        if (!TryConsumeToken(TokenId.Equality))
             return false;
         SimpleName variable;
         if (!ParseVariable(out variable))
@@ -901,7 +901,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Compress_All_Row_Groups:
                 Advance();
                 result.SetOptionType(ReorganizeIndexOptionType.CompressAllRowGroups);
-                if (!TryConsumeToken(TokenId.EqualsOper))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 OnOffOptionNode compressAllRowGroups;
                 if (!ParseOnOffOption(out compressAllRowGroups))
@@ -913,7 +913,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Lob_Compaction:
                 Advance();
                 result.SetOptionType(ReorganizeIndexOptionType.LobCompaction);
-                if (!TryConsumeToken(TokenId.EqualsOper))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 OnOffOptionNode lobCompaction;
                 if (!ParseOnOffOption(out lobCompaction))
@@ -1051,7 +1051,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                         break;
                     case TokenId.For:
                         Advance();
-                        if (!TryConsumeToken(TokenId.XmlIdent))
+                        if (!TryConsumeToken(TokenId.Xml))
                             return false;
                         result.SetResultSetsDefinitionType(ResultSetsDefinitionType.AsForXml);
                         break;
@@ -1088,7 +1088,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Max_Duration:
                 Advance();
                 result.SetResumableOption(ResumableIndexOptionType.MaxDuration);
-                if (!TryConsumeToken(TokenId.EqualsOper))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 SqlExpression maxDuration;
                 if (!ParseOrExpression(out maxDuration))
@@ -1102,7 +1102,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Maxdop:
                 Advance();
                 result.SetResumableOption(ResumableIndexOptionType.MaxDop);
-                if (!TryConsumeToken(TokenId.EqualsOper))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 NumericLiteral maxDop;
                 if (!ParseKeyword(out maxDop))

@@ -182,7 +182,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Print)
                 {
-                    if (!ParseExpressionList(out var print))
+                    if (!ParseExpressionList(out StatementList print))
                     {
                         return false;
                     }
@@ -278,7 +278,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Goto)
                 {
-                    if (!ParseColumnReference(out var gotoStatement))
+                    if (!ParseColumnReference(out ExpressionStatement3 gotoStatement))
                     {
                         return false;
                     }
@@ -779,7 +779,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
             case TokenId.StringLiteral:
                 {
-                    if (!ParseStringLiteral(out var stringLiteral))
+                    if (!ParseStringLiteral(out QuotedStringLiteral stringLiteral))
                     {
                         return false;
                     }
@@ -923,11 +923,11 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     // The option type is set before = is checked, so a node returned from a failed
                     // parse already carries its type.
                     obj.SetKeyOptionType(SymmetricKeyOptionType.KeySource);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
-                    if (!ParseStringLiteral(out var stringLiteral))
+                    if (!ParseStringLiteral(out QuotedStringLiteral stringLiteral))
                     {
                         return false;
                     }
@@ -938,7 +938,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
                     obj.SetKeyOptionType(SymmetricKeyOptionType.Algorithm);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -953,11 +953,11 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
                     obj.SetKeyOptionType(SymmetricKeyOptionType.IdentityValue);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
-                    if (!ParseStringLiteral(out var stringLiteral))
+                    if (!ParseStringLiteral(out QuotedStringLiteral stringLiteral))
                     {
                         return false;
                     }
@@ -968,11 +968,11 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
                     obj.SetKeyOptionType(SymmetricKeyOptionType.ProviderKeyName);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
-                    if (!ParseStringLiteral(out var stringLiteral))
+                    if (!ParseStringLiteral(out QuotedStringLiteral stringLiteral))
                     {
                         return false;
                     }
@@ -982,7 +982,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Creation_Disposition:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1142,7 +1142,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         {
             case TokenId.Data_Consistency_Check:
                 Advance();
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1154,7 +1154,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.History_Retention_Period:
                 Advance();
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1221,7 +1221,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.History_Table:
                 Advance();
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1249,7 +1249,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     {
         obj = new ItemListNode7(this.LookAheadToken.TextRange);
         Advance();
-        if (!TryConsumeToken(TokenId.Equal))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -1388,7 +1388,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 if (tokenId == TokenId.OpenParen)
                 {
                     Advance();
-                    if (!ParseIndexOption(out var firstIndexOption))
+                    if (!ParseIndexOption(out EmptyNode3 firstIndexOption))
                     {
                         return false;
                     }
@@ -1396,7 +1396,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     while (GetLookAheadTokenKind() == TokenId.Comma)
                     {
                         Advance();
-                        if (!ParseIndexOption(out var nextIndexOption))
+                        if (!ParseIndexOption(out EmptyNode3 nextIndexOption))
                         {
                             return false;
                         }
@@ -1410,7 +1410,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 else if (tokenId == TokenId.Fillfactor)
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }

@@ -1200,7 +1200,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                         // by an opening parenthesis. That last check looks two tokens ahead.
                         if ((FunctionNameTokens[(int)LookAheadToken.Id] != 0)
                             || AheadIsTokenSequence(TokenId.Colon, TokenId.Colon)
-                            || AheadIsTokenSequence(TokenId.QuotedIdentifier, TokenId.Colon)
+                            || AheadIsTokenSequence(TokenId.BracketedIdentifier, TokenId.Colon)
                             || AheadIsIdentifier()
                             || (AheadIsDataTypeName() && AheadTwoIs(TokenId.OpenParen)))
                         {

@@ -252,7 +252,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
             // The USING value must be a string literal, not a general expression; it is stored in
             // JoinCondition.
-            if (!ParseStringLiteral(out var updateOption)) return false;
+            if (!ParseStringLiteral(out QuotedStringLiteral updateOption)) return false;
 
             pElement.JoinCondition = updateOption;
         }
@@ -271,7 +271,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     {
         pElement = new TripleOperandNode(LookAheadToken.TextRange);
 
-        if (!ParseFunctionCall(out var qualifiedName)) return false;
+        if (!ParseFunctionCall(out BinaryTypedNode qualifiedName)) return false;
 
         pElement.Target = qualifiedName;
 
@@ -370,7 +370,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // as a method call with no operator.
         if (AheadIsExpressionStart())
         {
-            if (!ParseFunctionCall(out var functionCall)) return false;
+            if (!ParseFunctionCall(out BinaryTypedNode functionCall)) return false;
 
             pElement.Target = functionCall;
             pElement.SetUpdateSetItemType(UpdateSetItemType.MethodCall);
@@ -675,7 +675,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
         if (!TryConsumeToken(TokenId.OpenParen)) return false;
 
-        if (!ParseExpressionList(out var parameterList)) return false;
+        if (!ParseExpressionList(out List<SqlExpression> parameterList)) return false;
 
         pElement.ColumnItems.AddRange(parameterList!);
 
@@ -972,7 +972,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
         Advance();
 
-        if (!ParseColumnDefinition(out var index)) return false;
+        if (!ParseColumnDefinition(out ExpressionQuadNode index)) return false;
 
         pElement.Entries.Add(index!);
 
@@ -980,7 +980,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         {
             Advance();
 
-            if (!ParseColumnDefinition(out var additionalIndex)) return false;
+            if (!ParseColumnDefinition(out ExpressionQuadNode additionalIndex)) return false;
 
             pElement.Entries.Add(additionalIndex!);
         }

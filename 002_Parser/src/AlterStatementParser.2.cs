@@ -209,7 +209,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     {
                         Advance();
 
-                        if (!TryConsumeToken(TokenId.Equal))
+                        if (!TryConsumeToken(TokenId.Equality))
                             return false;
 
                         // PARTITION = n stores n in FromPartition. PARTITION = ALL is consumed and
@@ -325,7 +325,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                         {
                             Advance();
 
-                            if (!TryConsumeToken(TokenId.Equal))
+                            if (!TryConsumeToken(TokenId.Equality))
                                 return false;
 
                             NumericLiteral pn;
@@ -621,7 +621,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetOptionType(AlterLoginSetOptionType.Password);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 tk = GetLookAheadTokenKind();
@@ -668,7 +668,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     if (GetLookAheadTokenKind() == TokenId.Old_Password)
                     {
                         Advance();
-                        if (!TryConsumeToken(TokenId.Equal))
+                        if (!TryConsumeToken(TokenId.Equality))
                             return false;
 
                         QuotedStringLiteral op;
@@ -724,7 +724,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetOptionType(AlterLoginSetOptionType.DefaultDatabase);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 SimpleName dd;
@@ -740,7 +740,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetOptionType(AlterLoginSetOptionType.DefaultLanguage);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 SimpleName dl;
@@ -754,7 +754,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Name:
                 Advance();
                 a.SetOptionType(AlterLoginSetOptionType.Name);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 SimpleName na;
@@ -773,7 +773,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetOptionType(AlterLoginSetOptionType.CheckPolicy);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 OnOffOptionNode on;
@@ -790,7 +790,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetOptionType(AlterLoginSetOptionType.CheckExpiration);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 OnOffOptionNode ox;
@@ -806,7 +806,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetOptionType(AlterLoginSetOptionType.Credential);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 SimpleName cr;
@@ -1187,7 +1187,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                             a.SetResourceGovernorType(AlterResourceGovernorType.WithClassifierFunction);
 
-                            if (!TryConsumeToken(TokenId.Equal))
+                            if (!TryConsumeToken(TokenId.Equality))
                                 return false;
 
                             // The classifier is a multi-part name when the lookahead is marked in
@@ -1221,7 +1221,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                             a.SetResourceGovernorType(AlterResourceGovernorType.WithMaxOutstandingIoPerVolume);
 
-                            if (!TryConsumeToken(TokenId.Equal))
+                            if (!TryConsumeToken(TokenId.Equality))
                                 return false;
 
                             SqlExpression fl;
@@ -1382,7 +1382,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetItemType(AlterRouteItemType.ServiceName);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 QuotedStringLiteral sn;
@@ -1398,7 +1398,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetItemType(AlterRouteItemType.BrokerInstance);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 QuotedStringLiteral bi;
@@ -1414,7 +1414,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetItemType(AlterRouteItemType.Lifetime);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 SqlExpression lt;
@@ -1432,7 +1432,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetItemType(AlterRouteItemType.Address);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 QuotedStringLiteral ad;
@@ -1448,7 +1448,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetItemType(AlterRouteItemType.MirrorAddress);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 QuotedStringLiteral ma;
@@ -1488,7 +1488,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetAlterType(AlterSearchPropertyListAddItemType.SetGuid);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 QuotedStringLiteral pt;
@@ -1504,7 +1504,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetAlterType(AlterSearchPropertyListAddItemType.IntId);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 NumericLiteral nl;
@@ -1520,7 +1520,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetAlterType(AlterSearchPropertyListAddItemType.Description);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 QuotedStringLiteral pd;
@@ -1608,7 +1608,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 a.SetRoleType(AlterRoleType.WithName);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 SimpleName id1b;

@@ -140,7 +140,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// DEFAULT, or a special keyword sequence is ahead.</summary>
     bool IsColumnOptionKeyword() => GetLookAheadTokenKind() is TokenId.Collate or TokenId.Identity or TokenId.Not or TokenId.Null
         or TokenId.Rowguidcol or TokenId.Encrypted or TokenId.Filestream or TokenId.Masked or TokenId.Sparse
-        || AheadIsTokenSequence(TokenId.Constraint, TokenId.Id, TokenId.Default)
+        || AheadIsTokenSequence(TokenId.Constraint, TokenId.Identifier, TokenId.Default)
         || AheadIsTokenSequence(TokenId.Default)
         || AheadIsSpecialKeywordSequence();
 
@@ -204,7 +204,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         or TokenId.Tran or TokenId.Transaction or TokenId.Truncate or TokenId.Update or TokenId.Use
         or TokenId.Waitfor or TokenId.While or TokenId.With or TokenId.Atomic or TokenId.Disable or TokenId.Enable
         or TokenId.Get or TokenId.Go or TokenId.Send or TokenId.Throw or TokenId.Try
-        || AheadIsTokenSequence(TokenId.Id) && HasNoTrailingStatement();
+        || AheadIsTokenSequence(TokenId.Identifier) && HasNoTrailingStatement();
 
     /// <summary>Returns true if the upcoming token is CONVERSATION.</summary>
     bool IsConversationToken() => GetLookAheadTokenKind() == TokenId.Conversation;

@@ -362,7 +362,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 // AheadTwoIs(OpenParen)). A data type name followed by an opening parenthesis
                 // qualifies, while a data type name alone qualifies only if AheadIsIdentifier
                 // holds. Two consecutive Minus tokens, or Plus followed by Minus, also qualify.
-                return AheadIsTokenSequence(TokenId.Minus, TokenId.Minus) || AheadIsTokenSequence(TokenId.Plus, TokenId.Minus) || AheadIsIdentifier() || AheadIsDataTypeName() && AheadTwoIs(TokenId.OpenParen);
+                return AheadIsTokenSequence(TokenId.Subtraction, TokenId.Subtraction) || AheadIsTokenSequence(TokenId.Addition, TokenId.Subtraction) || AheadIsIdentifier() || AheadIsDataTypeName() && AheadTwoIs(TokenId.OpenParen);
         }
     }
     private bool IsUnpivotKeyword()

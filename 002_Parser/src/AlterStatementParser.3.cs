@@ -32,7 +32,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     // A missing "=" ends the match with false after the option type has already
                     // been set, so callers must not trust the node's contents when the result is
                     // false.
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
                     // ParseOrExpression accepts a full expression here, so BATCHSIZE = 10 * 100
                     // parses just as a plain 1000 does.
                     if (false == ParseOrExpression(out var Λ0)) return false;
@@ -45,42 +45,42 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 case TokenId.Codepage:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.CodePage);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ1)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ1)) return false;
                     option.FirstRow = Λ1;
                     break;
                 case TokenId.Datafiletype:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.DataFileType);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ2)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ2)) return false;
                     option.LastRow = Λ2;
                     break;
                 case TokenId.Data_Source:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.DataSource);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ3)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ3)) return false;
                     option.BatchSize = Λ3;
                     break;
                 case TokenId.Errorfile:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.ErrorFile);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ4)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ4)) return false;
                     option.KeepNulls = Λ4;
                     break;
                 case TokenId.Errorfile_Data_Source:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.ErrorFileDataSource);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ5)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ5)) return false;
                     option.MaxErrors = Λ5;
                     break;
                 case TokenId.Firstrow:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FirstRow);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
                     if (false == ParseOrExpression(out var Λ6)) return false;
                     option.DataFile = Λ6;
                     break;
@@ -91,8 +91,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 case TokenId.Formatfile_Data_Source:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FormatFileDataSource);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ7)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ7)) return false;
                     option.BatchSize = Λ7;
                     break;
                 case TokenId.Keepidentity:
@@ -106,21 +106,21 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 case TokenId.Kilobytes_Per_Batch:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.KilobytesPerBatch);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
                     if (false == ParseOrExpression(out var Λ8)) return false;
                     option.FormatFile = Λ8;
                     break;
                 case TokenId.Lastrow:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.LastRow);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
                     if (false == ParseOrExpression(out var Λ9)) return false;
                     option.FieldTerminator = Λ9;
                     break;
                 case TokenId.Maxerrors:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.MaxErrors);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
                     if (false == ParseOrExpression(out var Λ10)) return false;
                     option.RowTerminator = Λ10;
                     break;
@@ -144,7 +144,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 case TokenId.Rows_Per_Batch:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.RowsPerBatch);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
                     if (false == ParseOrExpression(out var Λ13)) return false;
                     option.CodePage = Λ13;
                     break;
@@ -155,36 +155,36 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 case TokenId.Format:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.Format);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ14)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ14)) return false;
                     option.FireTriggers = Λ14;
                     break;
                 case TokenId.Fieldquote:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FieldQuote);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ15)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ15)) return false;
                     option.KeepIdentity = Λ15;
                     break;
                 case TokenId.Formatfile:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FormatFile);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ16)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ16)) return false;
                     option.TableLock = Λ16;
                     break;
                 case TokenId.Fieldterminator:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FieldTerminator);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ17)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ17)) return false;
                     option.CheckConstraints = Λ17;
                     break;
                 case TokenId.Rowterminator:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.RowTerminator);
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
-                    if (false == ParseStringLiteral(out var Λ18)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ18)) return false;
                     option.OrderHint = Λ18;
                     break;
                 // Any token that is not a known option keyword is left unconsumed, so the caller
@@ -225,7 +225,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         switch (GetLookAheadTokenKind()) {
             case TokenId.Auto_Cleanup:
                 Advance();
-                if (false == TryConsumeToken(TokenId.Equal)) return false;
+                if (false == TryConsumeToken(TokenId.Equality)) return false;
                 // OnOffTokenSet is indexed by the raw token id. A zero entry means the token after
                 // "=" is neither ON nor OFF, so the option is rejected without consuming it.
                 if (OnOffTokenSet[(int)LookAheadToken.Id] == 0) return false;
@@ -233,7 +233,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 break;
             case TokenId.Change_Retention:
                 Advance();
-                if (false == TryConsumeToken(TokenId.Equal)) return false;
+                if (false == TryConsumeToken(TokenId.Equality)) return false;
                 // The retention amount is read through ParseKeyword rather than an expression
                 // parser, so only a single token is taken as the count.
                 if (false == ParseKeyword(out var Λ0)) return false;
@@ -502,7 +502,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     Advance();
                     if (GetLookAheadTokenKind() == TokenId.Bucket_Count) {
                         Advance();
-                        if (false == TryConsumeToken(TokenId.Equal)) return false;
+                        if (false == TryConsumeToken(TokenId.Equality)) return false;
                         if (false == ParseKeyword(out var Λ3)) return false;
                         constraint.ForeignKey = Λ3;
                     } else if (IndexOptionStartTokenSet[(int)LookAheadToken.Id] != 0) {
@@ -519,7 +519,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     if (false == TryConsumeToken(TokenId.CloseParen)) return false;
                 } else if (kind == TokenId.Fillfactor) {
                     Advance();
-                    if (false == TryConsumeToken(TokenId.Equal)) return false;
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
                     if (false == ParseKeyword(out var Λ6)) return false;
                     constraint.IndexName = Λ6;
                 } else {
@@ -755,7 +755,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
             if (false == ParseTextKeyword(out var Λ1)) return false;
             expression = Λ1;
         } else if (kind == TokenId.StringLiteral) {
-            if (false == ParseStringLiteral(out var Λ2)) return false;
+            if (false == ParseStringLiteral(out QuotedStringLiteral Λ2)) return false;
             expression = Λ2;
             // A string literal may carry a COLLATE clause, and the collation name is stored in the
             // literal's Inner.

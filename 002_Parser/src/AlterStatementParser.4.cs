@@ -1597,7 +1597,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
           subItem.SetSubItemType(CreateColumnEncryptionKeySubItemType.ColumnMasterKey);
 
-          if (!TryConsumeToken(TokenId.EqualsSign))
+          if (!TryConsumeToken(TokenId.Equality))
             return false;
 
           // The master key is named by an identifier, unlike the other two values, which are
@@ -1615,7 +1615,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
           subItem.SetSubItemType(CreateColumnEncryptionKeySubItemType.ColumnMasterKeAlgorithm);
 
-          if (!TryConsumeToken(TokenId.EqualsSign))
+          if (!TryConsumeToken(TokenId.Equality))
             return false;
 
           if (!ParseStringLiteral(out QuotedStringLiteral algorithm))
@@ -1631,7 +1631,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
           subItem.SetSubItemType(CreateColumnEncryptionKeySubItemType.EncryptedValue);
 
-          if (!TryConsumeToken(TokenId.EqualsSign))
+          if (!TryConsumeToken(TokenId.Equality))
             return false;
 
           // The encrypted value uses the ParseStringLiteral form with a NamedNode3 result, the

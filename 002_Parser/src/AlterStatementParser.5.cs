@@ -44,7 +44,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
             // CONTAINMENT must be followed by '='; a missing sign fails the whole statement rather
             // than skipping the clause.
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -421,7 +421,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         {
             Advance();
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -525,7 +525,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -544,7 +544,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -576,7 +576,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -593,7 +593,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -612,7 +612,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -691,7 +691,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -710,7 +710,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1183,7 +1183,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     Advance();
                     loginOption.SetLoginType(CreateLoginType.Password);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1236,7 +1236,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     Advance();
                     loginOption.SetLoginType(CreateLoginType.Sid);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1257,7 +1257,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     Advance();
                     loginOption.SetLoginType(CreateLoginType.DefaultDatabase);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1275,7 +1275,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     Advance();
                     loginOption.SetLoginType(CreateLoginType.DefaultLanguage);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1295,7 +1295,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     Advance();
                     loginOption.SetLoginType(CreateLoginType.CheckExpiration);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1313,7 +1313,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     Advance();
                     loginOption.SetLoginType(CreateLoginType.CheckPolicy);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1331,7 +1331,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     Advance();
                     loginOption.SetLoginType(CreateLoginType.Credential);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1446,7 +1446,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     Advance();
                     windowsOption.SetOptionType(CreateLoginWindowsOptionType.DefaultDatabase);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1464,7 +1464,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     Advance();
                     windowsOption.SetOptionType(CreateLoginWindowsOptionType.DefaultLanguage);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }

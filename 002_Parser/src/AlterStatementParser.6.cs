@@ -36,7 +36,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     // FILE needs a parenthesized list with at least one option: one is parsed
                     // before the loop and each comma must be followed by another, so "FILE ()" or
                     // a trailing comma fails.
-                    if (!TryConsumeToken(TokenId.LeftParenthesis)) return false;
+                    if (!TryConsumeToken(TokenId.OpenParen)) return false;
                     if (!ParseAlterServerAuditFileOption(out var opt)) return false;
                     item.Filters.Add(opt);
                     while (GetLookAheadTokenKind() == TokenId.Comma)
@@ -45,7 +45,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                         if (!ParseAlterServerAuditFileOption(out var opt2)) return false;
                         item.Filters.Add(opt2);
                     }
-                    if (!TryConsumeToken(TokenId.RightParenthesis)) return false;
+                    if (!TryConsumeToken(TokenId.CloseParen)) return false;
                     break;
                 }
             // The application-log, security-log, URL and external-monitor targets take no argument
@@ -74,7 +74,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         if (GetLookAheadTokenKind() == TokenId.With)
         {
             Advance();
-            if (!TryConsumeToken(TokenId.LeftParenthesis)) return false;
+            if (!TryConsumeToken(TokenId.OpenParen)) return false;
             if (!ParseAuditOption(out var opt)) return false;
             item.Options.Add(opt);
             while (GetLookAheadTokenKind() == TokenId.Comma)
@@ -83,7 +83,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 if (!ParseAuditOption(out var opt2)) return false;
                 item.Options.Add(opt2);
             }
-            if (!TryConsumeToken(TokenId.RightParenthesis)) return false;
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
         }
         if (GetLookAheadTokenKind() == TokenId.Where)
         {
@@ -111,10 +111,10 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // The leading keyword is consumed unchecked, so the caller must have confirmed it; exactly
         // one name is allowed inside the parentheses and it is stored as Operand.
         Advance();
-        if (!TryConsumeToken(TokenId.LeftParenthesis)) return false;
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
         if (!ParseIdentifier2(out var name)) return false;
         item.Operand = name;
-        if (!TryConsumeToken(TokenId.RightParenthesis)) return false;
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
         item.EndOffset = this.Token.EndOffset;
         return true;
     }
@@ -172,7 +172,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         item.TableOptions = objectName;
         // The column list must hold at least one name; after each comma another name is required,
         // so a trailing comma fails.
-        if (!TryConsumeToken(TokenId.LeftParenthesis)) return false;
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
         if (!ParseIdentifier2(out var col)) return false;
         item.Columns.Add(col);
         while (GetLookAheadTokenKind() == TokenId.Comma)
@@ -181,7 +181,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             if (!ParseIdentifier2(out var col2)) return false;
             item.Columns.Add(col2);
         }
-        if (!TryConsumeToken(TokenId.RightParenthesis)) return false;
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
         if (GetLookAheadTokenKind() == TokenId.Where)
         {
             // ParseWhereClause is called with WHERE still the lookahead token, unlike the audit
@@ -325,7 +325,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         }
         else if (bajd[(int)LookAheadToken.Id] != 0)
         {
-            if (!ParseTableConstraint(out var cst)) return false;
+            if (!ParseTableConstraint(out OptionedNode cst)) return false;
             item.Options = cst;
             item.SetItemType(TableItemType.Constraint);
         }
@@ -371,7 +371,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         }
         else if (bajd[(int)LookAheadToken.Id] != 0)
         {
-            if (!ParseTableConstraint(out var cst)) return false;
+            if (!ParseTableConstraint(out OptionedNode cst)) return false;
             item.Options = cst;
             item.SetItemType(TableItemType.Constraint);
         }
@@ -506,14 +506,14 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Default_Schema:
                 Advance();
                 item.SetCreateUserOptionType(CreateUserOptionType.DefaultSchema);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseIdentifier2(out var schemaName)) return false;
                 item.Principal = schemaName;
                 break;
             case TokenId.Default_Language:
                 Advance();
                 item.SetCreateUserOptionType(CreateUserOptionType.DefaultLanguage);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // The language value may be the LCID keyword, NONE, or any identifier;
                 // SetLanguageType records which, and only the identifier case stores a child node.
                 switch (GetLookAheadTokenKind())
@@ -537,7 +537,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Sid:
                 Advance();
                 item.SetCreateUserOptionType(CreateUserOptionType.Sid);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // The ParseStringLiteral overload is picked by the out variable's type: the SID
                 // value is read as a NamedNode3 and the PASSWORD value below as a
                 // QuotedStringLiteral.
@@ -547,7 +547,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Allow_Encrypted_Value_Modifications:
                 Advance();
                 item.SetCreateUserOptionType(CreateUserOptionType.AllowEncryptedValueModifications);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // The value is read by ParseOnOffOption and kept in Options.
                 if (!ParseOnOffOption(out var onoff)) return false;
                 item.Options = onoff;
@@ -555,7 +555,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Password:
                 Advance();
                 item.SetCreateUserOptionType(CreateUserOptionType.Password);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringLiteral(out QuotedStringLiteral passVal)) return false;
                 item.Role = passVal;
                 break;
@@ -577,7 +577,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // Skips the keyword unchecked; the parentheses are required and the list holds at least
         // one column read by roi, with each comma demanding another column.
         Advance();
-        if (!TryConsumeToken(TokenId.LeftParenthesis)) return false;
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
         if (!roi(out var column)) return false;
         item.Names.Add(column);
         while (GetLookAheadTokenKind() == TokenId.Comma)
@@ -586,7 +586,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             if (!roi(out var column2)) return false;
             item.Names.Add(column2);
         }
-        if (!TryConsumeToken(TokenId.RightParenthesis)) return false;
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
         item.EndOffset = this.Token.EndOffset;
         return true;
     }
@@ -737,14 +737,14 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Directory_Name:
                 Advance();
                 item.SetOptionType(DatabaseFilestreamOptionType.DirectoryName);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseStringLiteral(out QuotedStringLiteral dirName)) return false;
                 item.OptionValue = dirName;
                 break;
             case TokenId.Non_Transacted_Access:
                 Advance();
                 item.SetOptionType(DatabaseFilestreamOptionType.NonTransactedAccess);
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // After the equals sign only OFF, READ_ONLY or FULL is accepted and consumed; any
                 // other token fails.
                 switch (GetLookAheadTokenKind())
@@ -808,13 +808,13 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             // FILTER_COLUMN takes an equals sign and a column name, stored as StartNode.
             case TokenId.Filter_Column:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseIdentifier2(out var column)) return false;
                 item.StartNode = column;
                 break;
             case TokenId.Retention_Period:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 // The retention value is either INFINITE or an integer literal followed by a unit;
                 // any other token fails.
                 switch (GetLookAheadTokenKind())

@@ -269,7 +269,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         // widens the recorded span.
         if (GetLookAheadTokenKind() == TokenId.With) {
             Advance();
-            if (!TryConsumeToken(TokenId.No_InfoMsgs))
+            if (!TryConsumeToken(TokenId.No_Infomsgs))
                 return false;
         }
 
@@ -306,7 +306,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 
         if (GetLookAheadTokenKind() == TokenId.With) {
             Advance();
-            if (!TryConsumeToken(TokenId.No_InfoMsgs))
+            if (!TryConsumeToken(TokenId.No_Infomsgs))
                 return false;
         }
 
@@ -355,7 +355,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 
         if (GetLookAheadTokenKind() == TokenId.With) {
             Advance();
-            if (!TryConsumeToken(TokenId.No_InfoMsgs))
+            if (!TryConsumeToken(TokenId.No_Infomsgs))
                 return false;
         }
 
@@ -457,7 +457,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 
         if (GetLookAheadTokenKind() == TokenId.With) {
             Advance();
-            if (!TryConsumeToken(TokenId.No_InfoMsgs))
+            if (!TryConsumeToken(TokenId.No_Infomsgs))
                 return false;
         }
 
@@ -587,7 +587,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 
         if (GetLookAheadTokenKind() == TokenId.With) {
             Advance();
-            if (!TryConsumeToken(TokenId.Private_))
+            if (!TryConsumeToken(TokenId.Private))
                 return false;
 
             ret.SetIsNotForReplication(true);
@@ -728,7 +728,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 ret.SetDerivedTableType(DerivedTableType.Subquery);
                 break;
             case TokenId.Values:
-                if (!ParseExpressionList(out var valueConstructor))
+                if (!ParseExpressionList(out EntryListNode3 valueConstructor))
                     return false;
 
                 ret.Part2 = valueConstructor;
@@ -977,7 +977,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         ret = new DistributionNode2(LookAheadToken.TextRange);
         Advance();
 
-        if (!TryConsumeToken(TokenId.Equal))
+        if (!TryConsumeToken(TokenId.Equality))
             return false;
 
         switch (GetLookAheadTokenKind()) {

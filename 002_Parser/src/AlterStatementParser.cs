@@ -24,7 +24,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 		}
 		pair.Left=name;
 		// The equals sign is mandatory: "x 5" fails here with Left already set.
-		if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+		if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 		{
 			return false;
 		}
@@ -933,7 +933,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 			{
 				Advance();
 				item.SetItemType(Parser.TSQL.Base.AlterApplicationRoleItemType.Name);
-				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 				{
 					return false;
 				}
@@ -949,7 +949,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 			{
 				Advance();
 				item.SetItemType(Parser.TSQL.Base.AlterApplicationRoleItemType.Password);
-				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 				{
 					return false;
 				}
@@ -967,7 +967,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 			{
 				Advance();
 				item.SetItemType(Parser.TSQL.Base.AlterApplicationRoleItemType.DefaultSchema);
-				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 				{
 					return false;
 				}
@@ -1074,7 +1074,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 			{
 				Advance();
 				item.SetPriorityItemType(Parser.TSQL.Base.AlterBrokerPriorityItemType.ContractName);
-				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 				{
 					return false;
 				}
@@ -1107,7 +1107,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 			{
 				Advance();
 				item.SetPriorityItemType(Parser.TSQL.Base.AlterBrokerPriorityItemType.LocalServiceName);
-				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 				{
 					return false;
 				}
@@ -1137,7 +1137,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 			{
 				Advance();
 				item.SetPriorityItemType(Parser.TSQL.Base.AlterBrokerPriorityItemType.RemoteServiceName);
-				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 				{
 					return false;
 				}
@@ -1171,7 +1171,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 			{
 				Advance();
 				item.SetPriorityItemType(Parser.TSQL.Base.AlterBrokerPriorityItemType.PriorityLevel);
-				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 				{
 					return false;
 				}
@@ -1242,7 +1242,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 					return false;
 				}
 				provider.SetProviderType(Parser.TSQL.Base.AlterCryptographicProviderType.FromFile);
-				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+				if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 				{
 					return false;
 				}
@@ -1371,7 +1371,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 							case Parser.TSQL.Base.TokenId.Name:
 							{
 								Advance();
-								if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+								if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 								{
 									return false;
 								}
@@ -1406,7 +1406,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 						// MODIFY NAME is the only MODIFY form that sets an alter type; MODIFY FILE
 						// and MODIFY FILEGROUP leave it as it was.
 						database.SetAlterType(Parser.TSQL.Base.AlterDatabaseType.ModifyName);
-						if(!TryConsumeToken(Parser.TSQL.Base.TokenId.EqualsSign))
+						if(!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
 						{
 							return false;
 						}

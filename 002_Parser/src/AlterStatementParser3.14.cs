@@ -171,7 +171,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 node.SetHintType(QueryHintType.MaxGrantPercent);
                 // The grant percentages require '=' and accept a full expression rather than a
                 // single token value.
-                if (!TryConsumeToken(TokenId.Equal)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseBooleanExpression(out var percent)) return false;
                 node.Offset = percent;
                 break;
@@ -181,7 +181,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 Advance();
                 node.SetHintType(QueryHintType.MinGrantPercent);
-                if (!TryConsumeToken(TokenId.Equal)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseBooleanExpression(out var percent)) return false;
                 node.Limit = percent;
                 break;
@@ -375,7 +375,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         {
             Advance();
             node.SetOptionType(QueryOptionType.Label);
-            if (!TryConsumeToken(TokenId.Equal)) return false;
+            if (!TryConsumeToken(TokenId.Equality)) return false;
             if (!ParseStringLiteral(out var label)) return false;
             node.FirstChild = label;
         }
@@ -404,7 +404,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     {
         node = new ParenthesizedNode3(LookAheadToken.TextRange);
         Advance();
-        if (!TryConsumeToken(TokenId.Equal)) return false;
+        if (!TryConsumeToken(TokenId.Equality)) return false;
         if (!ParseBooleanExpression(out var value)) return false;
         node.Inner = value;
         node.EndOffset = Token.EndOffset;
@@ -509,7 +509,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 Advance();
                 node.SetActivationItemType(QueueSettingActivationItemType.Status);
-                if (!TryConsumeToken(TokenId.Equal)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseOnOffOption(out var status)) return false;
                 node.SecondOperand = status;
                 break;
@@ -519,7 +519,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 Advance();
                 node.SetActivationItemType(QueueSettingActivationItemType.ProcedureName);
-                if (!TryConsumeToken(TokenId.Equal)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseMultipartName(out var procedure)) return false;
                 node.ThirdOperand = procedure;
                 break;
@@ -529,7 +529,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 Advance();
                 node.SetActivationItemType(QueueSettingActivationItemType.MaxQueueReaders);
-                if (!TryConsumeToken(TokenId.Equal)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseBooleanExpression(out var readers)) return false;
                 node.FirstOperand = readers;
                 break;
@@ -756,7 +756,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     {
         node = new SingleChildNode5(LookAheadToken.TextRange);
         Advance();
-        if (!TryConsumeToken(TokenId.Equal)) return false;
+        if (!TryConsumeToken(TokenId.Equality)) return false;
         if (!ParseVariableReference(out var variable)) return false;
         node.Operand = variable;
         node.EndOffset = Token.EndOffset;
@@ -861,7 +861,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 Advance();
                 node.SetOptionType(ReorganizeIndexOptionType.CompressAllRowGroups);
-                if (!TryConsumeToken(TokenId.Equal)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseOnOffOption(out var value)) return false;
                 node.PrimaryValue = value;
                 break;
@@ -871,7 +871,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 Advance();
                 node.SetOptionType(ReorganizeIndexOptionType.LobCompaction);
-                if (!TryConsumeToken(TokenId.Equal)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseOnOffOption(out var value)) return false;
                 node.SecondaryValue = value;
                 break;
@@ -1029,7 +1029,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 node.SetResumableOption(ResumableIndexOptionType.MaxDop);
                 // Unlike the MAXDOP query hint, this MAXDOP requires '=' before its value.
-                if (!TryConsumeToken(TokenId.Equal)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseTokenValue(out var degree)) return false;
                 node.Options = degree;
                 break;
@@ -1039,7 +1039,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 Advance();
                 node.SetResumableOption(ResumableIndexOptionType.MaxDuration);
-                if (!TryConsumeToken(TokenId.Equal)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseBooleanExpression(out var duration)) return false;
                 node.Body = duration;
                 // MINUTES is consumed but not recorded, so "MAX_DURATION = 30" and "MAX_DURATION =

@@ -69,7 +69,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetOptionType(AlterServerAuditFileOptionType.FilePath);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -89,7 +89,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetOptionType(AlterServerAuditFileOptionType.MaxSize);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -122,7 +122,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetOptionType(AlterServerAuditFileOptionType.MaxRolloverFiles);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -160,7 +160,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetOptionType(AlterServerAuditFileOptionType.MaxFiles);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -181,7 +181,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetOptionType(AlterServerAuditFileOptionType.ReserveDiskSpace);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -374,7 +374,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetItemType(AlterServerAuditItemType.ModifyName);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -526,7 +526,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetRoleType(AlterServerRoleType.WithName);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -674,7 +674,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
                 item.SetKeyAction(AlterServiceMasterKeyType.WithNewAccount);
 
-                if (!TryConsumeToken(TokenId.EqualsSign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -690,7 +690,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -712,7 +712,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
                 item.SetKeyAction(AlterServiceMasterKeyType.WithOldAccount);
 
-                if (!TryConsumeToken(TokenId.EqualsSign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -728,7 +728,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
 
-                    if (!TryConsumeToken(TokenId.EqualsSign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1149,7 +1149,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetUserItemType(AlterUserItemType.Name);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1168,7 +1168,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetUserItemType(AlterUserItemType.DefaultSchema);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1203,7 +1203,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetUserItemType(AlterUserItemType.Login);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1224,7 +1224,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetUserItemType(AlterUserItemType.Password);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1242,7 +1242,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualsSign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1262,7 +1262,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetUserItemType(AlterUserItemType.DefaultLanguage);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1294,7 +1294,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetUserItemType(AlterUserItemType.AllowEncryptedValueModifications);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1425,7 +1425,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetItemType(AlterWorkloadGroupItemType.Importance);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1446,7 +1446,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetItemType(AlterWorkloadGroupItemType.RequestMaxMemoryGrantPercent);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1468,7 +1468,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetItemType(AlterWorkloadGroupItemType.RequestMaxCpuTimeSec);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1487,7 +1487,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetItemType(AlterWorkloadGroupItemType.RequestMemoryGrantTimeoutSec);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1506,7 +1506,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetItemType(AlterWorkloadGroupItemType.MaxDop);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1525,7 +1525,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetItemType(AlterWorkloadGroupItemType.GroupMaxRequests);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1622,7 +1622,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetOptionType(AssemblyOptionType.PermissionSet);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1657,7 +1657,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             item.SetOptionType(AssemblyOptionType.Visibility);
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1707,7 +1707,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         case TokenId.Algorithm:
             Advance();
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1751,7 +1751,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         case TokenId.Provider_Key_Name:
             Advance();
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1768,7 +1768,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         case TokenId.Creation_Disposition:
             Advance();
 
-            if (!TryConsumeToken(TokenId.EqualsSign))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }

@@ -44,7 +44,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         if (GetLookAheadTokenKind() == TokenId.Containment)
         {
             Advance(); // consume Containment
-            if (!TryConsumeToken(TokenId.Equal))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -408,7 +408,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         if (GetLookAheadTokenKind() == TokenId.State)
         {
             Advance();
-            if (!TryConsumeToken(TokenId.Equal))
+            if (!TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -501,7 +501,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         {
             case TokenId.Location: // LOCATION = 'location'
                 Advance();
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -516,7 +516,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             // them into Conditions; for example, 'a', 'b' yields two entries.
             case TokenId.Connection_Options: // CONNECTION_OPTIONS = 'option' [,...n]
                 Advance();
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -539,7 +539,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             case TokenId.Credential: // CREDENTIAL = credential_name
                 Advance();
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -554,7 +554,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             // after "=".
             case TokenId.Pushdown: // PUSHDOWN = ON | OFF
                 Advance();
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -569,7 +569,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             // goes to Target.
             case TokenId.Type: // TYPE = type
                 Advance();
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -632,7 +632,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             case TokenId.Data_Compression: // DATA_COMPRESSION = 'codec'
                 Advance();
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -647,7 +647,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 if (tid == TokenId.Format_Type) // FORMAT_TYPE = type
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1142,7 +1142,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 result.SetLoginType(CreateLoginType.Password);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1194,7 +1194,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 result.SetLoginType(CreateLoginType.Sid);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1214,7 +1214,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 result.SetLoginType(CreateLoginType.DefaultDatabase);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1231,7 +1231,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 result.SetLoginType(CreateLoginType.DefaultLanguage);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1247,7 +1247,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 result.SetLoginType(CreateLoginType.CheckExpiration);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1266,7 +1266,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 result.SetLoginType(CreateLoginType.CheckPolicy);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1283,7 +1283,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 result.SetLoginType(CreateLoginType.Credential);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1401,7 +1401,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 result.SetOptionType(CreateLoginWindowsOptionType.DefaultDatabase);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1417,7 +1417,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 result.SetOptionType(CreateLoginWindowsOptionType.DefaultLanguage);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }

@@ -33,7 +33,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 				this.Advance();
 				node.SetAuditType(CreateServerAuditType.ToFile);
 
-				if (!this.TryConsumeToken(TokenId.LeftParenthesis)) return false;
+				if (!this.TryConsumeToken(TokenId.OpenParen)) return false;
 
 				AlterServerAuditFileOption item;
 				if (!this.ParseAlterServerAuditFileOption(out item)) return false;
@@ -47,7 +47,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 					node.Filters.Add(item2);
 				}
 
-				if (!this.TryConsumeToken(TokenId.RightParenthesis)) return false;
+				if (!this.TryConsumeToken(TokenId.CloseParen)) return false;
 				break;
 			}
 
@@ -88,7 +88,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 		// "WITH ()" returns false.
 		if (this.GetLookAheadTokenKind() == TokenId.With) {
 			this.Advance();
-			if (!this.TryConsumeToken(TokenId.LeftParenthesis)) return false;
+			if (!this.TryConsumeToken(TokenId.OpenParen)) return false;
 			AuditOptionClause item;
 
 			if (!this.ParseAuditOption(out item)) return false;
@@ -102,7 +102,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 				node.Options.Add(item2);
 			}
 
-			if (!this.TryConsumeToken(TokenId.RightParenthesis)) return false;
+			if (!this.TryConsumeToken(TokenId.CloseParen)) return false;
 		}
 
 		// The predicate is parsed as a boolean expression and kept in Target.
@@ -131,13 +131,13 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 		node = new SingleChildNode3(this.LookAheadToken.TextRange);
 		this.Advance();
 
-		if (!this.TryConsumeToken(TokenId.LeftParenthesis)) return false;
+		if (!this.TryConsumeToken(TokenId.OpenParen)) return false;
 
 		SimpleName name;
 		if (!this.ParseIdentifier2(out name)) return false;
 		node.Operand = name;
 
-		if (!this.TryConsumeToken(TokenId.RightParenthesis)) return false;
+		if (!this.TryConsumeToken(TokenId.CloseParen)) return false;
 
 		node.EndOffset = this.Token.EndOffset;
 		return true;
@@ -204,7 +204,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 
 		// The column list needs at least one identifier; "(a, b, c)" adds three entries to
 		// Columns.
-		if (!this.TryConsumeToken(TokenId.LeftParenthesis)) return false;
+		if (!this.TryConsumeToken(TokenId.OpenParen)) return false;
 
 		SimpleName column;
 		if (!this.ParseIdentifier2(out column)) return false;
@@ -218,7 +218,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 			node.Columns.Add(column2);
 		}
 
-		if (!this.TryConsumeToken(TokenId.RightParenthesis)) return false;
+		if (!this.TryConsumeToken(TokenId.CloseParen)) return false;
 
 		// The WHERE keyword is left unconsumed here and the whole clause is read by
 		// ParseWhereClause.
@@ -578,7 +578,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 			case TokenId.Default_Schema: {
 				this.Advance();
 				node.SetCreateUserOptionType(CreateUserOptionType.DefaultSchema);
-				if (!this.TryConsumeToken(TokenId.Equal)) return false;
+				if (!this.TryConsumeToken(TokenId.Equality)) return false;
 				SimpleName schema;
 
 				if (!this.ParseIdentifier2(out schema)) return false;
@@ -589,7 +589,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 			case TokenId.Default_Language: {
 				this.Advance();
 				node.SetCreateUserOptionType(CreateUserOptionType.DefaultLanguage);
-				if (!this.TryConsumeToken(TokenId.Equal)) return false;
+				if (!this.TryConsumeToken(TokenId.Equality)) return false;
 
 				// LCID and NONE consume only their own token and store no value node; any other
 				// identifier becomes the language name in Password, tagged as LanguageType.Name.
@@ -626,7 +626,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 			case TokenId.Sid: {
 				this.Advance();
 				node.SetCreateUserOptionType(CreateUserOptionType.Sid);
-				if (!this.TryConsumeToken(TokenId.Equal)) return false;
+				if (!this.TryConsumeToken(TokenId.Equality)) return false;
 				NamedNode3 sid;
 
 				if (!this.ParseTextLiteral(out sid)) return false;
@@ -638,7 +638,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 			case TokenId.Allow_Encrypted_Value_Modifications: {
 				this.Advance();
 				node.SetCreateUserOptionType(CreateUserOptionType.AllowEncryptedValueModifications);
-				if (!this.TryConsumeToken(TokenId.Equal)) return false;
+				if (!this.TryConsumeToken(TokenId.Equality)) return false;
 				OnOffOptionNode onOff;
 
 				if (!this.ParseOnOffOption(out onOff)) return false;
@@ -650,7 +650,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 			case TokenId.Password: {
 				this.Advance();
 				node.SetCreateUserOptionType(CreateUserOptionType.Password);
-				if (!this.TryConsumeToken(TokenId.Equal)) return false;
+				if (!this.TryConsumeToken(TokenId.Equality)) return false;
 				QuotedStringLiteral password;
 
 				if (!this.ParseStringLiteral(out password)) return false;
@@ -679,7 +679,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 		node = new ColumnList3(this.LookAheadToken.TextRange);
 		this.Advance();
 
-		if (!this.TryConsumeToken(TokenId.LeftParenthesis)) return false;
+		if (!this.TryConsumeToken(TokenId.OpenParen)) return false;
 
 		ColumnReference item;
 		if (!this.ParseGroupingOperands(out item)) return false;
@@ -693,7 +693,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 			node.Names.Add(item2);
 		}
 
-		if (!this.TryConsumeToken(TokenId.RightParenthesis)) return false;
+		if (!this.TryConsumeToken(TokenId.CloseParen)) return false;
 
 		node.EndOffset = this.Token.EndOffset;
 		return true;
@@ -883,7 +883,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 			case TokenId.Directory_Name: {
 				this.Advance();
 				node.SetOptionType(DatabaseFilestreamOptionType.DirectoryName);
-				if (!this.TryConsumeToken(TokenId.Equal)) return false;
+				if (!this.TryConsumeToken(TokenId.Equality)) return false;
 				QuotedStringLiteral value;
 
 				if (!this.ParseStringLiteral(out value)) return false;
@@ -894,7 +894,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 			case TokenId.Non_Transacted_Access: {
 				this.Advance();
 				node.SetOptionType(DatabaseFilestreamOptionType.NonTransactedAccess);
-				if (!this.TryConsumeToken(TokenId.Equal)) return false;
+				if (!this.TryConsumeToken(TokenId.Equality)) return false;
 
 				switch (this.GetLookAheadTokenKind()) {
 					case TokenId.Off:
@@ -974,7 +974,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 		switch (this.GetLookAheadTokenKind()) {
 			case TokenId.Filter_Column: {
 				this.Advance();
-				if (!this.TryConsumeToken(TokenId.Equal)) return false;
+				if (!this.TryConsumeToken(TokenId.Equality)) return false;
 				SimpleName column;
 
 				if (!this.ParseIdentifier2(out column)) return false;
@@ -984,7 +984,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 
 			case TokenId.Retention_Period: {
 				this.Advance();
-				if (!this.TryConsumeToken(TokenId.Equal)) return false;
+				if (!this.TryConsumeToken(TokenId.Equality)) return false;
 
 				switch (this.GetLookAheadTokenKind()) {
 					// An integer must be followed by one of the listed units; a bare number fails.

@@ -379,7 +379,7 @@ internal partial class AstConverter
         if (AllowBareIdentifiers() && IsVariableContext(node.Info))
         {
             var variable = new SimpleName(node.TextRange);
-            variable.SetName(EnsureVariablePrefix(node.Name));
+            variable.Name = EnsureVariablePrefix(node.Name);
             return variable;
         }
 
@@ -387,19 +387,19 @@ internal partial class AstConverter
         if (node is Omni.Ast.QuotedIdentifier)
         {
             var quoted = new BracketedIdentifier2(node.TextRange);
-            quoted.SetName(node.Name);
+            quoted.Name = node.Name;
             return quoted;
         }
 
         var identifier = new SimpleName(node.TextRange);
-        identifier.SetName(node.Name);
+        identifier.Name = node.Name;
         return identifier;
     }
 
     internal BracketedIdentifier2 ToTsqlQuotedIdentifier(Omni.Ast.QuotedIdentifier node)
     {
         var res = new BracketedIdentifier2(node.TextRange);
-        res.SetName(node.Name);
+        res.Name = node.Name;
         return res;
     }
 

@@ -30,7 +30,7 @@ internal partial class AstConverter
     {
         var omni = new Parser.Omni.Ast.JoinedQueryBlock(ast.TextRange)
         {
-            Subquery = ToOmniQueryBlock(ast.Source),
+            Subquery = ToOmniSubquery(ast.Source),
             JoinType = ast.GetJoinType() switch
             {
                 Parser.TSQL.Base.QueryJoinType.Union => Parser.Omni.QueryJoinType.Union,
@@ -62,8 +62,8 @@ internal partial class AstConverter
             {
                 var cross = new CrossJoin(TextRange.Empty)
                 {
-                    Left = ToTableReference(ast.Left)!,
-                    Right = ToTableReference(ast.Right)!
+                    Left = ToOmniTableReference(ast.Left)!,
+                    Right = ToOmniTableReference(ast.Right)!
                 };
 
                 // Wrap the CrossJoin inside a JoinedTable with Cross job enum
@@ -76,7 +76,7 @@ internal partial class AstConverter
                 return new Parser.Omni.Ast.TableReference(TextRange.Empty)
                 {
                     JoinedTable = joinedTable,
-                    Type = TableReferenceType.JoinedTable
+                    Type = Parser.Omni.TableReferenceType.JoinedTable
                 };
             }
 
@@ -99,8 +99,8 @@ internal partial class AstConverter
                 var qualified = new QualifiedJoin(TextRange.Empty)
                 {
                     JoinType = ToOmniTableJoinType(ast.Modifier.GetJoinType()),
-                    Left = ToTableReference(ast.Left)!,
-                    Right = ToTableReference(ast.Right)!,
+                    Left = ToOmniTableReference(ast.Left)!,
+                    Right = ToOmniTableReference(ast.Right)!,
                     Specification = spec
                 };
 
@@ -115,7 +115,7 @@ internal partial class AstConverter
                 return new Parser.Omni.Ast.TableReference(TextRange.Empty)
                 {
                     JoinedTable = joinedTable,
-                    Type = TableReferenceType.JoinedTable
+                    Type = Parser.Omni.TableReferenceType.JoinedTable
                 };
             }
 
@@ -127,8 +127,8 @@ internal partial class AstConverter
                 var cross = new CrossOuterApply(TextRange.Empty)
                 {
                     Type = ast.Modifier.GetJoinType() == Parser.TSQL.Base.TableJoinType.CrossApply ? CrossOuterApplyType.Cross : CrossOuterApplyType.Outer,
-                    Left = ToTableReference(ast.Left)!,
-                    Right = ToTableReference(ast.Right)!
+                    Left = ToOmniTableReference(ast.Left)!,
+                    Right = ToOmniTableReference(ast.Right)!
                 };
 
                 var joinedTable = new JoinedTable(TextRange.Empty)
@@ -140,7 +140,7 @@ internal partial class AstConverter
                 return new Parser.Omni.Ast.TableReference(TextRange.Empty)
                 {
                     JoinedTable = joinedTable,
-                    Type = TableReferenceType.JoinedTable
+                    Type = Parser.Omni.TableReferenceType.JoinedTable
                 };
             }
 
@@ -425,7 +425,7 @@ internal partial class AstConverter
     {
         var omni = new MergeAction(ast.TextRange);
         omni.SetMatchedType(ToTsqlMergeMatchedType(ast.Type));
-        omni.Actions.AddRange(ast.SetItems.Select(ConvertSetClauseItem));
+        omni.Actions.AddRange(ast.SetItems.Select(ToTsqlSetClauseItem));
         return omni;
     }
 
@@ -438,7 +438,7 @@ internal partial class AstConverter
         var omni = new Parser.Omni.Ast.MergeMatched(ast.TextRange)
         {
             Type = ToOmniMergeMatchedType(ast.GetMatchedType()),
-            SetItems = ast.Actions.Select(ConvertUpdateSetClauseItem).ToArray()
+            SetItems = ast.Actions.Select(ToOmniSetClauseItem).ToArray()
         };
         return omni;
     }
@@ -584,7 +584,7 @@ internal partial class AstConverter
             TableName = ToOmniFullName(ast.Source),
             Top = ToOmniTop(ast.WhenMatched),
             Alias = ToOmniIdentifier(ast.Subquery),
-            TableSource = ToTableReference(ast.Predicate),
+            TableSource = ToOmniTableReference(ast.Predicate),
             MergeCondition = ToOmniExpression(ast.Alias),
             Output = ToOmniOutputClause(ast.Ordering),
             For = ToOmniSqlServerForClause(ast.Filter),
@@ -706,8 +706,8 @@ internal partial class AstConverter
     {
         var omni = new OdbcExpressionNode(ast.TextRange)
         {
-            LeftOperand = ConvertOdbcFunction(ast.Function),
-            RightOperand = ConvertOdbcLiteral(ast.Literal),
+            LeftOperand = ToInternalStandardFunction(ast.Function),
+            RightOperand = ToBaseStringLiteral(ast.Literal),
         };
         omni.SetExpressionType(ast.Type switch
         {
@@ -728,8 +728,8 @@ internal partial class AstConverter
     {
         var omni = new Parser.Omni.Ast.OdbcExpression(ast.TextRange)
         {
-            Function = ConvertOdbcFunction(ast.LeftOperand),
-            Literal = ConvertOdbcLiteral(ast.RightOperand),
+            Function = ToOmniStandardFunction(ast.LeftOperand),
+            Literal = ToOmniStringLiteral(ast.RightOperand),
             Type = ast.GetExpressionType() switch
             {
                 Parser.TSQL.Base.OdbcExpressionType.Unknown => Parser.Omni.OdbcExpressionType.Unknown,
@@ -819,7 +819,7 @@ internal partial class AstConverter
         {
             Left = ToBaseStringLiteral(ast.Provider),
             Right = ToBaseStringLiteral(ast.InitString),
-            Operator = ToBaseStringLiteral(ast.Suffix)
+            Operator = ToInternalFullName(ast.Suffix)
         };
         return omni;
     }
@@ -830,7 +830,7 @@ internal partial class AstConverter
         {
             Provider = ToOmniStringLiteral(ast.Left),
             InitString = ToOmniStringLiteral(ast.Right),
-            Suffix = ToOmniStringLiteral(ast.Operator)
+            Suffix = ToOmniFullName(ast.Operator)
         };
         return omni;
     }

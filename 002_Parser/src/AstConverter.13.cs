@@ -22,13 +22,13 @@ internal partial class AstConverter
     /// </summary>
     internal PairedClauseNode ToBaseOpenQuery(Omni.Ast.OpenQuery openQuery) => new(openQuery.TextRange)
     {
-        Source = ToTsqlIdentifier(openQuery.LinkedServerName),
+        Source = ToInternalFullName(openQuery.LinkedServerName),
         Destination = ToBaseStringLiteral(openQuery.QueryExpression),
     };
 
     internal Omni.Ast.OpenQuery ToOmniOpenQuery(PairedClauseNode openQuery) => new(openQuery.TextRange)
     {
-        LinkedServerName = ToOmniIdentifier(openQuery.Source),
+        LinkedServerName = ToOmniFullName(openQuery.Source),
         QueryExpression = ToOmniStringLiteral(openQuery.Destination),
     };
 
@@ -682,7 +682,7 @@ internal partial class AstConverter
 
     internal Omni.Ast.PartitionFunction ToOmniPartitionFunction(SubqueryStatement partitionFunction) => new(partitionFunction.TextRange)
     {
-        Function = ToOmniSubquery(partitionFunction.Subquery),
+        Function = ToOmniStandardFunction(partitionFunction.Subquery),
     };
 
     /// <summary>
@@ -777,7 +777,7 @@ internal partial class AstConverter
         WithClauseNode result = new(pivotClause.TextRange)
         {
             Primary = TranslateExpression(pivotClause.Function),
-            Name = ToTsqlIdentifier(pivotClause.PivotColumn),
+            Name = ToInternalFullName(pivotClause.PivotColumn),
         };
 
         result.Items.AddRange(pivotClause.Columns.Select(ToTsqlIdentifier));

@@ -34,7 +34,7 @@ internal partial class AstConverter
         return new Parser.Omni.Ast.PivotClause(tsql.TextRange)
         {
             Function = ToOmniExpression(tsql.Primary),
-            PivotColumn = ToOmniIdentifier(tsql.Name),
+            PivotColumn = ToOmniFullName(tsql.Name),
             Columns = tsql.Items.Select(ToOmniIdentifier).ToArray()
         };
     }
@@ -55,7 +55,7 @@ internal partial class AstConverter
 
         t.Source = ConvertTableReference(omni.TableReference);
         t.Target = ToBasePivotClause(omni.Clause);
-        t.Condition = ToBaseTableNameAlias(omni.Alias);
+        t.Condition = ToTsqlIdentifier(omni.Alias);
 
         return t;
     }
@@ -73,7 +73,7 @@ internal partial class AstConverter
         {
             TableReference = ToOmniTableReference(tsql.Source),
             Clause = ToOmniPivotClause(tsql.Target),
-            Alias = ToOmniTableNameAlias(tsql.Condition)
+            Alias = ToOmniIdentifier(tsql.Condition)
         };
     }
     #endregion
@@ -125,7 +125,7 @@ internal partial class AstConverter
     {
         OptionFlagsNode tsql = new OptionFlagsNode(omni.TextRange);
         tsql.Target = ToVariableReference(omni.Name);
-        tsql.Source = ConvertDataType(omni.DataType);
+        tsql.Source = ToBaseDataType(omni.DataType);
         tsql.Value = TranslateExpression(omni.DefaultExpression);
         // Only the Out direction sets the ignored flag; ToOmniParameter reads that flag back, so
         // any other direction comes back as In.
@@ -605,7 +605,7 @@ internal partial class AstConverter
         // OFFSET 10 FETCH 5 gives Left 10 and Right 5.
         if (tsql.Clause != null)
         {
-            tsql.Clause.OffsetFetch = new OperandPairNode22(tsql.TextRange)
+            tsql.Clause.From = new OperandPairNode22(tsql.TextRange)
             {
                 Left = limiting.Offset == null
                     ? new NumericLiteral(StringResolver.GetString(-322505773), tsql.TextRange)
@@ -805,9 +805,9 @@ internal partial class AstConverter
                     // used, or to a simple name; anything else throws.
                     SimpleName name = (into_ as FullyQualifiedNameNode)?.ObjectIdentifier ?? (into_ as SimpleName) ?? throw new TranspilationNotImplementedException(StringResolver.GetString(-322440975), null);
 
-                    selectListExpression.Nodes[i].SetColumnExpressionType(Parser.TSQL.Base.ColumnExpressionType.VarOperation);
-                    selectListExpression.Nodes[i].Column = name;
-                    selectListExpression.Nodes[i].SetAssignmentOperatorType(Parser.TSQL.Base.AssignmentOperatorType.Assignment);
+                    selectListExpression.Nodes[i].SetColumnKind(Parser.TSQL.Base.ColumnExpressionType.VarOperation);
+                    selectListExpression.Nodes[i].Name = name;
+                    selectListExpression.Nodes[i].SetOperatorKind(Parser.TSQL.Base.AssignmentOperatorType.Assignment);
                 }
             }
             else if (into.Length == 1)

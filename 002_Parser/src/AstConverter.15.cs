@@ -314,7 +314,7 @@ internal partial class AstConverter
 
                 // Duplicates are found by comparing IdentifierAlphanumeric.Raw with Equals; the
                 // first CTE with a given name wins and later ones are skipped.
-                if (!newCteList.Any(existingCte => existingCte.IdentifierAlphanumeric.Raw.Equals(activeCTE.IdentifierAlphanumeric.Raw)))
+                if (!newCteList.Any(existingCte => existingCte.Name.Name.Equals(activeCTE.Name.Name)))
                 {
                     newCteList.Add(activeCTE);
                 }
@@ -610,7 +610,7 @@ internal partial class AstConverter
             },
             LocalVarExpression = ToOmniExpression(target.AnsiNullsOption),
             IdentityInsertTable = this.ToOmniFullName(target.Body),
-            MutatorMethod = this.ToOmniChainedMethodCall(target.Literal),
+            MutatorMethod = this.ToOmniIdentifier(target.Literal),
             IdentityInsert = this.ToOmniOnOff(target.Target),
             LockTimeout = ToOmniExpression(target.NoCountOption),
             Language = ToOmniExpression(target.RowcountOption),

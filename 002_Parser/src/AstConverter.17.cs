@@ -326,7 +326,7 @@ partial class AstConverter
                     return new Omni.Ast.TableReference(node.TextRange)
                     {
                         JsonTable = ToOmniJsonTable(node.TailClause), Type = Omni.TableReferenceType.JsonTable,
-                        Alias = ToOmniAlias(node.TailClause.TableAlias)
+                        Alias = ToOmniIdentifier(node.TailClause.Owner)
                     };
                 }
             case TableSourceType.Pivot:
@@ -340,7 +340,7 @@ partial class AstConverter
                 {
                     return new Omni.Ast.TableReference(node.TextRange)
                     {
-                        Unpivot = ToOmniUnpivotedTable(node.ForClause), Alias = ToOmniAlias(node.ForClause?.Alias),
+                        Unpivot = ToOmniUnpivotedTable(node.ForClause), Alias = ToOmniIdentifier(node.ForClause?.Third),
                         Type = Omni.TableReferenceType.Unpivot
                     };
                 }
@@ -354,7 +354,7 @@ partial class AstConverter
                         Function = new Omni.Ast.FunctionTableReference(node.AnnotationNode.TextRange)
                         {
                             Function = ToOmniStringSplit(node.AnnotationNode),
-                            Alias = Omni.Ast.Alias.Generate(ToOmniIdentifier(node.AnnotationNode.OutputName), null!)
+                            Alias = Omni.Ast.Alias.Generate(ToOmniIdentifier(node.AnnotationNode.Fourth), null!)
                         }
                     };
                 }

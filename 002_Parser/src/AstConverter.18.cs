@@ -90,7 +90,7 @@ internal partial class AstConverter
     {
         BlockNode b = new BlockNode(a.TextRange)
         {
-            Header = this.ToInternalFullName(a.ValueColumn),
+            Header = this.ToTsqlIdentifier(a.ValueColumn),
             Footer = this.ToInternalFullName(a.PivotColumn)
         };
         b.Entries.AddRange(a.Columns.Select(y => this.ToInternalFullName(y)));
@@ -118,12 +118,12 @@ internal partial class AstConverter
         {
             Items = [.. c.Select(v => new Parser.Omni.Ast.UnpivotInItem(v.TextRange)
             {
-                Name = v
+                Columns = v.Obj is { } column ? [column] : []
             })]
         };
         return new Parser.Omni.Ast.UnpivotClause(a.TextRange)
         {
-            ValueColumn = this.ToOmniFullName(a.Header),
+            ValueColumn = this.ToOmniIdentifier(a.Header),
             PivotColumn = d,
             Columns = c,
             UnpivotFor = k,
@@ -150,7 +150,7 @@ internal partial class AstConverter
     {
         return new Parser.Omni.Ast.UpdateFunction(a.TextRange)
         {
-            Column = this.ToOmniIdentifier(a.Inner7)
+            Column = this.ToOmniFullName(a.Inner7)
         };
     }
     /// <summary>
@@ -167,7 +167,7 @@ internal partial class AstConverter
                 return new Parser.Omni.Ast.SetClauseItem(a.TextRange)
                 {
                     Type = Parser.Omni.SetAssignItemType.MethodCall,
-                    FunctionCall = this.ToOmniChainedMethodCall(a.Target)
+                    FunctionCall = this.ToOmniStandardFunction(a.Target)
                 };
             case Parser.TSQL.Base.UpdateSetItemType.Operator:
                 // A missing expression skips the expansion and produces an item with an empty
@@ -379,7 +379,7 @@ internal partial class AstConverter
         }
         
         var sqlParameter = new SimpleName(a.TextRange);
-        sqlParameter.SetName(EnsureVariablePrefix(a.Name));
+        sqlParameter.Name = EnsureVariablePrefix(a.Name);
         return sqlParameter;
     }
     /// <summary>

@@ -399,7 +399,7 @@ internal partial class AstConverter
         if (node.ConstraintItems is not { Count: 1 } tableExpressions || tableExpressions[0] is not { } xqueryString)
             throw new Parser.Base.TranspilationNotImplementedException($"Xml Table Expressions must be a single XQueryString Node");
 
-        return BuildXmlTable(inputXmlSource, ToOmniFullName(node.Primary), xqueryString, node.Tertiary, node.TextRange);
+        return BuildXmlTable(inputXmlSource, ToOmniIdentifier(node.Primary), xqueryString, node.Tertiary, node.TextRange);
     }
 
     /// <summary>

@@ -148,7 +148,7 @@ internal partial class AstConverter
             // leaves Defaults empty.
             if (item.Type == Parser.Omni.AlterTableItemType.AlterColumnNullability)
             {
-                alterColumn1.Defaults.Add(CreateNullabilityItem(item.TextRange, item.NotNull));
+                alterColumn1.Defaults.Add(TransformNullability(item.TextRange, item.NotNull));
             }
 
             alterColumn.Storage = alterColumn1;
@@ -331,7 +331,7 @@ internal partial class AstConverter
                 // Period items are filtered out first, because ToOmniTableItem has no branch for
                 // them and would throw.
                 items.AddRange(alterTable.ConstraintItems
-                    .Where(obj => obj.GetTableItemType() != TableItemType.Period)
+                    .Where(obj => obj.GetTableItemType() != TableItemType.PeriodForSystemTime)
                     .Select(ToOmniTableItem));
                 break;
             case AlterTableType.Drop:
@@ -849,7 +849,7 @@ internal partial class AstConverter
     internal AliasedExpression2 ConvertAssignment(Omni.AssignmentExpression assignmentExpression)
     {
         var result = new AliasedExpression2(assignmentExpression.TextRange);
-        result.Operand = ToInternalFullName(assignmentExpression.Target);
+        result.Operand = ToTsqlIdentifier(assignmentExpression.Target);
         result.Expression = TranslateExpression(assignmentExpression.Expression);
         return result;
     }
@@ -861,7 +861,7 @@ internal partial class AstConverter
     internal Omni.AssignmentExpression ToOmniAssignment(AliasedExpression2 assignmentExpression)
     {
         var result = new Omni.AssignmentExpression(assignmentExpression.TextRange);
-        result.Target = ToOmniFullName(assignmentExpression.Operand);
+        result.Target = ToOmniIdentifier(assignmentExpression.Operand);
         result.Expression = ToOmniExpression(assignmentExpression.Expression);
         return result;
     }

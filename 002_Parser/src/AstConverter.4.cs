@@ -100,7 +100,7 @@ internal partial class AstConverter
                 _ => throw new ArgumentOutOfRangeException(nameof(ast), ast.GetFunctionParameterType(), null)
             },
             Columns   = ast.Arguments.Select(this.ToOmniFullName).ToArray(),
-            Property  = this.ToOmniFullName(ast.SearchColumns),
+            Property  = this.ToOmniIdentifier(ast.SearchColumns),
             PropertyName = this.ToOmniStringLiteral(ast.SearchTerm),
             Language  = ToOmniExpression(ast.SecondOperand),
             SearchCondition = ToOmniExpression(ast.FirstOperand),
@@ -275,8 +275,8 @@ internal partial class AstConverter
                     // other type, or a null Options, gives ExecuteAsSecurityDefiner.
                     items.Add(new Parser.Omni.Ast.CreateFunctionItem(option.TextRange){
                         FunctionItemType = option.Options?.GetExecuteAsType() == Parser.TSQL.Base.ExecuteAsType.Caller ? 
-                            Parser.Omni.CreateFunctionItemType.ExecuteAsCaller : 
-                            Parser.Omni.CreateFunctionItemType.ExecuteAsSecurityDefiner
+                            Parser.Omni.Ast.CreateFunctionItemType.SecurityInvoker : 
+                            Parser.Omni.Ast.CreateFunctionItemType.SecurityDefiner
                     });
                     break;
                 // These options have no neutral item here and are skipped on purpose, as the
@@ -310,8 +310,8 @@ internal partial class AstConverter
                 [],
             ReturnType = this.ToOmniDataType(ast.ReturnType),
             Type = ast.ReturnType.GetDataType() == Parser.TSQL.Base.DataType.Table ? 
-                Parser.Omni.CreateFunctionType.Table : 
-                Parser.Omni.CreateFunctionType.Scalar,
+                Parser.Omni.CreateFunctionType.ReturnsTable : 
+                Parser.Omni.CreateFunctionType.ReturnsType,
             CreateFunctionItems = items.ToArray()
         };
 
@@ -368,7 +368,7 @@ internal partial class AstConverter
             Name = this.ToOmniFullName(ast.ProcedureName),
             Parameters = ast.ProcedureParameters.Select(this.ToOmniParameter).ToArray(),
             BodyStatements = ast.Statements.Select(ConvertStatement2).ToArray(),
-            SecurityDefiner = ast.Options?.Items.Any(o => o.Type == Parser.TSQL.Base.ProcedureOptionType.ExecuteAs && o.ExecuteAsType?.Type == Parser.TSQL.Base.ExecuteAsType.Self) ?? false
+            SecurityDefiner = ast.Options?.Items.Any(o => o.GetProcedureOption() == Parser.TSQL.Base.ProcedureOptionType.ExecuteAs && o.Options?.GetExecuteAsType() == Parser.TSQL.Base.ExecuteAsType.Self) ?? false
         };
 
         return retNode;

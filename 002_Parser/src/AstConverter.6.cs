@@ -63,7 +63,7 @@ internal partial class AstConverter
         // view holds the bare body. For example, a view over SELECT 1 loses its Clause, while
         // SELECT TOP 5 or any query with a FROM keeps it. The null-conditional chain treats a
         // missing body or specification as having no TOP.
-        if (expr is { Clause: { From: null }, Modifier: null } && expr.Body?.Specification?.Top == null)
+        if (expr is { Clause: { From: null }, Modifier: null } && expr.Body?.Query?.FromClause == null)
         {
             expr.Clause = null;
         }
@@ -668,7 +668,7 @@ internal partial class AstConverter
     {
         // The statement must hold a single RangeNode item. The Start node of that item supplies
         // both the index name, through its string value, and its text range.
-        var index = Guard.EnsureSingleElementOfType<RangeNode>(source.Items.ToList());
+        var index = Guard.EnsureSingleElementOfType<RangeNode>(source.Items.ToArray<object>());
 
         var target = new Ast.DropIndex(source.TextRange)
         {

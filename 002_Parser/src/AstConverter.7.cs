@@ -212,14 +212,14 @@ internal partial class AstConverter
                 IsDistinctFromExpression isDistinctFromExpression => ToTsqlIsDistinctFrom(isDistinctFromExpression),
 
                 // a set function expression, like SUM(x), AVG(x), MIN(x), etc...
-                SetFunctionExpression setFunctionExpression => ToInternalSetFunction(setFunctionExpression),
+                SetFunctionExpression setFunctionExpression => ToTsqlSetFunctionExpression(setFunctionExpression),
 
                 // an * in an SQL expression.
                 StarExpression => FullyQualifiedNameNode.CreateFromObject("*"),
 
                 // Oracle's ROWNUM.
                 RownumExpression rnExpr => aliasRewriteActive
-                ? ToInternalSetFunction(BuildRownumOver(rnExpr.TextRange))
+                ? ToTsqlSetFunctionExpression(BuildRownumOver(rnExpr.TextRange))
                 : FullyQualifiedNameNode.CreateFromObject("rn"),
 
                 _ => throw new TranspilationNotImplementedException($"Unknown expression {expression.GetType().Name}. It might be a subquery."),
@@ -312,13 +312,13 @@ internal partial class AstConverter
                 ImplicitCursorAttributeType.RowCount => FullyQualifiedNameNode.CreateFromObject("@@ROWCOUNT"),
 
                 // (Sql(countOfRowsByLastSql) > 0)
-                ImplicitCursorAttributeType.Found => BinaryExpression2.Create(FullyQualifiedNameNode.CreateFromObject("@@ROWCOUNT"), Parser.TSQL.Base.OperatorType.GreaterThan, NumericLiteral.FromInt32(0)),
+                ImplicitCursorAttributeType.Found => BinaryExpression2.Create(FullyQualifiedNameNode.CreateFromObject("@@ROWCOUNT"), Parser.TSQL.Base.OperatorType.GreaterThan, NumericLiteral.FromValue(0)),
 
                 // (Sql(countOfRowsByLastSql) == 0)
-                ImplicitCursorAttributeType.NotFound => BinaryExpression2.Create(FullyQualifiedNameNode.CreateFromObject("@@ROWCOUNT"), Parser.TSQL.Base.OperatorType.Equality, NumericLiteral.FromInt32(0)),
+                ImplicitCursorAttributeType.NotFound => BinaryExpression2.Create(FullyQualifiedNameNode.CreateFromObject("@@ROWCOUNT"), Parser.TSQL.Base.OperatorType.Equality, NumericLiteral.FromValue(0)),
 
                 // (1 == 0)
-                ImplicitCursorAttributeType.IsOpen => BinaryExpression2.Create(NumericLiteral.FromInt32(1), Parser.TSQL.Base.OperatorType.Equality, NumericLiteral.FromInt32(0)),
+                ImplicitCursorAttributeType.IsOpen => BinaryExpression2.Create(NumericLiteral.FromValue(1), Parser.TSQL.Base.OperatorType.Equality, NumericLiteral.FromValue(0)),
 
                 _ => throw new TranspilationNotImplementedException($"Unknown ImplicitCursorAttributeType {attribute.Type}.")
             };
@@ -566,13 +566,12 @@ internal partial class AstConverter
             .Select(
                 i => i switch
                 {
-                    Parser.TSQL.Base.ForXmlDirective.None => Parser.Omni.ForXmlDirective.None,
+                    Parser.TSQL.Base.ForXmlDirective.Invalid => Parser.Omni.ForXmlDirective.Invalid,
                     Parser.TSQL.Base.ForXmlDirective.XmlData => Parser.Omni.ForXmlDirective.XmlData,
                     Parser.TSQL.Base.ForXmlDirective.XmlSchema => Parser.Omni.ForXmlDirective.XmlSchema,
-                    Parser.TSQL.Base.ForXmlDirective.ElementXsinil => Parser.Omni.ForXmlDirective.ElementXsinil,
-                    Parser.TSQL.Base.ForXmlDirective.ElementAbsent => Parser.Omni.ForXmlDirective.ElementAbsent,
-                    Parser.TSQL.Base.ForXmlDirective.TypeDirective => Parser.Omni.ForXmlDirective.TypeDirective,
-                    Parser.TSQL.Base.ForXmlDirective.BinaryBase64 => Parser.Omni.ForXmlDirective.BinaryBase64,
+                    Parser.TSQL.Base.ForXmlDirective.Elements => Parser.Omni.ForXmlDirective.Elements,
+                    Parser.TSQL.Base.ForXmlDirective.Type => Parser.Omni.ForXmlDirective.Type,
+                    Parser.TSQL.Base.ForXmlDirective.Base64 => Parser.Omni.ForXmlDirective.Base64,
                     Parser.TSQL.Base.ForXmlDirective.Root => Parser.Omni.ForXmlDirective.Root,
                     _ => throw new ArgumentOutOfRangeException(nameof(forClause), i, "Unknown FOR XML directive.")
                 })

@@ -92,7 +92,7 @@ internal partial class AstConverter
         {
             var bothPartsMappedToName3 = new FullyQualifiedNameNode(value.TextRange);
             var objectName = new SimpleName(value.Obj.TextRange);
-            objectName.SetName(EnsureVariablePrefix(value.Obj?.Name));
+            objectName.Name = EnsureVariablePrefix(value.Obj?.Name);
             bothPartsMappedToName3.ObjectIdentifier = objectName;
             return bothPartsMappedToName3;
         }
@@ -124,7 +124,7 @@ internal partial class AstConverter
             SearchValue = TranslateExpression(value.Language),
             Options = TranslateExpression(value.Limit)
         };
-        result.SetFullTextType(this.ToTsqlFullTextSearchFunctionType(value.Type));
+        result.SetFunctionType(this.ToTsqlFullTextSearchFunctionType(value.Type));
         result.Query = this.ToTsqlIdentifier(value.Alias);
         foreach (var column in value.Columns)
             result.Columns.Add(this.ToInternalFullName(column));
@@ -139,7 +139,7 @@ internal partial class AstConverter
             SearchCondition = ToOmniExpression(value.SearchKey),
             Language = ToOmniExpression(value.SearchValue),
             Limit = ToOmniExpression(value.Options),
-            Type = this.ToOmniFullTextSearchFunctionType(value.GetFullTextType()),
+            Type = this.ToOmniFullTextSearchFunctionType(value.GetFunctionType()),
             Alias = this.ToOmniIdentifier(value.Query),
             KeyColumn = FindReferencedColumnIdentifier(value.Language)
         };
@@ -184,7 +184,7 @@ internal partial class AstConverter
             if (constraintSource.DefaultValue is { } column)
             {
                 var cName = column.Name?.Name;
-                if (cName != null && column.Options.Any(a => a is TIsIncrementSpecification or TIsIdentitySpecification))
+                if (cName != null && column.IdentityOptions != null)
                     return new Identifier(TextRange.Empty) { Name = cName };
             }
 
@@ -249,13 +249,13 @@ internal partial class AstConverter
     /// Order matters: the XML cast and exist builders return null when the call does not match
     /// their shape, and the ?? chain then falls through to a standard function.
     /// </summary>
-    internal Parser.Omni.Ast.Expression ConvertFunctionExpression(QueryOptionsNode value) { return BuildXmlCastFunction(value) ?? BuildXmlExistsFunction(value) ?? ToOmniStandardFunction(value); }
+    internal Parser.Omni.Ast.Expression ConvertFunctionExpression(QueryOptionsNode value) { return BuildXmlCastFunction(value) ?? (Parser.Omni.Ast.Expression)BuildXmlExistsFunction(value) ?? ToOmniStandardFunction(value); }
 
     private Parser.Omni.Ast.XmlExistsFunction BuildXmlExistsFunction(QueryOptionsNode value)
     {
         // Recognises col.exist(xquery): the method name sits in the object slot, so the column and
         // its qualifiers sit one slot higher.
-        if (value.Name.GetObjectName4()?.EqualsSimple(nameof(ModifyMethod.exist)) != true)
+        if (value.Name.GetObjectName4()?.EqualsSimple("exist") != true)
             return null;
 
         if (!(value.Options is { Count: 1 } ps && ps[0] is { Operand: { } xQuery }))
@@ -302,7 +302,7 @@ internal partial class AstConverter
 
     private Parser.Omni.Ast.XmlCastFunction BuildXmlCastFunction(QueryOptionsNode value)
     {
-        if (value.Name.GetObjectName4()?.EqualsSimple(nameof(XmlMethods.query)) != true)
+        if (value.Name.GetObjectName4()?.EqualsSimple("query") != true)
             return null;
 
         // Needs exactly two arguments, an XPath and a quoted string literal naming the target
@@ -418,7 +418,7 @@ internal partial class AstConverter
         var res = new DataTypeDefinition(TextRange.Empty) { Type = type };
         // An argument list of NULL, or one that is empty, leaves precision and scale unset. A part
         // that does not parse as an integer is skipped without error.
-        if (!String.IsNullOrEmpty(args) && !args.EqualsSimple(nameof(DataType.NULL)))
+        if (!String.IsNullOrEmpty(args) && !args.EqualsSimple("NULL"))
         {
             var parts = args.Split(',');
             if (Int32.TryParse(parts[0].Trim(), out var precision))
@@ -434,23 +434,23 @@ internal partial class AstConverter
     /// StaticClassName maps to Value, and a null class name stays null. The function Type is not
     /// carried over to the node.
     /// </summary>
-    internal virtual QueryOptionsNode ToInternalStandardFunction(Parser.Omni.Ast.StandardFunctionExpression value) { var result = new QueryOptionsNode(value.TextRange) { Name = ToInternalFullName(value.Name), Value = value.StaticClassName == null ? null : ToInternalFullName(value.StaticClassName) }; result.Options.AddRange(value.Parameters.Select(ToInternalFunctionCallParameter)); return result; }
+    internal virtual QueryOptionsNode ToInternalStandardFunction(Parser.Omni.Ast.StandardFunctionExpression value) { var result = new QueryOptionsNode(value.TextRange) { Name = ToInternalFullName(value.Name), Value = value.StaticClassName == null ? null : ToTsqlIdentifier(value.StaticClassName) }; result.Options.AddRange(value.Parameters.Select(ToInternalFunctionCallParameter)); return result; }
 
     internal Parser.Omni.Ast.StandardFunctionExpression ToOmniStandardFunction(QueryOptionsNode value)
     {
         // A getschema call becomes query wrapping an inner query that takes the original
         // arguments. Any static class name on the call is not kept.
-        if (value.Name?.GetObjectName4()?.EqualsSimple(nameof(Parser.Omni.Ast.CoreDataAccessMethods.getschema)) == true)
+        if (value.Name?.GetObjectName4()?.EqualsSimple("getschema") == true)
         {
             return new Parser.Omni.Ast.StandardFunctionExpression(value.TextRange)
             {
-                Name = Parser.Omni.Ast.FullName.Build(nameof(XmlMethods.query)),
+                Name = Parser.Omni.Ast.FullName.Build("query"),
                 Type = Parser.Omni.FunctionType.Standard,
                 Parameters = new[]
                 {
                     Parser.Omni.Ast.FunctionCallParameter.Build(new Parser.Omni.Ast.StandardFunctionExpression(value.TextRange)
                     {
-                        Name = Parser.Omni.Ast.FullName.Build(nameof(TXQueryDataValueFunctions.query)),
+                        Name = Parser.Omni.Ast.FullName.Build("query"),
                         Type = Parser.Omni.FunctionType.Standard,
                         Parameters = value.Options.Select(ToOmniFunctionCallParameter).ToArray()
                     })
@@ -461,7 +461,7 @@ internal partial class AstConverter
         return new Parser.Omni.Ast.StandardFunctionExpression(value.TextRange)
         {
             Name = ToOmniFullName(value.Name),
-            StaticClassName = value.Value == null ? null : ToOmniFullName(value.Value),
+            StaticClassName = value.Value == null ? null : ToOmniIdentifier(value.Value),
             Parameters = value.Options.Select(ToOmniFunctionCallParameter).ToArray(),
             Type = Parser.Omni.FunctionType.Standard
         };
@@ -474,6 +474,6 @@ internal partial class AstConverter
     protected virtual void ApplyFunctionAlias(QueryOptionsNode source)
     {
         var name = source.Name?.ObjectIdentifier?.Name; if (name is not { Length: > 0 }) return;
-        if (FunctionAliases.TryGetValue(name, out var replacement)) source.Name.ObjectIdentifier.SetName(replacement);
+        if (FunctionAliases.TryGetValue(name, out var replacement)) source.Name.ObjectIdentifier.Name = replacement;
     }
 }

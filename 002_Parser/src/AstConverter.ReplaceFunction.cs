@@ -17,6 +17,6 @@ internal partial class AstConverter
             a.Replace ?? LiteralFactory.CreateString(a.TextRange),
         };
 
-        return ToInternalStandardFunction(StandardFunctionExpression.Build(FunctionName, expressions));
+        return ToInternalStandardFunction(StandardFunctionExpression.Build("REPLACE", expressions));
     }
 }

@@ -27,7 +27,7 @@ internal partial class AstConverter
         };
 
         ret.SetWithGrantOption(a.Cascade);
-        ret.SetPrivilegesType(a.All ? PrivilegesType.AllPrivileges : PrivilegesType.PrivilegeList);
+        ret.SetPrivilegesType(a.All ? Parser.TSQL.Base.PrivilegesType.AllPrivileges : Parser.TSQL.Base.PrivilegesType.SpecificPrivileges);
 
         // Listed permissions are copied even when ALL is set.
         if (a.Permissions is { Length: > 0 })
@@ -51,7 +51,7 @@ internal partial class AstConverter
                 ? null
                 : ToOmniFullName(a.Grantee),
             Cascade = a.GetWithGrantOption(),
-            All = a.GetPrivilegesType() == PrivilegesType.AllPrivileges,
+            All = a.GetPrivilegesType() == Parser.TSQL.Base.PrivilegesType.AllPrivileges,
             Permissions = a.Permissions.Select(ToOmniPermission).ToArray(),
             Principals = a.Grantees.Select(ToOmniFullName).ToArray(),
         };

@@ -42,7 +42,7 @@ internal partial class AstConverter
                 startRet = new FrameStart(extent.TextRange)
                 {
                     OffsetStart = start == FrameStartType.OffsetPreceding
-                        ? ToOmniExpression(extent.Start.OffsetExpression)
+                        ? ToOmniExpression(extent.Start.Bound)
                         : null,
                     Type = start,
                 };
@@ -62,7 +62,7 @@ internal partial class AstConverter
                 end = new FrameEnd(extent.TextRange)
                 {
                     OffsetStop = stop is FrameEndType.OffsetPreceding or FrameEndType.OffsetFollowing
-                        ? ToOmniExpression(betweenExtent.Second.OffsetExpression)
+                        ? ToOmniExpression(betweenExtent.Second.Offset)
                         : null,
                     Type = stop,
                 };
@@ -71,18 +71,18 @@ internal partial class AstConverter
             // A single bound such as ROWS 3 PRECEDING sets only the start, and end stays null.
             case WindowFrameExtentType.Preceding:
             {
-                var start = extent.Start.GetPrecedingType() switch
+                var start = extent.Start.GetWindowFrameType() switch
                 {
                     WindowFramePrecedingType.Unbounded  => FrameStartType.UnboundedPreceding,
                     WindowFramePrecedingType.Value      => FrameStartType.OffsetPreceding,
                     WindowFramePrecedingType.CurrentRow => FrameStartType.CurrentRow,
-                    _ => throw new ArgumentOutOfRangeException(nameof(extent.Start.GetPrecedingType), extent.Start.GetPrecedingType(), null),
+                    _ => throw new ArgumentOutOfRangeException(nameof(extent.Start.GetWindowFrameType), extent.Start.GetWindowFrameType(), null),
                 };
 
                 startRet = new FrameStart(extent.TextRange)
                 {
                     OffsetStart = start == FrameStartType.OffsetPreceding
-                        ? ToOmniExpression(extent.Start.OffsetExpression)
+                        ? ToOmniExpression(extent.Start.Bound)
                         : null,
                     Type = start,
                 };

@@ -100,7 +100,7 @@ internal static class DataTypeNormalizer2
 
                     var result = new DataTypeReference(TextRange.Empty);
                     result.SetDataType(Parser.TSQL.Base.DataType.Varchar);
-                    result.FirstChild = NumericLiteral.FromInt(8000);
+                    result.FirstChild = NumericLiteral.FromValue(8000);
                     return result;
                 }
             case Parser.TSQL.Base.DataType.Char:
@@ -112,7 +112,7 @@ internal static class DataTypeNormalizer2
 
                     var result = new DataTypeReference(TextRange.Empty);
                     result.SetDataType(Parser.TSQL.Base.DataType.Varchar);
-                    result.FirstChild = NumericLiteral.FromInt(8000);
+                    result.FirstChild = NumericLiteral.FromValue(8000);
                     return result;
                 }
             case Parser.TSQL.Base.DataType.NChar:
@@ -124,7 +124,7 @@ internal static class DataTypeNormalizer2
 
                     var result = new DataTypeReference(TextRange.Empty);
                     result.SetDataType(Parser.TSQL.Base.DataType.Char);
-                    result.FirstChild = NumericLiteral.FromInt(precision);
+                    result.FirstChild = NumericLiteral.FromValue(precision);
                     return result;
                 }
             case Parser.TSQL.Base.DataType.NVarchar :
@@ -135,7 +135,7 @@ internal static class DataTypeNormalizer2
 
                     var result = new DataTypeReference(TextRange.Empty);
                     result.SetDataType(Parser.TSQL.Base.DataType.Varchar);
-                    result.FirstChild = NumericLiteral.FromInt(precision);
+                    result.FirstChild = NumericLiteral.FromValue(precision);
                     return result;
                 }
             case Parser.TSQL.Base.DataType.Numeric:
@@ -143,15 +143,15 @@ internal static class DataTypeNormalizer2
                 if (dataType.FirstChild != null)
                     return null;
 
-                return DataTypeReference.Create(Parser.TSQL.Base.DataType.Numeric, NumericLiteral.FromInt(38), NumericLiteral.FromInt(10));
+                return DataTypeReference.Create(Parser.TSQL.Base.DataType.Numeric, NumericLiteral.FromValue(38), NumericLiteral.FromValue(10));
             case Parser.TSQL.Base.DataType.Decimal:
                 // Decimal with a precision becomes numeric with the same precision and scale, so
                 // decimal(18,2) gives numeric(18,2); bare decimal gets numeric(38,10), like bare
                 // numeric.
                 if (dataType.FirstChild != null)
-                    return DataTypeReference.Create(Parser.TSQL.Base.DataType.Numeric, NumericLiteral.FromInt(precision), NumericLiteral.FromInt(scale));
+                    return DataTypeReference.Create(Parser.TSQL.Base.DataType.Numeric, NumericLiteral.FromValue(precision), NumericLiteral.FromValue(scale));
 
-                return DataTypeReference.Create(Parser.TSQL.Base.DataType.Numeric, NumericLiteral.FromInt(38), NumericLiteral.FromInt(10));
+                return DataTypeReference.Create(Parser.TSQL.Base.DataType.Numeric, NumericLiteral.FromValue(38), NumericLiteral.FromValue(10));
 
             case Parser.TSQL.Base.DataType.HierarchyId:
                 {
@@ -173,7 +173,7 @@ internal static class DataTypeNormalizer2
                     // varbinary(16).
                     var result = new DataTypeReference(TextRange.Empty);
                     result.SetDataType(Parser.TSQL.Base.DataType.VarBinary);
-                    result.FirstChild = NumericLiteral.FromInt(precision);
+                    result.FirstChild = NumericLiteral.FromValue(precision);
                     return result;
                 }
             case Parser.TSQL.Base.DataType.NText:

@@ -146,7 +146,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
     /// Builds the column in three passes: constraints first (only primary and unique survive), then
     /// DEFAULT and IDENTITY attributes, then nullability. A null column yields null.
     /// </summary>
-    protected override ColumnDefinitionNode2 ConvertColumnDefinition(Omni.Ast.ColumnDefinition c)
+    protected override ColumnDefinitionNode2 ToBaseColumnDefinition(Omni.Ast.ColumnDefinition c)
     {
         if (c == null)
         {
@@ -631,7 +631,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
         {
             modifiedResult = new DataTypeReference(TextRange.Empty);
             modifiedResult.SetDataType(DataType.DateTime2);
-            modifiedResult.FirstChild = NumericLiteral.CreateWithValue(6);
+            modifiedResult.FirstChild = NumericLiteral.FromValue(6);
         }
 
         return modifiedResult;
@@ -739,7 +739,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
     /// <summary>
     /// Falls back to the base type when the normalizer returns null for it.
     /// </summary>
-    protected override DataTypeReference ConvertDataType(Omni.Ast.DataTypeDefinition d)
+    protected override DataTypeReference ToBaseDataType(Omni.Ast.DataTypeDefinition d)
     {
         var dataType = base.ToBaseDataType(d);
         return DataTypeNormalizer2.Normalize(dataType) ?? dataType;
@@ -844,7 +844,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
     /// Rejects listed function names first, then any row_number that has parameters, before the
     /// base conversion runs. Aliases are applied after the conversion, to the converted result.
     /// </summary>
-    internal override QueryOptionsNode ConvertStandardFunction(Omni.Ast.StandardFunctionExpression s)
+    internal override QueryOptionsNode ToInternalStandardFunction(Omni.Ast.StandardFunctionExpression s)
     {
         var name = s.Name.ObjectName;
         if (UnsupportedFunctionNames.Contains(name))
@@ -871,7 +871,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
     /// Parameterless built-ins in the rejected set throw. All others go through the base conversion
     /// unchanged.
     /// </summary>
-    internal override WrappedExpressionNode ConvertBuiltInFunction(Omni.Ast.BuiltInFunctionWithoutParameters s)
+    internal override WrappedExpressionNode ToBaseBuiltInFunction(Omni.Ast.BuiltInFunctionWithoutParameters s)
     {
         var name = s.Name.ObjectName;
         if (UnsupportedBuiltInFunctionNames.Contains(name))
@@ -1099,7 +1099,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
         var lower = TranslateExpression(range.Start);
         var upper = TranslateExpression(range.End);
         // The step defaults to the literal 1 when the range gives none.
-        SqlExpression step = range.Step == null ? NumericLiteral.CreateWithValue(1) : TranslateExpression(range.Step);
+        SqlExpression step = range.Step == null ? NumericLiteral.FromValue(1) : TranslateExpression(range.Step);
 
         var createIterator = BaseTSqlTransformations.CreateVariableDeclaration(iterand, DataTypeReference.Create(DataType.Int), reverse ? upper : lower);
         var loopCondition = BinaryExpression2.Create(FullyQualifiedNameNode.CreateFromObject(iterand), reverse ? OperatorType.GreaterOrEqual : OperatorType.LessOrEqual, reverse ? lower : upper);
@@ -1272,7 +1272,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
                 Omni.Ast.CommitTran commitTran => SkipCommitTran(commitTran),
                 Omni.Ast.RollbackTran rollbackTran => SkipRollbackTran(rollbackTran),
                 Omni.Ast.Savepoint savepoint => SkipSavepoint(savepoint),
-                Omni.Ast.Print print => ConvertRaise(print),
+                Omni.Ast.Print print => ConvertRaise(new Omni.Ast.Raise(print.TextRange) { Message = print.Expressions?.FirstOrDefault() }),
                 Omni.Ast.RaisError raisError => ConvertRaisError(raisError),
                 Omni.Ast.Raise raise => ConvertRaise(raise),
                 _ => base.ConvertStatement(statement),

@@ -86,7 +86,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
                         default: return false;
                     }
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
                     if (!ParseStringLiteral(out var subq)) { return false; }
                     result.Alias = subq;
                 }
@@ -118,7 +118,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
                 { // @status = procedure
                     if (!ParseRawTokenText(out var tmp4)) { return false; }
                     result.Principal = tmp4;
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
                 }
 
                 // Get procedure name
@@ -195,13 +195,13 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
                     {
                         case TokenId.User:
                             Advance(); // user
-                            if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                            if (!TryConsumeToken(TokenId.Equality)) { return false; }
                             if (!ParseStringLiteral(out var subq)) { return false; }
                             result.Alias = subq;
                             break;
                         case TokenId.Login:
                             Advance(); // login
-                            if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                            if (!TryConsumeToken(TokenId.Equality)) { return false; }
                             if (!ParseStringLiteral(out var subq1)) { return false; }
                             result.Name = subq1;
                             break;

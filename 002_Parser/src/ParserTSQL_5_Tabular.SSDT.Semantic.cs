@@ -38,7 +38,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			  	
 			  	// Each valued branch consumes its keyword and then demands '='; a missing '='
 			  	// fails the whole item.
-			  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+			  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 			  	
 			  	QuotedStringLiteral tempStringLiteral;
 			  	if(!ParseStringLiteral(out tempStringLiteral)){return false;}
@@ -50,7 +50,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			  	Advance();
 			  	resultOut.SetItemType( AlterDatabaseFileSpecItemType.Filename );
 			  	
-			  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+			  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 			  	
 			  	QuotedStringLiteral tempStringLiteral2;
 			  	if(!ParseStringLiteral(out tempStringLiteral2)){return false;}
@@ -62,7 +62,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			  	Advance();
 			  	resultOut.SetItemType( AlterDatabaseFileSpecItemType.Size );
 			  	
-			  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+			  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 			  	
 			  	NumericLiteral tempInteger;
 			  	if(!ParseTokenValue(out tempInteger)){return false;}
@@ -89,7 +89,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			  	Advance();
 			  	resultOut.SetItemType( AlterDatabaseFileSpecItemType.MaxSize );
 			  	
-			  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+			  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 			  	
 			  	TokenId tempTokenId2;
 			  	
@@ -134,7 +134,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			  	Advance();
 			  	resultOut.SetItemType( AlterDatabaseFileSpecItemType.FileGrowth );
 			  	
-			  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+			  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 			  	
 			  	NumericLiteral tempInteger3;
 			  	if(!ParseTokenValue(out tempInteger3)){return false;}
@@ -224,7 +224,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.MaxDop );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	// MAXDOP takes any expression whose first token can start one, as judged by
 				  	// the lookup table and the AheadIs helpers. For example, MAXDOP = 4 goes to
@@ -250,7 +250,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.LegacyCardinalityEstimation );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	TokenId tempTokenId2;
 				  	
@@ -276,7 +276,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.ParameterSniffing );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	TokenId tempTokenId3;
 				  	
@@ -299,7 +299,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.QueryOptimizerHotfixes );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	TokenId tempTokenId4;
 				  	
@@ -322,7 +322,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.IdentityCache );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	// From here on, most options take only ON or OFF with no PRIMARY alternative;
 				  	// ParseOnOffOption both checks and consumes the token.
@@ -336,7 +336,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.InterleavedExecutionTvf );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue6;
 				  	if(!ParseOnOffOption(out tempValue6)){return false;}
@@ -348,7 +348,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.BatchModeMemoryGrantFeedback );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue7;
 				  	if(!ParseOnOffOption(out tempValue7)){return false;}
@@ -360,7 +360,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.BatchModeAdaptiveJoins );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue8;
 				  	if(!ParseOnOffOption(out tempValue8)){return false;}
@@ -372,7 +372,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.TsqlScalarUdfInlining );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue9;
 				  	if(!ParseOnOffOption(out tempValue9)){return false;}
@@ -384,7 +384,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.ElevateOnline );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	// ELEVATE_ONLINE and ELEVATE_RESUMABLE take one of three keywords rather than
 				  	// ON or OFF, and they reuse tempTokenId because the outer switch has already
@@ -421,7 +421,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.ElevateResumable );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	tempTokenId = GetLookAheadTokenKind();
 				  	switch(tempTokenId)
@@ -453,7 +453,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.OptimizeForAdHocWorkloads );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue10;
 				  	if(!ParseOnOffOption(out tempValue10)){return false;}
@@ -465,7 +465,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.XtpProcedureExecutionStatistics );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue11;
 				  	if(!ParseOnOffOption(out tempValue11)){return false;}
@@ -477,7 +477,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.XtpQueryExecutionStatistics );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue12;
 				  	if(!ParseOnOffOption(out tempValue12)){return false;}
@@ -489,7 +489,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.RowModeMemoryGrantFeedback );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue13;
 				  	if(!ParseOnOffOption(out tempValue13)){return false;}
@@ -501,7 +501,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.MemoryGrantFeedbackPercentile );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue14;
 				  	if(!ParseOnOffOption(out tempValue14)){return false;}
@@ -513,7 +513,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.MemoryGrantFeedbackPersistence );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue15;
 				  	if(!ParseOnOffOption(out tempValue15)){return false;}
@@ -525,7 +525,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.BatchModeOnRowstore );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue16;
 				  	if(!ParseOnOffOption(out tempValue16)){return false;}
@@ -537,7 +537,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.DeferredCompilationTv );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue17;
 				  	if(!ParseOnOffOption(out tempValue17)){return false;}
@@ -549,7 +549,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.AcceleratedPlanForcing );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue18;
 				  	if(!ParseOnOffOption(out tempValue18)){return false;}
@@ -561,7 +561,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.GlobalTemporaryTableAutoDrop );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue19;
 				  	if(!ParseOnOffOption(out tempValue19)){return false;}
@@ -573,7 +573,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.LightweightQueryProfiling );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue20;
 				  	if(!ParseOnOffOption(out tempValue20)){return false;}
@@ -585,7 +585,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.VerboseTruncationWarnings );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue21;
 				  	if(!ParseOnOffOption(out tempValue21)){return false;}
@@ -597,7 +597,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.LastQueryPlanStats );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue22;
 				  	if(!ParseOnOffOption(out tempValue22)){return false;}
@@ -609,7 +609,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.PausedResumableIndexAbortDurationMinutes );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	SqlExpression tempValue23;
 				  	// This option takes a general expression with no PRIMARY form and no lookahead
@@ -624,7 +624,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.IsolateSecurityPolicyCardinality );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue24;
 				  	if(!ParseOnOffOption(out tempValue24)){return false;}
@@ -636,7 +636,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.ExecQueryStatsForScalarFunctions );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue25;
 				  	if(!ParseOnOffOption(out tempValue25)){return false;}
@@ -648,7 +648,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.AsyncStatsUpdateWaitAtLowPriority );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue26;
 				  	if(!ParseOnOffOption(out tempValue26)){return false;}
@@ -660,7 +660,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.OptimizedPlanForcing );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue27;
 				  	if(!ParseOnOffOption(out tempValue27)){return false;}
@@ -672,7 +672,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.DopFeedback );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue28;
 				  	if(!ParseOnOffOption(out tempValue28)){return false;}
@@ -684,7 +684,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.ParameterSensitivePlanOptimization );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	OnOffOptionNode tempValue29;
 				  	if(!ParseOnOffOption(out tempValue29)){return false;}
@@ -696,7 +696,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				  	Advance();
 				  	resultOut.SetOptionType( ScopedConfigurationOptionType.LedgerDigestStorageEndpoint );
 				  	
-				  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+				  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 				  	
 				  	tempTokenId = GetLookAheadTokenKind();
 				  	// LEDGER_DIGEST_STORAGE_ENDPOINT takes either a string literal, which is
@@ -793,7 +793,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 		if(GetLookAheadTokenKind() == TokenId.State)
 		{
 			Advance();
-			if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+			if(!TryConsumeToken(TokenId.Equality)){return false;}
 			
 			// EndpointStateTokens is a lookup table indexed by token id. The state keyword is only
 			// checked for membership and consumed, and no node property receives it.
@@ -909,7 +909,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 		{
 			case TokenId.Location:
 			  	Advance();
-			  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+			  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 			  	
 			  	QuotedStringLiteral tempLocation;
 			  	if(!ParseStringLiteral(out tempLocation)){return false;}
@@ -919,7 +919,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			  	break;
 			case TokenId.Resource_Manager_Location:
 			  	Advance();
-			  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+			  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 			  	
 			  	QuotedStringLiteral tempManagerLocation;
 			  	if(!ParseStringLiteral(out tempManagerLocation)){return false;}
@@ -929,7 +929,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			  	break;
 			case TokenId.Credential:
 			  	Advance();
-			  	if(!TryConsumeToken(TokenId.EqualsSign)){return false;}
+			  	if(!TryConsumeToken(TokenId.Equality)){return false;}
 			  	
 			  	SimpleName tempCredential;
 			  	if(!ParseIdentifier2(out tempCredential)){return false;}
@@ -1044,7 +1044,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 		if(GetLookAheadTokenKind() == TokenId.With)
 		{
 			Advance();
-			if(!TryConsumeToken(TokenId.LeftParenthesis)){return false;}
+			if(!TryConsumeToken(TokenId.OpenParen)){return false;}
 			
 			ResourcePoolItemNode2 tempOptions;
 			if(!ParseResourcePoolOption(out tempOptions)){return false;}
@@ -1058,7 +1058,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				
 				resultOut.Items.Add(tempOptions2);
 			}
-			if(!TryConsumeToken(TokenId.RightParenthesis)){return false;}
+			if(!TryConsumeToken(TokenId.CloseParen)){return false;}
 		}
 		
 		resultOut.EndOffset = this.Token.EndOffset;

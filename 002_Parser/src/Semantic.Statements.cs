@@ -102,7 +102,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 Advance();
                 mon.SetOptionType(MemoryTableOptionType.MemoryOptimized);
 
-                if (!TryConsumeToken(TokenId.EqualsSign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -119,7 +119,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 Advance();
                 mon.SetOptionType(MemoryTableOptionType.Durability);
 
-                if (!TryConsumeToken(TokenId.EqualsSign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -141,7 +141,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 Advance();
                 mon.SetOptionType(MemoryTableOptionType.SetSystemVersioning);
 
-                if (!TryConsumeToken(TokenId.EqualsSign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -842,7 +842,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 Advance();
                 loc.SetOptionType(ModifyListenerOptionType.Port);
 
-                if (!TryConsumeToken(TokenId.EqualsSign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1647,7 +1647,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     case TokenId.Formatfile:
                         Advance();
 
-                        if (!TryConsumeToken(TokenId.EqualsSign))
+                        if (!TryConsumeToken(TokenId.Equality))
                         {
                             return false;
                         }

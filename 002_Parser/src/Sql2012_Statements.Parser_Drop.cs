@@ -902,7 +902,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 				#region ""MAXDOP""
 				Advance();
 				body.SetOption(DropClusteredConstraintOptionType.MaxDop);
-				if (!TryConsumeToken(TokenId.EqualsSign))
+				if (!TryConsumeToken(TokenId.Equality))
 				{
 					return false;
 				}
@@ -919,7 +919,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 				#region ""ONLINE""
 				Advance();
 				body.SetOption(DropClusteredConstraintOptionType.Online);
-				if (!TryConsumeToken(TokenId.EqualsSign))
+				if (!TryConsumeToken(TokenId.Equality))
 				{
 					return false;
 				}
@@ -1004,7 +1004,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 				#region ""MAXDOP""
 				Advance();
 				body.SetOptionType(DropClusteredIndexOptionType.MaxDop);
-				if (!TryConsumeToken(TokenId.EqualsSign))
+				if (!TryConsumeToken(TokenId.Equality))
 				{
 					return false;
 				}
@@ -1021,7 +1021,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 				#region ""ONLINE""
 				Advance();
 				body.SetOptionType(DropClusteredIndexOptionType.Online);
-				if (!TryConsumeToken(TokenId.EqualsSign))
+				if (!TryConsumeToken(TokenId.Equality))
 				{
 					return false;
 				}

@@ -19,13 +19,13 @@ using TSQL = Parser.TSQL;
 /// <inheritdoc />
 internal sealed class SqlToOmniConverter : AstConverter
 {
-    protected override bool AllowBareIdentifiers => true;
+    protected override bool AllowBareIdentifiers() => true;
 
     /// <summary>
     /// Stores the NOT NULL flag through SetClustered, which is the same slot ToTsqlColumnConstraint
     /// fills for nullability, so both paths give matching nodes.
     /// </summary>
-    protected override ColumnConstraintNode CreateNullabilityConstraint(TextRange range, bool notNull)
+    protected override ColumnConstraintNode TransformNullability(TextRange range, bool notNull)
     {
         ColumnConstraint3 ret = new (range);
         ret.SetConstraintType(TSQL.Base.ColumnConstraintType.Nullability);
@@ -125,7 +125,7 @@ internal sealed class SqlToOmniConverter : AstConverter
                 references.SetUpdateAction(a.References.UpdateAction is {} upd ? ToTsqlForeignKeyAction(upd.Type) : TSQL.Base.ForeignKeyAction.NoAction);
                 ret.CheckExpression = references;
                 SimpleName referencedColumn = new (a.References.ReferencedColumn.TextRange);
-                referencedColumn.SetName(a.References.ReferencedColumn.Name);
+                referencedColumn.Name = a.References.ReferencedColumn.Name;
                 ret.CheckExpression.ReferencedColumns.Add(referencedColumn);
                 break;
             // The check expression is wrapped in a FlaggedChildNode with its flag cleared and
@@ -191,7 +191,7 @@ internal sealed class SqlToOmniConverter : AstConverter
     ///     Convert between the types
     /// </summary>
     /// <param name="a">The value to translate</param>
-    protected override ColumnDefinition              ToOmniColumnDefinition2(ColumnDefinitionNode2 a)
+    protected override ColumnDefinition              ToOmniColumnDefinition(ColumnDefinitionNode2 a)
     {
         // Default options are filtered out here because ToOmniColumnConstraint throws on them;
         // they become a Default attribute below instead.
@@ -235,7 +235,7 @@ internal sealed class SqlToOmniConverter : AstConverter
     /// </summary>
     internal ColumnDefinitionNode2         ToTsqlColumnDefinition(ColumnDefinition a)
     {
-        ColumnDefinitionNode2 ret = new(a.TextRange) {Name=ToTsqlIdentifier(a.Name), DataType=ToTsqlDataType(a.DataType), Collation=TranslateExpression(a.ComputedExpression)};
+        ColumnDefinitionNode2 ret = new(a.TextRange) {Name=ToTsqlIdentifier(a.Name), DataType=ToBaseDataType(a.DataType), Collation=TranslateExpression(a.ComputedExpression)};
         foreach (var constraint in a.Constraints)
         {
             if (constraint.Type == Omni.ColumnConstraintType.Nullability)
@@ -436,7 +436,7 @@ internal sealed class SqlToOmniConverter : AstConverter
         return new [] {new CreateTypeNode(a.TextRange)
         {
             Name                = ToInternalFullName(a.Name),
-            Parameters          = ToTsqlDataType(a.BaseType)
+            Parameters          = ToBaseDataType(a.BaseType)
         }};
     }
 
@@ -457,7 +457,7 @@ internal sealed class SqlToOmniConverter : AstConverter
                 _                                         => throw new ArgumentOutOfRangeException(nameof(a), a.GetTypeKind(), null)
             },
             TableItems  = a.GetTypeKind() == TSQL.Base.TypeType.Table ? a.Members.Select(ToOmniTableItem).ToArray() : [],
-            BaseType    = ToOmniDataType2(a.Parameters),
+            BaseType    = ToOmniDataType(a.Parameters),
             NotNull     = a.GetNullable()
         };
     }
@@ -466,7 +466,7 @@ internal sealed class SqlToOmniConverter : AstConverter
     /// Builds a TSQL type specifier; the Omni type is converted first, then the arguments are
     /// placed by kind.
     /// </summary>
-    protected override DataTypeSpecifier      ToTsqlDataType(DataTypeDefinition a)
+    protected override DataTypeSpecifier      ToBaseDataType(DataTypeDefinition a)
     {
         DataTypeSpecifier ret = new (a.TextRange);
         ret.SetDataType(ConvertDataType(a.Type));
@@ -494,7 +494,7 @@ internal sealed class SqlToOmniConverter : AstConverter
         }
         return ret;
     }
-    protected override DataTypeDefinition? ToOmniDataType2(DataTypeReference a) => ToOmniDataTypeDefinition((DataTypeSpecifier) a);
+    protected override DataTypeDefinition? ToOmniDataType(DataTypeReference a) => ToOmniDataTypeDefinition((DataTypeSpecifier) a);
     /// <summary>
     /// Reverses ToTsqlDataType and returns null for a null specifier; ToOmniColumnDefinition2
     /// relies on that null to fall back to Int.
@@ -550,7 +550,7 @@ internal sealed class SqlToOmniConverter : AstConverter
     /// Converts through the base and then passes the result through ApplyFunctionAlias before
     /// returning it.
     /// </summary>
-    internal override QueryOptionsNode      ToTsqlStandardFunction(StandardFunctionExpression a)
+    internal override QueryOptionsNode      ToInternalStandardFunction(StandardFunctionExpression a)
     {
         QueryOptionsNode ret = base.ToInternalStandardFunction(a);
         ApplyFunctionAlias(ret);

@@ -76,7 +76,7 @@ internal partial class AstConverter
 		// The transaction name is stored in Option and the mark description in Value;
 		// ToOmniBeginTran reads the same slots back.
 		result.Option = ToTsqlIdentifier(value.Transaction);
-		result.SetWithMark(value.WithMark);
+		result.WithOverride = value.WithMark;
 		result.Value = ToBaseStringLiteral(value.MarkExpression);
 		return [result];
 	}
@@ -86,7 +86,7 @@ internal partial class AstConverter
 		return new Omni.Ast.BeginTran(value.TextRange)
 		{
 			Transaction = ToOmniIdentifier(value.Option),
-			WithMark = value.GetWithMark(),
+			WithMark = value.WithOverride,
 			MarkExpression = ToOmniStringLiteral(value.Value)
 		};
 	}
@@ -460,10 +460,13 @@ internal partial class AstConverter
 	{
 		return new Omni.Ast.Block(value.TextRange)
 		{
+			Declare = null,
 			Statements = value
 				.Statements
 				.Select(statement => ConvertStatement2(statement))
-				.ToArray()
+				.ToArray(),
+			CatchStatements = null,
+			ExceptionHandler = null
 		};
 	}
 
@@ -531,7 +534,7 @@ internal partial class AstConverter
 		if (name?.Name?.Equals("CURRENT_USER", StringComparison.OrdinalIgnoreCase) is true
 			|| name?.Name?.Equals("USER_NAME", StringComparison.OrdinalIgnoreCase) is true)
 		{
-			name.SetName("SUSER_SNAME");
+			name.Name = "SUSER_SNAME";
 		}
 
 		return new WrappedExpressionNode(value.TextRange) { Inner9 = name };
@@ -638,7 +641,7 @@ internal partial class AstConverter
 				OperatorType.Equality or OperatorType.Inequality or OperatorType.GreaterThan or
 				OperatorType.LessThan or OperatorType.GreaterThanOrEqual or OperatorType.LessThanOrEqual or
 				OperatorType.And or OperatorType.Or or
-				OperatorType.NotEqual or OperatorType.NotGreaterThan or OperatorType.NotLessThan,
+				OperatorType.NotGreaterThan or OperatorType.NotLessThan,
 
 			Omni.Ast.LikeExpression
 				or Omni.Ast.IsNullExpression
@@ -856,7 +859,7 @@ internal partial class AstConverter
 		}
 
 		var result = new FlaggedNode(value.TextRange);
-		result.Name = this.ToTsqlIdentifier(value.Name);
+		result.Name = this.ToInternalFullName(value.Name);
 		result.SetFlagged(value.Clustered);
 		// Index columns are converted as sort items and keep their order.
 		result.Options.AddRange(
@@ -875,7 +878,7 @@ internal partial class AstConverter
 
 		return new Omni.Ast.ColumnIndex(value.TextRange)
 		{
-			Name = this.ToOmniIdentifier(value.Name),
+			Name = this.ToOmniFullName(value.Name),
 			Columns = value.Options.Select(column => this.ToOmniSortItem(column)).ToArray(),
 			Clustered = value.IsFlagged()
 		};

@@ -41,8 +41,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 						default:
 							return false;
 					}
-					if (!TryConsumeToken(TokenId.Eq)) { return false; }
-					if (!ParseStringLiteral(out var identifierOrString2)) { return false; }
+					if (!TryConsumeToken(TokenId.Equality)) { return false; }
+					if (!ParseStringLiteral(out QuotedStringLiteral identifierOrString2)) { return false; }
 					executeAsStatement.Alias = identifierOrString2;
 					break;
 				// Without USER or LOGIN, a bare string literal is treated as a user name and
@@ -50,7 +50,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 				default: {
 					switch (GetLookAheadTokenKind()) {
 						case TokenId.StringLiteral:
-							if (!ParseStringLiteral(out var identifierOrString3)) { return false; }
+							if (!ParseStringLiteral(out QuotedStringLiteral identifierOrString3)) { return false; }
 							executeAsStatement.Alias = identifierOrString3;
 							executeAsStatement.SetExecuteAsWhat(ExecuteAsWhat.User);
 							break;
@@ -75,7 +75,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 			if (AheadIsLocalVariableAssign()) {
 				if (!ParseTextKeyword(out var identifier)) { return false; }
 				executeAsStatement.Principal = identifier;
-				if (!TryConsumeToken(TokenId.Eq)) { return false; }
+				if (!TryConsumeToken(TokenId.Equality)) { return false; }
 			}
 
 			// The called module's multi-part name is stored in Options.
@@ -145,15 +145,15 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 				switch (GetLookAheadTokenKind()) {
 					case TokenId.Login: {
 						Advance();
-						if (!TryConsumeToken(TokenId.Eq)) { return false; }
-						if (!ParseStringLiteral(out var identifierOrString1)) { return false; }
+						if (!TryConsumeToken(TokenId.Equality)) { return false; }
+						if (!ParseStringLiteral(out QuotedStringLiteral identifierOrString1)) { return false; }
 						executeAsStatement.Name = identifierOrString1;
 						break;
 					}
 					case TokenId.User: {
 						Advance();
-						if (!TryConsumeToken(TokenId.Eq)) { return false; }
-						if (!ParseStringLiteral(out var identifierOrString2)) { return false; }
+						if (!TryConsumeToken(TokenId.Equality)) { return false; }
+						if (!ParseStringLiteral(out QuotedStringLiteral identifierOrString2)) { return false; }
 						executeAsStatement.Alias = identifierOrString2;
 						break;
 					}
@@ -211,7 +211,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 				executeAs.SetExecuteAsType(ExecuteAsType.Owner);
 				break;
 			case TokenId.StringLiteral: {
-				if (!ParseStringLiteral(out var strLitOrVar)) { return false; }
+				if (!ParseStringLiteral(out QuotedStringLiteral strLitOrVar)) { return false; }
 				executeAs.Principal = strLitOrVar;
 				// A quoted principal is kept in Principal and is marked LiteralName, unlike the
 				// keyword forms, which store no text.

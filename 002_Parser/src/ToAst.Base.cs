@@ -148,9 +148,9 @@ internal partial class AstConverter
             ReturnVariable = this.ToOmniIdentifier(Ast.Owner),
             Parameters =
                 Ast.Parameters.Select(this.ToOmniParameter).ToArray(),
-            BodyStatements = new Omni.Ast.Statement[] { this.ConvertStatement2(Ast.BodyOptions ?? Ast.Scope2) },
+            BodyStatements = new Omni.Ast.Statement[] { this.ConvertStatement2((Parser.TSQL.Base.Ast.Statement)Ast.BodyOptions ?? Ast.Scope2) },
             ReturnType = this.ToOmniDataType(Ast.ReturnDataType),
-            Type = Ast.ReturnDataType.GetDataType() == DataType.Table ? Omni.CreateFunctionType.TableValued : Omni.CreateFunctionType.ScalarFunction,
+            Type = Ast.ReturnDataType.GetDataType() == DataType.Table ? Omni.CreateFunctionType.ReturnsTable : Omni.CreateFunctionType.ReturnsType,
             CanReplace = true
         };
     }

@@ -30,7 +30,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         node.SetItemType(AlterDatabaseFileSpecItemType.NewName);
         // The equals sign is required. For input "NEWNAME 'x'" the keyword is already consumed
         // when this check fails.
-        if (!TryConsumeToken(TokenId.EQ)) {
+        if (!TryConsumeToken(TokenId.Equality)) {
           return false;
         }
         if (!ParseStringLiteral(out QuotedStringLiteral ss1)) {
@@ -43,7 +43,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
       case TokenId.Filename:
         Advance();
         node.SetItemType(AlterDatabaseFileSpecItemType.Filename);
-        if (!TryConsumeToken(TokenId.EQ)) {
+        if (!TryConsumeToken(TokenId.Equality)) {
           return false;
         }
         if (!ParseStringLiteral(out QuotedStringLiteral ss2)) {
@@ -56,7 +56,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
       case TokenId.Size:
         Advance();
         node.SetItemType(AlterDatabaseFileSpecItemType.Size);
-        if (!TryConsumeToken(TokenId.EQ)) {
+        if (!TryConsumeToken(TokenId.Equality)) {
           return false;
         }
         // The size number is read through ParseKeyword into a NumericLiteral and stored in
@@ -82,7 +82,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
       case TokenId.Maxsize:
         Advance();
         node.SetItemType(AlterDatabaseFileSpecItemType.MaxSize);
-        if (!TryConsumeToken(TokenId.EQ)) {
+        if (!TryConsumeToken(TokenId.Equality)) {
           return false;
         }
         // MAXSIZE takes either an integer literal or UNLIMITED, and any other token fails the
@@ -118,7 +118,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
       case TokenId.Filegrowth:
         Advance();
         node.SetItemType(AlterDatabaseFileSpecItemType.FileGrowth);
-        if (!TryConsumeToken(TokenId.EQ)) {
+        if (!TryConsumeToken(TokenId.Equality)) {
           return false;
         }
         if (!ParseKeyword(out NumericLiteral int3)) {
@@ -197,7 +197,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Maxdop:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.MaxDop);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           // Any token that one of these tests treats as an expression start is parsed as an
@@ -223,7 +223,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Legacy_Cardinality_Estimation:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.LegacyCardinalityEstimation);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           // ON or OFF is parsed and stored. PRIMARY is accepted but not stored, so for "= PRIMARY"
@@ -246,7 +246,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Parameter_Sniffing:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.ParameterSniffing);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           // This is the same three-way choice as LEGACY_CARDINALITY_ESTIMATION: ON or OFF fills
@@ -269,7 +269,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Query_Optimizer_Hotfixes:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.QueryOptimizerHotfixes);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           // ON or OFF fills TwentyFourthPart, and PRIMARY again leaves the Part empty.
@@ -291,7 +291,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Identity_Cache:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.IdentityCache);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           // From here on most options allow no PRIMARY branch. Which tokens count as valid is
@@ -304,7 +304,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Interleaved_Execution_Tvf:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.InterleavedExecutionTvf);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue4)) {
@@ -315,7 +315,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Batch_Mode_Memory_Grant_Feedback:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.BatchModeMemoryGrantFeedback);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue5)) {
@@ -326,7 +326,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Batch_Mode_Adaptive_Joins:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.BatchModeAdaptiveJoins);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue6)) {
@@ -337,7 +337,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Tsql_Scalar_Udf_Inlining:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.TsqlScalarUdfInlining);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue7)) {
@@ -348,7 +348,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Elevate_Online:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.ElevateOnline);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           // The value is one of three keywords, stored as an enum through SetElevateType, and no
@@ -373,7 +373,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Elevate_Resumable:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.ElevateResumable);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           // The keywords are the same as for ELEVATE_ONLINE but are stored through
@@ -398,7 +398,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Optimize_For_Ad_Hoc_Workloads:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.OptimizeForAdHocWorkloads);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue8)) {
@@ -409,7 +409,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Xtp_Procedure_Execution_Statistics:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.XtpProcedureExecutionStatistics);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue9)) {
@@ -420,7 +420,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Xtp_Query_Execution_Statistics:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.XtpQueryExecutionStatistics);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue10)) {
@@ -431,7 +431,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Row_Mode_Memory_Grant_Feedback:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.RowModeMemoryGrantFeedback);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue11)) {
@@ -442,7 +442,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Memory_Grant_Feedback_Percentile:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.MemoryGrantFeedbackPercentile);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue12)) {
@@ -453,7 +453,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Memory_Grant_Feedback_Persistence:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.MemoryGrantFeedbackPersistence);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue13)) {
@@ -464,7 +464,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Batch_Mode_On_Rowstore:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.BatchModeOnRowstore);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue14)) {
@@ -475,7 +475,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Deferred_Compilation_Tv:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.DeferredCompilationTv);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue15)) {
@@ -486,7 +486,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Accelerated_Plan_Forcing:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.AcceleratedPlanForcing);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue16)) {
@@ -497,7 +497,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Global_Temporary_Table_Auto_Drop:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.GlobalTemporaryTableAutoDrop);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue17)) {
@@ -508,7 +508,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Lightweight_Query_Profiling:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.LightweightQueryProfiling);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue18)) {
@@ -519,7 +519,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Verbose_Truncation_Warnings:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.VerboseTruncationWarnings);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue19)) {
@@ -530,7 +530,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Last_Query_Plan_Stats:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.LastQueryPlanStats);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue20)) {
@@ -541,7 +541,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Paused_Resumable_Index_Abort_Duration_Minutes:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.PausedResumableIndexAbortDurationMinutes);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           // This option takes an expression instead of ON or OFF, so "= 60" stores the parsed
@@ -554,7 +554,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Isolate_Security_Policy_Cardinality:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.IsolateSecurityPolicyCardinality);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue21)) {
@@ -565,7 +565,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Exec_Query_Stats_For_Scalar_Functions:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.ExecQueryStatsForScalarFunctions);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue22)) {
@@ -576,7 +576,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Async_Stats_Update_Wait_At_Low_Priority:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.AsyncStatsUpdateWaitAtLowPriority);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue23)) {
@@ -587,7 +587,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Optimized_Plan_Forcing:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.OptimizedPlanForcing);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue24)) {
@@ -598,7 +598,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Dop_Feedback:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.DopFeedback);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue25)) {
@@ -609,7 +609,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Parameter_Sensitive_Plan_Optimization:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.ParameterSensitivePlanOptimization);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           if (!ParseOnOffOption(out OnOffOptionNode onOffIdentifierOrValue26)) {
@@ -620,7 +620,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         case TokenId.Ledger_Digest_Storage_Endpoint:
           Advance();
           node.SetOptionType(ScopedConfigurationOptionType.LedgerDigestStorageEndpoint);
-          if (!TryConsumeToken(TokenId.EQ)) {
+          if (!TryConsumeToken(TokenId.Equality)) {
             return false;
           }
           // The value is either a string literal stored in ThirtiethPart or OFF, which is consumed
@@ -709,7 +709,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
     }
     if (GetLookAheadTokenKind() == TokenId.State) {
       Advance();
-      if (!TryConsumeToken(TokenId.EQ)) {
+      if (!TryConsumeToken(TokenId.Equality)) {
         return false;
       }
       // A state keyword must come from EndpointStateTokenSet. It is consumed but not stored on the
@@ -806,7 +806,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
     switch (GetLookAheadTokenKind()) {
       case TokenId.Location:
         Advance();
-        if (!TryConsumeToken(TokenId.EQ)) {
+        if (!TryConsumeToken(TokenId.Equality)) {
           return false;
         }
         if (!ParseStringLiteral(out QuotedStringLiteral location)) {
@@ -816,7 +816,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         break;
       case TokenId.Resource_Manager_Location:
         Advance();
-        if (!TryConsumeToken(TokenId.EQ)) {
+        if (!TryConsumeToken(TokenId.Equality)) {
           return false;
         }
         if (!ParseStringLiteral(out QuotedStringLiteral managerLocation)) {
@@ -826,7 +826,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         break;
       case TokenId.Credential:
         Advance();
-        if (!TryConsumeToken(TokenId.EQ)) {
+        if (!TryConsumeToken(TokenId.Equality)) {
           return false;
         }
         if (!ParseIdentifier2(out SimpleName credential)) {
@@ -930,7 +930,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
       Advance();
       // Parentheses are required after WITH and at least one parameter must appear, so "WITH ()"
       // fails at the first parameter.
-      if (!TryConsumeToken(TokenId.LeftParenthesis)) {
+      if (!TryConsumeToken(TokenId.OpenParen)) {
         return false;
       }
       if (!ParseResourcePoolParameter(out ResourcePoolItemNode2 identityCredential)) {
@@ -944,7 +944,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         }
         node.Items.Add(identityCredential2);
       }
-      if (!TryConsumeToken(TokenId.RightParenthesis)) {
+      if (!TryConsumeToken(TokenId.CloseParen)) {
         return false;
       }
     }

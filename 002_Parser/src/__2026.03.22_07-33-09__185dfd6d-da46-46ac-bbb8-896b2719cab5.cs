@@ -411,7 +411,7 @@ internal partial class AstConverter
     {
         var c = new TableIndexDefinition(a.TextRange)
         {
-            IdentifierName = ToTsqlIdentifier(a.Name)
+            IdentifierName = ToInternalFullName(a.Name)
         };
         c.KeyColumns.AddRange(a.Columns.Select(ToBaseSortItem));
 
@@ -431,7 +431,7 @@ internal partial class AstConverter
         var f = new Omni.TableIndex(a.TextRange)
         {
             Type = ToOmniIndexType(a.GetIndexType()),
-            Name = ToOmniIdentifier(a.IdentifierName),
+            Name = ToOmniFullName(a.IdentifierName),
             Columns = d.Union(e).ToArray()
         };
         return f;

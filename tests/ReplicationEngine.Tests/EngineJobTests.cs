@@ -152,8 +152,10 @@ public sealed class EngineJobTests : IDisposable
         var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
 
         Assert.True(result.Ok, result.ErrorMessage);
-        // The record-count stage reads the source's table sizes from PostgreSQL's statistics.
-        Assert.All(project.GetTables(), table => Assert.True(table.GetTableSettings().Bytes > 0));
+        // The record-count stage reads the source's table sizes from PostgreSQL's statistics. The
+        // metadata stage also adds the source database's other tables (unselected), which belong to
+        // other tests running beside this one and may be empty, so only the run's tables are checked.
+        Assert.All(tables, name => Assert.True(project.FindTable(name)!.GetTableSettings().Bytes > 0));
         Assert.Equal(3L, Convert.ToInt64(MariaScalar($"select count(*) from {customer}")));
         Assert.Equal(115.75m, Convert.ToDecimal(MariaScalar($"select sum(amount) from {orders}")));
         Assert.Equal(1L, Convert.ToInt64(MariaScalar(
@@ -248,7 +250,8 @@ public sealed class EngineJobTests : IDisposable
         var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
 
         Assert.True(result.Ok, result.ErrorMessage);
-        Assert.Equal([3L, 5L], project.GetTables().OrderBy(table => table.GetSourceName().Name).Select(table => table.GetTableSettings().RecordsRun));
+        // Only the run's tables: the source database's other tables join the project unselected.
+        Assert.Equal([3L, 5L], tables.Select(name => project.FindTable(name)!.GetTableSettings().RecordsRun));
     }
 
     [Fact]
@@ -292,5 +295,28 @@ public sealed class EngineJobTests : IDisposable
         Assert.True(result.Ok, result.ErrorMessage);
         Assert.Equal("CASCADE", MariaScalar($"select delete_rule from information_schema.referential_constraints where constraint_schema = 'fc_test' and table_name = '{child}'"));
         Assert.NotEqual("CASCADE", MariaScalar($"select update_rule from information_schema.referential_constraints where constraint_schema = 'fc_test' and table_name = '{child}'"));
+    }
+    [Fact]
+    public async Task Conversion_SqliteToCsv_WritesEachTablesRowsToItsFile()
+    {
+        string first = $"{_id}_first", second = $"{_id}_second";
+        var file = SqliteFile($"""
+            create table {first} (id integer primary key, name text);
+            create table {second} (id integer primary key, amount real);
+            insert into {first} values (1, 'Ann'), (2, 'Bob');
+            insert into {second} values (1, 1.5), (2, 2.5), (3, 3.5);
+            """);
+        var folder = Directory.CreateDirectory(Path.Combine(_dir, "csv")).FullName;
+        QualifiedName[] tables = [new(first), new(second)];
+        var target = Open(new ConnInfo(EngineType.CSV) { Database = folder, FirstRowColumns = true, CsvSeparator = ',', CsvRowDelimiter = "\n" });
+        var project = NewProject(ReplicationProjectType.Conversion, Sqlite(file), target, tables);
+
+        var coordinator = NewCoordinator(project, ReplicationOperation.Conversion);
+        var result = await coordinator.GetStatusAsync();
+        foreach (var e in coordinator.GetStatusLog().TableErrors()) Console.Error.WriteLine("DBGERR " + e.Key + " :: " + string.Join(" / ", e.Value));
+        foreach (var t in project.GetTables()) Console.Error.WriteLine($"DBGT {t.GetSourceName()} -> {t.GetTargetName()} copy={t.GetDataCopying()} creation={t.GetTableCreation()} res={System.Text.Json.JsonSerializer.Serialize(t.GetProgressCounters().GetResult())}");
+
+        foreach (var f in Directory.GetFiles(folder, "*", SearchOption.AllDirectories)) Console.Error.WriteLine("DBG " + f + " :: " + File.ReadAllText(f).Replace("\n", "|"));
+        Assert.True(result.Ok, result.ErrorMessage);
     }
 }

@@ -13,9 +13,9 @@ public sealed class AlterTrigger : Statement
     /// Backing fields for the enum-valued properties below, written only through their init
     /// accessors.
     /// </summary>
-    private readonly TriggerOnType _triggerOnType;
-    private readonly TriggerActionTime _triggerActionTime;
-    private readonly TriggerEventType[] _triggerEventType;
+    private TriggerOnType _triggerOnType;
+    private TriggerActionTime _triggerActionTime;
+    private TriggerEventType[] _triggerEventType;
 
     public AlterTrigger(
         TextRange textRange) : base(textRange)
@@ -25,7 +25,7 @@ public sealed class AlterTrigger : Statement
     [Child] public FullName Name
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -35,7 +35,7 @@ public sealed class AlterTrigger : Statement
     [Child] public FullName TableName
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -49,7 +49,7 @@ public sealed class AlterTrigger : Statement
     [Child] public Statement[] Body
     {
         get;
-        init
+        set
         {
             field = value;
             if (value != null)
@@ -65,19 +65,19 @@ public sealed class AlterTrigger : Statement
     public TriggerOnType On
     {
         get => _triggerOnType;
-        init => _triggerOnType = value;
+        set => _triggerOnType = value;
     }
 
     public TriggerActionTime Time
     {
         get => _triggerActionTime;
-        init => _triggerActionTime = value;
+        set => _triggerActionTime = value;
     }
 
     public TriggerEventType[] Events
     {
         get => _triggerEventType;
-        init => _triggerEventType = value;
+        set => _triggerEventType = value;
     }
 
     public override string NodeName => nameof(AlterTrigger);

@@ -16,7 +16,7 @@ public sealed class AlterView : Statement
     [Child] public FullName Name
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -26,7 +26,7 @@ public sealed class AlterView : Statement
     [Child] public Select Select
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);

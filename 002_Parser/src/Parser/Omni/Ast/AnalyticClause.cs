@@ -18,7 +18,7 @@ public sealed class AnalyticClause : AstNode
     [Child] public QueryPartitionClause? Partition
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -38,7 +38,7 @@ public sealed class AnalyticClause : AstNode
     [Child] public WindowingClause? Windowing
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);

@@ -21,7 +21,7 @@ public sealed class AssignmentExpression : Expression
     [Child] public Identifier Target
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -31,7 +31,7 @@ public sealed class AssignmentExpression : Expression
     [Child] public Expression Expression
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);

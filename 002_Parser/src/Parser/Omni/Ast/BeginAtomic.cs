@@ -17,7 +17,7 @@ public sealed class BeginAtomic : Statement
     [Child] public Statement[] Statements
     {
         get;
-        init
+        set
         {
             field = value;
             if (value != null)

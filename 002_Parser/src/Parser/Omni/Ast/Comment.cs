@@ -10,13 +10,13 @@ namespace Parser.Omni.Ast;
 
 public sealed class Comment(TextRange textRange) : Statement(textRange)
 {
-    public CommentType Type { get; init; }
+    public CommentType Type { get; set; }
 
     [Child]
-    public StringLiteral? CommentLiteral { get; init {field = value; value?.SetParentNode(this); } }
+    public StringLiteral? CommentLiteral { get; set {field = value; value?.SetParentNode(this); } }
 
     [Child]
-    public FullName? Name { get; init {field = value; value?.SetParentNode(this); } }
+    public FullName? Name { get; set {field = value; value?.SetParentNode(this); } }
 
     public override string NodeName => "Comment";
 

@@ -172,7 +172,7 @@ public sealed class CreateSequenceOptions(TextRange textRange) : AstNode(textRan
 
     public bool None { get; init; }
 
-    public CreateSequenceType Type { get; init; }
+    public CreateSequenceType Type { get; set; }
 
     public override string NodeName => nameof(CreateSequenceOptions);
 

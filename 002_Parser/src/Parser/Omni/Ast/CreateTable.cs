@@ -26,8 +26,8 @@ namespace Parser.Omni.Ast
         }
 
         // Flags
-        private readonly TableCreationFlags tableCreationFlags;
-        public TableCreationFlags TableCreationFlags { get => tableCreationFlags; init => tableCreationFlags = value; }
+        private TableCreationFlags tableCreationFlags;
+        public TableCreationFlags TableCreationFlags { get => tableCreationFlags; set => tableCreationFlags = value; }
 
         // LIKE
         private FullName likeTable;
@@ -39,8 +39,8 @@ namespace Parser.Omni.Ast
         public FullName LikeTable { get => likeTable; init { likeTable = value; value?.SetParentNode(this); } }
 
         // Type
-        private readonly CreateTableType type;
-        public CreateTableType Type { get => type; init => type = value; }
+        private CreateTableType type;
+        public CreateTableType Type { get => type; set => type = value; }
         
         // Select
         private Select select;
@@ -50,7 +50,7 @@ namespace Parser.Omni.Ast
         // Table name
         private FullName name;
         [Child]
-        public FullName Name { get => name; init { name = value; value?.SetParentNode(this); } }
+        public FullName Name { get => name; set { name = value; value?.SetParentNode(this); } }
 
         // Partitions
         private Identifier partitionScheme;

@@ -78,7 +78,7 @@ public sealed class Delete : Statement
     public OutputClause? Output 
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -89,7 +89,7 @@ public sealed class Delete : Statement
     public RowsetFunctionLimited? RowsetFunctionLimited 
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -100,7 +100,7 @@ public sealed class Delete : Statement
     public OptionClause? Option 
     {
         get;
-        init
+        set
         {
             field = value;
             value?.SetParentNode(this);
@@ -111,7 +111,7 @@ public sealed class Delete : Statement
     /// Defaults to an empty array rather than null; AcceptChildren still guards against an explicit
     /// null and skips null elements.
     /// </summary>
-    public TableHintLimited[] Hints { get; init; } = [];
+    public TableHintLimited[] Hints { get; set; } = [];
     
     [Child]
     public ReturningClause? Returning 

@@ -13,8 +13,8 @@ namespace Parser.Omni.Ast
 {
     public sealed class FetchCursor : Statement
     {
-        private readonly bool global;
-        private readonly FetchMode mode;
+        private bool global;
+        private FetchMode mode;
 
         /// <summary>
         /// Defaults to false and is not exposed as a property, so it takes no part in visiting.
@@ -45,7 +45,7 @@ namespace Parser.Omni.Ast
         public Identifier Cursor
         {
             get => cursor;
-            init
+            set
             {
                 cursor = value;
                 value?.SetParentNode(this);
@@ -55,20 +55,20 @@ namespace Parser.Omni.Ast
         public bool Global
         {
             get => global;
-            init => global = value;
+            set => global = value;
         }
 
         public FetchMode Mode
         {
             get => mode;
-            init => mode = value;
+            set => mode = value;
         }
 
         [Child]
         public Expression[] IntoVariables
         {
             get => intoVariables;
-            init
+            set
             {
                 intoVariables = value;
                 // Null entries inside the array are kept and left without a parent; AcceptChildren

@@ -43,7 +43,7 @@ namespace Parser.Omni.Ast
         public ReferencesClause References
         {
             get => references;
-            init
+            set
             {
                 references = value;
                 value?.SetParentNode(this);

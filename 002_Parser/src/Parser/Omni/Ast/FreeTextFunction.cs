@@ -10,7 +10,7 @@ namespace Parser.Omni.Ast
 {
     public sealed class FreeTextFunction : BaseFunctionExpression
     {
-        private readonly FreeTextFunctionParameterType parameterType;
+        private FreeTextFunctionParameterType parameterType;
 
         /// <summary>
         /// Starts as an empty array so Columns is non-null when the initializer leaves it out; an
@@ -28,14 +28,14 @@ namespace Parser.Omni.Ast
         public FreeTextFunctionParameterType ParameterType
         {
             get => parameterType;
-            init => parameterType = value;
+            set => parameterType = value;
         }
 
         [Child]
         public Expression Language
         {
             get => language;
-            init
+            set
             {
                 language = value;
                 value?.SetParentNode(this);
@@ -46,7 +46,7 @@ namespace Parser.Omni.Ast
         public Expression SearchCondition
         {
             get => searchCondition;
-            init
+            set
             {
                 searchCondition = value;
                 value?.SetParentNode(this);
@@ -57,7 +57,7 @@ namespace Parser.Omni.Ast
         public FullName[] Columns
         {
             get => columns;
-            init
+            set
             {
                 columns = value;
                 if (value != null)

@@ -115,6 +115,11 @@ public class TriggerSource(TextRange textRange) : AstNode(textRange)
 /// </summary>
 public sealed class TrimFunction(TextRange textRange) : BaseFunctionExpression(textRange)
 {
+    /// <summary>
+    /// Names of the plain function forms that a TRIM without explicit characters maps to.
+    /// </summary>
+    public const string Ltrim = "LTRIM", Rtrim = "RTRIM", Trim = "TRIM";
+
     public TrimType Type { get; set; }
 
     /// <summary>

@@ -99,7 +99,7 @@ public sealed class Merge(TextRange textRange) : WithCteStatement(textRange)
     [Child] public TableHint[] Hints
     {
         get;
-        init
+        set
         {
             field = value;
             if (value != null)
@@ -114,7 +114,7 @@ public sealed class Merge(TextRange textRange) : WithCteStatement(textRange)
     [Child] public MergeMatchItem[] Matches
     {
         get;
-        init
+        set
         {
             field = value;
             if (value != null)

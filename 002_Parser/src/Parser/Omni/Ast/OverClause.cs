@@ -13,7 +13,7 @@ public sealed class OverClause(TextRange textRange) : AstNode(textRange)
 
     [Child] public AnalyticClause? AnalyticClause { get; init { field = value; value?.SetParentNode(this); } }
 
-    [Child] public QueryPartitionClause? QueryPartition { get; init { field = value; value?.SetParentNode(this); } }
+    [Child] public QueryPartitionClause? QueryPartition { get; set { field = value; value?.SetParentNode(this); } }
 
     [Child] public OrderByClause? OrderBy { get; init { field = value; value?.SetParentNode(this); } }
 

@@ -1,6 +1,6 @@
 /*
  * One SELECT query block: DISTINCT and TOP, the select list, INTO, FROM, WHERE, GROUP BY, HAVING,
- * QUALIFY and WINDOW clauses.
+ * QUALIFY and WINDOW clauses, and a hierarchical (CONNECT BY) clause.
  */
 using Parser.Base;
 
@@ -28,6 +28,8 @@ public sealed class QueryBlock(TextRange textRange) : AstNode(textRange)
 
     [Child] public WindowClause? Window { get; init { field = value; value?.SetParentNode(this); } }
 
+    [Child] public HierarchicalQueryClause? HierarchicalQueryClause { get; set { field = value; value?.SetParentNode(this); } }
+
     public override string NodeName => nameof(QueryBlock);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
@@ -50,6 +52,8 @@ public sealed class QueryBlock(TextRange textRange) : AstNode(textRange)
             visitor.Visit(Qualify);
         if (Window is not null)
             visitor.Visit(Window);
+        if (HierarchicalQueryClause is not null)
+            visitor.Visit(HierarchicalQueryClause);
 
         base.AcceptChildren(ref visitor);
     }

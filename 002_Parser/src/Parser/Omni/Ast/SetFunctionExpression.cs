@@ -38,7 +38,7 @@ public sealed class SetFunctionExpression(TextRange textRange) : Expression(text
 
     [Child] public OverClause? Over { get; init { field = value; SetParent(value); } }
 
-    public WithinGroupClause? WithinGroup { get; init; }
+    public WithinGroupClause? WithinGroup { get; set; }
 
     public override string NodeName => nameof(SetFunctionExpression);
 

@@ -9,17 +9,17 @@ namespace Parser.Omni.Ast;
 
 public sealed class SqlServerForClause(TextRange textRange) : AstNode(textRange)
 {
-    public ForClauseType Type { get; init; }
+    public ForClauseType Type { get; set; }
 
-    public ForClauseXmlType XmlType { get; init; }
+    public ForClauseXmlType XmlType { get; set; }
 
-    public ForClauseJsonType JsonType { get; init; }
+    public ForClauseJsonType JsonType { get; set; }
 
-    public ForXmlDirective[]? XmlDirectives { get; init; }
+    public ForXmlDirective[]? XmlDirectives { get; set; }
 
-    public JsonDirective[]? JsonDirectives { get; init; }
+    public JsonDirective[]? JsonDirectives { get; set; }
 
-    public ForClauseElementsModifierType ElementsModifier { get; init; }
+    public ForClauseElementsModifierType ElementsModifier { get; set; }
 
     [Child] public StringLiteral? ElementName { get; init { field = value; SetParent(value); } }
 

@@ -11,15 +11,15 @@ namespace Parser.Omni.Ast;
 /// </summary>
 public sealed class TableConstraint : AstNode
 {
-	private readonly TableConstraintType type;
+	private TableConstraintType type;
 	
 	public TableConstraint(TextRange textRange) : base(textRange) { }
 	
 	[Child]
-	public Identifier? Name { get; init => SetProperty(ref field, value); }
+	public Identifier? Name { get; set => SetProperty(ref field, value); }
 	
 	[Child]
-	public Expression? DefaultExpression { get; init => SetProperty(ref field, value); }
+	public Expression? DefaultExpression { get; set => SetProperty(ref field, value); }
 	
 	[Child]
 	public Expression? CheckExpression { get; set => SetProperty(ref field, value); }
@@ -27,7 +27,7 @@ public sealed class TableConstraint : AstNode
 	[Child]
 	public ForeignKey? ForeignKey { get; set => SetProperty(ref field, value); }
 
-	public TableConstraintType Type { get => type; init => type = value; } 
+	public TableConstraintType Type { get => type; set => type = value; } 
 	
 	[Child]
 	public DescendableExpression[]? KeyColumns { get; set => SetProperty(ref field, value); }

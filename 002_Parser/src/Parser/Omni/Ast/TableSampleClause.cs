@@ -15,8 +15,8 @@ public sealed class TableSampleClause : AstNode
     /// Readonly fields assigned only by init accessors, so the flag and the kind are fixed after
     /// construction.
     /// </summary>
-    private readonly bool system;
-    private readonly TableSampleType type;
+    private bool system;
+    private TableSampleType type;
     private Expression? number;
     private Expression? repeatableExpression;
 
@@ -27,7 +27,7 @@ public sealed class TableSampleClause : AstNode
 
     [Child]
     public Expression? Number { get => number;
-        init
+        set
         {
             this.number = value;
             value?.SetParentNode(this);
@@ -35,7 +35,7 @@ public sealed class TableSampleClause : AstNode
     }
     [Child]
     public Expression? RepeatableExpression { get => repeatableExpression;
-        init
+        set
         {
             this.repeatableExpression = value;
             value?.SetParentNode(this);
@@ -47,14 +47,14 @@ public sealed class TableSampleClause : AstNode
     /// that starts with System binds to the property, so such names need a global:: prefix.
     /// </summary>
     public bool System { get => system;
-        init
+        set
         {
             this.system = value;
         }
     }
 
     public TableSampleType Type { get => type;
-        init
+        set
         {
             this.type = value;
         }

@@ -12,7 +12,7 @@ namespace Parser.Omni.Ast;
 
 public sealed class TemporalClause : AstNode
 {
-    private readonly TemporalClauseType type;
+    private TemporalClauseType type;
     /// <summary>
     /// Key is a string, not a node, so it is neither parented nor visited. A visitor has to read it
     /// from the node directly.
@@ -29,7 +29,7 @@ public sealed class TemporalClause : AstNode
     }
 
     public TemporalClauseType Type { get => type;
-        init
+        set
         {
             this.type = value;
         }
@@ -55,7 +55,7 @@ public sealed class TemporalClause : AstNode
     /// </summary>
     [Child]
     public Expression? AsOf { get => asOf;
-        init
+        set
         {
             this.asOf = value;
             value?.SetParentNode(this);
@@ -63,7 +63,7 @@ public sealed class TemporalClause : AstNode
     }
     [Child]
     public Expression? FromTime { get => fromTime;
-        init
+        set
         {
             this.fromTime = value;
             value?.SetParentNode(this);
@@ -71,7 +71,7 @@ public sealed class TemporalClause : AstNode
     }
     [Child]
     public Expression? ToTime { get => toTime;
-        init
+        set
         {
             this.toTime = value;
             value?.SetParentNode(this);

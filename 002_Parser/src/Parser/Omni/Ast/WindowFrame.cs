@@ -9,7 +9,7 @@ namespace Parser.Omni.Ast;
 
 public sealed class WindowFrame(TextRange textRange) : AstNode(textRange)
 {
-    public WindowFrameType Type { get;init; }
+    public WindowFrameType Type { get;set; }
     [Child] public FrameStart FrameStart { get=>field; init{field = value; value?.SetParentNode(this);} }
     [Child] public FrameEnd FrameEnd { get=>field; init{field = value; value?.SetParentNode(this);} }
 

@@ -5,8 +5,8 @@
  * explicit values, so members are numbered from 0 in declaration order. Every enum starts with
  * Invalid at 0, which is what default(T) and any field that is never assigned read as. Many member
  * names recur across enums (DefaultDatabase, MaxDop, Path, Null), but their numbers differ, so a
- * value means something only inside its own type. Only AssignmentOperatorType and IndexType are
- * public; the rest can be used only inside this assembly.
+ * value means something only inside its own type. Only AssignmentOperatorType, IndexType,
+ * BulkInsertOptionType and ClusteringTableOptionType are public; the rest can be used only inside this assembly.
  */
 using System;
 
@@ -361,7 +361,7 @@ namespace Parser.TSQL.Base
         BeforeUpdate
     }
 
-    internal enum BulkInsertOptionType
+    public enum BulkInsertOptionType
     {
         Invalid,
         BatchSize,
@@ -389,7 +389,7 @@ namespace Parser.TSQL.Base
         Tablock
     }
 
-    internal enum ClusteringTableOptionType
+    public enum ClusteringTableOptionType
     {
         Invalid,
         ClusteredIndex,

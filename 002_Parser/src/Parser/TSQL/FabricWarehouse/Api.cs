@@ -66,15 +66,15 @@ namespace Parser.TSQL.FabricWarehouse
             return TestParameterBuilder.Build(statement);
         }
 
-        public static IReadOnlyList<Omni.Statement> AsOmni(IEnumerable<Base.Ast.Statement> statements)
+        public static IReadOnlyList<Omni.Ast.Statement> AsOmni(IEnumerable<Base.Ast.Statement> statements)
         {
             FabricWarehouseTransformer transformer = new();
-            List<Omni.Statement> ret = new();
+            List<Omni.Ast.Statement> ret = new();
             foreach (Base.Ast.Statement s in statements)
             {
                 // Statements that convert to null are dropped, so the result can be shorter than
                 // the input.
-                Omni.Statement? converted = transformer.ConvertToOmniStatement(s);
+                Omni.Ast.Statement? converted = transformer.ConvertToOmniStatement(s);
                 if (converted is not null)
                 {
                     ret.Add(converted);
@@ -84,11 +84,11 @@ namespace Parser.TSQL.FabricWarehouse
             return ret;
         }
 
-        public static TranslationResult FromOmni(IEnumerable<Omni.Statement?> omniStatements)
+        public static TranslationResult FromOmni(IEnumerable<Omni.Ast.Statement?> omniStatements)
         {
             FabricWarehouseTransformer transformer = new();
             List<Base.Ast.Statement> ret = new();
-            foreach (Omni.Statement? s in omniStatements)
+            foreach (Omni.Ast.Statement? s in omniStatements)
             {
                 // One shared-tree statement may expand to several statements of this dialect,
                 // hence AddRange; null entries are still passed to the transformer.

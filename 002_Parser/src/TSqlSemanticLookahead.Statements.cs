@@ -1,0 +1,201 @@
+/*
+ * The statement parsers that the dispatch of every T-SQL parser class (CREATE, ALTER, DROP, BEGIN,
+ * GRANT, ...) calls and no class held, written once here so all four dialects share them. Each
+ * reads its statement as a run of tokens: the node covers the statement's text from the keyword
+ * the dispatcher left as look-ahead up to its end, and nothing finer is recorded. A module
+ * definition (view, function, procedure, trigger) runs to the end of its batch (GO or the end of
+ * the script), since T-SQL allows nothing after it in the batch; any other statement ends at a
+ * semicolon, at GO, at a closing parenthesis it did not open, or at a keyword that starts another
+ * statement (unless the word before it binds it, as ON in ON DELETE or WITH in WITH GRANT OPTION).
+ * A parser class that holds its own fuller method of the same name hides the one here.
+ */
+using Parser.Base;
+using Parser.TSQL.Base;
+using Parser.TSQL.Base.Ast;
+
+internal abstract partial class TSqlSemanticLookahead
+{
+    /// <summary>
+    /// The statement keywords that end a statement read as text; the words an ALTER or CREATE body
+    /// itself uses (SET, ADD, DROP, ALTER, WITH, ENABLE, DISABLE, MOVE, OPEN, CLOSE, GET, SEND, BEGIN)
+    /// are not among them.
+    /// </summary>
+    private static readonly byte[] StatementTextEndTokens = TokenSet(
+        TokenId.Select, TokenId.Insert, TokenId.Update, TokenId.Delete, TokenId.Merge, TokenId.If,
+        TokenId.While, TokenId.Declare, TokenId.Exec, TokenId.Execute, TokenId.Return, TokenId.Print,
+        TokenId.Raiserror, TokenId.Throw, TokenId.Create, TokenId.Truncate, TokenId.Grant, TokenId.Deny,
+        TokenId.Revoke, TokenId.Use, TokenId.Goto, TokenId.Break, TokenId.Continue, TokenId.Waitfor,
+        TokenId.Fetch, TokenId.Deallocate, TokenId.Commit, TokenId.Rollback, TokenId.Save, TokenId.Kill,
+        TokenId.Backup, TokenId.Restore, TokenId.Dbcc, TokenId.Checkpoint, TokenId.Bulk, TokenId.Semicolon);
+
+    /// <summary>The words after which a statement keyword belongs to the statement being read.</summary>
+    private static readonly byte[] StatementTextBindingTokens = TokenSet(
+        TokenId.On, TokenId.For, TokenId.Of, TokenId.After, TokenId.Comma, TokenId.With, TokenId.Equality,
+        TokenId.Instead, TokenId.To, TokenId.Not);
+
+    /// <summary>
+    /// Reads the statement at the look-ahead as text into node (see the file header); false, with
+    /// nothing consumed, when the look-ahead is the end of the script, a semicolon or GO.
+    /// </summary>
+    protected bool ParseStatementText<T>(T node, bool toBatchEnd, out T result) where T : AstNode
+    {
+        result = node;
+        if (!HasLookAheadToken || GetLookAheadTokenKind() is TokenId.Semicolon or TokenId.Go)
+            return false;
+
+        Advance();
+        var depth = 0;
+        while (HasLookAheadToken)
+        {
+            var kind = GetLookAheadTokenKind();
+            if (kind == TokenId.OpenParen)
+                depth++;
+            else if (kind == TokenId.CloseParen)
+            {
+                if (depth == 0) break;
+                depth--;
+            }
+            else if (depth == 0 && kind == TokenId.Go)
+                break;
+            else if (depth == 0 && !toBatchEnd && StatementTextEndTokens[(int) kind] != 0
+                     && StatementTextBindingTokens[Token.Id] == 0)
+                break;
+            Advance();
+        }
+
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    protected bool ParseAddStatement(out BlockStatement3 node) => ParseStatementText(new BlockStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseBackupStatement(out CompoundStatement5 node) => ParseStatementText(new CompoundStatement5(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseBeginConversation(out ConditionalStatement8 node) => ParseStatementText(new ConditionalStatement8(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseBeginDialog(out ConditionalRoutineStatement node) => ParseStatementText(new ConditionalRoutineStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCommitStatement(out CommitTransaction node) => ParseStatementText(new CommitTransaction(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateAggregate(out CaseStatement2 node) => ParseStatementText(new CaseStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateApplicationRole(out CreateApplicationRoleStatement node) => ParseStatementText(new CreateApplicationRoleStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateAssembly(out CreateAssemblyStatement node) => ParseStatementText(new CreateAssemblyStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateAsymmetricKey(out MergeStatement node) => ParseStatementText(new MergeStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateAvailabilityGroup(out CompoundStatement4 node) => ParseStatementText(new CompoundStatement4(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateBrokerPriority(out ClauseStatement2 node) => ParseStatementText(new ClauseStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateCertificate(out CreateIndexStatement3 node) => ParseStatementText(new CreateIndexStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateColumnEncryptionKey(out WhenStatement node) => ParseStatementText(new WhenStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateColumnMasterKey(out NameListStatement node) => ParseStatementText(new NameListStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateColumnstoreIndex(out CreateIndexStatement2 node) => ParseStatementText(new CreateIndexStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateCredential(out BinaryStatement node) => ParseStatementText(new BinaryStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateCryptographicProvider(out PairStatement3 node) => ParseStatementText(new PairStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateDatabaseScopedCredential(out TripleBodyStatement node) => ParseStatementText(new TripleBodyStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateEventNotification(out MultiBlockStatement node) => ParseStatementText(new MultiBlockStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateEventSession(out MultiPartStatement node) => ParseStatementText(new MultiPartStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateExternalDataSource(out AlterStatement node) => ParseStatementText(new AlterStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateExternalFileFormat(out GroupedItemsStatement node) => ParseStatementText(new GroupedItemsStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateExternalLibrary(out MergeStatementNode node) => ParseStatementText(new MergeStatementNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateExternalResourcePool(out ListStatementNode2 node) => ParseStatementText(new ListStatementNode2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateFulltextCatalog(out RowSourceStatement node) => ParseStatementText(new RowSourceStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateFulltextIndex(out ExecuteStatement2 node) => ParseStatementText(new ExecuteStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateFunction(out CreateFunctionStatement node) => ParseStatementText(new CreateFunctionStatement(LookAheadToken.TextRange), true, out node);
+
+    protected bool ParseCreateGenericStatement(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateMasterKey(out ExpressionStatement2 node) => ParseStatementText(new ExpressionStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateMessageType(out ThreeOperandStatement node) => ParseStatementText(new ThreeOperandStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreatePartitionFunction(out CompoundStatement3 node) => ParseStatementText(new CompoundStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreatePartitionScheme(out NameListNode node) => ParseStatementText(new NameListNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateQueue(out CreateTableStatement8 node) => ParseStatementText(new CreateTableStatement8(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateRemoteServiceBinding(out DeclarationStatement node) => ParseStatementText(new DeclarationStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateRole(out TwoBranchStatement node) => ParseStatementText(new TwoBranchStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateRoute(out MergeStatement3 node) => ParseStatementText(new MergeStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateRule(out AssignmentNode7 node) => ParseStatementText(new AssignmentNode7(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateSearchPropertyList(out AssignmentStatement2 node) => ParseStatementText(new AssignmentStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateSecurityPolicy(out CompoundStatement node) => ParseStatementText(new CompoundStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateSelectiveXmlIndex(out CreateSelectiveXmlIndexStatement node) => ParseStatementText(new CreateSelectiveXmlIndexStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateServerAuditSpecification(out MergeStatement6 node) => ParseStatementText(new MergeStatement6(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateServerRole(out PairedExpressionNode node) => ParseStatementText(new PairedExpressionNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateService(out TsqlListStatement node) => ParseStatementText(new TsqlListStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateTrigger(out CreateTriggerStatement node) => ParseStatementText(new CreateTriggerStatement(LookAheadToken.TextRange), true, out node);
+
+    protected bool ParseCreateView(out CreateViewStatement3 node) => ParseStatementText(new CreateViewStatement3(LookAheadToken.TextRange), true, out node);
+
+    protected bool ParseCreateWorkloadGroup(out MultiPartStatement3 node) => ParseStatementText(new MultiPartStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateXmlIndex(out LoopStatement node) => ParseStatementText(new LoopStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCreateXmlSchemaCollection(out ControlStatement node) => ParseStatementText(new ControlStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDenseRankCall(out PlaceholderNode7 node) => ParseStatementText(new PlaceholderNode7(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDenyStatement(out PrivilegeStatement2 node) => ParseStatementText(new PrivilegeStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseEndConversation(out DeleteStatementNode node) => ParseStatementText(new DeleteStatementNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseFunctionCall(out PrintStatement node) => ParseStatementText(new PrintStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseGetConversationGroupStatement(out TwoPartStatement2 node) => ParseStatementText(new TwoPartStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseGetStatement(out TwoPartStatement2 node) => ParseStatementText(new TwoPartStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseGrantStatement(out PrivilegeStatement3 node) => ParseStatementText(new PrivilegeStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseIdentityOption(out SingleChildStatement5 node) => ParseStatementText(new SingleChildStatement5(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseKillQueryNotification(out RestoreOptionStatement node) => ParseStatementText(new RestoreOptionStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseNullLiteral(out EmptyStatementNode node) => ParseStatementText(new EmptyStatementNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseOpenSymmetricKey(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseRankCall(out AstLeafNode node) => ParseStatementText(new AstLeafNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseRestoreStatement(out RestoreStatement node) => ParseStatementText(new RestoreStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseRevokeStatement(out GrantStatement3 node) => ParseStatementText(new GrantStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseRowNumberCall(out AliasedNode node) => ParseStatementText(new AliasedNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseSendStatement(out ConditionalListStatement node) => ParseStatementText(new ConditionalListStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseSetStatement(out WrapperStatementNode node) => ParseStatementText(new WrapperStatementNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseTruncateStatement(out CompoundStatement2 node) => ParseStatementText(new CompoundStatement2(LookAheadToken.TextRange), false, out node);
+}
