@@ -331,7 +331,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 					{
 						case Parser.TSQL.Base.TokenId.Audit:
 						{
-							MultiPartStatement2 audit;
+							Parser.TSQL.Base.MultiPartStatement2 audit;
 							if(!ParseAlterDatabaseAudit(out audit))
 							{
 								return false;
@@ -513,7 +513,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 					{
 						case Parser.TSQL.Base.TokenId.Catalog:
 						{
-							AlterFulltextCatalogStatement catalog;
+							Parser.Db2.Ast.AlterFulltextCatalogStatement catalog;
 							if(!ParseAlterFulltextCatalog(out catalog))
 							{
 								return false;

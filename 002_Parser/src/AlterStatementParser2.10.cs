@@ -321,7 +321,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
                 result.Subquery = alias;
             } else if (GetLookAheadTokenKind() == Base.TokenId.TempVar) {
                 SimpleName tempAlias;
-                if (!ParseTempVariable(out tempAlias)) {
+                if (!ParseTempVariableName(out tempAlias)) {
                     return false;
                 }
                 result.Subquery = tempAlias;
@@ -661,9 +661,9 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             return false;
         }
         result.Left = offset;
-        // `RowOrRowsTokens` is a lookup table indexed by token id, where a nonzero entry marks an
+        // `RowsKeywordTokens` is a lookup table indexed by token id, where a nonzero entry marks an
         // allowed token. This test accepts either spelling with a single check.
-        if (RowOrRowsTokens[(int)LookAheadToken.Id] != 0) {
+        if (RowsKeywordTokens[(int)LookAheadToken.Id] != 0) {
             Advance();
         } else {
             return false;
@@ -671,9 +671,9 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
         // Without `FETCH`, the node ends after the `ROW`/`ROWS` token.
         if (GetLookAheadTokenKind() == Base.TokenId.Fetch) {
             Advance();
-            // `FirstOrNextTokens` works the same way as `RowOrRowsTokens`, accepting either
+            // `FirstNextKeywordTokens` works the same way as `RowsKeywordTokens`, accepting either
             // keyword after `FETCH`.
-            if (FirstOrNextTokens[(int)LookAheadToken.Id] != 0) {
+            if (FirstNextKeywordTokens[(int)LookAheadToken.Id] != 0) {
                 Advance();
             } else {
                 return false;
@@ -685,7 +685,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             result.Right = fetchCount;
             // The row keyword is required again after the fetch count, and then `ONLY` is
             // mandatory.
-            if (RowOrRowsTokens[(int)LookAheadToken.Id] != 0) {
+            if (RowsKeywordTokens[(int)LookAheadToken.Id] != 0) {
                 Advance();
             } else {
                 return false;

@@ -58,7 +58,7 @@ bool ParseOpenXmlSource(out MultiPartNode ret) {
       SimpleName dv; if (!ParseIdentifier(out dv)) return false;
       ret.Options = dv;
     } else if (GetLookAheadTokenKind()==TokenId.TempVar) {
-      SimpleName dv; if (!ParseTempTableName(out dv)) return false;
+      SimpleName dv; if (!ParseTempVariableName(out dv)) return false;
       ret.Options = dv;
     } else return false;
   }
@@ -576,7 +576,7 @@ bool ParseProcedureParameter(out OptionFlagsNode ret) {
   // these routines.
   if (GetLookAheadTokenKind()==TokenId.Equality) {
     Advance();
-    SqlExpression e; if (!ParseExpression(out e)) return false;
+    SqlExpression e; if (!ParseOrExpression(out e)) return false;
     ret.Value = e;
   }
   switch(GetLookAheadTokenKind()) {

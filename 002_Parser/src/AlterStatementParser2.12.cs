@@ -252,7 +252,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					this.Advance();
 					hint.SetHintType(QueryHintType.MaxGrantPercent);
 
-					if (!this.TryConsumeToken(TokenId.Equal))
+					if (!this.TryConsumeToken(TokenId.Equality))
 						return false;
 
 					SqlExpression value;
@@ -267,7 +267,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					this.Advance();
 					hint.SetHintType(QueryHintType.MinGrantPercent);
 
-					if (!this.TryConsumeToken(TokenId.Equal))
+					if (!this.TryConsumeToken(TokenId.Equality))
 						return false;
 
 					SqlExpression value;
@@ -548,7 +548,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			this.Advance();
 			option.SetOptionType(QueryOptionType.Label);
 
-			if (!this.TryConsumeToken(TokenId.Equal))
+			if (!this.TryConsumeToken(TokenId.Equality))
 				return false;
 
 			QuotedStringLiteral label;
@@ -581,7 +581,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 		node = new ParenthesizedNode3(this.LookAheadToken.TextRange);
 		this.Advance();
 
-		if (!this.TryConsumeToken(TokenId.Equal))
+		if (!this.TryConsumeToken(TokenId.Equality))
 			return false;
 
 		SqlExpression value;
@@ -737,7 +737,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					this.Advance();
 					item.SetActivationItemType(QueueSettingActivationItemType.Status);
 
-					if (!this.TryConsumeToken(TokenId.Equal))
+					if (!this.TryConsumeToken(TokenId.Equality))
 						return false;
 
 					OnOffOptionNode status;
@@ -752,7 +752,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					this.Advance();
 					item.SetActivationItemType(QueueSettingActivationItemType.ProcedureName);
 
-					if (!this.TryConsumeToken(TokenId.Equal))
+					if (!this.TryConsumeToken(TokenId.Equality))
 						return false;
 
 					FullyQualifiedNameNode procedureName;
@@ -767,7 +767,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					this.Advance();
 					item.SetActivationItemType(QueueSettingActivationItemType.MaxQueueReaders);
 
-					if (!this.TryConsumeToken(TokenId.Equal))
+					if (!this.TryConsumeToken(TokenId.Equality))
 						return false;
 
 					SqlExpression readers;
@@ -907,14 +907,14 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			}
 
 			// Substitution arguments can only follow severity and state, since any comma right
-			// after the message was already consumed above; each is read by ParseArgument in
+			// after the message was already consumed above; each is read by ParseOrExpression in
 			// order.
 			if (this.GetLookAheadTokenKind() == TokenId.Comma)
 			{
 				this.Advance();
 
 				SqlExpression firstArgument;
-				if (!this.ParseArgument(out firstArgument))
+				if (!this.ParseOrExpression(out firstArgument))
 					return false;
 
 				statement.Arguments.Add(firstArgument);
@@ -924,7 +924,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					this.Advance();
 
 					SqlExpression nextArgument;
-					if (!this.ParseArgument(out nextArgument))
+					if (!this.ParseOrExpression(out nextArgument))
 						return false;
 
 					statement.Arguments.Add(nextArgument);
@@ -1055,7 +1055,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 		node = new SingleChildNode5(this.LookAheadToken.TextRange);
 		this.Advance();
 
-		if (!this.TryConsumeToken(TokenId.Equal))
+		if (!this.TryConsumeToken(TokenId.Equality))
 			return false;
 
 		SimpleName name;
@@ -1310,7 +1310,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 				{
 					this.Advance();
 					option.SetOptionType(ReorganizeIndexOptionType.CompressAllRowGroups);
-					if (!this.TryConsumeToken(TokenId.Equal))
+					if (!this.TryConsumeToken(TokenId.Equality))
 						return false;
 
 					OnOffOptionNode value;
@@ -1325,7 +1325,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					this.Advance();
 					option.SetOptionType(ReorganizeIndexOptionType.LobCompaction);
 
-					if (!this.TryConsumeToken(TokenId.Equal))
+					if (!this.TryConsumeToken(TokenId.Equality))
 						return false;
 
 					OnOffOptionNode value;
@@ -1534,7 +1534,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 				{
 					this.Advance();
 					option.SetResumableOption(ResumableIndexOptionType.MaxDop);
-					if (!this.TryConsumeToken(TokenId.Equal))
+					if (!this.TryConsumeToken(TokenId.Equality))
 						return false;
 
 					NumericLiteral maxDop;
@@ -1550,7 +1550,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 				{
 					this.Advance();
 					option.SetResumableOption(ResumableIndexOptionType.MaxDuration);
-					if (!this.TryConsumeToken(TokenId.Equal))
+					if (!this.TryConsumeToken(TokenId.Equality))
 						return false;
 
 					SqlExpression duration;

@@ -299,7 +299,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
         // The operand comes from ParseLiteral instead of ParseNameLiteral. For example, "~0x0F"
         // would yield a BitwiseNot unary over whatever ParseLiteral produces for the literal.
-        if (!ParseLiteral(out var literal))
+        if (!ParseLiteral(out NamedNode literal))
             return false;
         expr = literal;
 
@@ -407,7 +407,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 Advance();  // SORT_IN_TEMPDB
                 option.SetSinglePartitionOption(SinglePartitionRebuildOptionType.SortInTempdb);
                 // Every option requires '=' between the keyword and its value.
-                if (!TryConsumeToken(TokenId.EqualsTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 // The ON or OFF value is parsed by ParseOnOffOption into a node that is stored on
                 // the option.
@@ -418,7 +418,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Online:
                 Advance();  // ONLINE
                 option.SetSinglePartitionOption(SinglePartitionRebuildOptionType.Online);
-                if (!TryConsumeToken(TokenId.EqualsTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 // For ONLINE, OFF takes no further tokens, while ON may carry a parenthesized
                 // low-priority wait clause. Any other value fails.
@@ -449,7 +449,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Resumable:
                 Advance();  // RESUMABLE
                 option.SetSinglePartitionOption(SinglePartitionRebuildOptionType.Resumable);
-                if (!TryConsumeToken(TokenId.EqualsTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 if (!ParseOnOffOption(out var resumable))
                     return false;
@@ -458,7 +458,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Max_Duration:
                 Advance();  // MAX_DURATION
                 option.SetSinglePartitionOption(SinglePartitionRebuildOptionType.MaxDuration);
-                if (!TryConsumeToken(TokenId.EqualsTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 // MAX_DURATION takes a full expression. The MINUTES keyword after it is optional
                 // and is consumed without being recorded anywhere on the node.
@@ -471,7 +471,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Maxdop:
                 Advance();  // MAXDOP
                 option.SetSinglePartitionOption(SinglePartitionRebuildOptionType.Maxdop);
-                if (!TryConsumeToken(TokenId.EqualsTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 // The MAXDOP value is read with ParseNameLiteral, unlike MAX_DURATION, which uses
                 // ParseOrExpression.
@@ -482,7 +482,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Data_Compression:
                 Advance();  // DATA_COMPRESSION
                 option.SetSinglePartitionOption(SinglePartitionRebuildOptionType.DataCompression);
-                if (!TryConsumeToken(TokenId.EqualsTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 // Only the five listed compression keywords are accepted. Any other token fails
                 // here after '=' has been consumed, and each accepted keyword maps to one
@@ -516,7 +516,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Xml_Compression:
                 Advance();  // XML_COMPRESSION
                 option.SetSinglePartitionOption(SinglePartitionRebuildOptionType.XmlCompression);
-                if (!TryConsumeToken(TokenId.EqualsTo))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
                 // XML_COMPRESSION takes the same ON or OFF value form as SORT_IN_TEMPDB and
                 // RESUMABLE.

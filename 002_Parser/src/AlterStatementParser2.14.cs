@@ -175,7 +175,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               statement = resultDeallocate;
               break;
             case TokenId.Close:
-              if (!this.TryParseCloseStatement(out statement))
+              if (!this.ParseCloseStatement(out statement))
                 return false;
               break;
             case TokenId.While:
@@ -233,13 +233,13 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               {
                 case TokenId.Conversation:
                   ConditionalStatement8 result13;
-                  if (!this.TryParseBeginConversationTimerStatement(out result13))
+                  if (!this.ParseBeginConversation(out result13))
                     return false;
                   statement = result13;
                   break;
                 case TokenId.Dialog:
                   ConditionalRoutineStatement result14;
-                  if (!this.TryParseBeginDialogStatement(out result14))
+                  if (!this.ParseBeginDialog(out result14))
                     return false;
                   statement = result14;
                   break;
@@ -264,13 +264,13 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               break;
             case TokenId.Send:
               ConditionalListStatement resultSend;
-              if (!this.TryParseSendStatement(out resultSend))
+              if (!this.ParseSendStatement(out resultSend))
                 return false;
               statement = resultSend;
               break;
             case TokenId.Commit:
               CommitTransaction resultCommit;
-              if (!this.TryParseCommitTransactionStatement(out resultCommit))
+              if (!this.ParseCommitStatement(out resultCommit))
                 return false;
               statement = resultCommit;
               break;
@@ -282,19 +282,19 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               break;
             case TokenId.Grant:
               PrivilegeStatement3 resultGrant;
-              if (!this.TryParseGrantStatement(out resultGrant))
+              if (!this.ParseGrantStatement(out resultGrant))
                 return false;
               statement = resultGrant;
               break;
             case TokenId.Deny:
               PrivilegeStatement2 resultDeny;
-              if (!this.TryParseDenyStatement(out resultDeny))
+              if (!this.ParseDenyStatement(out resultDeny))
                 return false;
               statement = resultDeny;
               break;
             case TokenId.Revoke:
               GrantStatement3 resultRevoke;
-              if (!this.TryParseRevokeStatement(out resultRevoke))
+              if (!this.ParseRevokeStatement(out resultRevoke))
                 return false;
               statement = resultRevoke;
               break;
@@ -306,13 +306,13 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               break;
             case TokenId.Checkpoint:
               CheckpointStatement resultCheckpoint;
-              if (!this.TryParseCheckpointStatement(out resultCheckpoint))
+              if (!this.ParseCheckpointStatement(out resultCheckpoint))
                 return false;
               statement = resultCheckpoint;
               break;
             case TokenId.Restore:
               RestoreStatement resultRestore;
-              if (!this.TryParseRestoreStatement(out resultRestore))
+              if (!this.ParseRestoreStatement(out resultRestore))
                 return false;
               statement = resultRestore;
               break;
@@ -330,7 +330,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               break;
             case TokenId.Truncate:
               CompoundStatement2 resultTruncate;
-              if (!this.TryParseTruncateStatement(out resultTruncate))
+              if (!this.ParseTruncateStatement(out resultTruncate))
                 return false;
               statement = resultTruncate;
               break;
@@ -387,7 +387,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               break;
             case TokenId.Backup:
               CompoundStatement5 resultBackup;
-              if (!this.TryParseBackupStatement(out resultBackup))
+              if (!this.ParseBackupStatement(out resultBackup))
                 return false;
               statement = resultBackup;
               break;
@@ -400,7 +400,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               {
                 case TokenId.Query:
                   RestoreOptionStatement resultKillQuery;
-                  if (!this.TryParseKillQueryNotificationSubscriptionStatement(out resultKillQuery))
+                  if (!this.ParseKillQueryNotification(out resultKillQuery))
                     return false;
                   statement = resultKillQuery;
                   break;
@@ -430,7 +430,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               break;
             case TokenId.Get:
               TwoPartStatement2 resultGet;
-              if (!this.TryParseGetConversationStatement(out resultGet))
+              if (!this.ParseGetConversationGroupStatement(out resultGet))
                 return false;
               statement = resultGet;
               break;
@@ -442,7 +442,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               break;
             case TokenId.Add:
               BlockStatement3 resultAdd;
-              if (!this.TryParseAddStatement(out resultAdd))
+              if (!this.ParseAddStatement(out resultAdd))
                 return false;
               statement = resultAdd;
               break;
@@ -452,7 +452,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               if (this.AheadIsTokenSequence(TokenId.End) && this.AheadTwoIs(TokenId.Conversation))
               {
                 DeleteStatementNode result17;
-                if (!this.TryParseEndConversationStatement(out result17))
+                if (!this.ParseEndConversation(out result17))
                   return false;
                 statement = result17;
                 break;
@@ -505,7 +505,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
       // The loop stops without consuming the token at GO, at END unless it begins END
       // CONVERSATION, and at CREATE followed by PROCEDURE, FUNCTION or TRIGGER. For example, 'END
       // CONVERSATION @h' is parsed as a statement, while a bare 'END' ends the list.
-      if (!this.AheadIsTokenSequence(TokenId.Go) && (!this.AheadIsTokenSequence(TokenId.End) || this.AheadTwoIs(TokenId.Conversation)) && (!this.AheadIsTokenSequence(TokenId.Create) || !this.AheadSecondIsAnyOf(TokenId.Procedure, TokenId.Function, TokenId.Trigger)))
+      if (!this.AheadIsTokenSequence(TokenId.Go) && (!this.AheadIsTokenSequence(TokenId.End) || this.AheadTwoIs(TokenId.Conversation)) && (!this.AheadIsTokenSequence(TokenId.Create) || !this.AheadSecondIsAnyOf([TokenId.Procedure, TokenId.Function, TokenId.Trigger])))
       {
         Statement statement;
         if (this.ParseStatement(out statement))
@@ -565,7 +565,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
     if (!this.ParseOrExpression(out property_2))
       return false;
     a.Right = property_2;
-    if (!this.TryConsumeToken(TokenId.ClosedParen))
+    if (!this.TryConsumeToken(TokenId.CloseParen))
       return false;
     // The WITHIN clause is optional; when it is absent, Operator is never assigned.
     if (this.GetLookAheadTokenKind() == TokenId.Within)
@@ -649,7 +649,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         return false;
       a.Third = period;
     }
-    if (!this.TryConsumeToken(TokenId.ClosedParen))
+    if (!this.TryConsumeToken(TokenId.CloseParen))
       return false;
     // An alias is taken when AS is present or an identifier directly follows the closing
     // parenthesis. After AS, an identifier is required, otherwise the method fails.
@@ -729,7 +729,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
       case TokenId.Key_Source:
         this.Advance();
         a.SetKeyOptionType(SymmetricKeyOptionType.KeySource);
-        if (!this.TryConsumeToken(TokenId.Assign))
+        if (!this.TryConsumeToken(TokenId.Equality))
           return false;
         QuotedStringLiteral keySource;
         if (!this.ParseStringLiteralOperand(out keySource))
@@ -739,7 +739,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
       case TokenId.Algorithm:
         this.Advance();
         a.SetKeyOptionType(SymmetricKeyOptionType.Algorithm);
-        if (!this.TryConsumeToken(TokenId.Assign))
+        if (!this.TryConsumeToken(TokenId.Equality))
           return false;
         PunctuationNode algorithm;
         if (!this.ParseEncryptionAlgorithm(out algorithm))
@@ -749,7 +749,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
       case TokenId.Identity_Value:
         this.Advance();
         a.SetKeyOptionType(SymmetricKeyOptionType.IdentityValue);
-        if (!this.TryConsumeToken(TokenId.Assign))
+        if (!this.TryConsumeToken(TokenId.Equality))
           return false;
         QuotedStringLiteral identityValue;
         if (!this.ParseStringLiteralOperand(out identityValue))
@@ -759,7 +759,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
       case TokenId.Provider_Key_Name:
         this.Advance();
         a.SetKeyOptionType(SymmetricKeyOptionType.ProviderKeyName);
-        if (!this.TryConsumeToken(TokenId.Assign))
+        if (!this.TryConsumeToken(TokenId.Equality))
           return false;
         QuotedStringLiteral providerKeyName;
         if (!this.ParseStringLiteralOperand(out providerKeyName))
@@ -770,7 +770,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
       // consumed, and any other token returns false.
       case TokenId.Creation_Disposition:
         this.Advance();
-        if (!this.TryConsumeToken(TokenId.Assign))
+        if (!this.TryConsumeToken(TokenId.Equality))
           return false;
         switch (this.GetLookAheadTokenKind())
         {
@@ -859,7 +859,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         if (!this.ParseStringOrVariable(out property_7))
           return false;
         a.PeriodName = property_7;
-        if (!this.TryConsumeToken(TokenId.ClosedParen))
+        if (!this.TryConsumeToken(TokenId.CloseParen))
           return false;
         break;
       // ALL takes no operands, so none of the operand properties is assigned.
@@ -887,7 +887,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
     {
       case TokenId.Data_Consistency_Check:
         this.Advance();
-        if (!this.TryConsumeToken(TokenId.Assign))
+        if (!this.TryConsumeToken(TokenId.Equality))
           return false;
         OnOffOptionNode result1;
         if (!this.ParseOnOffOption(out result1))
@@ -896,7 +896,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         break;
       case TokenId.History_Retention_Period:
         this.Advance();
-        if (!this.TryConsumeToken(TokenId.Assign))
+        if (!this.TryConsumeToken(TokenId.Equality))
           return false;
         switch (this.GetLookAheadTokenKind())
         {
@@ -962,7 +962,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         if (key != TokenId.History_Table)
           return false;
         this.Advance();
-        if (!this.TryConsumeToken(TokenId.Assign))
+        if (!this.TryConsumeToken(TokenId.Equality))
           return false;
         FullyQualifiedNameNode result3;
         if (!this.ParseMultiPartIdentifier(out result3))
@@ -984,7 +984,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
   {
     a = new ItemListNode7(this.LookAheadToken.TextRange);
     this.Advance();
-    if (!this.TryConsumeToken(TokenId.Assign))
+    if (!this.TryConsumeToken(TokenId.Equality))
       return false;
     switch (this.GetLookAheadTokenKind())
     {
@@ -1011,7 +1011,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
               return false;
             a.Items.Add(result2);
           }
-          if (!this.TryConsumeToken(TokenId.ClosedParen))
+          if (!this.TryConsumeToken(TokenId.CloseParen))
             return false;
           break;
         }

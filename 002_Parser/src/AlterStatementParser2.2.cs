@@ -45,7 +45,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                 // The equals sign is required for every valued item; for example NEWNAME 'x'
                 // without it fails here after NEWNAME has been consumed.
-                if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                 if (!ParseStringLiteralOperand(out var newName)) { return false; }
 
@@ -58,7 +58,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                 alterDatabaseFileSpec.SetItemType(AlterDatabaseFileSpecItemType.Filename);
 
-                if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                 if (!ParseStringLiteralOperand(out var filepath)) { return false; }
 
@@ -72,7 +72,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                 alterDatabaseFileSpec.SetItemType(AlterDatabaseFileSpecItemType.Size);
 
-                if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                 if (!ParseNameLiteral(out var size)) { return false; }
 
@@ -99,7 +99,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                 alterDatabaseFileSpec.SetItemType(AlterDatabaseFileSpecItemType.MaxSize);
 
-                if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                 lookAhead = GetLookAheadTokenKind();
 
@@ -140,7 +140,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                 alterDatabaseFileSpec.SetItemType(AlterDatabaseFileSpecItemType.FileGrowth);
 
-                if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                 if (!ParseNameLiteral(out var fileGrowth)) { return false; }
 
@@ -153,7 +153,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 // suffix table accepts that is neither a size unit nor a percent sign makes the
                 // item fail instead of ending it. For example, FILEGROWTH = 10 % takes the percent
                 // branch, and FILEGROWTH = 10 with no suffix keeps MB.
-                if (FileGrowthSuffixTokens[(int)LookAheadToken.Id] != 0)
+                if (FileGrowthUnitTokens[(int)LookAheadToken.Id] != 0)
                 {
                     if (SizeUnitTokens[(int)LookAheadToken.Id] != 0)
                     {
@@ -240,7 +240,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.MaxDop);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     // A value that any of these tests accepts goes to ParseOrExpression. PRIMARY
                     // is checked only after them, so it is taken as the keyword only when none of
@@ -278,7 +278,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.LegacyCardinalityEstimation);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     lookAhead = GetLookAheadTokenKind();
 
@@ -308,7 +308,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.ParameterSniffing);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     lookAhead = GetLookAheadTokenKind();
 
@@ -333,7 +333,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.QueryOptimizerHotfixes);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     lookAhead = GetLookAheadTokenKind();
 
@@ -363,7 +363,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.IdentityCache);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     // ParseOnOffOption is called directly with no lookahead check, so any value it
                     // rejects fails the whole statement.
@@ -377,7 +377,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.InterleavedExecutionTvf);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var interleavedExecutionTvf)) { return false; }
 
@@ -389,7 +389,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.BatchModeMemoryGrantFeedback);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var batchModeMemoryGrantFeedback))
                     {
@@ -404,7 +404,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.BatchModeAdaptiveJoins);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var batchModeAdaptiveJoins)) { return false; }
 
@@ -416,7 +416,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.TsqlScalarUdfInlining);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var tsqlScalarUdfInlining)) { return false; }
 
@@ -431,7 +431,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.ElevateOnline);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     lookAhead = GetLookAheadTokenKind();
 
@@ -467,7 +467,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.ElevateResumable);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     lookAhead = GetLookAheadTokenKind();
 
@@ -501,7 +501,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.OptimizeForAdHocWorkloads);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var optimizeForAdHocWorkloads)) { return false; }
 
@@ -513,7 +513,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.XtpProcedureExecutionStatistics);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var xtpProcedureExecutionStatistics))
                     {
@@ -528,7 +528,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.XtpQueryExecutionStatistics);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var xtpQueryExecutionStatistics)) { return false; }
 
@@ -540,7 +540,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.RowModeMemoryGrantFeedback);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var rowModeMemoryGrantFeedback))
                     {
@@ -555,7 +555,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.MemoryGrantFeedbackPercentile);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var memoryGrantFeedbackPercentile))
                     {
@@ -570,7 +570,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.MemoryGrantFeedbackPersistence);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var memoryGrantFeedbackPersistence))
                     {
@@ -585,7 +585,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.BatchModeOnRowstore);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var batchModeOnRowstore)) { return false; }
 
@@ -597,7 +597,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.DeferredCompilationTv);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var deferredCompilationTv)) { return false; }
 
@@ -609,7 +609,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.AcceleratedPlanForcing);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var acceleratedPlanForcing)) { return false; }
 
@@ -621,7 +621,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.GlobalTemporaryTableAutoDrop);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var globalTemporaryTableAutoDrop))
                     {
@@ -636,7 +636,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.LightweightQueryProfiling);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var lightweightQueryProfiling)) { return false; }
 
@@ -648,7 +648,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.VerboseTruncationWarnings);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var verboseTruncationWarnings)) { return false; }
 
@@ -660,7 +660,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.LastQueryPlanStats);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var lastQueryPlanStats)) { return false; }
 
@@ -674,7 +674,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.PausedResumableIndexAbortDurationMinutes);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOrExpression(out var pausedResumableIndexAbortDuration))
                     {
@@ -690,7 +690,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.IsolateSecurityPolicyCardinality);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var isolateSecurityPolicyCardinality))
                     {
@@ -705,7 +705,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.ExecQueryStatsForScalarFunctions);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var execQueryStatsForScalarFunctions))
                     {
@@ -720,7 +720,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.AsyncStatsUpdateWaitAtLowPriority);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var asyncStatsUpdateWaitAtLowPriority))
                     {
@@ -735,7 +735,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.OptimizedPlanForcing);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var optimizedPlanForcing)) { return false; }
 
@@ -747,7 +747,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.DopFeedback);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var dopFeedback)) { return false; }
 
@@ -759,7 +759,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.ParameterSensitivePlanOptimization);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     if (!ParseOnOffOption(out var parameterSensitivePlanOptimization))
                     {
@@ -776,7 +776,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     sqlStmt.SetOptionType(ScopedConfigurationOptionType.LedgerDigestStorageEndpoint);
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                    if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                     lookAhead = GetLookAheadTokenKind();
 
@@ -893,7 +893,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             Advance();
 
-            if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+            if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
             // The state value must be a token whose EndpointStateTokens entry is nonzero. It is
             // consumed but not stored on the node.
@@ -1033,7 +1033,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Location:
                 Advance(); // Location
 
-                if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                 if (!ParseStringLiteralOperand(out var location)) { return false; }
 
@@ -1043,7 +1043,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Resource_Manager_Location:
                 Advance(); // Resource_Manager_Location
 
-                if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                 if (!ParseStringLiteralOperand(out var resourceManagerLocation))
                 {
@@ -1056,7 +1056,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Credential:
                 Advance(); // Credential
 
-                if (!TryConsumeToken(TokenId.EqualsSign)) { return false; }
+                if (!TryConsumeToken(TokenId.Equality)) { return false; }
 
                 if (!ParseIdentifier(out var credential)) { return false; }
 
@@ -1188,7 +1188,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
             // WITH must be followed by an opening parenthesis, and at least one parameter is
             // always parsed before any comma or closing parenthesis is checked.
-            if (!TryConsumeToken(TokenId.OpParen)) { return false; }
+            if (!TryConsumeToken(TokenId.OpenParen)) { return false; }
 
             if (!ParseResourcePoolParameter(out var spec)) { return false; }
 
@@ -1207,7 +1207,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
             // A missing closing parenthesis fails the whole setting even though Items has already
             // been filled.
-            if (!TryConsumeToken(TokenId.ClParen)) { return false; }
+            if (!TryConsumeToken(TokenId.CloseParen)) { return false; }
         }
 
         sqlStmt.EndOffset = Token.EndOffset;

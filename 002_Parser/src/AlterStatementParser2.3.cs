@@ -590,7 +590,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 		if (GetLookAheadTokenKind() == TokenId.With)
 		{
 			Advance();
-			if (!TryConsumeToken(TokenId.LParen))
+			if (!TryConsumeToken(TokenId.OpenParen))
 				return false;
 			BulkInsertStatement item;
 			if (!ParseBulkInsertItem(out item))
@@ -606,7 +606,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					return false;
 				node.Items.Add(next);
 			}
-			if (!TryConsumeToken(TokenId.RParen))
+			if (!TryConsumeToken(TokenId.CloseParen))
 				return false;
 		}
 		node.EndOffset = Token.EndOffset;

@@ -23,7 +23,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 // Example: BATCHSIZE = 1000 consumes three tokens: the keyword through Advance,
                 // '=' through TryConsumeToken, then the value through ParseOrExpression. Because
                 // || short-circuits, a missing '=' fails before any value is tried.
-                if (!TryConsumeToken(TokenId.Equal) || !ParseOrExpression(out var batchSize))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseOrExpression(out var batchSize))
                     return false;
                 option.TableName = batchSize;
                 break;
@@ -34,42 +34,42 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Codepage:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.CodePage);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var codePage))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var codePage))
                     return false;
                 option.FirstRow = codePage;
                 break;
             case TokenId.Datafiletype:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.DataFileType);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var dataFileType))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var dataFileType))
                     return false;
                 option.LastRow = dataFileType;
                 break;
             case TokenId.Data_Source:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.DataSource);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var dataSource))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var dataSource))
                     return false;
                 option.BatchSize = dataSource;
                 break;
             case TokenId.Errorfile:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.ErrorFile);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var errorFile))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var errorFile))
                     return false;
                 option.KeepNulls = errorFile;
                 break;
             case TokenId.Errorfile_Data_Source:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.ErrorFileDataSource);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var errorFileDataSource))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var errorFileDataSource))
                     return false;
                 option.MaxErrors = errorFileDataSource;
                 break;
             case TokenId.Firstrow:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.FirstRow);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseOrExpression(out var firstRow))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseOrExpression(out var firstRow))
                     return false;
                 option.DataFile = firstRow;
                 break;
@@ -80,7 +80,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Formatfile_Data_Source:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.FormatFileDataSource);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var formatFileDataSource))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var formatFileDataSource))
                     return false;
                 option.BatchSize = formatFileDataSource;
                 break;
@@ -95,21 +95,21 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Kilobytes_Per_Batch:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.KilobytesPerBatch);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseOrExpression(out var kilobytesPerBatch))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseOrExpression(out var kilobytesPerBatch))
                     return false;
                 option.FormatFile = kilobytesPerBatch;
                 break;
             case TokenId.Lastrow:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.LastRow);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseOrExpression(out var lastRow))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseOrExpression(out var lastRow))
                     return false;
                 option.FieldTerminator = lastRow;
                 break;
             case TokenId.Maxerrors:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.MaxErrors);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseOrExpression(out var maxErrors))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseOrExpression(out var maxErrors))
                     return false;
                 option.RowTerminator = maxErrors;
                 break;
@@ -136,7 +136,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Rows_Per_Batch:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.RowsPerBatch);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseOrExpression(out var rowsPerBatch))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseOrExpression(out var rowsPerBatch))
                     return false;
                 option.CodePage = rowsPerBatch;
                 break;
@@ -147,35 +147,35 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Format:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.Format);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var format))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var format))
                     return false;
                 option.FireTriggers = format;
                 break;
             case TokenId.Fieldquote:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.FieldQuote);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var fieldQuote))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var fieldQuote))
                     return false;
                 option.KeepIdentity = fieldQuote;
                 break;
             case TokenId.Formatfile:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.FormatFile);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var formatFile))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var formatFile))
                     return false;
                 option.TableLock = formatFile;
                 break;
             case TokenId.Fieldterminator:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.FieldTerminator);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var fieldTerminator))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var fieldTerminator))
                     return false;
                 option.CheckConstraints = fieldTerminator;
                 break;
             case TokenId.Rowterminator:
                 Advance();
                 option.SetOptionType(BulkInsertOptionType.RowTerminator);
-                if (!TryConsumeToken(TokenId.Equal) || !ParseStringLiteralOperand(out var rowTerminator))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseStringLiteralOperand(out var rowTerminator))
                     return false;
                 option.OrderHint = rowTerminator;
                 break;
@@ -226,13 +226,13 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 // The on/off value is checked through the lookup table before Advance consumes it,
                 // so an unexpected token is left unconsumed when false is returned; the '=' has
                 // already been consumed by then.
-                if (!TryConsumeToken(TokenId.Equal) || OnOffTokens[LookAheadToken.Id] == 0)
+                if (!TryConsumeToken(TokenId.Equality) || OnOffTokens[LookAheadToken.Id] == 0)
                     return false;
                 Advance();
                 break;
             case TokenId.Change_Retention:
                 Advance();
-                if (!TryConsumeToken(TokenId.Equal) || !ParseNameLiteral(out var period))
+                if (!TryConsumeToken(TokenId.Equality) || !ParseNameLiteral(out var period))
                     return false;
                 option.Child = period;
                 // The unit must come directly after the period, and only tokens marked in
@@ -719,7 +719,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             Advance();
             value = new EmptyTypedNode(Token.TextRange);
         }
-        else if (SignedLiteralStartTokens[LookAheadToken.Id] != 0)
+        else if (SignedScalarFirstSet[LookAheadToken.Id] != 0)
         {
             if (!TryParseSignedSimple(out var signedValue))
                 return false;
@@ -879,7 +879,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
     {
         expression = null!;
         int start = LookAheadToken.StartOffset;
-        if (!ParseValueExpression(out var left))
+        if (!ParseValueExpression(out SqlExpression left))
             return false;
         expression = left;
         while (MultiplicativeOperatorTokens[LookAheadToken.Id] != 0)
@@ -949,7 +949,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
     /// <summary>
     /// A narrower sibling of ParseDefaultValue that accepts NULL, a literal marked in
-    /// LiteralStartTokens (parsed through the NamedNode overload of ParseLiteral), TRUE or FALSE, a
+    /// LiteralFirstSet (parsed through the NamedNode overload of ParseLiteral), TRUE or FALSE, a
     /// parenthesized additive expression wrapped in DelegatingExpression, or a string literal. It
     /// has no branches for variables, identifiers, DEFAULT, ODBC literals or date-time functions.
     /// </summary>
@@ -962,7 +962,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             Advance();
             value = new EmptyTypedNode(Token.TextRange);
         }
-        else if (LiteralStartTokens[LookAheadToken.Id] != 0)
+        else if (LiteralFirstSet[LookAheadToken.Id] != 0)
         {
             if (!ParseLiteral(out NamedNode literal))
                 return false;

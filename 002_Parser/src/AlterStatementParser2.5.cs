@@ -58,13 +58,13 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                             this.Advance();
                             e.SetDataType(Parser.TSQL.Base.DataType.BigInt);
                             break;
-                        // Dec and Decimal both produce Decimal, but only when DecimalTokenFlags
+                        // Dec and Decimal both produce Decimal, but only when DecimalTypeTokens
                         // also has a nonzero entry for this token. Otherwise the method returns
                         // false without consuming anything.
                         case Parser.TSQL.Base.TokenId.Dec:
                         case Parser.TSQL.Base.TokenId.Decimal:
                             {
-                                if (DecimalTokenFlags[(int)this.LookAheadToken.Id] != 0) { this.Advance(); } else { return false; }
+                                if (DecimalTypeTokens[(int)this.LookAheadToken.Id] != 0) { this.Advance(); } else { return false; }
                                 e.SetDataType(Parser.TSQL.Base.DataType.Decimal); break;
                             }
                         // Numeric is consumed by TryConsumeToken with id 1217, not by Advance. If
@@ -75,11 +75,11 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                             e.SetDataType(Parser.TSQL.Base.DataType.Numeric);
                             break;
                         // Int and Integer both map to Int, with the same extra flag-table check as
-                        // the decimal case, here against IntegerTokenFlags.
+                        // the decimal case, here against IntTypeTokens.
                         case Parser.TSQL.Base.TokenId.Int:
                         case Parser.TSQL.Base.TokenId.Integer:
                             {
-                                if (IntegerTokenFlags[(int)this.LookAheadToken.Id] != 0) { this.Advance(); } else { return false; }
+                                if (IntTypeTokens[(int)this.LookAheadToken.Id] != 0) { this.Advance(); } else { return false; }
                                 e.SetDataType(Parser.TSQL.Base.DataType.Int); break;
                             }
                         case Parser.TSQL.Base.TokenId.Smallint:

@@ -547,7 +547,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 		// The list is parsed only when one of these lookahead tests recognizes an expression
 		// start. Otherwise CloseParen is required at once, so TRACESTATUS() gives a node with an
 		// empty Items list.
-		if (ExpressionStartTokenTable[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
+		if (ExpressionStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
 		{
 			SqlExpression result_0;
 			if (!ParseOrExpression(out result_0))
@@ -923,7 +923,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 		// A target is required. An object-name start wins over a rowset function start, and if
 		// neither matches the statement fails.
-		if (ObjectNameStartTokenTable[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+		if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
 		{
 			FullyQualifiedNameNode result_1;
 			if (!ParseMultiPartIdentifier(out result_1))
@@ -1146,7 +1146,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			else if (GetLookAheadTokenKind() == TokenId.TempVar)
 			{
 				SimpleName result_7;
-				if (!ParseTempVarIdentifier(out result_7))
+				if (!ParseTempVariableName(out result_7))
 				{
 					return false;
 				}
@@ -1216,7 +1216,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			Advance();
 			result.SetEnabled(true);
 		}
-		else if (ObjectNameStartTokenTable[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+		else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
 		{
 			FullyQualifiedNameNode result_0;
 			if (!ParseMultiPartIdentifier(out result_0))
@@ -1248,7 +1248,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 		// The object-name test runs before the switch, so a token it accepts never reaches the ALL
 		// or DATABASE cases.
-		if (ObjectNameStartTokenTable[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+		if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
 		{
 			FullyQualifiedNameNode result_2;
 			if (!ParseMultiPartIdentifier(out result_2))
@@ -1373,7 +1373,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 		result = new DistributionNode2(startToken.TextRange);
 		Advance();
 
-		if (!TryConsumeToken(TokenId.Equal))
+		if (!TryConsumeToken(TokenId.Equality))
 		{
 			return false;
 		}

@@ -861,7 +861,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 // The option type is set before '=' is checked, so a node abandoned on a missing
                 // '=' already carries its type.
                 option.SetOption(DropClusteredConstraintOptionType.MaxDop);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -876,7 +876,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Online:
                 Advance();
                 option.SetOption(DropClusteredConstraintOptionType.Online);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -960,7 +960,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Maxdop:
                 Advance();
                 option.SetOptionType(DropClusteredIndexOptionType.MaxDop);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -975,7 +975,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Online:
                 Advance();
                 option.SetOptionType(DropClusteredIndexOptionType.Online);
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }

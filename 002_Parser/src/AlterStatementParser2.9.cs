@@ -111,7 +111,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                 // Each of the three named options requires "=" right after its keyword; a missing
                 // equals sign fails after the keyword has been consumed.
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -126,7 +126,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 Advance();
                 node.SetOption(ExternalTableOptionType.FileFormat);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -141,7 +141,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 Advance();
                 node.SetOption(ExternalTableOptionType.Location);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -257,7 +257,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Reject_Type:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -281,7 +281,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Reject_Value:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -298,7 +298,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Reject_Sample_Value:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -312,7 +312,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Rejected_Row_Location:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -499,7 +499,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 Advance();
                 node.SetFileType(FileOrFilegroupType.File);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -514,7 +514,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 Advance();
                 node.SetFileType(FileOrFilegroupType.Filegroup);
 
-                if (!TryConsumeToken(TokenId.Equal))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -544,7 +544,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         // and differ only in node type and in the member that holds the literal.
         Advance();
 
-        if (!TryConsumeToken(TokenId.Equal))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -570,7 +570,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         // SingleExpressionNode3.
         Advance();
 
-        if (!TryConsumeToken(TokenId.Equal))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -594,7 +594,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         // Same shape again; the literal is stored in Child.
         Advance();
 
-        if (!TryConsumeToken(TokenId.Equal))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -618,7 +618,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         // Same shape again; the literal is stored in axob.
         Advance();
 
-        if (!TryConsumeToken(TokenId.Equal))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -642,7 +642,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         // Same shape again; the literal is stored in InnerNode.
         Advance();
 
-        if (!TryConsumeToken(TokenId.Equal))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -1519,11 +1519,11 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             // CONTAINSTABLE or FREETEXTTABLE, recorded through wkk, lets parsing continue.
             case TokenId.Containstable:
                 Advance();
-                node.wkk(FullTextSearchFunctionType.ContainsTable);
+                node.SetFunctionType(FullTextSearchFunctionType.ContainsTable);
                 break;
             case TokenId.Freetexttable:
                 Advance();
-                node.wkk(FullTextSearchFunctionType.FreeTextTable);
+                node.SetFunctionType(FullTextSearchFunctionType.FreeTextTable);
                 break;
             default:
                 return false;

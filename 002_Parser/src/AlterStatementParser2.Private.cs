@@ -388,7 +388,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
             // The hint, when present, sits between CROSS and JOIN or APPLY, so it is read before
             // the join word.
-            if (JoinHintStartTokens[(int)LookAheadToken.Id] != 0)
+            if (JoinHintFirstTokens[(int)LookAheadToken.Id] != 0)
             {
                 Base.TableJoinHintType? h;
                 if (!ParseJoinHint(out h)) { return false; }
@@ -410,9 +410,9 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 return false;
             }
         }
-        else if (OuterJoinStartTokens[(int)LookAheadToken.Id] != 0)
+        else if (OuterJoinFirstTokens[(int)LookAheadToken.Id] != 0)
         {
-            // Entry depends on OuterJoinStartTokens, but a type is set only for LEFT, RIGHT and
+            // Entry depends on OuterJoinFirstTokens, but a type is set only for LEFT, RIGHT and
             // FULL; any other token that table marks fails here.
             var id = GetLookAheadTokenKind();
             if (id == Base.TokenId.Left)
@@ -439,7 +439,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             {
                 Advance();
             }
-            if (JoinHintStartTokens[(int)LookAheadToken.Id] != 0)
+            if (JoinHintFirstTokens[(int)LookAheadToken.Id] != 0)
             {
                 Base.TableJoinHintType? h;
                 if (!ParseJoinHint(out h)) { return false; }
@@ -455,7 +455,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             if (id == Base.TokenId.Inner)
             {
                 Advance();
-                if (JoinHintStartTokens[(int)LookAheadToken.Id] != 0)
+                if (JoinHintFirstTokens[(int)LookAheadToken.Id] != 0)
                 {
                     Base.TableJoinHintType? h;
                     if (!ParseJoinHint(out h)) { return false; }
@@ -872,7 +872,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 return false;
             }
         }
-        else if (TableNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+        else if (TableNameFirstTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
         {
             // Only when the lookahead looks like a table with hints does a plain name become a
             // NamedObjectReference with its alias, hints and sample.
@@ -912,7 +912,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 t2.ForClause = t4;
                 a = t2;
             }
-            else if (JoinStartTokens[(int)LookAheadToken.Id] != 0)
+            else if (JoinFirstTokens[(int)LookAheadToken.Id] != 0)
             {
                 // The condition is cleared on every pass so a condition from an earlier join in
                 // the chain is not carried into a CROSS JOIN or APPLY that has none.

@@ -195,7 +195,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             return false;
         }
-        if (!ParseColumnReference(out var grouping_set))
+        if (!ParseMultiPartIdentifier(out var grouping_set))
         {
             return false;
         }
@@ -203,7 +203,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         while (GetLookAheadTokenKind() == TokenId.Comma)
         {
             Advance();
-            if (!ParseColumnReference(out grouping_set))
+            if (!ParseMultiPartIdentifier(out grouping_set))
             {
                 return false;
             }
@@ -787,7 +787,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         output.SelectClause = top_expr;
         if (GetLookAheadTokenKind() == TokenId.Option)
         {
-            if (!ParseOptionClause(out var top_with_ties))
+            if (!ParseOptionClause(out Parser.TSQL.Base.Ast.OptionClause top_with_ties))
             {
                 return false;
             }

@@ -184,7 +184,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 		astNode.Left = optionName;
 
-		if (TryConsumeToken(TokenId.Binop_Equals) == false)
+		if (TryConsumeToken(TokenId.Equality) == false)
 		{
 			return false;
 		}
@@ -1008,7 +1008,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 				astNode.SetItemType(AlterApplicationRoleItemType.Name);
 
-				if (TryConsumeToken(TokenId.Binop_Equals) == false)
+				if (TryConsumeToken(TokenId.Equality) == false)
 				{
 					return false;
 				}
@@ -1029,7 +1029,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 				astNode.SetItemType(AlterApplicationRoleItemType.Password);
 
-				if (TryConsumeToken(TokenId.Binop_Equals) == false)
+				if (TryConsumeToken(TokenId.Equality) == false)
 				{
 					return false;
 				}
@@ -1052,7 +1052,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 				astNode.SetItemType(AlterApplicationRoleItemType.DefaultSchema);
 
-				if (TryConsumeToken(TokenId.Binop_Equals) == false)
+				if (TryConsumeToken(TokenId.Equality) == false)
 				{
 					return false;
 				}
@@ -1168,7 +1168,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 				astNode.SetPriorityItemType(AlterBrokerPriorityItemType.ContractName);
 
-				if (TryConsumeToken(TokenId.Binop_Equals) == false)
+				if (TryConsumeToken(TokenId.Equality) == false)
 				{
 					return false;
 				}
@@ -1206,7 +1206,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 				astNode.SetPriorityItemType(AlterBrokerPriorityItemType.LocalServiceName);
 
-				if (TryConsumeToken(TokenId.Binop_Equals) == false)
+				if (TryConsumeToken(TokenId.Equality) == false)
 				{
 					return false;
 				}
@@ -1241,7 +1241,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 				astNode.SetPriorityItemType(AlterBrokerPriorityItemType.RemoteServiceName);
 
-				if (TryConsumeToken(TokenId.Binop_Equals) == false)
+				if (TryConsumeToken(TokenId.Equality) == false)
 				{
 					return false;
 				}
@@ -1284,7 +1284,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 				astNode.SetPriorityItemType(AlterBrokerPriorityItemType.PriorityLevel);
 
-				if (TryConsumeToken(TokenId.Binop_Equals) == false)
+				if (TryConsumeToken(TokenId.Equality) == false)
 				{
 					return false;
 				}
@@ -1372,7 +1372,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 				// point returns a node already typed FromFile.
 				astNode.SetProviderType(AlterCryptographicProviderType.FromFile);
 
-				if (TryConsumeToken(TokenId.Binop_Equals) == false)
+				if (TryConsumeToken(TokenId.Equality) == false)
 				{
 					return false;
 				}
@@ -1505,7 +1505,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 							{
 								Advance();
 
-								if (TryConsumeToken(TokenId.Binop_Equals) == false)
+								if (TryConsumeToken(TokenId.Equality) == false)
 								{
 									return false;
 								}
@@ -1537,7 +1537,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 						astNode.SetAlterType(AlterDatabaseType.ModifyName);
 
-						if (TryConsumeToken(TokenId.Binop_Equals) == false)
+						if (TryConsumeToken(TokenId.Equality) == false)
 						{
 							return false;
 						}

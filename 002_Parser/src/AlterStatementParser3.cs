@@ -166,7 +166,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     {
                         // These sub-parsers start with the lookahead on their own keyword, which
                         // is AUDIT, COMPATIBILITY or ENCRYPTION.
-                        case Parser.TSQL.Base.TokenId.Audit: { MultiPartStatement2 audit; if (!ParseAlterDatabaseAudit(out audit)) { return false; } result = audit; break; }
+                        case Parser.TSQL.Base.TokenId.Audit: { Parser.TSQL.Base.MultiPartStatement2 audit; if (!ParseAlterDatabaseAudit(out audit)) { return false; } result = audit; break; }
                         case Parser.TSQL.Base.TokenId.Compatibility: { SingleOperandStatement3 compatibility; if (!ParseDatabaseCompatibility(out compatibility)) { return false; } result = compatibility; break; }
                         case Parser.TSQL.Base.TokenId.Encryption: { PairStatement2 encryption; if (!ParseAlterDatabaseEncryption(out encryption)) { return false; } result = encryption; break; }
                         // SCOPED needs one more keyword to decide, so it is consumed and the
@@ -238,7 +238,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     nextKind = GetLookAheadTokenKind();
                     switch (nextKind)
                     {
-                        case Parser.TSQL.Base.TokenId.Catalog: { AlterFulltextCatalogStatement catalog; if (!ParseAlterFulltextCatalogClause(out catalog)) { return false; } result = catalog; break; }
+                        case Parser.TSQL.Base.TokenId.Catalog: { Parser.Db2.Ast.AlterFulltextCatalogStatement catalog; if (!ParseAlterFulltextCatalogClause(out catalog)) { return false; } result = catalog; break; }
                         case Parser.TSQL.Base.TokenId.Index: { BlockStatement2 fulltextIndex; if (!ParseAlterFulltextIndex(out fulltextIndex)) { return false; } result = fulltextIndex; break; }
                         case Parser.TSQL.Base.TokenId.Stoplist: { AlterFulltextStoplistStatement stoplist; if (!ParseAlterFulltextStoplist(out stoplist)) { return false; } result = stoplist; break; }
                         default: return false;

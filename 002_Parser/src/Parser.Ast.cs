@@ -71,7 +71,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         // The table lookup only decides whether a direction keyword is present; the switch then
         // picks which one, and a token the table accepts but the switch does not match makes the
         // whole parse fail.
-        if (TrimDirectionTokens[(int)LookAheadToken.Id] != 0)
+        if (TrimSpecifierTokens[(int)LookAheadToken.Id] != 0)
         {
             switch (GetLookAheadTokenKind())
             {
@@ -459,7 +459,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
         if (GetLookAheadTokenKind() == TokenId.Option)
         {
-            if (!ParseOptionClause(out var optionClause)) { return false; }
+            if (!ParseOptionClause(out Parser.TSQL.Base.Ast.OptionClause optionClause)) { return false; }
             output.QueryOption = optionClause;
         }
 

@@ -79,7 +79,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 r.SetOptionType(global::Parser.TSQL.Base.AlterServerAuditFileOptionType.FilePath);
                 // Every branch requires '=' right after its keyword, and a missing equals sign
                 // fails the whole option.
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -95,7 +95,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Maxsize:
                 Advance();
                 r.SetOptionType(global::Parser.TSQL.Base.AlterServerAuditFileOptionType.MaxSize);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -122,7 +122,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Max_Rollover_Files:
                 Advance();
                 r.SetOptionType(global::Parser.TSQL.Base.AlterServerAuditFileOptionType.MaxRolloverFiles);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -154,7 +154,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Max_Files:
                 Advance();
                 r.SetOptionType(global::Parser.TSQL.Base.AlterServerAuditFileOptionType.MaxFiles);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -172,7 +172,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Reserve_Disk_Space:
                 Advance();
                 r.SetOptionType(global::Parser.TSQL.Base.AlterServerAuditFileOptionType.ReserveDiskSpace);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -340,7 +340,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 }
 
                 r.SetItemType(global::Parser.TSQL.Base.AlterServerAuditItemType.ModifyName);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -482,7 +482,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 }
 
                 r.SetRoleType(global::Parser.TSQL.Base.AlterServerRoleType.WithName);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -602,7 +602,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
         Advance();
 
-        if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Master_Key))
+        if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Master) || !TryConsumeToken(global::Parser.TSQL.Base.TokenId.Key))
         {
             return false;
         }
@@ -649,7 +649,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 case global::Parser.TSQL.Base.TokenId.Old_Account:
                     Advance();
                     r.SetKeyAction(global::Parser.TSQL.Base.AlterServiceMasterKeyType.WithOldAccount);
-                    if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                    if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                     {
                         return false;
                     }
@@ -665,7 +665,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                     if (GetLookAheadTokenKind() == global::Parser.TSQL.Base.TokenId.Old_Password)
                     {
                         Advance();
-                        if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                        if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                         {
                             return false;
                         }
@@ -682,7 +682,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 case global::Parser.TSQL.Base.TokenId.New_Account:
                     Advance();
                     r.SetKeyAction(global::Parser.TSQL.Base.AlterServiceMasterKeyType.WithNewAccount);
-                    if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                    if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                     {
                         return false;
                     }
@@ -696,7 +696,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                     if (GetLookAheadTokenKind() == global::Parser.TSQL.Base.TokenId.New_Password)
                     {
                         Advance();
-                        if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                        if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                         {
                             return false;
                         }
@@ -1130,7 +1130,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Name:
                 Advance();
                 r.SetUserItemType(global::Parser.TSQL.Base.AlterUserItemType.Name);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1145,7 +1145,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Default_Schema:
                 Advance();
                 r.SetUserItemType(global::Parser.TSQL.Base.AlterUserItemType.DefaultSchema);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1177,7 +1177,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Login:
                 Advance();
                 r.SetUserItemType(global::Parser.TSQL.Base.AlterUserItemType.Login);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1193,7 +1193,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Password:
                 Advance();
                 r.SetUserItemType(global::Parser.TSQL.Base.AlterUserItemType.Password);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1209,7 +1209,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 if (GetLookAheadTokenKind() == global::Parser.TSQL.Base.TokenId.Old_Password)
                 {
                     Advance();
-                    if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                    if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                     {
                         return false;
                     }
@@ -1228,7 +1228,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Default_Language:
                 Advance();
                 r.SetUserItemType(global::Parser.TSQL.Base.AlterUserItemType.DefaultLanguage);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1258,7 +1258,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Allow_Encrypted_Value_Modifications:
                 Advance();
                 r.SetUserItemType(global::Parser.TSQL.Base.AlterUserItemType.AllowEncryptedValueModifications);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1377,7 +1377,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
     /// <summary>
     /// Parses one keyword = value setting of a workload group. IMPORTANCE takes a level keyword
-    /// from ImportanceLevelTokens, which is consumed but not stored. The five numeric settings each
+    /// from ImportanceTokens, which is consumed but not stored. The five numeric settings each
     /// take an OR-level expression and store it in a separate slot, First through Fifth, so the
     /// item type shows which slot is filled.
     /// </summary>
@@ -1393,12 +1393,12 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Importance:
                 Advance();
                 r.SetItemType(global::Parser.TSQL.Base.AlterWorkloadGroupItemType.Importance);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
 
-                if (ImportanceLevelTokens[(int)LookAheadToken.Id] != 0)
+                if (ImportanceTokens[(int)LookAheadToken.Id] != 0)
                 {
                     Advance();
                 }
@@ -1411,7 +1411,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Request_Max_Memory_Grant_Percent:
                 Advance();
                 r.SetItemType(global::Parser.TSQL.Base.AlterWorkloadGroupItemType.RequestMaxMemoryGrantPercent);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1426,7 +1426,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Request_Max_Cpu_Time_Sec:
                 Advance();
                 r.SetItemType(global::Parser.TSQL.Base.AlterWorkloadGroupItemType.RequestMaxCpuTimeSec);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1441,7 +1441,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Request_Memory_Grant_Timeout_Sec:
                 Advance();
                 r.SetItemType(global::Parser.TSQL.Base.AlterWorkloadGroupItemType.RequestMemoryGrantTimeoutSec);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1456,7 +1456,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Max_Dop:
                 Advance();
                 r.SetItemType(global::Parser.TSQL.Base.AlterWorkloadGroupItemType.MaxDop);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1471,7 +1471,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Group_Max_Requests:
                 Advance();
                 r.SetItemType(global::Parser.TSQL.Base.AlterWorkloadGroupItemType.GroupMaxRequests);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1518,7 +1518,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Permission_Set:
                 Advance();
                 r.SetOptionType(global::Parser.TSQL.Base.AssemblyOptionType.PermissionSet);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1542,7 +1542,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case global::Parser.TSQL.Base.TokenId.Visibility:
                 Advance();
                 r.SetOptionType(global::Parser.TSQL.Base.AssemblyOptionType.Visibility);
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1589,7 +1589,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             case global::Parser.TSQL.Base.TokenId.Algorithm:
                 Advance();
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1620,7 +1620,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 break;
             case global::Parser.TSQL.Base.TokenId.Provider_Key_Name:
                 Advance();
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1634,7 +1634,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 break;
             case global::Parser.TSQL.Base.TokenId.Creation_Disposition:
                 Advance();
-                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equal))
+                if (!TryConsumeToken(global::Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }

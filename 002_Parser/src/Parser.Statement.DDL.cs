@@ -604,7 +604,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 				node.SetMechanismType(EncryptingMechanismType.Password);
 				// The password form has no identifier; without the assignment token and a string
 				// literal the clause fails after the mechanism type is already set.
-				if (!TryConsumeToken(TokenId.Assignment)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				QuotedStringLiteral password;
 				if (!ParseStringLiteralOperand(out password)) return false;
 				node.Option = password;
@@ -653,7 +653,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 				break;
 			default: return false;
 		}
-		if (!TryConsumeToken(TokenId.Assignment)) return false;
+		if (!TryConsumeToken(TokenId.Equality)) return false;
 		SimpleName name;
 		if (!ParseIdentifier(out name)) return false;
 		node.Value = name;
@@ -863,7 +863,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 		switch (GetLookAheadTokenKind()) {
 			case TokenId.Max_Memory:
 				Advance();
-				if (!TryConsumeToken(TokenId.Assignment)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				RealLiteral2 memorySize;
 				if (!ParseTextToken(out memorySize)) return false;
 				node.End = memorySize;
@@ -873,7 +873,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 				break;
 			case TokenId.Event_Retention_Mode:
 				Advance();
-				if (!TryConsumeToken(TokenId.Assignment)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				switch (GetLookAheadTokenKind()) {
 					// Only these three retention keywords are accepted after the assignment token.
 					case TokenId.Allow_Single_Event_Loss:
@@ -890,7 +890,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 				break;
 			case TokenId.Max_Dispatch_Latency:
 				Advance();
-				if (!TryConsumeToken(TokenId.Assignment)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				// When the lookahead can start an expression, the latency is parsed as an OR
 				// expression and must be followed by SECONDS. Otherwise only INFINITE is accepted,
 				// and it sets no property.
@@ -907,7 +907,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 				break;
 			case TokenId.Max_Event_Size:
 				Advance();
-				if (!TryConsumeToken(TokenId.Assignment)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				RealLiteral2 eventSize;
 				if (!ParseTextToken(out eventSize)) return false;
 				// The maximum event size goes into Start, while the maximum memory above goes into
@@ -917,7 +917,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 				break;
 			case TokenId.Memory_Partition_Mode:
 				Advance();
-				if (!TryConsumeToken(TokenId.Assignment)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				// The partition mode must be NONE, PER_NODE or PER_CPU.
 				switch (GetLookAheadTokenKind()) {
 					case TokenId.None:
@@ -934,7 +934,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 				break;
 			case TokenId.Track_Causality:
 				Advance();
-				if (!TryConsumeToken(TokenId.Assignment)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				OnOffOptionNode onOff;
 				if (!ParseOnOffOption(out onOff)) return false;
 				// Both TRACK_CAUSALITY and STARTUP_STATE store their ON or OFF value in Limit.
@@ -942,7 +942,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 				break;
 			case TokenId.Startup_State:
 				Advance();
-				if (!TryConsumeToken(TokenId.Assignment)) return false;
+				if (!TryConsumeToken(TokenId.Equality)) return false;
 				if (!ParseOnOffOption(out onOff)) return false;
 				node.Limit = onOff;
 				break;
@@ -1010,7 +1010,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 		if (AheadIsLocalVariableAssign()) {
 			if (!ParseStringIdentifier(out name)) return false;
 			node.Right = name;
-			if (!TryConsumeToken(TokenId.Assignment)) return false;
+			if (!TryConsumeToken(TokenId.Equality)) return false;
 		}
 		SqlExpression выражение;
 		if (!ParseDefaultableExpression(out выражение)) return false;
@@ -1018,10 +1018,10 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 		switch (GetLookAheadTokenKind()) {
 			case TokenId.Out:
 			case TokenId.Output:
-				// The marker counts only when OutputKeywordTokens has a non-zero entry for its id;
+				// The marker counts only when OutputKeywordSet has a non-zero entry for its id;
 				// otherwise the item fails. For example, an expression followed by OUTPUT sets the
 				// first flag.
-				if (OutputKeywordTokens[(int)LookAheadToken.Id] != 0) Advance();
+				if (OutputKeywordSet[(int)LookAheadToken.Id] != 0) Advance();
 				else return false;
 				node.SetFirstFlag(true);
 				break;
@@ -1048,7 +1048,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 		switch (GetLookAheadTokenKind()) {
 			case TokenId.Out:
 			case TokenId.Output:
-				if (OutputKeywordTokens[(int)LookAheadToken.Id] != 0) Advance();
+				if (OutputKeywordSet[(int)LookAheadToken.Id] != 0) Advance();
 				else return false;
 				node.SetFirstFlag(true);
 				break;

@@ -671,14 +671,14 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.DollarIdentifier:
                 {
                     Advance();
-                    id.SetName(TokenText);
+                    id.Name = TokenText;
                     break;
                 }
 
             default:
                 {
                     Advance();
-                    id.SetName(TokenText);
+                    id.Name = TokenText;
                     break;
                 }
         }
@@ -914,7 +914,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             };
             operand = delegatingExpression;
         }
-        else if (OperandStartTokens[(int)LookAheadToken.Id] != 0
+        else if (TermStartTokens[(int)LookAheadToken.Id] != 0
                  || AheadIsIdentifier()
                  || AheadIsTableFunctionCall()
                  || AheadIsExpressionStart()
@@ -967,9 +967,9 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             Advance();
         }
 
-        // The target is required. It is a multi-part name when InsertTargetTokens marks the token
+        // The target is required. It is a multi-part name when ObjectNameStartTokens marks the token
         // or the token is an identifier, or else a rowset function, which is stored in With.
-        if (InsertTargetTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+        if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
         {
             if (! ParseMultiPartIdentifier(out FullyQualifiedNameNode target))
             {
@@ -1262,7 +1262,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             return false;
         }
 
-        if (! ParseJoinType(out joinNode))
+        if (! ParseJoinOperator(out joinNode))
         {
             return false;
         }

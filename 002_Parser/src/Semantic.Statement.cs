@@ -157,7 +157,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					// not just a value term, and the closing parenthesis is mandatory.
 					Advance();
 
-					if (!ParseExpression(out SqlExpression bracketedNode))
+					if (!ParseOrExpression(out SqlExpression bracketedNode))
 					{
 						return (false);
 					}
@@ -1378,7 +1378,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			Advance();
 			antlrNode.SetSubItemType(CreateColumnEncryptionKeySubItemType.ColumnMasterKey);
 
-			if (!TryConsumeToken(TokenId.EqualsSign))
+			if (!TryConsumeToken(TokenId.Equality))
 			{
 				return (false);
 			}
@@ -1395,7 +1395,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			Advance();
 			antlrNode.SetSubItemType(CreateColumnEncryptionKeySubItemType.ColumnMasterKeAlgorithm);
 
-			if (!TryConsumeToken(TokenId.EqualsSign))
+			if (!TryConsumeToken(TokenId.Equality))
 			{
 				return (false);
 			}
@@ -1412,7 +1412,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			Advance();
 			antlrNode.SetSubItemType(CreateColumnEncryptionKeySubItemType.EncryptedValue);
 
-			if (!TryConsumeToken(TokenId.EqualsSign))
+			if (!TryConsumeToken(TokenId.Equality))
 			{
 				return (false);
 			}
@@ -1588,7 +1588,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			Advance();
 			antlrNode.SetOptionKind(FabricWarehouseDatabaseOptionType.MaxSize);
 
-			if (!TryConsumeToken(TokenId.EqualsSign))
+			if (!TryConsumeToken(TokenId.Equality))
 			{
 				return (false);
 			}
@@ -1610,7 +1610,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			Advance();
 			antlrNode.SetOptionKind(FabricWarehouseDatabaseOptionType.Edition);
 
-			if (!TryConsumeToken(TokenId.EqualsSign))
+			if (!TryConsumeToken(TokenId.Equality))
 			{
 				return (false);
 			}
@@ -1627,7 +1627,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			Advance();
 			antlrNode.SetOptionKind(FabricWarehouseDatabaseOptionType.ServiceObjective);
 
-			if (!TryConsumeToken(TokenId.EqualsSign))
+			if (!TryConsumeToken(TokenId.Equality))
 			{
 				return (false);
 			}
@@ -1722,7 +1722,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 		{
 			Advance();
 
-			if (!TryConsumeToken(TokenId.EqualsSign))
+			if (!TryConsumeToken(TokenId.Equality))
 			{
 				return (false);
 			}

@@ -205,7 +205,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
                     // The equals sign is required: "MAXDOP 4" returns false after MAXDOP has
                     // already been consumed.
-                    if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                    if (!TryConsumeToken(TokenId.Equality)) return false;
 
                     SqlExpression maxDopExpression;
                     if (!ParseOrExpression(out maxDopExpression)) return false;
@@ -295,7 +295,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance(); // Maxdop
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                    if (!TryConsumeToken(TokenId.Equality)) return false;
 
                     SqlExpression maxDopExpression;
                     if (!ParseOrExpression(out maxDopExpression)) return false;
@@ -459,7 +459,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance(); // Maxdop
 
-                    if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                    if (!TryConsumeToken(TokenId.Equality)) return false;
 
                     SqlExpression maxDopExpression;
                     if (!ParseOrExpression(out maxDopExpression)) return false;

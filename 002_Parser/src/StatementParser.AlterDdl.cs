@@ -195,7 +195,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                         if (GetLookAheadTokenKind() == TokenId.Partition)
                         {
                             Advance();
-                            if (!TryConsumeToken(TokenId.Equal))
+                            if (!TryConsumeToken(TokenId.Equality))
                             {
                                 return false;
                             }
@@ -311,7 +311,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                         if (GetLookAheadTokenKind() == TokenId.Partition)
                         {
                             Advance();
-                            if (!TryConsumeToken(TokenId.Equal))
+                            if (!TryConsumeToken(TokenId.Equality))
                             {
                                 return false;
                             }
@@ -608,7 +608,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetOptionType(AlterLoginSetOptionType.Password);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -619,7 +619,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                     {
                         case TokenId.HexIntegerLiteral:
                             {
-                                if (!ParseLiteral(out var hashedResult))
+                                if (!ParseLiteral(out NamedNode3 hashedResult))
                                 {
                                     return false;
                                 }
@@ -654,7 +654,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                         if (GetLookAheadTokenKind() == TokenId.Old_Password)
                         {
                             Advance();
-                            if (!TryConsumeToken(TokenId.Equal))
+                            if (!TryConsumeToken(TokenId.Equality))
                             {
                                 return false;
                             }
@@ -731,7 +731,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetOptionType(AlterLoginSetOptionType.DefaultDatabase);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -747,7 +747,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetOptionType(AlterLoginSetOptionType.DefaultLanguage);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -763,7 +763,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetOptionType(AlterLoginSetOptionType.Name);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -779,7 +779,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetOptionType(AlterLoginSetOptionType.CheckPolicy);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -795,7 +795,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetOptionType(AlterLoginSetOptionType.CheckExpiration);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -811,7 +811,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetOptionType(AlterLoginSetOptionType.Credential);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1161,7 +1161,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                             {
                                 Advance();
                                 alterStatement.SetResourceGovernorType(AlterResourceGovernorType.WithClassifierFunction);
-                                if (!TryConsumeToken(TokenId.Equal))
+                                if (!TryConsumeToken(TokenId.Equality))
                                 {
                                     return false;
                                 }
@@ -1199,7 +1199,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                             {
                                 Advance();
                                 alterStatement.SetResourceGovernorType(AlterResourceGovernorType.WithMaxOutstandingIoPerVolume);
-                                if (!TryConsumeToken(TokenId.Equal))
+                                if (!TryConsumeToken(TokenId.Equality))
                                 {
                                     return false;
                                 }
@@ -1369,7 +1369,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                         return false;
                     }
                     alterStatement.SetRoleType(AlterRoleType.WithName);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1445,7 +1445,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetItemType(AlterRouteItemType.ServiceName);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1461,7 +1461,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetItemType(AlterRouteItemType.BrokerInstance);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1477,7 +1477,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetItemType(AlterRouteItemType.Lifetime);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1493,7 +1493,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetItemType(AlterRouteItemType.Address);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1509,7 +1509,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetItemType(AlterRouteItemType.MirrorAddress);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1547,7 +1547,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetAlterType(AlterSearchPropertyListAddItemType.SetGuid);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1563,7 +1563,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetAlterType(AlterSearchPropertyListAddItemType.IntId);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1581,7 +1581,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     Advance();
                     alterStatement.SetAlterType(AlterSearchPropertyListAddItemType.Description);
-                    if (!TryConsumeToken(TokenId.Equal))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }

@@ -15,14 +15,14 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             case TokenId.Location:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 QuotedStringLiteral i;
                 if (!ParseStringLiteralOperand(out i)) return false;
                 a.LeadingItem = i;
                 break;
             case TokenId.Connection_Options:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 QuotedStringLiteral n;
                 if (!ParseStringLiteralOperand(out n)) return false;
                 a.Conditions.Add(n);
@@ -36,21 +36,21 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 break;
             case TokenId.Credential:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 SimpleName x;
                 if (!ParseIdentifier(out x)) return false;
                 a.Target = x;
                 break;
             case TokenId.Pushdown:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 OnOffOptionNode y;
                 if (!ParseOnOffOption(out y)) return false;
                 a.Body = y;
                 break;
             case TokenId.Type:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 SimpleName @as;
                 if (!ParseIdentifier(out @as)) return false;
                 a.Tail = @as;
@@ -87,14 +87,14 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 break;
             case TokenId.Data_Compression:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 QuotedStringLiteral s;
                 if (!ParseStringLiteralOperand(out s)) return false;
                 a.Expression = s;
                 break;
             case TokenId.Format_Type:
                 Advance();
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 SimpleName d;
                 if (!ParseIdentifier(out d)) return false;
                 a.Header = d;
@@ -348,7 +348,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 Advance();
 
                 a.SetLoginType(CreateLoginType.Password);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 switch (GetLookAheadTokenKind())
                 {
                     case TokenId.HexIntegerLiteral:
@@ -374,7 +374,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Sid:
                 Advance();
                 a.SetLoginType(CreateLoginType.Sid);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 SqlExpression n;
                 if (!ParseOrExpression(out n)) return false;
                 a.TertiaryOption = n;
@@ -382,7 +382,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Default_Database:
                 Advance();
                 a.SetLoginType(CreateLoginType.DefaultDatabase);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 SqlExpression x;
                 if (!ParseOrExpression(out x)) return false;
                 a.PrimaryOption = x;
@@ -390,7 +390,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Default_Language:
                 Advance();
                 a.SetLoginType(CreateLoginType.DefaultLanguage);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 SqlExpression y;
                 if (!ParseOrExpression(out y)) return false;
                 a.SecondaryOption = y;
@@ -398,7 +398,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Check_Expiration:
                 Advance();
                 a.SetLoginType(CreateLoginType.CheckExpiration);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 OnOffOptionNode @as;
                 if (!ParseOnOffOption(out @as)) return false;
                 a.FirstSpec = @as;
@@ -406,7 +406,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Check_Policy:
                 Advance();
                 a.SetLoginType(CreateLoginType.CheckPolicy);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 OnOffOptionNode by;
                 if (!ParseOnOffOption(out by)) return false;
                 a.SecondSpec = by;
@@ -414,7 +414,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Credential:
                 Advance();
                 a.SetLoginType(CreateLoginType.Credential);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 SimpleName bz;
                 if (!ParseIdentifier(out bz)) return false;
                 a.NameExpression = bz;
@@ -486,7 +486,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Default_Database:
                 Advance();
                 a.SetOptionType(CreateLoginWindowsOptionType.DefaultDatabase);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 SimpleName i;
                 if (!ParseIdentifier(out i)) return false;
                 a.PrimaryOption = i;
@@ -494,7 +494,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Default_Language:
                 Advance();
                 a.SetOptionType(CreateLoginWindowsOptionType.DefaultLanguage);
-                if (!TryConsumeToken(TokenId.EqualsSign)) return false;
+                if (!TryConsumeToken(TokenId.Equality)) return false;
                 SimpleName n;
                 if (!ParseIdentifier(out n)) return false;
                 a.SecondaryOption = n;
@@ -539,7 +539,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         a = new CreateProcedureStatement(currentToken.TextRange);
 
         currentToken = LookAheadToken;
-        if (ProcedureKeywordSet[(int)currentToken.Id] != 0)
+        if (ProcedureKeywordTokens[(int)currentToken.Id] != 0)
         {
             Advance();
         }
@@ -615,7 +615,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         if (!TryConsumeToken(TokenId.As)) return false;
 
         currentToken = LookAheadToken;
-        if (StatementStartSet[(int)currentToken.Id] != 0 || AheadIsTokenSequence(TokenId.Begin, TokenId.Atomic) || AheadIsTokenSequence(TokenId.Begin) && !AheadSecondIsAnyOf(new[] { TokenId.Tran, TokenId.Transaction }) || AheadIsTokenSequence(TokenId.File) && HasNoTrailingStatement())
+        if (StatementStartTokens[(int)currentToken.Id] != 0 || AheadIsTokenSequence(TokenId.Begin, TokenId.Atomic) || AheadIsTokenSequence(TokenId.Begin) && !AheadSecondIsAnyOf(new[] { TokenId.Tran, TokenId.Transaction }) || AheadIsTokenSequence(TokenId.File) && HasNoTrailingStatement())
         {
             if (AheadIsTokenSequence(TokenId.Begin, TokenId.Atomic))
             {
@@ -794,7 +794,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             a.Options = i;
         }
 
-        while (SequenceOptionStartSet[(int)LookAheadToken.Id] != 0)
+        while (SequenceOptionStartTokens[(int)LookAheadToken.Id] != 0)
         {
             SequenceOptions s;
             if (!ParseSequenceOption(out s)) return false;
@@ -941,7 +941,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         else if (GetLookAheadTokenKind() == TokenId.TempVar)
         {
             SimpleName c;
-            if (!ParseTempTableName(out c)) return false;
+            if (!ParseTempVariableName(out c)) return false;
             a.TableName = c;
         }
         else
@@ -1017,7 +1017,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         else if (GetLookAheadTokenKind() == TokenId.TempVar)
         {
             SimpleName n;
-            if (!ParseTempTableName(out n)) return false;
+            if (!ParseTempVariableName(out n)) return false;
             a.Subject = n;
         }
         else

@@ -69,11 +69,93 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAddStatement(out BlockStatement3 node) => ParseStatementText(new BlockStatement3(LookAheadToken.TextRange), false, out node);
 
+    protected bool ParseAlterAssembly(out MergeStatement2 node) => ParseStatementText(new MergeStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterAsymmetricKey(out AlterAsymmetricKeyStatement node) => ParseStatementText(new AlterAsymmetricKeyStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterAuthorization(out TripleOperandStatement node) => ParseStatementText(new TripleOperandStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterAvailabilityGroup(out AlterAvailabilityGroupStatement node) => ParseStatementText(new AlterAvailabilityGroupStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterBroker(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterCertificate(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterColumnEncryptionKey(out AlterColumnEncryptionKeyStatement node) => ParseStatementText(new AlterColumnEncryptionKeyStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterCredential(out IfStatement3 node) => ParseStatementText(new IfStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterDatabase(out AlterDatabaseStatement node) => ParseStatementText(new AlterDatabaseStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterDatabaseAuditSpec(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterDatabaseEncryptionKey(out PairStatement2 node) => ParseStatementText(new PairStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterEvent(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterExternalLibrary(out CaseNode node) => ParseStatementText(new CaseNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterFulltextCatalog(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterFulltextIndex(out BlockStatement2 node) => ParseStatementText(new BlockStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterFulltextStoplist(out AlterFulltextStoplistStatement node) => ParseStatementText(new AlterFulltextStoplistStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterFunction(out CreateFunctionStatement2 node) => ParseStatementText(new CreateFunctionStatement2(LookAheadToken.TextRange), true, out node);
+
+    protected bool ParseAlterIndex(out AlterIndexStatement node) => ParseStatementText(new AlterIndexStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterLogin(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterMasterKey(out AlterMasterKeyStatement node) => ParseStatementText(new AlterMasterKeyStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterMessageType(out AlterMessageTypeValidationStatement node) => ParseStatementText(new AlterMessageTypeValidationStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterPartitionFunction(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterPartitionScheme(out SetStatement3 node) => ParseStatementText(new SetStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterProcedure(out CompoundStatement8 node) => ParseStatementText(new CompoundStatement8(LookAheadToken.TextRange), true, out node);
+
+    protected bool ParseAlterQueue(out AlterQueueStatement node) => ParseStatementText(new AlterQueueStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterRemoteServiceBinding(out TransactionStatement node) => ParseStatementText(new TransactionStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterResourceGovernor(out AlterResourceGovernorStatement node) => ParseStatementText(new AlterResourceGovernorStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterRole(out AlterRoleStatement node) => ParseStatementText(new AlterRoleStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterRoute(out AlterIndexStatement3 node) => ParseStatementText(new AlterIndexStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterSchema(out SchemaTransferStatement node) => ParseStatementText(new SchemaTransferStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterSearchProperty(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterSecurityPolicy(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterSequence(out ConstraintListStatement node) => ParseStatementText(new ConstraintListStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterServerAuditSpecification(out ListedStatementNode node) => ParseStatementText(new ListedStatementNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterServerConfiguration(out AlterServerConfigurationStatement node) => ParseStatementText(new AlterServerConfigurationStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterSymmetricKey(out AssignmentNode7 node) => ParseStatementText(new AssignmentNode7(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterTable(out AlterTableStatement3 node) => ParseStatementText(new AlterTableStatement3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseAlterTrigger(out TriggerStatement2 node) => ParseStatementText(new TriggerStatement2(LookAheadToken.TextRange), true, out node);
+
+    protected bool ParseAlterView(out FlaggedStatement5 node) => ParseStatementText(new FlaggedStatement5(LookAheadToken.TextRange), true, out node);
+
+    protected bool ParseAlterXmlSchemaCollection(out AssignmentStatement3 node) => ParseStatementText(new AssignmentStatement3(LookAheadToken.TextRange), false, out node);
+
     protected bool ParseBackupStatement(out CompoundStatement5 node) => ParseStatementText(new CompoundStatement5(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseBeginConversation(out ConditionalStatement8 node) => ParseStatementText(new ConditionalStatement8(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseBeginDialog(out ConditionalRoutineStatement node) => ParseStatementText(new ConditionalRoutineStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseCheckpointStatement(out CheckpointStatement node) => ParseStatementText(new CheckpointStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCommitStatement(out CommitTransaction node) => ParseStatementText(new CommitTransaction(LookAheadToken.TextRange), false, out node);
 
@@ -167,7 +249,29 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseDenyStatement(out PrivilegeStatement2 node) => ParseStatementText(new PrivilegeStatement2(LookAheadToken.TextRange), false, out node);
 
+    protected bool ParseDropAssembly(out ConditionalBlockStatement2 node) => ParseStatementText(new ConditionalBlockStatement2(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDropAsymmetricKey(out OptionalStatement node) => ParseStatementText(new OptionalStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDropAvailabilityGroup(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDropEventSession(out WrappedStatement10 node) => ParseStatementText(new WrappedStatement10(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDropRemoteServiceBinding(out TargetStatement node) => ParseStatementText(new TargetStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDropSearchPropertyList(out SingleOperandStatement node) => ParseStatementText(new SingleOperandStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDropSensitivityClassification(out StatementBlock node) => ParseStatementText(new StatementBlock(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDropSignature(out ClauseNode3 node) => ParseStatementText(new ClauseNode3(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDropSymmetricKey(out FlaggedStatement node) => ParseStatementText(new FlaggedStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseDropXmlSchemaCollection(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
     protected bool ParseEndConversation(out DeleteStatementNode node) => ParseStatementText(new DeleteStatementNode(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParseFileSpec(out SizeSpecification node) => ParseStatementText(new SizeSpecification(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseFunctionCall(out PrintStatement node) => ParseStatementText(new PrintStatement(LookAheadToken.TextRange), false, out node);
 
@@ -184,6 +288,8 @@ internal abstract partial class TSqlSemanticLookahead
     protected bool ParseNullLiteral(out EmptyStatementNode node) => ParseStatementText(new EmptyStatementNode(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseOpenSymmetricKey(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
+
+    protected bool ParsePredictFunction(out QuadPartNode node) => ParseStatementText(new QuadPartNode(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseRankCall(out AstLeafNode node) => ParseStatementText(new AstLeafNode(LookAheadToken.TextRange), false, out node);
 

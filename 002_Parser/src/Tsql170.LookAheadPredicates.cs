@@ -644,7 +644,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             _ => false
         } ||
             AheadIsTokenSequence(TI.Identifier, TI.Identifier) ||
-            AheadIsTokenSequence(TI.QuotedIdentifier, TI.Identifier) ||
+            AheadIsTokenSequence(TI.BracketedIdentifier, TI.Identifier) ||
             AheadIsIdentifier() ||
             AheadIsDataTypeName() && AheadTwoIs(TI.OpenParen);
     }

@@ -86,11 +86,11 @@ internal static class ConnectionStore
         byte[] compressed;
         try
         {
-            compressed = Crypto.Encryptor.Decrypt(encrypted, CurrentKey);
+            compressed = Encryptor.Decrypt(encrypted, CurrentKey);
         }
         catch
         {
-            compressed = Crypto.Encryptor.Decrypt(encrypted, LegacyKey);
+            compressed = Encryptor.Decrypt(encrypted, LegacyKey);
         }
 
         string xml = Encoding.UTF8.GetString(Helper.Bunzip2(compressed));
@@ -173,7 +173,7 @@ internal static class ConnectionStore
             writer.WriteEndDocument();
         }
 
-        byte[] data = Crypto.Encryptor.Encrypt(Helper.Bzip2(Encoding.UTF8.GetBytes(xml.ToString())), CurrentKey);
+        byte[] data = Encryptor.Encrypt(Helper.Bzip2(Encoding.UTF8.GetBytes(xml.ToString())), CurrentKey);
         Directory.CreateDirectory(Path.GetDirectoryName(FilePath));
         File.WriteAllBytes(FilePath, data);
     }

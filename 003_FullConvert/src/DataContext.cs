@@ -79,6 +79,12 @@ public sealed class DataContext
     public IDatabase GetTargetDatabase(QualifiedName name) =>
         name?.DatabaseAlias != null && sources.TryGetValue(name.DatabaseAlias, out IDatabase database) ? database : pem;
 
+    /// <summary>The source under the alias (a null alias is the empty one), else the first source.</summary>
+    public IDatabase GetSourceDatabase(string alias) =>
+        sources.TryGetValue(alias ?? string.Empty, out IDatabase database) ? database : SourceDatabase;
+
+    public CancellationToken GetCancellationToken() => token;
+
     /// <summary>Lets running commands end before the connections close.</summary>
     public Task hjl() => Task.CompletedTask;
 
@@ -95,6 +101,15 @@ public sealed class DataContext
         alert.SetTableIndex(pen?.GetTargetId());
         alert.SetWorkItemId(pen?.GetAttempt());
         gateway.OnConfigChanged(alert);
+    }
+
+    /// <summary>A warning of the current item, under its table.</summary>
+    public void ReportWarning(string message)
+    {
+        var warning = new ValueRecord { Message = message };
+        warning.SetSourceName(Util.Helper.Shortened(id));
+        warning.SetTableIndex(pen?.GetTargetId());
+        gateway.OnStateChanged(warning);
     }
 
     /// <summary>A trace line of a database's logger.</summary>
@@ -136,6 +151,17 @@ public sealed class DataContext
                 WorkItemType.CleanupDataLoad => SqlExecution.ExecuteRelationalSqlAsync(this, item.Cleanup, item.Context),
                 WorkItemType.CompareByRowVersion => BoundaryQuery.ComputeBoundariesAsync(this, item.Policy, item.Context, gateway),
                 WorkItemType.ResetIdentityCounters => CounterIncrement.IncrementCounterAsync(this, item.GetIdentityReset(), item.Context),
+                WorkItemType.ReadMetadata => MetadataReader.ReadMetadataAsync(this, item.GetMetadata(), gateway),
+                WorkItemType.CountRecords => TableDataLoader.CountRecordsAsync(this, item.GetRecordCount(), gateway),
+                WorkItemType.LoadTableData => TableDataLoader.LoadTableDataAsync(this, item.GetTableLoad(), item.Context, gateway),
+                WorkItemType.CompareData => DataComparer.CompareDataAsync(this, item.GetComparison(), gateway),
+                WorkItemType.SynchronizeData => DataSynchronizer.SynchronizeDataAsync(this, item.GetSynchronization(), item.Context, gateway),
+                WorkItemType.CreateSchema => TargetObjectCreator.CreateSchemaAsync(this, item.GetSchema(), item.Context),
+                WorkItemType.CreateTable => TargetObjectCreator.CreateTableAsync(this, item.GetTable(), item.Context, gateway),
+                WorkItemType.CreateIndex => TargetObjectCreator.CreateIndexAsync(this, item.GetIndex(), item.Context),
+                WorkItemType.CreateForeignKey => TargetObjectCreator.CreateForeignKeyAsync(this, item.GetForeignKey(), item.Context),
+                WorkItemType.DropTable => TargetObjectCreator.DropTableAsync(this, item.GetTruncation(), item.Context, gateway),
+                WorkItemType.CreateSequence => TargetObjectCreator.CreateSequenceAsync(this, item.GetSequence(), item.Context),
                 _ => throw new SwitchExpressionException(item.Type)
             });
         }
@@ -143,15 +169,13 @@ public sealed class DataContext
         {
             result = token.IsCancellationRequested ? ResultTuple.Canceled : ResultTuple.Failure(e, item.Type.ToString());
         }
-        finally
-        {
-            pen = null;
-        }
 
+        // Reported while the item is still current, so the failure is filed under its table.
         if (result is { Failed: true, Cancelled: false })
         {
             hiv(result.ErrorMessage, null);
         }
+        pen = null;
         return result;
     }
 }

@@ -133,7 +133,7 @@ public sealed class JobTracker
 		}
 
 		return GetRunning().Values.FirstOrDefault( delegate( WorkItem c ) {
-			if( !c.IsGroupItem() ) {
+			if( !c.IsTopLevel() ) {
 				return false;
 			}
 
@@ -151,7 +151,7 @@ public sealed class JobTracker
 			return null;
 		}
 
-		// GetCompletedByParent(null) returns every completed IsGroupItem() item; this then picks the first
+		// GetCompletedByParent(null) returns every completed IsTopLevel() item; this then picks the first
 		// whose GetJobGroupId() equals key.
 		return GetCompletedByParent( null ).FirstOrDefault( delegate( WorkItem c ) {
 			var num2 = c.GetJobGroupId();
@@ -270,14 +270,14 @@ public sealed class JobTracker
 	}
 
 	/// <summary>
-	/// Keeps only completed IsGroupItem() items; a null parentId keeps all of them, otherwise GetTableIndex() must
+	/// Keeps only completed IsTopLevel() items; a null parentId keeps all of them, otherwise GetTableIndex() must
 	/// equal it.
 	/// </summary>
 	public IEnumerable<WorkItem> GetCompletedByParent( int? parentId )
 	{
 		var num = parentId;
 		return completed.Values.Where( delegate( WorkItem c ) {
-			if( !c.IsGroupItem() ) {
+			if( !c.IsTopLevel() ) {
 				return false;
 			}
 

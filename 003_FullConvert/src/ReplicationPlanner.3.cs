@@ -317,6 +317,7 @@ public sealed partial class ReplicationPlanner
 								.ToArray(),
 							LoadMode = loadMode,
 							Policy = sliceStats,
+							DiffPath = Owner.Catalog.GetProjectTempFile(),
 							// SkipLoadScripts leaves both the pre-load and the post-load SQL unset.
 							StagingTable = Owner.Options.SkipLoadScripts()
 								? null

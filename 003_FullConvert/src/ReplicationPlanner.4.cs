@@ -443,7 +443,8 @@ public sealed partial class ReplicationPlanner
         /// </summary>
         internal void UpdateTableStatuses()
         {
-            foreach (TableReplicationConfig item in Owner.GetTables().Where((TableReplicationConfig t) => t.Status.TableStatus() != TableCreationStatus.FailedCreating))
+            // A table this run created keeps its Created status (CreateIndexesAsync takes those only).
+            foreach (TableReplicationConfig item in Owner.GetTables().Where((TableReplicationConfig t) => t.Status.TableStatus() is not (TableCreationStatus.FailedCreating or TableCreationStatus.Created)))
             {
                 if (Owner.GetCancellationToken().IsCancellationRequested)
                 {

@@ -43,6 +43,8 @@ public sealed partial class ReplicationPlanner {
     // creating or awaiting a completion source.
     if (!WorkerQueue.IsEmpty || ProcessedCount != 0) {
       Completion = new TaskCompletionSource();
+      // Items for every worker are sent only now, so that none can finish before Completion exists.
+      while (EveryWorkerQueue.TryDequeue(out WorkItem2 item)) await RunSettings.GetItemHandler()(item);
       // The queue is copied to an array before Clear, so the handler keeps its items after the
       // queue is emptied.
       await RunSettings.BatchHandler(System.Linq.Enumerable.ToArray(WorkerQueue));

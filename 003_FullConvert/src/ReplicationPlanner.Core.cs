@@ -82,6 +82,12 @@ public sealed partial class ReplicationPlanner
     /// <summary>Items queued since the last batch was handed to the workers.</summary>
     private ConcurrentQueue<(WorkItem2, WorkerConnectivity)> WorkerQueue { get; } = new();
 
+    /// <summary>
+    /// Items every worker carries out (Connect, Disconnect: each worker holds its own connections); the next
+    /// WaitForIdleAsync sends one numbered clone of each to every worker through the item handler.
+    /// </summary>
+    private ConcurrentQueue<WorkItem2> EveryWorkerQueue { get; } = new();
+
     /// <summary>Completed by OnWorkerCompleted when the last pending item is done.</summary>
     private TaskCompletionSource Completion { get; set; }
 
@@ -150,6 +156,14 @@ public sealed partial class ReplicationPlanner
         Interlocked.Increment(ref processedCount);
         // Every item runs with the planner's execution options, also the ones the job helpers build.
         item.Context ??= GetStorage();
+        if (item.Type is ReplicationEngine.WorkItems.WorkItemType.Connect or ReplicationEngine.WorkItems.WorkItemType.Disconnect)
+        {
+            // One clone per worker, each counted back by OnWorkerCompleted.
+            Interlocked.Add(ref processedCount, RunSettings.GetConcurrencyLimit() - 1);
+            EveryWorkerQueue.Enqueue(item);
+            return;
+        }
+
         WorkerQueue.Enqueue((item, WorkerConnectivity.SourceAndTarget));
     }
 
@@ -166,6 +180,7 @@ public sealed partial class ReplicationPlanner
     public void ResetQueue()
     {
         WorkerQueue.Clear();
+        EveryWorkerQueue.Clear();
         Interlocked.Exchange(ref processedCount, 0);
         Completion?.TrySetResult();
     }

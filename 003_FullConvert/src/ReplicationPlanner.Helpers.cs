@@ -159,7 +159,8 @@ public sealed partial class ReplicationPlanner
                 TargetColumns = targetColumns.ToArray(),
                 Expressions = loadOptions,
                 LoadMode = loadMode,
-                Status = status
+                Status = status,
+                IsTrial = context.Engine.Plan.IsTrial
             };
             var item = new WorkItem2 { Type = WorkItemType.LoadTableData, Context = context.Engine.GetStorage() };
             item.SetSourceId(status.IdJobGroup);

@@ -75,23 +75,52 @@ public sealed partial class ReplicationPlanner
         ProgressStage.Copying or ProgressStage.TransferData => CopyTableData(),
         ProgressStage.CreatingIndexes => CreateIndexesAsync(),
         ProgressStage.CreatingSequences => CreateSequencesAsync(),
+        ProgressStage.Disconnecting => DisconnectWorkersAsync(),
+        // The foreign keys of the created tables (the restored method's name hides it: ReplicationPlanner.restored.cs).
+        ProgressStage.CreatingForeignKeys => UpdateTargetMetadata(),
         ProgressStage.SynchronizeData => CleanupTableFkAsync(null, null),
-        ProgressStage.CompareData => ComparisonRunner.RunComparisonAsync(GetTables(), GetContext()),
+        // A data comparison compares the rows; the comparisons by row version compare the version column's range.
+        ProgressStage.CompareData => GetOperation() == ReplicationOperation.DataComparison
+            ? CompareTablesAsync()
+            : ComparisonRunner.RunComparisonAsync(GetTables(), GetContext()),
         ProgressStage.DataValidationFetch => ReplicationValidator.RunValidationAsync(Catalog, GetTables(), GetContext()),
         ProgressStage.DataValidationCompare => TableProcessor.ProcessTablesAsync(GetPrimaryDatabase(), GetTables(), GetContext()),
         _ => Task.FromResult(ResultTuple.Success)
     };
 
-    /// <summary>Reads the metadata of the run's databases and keeps the tables the catalog knows.</summary>
+    /// <summary>
+    /// Reads the metadata of the run's databases through the workers (the names only for a
+    /// metadata fetch; the full metadata of the sources and the target for the other operations,
+    /// then one read per table where an engine cannot read all tables at once), and keeps the
+    /// tables the catalog knows.
+    /// </summary>
     private async Task<ResultTuple> ReadMetadataAsync()
     {
-        await new DatabaseScope { Planner = this }.LoadDatabasesForSqlFetch();
+        var scope = new DatabaseScope { Planner = this, Databases = GetDatabases(), TargetRequest = new MetadataRequest { IsTarget = true } };
+        bool namesOnly = GetOperation() == ReplicationOperation.MetadataFetch;
+        await (namesOnly ? scope.QueueAllMetadata() : scope.QueueSourceAndTargetMetadata());
+        await scope.LoadDatabasesForSqlFetch();
+        if (!namesOnly)
+        {
+            await scope.QueueTableMetadata(false);
+        }
+
         return ResultTuple.Success;
     }
 
     private async Task<ResultTuple> MapTablesAsync()
     {
         await ReplicateTablesAsync(GetPrimaryDatabase(), Catalog.GetTables().ToArray(), GetTables(), true);
+        // The comparison keys come from the source tables' keys, which the run has read by now
+        // (PrepareTablesAsync resolved them before the metadata was read).
+        if (!OperationKind.HasConversion(GetOperation()))
+        {
+            foreach (TableReplicationConfig table in GetTables())
+            {
+                table.ResolveComparisonKeys(GetTableDatabase(table).FindTable(table.Name));
+            }
+        }
+
         return ResultTuple.Success;
     }
 
@@ -114,6 +143,59 @@ public sealed partial class ReplicationPlanner
         }
 
         return Task.CompletedTask;
+    }
+
+    /// <summary>
+    /// Queues one CompareData item per table that exists on the target: both sides are read in the
+    /// order of the table's comparison key (all mapped columns when it has none) and the rows that
+    /// were added, changed or deleted go to the diff files the review screens read.
+    /// </summary>
+    private async Task<ResultTuple> CompareTablesAsync()
+    {
+        TableReplicationConfig[] tables = GetTables();
+        Notifier.SetCounter(tables.Length);
+        foreach (TableReplicationConfig table in tables)
+        {
+            Meta.Model.Table targetTable = GetPrimaryDatabase().FindTable(table.TargetName);
+            if (targetTable is null || !table.IsMappingAllowed(Catalog.Type, Options))
+            {
+                ReportMessage(table.GetRetryCount(), $"{table.Name}: no table {table.TargetName} to compare with on the target.");
+                continue;
+            }
+
+            var mapping = new Meta.Loader.LoaderColumnMappingSet(table.GetSourceTableColumns(), table.GetTargetTableColumns());
+            string[] keys = table.GetComparisonKey().Where(mapping.ContainsSource).ToArray();
+            var item = new WorkItem2 { Type = ReplicationEngine.WorkItems.WorkItemType.CompareData, Context = GetStorage() };
+            item.SetTargetId(table.GetRetryCount());
+            item.SetComparison(new ComparisonInfo
+            {
+                Stats = new TableStats { IdRunTable = table.GetRetryCount(), RecordsTotal = table.GetTableOptions().RecordsRun ?? 0 },
+                SourceName = table.Name,
+                TargetName = targetTable.Name,
+                ColumnMappings = mapping,
+                KeyColumns = keys.Length != 0 ? keys : mapping.GetSourceColumnNames(),
+                SourceWhere = table.MergedSourceWhere,
+                TargetWhere = table.MergedTargetWhere,
+                Options = DefaultComparisonOptions,
+                DiffPath = Catalog.GetProjectTempFile()
+            });
+            EnqueueSourceTarget(item);
+        }
+
+        await WaitForIdleAsync();
+        return ResultTuple.Success;
+    }
+
+    /// <summary>
+    /// Every worker closes its connections. Work still counted from a stage that ended early
+    /// (cancelled, failed) is dropped first, so the wait covers the disconnects only.
+    /// </summary>
+    private async Task<ResultTuple> DisconnectWorkersAsync()
+    {
+        ResetQueue();
+        EnqueueSourceTarget(new WorkItem2 { Type = ReplicationEngine.WorkItems.WorkItemType.Disconnect });
+        await WaitForIdleAsync();
+        return ResultTuple.Success;
     }
 
     /// <summary>Every run ends with its workers disconnected, whatever happened before.</summary>

@@ -606,7 +606,8 @@ public partial class ReplicationProject3(
   {
     var aliasKey = alias.HasContent() ? alias : string.Empty;
 
-    return this.tablesByName.Values.Where(t => t.Name.DatabaseAlias == aliasKey).ToArray();
+    // A table's null alias is the empty one too.
+    return this.tablesByName.Values.Where(t => (t.Name.DatabaseAlias.HasContent() ? t.Name.DatabaseAlias : string.Empty) == aliasKey).ToArray();
   }
 
   public void RemoveTablesOfDatabase(string? alias)

@@ -161,6 +161,13 @@ public sealed class ReplicationRunner
         var planner = new ReplicationPlanner(partitions, request, GetProject(), GetOperation(), wrappedHandlers, errorReporter, cancel);
         planner.SetCurrentLabel(request.GetLabel());
         planner.SetStorage(request.GetStorage());
+        // The run's tables as the request selects them, numbered from 0 (the index that work
+        // items and messages carry); comparisons and syncs first resolve every table's key.
+        // Only a recovery run waits on anything here, and the handler answers at once.
+        planner.PrepareTablesAsync(
+                replicationOperation is not (ReplicationOperation.Conversion or ReplicationOperation.MetadataFetch or ReplicationOperation.FetchDdl),
+                request.hur(), request.hup())
+            .GetAwaiter().GetResult();
         _planner = planner;
 
         // Needs _planner assigned, because log file names are dated with GetStartedAt.
@@ -488,7 +495,8 @@ public sealed class ReplicationRunner
 
                     // The when guard makes a comparison wait for its whole group. While other
                     // slices still run, the switch matches nothing and no sanitize task starts.
-                    case WorkItems.WorkItemType.CompareData when GetWorkItems().IsGroupIdle(workItem.GetJobGroupId()):
+                    // A table compared in one piece has no group and no slice files to merge.
+                    case WorkItems.WorkItemType.CompareData when workItem.GetJobGroupId() != null && GetWorkItems().IsGroupIdle(workItem.GetJobGroupId()):
                     {
                         await SanitizeAsync(workItem);
 
@@ -958,6 +966,18 @@ public sealed class ReplicationRunner
     /// The indexes of the tables that had an error.
     /// </summary>
     public HashSet<int> GetFailedWorkItemIds() => _failedWorkItemIds;
+
+    /// <summary>
+    /// Added (issue 11) for the progress screen, which calls it at each stage start so that the
+    /// error count, the failed tables and both message dictionaries cover the current stage only.
+    /// </summary>
+    public void ClearWarningsAndErrors()
+    {
+        SetErrorCount(0);
+        GetFailedWorkItemIds().Clear();
+        GetSuccessMessages().Clear();
+        GetFailureMessages().Clear();
+    }
 
     /// <summary>
     /// Handles an error that should be written to the log files.

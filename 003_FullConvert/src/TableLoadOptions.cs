@@ -48,6 +48,7 @@ public sealed class TableLoadOptions : IEquatable<TableLoadOptions>
     this.useBulkCopy = original.useBulkCopy;
     this.StagingTable = original.StagingTable;
     this.ErrorTable = original.ErrorTable;
+    this.DiffPath = original.DiffPath;
   }
 
   public TableLoadOptions()
@@ -115,6 +116,9 @@ public sealed class TableLoadOptions : IEquatable<TableLoadOptions>
   public string StagingTable { get; init; }
 
   public string ErrorTable { get; init; }
+
+  /// <summary>The folder the table's differences are written to and applied from (the project's diff folder; issue 11).</summary>
+  public string DiffPath { get; init; }
 
   /// <summary>
   /// Returns the positions of mappings whose source column name appears in SelectedColumns, in

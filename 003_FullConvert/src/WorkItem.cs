@@ -39,6 +39,13 @@ public sealed class WorkItem
     /// </summary>
     public bool IsGroupItem() => isGroup;
 
+    /// <summary>
+    /// An item that stands for a whole piece of work: the group item of a sliced table, or an item
+    /// that belongs to no group; the slices themselves are not. The completed items of this kind
+    /// hold every table's final figures once each.
+    /// </summary>
+    public bool IsTopLevel() => isGroup || !IsGroupMember();
+
     public bool lke() => failed;
 
     public void SetFailed(bool value) => failed = value;

@@ -57,6 +57,11 @@ public sealed class TableDefinition
     public void SetResolvedSourceName(string value) => resolvedSourceName = value;
     public void SetResolvedTargetName(string value) => resolvedTargetName = value;
     public void SetDistributionDdl(string value) => distributionDdl = value;
+    public QualifiedName GetFullName() => fullName;
+    public QualifiedName GetTargetFullName() => targetFullName;
+    public LoaderColumnInfo[] GetColumns() => columns;
+    public MappingRule GetMappingRule() => mappingRule;
+    public string GetSql() => sql;
     /// <summary>The table's constraints (its foreign keys), kept with the definition.</summary>
     public ColumnMapping[] ColumnMappings { get; set; }
 }
@@ -78,6 +83,9 @@ public sealed class IndexDefinition2
     public void SetElementSql(string[] value) => elementSql = value;
     public void SetIndexColumns(string[] value) => indexColumns = value;
     public string[] GetIndexColumns() => indexColumns;
+    /// <summary>The statements that create the index, tried in order until one succeeds.</summary>
+    public string[] GetElementSql() => elementSql;
+    public QualifiedName GetObjectName() => objectName;
     public string GetIndexName() => indexName;
     public QualifiedName GetTargetObjectName() => targetObjectName;
 }
@@ -129,6 +137,8 @@ public sealed class CountRequest
 
     public void lmt(QualifiedName value) => tableName = value;
     public void lmx(int value) => partition = value;
+    public QualifiedName GetTableName() => tableName;
+    public int GetPartition() => partition;
 }
 
 /// <summary>A script to run on the source or target, with the message that reports it.</summary>
@@ -175,6 +185,8 @@ public sealed class LoadTableDataItem
     public string[] Expressions { get; set; }
     public LoadMode LoadMode { get; set; }
     public TransferStatus Status { get; set; }
+    /// <summary>A trial run: the reader marks the rows it passes on (TransformingReader.IsTrial).</summary>
+    public bool IsTrial { get; set; }
 }
 
 /// <summary>The cleanup after a table load: the table, its staging table, and the filter of the rows (MainWindowViewModel reads hhu and pel).</summary>
@@ -211,4 +223,15 @@ public sealed class BoundarySpec(
 public sealed class ComparisonInfo
 {
     public TableStats Stats { get; set; }
+    /// <summary>The comparison of one table (issue 11, set by the planner's CompareData stage): both tables,
+    /// the mapped column pairs, the source key columns the rows
+    /// are matched on, both filters, what counts as a difference, and the folder the diff files go to.</summary>
+    public QualifiedName SourceName { get; set; }
+    public QualifiedName TargetName { get; set; }
+    public Meta.Loader.LoaderColumnMappingSet ColumnMappings { get; set; }
+    public string[] KeyColumns { get; set; }
+    public string SourceWhere { get; set; }
+    public string TargetWhere { get; set; }
+    public ReplicationEngine.Options.DataComparisonOptions Options { get; set; }
+    public string DiffPath { get; set; }
 }

@@ -44,4 +44,38 @@ public class TranslationTests
 
         Assert.Throws<TranspilationNotImplementedException>(() => new AstConverter().ConvertStatement(omni));
     }
+
+    [Fact]
+    public void Transform_moves_the_key_constraints_of_a_create_table_into_alter_table_statements()
+    {
+        var unit = Parser.Teradata.Api.ParseScript(
+            "CREATE TABLE db1.t1 (id INTEGER NOT NULL, code VARCHAR(10), CONSTRAINT pk1 PRIMARY KEY (id), CONSTRAINT uq1 UNIQUE (code));");
+        var omni = ((Parser.Teradata.Ast.Statement)Assert.Single(unit.Statements)).AsOmniStatement();
+
+        var result = Parser.Omni.Transformations.Transform.TransformStatement(omni);
+
+        var table = Assert.IsType<Parser.Omni.Ast.CreateTable>(result[0]);
+        Assert.All(table.Items, i => Assert.Equal(Parser.Omni.CreateTableItemType.Column, i.Type));
+        Assert.Equal(
+            new[] { (Parser.Omni.TableConstraintType.PrimaryKey, "pk1"), (Parser.Omni.TableConstraintType.Unique, "uq1") },
+            result.Skip(1).Cast<Parser.Omni.Ast.AlterTable>().Select(a => (a.Items[0].Constraint.Type, a.Items[0].Constraint.Name!.Name)).ToArray());
+        Assert.All(result.Skip(1).Cast<Parser.Omni.Ast.AlterTable>(), a => Assert.Equal("db1.t1", a.TableName.AsString));
+    }
+
+    [Fact]
+    public void The_warehouse_printer_writes_back_a_script_translated_from_Omni()
+    {
+        // Keywords and separators come from the hidden-string accessors, so the check is on the
+        // names and values the statements carry, in statement order.
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript(
+            "SELECT a.id FROM db1.t1 a INNER JOIN db1.t2 b ON a.id = b.id;\nINSERT INTO db1.t3 (id, name) VALUES (1, 'x');");
+        var warehouse = new Parser.TSQL.FabricWarehouse.Ast.CompilationUnit(TextRange.Empty).FromOmni(unit.AsOmniCompilationUnit())!;
+
+        var text = new Parser.TSQL.FabricWarehouse.StringOutput().Script(warehouse.Statements.Cast<AstNode>());
+
+        Assert.Equal(2, warehouse.Statements.Count);
+        var positions = new[] { "t1", "t2", "t3", "'x'" }.Select(s => text.IndexOf(s, StringComparison.Ordinal)).ToArray();
+        Assert.DoesNotContain(-1, positions);
+        Assert.Equal(positions.OrderBy(p => p), positions);
+    }
 }

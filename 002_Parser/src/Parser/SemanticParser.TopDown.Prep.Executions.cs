@@ -188,7 +188,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             {
                 // Without parentheses only a token that can start a literal is accepted, so an
                 // unbracketed variable fails here.
-                if (LiteralStartTokens[(int)LookAheadToken.Id] == 0)
+                if (LiteralFirstSet[(int)LookAheadToken.Id] == 0)
                 {
                     return false;
                 }

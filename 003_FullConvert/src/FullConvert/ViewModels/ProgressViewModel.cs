@@ -133,7 +133,7 @@ public class ProgressViewModel : NotifyingModel
 
         // jobManager has to be assigned before the timer starts and before RunJobAsync, since
         // UpdateStats and every work item callback read it.
-        jobManager = replicator.GetJob().GetJobTracker();
+        jobManager = replicator.GetJob().GetWorkItems();
         updateStats = Observable.Interval(TimeSpan.FromMilliseconds(200))
             .Subscribe(_ => UpdateStats());
 
@@ -147,7 +147,7 @@ public class ProgressViewModel : NotifyingModel
             FatalError = result.ErrorMessage;
         // Attempted after every run, successful or not; SendEmailNotification decides from the
         // settings whether anything is sent.
-        SendEmailNotification(project, replicator.GetJob().GetReport().ToString());
+        SendEmailNotification(project, replicator.GetJob().GetOutputBuffer().ToString());
 
         return result;
     }
@@ -171,7 +171,7 @@ public class ProgressViewModel : NotifyingModel
         if (!IsLoadingData)
             return;
 
-        var elapsed = replicator.GetJob().TotalPreciseTime();
+        var elapsed = replicator.GetJob().GetEngineDuration();
         var elapsedSeconds = elapsed.TotalSeconds;
 
         // Throughput is cumulative records over the whole job's elapsed time; for example, 30,000
@@ -191,8 +191,8 @@ public class ProgressViewModel : NotifyingModel
 
         // Two separate counts: individual errors reported by the job and the number of distinct
         // objects that failed.
-        ErrorCount = replicator.GetJob().ErrorsCount();
-        ErrorTablesCount = replicator.GetJob().FailedObjects().Count;
+        ErrorCount = replicator.GetJob().GetErrorCount();
+        ErrorTablesCount = replicator.GetJob().GetFailedWorkItemIds().Count;
 
         // Unit words are pluralised from the counts just computed, so each label matches its
         // number.
@@ -824,10 +824,10 @@ public class ProgressViewModel : NotifyingModel
     /// Builds one view model per object from the job's per-object errors; WarningsPerObject does
     /// the same for warnings below.
     /// </summary>
-    public ObjectItemsViewModel[] GetObjectErrors() => replicator.GetJob().ErrorsPerObject()
+    public ObjectItemsViewModel[] GetObjectErrors() => replicator.GetJob().GetSuccessMessages()
         .Select(x => new ObjectItemsViewModel(x.Key, x.Value)).ToArray();
 
-    public ObjectItemsViewModel[] GetObjectWarnings() => replicator.GetJob().WarningsPerObject()
+    public ObjectItemsViewModel[] GetObjectWarnings() => replicator.GetJob().GetFailureMessages()
         .Select(x => new ObjectItemsViewModel(x.Key, x.Value)).ToArray();
 
     /// <summary>
@@ -887,18 +887,18 @@ public class ProgressViewModel : NotifyingModel
         if (item is null)
             return Task.CompletedTask;
 
-        var model = new StageJobViewModel(item.Definition.GetId(), item.Definition.Type, item.Definition.GetTitle(), item.Definition.GetPriority(), item.Definition.GetPartition());
+        var model = new StageJobViewModel(item.Definition.GetAttempt(), item.Definition.Type, item.Definition.GetTitle(), item.Definition.GetQualifiedName(), item.Definition.GetPartition());
         // Only the two data-moving item types carry a slice and a record total; every other type
         // starts with the model's defaults.
         switch (item.Definition.Type)
         {
             case WorkItemType.LoadTableData:
-                var table = item.Definition.GetLoadTableData();
+                var table = item.Definition.GetTableLoad();
                 model.Chunk = table.Status.Slice;
                 model.RecordsTotal = table.Status.RecordsTotal;
                 break;
             case WorkItemType.StreamDataIntoRemoteStorage:
-                var copyData = item.Definition.GetRemoteStream();
+                var copyData = item.Definition.GetExport();
                 model.Chunk = copyData.Status.Slice;
                 model.RecordsTotal = copyData.Status.RecordsTotal;
                 break;
@@ -991,9 +991,7 @@ public class ProgressViewModel : NotifyingModel
     /// them as open-ended.
     /// </summary>
     private readonly ImmutableHashSet<ProgressStage> progresStagesLooping = ImmutableHashSet.Create(
-        ProgressStage.Copying, ProgressStage.WaitingForIdempotentCopyingCompletion,
-        ProgressStage.WaitingForDirtyReplicationCompletion,
-        ProgressStage.WaitingForReplicationCompletion, ProgressStage.WaitingForComparisonCompletion);
+        ProgressStage.Copying);
 
     /// <summary>
     /// Receives the start and end of each stage. At the start it resets per-stage state and
@@ -1002,7 +1000,7 @@ public class ProgressViewModel : NotifyingModel
     private Task StageCallback(ProgressStage stage, ReplicationHandler.ProgressStagePhase phase, ResultTuple result,
         TimeSpan elapsed)
     {
-        var description = replicator.GetJob().HumanDescription;
+        var description = replicator.GetJob().CurrentPhase;
 
         switch (phase)
         {
@@ -1024,10 +1022,7 @@ public class ProgressViewModel : NotifyingModel
                 // even stages outside the looping set.
                 IsLoopingStep |= !project.GetFirstDatabase().CanReadAllMetadataAtOnce;
 
-                IsLoadingData = stage
-                    is ProgressStage.Copying
-                    or ProgressStage.WaitingForIdempotentCopyingCompletion
-                    or ProgressStage.WaitingForDirtyReplicationCompletion;
+                IsLoadingData = stage is ProgressStage.Copying;
                 if (IsLoadingData)
                 {
                     // Totals are summed over the selected tables when the stage starts and are not
@@ -1085,14 +1080,14 @@ public class ProgressViewModel : NotifyingModel
     private (long total, long bytes) GetTableTotalRecordsBytes(TableReplicationConfig table)
     {
         var readMetrics = table.GetTableOptions();
-        var writeMetrics = table.Status?.GetWriteStatus();
+        var writeMetrics = table.Status?.TableStatusResult();
 
         var dataDiff = table.GetSourceStats();
         // During synchronisation, bytes are scaled by the fraction of rows replicated. For
         // example, 50 of 200 rows with 1,000 total bytes gives 50 records and 250 bytes.
         if (currentStage == ProgressStage.SynchronizeData && dataDiff is not null)
         {
-            var rows = dataDiff.RowsReplicated();
+            var rows = dataDiff.GetDifferencesTotal();
             return (rows, (long)(dataDiff.BytesTotal * MathSimple.Div(rows, dataDiff.RecordsTotal)));
         }
 

@@ -1260,32 +1260,32 @@ public abstract class BaseReviewViewModel : NotifyingModel
     /// </summary>
     public void OpenSummaryLog()
     {
-        OpenLogFile(_project.GetProjectSettings().GetSummaryLogPath());
+        OpenLogFile(_project.GetProjectSettings().GetConflictTable());
     }
 
     public void OpenErrorLog()
     {
-        OpenLogFile(_project.GetProjectSettings().GetErrorLogPath());
+        OpenLogFile(_project.GetProjectSettings().GetDeltaTable());
     }
 
     public void OpenSqlLog()
     {
-        OpenLogFile(_project.GetProjectSettings().GetSqlLogPath());
+        OpenLogFile(_project.GetProjectSettings().GetStateTable());
     }
 
     public void OpenErrorSqlLog()
     {
-        OpenLogFile(_project.GetProjectSettings().GetErrorSqlLogPath());
+        OpenLogFile(_project.GetProjectSettings().GetHistoryTable());
     }
 
     public void OpenJsonLog()
     {
-        OpenLogFile(_project.GetProjectSettings().GetJsonLogPath());
+        OpenLogFile(_project.GetProjectSettings().GetMetaTable());
     }
 
     public void OpenWarningLog()
     {
-        OpenLogFile(_project.GetProjectSettings().GetWarningLogPath());
+        OpenLogFile(_project.GetProjectSettings().GetErrorTable());
     }
 
     /// <summary>
@@ -1432,25 +1432,25 @@ public abstract class BaseReviewViewModel : NotifyingModel
 
         // LOGS
 
-        UsingSummaryLog   = File.Exists(_project.GetProjectSettings().GetSummaryLogPath());
+        UsingSummaryLog   = File.Exists(_project.GetProjectSettings().GetConflictTable());
         // Each log is read twice: existence sets its Using flag, and LogSizeInfo reads its size
         // for the label.
-        SummaryLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetSummaryLogPath());
+        SummaryLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetConflictTable());
 
-        UsingErrorLog   = File.Exists(_project.GetProjectSettings().GetErrorLogPath());
-        ErrorLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetErrorLogPath());
+        UsingErrorLog   = File.Exists(_project.GetProjectSettings().GetDeltaTable());
+        ErrorLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetDeltaTable());
 
-        UsingSqlLog   = File.Exists(_project.GetProjectSettings().GetSqlLogPath());
-        SqlLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetSqlLogPath());
+        UsingSqlLog   = File.Exists(_project.GetProjectSettings().GetStateTable());
+        SqlLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetStateTable());
 
-        UsingErrorSqlLog   = File.Exists(_project.GetProjectSettings().GetErrorSqlLogPath());
-        ErrorSqlLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetErrorSqlLogPath());
+        UsingErrorSqlLog   = File.Exists(_project.GetProjectSettings().GetHistoryTable());
+        ErrorSqlLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetHistoryTable());
 
-        UsingJsonLog   = File.Exists(_project.GetProjectSettings().GetJsonLogPath());
-        JsonLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetJsonLogPath());
+        UsingJsonLog   = File.Exists(_project.GetProjectSettings().GetMetaTable());
+        JsonLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetMetaTable());
 
-        UsingWarningLog   = File.Exists(_project.GetProjectSettings().GetWarningLogPath());
-        WarningLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetWarningLogPath());
+        UsingWarningLog   = File.Exists(_project.GetProjectSettings().GetErrorTable());
+        WarningLogSizeInfo = LogSizeInfo(_project.GetProjectSettings().GetErrorTable());
 
         // A single existing log is enough to make the log section available.
         UsingLogs = UsingSummaryLog || UsingErrorLog || UsingWarningLog || UsingSqlLog || UsingErrorSqlLog || UsingJsonLog || UsingDiffLog;

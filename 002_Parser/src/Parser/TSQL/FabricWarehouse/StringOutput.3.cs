@@ -176,7 +176,7 @@ public partial class StringOutput :
             case TableItemType.Constraint:
                 // The optional constraint-name prefix comes first and ends with a space, so the
                 // type keywords below follow directly.
-                if (tableItem.Definition?.ConstraintIdentifier is { } tableConstraintIdentifier)
+                if (tableItem.Definition?.ColumnRef is { } tableConstraintIdentifier)
                 {
                     KeywordSpace(StringResolver.GetString(-322476261));
                     PrintIdentifier(tableConstraintIdentifier);
@@ -184,7 +184,7 @@ public partial class StringOutput :
                 }
                 // When ConstraintType() returns null, no type-specific text is written. An enum
                 // value with no case here is skipped silently rather than throwing.
-                if (tableItem.Definition?.ConstraintType() is { } tableConstraintType)
+                if (tableItem.Definition?.GetConstraintType() is { } tableConstraintType)
                 {
                     switch (tableConstraintType)
                     {
@@ -192,7 +192,7 @@ public partial class StringOutput :
                             {
                                 KeywordSpace(StringResolver.GetString(-322476280));
                                 KeywordSpace(StringResolver.GetString(-322476213));
-                                var primaryKeyColumns = tableItem.Definition?.PrimaryKeyColumns;
+                                var primaryKeyColumns = tableItem.Definition?.IndexOptions;
                                 // The column list and its parentheses are written only when the
                                 // list has at least one entry. A null or empty list leaves just
                                 // the two keywords.
@@ -209,7 +209,7 @@ public partial class StringOutput :
                             {
                                 KeywordSpace(StringResolver.GetString(-322476234));
                                 KeywordSpace(StringResolver.GetString(-322476213));
-                                var uniqueKeyColumns = tableItem.Definition?.PrimaryKeyColumns;
+                                var uniqueKeyColumns = tableItem.Definition?.IndexOptions;
                                 if (uniqueKeyColumns is { Count: > 0})
                                 {
                                     OpenParenthesis();
@@ -225,7 +225,7 @@ public partial class StringOutput :
                         case AlterTableConstraintType.ForeignKey:
                             {
                                 KeywordSpace(StringResolver.GetString(-322476245));
-                                var childColumns = tableItem.Definition?.ChildColumns;
+                                var childColumns = tableItem.Definition?.ColumnList;
                                 if (childColumns is not null)
                                 {
                                     if (childColumns.Count > 0)
@@ -238,13 +238,13 @@ public partial class StringOutput :
 
                                 Space();
                                 KeywordSpace(StringResolver.GetString(-322471491));
-                                if (tableItem.Definition?.ReferencedTableName is { } referencingTable)
+                                if (tableItem.Definition?.ReferencedTable is { } referencingTable)
                                 {
                                     FormatTableReference(referencingTable);
                                 }
 
                                 {
-                                    var parentColumns = tableItem.Definition?.ParentColumns;
+                                    var parentColumns = tableItem.Definition?.ReferencedColumns;
                                     if (parentColumns is { Count: > 0})
                                     {
                                         OpenParenthesis();

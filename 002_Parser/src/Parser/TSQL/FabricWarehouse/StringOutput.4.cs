@@ -289,14 +289,14 @@ namespace Parser.TSQL.FabricWarehouse
             {
                 Space();
                 KeywordSpace(StringResolver.GetString(-322443997));
-                if (rootNode.Extra.Seed != null)
+                if (rootNode.Extra.LowerBound != null)
                 {
                     OpenParenthesis();
-                    FormatExpression(rootNode.Extra.Seed);
-                    if (rootNode.Extra.Increment != null)
+                    FormatExpression(rootNode.Extra.LowerBound);
+                    if (rootNode.Extra.UpperBound != null)
                     {
                         CommaSpace();
-                        FormatExpression(rootNode.Extra.Increment);
+                        FormatExpression(rootNode.Extra.UpperBound);
                     }
 
                     CloseParenthesis();

@@ -179,8 +179,8 @@ OpenParenthesis();
 OpenIndentedBlock();
 // TrimToRememberedPosition runs once after the loop rather than once per item, the same pattern
 // this class uses for its other separated lists.
-if (a.Head.Items.Any){
-foreach (FlaggedPairNode3 d1 in a.Head.Items)
+if (a.Head.Columns.Any){
+foreach (FlaggedPairNode3 d1 in a.Head.Columns)
 {
 FormatAliasedExpression(d1);
 PrintLineBreakWithIndent();

@@ -73,14 +73,14 @@ public partial class StringOutput : BaseStringOutput
         }
         // With no Database or an empty item list the WITH clause is skipped entirely, so no empty
         // "WITH ()" is written.
-        if (clause.Database == null || clause.Database.Items.Count <= 0)
+        if (clause.Database == null || clause.Database.Elements.Count <= 0)
         {
             return;
         }
         Space();
         KeywordSpace("WITH");
         OpenParenthesis();
-        foreach (TableHintClause option in clause.Database.Items)
+        foreach (TableHintClause option in clause.Database.Elements)
         {
             // Each hint is followed by ListCommaSpace, and TrimToRememberedPosition runs only
             // after the loop, so it must stay before CloseParenthesis.

@@ -115,7 +115,7 @@ namespace Parser.TSQL.FabricWarehouse
                     PrintCreateUser(createUserTypeStatement);
                     break;
                 case CreateStatementNode createStatementNode:
-                    PrintForClause(createStatementNode);
+                    PrintUnimplementedStatement(createStatementNode);
                     break;
                 case StatementBlock3 statementBlock:
                     PrintBeginEndBlock(statementBlock);

@@ -904,10 +904,10 @@ public partial class StringOutput : BaseStringOutput
         }
 
         IndentIn();
-        // Elements come from the bcrv member of SelectClause. When SelectClause or that list is
+        // Elements come from the Nodes of SelectClause. When SelectClause or that list is
         // null, the same resolved string used for OperatorType.Multiplication is written in place
         // of the list.
-        OwnedList<AssignmentNode2>? selectElements = a.SelectClause?.bcrv;
+        OwnedList<AssignmentNode2>? selectElements = a.SelectClause?.Nodes;
 
         if (selectElements != null)
         {
@@ -995,8 +995,8 @@ public partial class StringOutput : BaseStringOutput
                 }
 
                 // A with-option adds a keyword and then one keyword for Cube or Rollup. Any value
-                // other than None, Cube or Rollup throws.
-                if (a.GetWithOption() != GroupByWith.None)
+                // other than Invalid (none), Cube or Rollup throws.
+                if (a.GetWithOption() != GroupByWith.Invalid)
                 {
                     Space();
                     KeywordSpace(StringResolver.GetString(-322467341));
@@ -1266,7 +1266,7 @@ public partial class StringOutput : BaseStringOutput
     /// </summary>
     private void WriteFullTextSearchFunction(FullTextSearchNode a)
     {
-        switch (a.wkj())
+        switch (a.GetFunctionType())
         {
             case FullTextSearchFunctionType.ContainsTable:
                 Keyword(StringResolver.GetString(-322467677));
@@ -1275,7 +1275,7 @@ public partial class StringOutput : BaseStringOutput
                 Keyword(StringResolver.GetString(-322467586));
                 break;
             default:
-                throw new SwitchExpressionException(a.wkj());
+                throw new SwitchExpressionException(a.GetFunctionType());
         }
 
         // Arguments appear in this order: Language as a table reference, the column list,

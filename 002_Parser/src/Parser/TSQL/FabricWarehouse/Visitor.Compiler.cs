@@ -768,7 +768,7 @@ namespace Parser.TSQL.FabricWarehouse
         #region Other
 
         /// <summary>
-        /// Writes two keywords and an optional identifier from Option. Only when GetFlag is true
+        /// Writes two keywords and an optional identifier from Option. Only when WithOverride is true
         /// does it add another keyword and an optional Value expression, so Value is ignored while
         /// the flag is false. The first keyword id (-322466479) is also the one the trigger
         /// printers use to open a statement block.
@@ -782,7 +782,7 @@ namespace Parser.TSQL.FabricWarehouse
                 Space();
                 PrintIdentifier(a.Option);
             }
-            if (a.GetFlag())
+            if (a.WithOverride)
             {
                 // KeywordSpaceBefore is used here because the text before it ends with Keyword or
                 // PrintIdentifier, not with a spaced keyword.

@@ -192,9 +192,9 @@ public static class FabricWarehouseAnalyzer
             if (node is not SelectStatement { WithClause: not null } select)
                 continue;
 
-            foreach (var cte in select.WithClause.bauz)
+            foreach (var cte in select.WithClause.Items)
             {
-                var names = cte.Value.ayyq.aceb().Select(n => n.FullName2).ToArray();
+                var names = cte.Value.Body.GetSelectItems().Select(n => n.FullName2).ToArray();
                 if (names.Any(name => !name.HasParent() && name.Is(cte.Key.AsString)))
                     yield return StringResolver.GetString(-322549113);
             }
@@ -281,7 +281,7 @@ public static class FabricWarehouseAnalyzer
         return stmt.GetAlterType() switch
         {
             AlterTableType.Add when !any => [StringResolver.GetString(-322551184)],
-            AlterTableType.AlterColumn when stmt.Storage.bcap.Count == 0 || stmt.Storage.bcap.Any(s =>
+            AlterTableType.AlterColumn when stmt.Storage.Constraints.Count == 0 || stmt.Storage.Constraints.Any(s =>
                 s.GetOptionType() is not (AlterColumnOptionType.AddMasked or
                     AlterColumnOptionType.DropMasked)) =>
                 [StringResolver.GetString(-322550379)],
@@ -420,13 +420,13 @@ public static class FabricWarehouseAnalyzer
             FullyQualifiedNameNode name => IsUnsupportedName(name),
             ExecuteAsStatement execute => execute.Options?.FullName2.Is(StringResolver.GetString(-322548983)) ?? false,
             SelectStatement select => select.WithClause != null ||
-                                      select.SelectClause?.ayyq?.bclv?.bdtd?.GetObjectName4()
+                                      select.SelectClause?.Body?.Query?.WhereClause?.GetObjectName4()
                                           .StartsWith(StringResolver.GetString(-322521094)) == true,
             CreateFunctionStatement function => function.ReturnType?.GetDataType() != DataType.Table ||
                                                 function.ExecuteAs != null,
             ExpressionPairNode => true,
             WrappedExpressionNode wrapped => wrapped.Inner9.Name.EqInsensitiveAnyOf(
-                [StringResolver.GetString(-322551291), StringResolver.GetString(-322551748)]),
+                StringResolver.GetString(-322551291), StringResolver.GetString(-322551748)),
             FullTextSearchNode => true,
             _ => false
         };

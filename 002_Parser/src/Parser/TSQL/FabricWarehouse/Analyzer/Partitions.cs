@@ -83,7 +83,7 @@ public static class Partitions
         TextRange partitionTextRange = TextRange.Merge(createTable.IdentityOption!.Items.Select(o => o.TextRange));
         none.Definition = lexer.GetText(partitionTextRange);
 
-        DataType partitionColType = partitionCol.DataType.SqlDataType();
+        DataType partitionColType = partitionCol.DataType.GetDataType();
 
         switch (partitionColType)
         {
@@ -108,7 +108,7 @@ public static class Partitions
                 IEnumerable<decimal> decimals = collector.Clause.Values.Cast<RealLiteral2>().Select(v => v.AsDecimalFromDouble());
                 // The same Decimal column type is recorded whether the column is decimal, float or
                 // real.
-                SimpleDataType sdt = new(new ColumnDataType(EngineType.TSQL, ColumnType.DECIMAL), ColumnType.Unknown);
+                SimpleDataType sdt = new(new ColumnDataType(EngineType.FabricWarehouse, ColumnType.DECIMAL), ColumnType.Unknown);
                 ExplicitDecimalPartitioning decPart = new(partitionCol.Name.Name, decimals, sdt) { Definition = lexer.GetText(partitionTextRange), IsRight = collector.Clause.GetRangeType() == PartitionRangeType.Right };
                 return decPart;
             case DataType.Date or DataType.DateTime or DataType.DateTime2:
@@ -135,7 +135,7 @@ public static class Partitions
                     return new NoPartitioning(); // Error could happen due to wrong parsing or partitioning directive
                 }
 
-                DataType sqlType = partitionCol.DataType.SqlDataType();
+                DataType sqlType = partitionCol.DataType.GetDataType();
 
                 // The arms cover exactly the three types admitted by the enclosing case label.
                 ColumnType coltype = sqlType switch
@@ -145,7 +145,7 @@ public static class Partitions
                     DataType.DateTime2 => ColumnType.DATETIME2_mssql
                 };
 
-                SimpleDataType sdtDt = new(new ColumnDataType(EngineType.TSQL, coltype), ColumnType.Unknown);
+                SimpleDataType sdtDt = new(new ColumnDataType(EngineType.FabricWarehouse, coltype), ColumnType.Unknown);
 
                 var res = new DatePartitioning(partitionCol.Name.Name, sdtDt, dts) { Definition = lexer.GetText(partitionTextRange), IsRight = collector.Clause.GetRangeType() == PartitionRangeType.Right};
                 return res;

@@ -17,7 +17,6 @@ using Parser.Base;
 using Parser.Base.Interfaces.Ast;
 using Parser.TSQL.Base;
 using Meta;
-using NodeType = Parser.TSQL.Base.Ast.NodeType;
 using Util.Extensions;
 
 public partial class FabricWarehouseBinder : BaseBinder

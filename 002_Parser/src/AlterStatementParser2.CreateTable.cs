@@ -1,0 +1,270 @@
+/*
+ * CREATE TABLE of the warehouse dialect, written from CreateTableStatement3 and its readers (the
+ * printer's PrintCreateTable, the partition analyzer, the binder and the Omni transformer). The
+ * dispatch leaves TABLE as the look-ahead. Forms:
+ *   CREATE TABLE name ( item, ... ) [WITH ( warehouse option, ... )]   -> Standard
+ *   CREATE TABLE name [WITH ( ... )] AS SELECT ...                      -> Select (query in Options)
+ *   CREATE TABLE name AS CLONE OF source                                -> Clone (source in SchemaName)
+ * An item is a column (name type [COLLATE c] [NULL | NOT NULL] [IDENTITY [(seed, increment)]]
+ * [[CONSTRAINT n] DEFAULT expr] [[CONSTRAINT n] PRIMARY KEY | UNIQUE [NONCLUSTERED | CLUSTERED]
+ * [NOT ENFORCED]]) or a table constraint ([CONSTRAINT n] PRIMARY KEY | UNIQUE [NONCLUSTERED |
+ * CLUSTERED] (column [ASC | DESC], ...) [NOT ENFORCED]). The warehouse options are the clustering,
+ * DISTRIBUTION, PARTITION and LOCATION options that ParseWarehouseTableOption reads.
+ */
+using Parser.Base;
+using Parser.TSQL.Base;
+using Parser.TSQL.Base.Ast;
+using Parser.TSQL.FabricWarehouse;
+
+internal partial class AlterStatementParser2
+{
+    private bool ParseCreateTable(out CreateTableStatement3 node)
+    {
+        node = new CreateTableStatement3(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Table)) return false;
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name)) return false;
+        node.TableName = name;
+        node.SetTableType(CreateTableType.Standard);
+
+        bool hasItems = false;
+        if (GetLookAheadTokenKind() == TokenId.OpenParen)
+        {
+            Advance();
+            do
+            {
+                if (!ParseCreateTableItem(out TableItem item)) return false;
+                node.Columns.Add(item);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+            hasItems = true;
+        }
+
+        if (GetLookAheadTokenKind() == TokenId.With)
+        {
+            Advance();
+            if (!TryConsumeToken(TokenId.OpenParen)) return false;
+            node.IdentityOption = new ItemListNode5(Token.TextRange);
+            do
+            {
+                if (!ParseWarehouseTableOption(out WarehouseTableOptions option)) return false;
+                node.IdentityOption.Items.Add(option);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+            node.IdentityOption.EndOffset = Token.EndOffset;
+        }
+
+        if (GetLookAheadTokenKind() == TokenId.As)
+        {
+            Advance();
+            if (TryConsumeToken(TokenId.Clone))
+            {
+                if (!TryConsumeToken(TokenId.Of)) return false;
+                if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode source)) return false;
+                node.SchemaName = source;
+                node.SetTableType(CreateTableType.Clone);
+            }
+            else
+            {
+                if (!ParseQueryStatement(out SelectStatement select)) return false;
+                node.Options = select;
+                node.SetTableType(CreateTableType.Select);
+            }
+        }
+        else if (!hasItems)
+        {
+            return false;
+        }
+
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool ParseCreateTableItem(out TableItem item)
+    {
+        item = new TableItem(LookAheadToken.TextRange);
+        if (GetLookAheadTokenKind() is TokenId.Constraint or TokenId.Primary or TokenId.Unique)
+        {
+            if (!ParseCreateTableConstraint(out TableConstraintNode constraint)) return false;
+            item.Options = constraint;
+            item.SetItemType(TableItemType.Constraint);
+        }
+        else
+        {
+            if (!ParseCreateTableColumn(out ColumnDefinitionNode2 column)) return false;
+            item.DefaultValue = column;
+            item.SetItemType(TableItemType.ColumnDefinition);
+        }
+
+        item.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool ParseCreateTableColumn(out ColumnDefinitionNode2 column)
+    {
+        column = new ColumnDefinitionNode2(LookAheadToken.TextRange);
+        if (!ParseIdentifier(out SimpleName name)) return false;
+        column.Name = name;
+        if (!ParseDataType(out DataTypeReference type)) return false;
+        column.DataType = type;
+        column.SetNullability(NullabilityType.NotSpecified);
+
+        while (true)
+        {
+            switch (GetLookAheadTokenKind())
+            {
+                case TokenId.Collate:
+                    Advance();
+                    if (!ParseIdentifier(out SimpleName collation)) return false;
+                    column.Collation = collation;
+                    continue;
+                case TokenId.Null:
+                    Advance();
+                    column.SetNullability(NullabilityType.Null);
+                    continue;
+                case TokenId.Not when AheadIsTokenSequence(TokenId.Not, TokenId.Null):
+                    Advance();
+                    Advance();
+                    column.SetNullability(NullabilityType.NotNull);
+                    continue;
+                case TokenId.Identity:
+                    Advance();
+                    column.SetIsIdentity(true);
+                    var identity = new FramePair(Token.TextRange);
+                    if (TryConsumeToken(TokenId.OpenParen))
+                    {
+                        if (!ParseOrExpression(out SqlExpression seed)) return false;
+                        identity.LowerBound = seed;
+                        if (!TryConsumeToken(TokenId.Comma)) return false;
+                        if (!ParseOrExpression(out SqlExpression increment)) return false;
+                        identity.UpperBound = increment;
+                        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+                    }
+
+                    identity.EndOffset = Token.EndOffset;
+                    column.Extra = identity;
+                    continue;
+                case TokenId.Constraint:
+                case TokenId.Default:
+                case TokenId.Primary:
+                case TokenId.Unique:
+                    if (!ParseCreateTableColumnConstraint(out ColumnConstraintNode constraint)) return false;
+                    column.Options.Add(constraint);
+                    continue;
+            }
+
+            break;
+        }
+
+        column.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// A named or unnamed DEFAULT, PRIMARY KEY or UNIQUE of one column; the default expression
+    /// goes into Reference.Option, where the Omni converter reads it.
+    /// </summary>
+    private bool ParseCreateTableColumnConstraint(out ColumnConstraintNode constraint)
+    {
+        constraint = new ColumnConstraintNode(LookAheadToken.TextRange);
+        if (TryConsumeToken(TokenId.Constraint))
+        {
+            if (!ParseIdentifier(out SimpleName constraintName)) return false;
+            constraint.Expression = FullyQualifiedNameNode.CreateFromObject(constraintName.Name);
+        }
+
+        switch (GetLookAheadTokenKind())
+        {
+            case TokenId.Default:
+                Advance();
+                if (!ParseOrExpression(out SqlExpression value)) return false;
+                constraint.SetConstraintType(ColumnConstraintType.Default);
+                constraint.Reference = new NotForReplicationClause(value.TextRange) { Option = value };
+                break;
+            case TokenId.Primary:
+                Advance();
+                if (!TryConsumeToken(TokenId.Key)) return false;
+                constraint.SetConstraintType(ColumnConstraintType.PrimaryKey);
+                SkipKeyClusteringAndEnforcement();
+                break;
+            case TokenId.Unique:
+                Advance();
+                constraint.SetConstraintType(ColumnConstraintType.UniqueKey);
+                SkipKeyClusteringAndEnforcement();
+                break;
+            default:
+                return false;
+        }
+
+        constraint.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool ParseCreateTableConstraint(out TableConstraintNode constraint)
+    {
+        constraint = new TableConstraintNode(LookAheadToken.TextRange);
+        if (TryConsumeToken(TokenId.Constraint))
+        {
+            if (!ParseIdentifier(out SimpleName constraintName)) return false;
+            constraint.Expression = FullyQualifiedNameNode.CreateFromObject(constraintName.Name);
+        }
+
+        if (TryConsumeToken(TokenId.Primary))
+        {
+            if (!TryConsumeToken(TokenId.Key)) return false;
+            constraint.SetConstraintType(TableConstraintType.PrimaryKey);
+        }
+        else if (TryConsumeToken(TokenId.Unique))
+        {
+            constraint.SetConstraintType(TableConstraintType.UniqueKey);
+        }
+        else
+        {
+            return false;
+        }
+
+        if (GetLookAheadTokenKind() is TokenId.Clustered or TokenId.Nonclustered)
+        {
+            Advance();
+        }
+
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode keyColumn)) return false;
+            bool descending = GetLookAheadTokenKind() == TokenId.Desc;
+            if (GetLookAheadTokenKind() is TokenId.Asc or TokenId.Desc)
+            {
+                Advance();
+            }
+
+            constraint.Columns.Add(ConstraintEntry.Create(keyColumn, descending));
+        }
+        while (TryConsumeToken(TokenId.Comma));
+
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        SkipKeyClusteringAndEnforcement();
+        constraint.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// CLUSTERED / NONCLUSTERED and NOT ENFORCED after a key carry nothing the tree keeps.
+    /// </summary>
+    private void SkipKeyClusteringAndEnforcement()
+    {
+        if (GetLookAheadTokenKind() is TokenId.Clustered or TokenId.Nonclustered)
+        {
+            Advance();
+        }
+
+        if (AheadIsTokenSequence(TokenId.Not, TokenId.Enforced))
+        {
+            Advance();
+            Advance();
+        }
+    }
+}

@@ -1,0 +1,325 @@
+/*
+ * Clause and call parsers of the Synapse parser that its files call and no file held. The CREATE
+ * TABLE column definition, the WITH table options, INSERT value rows and the WITH-led statement
+ * are parsed into their nodes; the other clauses (options, hints, constraints, built-in calls with
+ * their OVER or WITHIN GROUP part) are read as text: the node covers the clause's tokens and keeps
+ * no finer parts. A list item ends at a comma or closing parenthesis at its own depth; a call ends
+ * with its parenthesized argument list.
+ */
+using Parser.Base;
+using Parser.TSQL.Base;
+using Parser.TSQL.Base.Ast;
+
+internal sealed partial class TSqlClauseParser
+{
+    /// <summary>Consumes a balanced parenthesized group; false when the look-ahead is not '(' or it is not closed.</summary>
+    private bool SkipParenthesizedGroup()
+    {
+        if (GetLookAheadTokenKind() != TokenId.OpenParen)
+            return false;
+        var depth = 0;
+        do
+        {
+            var kind = GetLookAheadTokenKind();
+            if (kind == TokenId.OpenParen) depth++;
+            else if (kind == TokenId.CloseParen) depth--;
+            Advance();
+        } while (depth > 0 && HasLookAheadToken);
+        return depth == 0;
+    }
+
+    /// <summary>Reads a parenthesized group as the node's text.</summary>
+    private bool ReadParenthesizedText<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        if (!SkipParenthesizedGroup())
+            return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// Reads a call as text: its words up to the argument list, the list, and each OVER (...) or
+    /// WITHIN GROUP (...) that follows.
+    /// </summary>
+    private bool ReadCallText<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.OpenParen or TokenId.Comma
+                   or TokenId.CloseParen or TokenId.Semicolon))
+            Advance();
+        if (!SkipParenthesizedGroup())
+            return false;
+        while (GetLookAheadTokenKind() is TokenId.Over or TokenId.Within)
+        {
+            while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.OpenParen or TokenId.Comma
+                       or TokenId.CloseParen or TokenId.Semicolon))
+                Advance();
+            if (!SkipParenthesizedGroup())
+                return false;
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// Reads a list item as text: at least one token, then all up to a comma, closing parenthesis
+    /// or semicolon at the item's own depth, or the end.
+    /// </summary>
+    private bool ReadItemText<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        if (!HasLookAheadToken || GetLookAheadTokenKind() is TokenId.Comma or TokenId.CloseParen or TokenId.Semicolon)
+            return false;
+        while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.Comma or TokenId.CloseParen or TokenId.Semicolon))
+        {
+            if (GetLookAheadTokenKind() == TokenId.OpenParen)
+            {
+                if (!SkipParenthesizedGroup()) return false;
+            }
+            else
+                Advance();
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>Reads the keyword at the look-ahead and the parenthesized group that may follow it.</summary>
+    private bool ReadWordText<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        if (!HasLookAheadToken) return false;
+        Advance();
+        if (GetLookAheadTokenKind() == TokenId.OpenParen && !SkipParenthesizedGroup())
+            return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>Reads BEGIN ... END (the look-ahead word and the blocks nested in it) as text.</summary>
+    private bool ReadBlockText<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        var depth = 0;
+        while (HasLookAheadToken)
+        {
+            var kind = GetLookAheadTokenKind();
+            if (kind is TokenId.Begin or TokenId.Case) depth++;
+            else if (kind == TokenId.End) depth--;
+            Advance();
+            if (depth <= 0) break;
+        }
+        node.EndOffset = Token.EndOffset;
+        return depth == 0;
+    }
+
+    /// <summary>
+    /// column_name data_type [ COLLATE name ] { NULL | NOT NULL | IDENTITY [ ( seed , increment ) ]
+    /// | column constraint } ... ; a CREATE TABLE column definition.
+    /// </summary>
+    private bool ParseColumnDefinition(out ColumnDefinitionNode2 node)
+    {
+        node = new ColumnDefinitionNode2(LookAheadToken.TextRange);
+        node.SetNullability(NullabilityType.NotSpecified);
+        if (!ParseObjectNameToken(out SimpleName name)) return false;
+        node.Name = name;
+        if (!ParseDataType(out DataTypeReference dataType)) return false;
+        node.DataType = dataType;
+        if (GetLookAheadTokenKind() == TokenId.Collate)
+        {
+            Advance();
+            if (!ParseObjectNameToken(out SimpleName collation)) return false;
+            node.Collation = collation;
+        }
+
+        while (true)
+        {
+            var kind = GetLookAheadTokenKind();
+            if (kind == TokenId.Null)
+            {
+                Advance();
+                node.SetNullability(NullabilityType.Null);
+            }
+            else if (AheadIsTokenSequence(TokenId.Not, TokenId.Null))
+            {
+                Advance(2);
+                node.SetNullability(NullabilityType.NotNull);
+            }
+            else if (kind == TokenId.Identity)
+            {
+                Advance();
+                node.SetIsIdentity(true);
+                if (GetLookAheadTokenKind() == TokenId.OpenParen && !SkipParenthesizedGroup()) return false;
+            }
+            else if (kind != TokenId.Comma && kind != TokenId.CloseParen && ColumnConstraintStartTokens[(int) kind] != 0)
+            {
+                if (!ParseColumnConstraint(out ColumnConstraintNode constraint)) return false;
+                node.Options.Add(constraint);
+            }
+            else
+                break;
+        }
+
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>WITH ( table_option [ , ... ] ): the options of CREATE TABLE.</summary>
+    private bool ParseTableWithOptions(out ListNode2 node)
+    {
+        node = new ListNode2(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.With)) return false;
+        return ParseTableOptionList(node);
+    }
+
+    /// <summary>( table_option [ , ... ] ) into node's items.</summary>
+    private bool ParseTableOptionList(ListNode2 node)
+    {
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            if (!ParseTableOption(out TableOptionsNode2 option)) return false;
+            node.Items.Add(option);
+        } while (TryConsumeToken(TokenId.Comma));
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// Reads the whole input as WITH ( table_option [ , ... ] ) and nothing after it; false when
+    /// it is not that.
+    /// </summary>
+    internal bool TrySyntaxAssert(out ListNode2? options)
+    {
+        options = null;
+        if (!ParseTableWithOptions(out var node) || !IsAtEnd && HasLookAheadToken)
+            return false;
+        options = node;
+        return true;
+    }
+
+    /// <summary>( expression [ , ... ] ): one row of INSERT ... VALUES.</summary>
+    private bool ParseExecuteArguments(out OwnedEntriesNode node)
+    {
+        node = new OwnedEntriesNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        if (GetLookAheadTokenKind() != TokenId.CloseParen)
+        {
+            do
+            {
+                if (!ParseOrExpression(out SqlExpression value)) return false;
+                node.Entries.Add(value);
+            } while (TryConsumeToken(TokenId.Comma));
+        }
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// WITH common_table_expression [ , ... ] followed by the statement that uses them; the WITH
+    /// list is kept on a SELECT (its WithClause).
+    /// </summary>
+    private bool ParseWithStatement(out Statement statement)
+    {
+        statement = null;
+        if (!ParseSelectOptions(out var with)) return false;
+        if (AheadIsTokenSequence(TokenId.Select) || AheadIsTokenSequence(TokenId.OpenParen, TokenId.Select))
+        {
+            if (!ParseQuerySpecification(out SelectStatement select)) return false;
+            select.WithClause = with;
+            statement = select;
+            return true;
+        }
+        if (!ParseStatement(out var inner)) return false;
+        statement = inner;
+        return true;
+    }
+
+    private bool ParseComplexExpr(out SqlExpression node) => ParseOrExpression(out node);
+    private bool ParseRaiseErrorArgument(out SqlExpression node) => ParseOrExpression(out node);
+
+    private bool ParseCloseStatement(out Statement statement)
+    {
+        var result = ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out var close);
+        statement = close;
+        return result;
+    }
+
+    private bool ParseBeginStatement(out Statement statement)
+    {
+        var result = ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out var begin);
+        statement = begin;
+        return result;
+    }
+
+    private bool ParseAtomicBlock(out StatementAndBlockNode node) => ReadBlockText(new StatementAndBlockNode(LookAheadToken.TextRange), out node);
+    private bool ParseBlock(out BlockNode node) => ReadParenthesizedText(new BlockNode(LookAheadToken.TextRange), out node);
+
+    // built-in calls, read as text
+    private bool ParseCastExpression(out BinaryOperatorNode node) => ReadCallText(new BinaryOperatorNode(LookAheadToken.TextRange), out node);
+    private bool ParseCastFunctionCall(out TypedPairNode node) => ReadCallText(new TypedPairNode(LookAheadToken.TextRange), out node);
+    private bool ParseCharIndexCall(out ChildFiveNode node) => ReadCallText(new ChildFiveNode(LookAheadToken.TextRange), out node);
+    private bool ParseCountAggregate(out PercentileFunction node) => ReadCallText(new PercentileFunction(LookAheadToken.TextRange), out node);
+    private bool ParseCumeDistCall(out SingleChildNode4 node) => ReadCallText(new SingleChildNode4(LookAheadToken.TextRange), out node);
+    private bool ParsePercentRankCall(out ParenthesizedNode2 node) => ReadCallText(new ParenthesizedNode2(LookAheadToken.TextRange), out node);
+    private bool ParseTableValuedFunctionCall(out ComparisonNode2 node) => ReadCallText(new ComparisonNode2(LookAheadToken.TextRange), out node);
+    private bool ParseFreeTextFunction(out FreeTextFunctionNode node) => ReadCallText(new FreeTextFunctionNode(LookAheadToken.TextRange), out node);
+    private bool ParseSemanticTableFunction(out TableOptionsNode3 node) => ReadCallText(new TableOptionsNode3(LookAheadToken.TextRange), out node);
+    private bool ParseFullTextTableFunction(out FullTextSearchNode node) => ReadCallText(new FullTextSearchNode(LookAheadToken.TextRange), out node);
+    private bool ParseRowsetFunction(out RowsetFunctionNode node) => ReadCallText(new RowsetFunctionNode(LookAheadToken.TextRange), out node);
+    private bool ParseRowsetTableSource(out CompoundNode node) => ReadCallText(new CompoundNode(LookAheadToken.TextRange), out node);
+    private bool ParseQueryOptions(out QueryOptionsNode node) => ReadCallText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
+    private bool ParseXmlNamespaces(out ColumnListNode3 node) => ReadCallText(new ColumnListNode3(LookAheadToken.TextRange), out node);
+    private bool ParseWithinGroupClause(out FlaggedListNode node) => ReadCallText(new FlaggedListNode(LookAheadToken.TextRange), out node);
+    private bool ParseGroupingSetsClause(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);
+    private bool ParseGroupingSetsSpecification(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
+    private bool ParsePeriodForSystemTime(out PairNode10 node) => ReadCallText(new PairNode10(LookAheadToken.TextRange), out node);
+    private bool ParseWaitAtLowPriority(out AbortAfterWaitStatement node) => ReadCallText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
+    private bool ParseDistributionClause(out DistributionClause node) => ReadCallText(new DistributionClause(LookAheadToken.TextRange), out node);
+    private bool ParseExternalTableOptions(out ItemListNode10 node) => ReadCallText(new ItemListNode10(LookAheadToken.TextRange), out node);
+    private bool ParseDbccSqlPerfClause(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
+    private bool ParseDbccDllNameFreeClause(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
+
+    /// <summary>NEXT VALUE FOR sequence_name [ OVER ( ... ) ], read as text.</summary>
+    private bool ParseNextValueFor(out ExpressionPairNode node)
+    {
+        node = new ExpressionPairNode(LookAheadToken.TextRange);
+        if (!TryConsumeTokenSequence(TokenId.Next, TokenId.Value, TokenId.For)) return false;
+        if (!ParseColumnReference(out FullyQualifiedNameNode _)) return false;
+        if (GetLookAheadTokenKind() == TokenId.Over)
+        {
+            Advance();
+            if (!SkipParenthesizedGroup()) return false;
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // parenthesized option groups, read as text
+    private bool ParseDatabaseMirroringOptions(out ItemListNode14 node) => ReadParenthesizedText(new ItemListNode14(LookAheadToken.TextRange), out node);
+    private bool ParseServiceBrokerOptions(out ListNode3 node) => ReadParenthesizedText(new ListNode3(LookAheadToken.TextRange), out node);
+    private bool ParseEndpointProtocolOptions(out QueryExpression3 node) => ReadParenthesizedText(new QueryExpression3(LookAheadToken.TextRange), out node);
+    private bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
+    private bool ParseExternalLanguageFileClause(out ClauseNode node) => ReadParenthesizedText(new ClauseNode(LookAheadToken.TextRange), out node);
+
+    // list items, read as text
+    private bool ParseAlterColumnItem(out AlterColumnNode2 node) => ReadWordText(new AlterColumnNode2(LookAheadToken.TextRange), out node);
+    private bool ParseAlterColumnOption(out AlterColumnNode node) => ReadItemText(new AlterColumnNode(LookAheadToken.TextRange), out node);
+    private bool ParseAssignmentSetClause(out AssignmentNode5 node) => ReadItemText(new AssignmentNode5(LookAheadToken.TextRange), out node);
+    private bool ParseBackupOptions(out BackupOptionsNode node) => ReadItemText(new BackupOptionsNode(LookAheadToken.TextRange), out node);
+    private bool ParseColumnConstraint(out ColumnConstraintNode node) => ReadItemText(new ColumnConstraintNode(LookAheadToken.TextRange), out node);
+    private bool ParseComputedColumnDefinition(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
+    private bool ParseContractMessage(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
+    private bool ParseKeyValueItem(out KeyValueNode node) => ReadItemText(new KeyValueNode(LookAheadToken.TextRange), out node);
+    private bool ParseOnlineIndexOption(out AbortAfterWaitStatement node) => ReadItemText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
+    private bool ParseResourcePoolDefinition(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
+    private bool ParseStatisticsItem(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
+    private bool ParseTableHintClause(out TableHintClause node) => ReadItemText(new TableHintClause(LookAheadToken.TextRange), out node);
+    private bool ParseWindowFrameClause(out SimpleName node) => ReadItemText(new SimpleName(LookAheadToken.TextRange), out node);
+    private bool ParseSetTermination(out SimpleName node) => ReadItemText(new SimpleName(LookAheadToken.TextRange), out node);
+    private bool ParseTableConstraint(out SimpleName node) => ReadItemText(new SimpleName(LookAheadToken.TextRange), out node);
+    private bool ParseTableIndexDefinition(out SimpleName node) => ReadItemText(new SimpleName(LookAheadToken.TextRange), out node);
+    private bool ParseColumnNameEntry(out SimpleName node) => ParseObjectNameToken(out node);
+}

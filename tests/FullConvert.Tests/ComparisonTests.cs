@@ -1,0 +1,78 @@
+extern alias engine004;
+
+using engine004::ReplicationEngine;
+using engine004::ReplicationEngine.Diff;
+using Meta;
+using MetaAdapter;
+using Microsoft.Data.Sqlite;
+using Util;
+using Xunit;
+using Xunit.Abstractions;
+
+/// <summary>
+/// A data comparison as the program runs it (ApplicationViewModel.CompareDataAsync → ProgressViewModel.RunAsync
+/// with ReplicationOperation.DataComparison) on a replication project, after the overview's metadata
+/// fetch; the differences are read back as the review screen reads them (DiffDataReader on the
+/// project's diff folder).
+/// </summary>
+public class ComparisonTests(ITestOutputHelper output)
+{
+    [Fact]
+    public async Task ComparisonCountsAndWritesTheAddedChangedAndDeletedRows()
+    {
+        // the diff folder is per project id, shared by projects not saved yet: a table name of its own
+        string items = $"fc3_items_{Guid.NewGuid():N}"[..18];
+        string dir = Directory.CreateTempSubdirectory("fc-cmp-").FullName;
+        string sourceFile = Sqlite(dir, "source.db", items, "(1, 'a'), (2, 'b'), (3, 'c')");
+        string targetFile = Sqlite(dir, "target.db", items, "(1, 'a'), (2, 'x'), (4, 'd')");
+
+        var project = new ReplicationProject3();
+        project.SetProjectUuid(Guid.NewGuid());
+        project.Type = ReplicationProjectType.Replication;
+        project.GetProjectSettings().SetParallelCount(2);
+        await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(new ConnInfo { Type = EngineType.SQLite, Database = sourceFile }));
+        project.AssignPrimaryDatabase(new ConnInfo { Type = EngineType.SQLite, Database = targetFile });
+
+        var fetch = new ConversionRequest();
+        fetch.SetExecutionOptions(new ExecutionOptions { NeverCountRecords = true });
+        fetch.SetTableSelection(TableSelection.All);
+        Assert.True((await new TableReplicator(project, ReplicationOperation.MetadataFetch, fetch, CancellationToken.None).RunJobAsync()).Ok);
+        foreach (var table in project.GetTables())
+        {
+            table.SetIsSelected(true);
+        }
+
+        var request = new ConversionRequest();
+        request.SetExecutionOptions(new ExecutionOptions { NeverCountRecords = false });
+        request.SetTableSelection(TableSelection.Selected);
+        var replicator = new TableReplicator(project, ReplicationOperation.DataComparison, request, CancellationToken.None);
+        var result = await replicator.RunJobAsync().WaitAsync(TimeSpan.FromSeconds(60));
+        foreach (var e in replicator.GetJob().GetSuccessMessages()) output.WriteLine($"ERR {e.Key}: {string.Join(" | ", e.Value)}");
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        var compared = Assert.Single(project.GetTables());
+        var stats = compared.GetSourceStats();
+        Assert.Equal((1L, 1L, 1L, 1L), (stats.EqualRecords, stats.AddedRecords, stats.ChangedRecords, stats.DeletedRecords));
+        using var added = new engine004::DiffDataReader(project.GetProjectTempFile(), compared.Name, 0, DiffMode.Added);
+        Assert.True(added.Read());
+        // as DiffRowViewModelProvider reads them: an added row's source values, a deleted row's target values
+        Assert.Equal((3L, "c"), (Convert.ToInt64(added.GetBuffer().CurrentValues[0]), added.GetBuffer().CurrentValues[1]));
+        using var deleted = new engine004::DiffDataReader(project.GetProjectTempFile(), compared.Name, 0, DiffMode.Deleted);
+        Assert.True(deleted.Read());
+        Assert.Equal((4L, "d"), (Convert.ToInt64(deleted.GetBuffer().OtherValues[0]), deleted.GetBuffer().OtherValues[1]));
+    }
+
+    private static string Sqlite(string dir, string name, string table, string rows)
+    {
+        string file = Path.Combine(dir, name);
+        using (var conn = new SqliteConnection($"Data Source={file}"))
+        {
+            conn.Open();
+            using var cmd = conn.CreateCommand();
+            cmd.CommandText = $"CREATE TABLE {table} (id INTEGER PRIMARY KEY, name TEXT NOT NULL); INSERT INTO {table} VALUES {rows};";
+            cmd.ExecuteNonQuery();
+        }
+        SqliteConnection.ClearAllPools();
+        return file;
+    }
+}
