@@ -196,13 +196,13 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             // nonzero entry for the lookahead token's id. The comma between options is optional,
             // so both "WITH a, b" and "WITH a b" pass, but once a comma is consumed another option
             // must follow.
-            if (!sgs(out var opt)) return false;
+            if (!ParseStatisticsOption(out StatisticsNode opt)) return false;
             item.Indexes.Add(opt);
             while (baik[(int)LookAheadToken.Id] != 0)
             {
                 if (GetLookAheadTokenKind() == TokenId.Comma)
                     Advance();
-                if (!sgs(out var opt2)) return false;
+                if (!ParseStatisticsOption(out StatisticsNode opt2)) return false;
                 item.Indexes.Add(opt2);
             }
         }
@@ -269,12 +269,12 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             {
                 Advance();
                 if (!TryConsumeToken(TokenId.By)) return false;
-                if (!rxi(out var mechanism)) return false;
+                if (!ParseEncryptingMechanism(out EncryptionMechanismNode mechanism)) return false;
                 item.Branches.Add(mechanism);
                 while (GetLookAheadTokenKind() == TokenId.Comma)
                 {
                     Advance();
-                    if (!rxi(out var mechanism2)) return false;
+                    if (!ParseEncryptingMechanism(out EncryptionMechanismNode mechanism2)) return false;
                     item.Branches.Add(mechanism2);
                 }
             }
@@ -316,7 +316,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // passing an earlier test never reaches the column-definition branch.
         if (GetLookAheadTokenKind() == TokenId.Index)
         {
-            if (!shj(out var idx)) return false;
+            if (!ParseIndexDefinition(out IndexDefinition idx)) return false;
             // Each branch stores its child in a different property and tags the node with
             // SetItemType; consumers must read the item type to know which property holds the
             // child, since the others stay unset.
@@ -331,19 +331,19 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         }
         else if (AheadIsSpecialSuffix())
         {
-            if (!rof(out var columnSet)) return false;
+            if (!ParseColumnSet(out ParenthesizedNode columnSet)) return false;
             item.NameNode = columnSet;
             item.SetItemType(TableItemType.ColumnSet);
         }
         else if (GetLookAheadTokenKind() == TokenId.Period)
         {
-            if (!sdk(out var period)) return false;
+            if (!ParsePeriodForSystemTime(out PairNode10 period)) return false;
             item.DefaultNode = period;
             item.SetItemType(TableItemType.PeriodForSystemTime);
         }
         else if (AheadIsIdentifier())
         {
-            if (!roc(out var col)) return false;
+            if (!ParseColumnDefinition(out ColumnDefinitionNode2 col)) return false;
             item.DefaultValue = col;
             item.SetItemType(TableItemType.ColumnDefinition);
         }
@@ -365,7 +365,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         item = new ColumnDefinitionNode4(this.LookAheadToken.TextRange);
         if (GetLookAheadTokenKind() == TokenId.Index)
         {
-            if (!shj(out var idx)) return false;
+            if (!ParseIndexDefinition(out IndexDefinition idx)) return false;
             item.Name = idx;
             item.SetItemType(TableItemType.Index);
         }
@@ -578,12 +578,12 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // one column read by roi, with each comma demanding another column.
         Advance();
         if (!TryConsumeToken(TokenId.OpenParen)) return false;
-        if (!roi(out var column)) return false;
+        if (!ParseColumnReference(out ColumnReference column)) return false;
         item.Names.Add(column);
         while (GetLookAheadTokenKind() == TokenId.Comma)
         {
             Advance();
-            if (!roi(out var column2)) return false;
+            if (!ParseColumnReference(out ColumnReference column2)) return false;
             item.Names.Add(column2);
         }
         if (!TryConsumeToken(TokenId.CloseParen)) return false;

@@ -76,7 +76,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     Advance();
 
                     // column definitions...
-                    if (!ParseColumnDefinition(out ExpressionQuadNode tableCol)) return false;
+                    if (!ParseTableItem(out ColumnDefinitionNode4 tableCol)) return false;
                     // Each column definition is appended to Arguments in source order. At least
                     // one definition is required before the first comma.
                     node.Arguments.Add(tableCol);
@@ -86,7 +86,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     while (AheadIsTokenSequence(TokenId.Comma) && !AheadIsTokenSequence(TokenId.Comma, TokenId.CloseParen))
                     {
                         Advance(); // comma
-                        if (!ParseColumnDefinition(out ExpressionQuadNode extraCol)) return false;
+                        if (!ParseTableItem(out ColumnDefinitionNode4 extraCol)) return false;
                         node.Arguments.Add(extraCol);
                     }
 
@@ -96,7 +96,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     // and a nonzero entry means the token is a member.
                     if (ColumnDefinitionStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsSpecialSuffix())
                     {
-                        if (!ParseColumnDefinition(out ExpressionQuadNode con)) return false;
+                        if (!ParseTableItem(out ColumnDefinitionNode4 con)) return false;
                         node.Arguments.Add(con);
                     }
                     // This loop repeats the comma-separated pattern for anything after that extra
@@ -104,7 +104,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     while (AheadIsTokenSequence(TokenId.Comma) && !AheadIsTokenSequence(TokenId.Comma, TokenId.CloseParen))
                     {
                         Advance();
-                        if (!ParseColumnDefinition(out ExpressionQuadNode tCon)) return false;
+                        if (!ParseTableItem(out ColumnDefinitionNode4 tCon)) return false;
                         node.Arguments.Add(tCon);
                     }
 

@@ -1,7 +1,8 @@
 /*
  * Members of the SQL Server parser that its own files call but hold no body for, taken from the
  * sibling T-SQL parser classes (AlterStatementParser2, AlterStatementParser3, TSqlClauseParser)
- * and adapted to this class (node types renamed to the ones this class's callers use).
+ * and adapted to this class (node types renamed to the ones this class's callers use), and the
+ * one-token leaf parsers its literal and value dispatch calls (DEFAULT, a system value word).
  */
 using System;
 using System.Collections.Generic;
@@ -36,5 +37,179 @@ internal sealed partial class AlterStatementParser
         expression = parsedExpression;
 
         return result;
+    }
+
+	// from AlterStatementParser2 (AlterStatementParser2.Statements.cs)
+    private bool ParseAlterBrokerPriority(out BrokerStatement node) => ParseStatementText(new BrokerStatement(LookAheadToken.TextRange), false, out node);
+
+	// from AlterStatementParser2 (AlterStatementParser2.Statements.cs)
+    private bool ParseAlterEventSession(out AlterEventSessionStatement node) => ParseStatementText(new AlterEventSessionStatement(LookAheadToken.TextRange), false, out node);
+
+	// from AlterStatementParser2 (AlterStatementParser2.3.cs)
+	/// <summary>
+	/// Accepts only TRUE or FALSE and produces a GenericNode carrying the keyword's source text.
+	/// The node first built from the lookahead is replaced by one built from the consumed token, so
+	/// the text and range come from the token that was actually read.
+	/// </summary>
+	private bool ParseBooleanLiteral(out GenericNode node)
+	{
+		string text = LookAheadTokenText;
+		node = new GenericNode(text, LookAheadToken.TextRange);
+		switch (GetLookAheadTokenKind())
+		{
+		case TokenId.False: Advance(); { string rule = TokenText; node = new GenericNode(rule, Token.TextRange); } break;
+		case TokenId.True: Advance(); { string rule = TokenText; node = new GenericNode(rule, Token.TextRange); } break;
+		default:
+			return false;
+		}
+
+		node.EndOffset = Token.EndOffset;
+		return true;
+	}
+
+	// from AlterStatementParser2 (AlterStatementParser2.Statements.cs)
+    private bool ParseMasterKeyStatement(out MasterKeyStatement node) => ParseStatementText(new MasterKeyStatement(LookAheadToken.TextRange), false, out node);
+
+	// from AlterStatementParser3 (TSQLParser.Statements.cs)
+    /// <summary>
+    /// Skips one leading keyword and stores one identifier as Name.
+    /// </summary>
+    private bool ParseReconfigureStatement(out SingleNameStatement2 statement)
+    {
+        statement = new SingleNameStatement2(LookAheadToken.TextRange);
+
+        Advance();
+
+        if (!ParseIdentifier2(out SimpleName name))
+            return false;
+
+        statement.Name = name;
+        statement.EndOffset = Token.EndOffset;
+
+        return true;
+    }
+
+	// from AlterStatementParser2 (AlterStatementParser2.12.cs)
+	/// <summary>
+	/// COMPRESS_ALL_ROW_GROUPS = ON|OFF fills PrimaryValue and LOB_COMPACTION = ON|OFF fills
+	/// SecondaryValue, so one option node only ever has one of them set.
+	/// </summary>
+	private bool ParseReorganizeOption(out ReorganizeIndexOptionNode option)
+	{
+		option = new ReorganizeIndexOptionNode(this.LookAheadToken.TextRange);
+
+		switch (this.GetLookAheadTokenKind())
+		{
+			case TokenId.Compress_All_Row_Groups:
+				{
+					this.Advance();
+					option.SetOptionType(ReorganizeIndexOptionType.CompressAllRowGroups);
+					if (!this.TryConsumeToken(TokenId.Equality))
+						return false;
+
+					OnOffOptionNode value;
+					if (!this.ParseOnOffOption(out value))
+						return false;
+					option.PrimaryValue = value;
+					break;
+				}
+
+			case TokenId.Lob_Compaction:
+				{
+					this.Advance();
+					option.SetOptionType(ReorganizeIndexOptionType.LobCompaction);
+
+					if (!this.TryConsumeToken(TokenId.Equality))
+						return false;
+
+					OnOffOptionNode value;
+					if (!this.ParseOnOffOption(out value))
+						return false;
+					option.SecondaryValue = value;
+					break;
+				}
+
+			default:
+				{
+					return false;
+				}
+		}
+
+		option.EndOffset = this.Token.EndOffset;
+		return true;
+	}
+
+	// from AlterStatementParser2 (AlterStatementParser2.bea.cs)
+    /// <summary>
+    /// Consumes the leading token, then reads an optional expression into Expression. The
+    /// expression is skipped at end of input, before a reserved token, a semicolon or END, and when
+    /// a label (a name followed by a colon) comes next. In those cases Expression stays unset and
+    /// the node covers only the leading token.
+    /// </summary>
+    bool ParseReturnStatement(out SingleExpressionStatement output)
+    {
+        output = new SingleExpressionStatement(LookAheadToken.TextRange);
+        // The leading token is consumed without checking its kind, so the caller must already have
+        // matched it.
+        Advance();
+        if (!IsAtEnd && !IsReservedTokenAhead())
+        {
+            // A semicolon or END closes the statement, so neither is taken as the start of a
+            // return value.
+            if (GetLookAheadTokenKind() != TokenId.Semicolon && GetLookAheadTokenKind() != TokenId.End)
+            {
+                // A name followed by a colon begins a label for a following statement, so it is
+                // left for the caller rather than read as the value.
+                if (!AheadIsNameAndColon())
+                {
+                    if (!ParseOrExpression(out var execute_statement_args))
+                    {
+                        return false;
+                    }
+                    output.Expression = execute_statement_args;
+                }
+            }
+        }
+        // Token is the last consumed token, so with no expression the node ends at the leading
+        // keyword itself.
+        output.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+	// from AlterStatementParser2 (AlterStatementParser2.Statements.cs)
+    private bool ParseSymmetricKeyStatement(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
+
+	// from AlterStatementParser3 (ParseTextToken, under the name this class's literal dispatch uses)
+    /// <summary>
+    /// Consumes the real-literal token the caller matched; the node takes its text and range.
+    /// </summary>
+    private bool ParseRealLiteral(out RealLiteral2 node)
+    {
+        Advance();
+        node = new RealLiteral2(TokenText, Token.TextRange);
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>DEFAULT as a value: consumes the keyword; the node spans it.</summary>
+    private bool ParseDefaultKeyword(out SimpleNode node)
+    {
+        node = new SimpleNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Default)) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// A niladic system value written as a keyword (CURRENT_USER, SESSION_USER, ...): consumes the
+    /// word the caller matched and keeps it as a name in Inner9.
+    /// </summary>
+    private bool ParseSystemValue(out WrappedExpressionNode node)
+    {
+        node = new WrappedExpressionNode(LookAheadToken.TextRange);
+        Advance();
+        node.Inner9 = new SimpleName(TokenText, Token.TextRange);
+        node.EndOffset = Token.EndOffset;
+        return true;
     }
 }

@@ -292,4 +292,10 @@ internal sealed partial class AlterStatementParser
         TokenId.Persist_Sample_Percent, TokenId.Stats_Stream, TokenId.Rowcount, TokenId.Pagecount, TokenId.Columns,
         TokenId.All, TokenId.Index, TokenId.Comma);
     private static readonly byte[] baik = StatisticsOptionStartTokens;
+
+    /// <summary>ALTER SEQUENCE: the options after the first (as SequenceOptionStartTokens).</summary>
+    private static readonly byte[] SequenceOptionTokens = SequenceOptionStartTokens;
+
+    /// <summary>CREATE / ALTER SERVER AUDIT: the clauses after the name (TO, WITH, WHERE).</summary>
+    private static readonly byte[] AuditItemStartTokens = Tokens(TokenId.To, TokenId.With, TokenId.Where);
 }

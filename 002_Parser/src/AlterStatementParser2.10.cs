@@ -302,7 +302,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
         // Table hints are parsed only when `WITH` is ahead.
         if (GetLookAheadTokenKind() == Base.TokenId.With) {
             WithOptions hints;
-            if (!ParseWithOptions(out hints)) {
+            if (!ParseWithTableHints(out hints)) {
                 return false;
             }
             result.WhenNotMatched = hints;

@@ -35,7 +35,7 @@ bool ParseOpenXmlSource(out MultiPartNode ret) {
     Advance();
     // After WITH, a name-like token selects a table name stored in Tail and an opening parenthesis
     // selects an inline column list. Any other token fails, so WITH never stands alone.
-    if (NameStartTokens[(int)LookAheadToken.Id]!=0||AheadIsIdentifier()) {
+    if (ObjectNameStartTokens[(int)LookAheadToken.Id]!=0||AheadIsIdentifier()) {
       FullyQualifiedNameNode dt; if (!ParseMultiPartIdentifier(out dt)) return false;
       ret.Tail = dt;
     } else if (GetLookAheadTokenKind()==TokenId.OpenParen) {
@@ -219,7 +219,7 @@ bool ParseIntoClause(out MultiListNode ret) {
     if (GetLookAheadTokenKind()==TokenId.LocalVar) {
       SimpleName dr; if (!ParseStringIdentifier(out dr)) return false;
       ret.Lead = dr;
-    } else if (NameStartTokens[(int)LookAheadToken.Id]!=0||AheadIsIdentifier()) {
+    } else if (ObjectNameStartTokens[(int)LookAheadToken.Id]!=0||AheadIsIdentifier()) {
       FullyQualifiedNameNode dt; if (!ParseMultiPartIdentifier(out dt)) return false;
       ret.Tail = dt;
     } else return false;

@@ -866,7 +866,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 				// Severity may be a token with a nonzero RaiseErrorArgumentTokens entry, read as a
 				// possibly signed primary and kept on State, or a local variable kept on Code; any
 				// other token fails.
-				if (RaiseErrorArgumentTokens[(int)this.LookAheadToken.Id] != 0)
+				if (SignedPrimaryStartTokens[(int)this.LookAheadToken.Id] != 0)
 				{
 					SqlExpression severity;
 					if (!this.TryParseSignedPrimary(out severity))
@@ -888,7 +888,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
 				// State follows the same two choices, going to Argument for a primary or to Detail
 				// for a local variable.
-				if (RaiseErrorArgumentTokens[(int)this.LookAheadToken.Id] != 0)
+				if (SignedPrimaryStartTokens[(int)this.LookAheadToken.Id] != 0)
 				{
 					SqlExpression state;
 					if (!this.TryParseSignedPrimary(out state))

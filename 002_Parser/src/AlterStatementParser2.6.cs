@@ -859,7 +859,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 		Advance();
 
 		SqlExpression result_0;
-		if (!ParseConstantExpression(out result_0))
+		if (!ParseOrExpression(out result_0))
 		{
 			return false;
 		}

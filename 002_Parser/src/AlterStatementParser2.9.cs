@@ -671,10 +671,10 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             return false;
         }
 
-        // The argument is optional. It is parsed only when bcyo or one of the AheadIs checks says
+        // The argument is optional. It is parsed only when TermStartTokens or one of the AheadIs checks says
         // the lookahead can start an expression, so "f()" goes straight to the closing parenthesis
         // with Right left unset.
-        if (bcyo[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
+        if (TermStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
         {
             if (!ParseOrExpression(out var argument))
             {
@@ -969,7 +969,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         }
 
         // The column argument takes one of three forms: a parenthesised list (ColumnList), a
-        // single name admitted by bdbn or the identifier check (SingleColumn), or "*" (Star, with
+        // single name admitted by ObjectNameStartTokens or the identifier check (SingleColumn), or "*" (Star, with
         // no item added).
         if (GetLookAheadTokenKind() == TokenId.OpenParen)
         {
@@ -1000,7 +1000,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 return false;
             }
         }
-        else if (bdbn[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+        else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
         {
             if (!ParseMultiPartIdentifier(out var column))
             {
@@ -1094,7 +1094,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         }
 
         // The column argument is either a parenthesised list of select elements or a single
-        // element. The single form is accepted only when bcyo or one of the AheadIs checks says
+        // element. The single form is accepted only when TermStartTokens or one of the AheadIs checks says
         // the lookahead can start an element; otherwise the call fails.
         if (GetLookAheadTokenKind() == TokenId.OpenParen)
         {
@@ -1122,7 +1122,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 return false;
             }
         }
-        else if (bcyo[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsNamedArgument() || AheadIsCompoundAssignment() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
+        else if (TermStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsNamedArgument() || AheadIsCompoundAssignment() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
         {
             if (!ParseSelectElement(out var element))
             {
@@ -1175,7 +1175,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                     node.ThirdBound = thirdBound;
                 }
             }
-            else if (bcyo[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
+            else if (TermStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
             {
                 if (!ParseOrExpression(out var lastBound))
                 {
@@ -1207,10 +1207,10 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         node = new(LookAheadToken.TextRange);
 
         // Advance consumes the introducing keyword unchecked. One or more comma-separated table
-        // sources follow, each parsed by afip and collected in TableSources in order.
+        // sources follow, each parsed by ParseJoinedTableSource and collected in TableSources in order.
         Advance();
 
-        if (!afip(out var firstSource))
+        if (!ParseJoinedTableSource(out var firstSource))
         {
             return false;
         }
@@ -1220,7 +1220,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             Advance();
 
-            if (!afip(out var nextSource))
+            if (!ParseJoinedTableSource(out var nextSource))
             {
                 return false;
             }
@@ -1267,8 +1267,8 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                         }
                         break;
                     case TokenId.TempVar:
-                        // afit reads temp-var parts here and in each later position.
-                        if (!afit(out firstPart))
+                        // ParseTempVariableName reads temp-var parts here and in each later position.
+                        if (!ParseTempVariableName(out firstPart))
                         {
                             return false;
                         }
@@ -1301,7 +1301,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                         switch (GetLookAheadTokenKind())
                         {
                             case TokenId.TempVar:
-                                if (!afit(out secondPart))
+                                if (!ParseTempVariableName(out secondPart))
                                 {
                                     return false;
                                 }
@@ -1335,7 +1335,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                     switch (GetLookAheadTokenKind())
                     {
                         case TokenId.TempVar:
-                            if (!afit(out thirdPart))
+                            if (!ParseTempVariableName(out thirdPart))
                             {
                                 return false;
                             }
@@ -1366,7 +1366,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                     switch (GetLookAheadTokenKind())
                     {
                         case TokenId.TempVar:
-                            if (!afit(out fourthPart))
+                            if (!ParseTempVariableName(out fourthPart))
                             {
                                 return false;
                             }
@@ -1547,7 +1547,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         }
 
         // Columns follow the FREETEXT pattern without the "*" form: either a parenthesised list,
-        // or a single name admitted by bdbn or the identifier check. Both forms add to Columns.
+        // or a single name admitted by ObjectNameStartTokens or the identifier check. Both forms add to Columns.
         if (GetLookAheadTokenKind() == TokenId.OpenParen)
         {
             Advance();
@@ -1574,7 +1574,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 return false;
             }
         }
-        else if (bdbn[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+        else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
         {
             if (!ParseMultiPartIdentifier(out var column))
             {

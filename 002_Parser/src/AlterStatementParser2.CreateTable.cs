@@ -9,7 +9,12 @@
  * [[CONSTRAINT n] DEFAULT expr] [[CONSTRAINT n] PRIMARY KEY | UNIQUE [NONCLUSTERED | CLUSTERED]
  * [NOT ENFORCED]]) or a table constraint ([CONSTRAINT n] PRIMARY KEY | UNIQUE [NONCLUSTERED |
  * CLUSTERED] (column [ASC | DESC], ...) [NOT ENFORCED]). The warehouse options are the clustering,
- * DISTRIBUTION, PARTITION and LOCATION options that ParseWarehouseTableOption reads.
+ * DISTRIBUTION, PARTITION and LOCATION options that ParseWarehouseTableOption reads; the
+ * clustering, PARTITION and LOCATION readers are here too:
+ *   CLUSTERED COLUMNSTORE INDEX [ORDER (col, ...)] | CLUSTERED INDEX (col [ASC | DESC], ...) | HEAP
+ *   | CLUSTER BY (col, ...)
+ *   PARTITION ( col RANGE [LEFT | RIGHT] FOR VALUES ( value, ... ) )   (RIGHT unless LEFT is written)
+ *   LOCATION = name   (the name is not kept: the node has no slot for it)
  */
 using Parser.Base;
 using Parser.TSQL.Base;
@@ -266,5 +271,101 @@ internal partial class AlterStatementParser2
             Advance();
             Advance();
         }
+    }
+
+    private bool ParseClusteringOptions(out ClusteringOptionsNode node)
+    {
+        node = new ClusteringOptionsNode(LookAheadToken.TextRange);
+        if (TryConsumeToken(TokenId.Heap))
+        {
+            node.SetClusteringType(ClusteringTableOptionType.Heap);
+        }
+        else if (TryConsumeToken(TokenId.Cluster))
+        {
+            if (!TryConsumeToken(TokenId.By) || !ParseParenthesizedNames(node.Columns)) return false;
+            node.SetClusteringType(ClusteringTableOptionType.ClusterBy);
+        }
+        else if (TryConsumeToken(TokenId.Clustered))
+        {
+            if (TryConsumeToken(TokenId.Columnstore))
+            {
+                if (!TryConsumeToken(TokenId.Index)) return false;
+                node.SetClusteringType(ClusteringTableOptionType.ColumnstoreIndex);
+                if (TryConsumeToken(TokenId.Order))
+                {
+                    if (!ParseParenthesizedNames(node.Columns)) return false;
+                    node.SetClusteringType(ClusteringTableOptionType.ColumnsIndexOrder);
+                }
+            }
+            else
+            {
+                if (!TryConsumeToken(TokenId.Index) || !TryConsumeToken(TokenId.OpenParen)) return false;
+                do
+                {
+                    if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode column)) return false;
+                    bool descending = GetLookAheadTokenKind() == TokenId.Desc;
+                    if (GetLookAheadTokenKind() is TokenId.Asc or TokenId.Desc)
+                    {
+                        Advance();
+                    }
+
+                    node.Options.Add(ConstraintEntry.Create(column, descending));
+                }
+                while (TryConsumeToken(TokenId.Comma));
+
+                if (!TryConsumeToken(TokenId.CloseParen)) return false;
+                node.SetClusteringType(ClusteringTableOptionType.ClusteredIndex);
+            }
+        }
+        else
+        {
+            return false;
+        }
+
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool ParseParenthesizedNames(OwnedList<SimpleName> names)
+    {
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            if (!ParseIdentifier(out SimpleName name)) return false;
+            names.Add(name);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+
+        return TryConsumeToken(TokenId.CloseParen);
+    }
+
+    private bool ParsePartitionRange(out PartitionRangeNode2 node)
+    {
+        node = new PartitionRangeNode2(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Partition) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        if (!ParseIdentifier(out SimpleName boundary)) return false;
+        node.Boundary = boundary;
+        if (!TryConsumeToken(TokenId.Range)) return false;
+        node.SetRangeType(TryConsumeToken(TokenId.Left) ? PartitionRangeType.Left : PartitionRangeType.Right);
+        TryConsumeToken(TokenId.Right);
+        if (!TryConsumeToken(TokenId.For) || !TryConsumeToken(TokenId.Values) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            if (!ParseOrExpression(out SqlExpression value)) return false;
+            node.Values.Add(value);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+
+        if (!TryConsumeToken(TokenId.CloseParen) || !TryConsumeToken(TokenId.CloseParen)) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool ParseLocation(out PlaceholderNode2 node)
+    {
+        node = new PlaceholderNode2(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Location) || !TryConsumeToken(TokenId.Equality) || !ParseIdentifier(out _)) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
     }
 }

@@ -10,7 +10,21 @@
  * PERCENT_RANK are NAME ( ) OVER ( ... ), each kept in the node AstConverter reads its OVER clause
  * from (AliasedNode, AstLeafNode, PlaceholderNode7 Body; SingleChildNode4 Child; ParenthesizedNode2
  * Inner3). RANK here hides the shared statement-text fallback, which would read to the end of the
- * statement.
+ * statement. TryParsePrimary reads one operand of the precedence climbing: a literal, NULL, a
+ * variable, *, a parenthesized expression or subquery, CASE, a built-in keyword function
+ * (TryParseFunctionCall), an ODBC escape, a niladic user or time function, or a name, which is a
+ * call (QueryOptionsNode: name and arguments, the shape AstConverter reads) when "(" follows.
+ * ParseCastFunction reads CAST ( expression AS type ) into a TypedPairNode (Key, Value), the
+ * node AstConverter turns into Omni's CastFunction.
+ * ParseCharIndexFunction reads CHARINDEX ( expression [COLLATE c], expression [COLLATE c]
+ * [, start] ) into ChildFiveNode (First, Second, their collations in Third and Fourth, the start in
+ * Fifth), and ParseNextValueForFunction NEXT VALUE FOR sequence [OVER ( ORDER BY ... )] into
+ * ExpressionPairNode (First, Second), the slots AstConverter reads.
+ * ParseQueryOptions reads such a call on its own (name ( [DISTINCT] argument, ... )).
+ * TryParseWithStatement reads WITH [XMLNAMESPACES (...),] name [(column, ...)] AS (query), ... (the
+ * list through ParseXmlNamespaces, each common table expression through ParseKeyValue) and the
+ * SELECT it prefixes, whose WithClause keeps them (ListNode of KeyValueNode: name in Key, query in
+ * Value, column names in Extras, as AstConverter and the analyzers read them).
  */
 using Parser.TSQL.Base;
 
@@ -137,6 +151,237 @@ internal partial class AlterStatementParser2
         if (!ParseEmptyCallOver(out FourPartNode over)) return false;
         node.Inner3 = over;
         node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool TryParsePrimary(out SqlExpression expr)
+    {
+        expr = null;
+        int start = LookAheadToken.StartOffset;
+        switch (GetLookAheadTokenKind())
+        {
+            case TokenId.IntegerLiteral:
+            case TokenId.RealLiteral:
+            case TokenId.HexIntegerLiteral:
+            case TokenId.StringLiteral:
+                if (!ParseConstantLiteral(out expr)) return false;
+                break;
+            case TokenId.MoneyLiteral:
+                if (!ParseMoneyLiteral(out NamedLiteral money)) return false;
+                expr = money;
+                break;
+            case TokenId.Null:
+                Advance();
+                expr = new EmptyTypedNode(Token.TextRange);
+                break;
+            case TokenId.LocalVar:
+                if (!ParseStringIdentifier(out SimpleName variable)) return false;
+                expr = variable;
+                break;
+            case TokenId.Multiplication:
+                Advance();
+                expr = FullyQualifiedNameNode.CreateFromObject("*");
+                expr.StartOffset = start;
+                break;
+            case TokenId.OpenBrace:
+                if (!ParseOdbcLiteral(out OdbcExpressionNode odbc)) return false;
+                expr = odbc;
+                break;
+            case TokenId.Case:
+                if (!ParseCaseExpression(out ClauseListNode4 caseExpression)) return false;
+                expr = caseExpression;
+                break;
+            case TokenId.OpenParen:
+                if (AheadIsTokenSequence(TokenId.OpenParen, TokenId.Select) || AheadIsTokenSequence(TokenId.OpenParen, TokenId.With))
+                {
+                    Advance();
+                    if (!ParseQuerySpecificationTail(out QueryExpressionNode subquery) || !TryConsumeToken(TokenId.CloseParen)) return false;
+                    expr = subquery;
+                }
+                else
+                {
+                    Advance();
+                    if (!ParseOrExpression(out SqlExpression inner) || !TryConsumeToken(TokenId.CloseParen)) return false;
+                    expr = new DelegatingExpression(RangeFrom(start)) { Inner6 = inner };
+                }
+                break;
+            case TokenId.Current_Timestamp:
+            case TokenId.Current_User:
+            case TokenId.Session_User:
+            case TokenId.System_User:
+            case TokenId.User:
+                Advance();
+                expr = new FullyQualifiedNameNode(Token.TextRange) { ObjectIdentifier = new SimpleName(TokenText, Token.TextRange) };
+                break;
+            default:
+                // A built-in keyword function is tried first; a failure that consumed nothing
+                // leaves the token to the name branch, any other failure is the call's own.
+                int mark = Offset;
+                if (TryParseFunctionCall(out TypedNodeBase call))
+                {
+                    expr = call;
+                    break;
+                }
+
+                if (Offset != mark)
+                {
+                    return false;
+                }
+
+                if (!AheadIsIdentifier() && GetLookAheadTokenKind() is not (TokenId.Dot or TokenId.TempVar))
+                {
+                    return false;
+                }
+
+                if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name)) return false;
+                if (GetLookAheadTokenKind() != TokenId.OpenParen)
+                {
+                    expr = name;
+                    break;
+                }
+
+                var function = new QueryOptionsNode(RangeFrom(start)) { Name = name };
+                if (!ParseFunctionArguments(function)) return false;
+                expr = function;
+                break;
+        }
+
+        expr.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool TryParseWithStatement(out Parser.TSQL.Base.Ast.Statement statement)
+    {
+        statement = null;
+        if (!TryConsumeToken(TokenId.With) || !ParseXmlNamespaces(out ListNode? ctes)) return false;
+        if (!ParseQueryStatement(out SelectStatement select)) return false;
+        select.WithClause = ctes;
+        statement = select;
+        return true;
+    }
+
+    /// <summary>
+    /// One common table expression: name [(column, ...)] AS ( query ).
+    /// </summary>
+    private bool ParseKeyValue(out KeyValueNode cte)
+    {
+        cte = new KeyValueNode(LookAheadToken.TextRange);
+        if (!ParseIdentifier(out SimpleName name)) return false;
+        cte.Key = name;
+        if (TryConsumeToken(TokenId.OpenParen))
+        {
+            do
+            {
+                if (!ParseIdentifier(out SimpleName column)) return false;
+                cte.Extras.Add(column);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+
+        if (!TryConsumeToken(TokenId.As) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        if (!ParseQuerySpecificationTail(out QueryExpressionNode query) || !TryConsumeToken(TokenId.CloseParen)) return false;
+        cte.Value = query;
+        cte.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool ParseCastFunction(out TypedPairNode cast)
+    {
+        cast = new TypedPairNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Cast) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        if (!ParseOrExpression(out SqlExpression value)) return false;
+        cast.Key = value;
+        if (!TryConsumeToken(TokenId.As) || !ParseDataType(out DataTypeReference type)) return false;
+        cast.Value = type;
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        cast.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool ParseCharIndexFunction(out ChildFiveNode call)
+    {
+        call = new ChildFiveNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Charindex) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        if (!ParseOrExpression(out SqlExpression first)) return false;
+        call.First = first;
+        if (TryConsumeToken(TokenId.Collate))
+        {
+            if (!ParseIdentifier(out SimpleName collation)) return false;
+            call.Third = collation;
+        }
+
+        if (!TryConsumeToken(TokenId.Comma) || !ParseOrExpression(out SqlExpression second)) return false;
+        call.Second = second;
+        if (TryConsumeToken(TokenId.Collate))
+        {
+            if (!ParseIdentifier(out SimpleName collation)) return false;
+            call.Fourth = collation;
+        }
+
+        if (TryConsumeToken(TokenId.Comma))
+        {
+            if (!ParseOrExpression(out SqlExpression startLocation)) return false;
+            call.Fifth = startLocation;
+        }
+
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        call.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool ParseNextValueForFunction(out ExpressionPairNode call)
+    {
+        call = new ExpressionPairNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Next) || !TryConsumeToken(TokenId.Value) || !TryConsumeToken(TokenId.For)) return false;
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode sequence)) return false;
+        call.First = sequence;
+        if (TryConsumeToken(TokenId.Over))
+        {
+            if (!TryConsumeToken(TokenId.OpenParen) || GetLookAheadTokenKind() != TokenId.Order || !ParseOrderByClause(out SetClauseNode2 order)) return false;
+            call.Second = order;
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+
+        call.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool ParseQueryOptions(out QueryOptionsNode function)
+    {
+        function = new QueryOptionsNode(LookAheadToken.TextRange);
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name)) return false;
+        function.Name = name;
+        return GetLookAheadTokenKind() == TokenId.OpenParen && ParseFunctionArguments(function);
+    }
+
+    /// <summary>
+    /// The argument list of a call, from its "(" to its ")"; each argument may carry DISTINCT.
+    /// </summary>
+    private bool ParseFunctionArguments(QueryOptionsNode function)
+    {
+        Advance();
+        if (GetLookAheadTokenKind() != TokenId.CloseParen)
+        {
+            do
+            {
+                var argument = new WrappedNode6(LookAheadToken.TextRange);
+                if (TryConsumeToken(TokenId.Distinct))
+                {
+                    argument.SetNegated(true);
+                }
+
+                if (!ParseOrExpression(out SqlExpression operand)) return false;
+                argument.Operand = operand;
+                argument.EndOffset = Token.EndOffset;
+                function.Options.Add(argument);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+        }
+
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        function.EndOffset = Token.EndOffset;
         return true;
     }
 }

@@ -288,7 +288,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
         if (!TryConsumeToken(Base.TokenId.OpenParen)) { return false; }
         TableHintClause temp;
-        if (!ParseTableHintClause(out temp)) { return false; }
+        if (!ParseTableHintOption(out temp)) { return false; }
         a.Elements.Add(temp);
         // The loop runs while TableHintClauseStartTokens marks the lookahead; because that test
         // comes before the comma check, a comma-separated list continues only if the table also
@@ -299,7 +299,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             {
                 Advance();
             }
-            if (!ParseTableHintClause(out temp)) { return false; }
+            if (!ParseTableHintOption(out temp)) { return false; }
             a.Elements.Add(temp);
         }
         if (!TryConsumeToken(Base.TokenId.CloseParen)) { return false; }
@@ -354,7 +354,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         }
         if (!TryConsumeToken(Base.TokenId.OpenParen)) { return false; }
         TableHintClause temp;
-        if (!ParseTableHintClause(out temp)) { return false; }
+        if (!ParseTableHintOption(out temp)) { return false; }
         a.Elements.Add(temp);
         while (TableHintClauseStartTokens[(int)LookAheadToken.Id] != 0)
         {
@@ -362,7 +362,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             {
                 Advance();
             }
-            if (!ParseTableHintClause(out temp)) { return false; }
+            if (!ParseTableHintOption(out temp)) { return false; }
             a.Elements.Add(temp);
         }
         if (!TryConsumeToken(Base.TokenId.CloseParen)) { return false; }

@@ -4,6 +4,10 @@
  * ParseStatementText (TSqlSemanticLookahead.Statements.cs): the node covers the statement's text
  * and nothing finer is recorded. Where the shared base holds a method of the same name with
  * another node type, the one here is an overload for the type this dispatch asks for.
+ * EXEC[UTE] is read for real: EXEC name [[@p =] value [OUTPUT], ...] keeps the procedure name in
+ * Options and each argument (ParseSelectItem: value in Left, parameter in Right, OUTPUT as the
+ * first flag) in Arguments; EXEC ( string expression ) marks the statement Expression and keeps
+ * the expression as its argument, the shapes AstConverter turns into Omni's ProcedureCall.
  */
 using Parser.Base;
 using Parser.TSQL.Base;
@@ -33,8 +37,6 @@ internal partial class AlterStatementParser2
 
     private bool ParseDropXmlSchemaCollection(out WrappedStatement node) => ParseStatementText(new WrappedStatement(LookAheadToken.TextRange), false, out node);
 
-    private bool ParseExecuteStatement(out ExecuteAsStatement node) => ParseStatementText(new ExecuteAsStatement(LookAheadToken.TextRange), false, out node);
-
     private bool ParseMasterKeyStatement(out MasterKeyStatement node) => ParseStatementText(new MasterKeyStatement(LookAheadToken.TextRange), false, out node);
 
     private bool ParseSymmetricKeyStatement(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
@@ -52,5 +54,37 @@ internal partial class AlterStatementParser2
         bool ok = ParseStatementText(new BoolOptionStatement(Token.TextRange), false, out BoolOptionStatement node);
         statement = node;
         return ok;
+    }
+
+    private bool ParseExecuteStatement(out ExecuteAsStatement node)
+    {
+        node = new ExecuteAsStatement(LookAheadToken.TextRange);
+        Advance();
+        if (TryConsumeToken(TokenId.OpenParen))
+        {
+            node.SetExecuteAsWhat(ExecuteAsWhat.Expression);
+            var text = new FlaggedPairNode4(LookAheadToken.TextRange);
+            if (!ParseOrExpression(out SqlExpression value)) return false;
+            text.Left = value;
+            node.Arguments.Add(text);
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+        else
+        {
+            if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode procedure)) return false;
+            node.Options = procedure;
+            if (TermStartTokens[(int)LookAheadToken.Id] != 0 || GetLookAheadTokenKind() is TokenId.LocalVar or TokenId.Default || AheadIsIdentifier())
+            {
+                do
+                {
+                    if (!ParseSelectItem(out FlaggedPairNode4 argument)) return false;
+                    node.Arguments.Add(argument);
+                }
+                while (TryConsumeToken(TokenId.Comma));
+            }
+        }
+
+        node.EndOffset = Token.EndOffset;
+        return true;
     }
 }

@@ -27,4 +27,25 @@ internal partial class AlterStatementParser2
 
     /// <summary>The rowset functions ParseRowsetFunctionLimited reads: OPENROWSET, OPENQUERY, OPENDATASOURCE.</summary>
     private static readonly byte[] RowsetFunctionTokens = TokenSet(TokenId.Openrowset, TokenId.Openquery, TokenId.Opendatasource);
+
+    /// <summary>What may follow an ORDER BY item: ASC, DESC or USING.</summary>
+    private static readonly byte[] SortOptionTokens = TokenSet(TokenId.Asc, TokenId.Desc, TokenId.Using);
+
+    /// <summary>What starts an optionally signed number (TryParseSignedPrimary): a sign or an integer.</summary>
+    private static readonly byte[] SignedPrimaryStartTokens = Union(UnaryOperatorTokens, TokenSet(TokenId.IntegerLiteral));
+
+    /// <summary>ON or OFF after "option =".</summary>
+    private static readonly byte[] OnOffTokens = TokenSet(TokenId.On, TokenId.Off);
+
+    /// <summary>The functions ParseDateTimeFunction reads: GETDATE, CURRENT_TIMEZONE, GETUTCDATE and the SYSDATETIME family.</summary>
+    private static readonly byte[] DateTimeFunctionTokens = TokenSet(TokenId.Getdate, TokenId.Current_Timezone, TokenId.Getutcdate, TokenId.Sysdatetime, TokenId.Sysdatetimeoffset, TokenId.Sysutcdatetime);
+
+    /// <summary>The unit after CHANGE_RETENTION = n: DAYS, HOURS or MINUTES.</summary>
+    private static readonly byte[] RetentionUnitTokens = TokenSet(TokenId.Days, TokenId.Hours, TokenId.Minutes);
+
+    /// <summary>
+    /// What starts the WITH list besides a common table expression's name: XMLNAMESPACES, or a
+    /// variable-named item (ParseXmlNamespaces).
+    /// </summary>
+    private static readonly byte[] XmlNamespaceStartTokens = TokenSet(TokenId.Xmlnamespaces, TokenId.LocalVar, TokenId.TempVar);
 }

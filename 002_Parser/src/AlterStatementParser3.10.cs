@@ -1101,7 +1101,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 
     /// <summary>
-    /// Skips the option keyword, requires '=' as TokenId.Eq1, then one of three distribution kinds.
+    /// Skips the option keyword, requires '=' as TokenId.Equality, then one of three distribution kinds.
     /// Only HASH takes an argument, a single parenthesized column: HASH (id) sets
     /// DistributionTarget to id, while ROUND_ROBIN and REPLICATE leave it null.
     /// </summary>
@@ -1110,7 +1110,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         result = new DistributionNode2(LookAheadToken.TextRange);
 
         Advance();
-        if (!TryConsumeToken(TokenId.Eq1))
+        if (!TryConsumeToken(TokenId.Equality))
             return false;
 
         switch (GetLookAheadTokenKind())

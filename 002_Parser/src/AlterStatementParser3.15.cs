@@ -195,7 +195,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             if (GetLookAheadTokenKind() == TokenId.With)
             {
                 Advance();
-                if (!TryConsumeToken(TokenId.StatusOnly))
+                if (!TryConsumeToken(TokenId.Statusonly))
                 {
                     return false;
                 }
@@ -218,7 +218,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         if (GetLookAheadTokenKind() == TokenId.With)
         {
             Advance();
-            if (!TryConsumeToken(TokenId.NoWait))
+            if (!TryConsumeToken(TokenId.Nowait))
             {
                 return false;
             }

@@ -900,7 +900,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Key_Source:
                 Advance();
                 value.SetKeyOptionType(SymmetricKeyOptionType.KeySource);
-                if (!TryConsumeToken(TokenId.Assign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -917,7 +917,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Algorithm:
                 Advance();
                 value.SetKeyOptionType(SymmetricKeyOptionType.Algorithm);
-                if (!TryConsumeToken(TokenId.Assign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -932,7 +932,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Identity_Value:
                 Advance();
                 value.SetKeyOptionType(SymmetricKeyOptionType.IdentityValue);
-                if (!TryConsumeToken(TokenId.Assign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -947,7 +947,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Provider_Key_Name:
                 Advance();
                 value.SetKeyOptionType(SymmetricKeyOptionType.ProviderKeyName);
-                if (!TryConsumeToken(TokenId.Assign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -963,7 +963,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             // token fails.
             case TokenId.Creation_Disposition:
                 Advance();
-                if (!TryConsumeToken(TokenId.Assign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1119,7 +1119,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         {
             case TokenId.Data_Consistency_Check:
                 Advance();
-                if (!TryConsumeToken(TokenId.Assign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1133,7 +1133,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 break;
             case TokenId.History_Retention_Period:
                 Advance();
-                if (!TryConsumeToken(TokenId.Assign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1201,7 +1201,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 break;
             case TokenId.History_Table:
                 Advance();
-                if (!TryConsumeToken(TokenId.Assign))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1230,7 +1230,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     {
         value = new ItemListNode7(LookAheadToken.TextRange);
         Advance();
-        if (!TryConsumeToken(TokenId.Assign))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -1400,7 +1400,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 else if (tokenId == TokenId.Fillfactor)
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.Assign))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }

@@ -421,7 +421,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 // After the WITH branch is taken, XMLNAMESPACES must follow. The type is set only
                 // after that keyword, so a failure here leaves the type unset.
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.XmlNamespaces))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Xmlnamespaces))
                 {
                     return false;
                 }

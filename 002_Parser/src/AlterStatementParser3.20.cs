@@ -321,7 +321,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 		{
 			TokenId.Dot or TokenId.LocalVar or TokenId.TempVar or TokenId.Multiplication or TokenId.Coalesce or TokenId.Left or TokenId.Nullif or TokenId.Right => true,
 			_ => false
-		} || this.AheadIsTokenSequence(TokenId.Greater, TokenId.Greater) || this.AheadIsTokenSequence(TokenId.Variant_Join, TokenId.Greater) || this.AheadIsIdentifier() || (this.AheadIsDataTypeName() && this.AheadTwoIs(TokenId.OpenParen));
+		} || this.AheadIsTokenSequence(TokenId.Colon, TokenId.Colon) || this.AheadIsTokenSequence(TokenId.BracketedIdentifier, TokenId.Colon) || this.AheadIsIdentifier() || (this.AheadIsDataTypeName() && this.AheadTwoIs(TokenId.OpenParen));
 	}
 
 	private bool IsGet() => this.GetLookAheadTokenKind() == TokenId.Get;

@@ -1207,7 +1207,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             // A statement is attempted when the lookahead token is in the StatementFirstSet lookup
             // table, or when a statement terminator is ahead and HasNoTrailingStatement holds; all
             // other tokens go straight to the skip path.
-            if (StatementFirstSet[(int)LookAheadToken.Id] != 0 || (AheadIsTokenSequence(TokenId.StatementTerminator) && HasNoTrailingStatement()))
+            if (StatementFirstSet[(int)LookAheadToken.Id] != 0 || (AheadIsTokenSequence(TokenId.Semicolon) && HasNoTrailingStatement()))
             {
                 if (ParseStatement(out statement))
                 {

@@ -215,7 +215,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 						// A missing closing parenthesis fails the whole value even though the
 						// inner expression parsed.
-						if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParenthesis)) return false;
+						if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 
 						var enclosedExp = new DelegatingExpression(new TextRange(startOffset, Token.EndOffset));
 						enclosedExp.Inner6 = constant;
@@ -359,7 +359,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 									constant = expression;
 
-									if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParenthesis)) return false;
+									if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 
 									var enclosedExp = new DelegatingExpression(new TextRange(startOffset, Token.EndOffset));
 									enclosedExp.Inner6 = constant;
@@ -386,7 +386,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// <summary>
 	/// Parses a CONTAINS-style predicate in this order: the keyword at the lookahead (consumed by
 	/// Advance), an opening parenthesis, and a column specification chosen by lookahead. Then come
-	/// the ForBinary token, the search condition, an optional comma with TransferedTerm and a
+	/// the comma, the search condition, an optional comma with TransferedTerm and a
 	/// second condition, and the closing parenthesis. SetFunctionParameterType records which column
 	/// form was read: ColumnList, Property, SingleColumn or Star.
 	/// </summary>
@@ -394,7 +394,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	{
 		query = new ContainsPredicate(LookAheadToken.TextRange);
 		Advance();
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParenthesis)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParen)) return false;
 		SqlExpression condition;
 
 		// Column-list form reads one or more multipart names, comma separated, inside their own
@@ -414,19 +414,19 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				query.Arguments.Add(columnName);
 			}
 
-			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParenthesis)) return false;
+			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 		}
 		else if (AheadIsTokenSequence(Parser.TSQL.Base.TokenId.Tablesample) && AheadTwoIs(Parser.TSQL.Base.TokenId.OpenParen))
 		{
 			Advance();
 			query.SetFunctionParameterType(Parser.TSQL.Base.ContainsFunctionParameterType.Property);
-			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParenthesis)) return false;
+			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParen)) return false;
 			if (!ParseIdentifier2(out SimpleName propertyName)) return false;
 			query.SearchColumns = propertyName;
-			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.ForBinary)) return false;
+			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Comma)) return false;
 			if (!ParseStringLiteral(out QuotedStringLiteral path)) return false;
 			query.SearchTerm = path;
-			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParenthesis)) return false;
+			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 		}
 		else if (IdentifierFirstSet[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
 		{
@@ -437,7 +437,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 		}
 		else if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Multiplication)
 		{
-			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Star)) return false;
+			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Multiplication)) return false;
 			query.SetFunctionParameterType(Parser.TSQL.Base.ContainsFunctionParameterType.Star);
 		}
 		else
@@ -447,7 +447,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 		// All four column forms converge here, and the first search condition is stored in
 		// FirstOperand.
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.ForBinary)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Comma)) return false;
 		if (!ParseBooleanExpression(out condition)) return false;
 
 		query.FirstOperand = condition;
@@ -462,7 +462,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			query.SecondOperand = condition;
 		}
 
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParenthesis)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 		query.EndOffset = Token.EndOffset;
 
 		return true;
@@ -478,15 +478,15 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	{
 		rank = new IndexDefinition2(LookAheadToken.TextRange);
 		Advance();
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParenthesis)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParen)) return false;
 		if (!ParseMultipartName(out FullyQualifiedNameNode column)) return false;
 		rank.Owner = column;
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.ForBinary)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Comma)) return false;
 		SqlExpression cont, searchCondition;
 
 		// Columns are either a parenthesized, comma-separated list of select-column expressions,
 		// or a single such expression admitted by any of the listed lookahead tests. Otherwise the
-		// call fails before ForBinary is read.
+		// call fails before the comma is read.
 		if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.OpenParen)
 		{
 			Advance();
@@ -500,7 +500,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				rank.IndexColumns.Add(featuredCont);
 			}
 
-			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParenthesis)) return false;
+			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 		}
 		else if (ExpressionFirstSet[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() ||
 			AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsNamedArgument() ||
@@ -514,7 +514,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			return false;
 		}
 
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.ForBinary)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Comma)) return false;
 		if (!ParseBooleanExpression(out searchCondition)) return false;
 		rank.Filegroup = searchCondition;
 
@@ -553,7 +553,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 		// The closing parenthesis is required on every path. Compression and PartitionScheme stay
 		// unset when their arguments are absent.
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParenthesis)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 		rank.EndOffset = Token.EndOffset;
 
 		return true;
@@ -573,7 +573,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 	/// <summary>
 	/// Parses a typed three-part call. After the consumed keyword and an opening parenthesis, it
-	/// reads a data type into Selector, the ForBinary token, and a value expression into WhenValue.
+	/// reads a data type into Selector, the comma, and a value expression into WhenValue.
 	/// After an optional comma, a third expression goes into ElseValue. A closing parenthesis and
 	/// an optional COLLATE clause stored in Inner follow, so the node's range covers the collation
 	/// name when one is present.
@@ -582,12 +582,12 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	{
 		schemaName = new PredicateExpression(LookAheadToken.TextRange);
 		Advance();
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParenthesis)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParen)) return false;
 		// The data type must come first: if TryParseDataType fails, the method returns false
 		// before any expression is read.
 		if (!TryParseDataType(out DataTypeSpec identifier)) return false;
 		schemaName.Selector = identifier;
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.ForBinary)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Comma)) return false;
 		if (!ParseBooleanExpression(out SqlExpression constant)) return false;
 		schemaName.WhenValue = constant;
 
@@ -598,7 +598,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			schemaName.ElseValue = target;
 		}
 
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParenthesis)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 
 		if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Collate)
 		{
@@ -1084,7 +1084,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 						// The XML schema collection form needs two tokens of lookahead
 						// (XmlKeyword, then SchemaKeyword). It is checked before the Primary or
 						// Xml test that routes to ParseCreateXmlIndex.
-						if (AheadIsTokenSequence(Parser.TSQL.Base.TokenId.XmlKeyword, Parser.TSQL.Base.TokenId.SchemaKeyword))
+						if (AheadIsTokenSequence(Parser.TSQL.Base.TokenId.Xml, Parser.TSQL.Base.TokenId.Schema))
 						{
 							if (!ParseCreateXmlSchemaCollection(out ControlStatement xmlSchemeString)) return false;
 							statement = xmlSchemeString;
@@ -1149,7 +1149,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			asymmetricKeyOptions.Statements.Add(akOption);
 		}
 
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParenthesis)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 		asymmetricKeyOptions.EndOffset = Token.EndOffset;
 
 		return true;
@@ -1159,7 +1159,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Reads one keyword-value entry, where the keyword picks both the sub-item type and the part
 	/// that is filled. COLUMN_MASTER_KEY puts an identifier in PrimaryPart, ALGORITHM puts a quoted
 	/// string in SecondaryPart, and ENCRYPTED_VALUE puts a text literal in TertiaryPart. Each entry
-	/// fills exactly one part, and the BinaryLocal token must sit between the keyword and its
+	/// fills exactly one part, and the equals sign must sit between the keyword and its
 	/// value.
 	/// </summary>
 	private bool ParseColumnEncryptionKeyValue(out ColumnEncryptionKeySubItem asymmetricKeyOption)
@@ -1173,7 +1173,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			case Parser.TSQL.Base.TokenId.Column_Master_Key:
 				Advance();
 				asymmetricKeyOption.SetSubItemType(CreateColumnEncryptionKeySubItemType.ColumnMasterKey);
-				if (!TryConsumeToken(Parser.TSQL.Base.TokenId.BinaryLocal)) return false;
+				if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality)) return false;
 				if (!ParseIdentifier2(out SimpleName cmk)) return false;
 				asymmetricKeyOption.PrimaryPart = cmk;
 				break;
@@ -1181,7 +1181,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			case Parser.TSQL.Base.TokenId.Algorithm:
 				Advance();
 				asymmetricKeyOption.SetSubItemType(CreateColumnEncryptionKeySubItemType.ColumnMasterKeAlgorithm);
-				if (!TryConsumeToken(Parser.TSQL.Base.TokenId.BinaryLocal)) return false;
+				if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality)) return false;
 				if (!ParseStringLiteral(out QuotedStringLiteral algorithm)) return false;
 				asymmetricKeyOption.SecondaryPart = algorithm;
 				break;
@@ -1189,7 +1189,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			case Parser.TSQL.Base.TokenId.Encrypted_Value:
 				Advance();
 				asymmetricKeyOption.SetSubItemType(CreateColumnEncryptionKeySubItemType.EncryptedValue);
-				if (!TryConsumeToken(Parser.TSQL.Base.TokenId.BinaryLocal)) return false;
+				if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality)) return false;
 				if (!ParseTextLiteral(out NamedNode3 binLiteral)) return false;
 				asymmetricKeyOption.TertiaryPart = binLiteral;
 				break;
@@ -1224,7 +1224,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 		// The message list is mandatory, so a missing opening parenthesis or an empty list fails
 		// the whole statement.
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParenthesis)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParen)) return false;
 		if (!ParseContractMessage(out UnaryNode onIdent)) return false;
 		contract.ListItems.Add(onIdent);
 		while (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Comma)
@@ -1234,7 +1234,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 			contract.ListItems.Add(onIdent);
 		}
 
-		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParenthesis)) return false;
+		if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 		contract.EndOffset = Token.EndOffset;
 		return true;
 	}

@@ -1,7 +1,8 @@
 /*
  * One item of a CREATE TABLE (CreateTableStatement7.TableItems) or of a type's argument list. Its
  * item type says which child is set: DefaultValue for a column definition, Options for a table
- * constraint.
+ * constraint, Name for an inline index, NameNode for a column set, DefaultNode for a PERIOD FOR
+ * SYSTEM_TIME.
  */
 using Parser.Base;
 using Parser.TSQL.Base;
@@ -11,6 +12,9 @@ internal sealed class ColumnDefinitionNode4 : AstNode
     private TableItemType _itemType;
     private ColumnDefinitionNode2 _defaultValue;
     private TableConstraintNode _options;
+    private IndexDefinition _name;
+    private ParenthesizedNode _nameNode;
+    private PairNode10 _defaultNode;
 
     public ColumnDefinitionNode4(TextRange textRange) : base(textRange)
     {
@@ -34,6 +38,27 @@ internal sealed class ColumnDefinitionNode4 : AstNode
         set { _options = value; value?.SetParentNode(this); }
     }
 
+    [Child]
+    internal IndexDefinition Name
+    {
+        get => _name;
+        set { _name = value; value?.SetParentNode(this); }
+    }
+
+    [Child]
+    internal ParenthesizedNode NameNode
+    {
+        get => _nameNode;
+        set { _nameNode = value; value?.SetParentNode(this); }
+    }
+
+    [Child]
+    internal PairNode10 DefaultNode
+    {
+        get => _defaultNode;
+        set { _defaultNode = value; value?.SetParentNode(this); }
+    }
+
     public override string NodeName => nameof(ColumnDefinitionNode4);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
@@ -42,6 +67,12 @@ internal sealed class ColumnDefinitionNode4 : AstNode
             visitor.Visit(DefaultValue);
         if (Options != null)
             visitor.Visit(Options);
+        if (Name != null)
+            visitor.Visit(Name);
+        if (NameNode != null)
+            visitor.Visit(NameNode);
+        if (DefaultNode != null)
+            visitor.Visit(DefaultNode);
         base.AcceptChildren(ref visitor);
     }
 }

@@ -9,5 +9,10 @@ internal sealed class ColumnReference : AstNode
     {
     }
 
+    private OwnedList<SqlExpression>? _axpd;
+
+    /// <summary>The expressions of a T-SQL column reference list, "(a, b + 1)" or a single "a", in source order.</summary>
+    internal OwnedList<SqlExpression> axpd => _axpd ??= new(this);
+
     public override string NodeName => nameof(ColumnReference);
 }

@@ -311,7 +311,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             output.Target = methodCall;
             output.SetUpdateSetItemType(UpdateSetItemType.MethodCall);
         }
-        else if (MultiPartNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+        else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
         {
             if (!ParseMultiPartIdentifier(out var column)) { return false; }
 
@@ -400,7 +400,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             if (!ParseRowsetFunctionLimited(out var rowsetFunction)) { return false; }
             output.Top = rowsetFunction;
         }
-        else if (MultiPartNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+        else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
         {
             if (!ParseMultiPartIdentifier(out var target)) { return false; }
             output.Filter = target;

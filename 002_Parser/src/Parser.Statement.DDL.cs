@@ -541,7 +541,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 			Advance();
 			node.SetEnabled(true);
 		}
-		else if (MultiPartIdentifierStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier()) {
+		else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier()) {
 			FullyQualifiedNameNode name;
 			if (!ParseMultiPartIdentifier(out name)) return false;
 			node.Statements.Add(name);
@@ -555,7 +555,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 		if (!TryConsumeToken(TokenId.Triggers)) return false;
 		// A name is tried first, so DATABASE and ALL SERVER are reached only when the lookahead
 		// cannot start a multi-part identifier.
-		if (MultiPartIdentifierStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier()) {
+		if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier()) {
 			FullyQualifiedNameNode name;
 			if (!ParseMultiPartIdentifier(out name)) return false;
 			node.Head = name;
@@ -1043,7 +1043,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
 		var lookAhead = LookAheadToken;
 		node = new FlaggedPairNode4(lookAhead.TextRange);
 		SqlExpression выражение;
-		if (!ParseArgumentExpression(out выражение)) return false;
+		if (!ParseDefaultableExpression(out выражение)) return false;
 		node.Left = выражение;
 		switch (GetLookAheadTokenKind()) {
 			case TokenId.Out:

@@ -468,7 +468,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             SelectStatement select;
 
             // The query after AS is parsed by ParseQuerySpecification and kept in TableOptions.
-            if ( ! ParseQuerySpecification( out select ) )
+            if ( ! ParseSelectStatement( out select ) )
                 return false;
 
             statement.TableOptions = select;
@@ -1061,7 +1061,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 
         // AS must come right after the distribution clause; the query itself is parsed by
         // ParseQuerySpecification.
-        if ( ! ParseQuerySpecification( out select ) )
+        if ( ! ParseSelectStatement( out select ) )
             return false;
 
         statement.ViewColumns = select;

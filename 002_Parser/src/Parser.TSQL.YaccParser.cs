@@ -43,7 +43,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             // Reached for SELECT or for '(' directly followed by SELECT. The two-token check sends
             // a parenthesized SELECT here before the later '(' case, which would otherwise pass it
             // to ParseParenthesizedStatement.
-            if (!ParseQuerySpecification(out SelectStatement select))
+            if (!ParseSelectStatement(out SelectStatement select))
                 return false;
             statement = select;
         }

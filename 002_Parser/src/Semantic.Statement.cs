@@ -288,7 +288,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 				return (false);
 			}
 		}
-		else if (IdentifierStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+		else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
 		{
 			FullyQualifiedNameNode singleColumnNode;
 
@@ -840,7 +840,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					}
 					antlrNode = scopedCredentialNode;
 				}
-				else if (IdentifierStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+				else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
 				{
 					if (!ParseCreateDatabase(out CopyIntoStatement databaseNode))
 					{

@@ -86,7 +86,7 @@ internal sealed partial class TSqlClauseParser
             else if (GetLookAheadTokenKind() == TokenId.OpenParen)
             {
                 Advance();
-                if (!ParseColumnDefinition(out var column))
+                if (!ParseColumnDefinition(out ExpressionQuadNode column))
                 {
                     return false;
                 }
@@ -97,7 +97,7 @@ internal sealed partial class TSqlClauseParser
                 while (GetLookAheadTokenKind() == TokenId.Comma)
                 {
                     Advance();
-                    if (!ParseColumnDefinition(out var column2))
+                    if (!ParseColumnDefinition(out ExpressionQuadNode column2))
                     {
                         return false;
                     }

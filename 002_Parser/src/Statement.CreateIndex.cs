@@ -111,8 +111,8 @@ internal sealed class CreateIndexStatement : Parser.Db2.Ast.Statement
 			Name = this.IndexNameNode.Object.ToOmniIdentifier(),
 			Type = this.GetIndexType() switch 
 			{ 
-				IndexType.Standard => Parser.Omni.Ast.IndexType.Default, 
-				IndexType.Unique => Parser.Omni.Ast.IndexType.Unique, 
+				IndexType.Standard => Parser.Omni.IndexType.Standard, 
+				IndexType.Unique => Parser.Omni.IndexType.Unique, 
 				_ => throw new ArgumentOutOfRangeException($"Unable to convert Db2 index type {this.GetIndexType()}") 
 			},
 			OnTable = this.TableNode.ToOmniFullName(),

@@ -1169,7 +1169,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                                 // is an identifier; NULL is checked only afterwards. For
                                 // CLASSIFIER_FUNCTION = NULL the Name property is not assigned
                                 // here, which is how the two forms differ on the node.
-                                if (SchemaObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+                                if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
                                 {
                                     if (!ParseMultiPartIdentifier(out var classifierFunctionNameResult))
                                     {

@@ -167,7 +167,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             // A WITH after AS is parsed by ParseSelectOptions before the query. The `&&`
             // short-circuit means the call happens only when WITH is present.
             if (GetLookAheadTokenKind() == TokenId.With && !ParseSelectOptions(out selectOptions)) return false;
-            if (!ParseQuerySpecification(out var select)) return false;
+            if (!ParseSelectStatement(out var select)) return false;
             ast.CollationOption = select;
             // When no WITH preceded the query, selectOptions is still null, so the query's
             // WithClause is set to null.
@@ -197,7 +197,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         }
         else if (ConstraintStartSet[(int)LookAheadToken.Id] != 0)
         {
-            if (!ParseTableConstraint(out var constraint)) return false;
+            if (!ParseTableConstraint(out TableConstraintNode constraint)) return false;
             ast.Options = constraint;
             ast.SetItemType(TableItemType.Constraint);
         }
@@ -206,7 +206,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             // A column definition is tried first. If ParseColumnDefinition rejects the input,
             // GoToOffset rewinds to the element's start and the same tokens are reread as a single
             // object name typed ColumnName. Only the bare name's own failure fails the element.
-            if (ParseColumnDefinition(out var columnDefinition))
+            if (ParseColumnDefinition(out ColumnDefinitionNode2 columnDefinition))
             {
                 ast.DefaultValue = columnDefinition;
                 ast.SetItemType(TableItemType.ColumnDefinition);
@@ -243,7 +243,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         }
         else if (ConstraintStartSet[(int)LookAheadToken.Id] != 0)
         {
-            if (!ParseTableConstraint(out var constraint)) return false;
+            if (!ParseTableConstraint(out TableConstraintNode constraint)) return false;
             ast.Options = constraint;
             ast.SetItemType(TableItemType.Constraint);
         }
@@ -561,7 +561,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         // WithClause.
         if (!TryConsumeToken(TokenId.For)) return false;
         if (GetLookAheadTokenKind() == TokenId.With && !ParseSelectOptions(out selectOptions)) return false;
-        if (!ParseQuerySpecification(out var select)) return false;
+        if (!ParseSelectStatement(out var select)) return false;
         ast.Name = select;
         ast.Name.WithClause = selectOptions;
 

@@ -816,7 +816,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
                 // The password form needs "=" and then a quoted string literal. An identifier in
                 // that position fails ParseStringLiteral.
-                if (!TryConsumeToken(TokenId.EqualsOperator))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 if (!ParseStringLiteral(out QuotedStringLiteral password))
@@ -900,7 +900,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
 
         // = encryptor_name
-        if (!TryConsumeToken(TokenId.EqualsOperator))
+        if (!TryConsumeToken(TokenId.Equality))
             return false;
 
         if (!ParseIdentifier2(out SimpleName encryptorName))
@@ -1194,7 +1194,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Max_Memory:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualsOperator))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 if (!ParseTextToken(out RealLiteral2 maxMemory))
@@ -1212,7 +1212,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Event_Retention_Mode:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualsOperator))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 switch (GetLookAheadTokenKind())
@@ -1232,7 +1232,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Max_Dispatch_Latency:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualsOperator))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 // The expression branch is tried first. A latency value is any token that passes
@@ -1266,7 +1266,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Max_Event_Size:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualsOperator))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 if (!ParseTextToken(out RealLiteral2 maxEventSize))
@@ -1282,7 +1282,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Memory_Partition_Mode:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualsOperator))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 switch (GetLookAheadTokenKind())
@@ -1302,7 +1302,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Track_Causality:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualsOperator))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 // TRACK_CAUSALITY and STARTUP_STATE share Limit, and one call parses only one
@@ -1317,7 +1317,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Startup_State:
                 Advance();
 
-                if (!TryConsumeToken(TokenId.EqualsOperator))
+                if (!TryConsumeToken(TokenId.Equality))
                     return false;
 
                 if (!ParseOnOffOption(out OnOffOptionNode startupState))
@@ -1403,7 +1403,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             statement.Right = variableName;
 
-            if (!TryConsumeToken(TokenId.EqualsOperator))
+            if (!TryConsumeToken(TokenId.Equality))
                 return false;
         }
 

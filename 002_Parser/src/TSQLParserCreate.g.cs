@@ -247,7 +247,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 Advance();
                 if (!TryConsumeToken(TokenId.SecurityIdentifier)) return false;
             }
-            else if (MultiPartIdentifierStartSet[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+            else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
             {
                 FullyQualifiedNameNode i;
                 if (!ParseMultiPartIdentifier(out i)) return false;

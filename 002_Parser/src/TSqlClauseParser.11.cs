@@ -863,7 +863,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         else if (kind == TokenId.OpenParen || kind == TokenId.Select)
         {
             SelectStatement select;
-            if (!ParseQuerySpecification(out select))
+            if (!ParseSelectStatement(out select))
                 return false;
             statement.Top = select;
         }

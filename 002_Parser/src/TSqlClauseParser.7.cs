@@ -34,7 +34,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 result.Argument = op1; result.SetDbccType(DbccType.CheckAlloc);
                 break;
             case TokenId.Checkcatalog:
-                if (!ParseCheckTableOptions(out var op2)) return false;
+                if (!ParseCheckTableOptions(out ChildAndListNode op2)) return false;
                 result.Option = op2; result.SetDbccType(DbccType.CheckCatalog);
                 break;
             case TokenId.Checkconstraints:

@@ -227,13 +227,31 @@ internal sealed partial class TSqlClauseParser
         if (!ParseSelectOptions(out var with)) return false;
         if (AheadIsTokenSequence(TokenId.Select) || AheadIsTokenSequence(TokenId.OpenParen, TokenId.Select))
         {
-            if (!ParseQuerySpecification(out SelectStatement select)) return false;
+            if (!ParseSelectStatement(out SelectStatement select)) return false;
             select.WithClause = with;
             statement = select;
             return true;
         }
         if (!ParseStatement(out var inner)) return false;
         statement = inner;
+        return true;
+    }
+
+    /// <summary>
+    /// A SELECT statement: the query expression with its ORDER BY, set operators and FOR clause,
+    /// then an optional OPTION ( query_hint [ , ... ] ).
+    /// </summary>
+    private bool ParseSelectStatement(out SelectStatement node)
+    {
+        node = new SelectStatement(LookAheadToken.TextRange);
+        if (!ParseSelectQueryBody(out QueryExpressionNode query)) return false;
+        node.SelectClause = query;
+        if (GetLookAheadTokenKind() == TokenId.Option)
+        {
+            if (!ParseOptionClause(out OptionClause option)) return false;
+            node.QueryOption = option;
+        }
+        node.EndOffset = Token.EndOffset;
         return true;
     }
 
@@ -317,9 +335,85 @@ internal sealed partial class TSqlClauseParser
     private bool ParseResourcePoolDefinition(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
     private bool ParseStatisticsItem(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
     private bool ParseTableHintClause(out TableHintClause node) => ReadItemText(new TableHintClause(LookAheadToken.TextRange), out node);
-    private bool ParseWindowFrameClause(out SimpleName node) => ReadItemText(new SimpleName(LookAheadToken.TextRange), out node);
-    private bool ParseSetTermination(out SimpleName node) => ReadItemText(new SimpleName(LookAheadToken.TextRange), out node);
-    private bool ParseTableConstraint(out SimpleName node) => ReadItemText(new SimpleName(LookAheadToken.TextRange), out node);
-    private bool ParseTableIndexDefinition(out SimpleName node) => ReadItemText(new SimpleName(LookAheadToken.TextRange), out node);
-    private bool ParseColumnNameEntry(out SimpleName node) => ParseObjectNameToken(out node);
+    private bool ParseWindowFrameClause(out RowRangeClause node) => ReadItemText(new RowRangeClause(LookAheadToken.TextRange), out node);
+    private bool ParseSetTermination(out CreateTableStatement node) => ReadItemText(new CreateTableStatement(LookAheadToken.TextRange), out node);
+    private bool ParseTableConstraint(out TableConstraintNode node) => ReadItemText(new TableConstraintNode(LookAheadToken.TextRange), out node);
+    private bool ParseTableConstraint(out AlterTableConstraint node) => ReadItemText(new AlterTableConstraint(LookAheadToken.TextRange), out node);
+    private bool ParseTableIndexDefinition(out TableIndexDefinition node) => ReadItemText(new TableIndexDefinition(LookAheadToken.TextRange), out node);
+    private bool ParseColumnNameEntry(out ColumnReference node) => ReadItemText(new ColumnReference(LookAheadToken.TextRange), out node);
+    private bool ParseStatisticsOption(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
+    private bool ParseDbccSeedOption(out EmptyNode6 node) => ReadItemText(new EmptyNode6(LookAheadToken.TextRange), out node);
+    private bool ParseDbccMoveOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
+
+    // column definitions of other statements (OPENJSON WITH, table types, ALTER TABLE), read as text
+    private bool ParseColumnDefinition(out ColumnDefinitionNode7 node) => ReadItemText(new ColumnDefinitionNode7(LookAheadToken.TextRange), out node);
+    private bool ParseColumnDefinition(out ColumnDefinitionNode node) => ReadItemText(new ColumnDefinitionNode(LookAheadToken.TextRange), out node);
+    private bool ParseColumnDefinition(out ClauseListNode2 node) => ReadItemText(new ClauseListNode2(LookAheadToken.TextRange), out node);
+    private bool ParseColumnDefinition(out ExpressionQuadNode node) => ReadItemText(new ExpressionQuadNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>A file specification: ( NAME = ..., FILENAME = ..., SIZE = ... ) or a single option, read as text.</summary>
+    private bool ParseFileSpec(out SizeSpecNode2 node)
+    {
+        node = new SizeSpecNode2(LookAheadToken.TextRange);
+        return GetLookAheadTokenKind() == TokenId.OpenParen ? ReadParenthesizedText(node, out node) : ReadItemText(node, out node);
+    }
+
+    /// <summary>The DBCC CHECKCATALOG argument: [ ( database ) ] [ WITH option ], read as text.</summary>
+    private bool ParseCheckTableOptions(out ChildAndListNode node)
+    {
+        if (!ReadWordText(new ChildAndListNode(LookAheadToken.TextRange), out node)) return false;
+        if (TryConsumeToken(TokenId.With))
+        {
+            if (!HasLookAheadToken) return false;
+            Advance();
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>RETURN [ expression ], read as statement text.</summary>
+    private bool ParseParameterDeclaration(out SingleExpressionStatement node) =>
+        ParseStatementText(new SingleExpressionStatement(LookAheadToken.TextRange), false, out node);
+
+    /// <summary>OPEN MASTER KEY DECRYPTION BY PASSWORD = '...', read as statement text.</summary>
+    private bool ParseOpenMasterKey(out MasterKeyStatement node) =>
+        ParseStatementText(new MasterKeyStatement(LookAheadToken.TextRange), false, out node);
+
+    /// <summary>The function call of an ODBC {fn ...} escape, read as text.</summary>
+    private bool ParseFunctionCall(out QueryOptionsNode node) => ReadCallText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>ROLLUP ( ... ) / CUBE ( ... ) of GROUP BY, read as text.</summary>
+    private bool ParsePartitionByClause(out ItemListNode11 node) => ReadCallText(new ItemListNode11(LookAheadToken.TextRange), out node);
+
+    /// <summary>
+    /// FROM table_source [ , ... ]: the keyword (consumed unchecked) and the comma-separated table
+    /// sources, each with its joins (AlterStatementParser2's FROM list, over this class's ParseTableSource).
+    /// </summary>
+    private bool ParseItemList(out TableSourceList node)
+    {
+        node = new TableSourceList(LookAheadToken.TextRange);
+        Advance();
+        if (!ParseTableSource(out TableSourceNode first)) return false;
+        node.TableSources.Add(first);
+        while (GetLookAheadTokenKind() == TokenId.Comma)
+        {
+            Advance();
+            if (!ParseTableSource(out TableSourceNode next)) return false;
+            node.TableSources.Add(next);
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>A table-valued source read by name and call (the set-operator and table-reference operand), as text.</summary>
+    private bool ics(out QueryOptionsNode node) => ParseQueryOptions(out node);
+
+    /// <summary>The target of an aliased item, read as a call.</summary>
+    private bool igq(out WithClauseNode node) => ReadCallText(new WithClauseNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>A parameter's default value.</summary>
+    private bool hrt(out SqlExpression node) => ParseOrExpression(out node);
+
+    /// <summary>OPEN SYMMETRIC KEY ... / OPEN ALL ..., read as statement text.</summary>
+    private bool hri(out ChildStatement3 node) => ParseStatementText(new ChildStatement3(LookAheadToken.TextRange), false, out node);
 }

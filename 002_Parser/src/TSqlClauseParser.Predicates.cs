@@ -391,12 +391,11 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// An inclusive enum range from Until to Until_Done, so any member declared between those two
-    /// also matches. It depends on TokenId order in the same way as IsShortTokenRangeA.
+    /// UNTIL (the token kinds hold no Until_Done, so the range from Until to it is Until alone).
     /// </summary>
     private bool IsShortTokenRangeB()
     {
-        return this.GetLookAheadTokenKind() is >= TokenId.Until and <= TokenId.Until_Done;
+        return this.GetLookAheadTokenKind() is TokenId.Until;
     }
 
     private bool IsFetch()

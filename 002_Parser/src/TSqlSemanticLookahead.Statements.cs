@@ -304,4 +304,18 @@ internal abstract partial class TSqlSemanticLookahead
     protected bool ParseSetStatement(out WrapperStatementNode node) => ParseStatementText(new WrapperStatementNode(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseTruncateStatement(out CompoundStatement2 node) => ParseStatementText(new CompoundStatement2(LookAheadToken.TextRange), false, out node);
+
+    /// <summary>
+    /// Consumes the words of text (separated by spaces) as the next tokens, comparing each token's
+    /// text case-insensitively; false at the first that differs, with the words before it consumed.
+    /// </summary>
+    protected bool ConsumeKeywords(string text)
+    {
+        foreach (var word in text.Split(' ', System.StringSplitOptions.RemoveEmptyEntries))
+        {
+            if (!LookAheadIs(word)) return false;
+            Advance();
+        }
+        return true;
+    }
 }

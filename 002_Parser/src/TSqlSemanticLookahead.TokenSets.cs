@@ -200,4 +200,192 @@ internal abstract partial class TSqlSemanticLookahead
     /// <summary>CREATE / ALTER SEQUENCE: the words that open a sequence option (as ParseSequenceOption dispatches them).</summary>
     protected static readonly byte[] SequenceOptionStartTokens = TokenSet(
         TokenId.Start, TokenId.Restart, TokenId.Increment, TokenId.Minvalue, TokenId.Maxvalue, TokenId.Cycle, TokenId.Cache);
+
+    // The sets below are the ones the Synapse parser (TSqlClauseParser) reads; each is written from
+    // the branch it guards (the cases or the parser called under it).
+
+    /// <summary>The words after BEGIN that start a statement: TRAN/TRANSACTION, DISTRIBUTED, TRY, ATOMIC.</summary>
+    protected static readonly byte[] BeginStatementTokens = TokenSet(
+        TokenId.Tran, TokenId.Transaction, TokenId.Distributed, TokenId.Try, TokenId.Atomic);
+
+    /// <summary>What may start a statement in a script: the statement keywords, or a parenthesized SELECT.</summary>
+    protected static readonly byte[] ayig = Union(StatementStartTokens, TokenSet(TokenId.OpenParen));
+
+    /// <summary>A unary operator: +, - or ~.</summary>
+    protected static readonly byte[] _unaryExpressionStartFirst = TokenSet(TokenId.Addition, TokenId.Subtraction, TokenId.BitwiseNot);
+
+    /// <summary>Same as _unaryExpressionStartFirst: what starts a signed value.</summary>
+    protected static readonly byte[] CanStartSignedScalar = _unaryExpressionStartFirst;
+
+    /// <summary>Same as _unaryExpressionStartFirst, for the signed primary of the additive chain.</summary>
+    protected static readonly byte[] ayiq = _unaryExpressionStartFirst;
+
+    /// <summary>Same as _unaryExpressionStartFirst, where an expression is tested by its sign.</summary>
+    protected static readonly byte[] _expressionStartSymbols = _unaryExpressionStartFirst;
+
+    /// <summary>The additive operators: +, -, &amp;, |, ^.</summary>
+    protected static readonly byte[] ayin = TokenSet(
+        TokenId.Addition, TokenId.Subtraction, TokenId.BitwiseAnd, TokenId.BitwiseOr, TokenId.BitwiseXor);
+
+    /// <summary>The multiplicative operators: *, /, %.</summary>
+    protected static readonly byte[] ayll = TokenSet(TokenId.Multiplication, TokenId.Division, TokenId.PercentageSign);
+
+    /// <summary>The literals ParseLiteral reads: numbers, money, binary, strings and NULL.</summary>
+    protected static readonly byte[] aymk = Union(LiteralFirstSet, TokenSet(TokenId.Null));
+
+    /// <summary>The niladic date and time functions.</summary>
+    protected static readonly byte[] aykv = TokenSet(
+        TokenId.Getdate, TokenId.Getutcdate, TokenId.Sysdatetime, TokenId.Sysdatetimeoffset, TokenId.Sysutcdatetime,
+        TokenId.Current_Timezone, TokenId.Current_Timestamp);
+
+    /// <summary>The niladic user functions.</summary>
+    protected static readonly byte[] _simpleExpressionStartSymbols = TokenSet(
+        TokenId.Current_Timestamp, TokenId.Current_User, TokenId.Session_User, TokenId.System_User, TokenId.User);
+
+    /// <summary>The size units that may follow a size value.</summary>
+    protected static readonly byte[] _valueExpressionPostfixSizeFollow = SizeUnitTokens;
+
+    /// <summary>The built-in type keywords the data type parser names.</summary>
+    protected static readonly byte[] BuiltInTypeTokens = TokenSet(
+        TokenId.Bigint, TokenId.Bit, TokenId.Date, TokenId.Datetime, TokenId.Datetime2, TokenId.Dec, TokenId.Decimal,
+        TokenId.Float, TokenId.Int, TokenId.Integer, TokenId.Money, TokenId.Numeric, TokenId.Real,
+        TokenId.Smalldatetime, TokenId.Smallint, TokenId.Smallmoney, TokenId.Tinyint);
+
+    /// <summary>Same as BuiltInTypeTokens, where a data type may start.</summary>
+    protected static readonly byte[] DataTypeStartTokens = BuiltInTypeTokens;
+
+    /// <summary>What starts a qualified (type, column, object) name besides an identifier.</summary>
+    protected static readonly byte[] TypeNameStartTokens = ObjectNameStartTokens;
+
+    /// <summary>Same as ObjectNameStartTokens, for a column reference.</summary>
+    protected static readonly byte[] ColumnReferenceStartTokens = ObjectNameStartTokens;
+
+    /// <summary>Same as ObjectNameStartTokens, for an identifier.</summary>
+    protected static readonly byte[] IdentifierStartSet = ObjectNameStartTokens;
+
+    /// <summary>Same as ObjectNameStartTokens, for a name in a list.</summary>
+    protected static readonly byte[] aylm = ObjectNameStartTokens;
+
+    /// <summary>Same as ObjectNameStartTokens, for a key or stoplist name.</summary>
+    protected static readonly byte[] KeyNameStartTokens = ObjectNameStartTokens;
+
+    /// <summary>Same as ObjectNameStartTokens, for a stoplist source.</summary>
+    protected static readonly byte[] StoplistSourceTokens = ObjectNameStartTokens;
+
+    /// <summary>The limited table hints.</summary>
+    protected static readonly byte[] TableHintFirstTokens = TokenSet(
+        TokenId.Fastfirstrow, TokenId.Holdlock, TokenId.Ignore_Constraints, TokenId.Ignore_Triggers,
+        TokenId.Keepdefaults, TokenId.Keepidentity, TokenId.Noexpand, TokenId.Nolock, TokenId.Nowait,
+        TokenId.Paglock, TokenId.Readcommitted, TokenId.Readcommittedlock, TokenId.Readpast,
+        TokenId.Repeatableread, TokenId.Rowlock, TokenId.Serializable, TokenId.Snapshot, TokenId.Tablock,
+        TokenId.Tablockx, TokenId.Updlock, TokenId.Xlock, TokenId.Index);
+
+    /// <summary>The table hints, and the comma between them (the list loop eats it).</summary>
+    protected static readonly byte[] TableHintClauseFirstTokens = Union(TableHintFirstTokens, TokenSet(TokenId.Comma));
+
+    /// <summary>Options of UPDATE STATISTICS, and the comma between them.</summary>
+    protected static readonly byte[] StatisticsOptionStartTokens = TokenSet(
+        TokenId.Comma, TokenId.Fullscan, TokenId.Sample, TokenId.Norecompute, TokenId.Incremental);
+
+    /// <summary>The rowset functions that may stand as a table source or INSERT target.</summary>
+    protected static readonly byte[] RowsetFunctionFirstTokens = TokenSet(
+        TokenId.Openrowset, TokenId.Openquery, TokenId.Opendatasource, TokenId.Openxml, TokenId.Openjson,
+        TokenId.Predict);
+
+    /// <summary>Same as RowsetFunctionFirstTokens, for the INSERT target.</summary>
+    protected static readonly byte[] RowsetFunctionStartTokens = RowsetFunctionFirstTokens;
+
+    /// <summary>What a function used as a table source may start with besides a name: the scope qualifier.</summary>
+    protected static readonly byte[] UserDefinedFunctionFirstTokens = ObjectNameStartTokens;
+
+    /// <summary>The column constraint words of a column definition.</summary>
+    protected static readonly byte[] ColumnConstraintStartTokens = TokenSet(
+        TokenId.Constraint, TokenId.Primary, TokenId.Unique, TokenId.Check, TokenId.References, TokenId.Foreign,
+        TokenId.Default, TokenId.Clustered, TokenId.Nonclustered);
+
+    /// <summary>The column options of ALTER COLUMN: CONSTRAINT, DEFAULT.</summary>
+    protected static readonly byte[] ColumnOptionStartTokens = TokenSet(TokenId.Constraint, TokenId.Default);
+
+    /// <summary>The column attributes that follow an ALTER COLUMN definition without separators.</summary>
+    protected static readonly byte[] AlterColumnItemStartTokens = TokenSet(
+        TokenId.Sparse, TokenId.Masked, TokenId.Hidden, TokenId.Rowguidcol, TokenId.Persisted, TokenId.Filestream,
+        TokenId.Encrypted, TokenId.Generated);
+
+    /// <summary>A frame bound that starts with UNBOUNDED, CURRENT ROW or a count.</summary>
+    protected static readonly byte[] PrecedingFrameBoundStartTokens = TokenSet(
+        TokenId.Unbounded, TokenId.Current, TokenId.IntegerLiteral);
+
+    /// <summary>The set operators that continue a query.</summary>
+    protected static readonly byte[] aylq = SetOperatorTokens;
+
+    /// <summary>ASC or DESC after an ordering expression.</summary>
+    protected static readonly byte[] ayji = TokenSet(TokenId.Asc, TokenId.Desc);
+
+    /// <summary>The time units after a retention threshold.</summary>
+    protected static readonly byte[] ayla = TokenSet(TokenId.Days, TokenId.Hours, TokenId.Minutes);
+
+    /// <summary>The change tracking options.</summary>
+    protected static readonly byte[] aync = TokenSet(TokenId.Change_Retention, TokenId.Auto_Cleanup);
+
+    /// <summary>Same as aync.</summary>
+    protected static readonly byte[] aylb = aync;
+
+    /// <summary>An argument's leading words besides an expression: DEFAULT, OUTPUT.</summary>
+    protected static readonly byte[] ArgumentStartSet = TokenSet(TokenId.Default, TokenId.Out, TokenId.Output);
+
+    /// <summary>A function argument's quantifier: ALL, DISTINCT.</summary>
+    protected static readonly byte[] ArgumentStartTokens = TokenSet(TokenId.All, TokenId.Distinct);
+
+    /// <summary>What starts an EXECUTE module call besides a name: a variable holding the module.</summary>
+    protected static readonly byte[] ModuleCallStartTokens = TokenSet(TokenId.LocalVar);
+
+    /// <summary>A variable that may lead an optional clause.</summary>
+    protected static readonly byte[] OptionalVariableLeadTokens = TokenSet(TokenId.LocalVar, TokenId.TempVar);
+
+    /// <summary>What a SELECT option list item starts with: XMLNAMESPACES or a variable.</summary>
+    protected static readonly byte[] SelectOptionStartTokens = TokenSet(TokenId.Xmlnamespaces, TokenId.LocalVar, TokenId.TempVar);
+
+    /// <summary>GROUP BY items that start with a keyword: ALL, CUBE, ROLLUP, and a parenthesized group.</summary>
+    protected static readonly byte[] GroupByItemStartTokens = TokenSet(TokenId.All, TokenId.Cube, TokenId.Rollup, TokenId.OpenParen);
+
+    /// <summary>The query hints of OPTION ( ... ).</summary>
+    protected static readonly byte[] CanStartQueryHintOption = TokenSet(
+        TokenId.Hash, TokenId.Order, TokenId.Concat, TokenId.Union, TokenId.Merge, TokenId.Loop, TokenId.Group,
+        TokenId.Force, TokenId.Maxdop, TokenId.Recompile, TokenId.Optimize, TokenId.Fast, TokenId.Label);
+
+    /// <summary>The distribution values of a table: HASH, ROUND_ROBIN, REPLICATE.</summary>
+    protected static readonly byte[] ClusterTypeValueTokens = TokenSet(TokenId.Hash, TokenId.Round_Robin, TokenId.Replicate);
+
+    /// <summary>CLUSTERED or NONCLUSTERED before an index kind.</summary>
+    protected static readonly byte[] _clStartSymbols = TokenSet(TokenId.Clustered, TokenId.Nonclustered);
+
+    /// <summary>The modules CREATE OR ALTER / CREATE may name: function, procedure, trigger, view.</summary>
+    protected static readonly byte[] _createOrReplaceStartSymbols = TokenSet(
+        TokenId.Function, TokenId.Proc, TokenId.Procedure, TokenId.Trigger, TokenId.View, TokenId.Materialized);
+
+    /// <summary>What an expression in an option may start with besides a name: a variable, a dot, '('.</summary>
+    protected static readonly byte[] _esStartSymbols = TokenSet(TokenId.LocalVar, TokenId.TempVar, TokenId.Dot, TokenId.OpenParen);
+
+    /// <summary>The body of a module: EXTERNAL NAME, or a statement.</summary>
+    protected static readonly byte[] ProcedureBodyStartTokens = Union(StatementStartTokens, TokenSet(TokenId.External));
+
+    /// <summary>The three-argument call's leading value: a literal, a variable or a sign.</summary>
+    protected static readonly byte[] TripleArgumentFirstSet = Union(SignedScalarFirstSet, TokenSet(TokenId.LocalVar, TokenId.BitwiseNot));
+
+    /// <summary>What may follow CREATE USER name: FOR/FROM LOGIN, CERTIFICATE, ASYMMETRIC KEY, EXTERNAL PROVIDER, WITHOUT LOGIN.</summary>
+    protected static readonly byte[] CreateUserSourceStartSet = TokenSet(
+        TokenId.For, TokenId.From, TokenId.Without, TokenId.External);
+
+    /// <summary>The authentication word after WINDOWS: NEGOTIATE, KERBEROS, NTLM.</summary>
+    protected static readonly byte[] WindowsAuthOptionSet = TokenSet(TokenId.Negotiate, TokenId.Kerberos, TokenId.Ntlm);
+
+    /// <summary>The options of a symmetric key.</summary>
+    protected static readonly byte[] SymmetricKeyOptionStartTokens = TokenSet(
+        TokenId.Key_Source, TokenId.Identity_Value, TokenId.Algorithm, TokenId.Provider_Key_Name, TokenId.Creation_Disposition);
+
+    /// <summary>The audit specification actions: ADD, DROP.</summary>
+    protected static readonly byte[] AuditItemStartTokens = TokenSet(TokenId.Add, TokenId.Drop);
+
+    /// <summary>What OPEN may name besides a cursor: MASTER KEY, SYMMETRIC KEY.</summary>
+    protected static readonly byte[] aymi = TokenSet(TokenId.Master, TokenId.Symmetric);
 }

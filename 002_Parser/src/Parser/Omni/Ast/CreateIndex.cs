@@ -12,7 +12,7 @@ using Parser.Base.Interfaces.Ast;
 namespace Parser.Omni.Ast
 {
     /// <summary>
-    /// Kind of index, recorded on CreateIndex.Type. Bitmap also appears in IndexMethod, but the two
+    /// Kind of index; CreateIndex.Type records Parser.Omni.IndexType, shared with TableIndex. Bitmap also appears in IndexMethod, but the two
     /// enums are separate, so each value must be read from its own property.
     /// </summary>
     public enum IndexType
@@ -69,7 +69,7 @@ namespace Parser.Omni.Ast
         [Child]
         public Identifier Name { get { return field; } init { field = value; value?.SetParentNode(this); } }
 
-        public IndexType Type { get { return field; } init { field = value; } }
+        public Parser.Omni.IndexType Type { get { return field; } init { field = value; } }
 
         [Child]
         public FullName OnTable { get { return field; } init { field = value; value?.SetParentNode(this); } }

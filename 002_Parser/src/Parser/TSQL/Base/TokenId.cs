@@ -2222,5 +2222,8 @@ namespace Parser.TSQL.Base
         ColumnSet,
         TableOrViewName,
         TableOrViewNameOrRpcProcedureOrFunction,
+        // Kinds the Synapse parser names and no lexer table yields (so its tests of them never hold).
+        Special,
+        EncryptionByPassPhrase,
     }
 }
