@@ -212,4 +212,170 @@ internal sealed partial class AlterStatementParser
         node.EndOffset = Token.EndOffset;
         return true;
     }
+
+	// from AlterStatementParser2 (AlterStatementParser2.Private.cs); the column-level form starts at REFERENCES
+    /// <summary>
+    /// Parses FOREIGN KEY (cols) REFERENCES table [(cols)], then any number of ON DELETE or ON
+    /// UPDATE actions and an optional NOT FOR REPLICATION. For FOREIGN KEY (a, b) REFERENCES dbo.T
+    /// (x, y) ON DELETE CASCADE NOT FOR REPLICATION the node gets Columns [a, b], ReferencedTable
+    /// dbo.T, ReferencedColumns [x, y], delete action Cascade and the replication flag set. The two
+    /// column lists are not compared in length here. A column constraint may start at REFERENCES,
+    /// with no FOREIGN KEY (cols) before it; Columns then stays empty.
+    /// </summary>
+    private bool ParseForeignKeyConstraint(out ForeignKeyConstraint a)
+    {
+        Parser.TSQL.Base.TokenId id;
+
+        // The node is created before any token is checked, so the caller always receives a node,
+        // only partly filled when false is returned, starting at the FOREIGN token's range.
+        var lt = LookAheadToken;
+        a = new ForeignKeyConstraint(lt.TextRange);
+
+        if (GetLookAheadTokenKind() != Parser.TSQL.Base.TokenId.References)
+        {
+            if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Foreign)) { return false; }
+            if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Key)) { return false; }
+            if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParen)) { return false; }
+            SimpleName first;
+            if (!ParseIdentifier2(out first)) { return false; }
+            a.Columns.Add(first);
+            // Each comma must be followed by another column; a trailing comma before the close
+            // paren makes ParseIdentifier2 fail.
+            while (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Comma)
+            {
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Comma)) { return false; }
+                SimpleName temp;
+                if (!ParseIdentifier2(out temp)) { return false; }
+                a.Columns.Add(temp);
+            }
+            if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) { return false; }
+        }
+        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.References)) { return false; }
+        FullyQualifiedNameNode table;
+        if (!ParseMultiPartIdentifier(out table)) { return false; }
+        a.ReferencedTable = table;
+        // The referenced column list is optional; when it is absent ReferencedColumns stays empty.
+        if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.OpenParen)
+        {
+            if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParen)) { return false; }
+            SimpleName referenced;
+            if (!ParseIdentifier2(out referenced)) { return false; }
+            a.ReferencedColumns.Add(referenced);
+            while (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Comma)
+            {
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Comma)) { return false; }
+                SimpleName temp;
+                if (!ParseIdentifier2(out temp)) { return false; }
+                a.ReferencedColumns.Add(temp);
+            }
+            if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) { return false; }
+        }
+        // ON clauses repeat until a non-ON token, so ON DELETE and ON UPDATE may both appear in
+        // either order, and repeating one calls its setter again. An ON followed by anything other
+        // than DELETE or UPDATE fails the whole constraint.
+        while (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.On)
+        {
+            if (!TryConsumeToken(Parser.TSQL.Base.TokenId.On)) { return false; }
+            id = GetLookAheadTokenKind();
+            if (id == Parser.TSQL.Base.TokenId.Delete)
+            {
+                Advance();
+                // After DELETE exactly one action must follow: CASCADE, SET DEFAULT, SET NULL or
+                // NO ACTION; SET and NO each need their second word or the parse fails.
+                id = GetLookAheadTokenKind();
+                if (id == Parser.TSQL.Base.TokenId.Cascade)
+                {
+                    Advance();
+                    a.SetDeleteAction(Parser.TSQL.Base.ForeignKeyAction.Cascade);
+                }
+                else if (id == Parser.TSQL.Base.TokenId.Set)
+                {
+                    Advance();
+                    id = GetLookAheadTokenKind();
+                    if (id == Parser.TSQL.Base.TokenId.Default)
+                    {
+                        Advance();
+                        a.SetDeleteAction(Parser.TSQL.Base.ForeignKeyAction.SetDefault);
+                    }
+                    else if (id == Parser.TSQL.Base.TokenId.Null)
+                    {
+                        Advance();
+                        a.SetDeleteAction(Parser.TSQL.Base.ForeignKeyAction.SetNull);
+                    }
+                    else
+                    {
+                        return false;
+                    }
+                }
+                else if (id == Parser.TSQL.Base.TokenId.No)
+                {
+                    Advance();
+                    if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Action)) { return false; }
+                    a.SetDeleteAction(Parser.TSQL.Base.ForeignKeyAction.NoAction);
+                }
+                else
+                {
+                    return false;
+                }
+            }
+            else if (id == Parser.TSQL.Base.TokenId.Update)
+            {
+                Advance();
+                // Accepts the same four actions as the DELETE branch, recorded through
+                // SetUpdateAction instead.
+                id = GetLookAheadTokenKind();
+                if (id == Parser.TSQL.Base.TokenId.Cascade)
+                {
+                    Advance();
+                    a.SetUpdateAction(Parser.TSQL.Base.ForeignKeyAction.Cascade);
+                }
+                else if (id == Parser.TSQL.Base.TokenId.Set)
+                {
+                    Advance();
+                    id = GetLookAheadTokenKind();
+                    if (id == Parser.TSQL.Base.TokenId.Default)
+                    {
+                        Advance();
+                        a.SetUpdateAction(Parser.TSQL.Base.ForeignKeyAction.SetDefault);
+                    }
+                    else if (id == Parser.TSQL.Base.TokenId.Null)
+                    {
+                        Advance();
+                        a.SetUpdateAction(Parser.TSQL.Base.ForeignKeyAction.SetNull);
+                    }
+                    else
+                    {
+                        return false;
+                    }
+                }
+                else if (id == Parser.TSQL.Base.TokenId.No)
+                {
+                    Advance();
+                    if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Action)) { return false; }
+                    a.SetUpdateAction(Parser.TSQL.Base.ForeignKeyAction.NoAction);
+                }
+                else
+                {
+                    return false;
+                }
+            }
+            else
+            {
+                return false;
+            }
+        }
+        // NOT must be followed by FOR REPLICATION; tokens are consumed one at a time, so a failure
+        // after NOT leaves the earlier ones consumed.
+        if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Not)
+        {
+            if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Not)) { return false; }
+            if (!TryConsumeToken(Parser.TSQL.Base.TokenId.For)) { return false; }
+            if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Replication)) { return false; }
+            a.SetNotForReplication(true);
+        }
+        // Token is the last consumed token, so the node ends at the final keyword or close paren
+        // actually read.
+        a.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

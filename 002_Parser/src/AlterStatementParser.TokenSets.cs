@@ -42,7 +42,7 @@ internal sealed partial class AlterStatementParser
     private static readonly byte[] InsertTargetFirstTokens = ObjectNameStartTokens;
     private static readonly byte[] ColumnNameStartTokens = ObjectNameStartTokens;
     private static readonly byte[] TypeNameStartTokens = ObjectNameStartTokens;
-    private static readonly byte[] WithItemStartTokens = ObjectNameStartTokens;
+    private static readonly byte[] WithItemStartTokens = Join(ObjectNameStartTokens, Tokens(TokenId.Xmlnamespaces));
     private static readonly byte[] SecurityNameStartTokens = Tokens(TokenId.LocalVar, TokenId.TempVar);
 
     /// <summary>A transaction or savepoint name after TRAN: a name or a variable.</summary>
@@ -200,7 +200,7 @@ internal sealed partial class AlterStatementParser
         TokenId.Paglock, TokenId.Readcommitted, TokenId.Readpast, TokenId.Readuncommitted, TokenId.Repeatableread,
         TokenId.Rowlock, TokenId.Serializable, TokenId.Snapshot, TokenId.Tablock, TokenId.Tablockx, TokenId.Updlock,
         TokenId.Xlock, TokenId.Noexpand, TokenId.Keepidentity, TokenId.Keepdefaults, TokenId.Ignore_Constraints,
-        TokenId.Ignore_Triggers, TokenId.Spatial_Window_Max_Cells, TokenId.Comma);
+        TokenId.Ignore_Triggers, TokenId.Spatial_Window_Max_Cells, TokenId.Fastfirstrow, TokenId.Readcommittedlock, TokenId.Comma);
     private static readonly byte[] LimitedTableHintTokens = TableHintTokens;
 
     /// <summary>The query hints of OPTION (...) that the hint switch reads.</summary>

@@ -831,7 +831,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 				}
 
 				StatementBlock6 result_3;
-				if (!TryParseDeclareCursor(out result_3))
+				if (!ParseDeclareCursor(out result_3))
 				{
 					return false;
 				}

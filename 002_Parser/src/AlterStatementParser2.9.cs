@@ -155,10 +155,10 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 node.DataSource = locationPath;
                 break;
             default:
-                // Any other token enters the reject-option branch only when bddn has a nonzero
+                // Any other token enters the reject-option branch only when RejectOptionStartTokens has a nonzero
                 // entry at its token id. ParseRejectOption still checks the keyword itself and
                 // fails on anything it does not know.
-                if (bddn[(int)LookAheadToken.Id] != 0)
+                if (RejectOptionStartTokens[(int)LookAheadToken.Id] != 0)
                 {
                     if (!ParseRejectOption(out var firstRejectOption))
                     {

@@ -600,7 +600,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 						{
 							case TokenId.Catalog:
 								{
-									if (!ParseAlterFulltextCatalogStatement(out AlterFulltextCatalogStatement alterFulltextCatalog))
+									if (!ParseAlterFulltextCatalogStatement(out Parser.Db2.Ast.AlterFulltextCatalogStatement alterFulltextCatalog))
 									{
 										return false;
 									}

@@ -249,7 +249,7 @@ internal sealed partial class AlterStatementParser3
         TokenId.Paglock, TokenId.Readcommitted, TokenId.Readpast, TokenId.Readuncommitted, TokenId.Repeatableread,
         TokenId.Rowlock, TokenId.Serializable, TokenId.Snapshot, TokenId.Tablock, TokenId.Tablockx, TokenId.Updlock,
         TokenId.Xlock, TokenId.Noexpand, TokenId.Keepidentity, TokenId.Keepdefaults, TokenId.Ignore_Constraints,
-        TokenId.Ignore_Triggers, TokenId.Spatial_Window_Max_Cells, TokenId.Comma);
+        TokenId.Ignore_Triggers, TokenId.Spatial_Window_Max_Cells, TokenId.Fastfirstrow, TokenId.Readcommittedlock, TokenId.Comma);
 
     /// <summary>As TableHintTokens.</summary>
     private static readonly byte[] TableHintLimitedTokens = TableHintTokens;

@@ -412,7 +412,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
         if (GetLookAheadTokenKind() == TokenId.With)
         {
-            if (!ParseElementList(out var tableHints)) { return false; }
+            if (!ParseTableHintList(out var tableHints)) { return false; }
             output.Output = tableHints;
         }
 
@@ -697,13 +697,13 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 output.Condition = time;
                 break;
             // Only the open parenthesis is consumed; GET and RECEIVE are left for
-            // ParseTwoPartStatement and ParseTopTargetClause, which start on those keywords.
+            // ParseGetConversationGroupStatement and ParseTopTargetClause, which start on those keywords.
             case TokenId.OpenParen:
                 Advance();
                 switch (GetLookAheadTokenKind())
                 {
                     case TokenId.Get:
-                        if (!ParseTwoPartStatement(out var getConversationGroup)) { return false; }
+                        if (!ParseGetConversationGroupStatement(out var getConversationGroup)) { return false; }
                         output.Delay = getConversationGroup;
                         output.SetWaitForType(WaitForType.GetConversationGroup);
                         break;

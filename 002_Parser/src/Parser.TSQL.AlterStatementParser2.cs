@@ -441,7 +441,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
     /// Reads one grouping-set element. A parenthesised list becomes a Simple item whose Members are
     /// the expressions inside, and a bare expression becomes a Simple item with one member. CUBE
     /// and ROLLUP are reached only when the token cannot start an expression: CUBE's list is stored
-    /// in Alias via TryParseColumnNameList and ROLLUP's in Expression via
+    /// in Alias via ParseColumnNameList and ROLLUP's in Expression via
     /// ParseParenthesizedExpressionList.
     /// </summary>
     private bool ParseGroupingSetItem(out GroupingSetItem gsip)
@@ -509,7 +509,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             {
                 case TokenId.Cube:
                     {
-                        if (! TryParseColumnNameList(out ColumnList3 cu))
+                        if (! ParseColumnNameList(out ColumnList3 cu))
                         {
                             return false;
                         }
@@ -994,7 +994,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
         if (GetLookAheadTokenKind() == TokenId.With)
         {
-            if (! ParseWithElementList(out ElementListNode hints))
+            if (! ParseTableHintList(out ElementListNode hints))
             {
                 return false;
             }

@@ -1227,7 +1227,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.Synonym:
-					if (!TryParseOptionAssignment(out CreateSynonymStatement synonymNode))
+					if (!ParseNameAssignment(out CreateSynonymStatement synonymNode))
 					{
 						return (false);
 					}
@@ -1235,7 +1235,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.User:
-					if (!TryParseCreateUser(out CreateUserTypeStatement userNode))
+					if (!ParseCreateUser(out CreateUserTypeStatement userNode))
 					{
 						return (false);
 					}

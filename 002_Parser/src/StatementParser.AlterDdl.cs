@@ -988,7 +988,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             // blocks to ParseBlockStatement.
             if (AheadIsTokenSequence(TokenId.Begin, TokenId.Atomic))
             {
-                if (!ParseStatementAndBlock(out var atomicBlockResult))
+                if (!ParseAtomicBlock(out var atomicBlockResult))
                 {
                     return false;
                 }

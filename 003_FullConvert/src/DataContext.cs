@@ -1,7 +1,8 @@
 /*
  * Added (issue 11): one worker of TableReplicator, written from its callers (TableReplicator, the
  * work-item handlers in this part: DatabaseConnector2, SqlExecution, ShutdownHelper, TableCreator,
- * BoundaryQuery, CounterIncrement). A Connect item gives the worker its own connections: the
+ * BoundaryQuery, CounterIncrement; and the ones added for the jobs: MetadataReader, TableDataLoader,
+ * TargetObjectCreator, DataComparer, DataSynchronizer). A Connect item gives the worker its own connections: the
  * sources by alias (him) and the target (pem). hit carries out one WorkItem2 with the handler of its
  * type and turns every outcome into a ResultTuple; the worker's log lines go to the run through the
  * gateway (failures as alerts, statements and trace lines as progress lines).

@@ -64,7 +64,7 @@ public static class DataSynchronizer
                 {
                     IsTrial = table.GetUseBulkCopy()
                 };
-                await using var loader = new ReplicationEngine.Loader(target, table.TargetName, table.ColumnMappings, TableDataLoader.ToLoaderMode(table.LoadMode))
+                await using var loader = new ReplicationEngine.Loader(target, table.TargetName, table.ColumnMappings, MetadataLoader.ToLoaderMode(table.LoadMode))
                 {
                     ReportError = e => context.hiv(e.Message, e.StackTrace),
                     LogSql = sql => context.hiy(sql, 0, stats.Slice),

@@ -67,7 +67,7 @@ public static class TableDataLoader
             IsTrial = load.IsTrial
         };
 
-        await using var loader = new ReplicationEngine.Loader(target, load.TableName, mapping, ToLoaderMode(load.LoadMode), statistics)
+        await using var loader = new ReplicationEngine.Loader(target, load.TableName, mapping, MetadataLoader.ToLoaderMode(load.LoadMode), statistics)
         {
             ProgressCallback = Report,
             ReportError = e => context.hiv(e.Message, e.StackTrace),
@@ -89,21 +89,4 @@ public static class TableDataLoader
             reporter.StartJob(status);
         }
     }
-
-    /// <summary>
-    /// The engines name their load modes their own way (IDatabase.OptimalLoadMode); the Loader
-    /// knows the same ways of writing rows by its names. Asked of 004 to be callable there
-    /// (/tmp/req-004.md, MetadataLoader.ToLoaderMode); replace this copy with that call once it is.
-    /// </summary>
-    internal static LoadMode ToLoaderMode(LoadMode mode) => mode switch
-    {
-        LoadMode.Bulk or LoadMode.BulkCopy or LoadMode.BulkInsert or LoadMode.COPY or LoadMode.BULK_INSERT => LoadMode.Copy,
-        LoadMode.SingleRowValues or LoadMode.Insert => LoadMode.InsertCopy,
-        LoadMode.MultiRowValues => LoadMode.InsertMultizoneCopy,
-        LoadMode.MultiRowSelect => LoadMode.Query,
-        LoadMode.SingleRowVarBinding => LoadMode.DifferentialCopy,
-        LoadMode.MultiInsertBlock => LoadMode.Script,
-        LoadMode.Hierarchical => LoadMode.DirectHierarchical,
-        _ => mode,
-    };
 }

@@ -35,13 +35,15 @@ public sealed partial class MetadataLoader
     /// The engines choose among their own load modes (IDatabase.OptimalLoadMode); the loader knows
     /// the same ways of writing rows by its own names: a bulk copy, one or many rows per INSERT
     /// ... VALUES, rows joined by SELECT ... UNION ALL, parameter-bound rows, or one statement per
-    /// row. A table's own copy settings (COPY, BULK_INSERT) ask for the bulk copy. Modes the
-    /// loader knows already pass unchanged.
+    /// row. A table's own copy settings (COPY, BULK_INSERT) ask for the bulk copy, a plain Insert
+    /// one row per INSERT, Hierarchical the hierarchical file writer. Modes the loader knows
+    /// already pass unchanged. (003's table-data handler maps its modes here too.)
     /// </summary>
-    private static LoadMode ToLoaderMode(LoadMode mode) => mode switch
+    internal static LoadMode ToLoaderMode(LoadMode mode) => mode switch
     {
         LoadMode.Bulk or LoadMode.BulkCopy or LoadMode.BulkInsert or LoadMode.COPY or LoadMode.BULK_INSERT => LoadMode.Copy,
-        LoadMode.SingleRowValues => LoadMode.InsertCopy,
+        LoadMode.SingleRowValues or LoadMode.Insert => LoadMode.InsertCopy,
+        LoadMode.Hierarchical => LoadMode.DirectHierarchical,
         LoadMode.MultiRowValues => LoadMode.InsertMultizoneCopy,
         LoadMode.MultiRowSelect => LoadMode.Query,
         LoadMode.SingleRowVarBinding => LoadMode.DifferentialCopy,

@@ -307,9 +307,7 @@ public sealed partial class ReplicationTable {
       return engineType switch {
         EngineType.DB2Luw => Parser.Db2.Analyzer.Partitions.AnalyzePartitions(ddl),
         EngineType.Teradata => Parser.Teradata.Analyzer.Partitions.AnalyzePartitions(ddl),
-        // Synapse's analyzer (Parser.TSQL.Synapse.Analyzer.Partitions) waits on 002's T-SQL parser (issue 7):
-        // until it is built, Synapse tables report unknown partitioning, as a failed analysis does.
-        // EngineType.Synapse => Parser.TSQL.Synapse.Analyzer.Partitions.AnalyzePartitions(ddl),
+        EngineType.Synapse => Parser.TSQL.Synapse.Analyzer.Partitions.AnalyzePartitions(ddl),
         _ => null
       };
     }
@@ -1731,7 +1729,8 @@ public sealed partial class ReplicationTable {
     int position = 0;
     // When the target keeps content in external storage, binary columns are replaced by reference
     // columns below.
-    bool storesExternally = state.Target.Info.StorageExternalConnInfo.StorageType != Meta.StorageType.None;
+    // Unset, 006's default, means no external storage was chosen, as None does.
+    bool storesExternally = state.Target.Info.StorageExternalConnInfo.StorageType is not (Meta.StorageType.Unset or Meta.StorageType.None);
     IExportDatabase exportDatabase = state.Source as IExportDatabase;
     bool shouldExport = exportDatabase?.ShouldExport ?? false;
     foreach (TableColumn sourceColumn in lookup.SourceTable.Columns) {

@@ -190,7 +190,8 @@ public static class TableExporter {
 			transformReader.IsTrial = job.IsIncremental;
 			transformReader.WhitelistedOffsets = job.GetPartitionIds();
 
-			if (targetDb.Info.StorageExternalConnInfo.StorageType != StorageType.LocalStorage) {
+			// Unset, 006's default, means no external storage was chosen (it has no storage factory).
+			if (targetDb.Info.StorageExternalConnInfo.StorageType is not (StorageType.Unset or StorageType.LocalStorage)) {
 				var bin = new ExternalFileWriter(targetDb.Info, job.TargetName, reporter.ReserveFileSequenceAsync);
 				transformReader.ExtractBlob = bin.WriteObject;
 			}

@@ -20,7 +20,6 @@ public class ComparisonTests(ITestOutputHelper output)
     [Fact]
     public async Task ComparisonCountsAndWritesTheAddedChangedAndDeletedRows()
     {
-        // the diff folder is per project id, shared by projects not saved yet: a table name of its own
         string items = $"fc3_items_{Guid.NewGuid():N}"[..18];
         string dir = Directory.CreateTempSubdirectory("fc-cmp-").FullName;
         string sourceFile = Sqlite(dir, "source.db", items, "(1, 'a'), (2, 'b'), (3, 'c')");
@@ -28,6 +27,8 @@ public class ComparisonTests(ITestOutputHelper output)
 
         var project = new ReplicationProject3();
         project.SetProjectUuid(Guid.NewGuid());
+        // as the project wizard does: the id names the project's diff folder
+        project.SetProjectId(Random.Shared.Next(int.MaxValue));
         project.Type = ReplicationProjectType.Replication;
         project.GetProjectSettings().SetParallelCount(2);
         await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(new ConnInfo { Type = EngineType.SQLite, Database = sourceFile }));

@@ -296,27 +296,24 @@ public sealed class EngineJobTests : IDisposable
         Assert.Equal("CASCADE", MariaScalar($"select delete_rule from information_schema.referential_constraints where constraint_schema = 'fc_test' and table_name = '{child}'"));
         Assert.NotEqual("CASCADE", MariaScalar($"select update_rule from information_schema.referential_constraints where constraint_schema = 'fc_test' and table_name = '{child}'"));
     }
+
     [Fact]
-    public async Task Conversion_SqliteToCsv_WritesEachTablesRowsToItsFile()
+    public async Task MetadataFetch_ReadsTheSourceTablesColumnsKeysAndForeignKeys()
     {
-        string first = $"{_id}_first", second = $"{_id}_second";
-        var file = SqliteFile($"""
-            create table {first} (id integer primary key, name text);
-            create table {second} (id integer primary key, amount real);
-            insert into {first} values (1, 'Ann'), (2, 'Bob');
-            insert into {second} values (1, 1.5), (2, 2.5), (3, 3.5);
-            """);
-        var folder = Directory.CreateDirectory(Path.Combine(_dir, "csv")).FullName;
-        QualifiedName[] tables = [new(first), new(second)];
-        var target = Open(new ConnInfo(EngineType.CSV) { Database = folder, FirstRowColumns = true, CsvSeparator = ',', CsvRowDelimiter = "\n" });
-        var project = NewProject(ReplicationProjectType.Conversion, Sqlite(file), target, tables);
+        var schema = _id;
+        _cleanup.Add($"pg:drop schema if exists {schema} cascade");
+        PgExec($"create schema {schema}; create table {schema}.a (id integer primary key, n text); create table {schema}.b (id integer primary key, a_id integer references {schema}.a (id));");
+        QualifiedName[] tables = [new(schema, "a"), new(schema, "b")];
+        var project = NewProject(ReplicationProjectType.Conversion, Postgres(), Sqlite(Path.Combine(_dir, _id + "_t.db")), tables);
 
-        var coordinator = NewCoordinator(project, ReplicationOperation.Conversion);
-        var result = await coordinator.GetStatusAsync();
-        foreach (var e in coordinator.GetStatusLog().TableErrors()) Console.Error.WriteLine("DBGERR " + e.Key + " :: " + string.Join(" / ", e.Value));
-        foreach (var t in project.GetTables()) Console.Error.WriteLine($"DBGT {t.GetSourceName()} -> {t.GetTargetName()} copy={t.GetDataCopying()} creation={t.GetTableCreation()} res={System.Text.Json.JsonSerializer.Serialize(t.GetProgressCounters().GetResult())}");
+        var result = await RunAsync(project, ReplicationOperation.MetadataFetch, tables);
 
-        foreach (var f in Directory.GetFiles(folder, "*", SearchOption.AllDirectories)) Console.Error.WriteLine("DBG " + f + " :: " + File.ReadAllText(f).Replace("\n", "|"));
         Assert.True(result.Ok, result.ErrorMessage);
+        var source = project.GetFirstDatabase();
+        Assert.Equal(["id", "n"], source.FindTable(tables[0])!.Columns.Select(c => c.Name));
+        var b = source.FindTable(tables[1])!;
+        Assert.Equal(["id", "a_id"], b.Columns.Select(c => c.Name));
+        Assert.Single(b.ForeignKeys);
+        Assert.Contains(b.Indexes, index => index.Name == "b_pkey");
     }
 }

@@ -250,8 +250,9 @@ public class Loader : global::System.IAsyncDisposable
             case LoadMode.InsertCopy:
             case LoadMode.InsertMultizoneCopy:
                 rowDelimiter = ",";
-                rowPrefix = "($";
-                rowSufix = this.targetEngineType.IsOracleEngine() ? "/* keep yaml happy---#####_AUTO_#####_COL_LEN_MARKER_###---#### */)" : "";
+                // Each row's values in parentheses, rows joined by commas.
+                rowPrefix = "(";
+                rowSufix = this.targetEngineType.IsOracleEngine() ? "/* keep yaml happy---#####_AUTO_#####_COL_LEN_MARKER_###---#### */)" : ")";
                 break;
             // Script mode turns every row into its own complete statement. The INSERT header moves
             // into the row prefix and the chunk header becomes empty.

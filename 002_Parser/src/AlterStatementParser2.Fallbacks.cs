@@ -1,0 +1,157 @@
+/*
+ * Clause parsers of the warehouse parser that its files call and no file held, for the rare
+ * server-level DDL (endpoints, contracts, queues, resource pools, DBCC, backup, bulk-load items,
+ * statistics and index rebuild options) and the clauses no printer, binder or converter reads
+ * finer than their text. Each is read as text the way the Synapse parser reads the same clauses
+ * (TSqlClauseParser.Clauses.cs): the node covers the clause's tokens and keeps no finer parts.
+ * A list item ends at a comma or closing parenthesis at its own depth; a call ends with its
+ * parenthesized argument list.
+ */
+using Parser.Base;
+using Parser.TSQL.Base;
+using Parser.TSQL.Base.Ast;
+
+internal partial class AlterStatementParser2
+{
+    /// <summary>
+    /// Reads a comma-separated list of items as text up to the closing parenthesis at its own
+    /// depth, which is left for the caller.
+    /// </summary>
+    private bool ReadListText<T>(T node, out T result) where T : AstNode
+    {
+        if (!ReadItemText(node, out result))
+            return false;
+        while (GetLookAheadTokenKind() == TokenId.Comma)
+        {
+            Advance();
+            if (!ReadItemText(node, out result))
+                return false;
+        }
+        return true;
+    }
+
+    /// <summary>
+    /// Reads tokens as text up to WITH, a semicolon or the end, skipping parenthesized groups
+    /// (BACKUP ... TO DISK = '...', DISK = '...' before its WITH options).
+    /// </summary>
+    private bool ReadTextBeforeWith<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        if (!HasLookAheadToken || GetLookAheadTokenKind() is TokenId.With or TokenId.Semicolon)
+            return false;
+        while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.With or TokenId.Semicolon))
+        {
+            if (GetLookAheadTokenKind() == TokenId.OpenParen)
+            {
+                if (!SkipParenthesizedGroup()) return false;
+            }
+            else
+                Advance();
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // ---- lists of options inside parentheses
+
+    /// <summary>WAIT_AT_LOW_PRIORITY ( MAX_DURATION = n [MINUTES], ABORT_AFTER_WAIT = ... ): the list inside the parentheses.</summary>
+    private bool ParseAbortAfterWaitStatement(out AbortAfterWaitStatement node) => ReadListText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
+
+    /// <summary>An endpoint's FOR DATABASE_MIRRORING ( ... ) options.</summary>
+    private bool ParseDatabaseMirroringOptions(out ItemListNode14 node) => ReadParenthesizedText(new ItemListNode14(LookAheadToken.TextRange), out node);
+
+    /// <summary>An endpoint's FOR SERVICE_BROKER ( ... ) options.</summary>
+    private bool ParseServiceBrokerOptions(out ListNode3 node) => ReadParenthesizedText(new ListNode3(LookAheadToken.TextRange), out node);
+
+    /// <summary>An endpoint's AS TCP | HTTP ( ... ): the protocol word and its options.</summary>
+    private bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
+
+    /// <summary>The parenthesized part of a table source (PIVOT/UNPIVOT body).</summary>
+    private bool ParseBlock(out BlockNode node) => ReadParenthesizedText(new BlockNode(LookAheadToken.TextRange), out node);
+
+    // ---- single list items
+
+    /// <summary>The destinations of BACKUP LOG before its WITH options (TO DISK = '...', ...).</summary>
+    private bool ParseBackupOptions(out BackupOptionsNode node) => ReadTextBeforeWith(new BackupOptionsNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>One WITH ( ... ) option of BULK INSERT.</summary>
+    private bool ParseBulkInsertItem(out BulkInsertStatement node) => ReadItemText(new BulkInsertStatement(LookAheadToken.TextRange), out node);
+
+    /// <summary>One message of CREATE CONTRACT ( name SENT BY ... ).</summary>
+    private bool ParseContractMessage(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>One file argument of a DBCC command.</summary>
+    private bool ParseDbccFileOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
+
+    /// <summary>One WITH option of a DBCC command.</summary>
+    private bool ParseDbccListOption(out EmptyNode6 node) => ReadItemText(new EmptyNode6(LookAheadToken.TextRange), out node);
+
+    /// <summary>DBCC dllname ( FREE ).</summary>
+    private bool ParseDllNameFreeOptions(out DbccDllNameFreeOption node) => ReadWordText(new DbccDllNameFreeOption(LookAheadToken.TextRange), out node);
+
+    /// <summary>DBCC SQLPERF ( ... ).</summary>
+    private bool ParseSqlPerfOptions(out WrapperNode7 node) => ReadWordText(new WrapperNode7(LookAheadToken.TextRange), out node);
+
+    /// <summary>One action of ALTER QUEUE (REBUILD [WITH (...)], REORGANIZE [WITH (...)], MOVE TO ...).</summary>
+    private bool ParseQueueAction(out QueueAlterStatement node) => ReadItemText(new QueueAlterStatement(LookAheadToken.TextRange), out node);
+
+    /// <summary>One setting of ALTER QUEUE ... WITH (STATUS = ..., RETENTION = ..., ACTIVATION (...), ...).</summary>
+    private bool ParseQueueSettings(out QueueSettingsNode node) => ReadItemText(new QueueSettingsNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>One option of ALTER INDEX ... REBUILD WITH ( ... ).</summary>
+    private bool ParseRebuildIndexItem(out RebuildIndexStatement node) => ReadItemText(new RebuildIndexStatement(LookAheadToken.TextRange), out node);
+
+    /// <summary>One option of CREATE/ALTER RESOURCE POOL ... WITH ( ... ).</summary>
+    private bool ParseResourcePoolDefinition(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
+
+    /// <summary>One parameter of a resource pool list (the ALTER form).</summary>
+    private bool ParseResourcePoolParam(out ResourcePoolItemNode2 node) => ReadItemText(new ResourcePoolItemNode2(LookAheadToken.TextRange), out node);
+
+    /// <summary>One option of INSERT ... WITH statistics-style hints (the loop skips the commas).</summary>
+    private bool ParseStatistics(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>One option of CREATE STATISTICS ... WITH (FULLSCAN, SAMPLE n PERCENT, NORECOMPUTE, ...).</summary>
+    private bool ParseStatisticsOption(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>A column constraint of ALTER COLUMN (the list is comma-separated).</summary>
+    private bool ParseColumnConstraint(out ColumnConstraintNode node) => ReadItemText(new ColumnConstraintNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>A computed column of a table element list (name AS expression [PERSISTED ...]).</summary>
+    private bool ParseComputedColumn(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>A table constraint of a table element list.</summary>
+    private bool ParseTableConstraint(out AlterTableConstraint node) => ReadItemText(new AlterTableConstraint(LookAheadToken.TextRange), out node);
+
+    /// <summary>One set of GROUPING SETS ( ... ).</summary>
+    private bool ParseGroupingSetsItem(out CompositeNode node) => ReadItemText(new CompositeNode(LookAheadToken.TextRange), out node);
+
+    // ---- calls (words, their argument list, and any OVER / WITHIN GROUP)
+
+    /// <summary>GROUPING SETS ( ... ).</summary>
+    private bool ParseGroupingSetsClause(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>PERIOD FOR SYSTEM_TIME ( start, end ).</summary>
+    private bool ParsePeriodForSystemTime(out PairNode10 node) => ReadCallText(new PairNode10(LookAheadToken.TextRange), out node);
+
+    /// <summary>OPENDATASOURCE ( provider, init_string ).</summary>
+    private bool ParseOpenDataSource(out ComparisonNode node) => ReadCallText(new ComparisonNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>PREDICT ( MODEL = ..., DATA = ... ) [WITH ( ... )].</summary>
+    private bool ParsePredict(out QuadPartNode node) => ReadCallText(new QuadPartNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>The WITH ( ... ) part of an aliased source.</summary>
+    private bool ParseWithClause(out WithClauseNode node) => ReadCallText(new WithClauseNode(LookAheadToken.TextRange), out node);
+
+    // ---- blocks and statements
+
+    /// <summary>BEGIN ATOMIC WITH ( ... ) ... END, read to its END.</summary>
+    private bool ParseAtomicBlock(out StatementAndBlockNode node) => ReadBlockText(new StatementAndBlockNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>ALTER FULLTEXT CATALOG name ..., read as statement text.</summary>
+    private bool ParseAlterFulltextCatalogStatement(out Parser.Db2.Ast.AlterFulltextCatalogStatement node) =>
+        ParseStatementText(new Parser.Db2.Ast.AlterFulltextCatalogStatement(LookAheadToken.TextRange), false, out node);
+
+    /// <summary>CLOSE ALL SYMMETRIC KEYS / CLOSE SYMMETRIC KEY name, read as statement text.</summary>
+    private bool ParseCloseSymmetricKeys(out CreateGenericStatement node) =>
+        ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+}
