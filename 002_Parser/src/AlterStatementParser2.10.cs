@@ -334,7 +334,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             return false;
         }
         TableSourceNode source;
-        if (!ParseTableSource(out source)) {
+        if (!ParseJoinedTableSource(out source)) {
             return false;
         }
         result.Predicate = source;
@@ -604,7 +604,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
                 Advance();
                 result.SetExpressionType(Base.OdbcExpressionType.Function);
                 QueryOptionsNode function;
-                if (!ParseFunctionCall(out function)) {
+                if (!ParseQueryOptions(out function)) {
                     return false;
                 }
                 result.LeftOperand = function;

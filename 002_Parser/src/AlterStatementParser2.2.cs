@@ -820,7 +820,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             {
                 // ParseLiteral reads the handle into ThirtyFirstPart. Any other token after
                 // PROCEDURE_CACHE is left for the caller, and the statement still succeeds.
-                if (!ParseLiteral(out var planHandle)) { return false; }
+                if (!ParseLiteral(out NamedNode3 planHandle)) { return false; }
 
                 sqlStmt.ThirtyFirstPart = planHandle;
             }
@@ -990,7 +990,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
         if (!TryConsumeToken(TokenId.Set)) { return false; }
 
-        if (!ParseExternalDataSourceOption(out var option)) { return false; }
+        if (!ParseExternalDataSourceOption(out RangeNode2? option)) { return false; }
 
         // The null-forgiving operator holds because ParseExternalDataSourceOption creates its node
         // before reading, and only a true return reaches this line.
@@ -1003,7 +1003,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
             // Each comma must be followed by a valid option. The first failure returns false, with
             // the earlier options already in Values.
-            if (!ParseExternalDataSourceOption(out var result)) { return false; }
+            if (!ParseExternalDataSourceOption(out RangeNode2? result)) { return false; }
 
             sqlStmt.Values.Add(result!);
         }

@@ -593,16 +593,16 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 			if (!TryConsumeToken(TokenId.OpenParen))
 				return false;
 			BulkInsertStatement item;
-			if (!ParseBulkInsertItem(out item))
+			if (!ParseBulkInsertOption(out item))
 				return false;
 			node.Items.Add(item);
-			// Items are separated by commas. A trailing comma fails because ParseBulkInsertItem is
+			// Items are separated by commas. A trailing comma fails because ParseBulkInsertOption is
 			// called again after each comma.
 			while (GetLookAheadTokenKind() == TokenId.Comma)
 			{
 				Advance();
 				BulkInsertStatement next;
-				if (!ParseBulkInsertItem(out next))
+				if (!ParseBulkInsertOption(out next))
 					return false;
 				node.Items.Add(next);
 			}

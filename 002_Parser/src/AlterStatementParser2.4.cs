@@ -618,43 +618,6 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Consumes the leading keyword unchecked, then reads one or more comma-separated query options
-    /// into Statements. An optional BY then introduces one or more comma-separated expressions,
-    /// which are collected in Trailers.
-    /// </summary>
-    private bool ParseOptionClause(out StatementBlock7 clause)
-    {
-        clause = new StatementBlock7(LookAheadToken.TextRange);
-        Advance();
-        if (!ParseQueryOption(out var firstOption))
-            return false;
-        clause.Statements.Add(firstOption);
-        while (GetLookAheadTokenKind() == TokenId.Comma)
-        {
-            Advance();
-            if (!ParseQueryOption(out var nextOption))
-                return false;
-            clause.Statements.Add(nextOption);
-        }
-        if (GetLookAheadTokenKind() == TokenId.By)
-        {
-            Advance();
-            if (!ParseOrExpression(out var firstTrailer))
-                return false;
-            clause.Trailers.Add(firstTrailer);
-            while (GetLookAheadTokenKind() == TokenId.Comma)
-            {
-                Advance();
-                if (!ParseOrExpression(out var nextTrailer))
-                    return false;
-                clause.Trailers.Add(nextTrailer);
-            }
-        }
-        clause.EndOffset = Token.EndOffset;
-        return true;
-    }
-
-    /// <summary>
     /// Builds additive-level expressions over multiplicative operands, so 1 + 2 * 3 becomes a
     /// BinaryExpression2 with Left 1 and Right (2 * 3). The switch handles +, - and &amp;, with
     /// &amp; mapped to BitwiseAnd.

@@ -220,4 +220,95 @@ internal partial class AlterStatementParser2
         node.EndOffset = Token.EndOffset;
         return true;
     }
+
+    /// <summary>The size unit word after a number (KB, MB, GB, TB), consumed; null when none follows.</summary>
+    private SizeUnit? ParseSizeUnit()
+    {
+        SizeUnit? unit = GetLookAheadTokenKind() switch
+        {
+            TokenId.Kb => SizeUnit.kB,
+            TokenId.Mb => SizeUnit.MB,
+            TokenId.Gb => SizeUnit.GB,
+            TokenId.Tb => SizeUnit.TB,
+            _ => null,
+        };
+        if (unit is not null) Advance();
+        return unit;
+    }
+
+    /// <summary>
+    /// A database file spec: ( NAME = logical_name, FILENAME = 'path', SIZE = n [unit],
+    /// MAXSIZE = n [unit] | UNLIMITED, FILEGROWTH = n [unit | %] ), the items in any order.
+    /// </summary>
+    private bool ParseFileSpec(out SizeSpecNode2 node)
+    {
+        node = new SizeSpecNode2(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            var kind = GetLookAheadTokenKind();
+            Advance();
+            if (!TryConsumeToken(TokenId.Equality)) return false;
+            switch (kind)
+            {
+                case TokenId.Name:
+                    if (!ParseStringLiteralOperand(out var logicalName)) return false;
+                    node.LogicalName = logicalName;
+                    break;
+                case TokenId.Filename:
+                    if (!ParseStringLiteralOperand(out var fileName)) return false;
+                    node.FileName = fileName;
+                    break;
+                case TokenId.Size:
+                    if (!ParseNameLiteral(out var size)) return false;
+                    node.Size = size;
+                    node.SetInitialSizeUnit(ParseSizeUnit());
+                    break;
+                case TokenId.Maxsize:
+                    if (GetLookAheadTokenKind() == TokenId.Unlimited)
+                    {
+                        Advance();
+                        node.SetUnbounded(true);
+                        break;
+                    }
+                    if (!ParseNameLiteral(out var limit)) return false;
+                    node.SizeLimit = limit;
+                    node.SetMaxSizeUnit(ParseSizeUnit());
+                    break;
+                case TokenId.Filegrowth:
+                    if (!ParseNameLiteral(out var growth)) return false;
+                    node.GrowthRate = growth;
+                    node.SetGrowable(true);
+                    if (GetLookAheadTokenKind() == TokenId.PercentageSign) Advance();
+                    else node.SetGrowthUnit(ParseSizeUnit());
+                    break;
+                default:
+                    return false;
+            }
+        } while (TryConsumeToken(TokenId.Comma));
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// One option of ALTER DATABASE ... SET (read as its text: the option word, = and its value or
+    /// parenthesized settings), into the node the statement's Files list holds.
+    /// </summary>
+    private bool ParseDatabaseOption(out CreateTableStatement node) => ReadItemText(new CreateTableStatement(LookAheadToken.TextRange), out node);
+
+    /// <summary>
+    /// One or more comma-separated expressions, read from the look-ahead (no leading token is
+    /// skipped; the callers consume their own parentheses or BY).
+    /// </summary>
+    private bool ParseExpressionList(out System.Collections.Generic.List<SqlExpression> expressions)
+    {
+        expressions = new System.Collections.Generic.List<SqlExpression>();
+        do
+        {
+            if (!ParseOrExpression(out var expression)) return false;
+            expressions.Add(expression);
+        } while (TryConsumeToken(TokenId.Comma));
+        return true;
+    }
 }

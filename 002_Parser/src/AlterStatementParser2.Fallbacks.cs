@@ -57,6 +57,12 @@ internal partial class AlterStatementParser2
     /// <summary>WAIT_AT_LOW_PRIORITY ( MAX_DURATION = n [MINUTES], ABORT_AFTER_WAIT = ... ): the list inside the parentheses.</summary>
     private bool ParseAbortAfterWaitStatement(out AbortAfterWaitStatement node) => ReadListText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
 
+    /// <summary>WAIT_AT_LOW_PRIORITY ( ... ): the keyword and its parenthesized options.</summary>
+    private bool ParseWaitAtLowPriority(out AbortAfterWaitStatement node) => ReadWordText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
+
+    /// <summary>WITHIN GROUP ( ORDER BY ... ) after an ordered-set call.</summary>
+    private bool TryParseWithinGroupClause(out FlaggedListNode node) => ReadCallText(new FlaggedListNode(LookAheadToken.TextRange), out node);
+
     /// <summary>An endpoint's FOR DATABASE_MIRRORING ( ... ) options.</summary>
     private bool ParseDatabaseMirroringOptions(out ItemListNode14 node) => ReadParenthesizedText(new ItemListNode14(LookAheadToken.TextRange), out node);
 
@@ -66,6 +72,12 @@ internal partial class AlterStatementParser2
     /// <summary>An endpoint's AS TCP | HTTP ( ... ): the protocol word and its options.</summary>
     private bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
 
+    /// <summary>An endpoint's AS TCP ( ... ) options, after TCP.</summary>
+    private bool ParseProtocolOptions(out QueryExpression3 node) => ReadParenthesizedText(new QueryExpression3(LookAheadToken.TextRange), out node);
+
+    /// <summary>The ( CONTENT = ..., FILE_NAME = ..., PLATFORM = ... ) file of ALTER EXTERNAL LANGUAGE ... SET | ADD.</summary>
+    private bool ParseExternalLanguageFile(out ClauseNode node) => ReadParenthesizedText(new ClauseNode(LookAheadToken.TextRange), out node);
+
     /// <summary>The parenthesized part of a table source (PIVOT/UNPIVOT body).</summary>
     private bool ParseBlock(out BlockNode node) => ReadParenthesizedText(new BlockNode(LookAheadToken.TextRange), out node);
 
@@ -73,9 +85,6 @@ internal partial class AlterStatementParser2
 
     /// <summary>The destinations of BACKUP LOG before its WITH options (TO DISK = '...', ...).</summary>
     private bool ParseBackupOptions(out BackupOptionsNode node) => ReadTextBeforeWith(new BackupOptionsNode(LookAheadToken.TextRange), out node);
-
-    /// <summary>One WITH ( ... ) option of BULK INSERT.</summary>
-    private bool ParseBulkInsertItem(out BulkInsertStatement node) => ReadItemText(new BulkInsertStatement(LookAheadToken.TextRange), out node);
 
     /// <summary>One message of CREATE CONTRACT ( name SENT BY ... ).</summary>
     private bool ParseContractMessage(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
@@ -104,17 +113,11 @@ internal partial class AlterStatementParser2
     /// <summary>One option of CREATE/ALTER RESOURCE POOL ... WITH ( ... ).</summary>
     private bool ParseResourcePoolDefinition(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
 
-    /// <summary>One parameter of a resource pool list (the ALTER form).</summary>
-    private bool ParseResourcePoolParam(out ResourcePoolItemNode2 node) => ReadItemText(new ResourcePoolItemNode2(LookAheadToken.TextRange), out node);
-
     /// <summary>One option of INSERT ... WITH statistics-style hints (the loop skips the commas).</summary>
     private bool ParseStatistics(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
 
     /// <summary>One option of CREATE STATISTICS ... WITH (FULLSCAN, SAMPLE n PERCENT, NORECOMPUTE, ...).</summary>
     private bool ParseStatisticsOption(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
-
-    /// <summary>A column constraint of ALTER COLUMN (the list is comma-separated).</summary>
-    private bool ParseColumnConstraint(out ColumnConstraintNode node) => ReadItemText(new ColumnConstraintNode(LookAheadToken.TextRange), out node);
 
     /// <summary>A computed column of a table element list (name AS expression [PERSISTED ...]).</summary>
     private bool ParseComputedColumn(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
@@ -154,4 +157,18 @@ internal partial class AlterStatementParser2
     /// <summary>CLOSE ALL SYMMETRIC KEYS / CLOSE SYMMETRIC KEY name, read as statement text.</summary>
     private bool ParseCloseSymmetricKeys(out CreateGenericStatement node) =>
         ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+
+    /// <summary>
+    /// ALTER SEARCH PROPERTY LIST as the statement the dispatch assigns: read by the parser of its
+    /// clause (ParseAlterSearchPropertyList(out SearchPropertyAlter)); the statement node has no
+    /// slot for that clause yet, so it keeps the clause's range only.
+    /// </summary>
+    private bool ParseAlterSearchPropertyList(out AlterSearchPropertyListStatement node)
+    {
+        node = new AlterSearchPropertyListStatement(LookAheadToken.TextRange);
+        if (!ParseAlterSearchPropertyList(out SearchPropertyAlter _))
+            return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

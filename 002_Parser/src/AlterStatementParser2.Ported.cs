@@ -444,4 +444,32 @@ internal partial class AlterStatementParser2
 
     /// <summary>One entry of a parenthesized column name list, read as text (as the Synapse parser reads it).</summary>
     private bool ParseColumnNameEntry(out ColumnReference node) => ReadItemText(new ColumnReference(LookAheadToken.TextRange), out node);
+
+    // ported from AlterStatementParser3 (ParseExec.Sql.cs); the set and literal reader are this class's
+    /// <summary>
+    /// EXEC | EXECUTE AS CALLER | SELF | OWNER | 'principal' (a module's or trigger's option). Only
+    /// the literal case fills Principal, with type LiteralName.
+    /// </summary>
+    private bool ParseExecuteAsClause(out ExecuteAsClause result)
+    {
+        result = new ExecuteAsClause(LookAheadToken.TextRange);
+        if (ExecuteKeywordTokens[(int)LookAheadToken.Id] == 0)
+            return false;
+        Advance();
+        if (!TryConsumeToken(TokenId.As)) return false;
+        switch (GetLookAheadTokenKind())
+        {
+            case TokenId.Caller: Advance(); result.SetExecuteAsType(ExecuteAsType.Caller); break;
+            case TokenId.Self: Advance(); result.SetExecuteAsType(ExecuteAsType.Self); break;
+            case TokenId.Owner: Advance(); result.SetExecuteAsType(ExecuteAsType.Owner); break;
+            case TokenId.StringLiteral:
+                if (!ParseStringLiteralOperand(out var principal)) return false;
+                result.Principal = principal;
+                result.SetExecuteAsType(ExecuteAsType.LiteralName);
+                break;
+            default: return false;
+        }
+        result.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

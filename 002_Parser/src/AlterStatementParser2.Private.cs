@@ -857,7 +857,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 a.AnnotationNode = temp;
                 a.SetSourceType(Base.TableSourceType.StringSplit);
             }
-            else if (TableFunctionStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsTokenSequence(Base.TokenId.ServerIden, Base.TokenId.ServerIden) || AheadIsTokenSequence(Base.TokenId.DoubleColon, Base.TokenId.ServerIden) ||
+            else if (TableFunctionStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsTokenSequence(Base.TokenId.Identifier, Base.TokenId.Identifier) || AheadIsTokenSequence(Base.TokenId.Colon, Base.TokenId.Colon, Base.TokenId.Identifier) ||
                 AheadIsIdentifier() || (AheadIsDataTypeName() && AheadTwoIs(Base.TokenId.OpenParen)))
             {
                 // A data type name counts only when an open paren follows it, so a type-named call

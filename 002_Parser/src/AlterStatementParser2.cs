@@ -380,7 +380,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					}
 				case TokenId.Certificate:
 					{
-						if (!ParseAlterCertificate(out AlterCertificateStatement alterCertificate))
+						if (!ParseAlterCertificate(out var alterCertificate))
 						{
 							return false;
 						}
@@ -781,7 +781,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					}
 				case TokenId.Security:
 					{
-						if (!ParseAlterSecurityPolicy(out UpdateStatement alterSecurityPolicy))
+						if (!ParseAlterSecurityPolicy(out var alterSecurityPolicy))
 						{
 							return false;
 						}
@@ -888,7 +888,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					}
 				case TokenId.Symmetric:
 					{
-						if (!ParseAlterSymmetricKey(out AlterSymmetricKeyStatement alterSymmetricKey))
+						if (!ParseAlterSymmetricKey(out var alterSymmetricKey))
 						{
 							return false;
 						}

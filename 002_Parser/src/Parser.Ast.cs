@@ -40,7 +40,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             // see that keyword itself; both spellings lead to the same node shape.
             case TokenId.Exec:
             case TokenId.Execute:
-                if (!ParseExecuteAsClause(out var executeAs)) { return false; }
+                if (!ParseExecuteAsClause(out ExecuteAsClause executeAs)) { return false; }
                 output.Body = executeAs;
                 output.SetTriggerOptionType(TriggerOptionType.ExecuteAs);
                 break;
@@ -559,7 +559,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
         if (!TryConsumeToken(TokenId.OpenParen)) { return false; }
 
-        if (!ParseExpressionList(out var columns)) { return false; }
+        if (!ParseExpressionList(out System.Collections.Generic.List<SqlExpression> columns)) { return false; }
         output.ColumnItems.AddRange(columns);
 
         if (!TryConsumeToken(TokenId.CloseParen)) { return false; }

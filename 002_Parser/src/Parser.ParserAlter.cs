@@ -909,7 +909,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             ColumnConstraintNode constraint;
 
-            if (!ParseColumnConstraint(out constraint))
+            if (!ParseCreateTableColumnConstraint(out constraint))
             {
                 return false;
             }
@@ -919,7 +919,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             while (GetLookAheadTokenKind() == global::Parser.TSQL.Base.TokenId.Comma)
             {
                 Advance();
-                if (!ParseColumnConstraint(out constraint))
+                if (!ParseCreateTableColumnConstraint(out constraint))
                 {
                     return false;
                 }

@@ -1257,7 +1257,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         bool needsCondition;
         SqlExpression condition = null;
 
-        if (! ParseTableSource(out left))
+        if (! ParseJoinedTableSource(out left))
         {
             return false;
         }
@@ -1267,7 +1267,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             return false;
         }
 
-        if (! ParseTableSource(out right))
+        if (! ParseJoinedTableSource(out right))
         {
             return false;
         }

@@ -1077,7 +1077,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.Resource:
-					if (!ParseCreateResourcePool(out AlterResourcePoolAffinityStatement resourcePoolNode))
+					if (!ParseResourcePoolAffinity(out AlterResourcePoolAffinityStatement resourcePoolNode))
 					{
 						return (false);
 					}

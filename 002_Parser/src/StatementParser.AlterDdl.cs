@@ -207,7 +207,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                             {
                                 case TokenId.IntegerLiteral:
                                     {
-                                        if (!ParseNumericLiteral(out var partitionNumberResult))
+                                        if (!ParseNameLiteral(out var partitionNumberResult))
                                         {
                                             return false;
                                         }
@@ -315,7 +315,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                             {
                                 return false;
                             }
-                            if (!ParseNumericLiteral(out var partitionNumberResult))
+                            if (!ParseNameLiteral(out var partitionNumberResult))
                             {
                                 return false;
                             }
@@ -878,7 +878,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         if (GetLookAheadTokenKind() == TokenId.Semicolon)
         {
             Advance();
-            if (!ParseNumericLiteral(out var procedureNumberResult))
+            if (!ParseNameLiteral(out var procedureNumberResult))
             {
                 return false;
             }
@@ -1242,7 +1242,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
     /// <summary>
     /// Parses an identifier or DEFAULT, then an optional WITH followed by a parenthesised,
-    /// comma-separated list that ParseResourcePoolParam reads into Items. DEFAULT is consumed
+    /// comma-separated list that ParseResourcePoolParameter reads into Items. DEFAULT is consumed
     /// without storing anything, so Header is assigned only for a named target.
     /// </summary>
     private bool ParseAlterFulltextCatalog(out ValueListStatement alterStatement)
@@ -1282,7 +1282,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                     return false;
                 }
             }
-            if (!ParseResourcePoolParam(out var alterResourcePoolParamsResult))
+            if (!ParseResourcePoolParameter(out var alterResourcePoolParamsResult))
             {
                 return false;
             }
@@ -1290,7 +1290,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             while (GetLookAheadTokenKind() == TokenId.Comma)
             {
                 Advance();
-                if (!ParseResourcePoolParam(out alterResourcePoolParamsResult))
+                if (!ParseResourcePoolParameter(out alterResourcePoolParamsResult))
                 {
                     return false;
                 }
@@ -1567,9 +1567,9 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                     {
                         return false;
                     }
-                    // The id is read with ParseNumericLiteral rather than an expression parser, so
+                    // The id is read with ParseNameLiteral rather than an expression parser, so
                     // an expression or variable here is not taken as the value.
-                    if (!ParseNumericLiteral(out var propertyIntResult))
+                    if (!ParseNameLiteral(out var propertyIntResult))
                     {
                         return false;
                     }

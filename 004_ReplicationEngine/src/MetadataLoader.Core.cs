@@ -198,9 +198,10 @@ public sealed partial class MetadataLoader
     private static int GetColumnCount(ReplicationTable table) => table.GetSelectedColumns().Length;
 
     /// <summary>
-    /// Whether the target takes rows through single-row inserts.
+    /// Whether the user chose single-row inserts (the option behind GetMailerEnabled, which
+    /// ReplicationSettings enables only for targets that support them).
     /// </summary>
-    private bool CanUseSingleInserts() => GetDatabase().SupportsSingleInserts;
+    private bool CanUseSingleInserts() => replicationOptions.GetMailerEnabled();
 
     /// <summary>
     /// Hands every queued item to the workers and waits until each one handed on so far has

@@ -95,4 +95,18 @@ public sealed class MariaDbJobsTests : IDisposable
         using var cmd = new MySqlCommand($"select delete_rule from information_schema.referential_constraints where constraint_schema = 'fc_test' and constraint_name = 'fk_{_prefix}'", conn);
         Assert.Equal("CASCADE", cmd.ExecuteScalar());
     }
+
+    [Fact]
+    public void Runs_a_statement_inside_the_open_transaction()
+    {
+        var db = Connect();
+        db.TransactionBegin();
+        db.ExecuteSql($"insert into {_prefix}_parent values (2, 'two')");
+        db.TransactionRollback();
+
+        using var conn = new MySqlConnection(Admin);
+        conn.Open();
+        using var cmd = new MySqlCommand($"select count(*) from {_prefix}_parent", conn);
+        Assert.Equal(1L, Convert.ToInt64(cmd.ExecuteScalar()));
+    }
 }

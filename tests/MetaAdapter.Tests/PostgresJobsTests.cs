@@ -128,4 +128,23 @@ public sealed class PostgresJobsTests : IDisposable
         using var cmd = new NpgsqlCommand($"set standard_conforming_strings = off; select {engine.SqlValue(new SimpleDataType(ColumnType.VARCHAR), false, @"it's a \ b")}", conn);
         Assert.Equal(@"it's a \ b", cmd.ExecuteScalar());
     }
+
+    [Fact]
+    public async Task Columns_and_sizes_are_read_although_another_table_is_dropped_meanwhile()
+    {
+        // Another session drops a table after this transaction's snapshot still lists it: a name
+        // cast to regclass failed the whole column (and size) query, so no table got columns.
+        Exec($"create table {_schema}.gone (id int)");
+        var db = Connect();
+        db.TransactionBegin(System.Data.IsolationLevel.RepeatableRead);
+        db.FetchTables(false);
+        Exec($"drop table {_schema}.gone");
+
+        db.FetchAllTableColumnsAtOnce();
+        var (_, sizes) = await db.GetApproximateTableSizesAsync();
+        db.TransactionRollback();
+
+        Assert.Equal(["id", "parent_id", "amount"], db.FindTable(new QualifiedName(_schema, "child")).Columns.Select(c => c.Name));
+        Assert.Contains(sizes, size => size.Name.Equals(new QualifiedName(_schema, "parent")) && size.Bytes > 0);
+    }
 }

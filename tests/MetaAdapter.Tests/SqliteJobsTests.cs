@@ -74,4 +74,14 @@ public sealed class SqliteJobsTests : IDisposable
         while (reader.Read()) rows.Add($"{reader.GetValue(0)}:{reader.GetValue(1)}");
         Assert.Equal(["1:one", "2:two"], rows);
     }
+
+    [Fact]
+    public void Escaped_text_keeps_its_quotes()
+    {
+        var engine = Connect().Engine;
+        using var conn = new SqliteConnection($"Data Source={_file}");
+        conn.Open();
+        using var cmd = new SqliteCommand($"select {engine.SqlValue(new SimpleDataType(ColumnType.VARCHAR), false, "it's")}", conn);
+        Assert.Equal("it's", cmd.ExecuteScalar());
+    }
 }

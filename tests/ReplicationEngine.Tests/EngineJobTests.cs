@@ -171,10 +171,10 @@ public sealed class EngineJobTests : IDisposable
         _cleanup.Add($"pg:drop table if exists public.{child}");
         _cleanup.Add($"pg:drop table if exists public.{parent}");
         var file = SqliteFile($"""
-            create table {parent} (id integer primary key, title text not null, price real);
+            create table {parent} (id integer primary key, title text not null, price real, data blob);
             create table {child} (id integer primary key, parent_id integer not null references {parent} (id), note text);
             create index ix_{_id}_note on {child} (note);
-            insert into {parent} values (1, 'one', 1.5), (2, 'two', null);
+            insert into {parent} values (1, 'one', 1.5, x'0102'), (2, 'two', null, null);
             insert into {child} values (1, 1, 'a'), (2, 1, 'b'), (3, 2, null);
             """);
         QualifiedName[] tables = [new(parent), new(child)];
@@ -184,8 +184,36 @@ public sealed class EngineJobTests : IDisposable
 
         Assert.True(result.Ok, result.ErrorMessage);
         Assert.Equal(2L, Convert.ToInt64(PgScalar($"select count(*) from public.{parent}")));
+        // A SQLite BLOB column becomes bytea and keeps its bytes.
+        Assert.Equal(1L, Convert.ToInt64(PgScalar($"select count(*) from public.{parent} where data = '\\x0102'::bytea")));
         Assert.Equal(3L, Convert.ToInt64(PgScalar($"select count(*) from public.{child} where parent_id in (1, 2)")));
         Assert.Equal(1L, Convert.ToInt64(PgScalar($"select count(*) from pg_indexes where tablename = '{child}' and indexdef like '%(note)%'")));
+    }
+
+    [Fact]
+    public async Task Conversion_PostgresToSqlite_LoadsRowsWithInsertsAndKeepsQuotes()
+    {
+        // SQLite has no bulk loader: the rows go in as INSERT statements, whose text values are
+        // escaped by the engine.
+        var schema = _id;
+        var notes = $"{_id}_notes";
+        _cleanup.Add($"pg:drop schema if exists {schema} cascade");
+        PgExec($"""
+            create schema {schema};
+            create table {schema}.{notes} (id integer primary key, body text);
+            insert into {schema}.{notes} values (1, 'it''s'), (2, null);
+            """);
+        var file = SqliteFile("select 1");
+        QualifiedName[] tables = [new(schema, notes)];
+
+        var project = NewProject(ReplicationProjectType.Conversion, Postgres(), Sqlite(file), tables);
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        using var conn = new SqliteConnection($"Data Source={file}");
+        conn.Open();
+        using var cmd = new SqliteCommand($"select group_concat(coalesce(body, '-'), '|') from (select body from {notes} order by id)", conn);
+        Assert.Equal("it's|-", cmd.ExecuteScalar());
     }
 
     [Fact]

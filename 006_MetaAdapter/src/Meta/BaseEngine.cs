@@ -597,25 +597,26 @@ public abstract class BaseEngine : IEngine, IUnderstandsDefaultValue
     }
 
     /// <summary>
-    /// Escapes the specified string.
+    /// Escapes the specified string: NUL characters are dropped and single quotes doubled, so
+    /// it's becomes it''s.
     /// </summary>
     /// <param name="value">The string to escape.</param>
     /// <returns>An escaped string.</returns>
     [return: NotNullIfNotNull("value")]
     public virtual string? Escape(string? value)
     {
-        return value?.Replace("'", string.Empty, StringComparison.OrdinalIgnoreCase).Replace("'", "''", StringComparison.OrdinalIgnoreCase);
+        return value?.Replace(DBNullCharReplacement, string.Empty, StringComparison.Ordinal).Replace("'", "''", StringComparison.OrdinalIgnoreCase);
     }
 
     /// <summary>
-    /// Escapes the specified string. Escape backslash and double quote.
+    /// Escapes the specified string. Drops NUL characters, doubles backslashes and single quotes.
     /// </summary>
     /// <param name="value">The string to escape.</param>
     /// <returns>An escaped string.</returns>
     [return: NotNullIfNotNull("value")]
     protected static string? EscapeBackslashAndQuote(string? value)
     {
-        return value?.Replace("'", string.Empty, StringComparison.OrdinalIgnoreCase).Replace(@"\", @"\\", StringComparison.Ordinal).Replace("'", "''", StringComparison.Ordinal);
+        return value?.Replace(DBNullCharReplacement, string.Empty, StringComparison.Ordinal).Replace(@"\", @"\\", StringComparison.Ordinal).Replace("'", "''", StringComparison.Ordinal);
     }
 
     /// <summary>

@@ -205,7 +205,10 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 	{
 		try
 		{
-			return GetCommand(sqlCommand, timeout).ExecuteNonQuery();
+			var command = GetCommand(sqlCommand, timeout);
+			// Joins the current transaction, as the base PrepareCommand does.
+			command.Transaction = (System.Data.Common.DbTransaction)Transaction;
+			return command.ExecuteNonQuery();
 		}
 		catch (Exception)
 		{
@@ -721,10 +724,12 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 			{
 				fetchedTableName = tableName;
 				table = FindTable(tableName);
-				table.ClearIndexes();
+				table?.ClearIndexes();
 			}
 
-			applyIndexInfo(table, reader);
+			// A table created after FetchTables is not in the model: its rows are skipped.
+			if (table != null)
+				applyIndexInfo(table, reader);
 		}
 	}
 

@@ -660,14 +660,15 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 		if (ParentServer.MajorVersion < 9)
 			return (false, Array.Empty<TableSizeInformation>());
 
-		// Bytes come from pg_table_size on a name quoted by format('%I.%I'). Rows are live plus
+		// Bytes come from pg_table_size on the table's oid (null for a table dropped meanwhile,
+		// where a name cast to regclass would fail the whole query). Rows are live plus
 		// dead tuple counts from the statistics system, so both numbers are estimates.
 		// GetTableFilterSql limits the query to tableNames when some are given.
 		var sql = $"""
 			select
 				n.nspname as "table_schema"
 				,c.relname as "table_name"
-				,pg_table_size(format('%I.%I', n.nspname, c.relname)) as "byte_count"
+				,pg_table_size(c.oid) as "byte_count"
 				,(
 					pg_catalog.pg_stat_get_live_tuples(c.oid) +
 					pg_catalog.pg_stat_get_dead_tuples(c.oid)
@@ -945,8 +946,9 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 		var guid = ParentServer.MajorVersion >= 12 ? "gen_random_uuid()" : "md5(random()::text)::uuid";
 
 		// pg_attribute is joined through the regclass of the quoted table name and the column
-		// name, to get the column comment and type oid. The ordering by schema, table and position
-		// keeps a table's rows together, which lets currentTable carry across rows.
+		// name, to get the column comment and type oid; to_regclass gives null (no row) for a table
+		// dropped meanwhile, where a ::regclass cast would fail the whole query. The ordering by
+		// schema, table and position keeps a table's rows together, which lets currentTable carry across rows.
 		var sql = $"""
 			select
 				{columnNullable}
@@ -981,7 +983,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 				pg_attribute.atttypid::int as type_oid
 			from information_schema.columns
 			join pg_attribute on 
-				attrelid = format('%I.%I', table_schema, table_name)::regclass and
+				attrelid = to_regclass(format('%I.%I', table_schema, table_name)) and
 				attname = column_name
 			join pg_class as c on c.oid = pg_attribute.attrelid
 			where table_schema not in {InternalSchemas}
