@@ -676,7 +676,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
             default:
                 Advance();
-                result.SetName(TokenText);
+                result.Name = TokenText;
                 break;
         }
 

@@ -592,13 +592,13 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             Advance();
             if (!ParseOrExpression(out var firstExpression))
                 return false;
-            list.axpd.Add(firstExpression);
+            list.Expressions.Add(firstExpression);
             while (GetLookAheadTokenKind() == TokenId.Comma)
             {
                 Advance();
                 if (!ParseOrExpression(out var nextExpression))
                     return false;
-                list.axpd.Add(nextExpression);
+                list.Expressions.Add(nextExpression);
             }
             if (!TryConsumeToken(TokenId.CloseParen))
                 return false;
@@ -607,7 +607,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             if (!ParseOrExpression(out var singleExpression))
                 return false;
-            list.axpd.Add(singleExpression);
+            list.Expressions.Add(singleExpression);
         }
         else
         {

@@ -951,7 +951,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 		if (GetLookAheadTokenKind() == TokenId.With)
 		{
 			ElementListNode result_3;
-			if (!ParseWithTableHints(out result_3))
+			if (!ParseTableHintList(out result_3))
 			{
 				return false;
 			}

@@ -549,7 +549,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 break;
             default:
                 Advance();
-                identifier.SetName(TokenText);
+                identifier.Name = TokenText;
                 break;
         }
         identifier.EndOffset = Token.EndOffset;

@@ -122,7 +122,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     bool isExecute = tokenId == TokenId.Exec || tokenId == TokenId.Execute;
                     if (isExecute)
                     {
-                        if (!ParseExecuteStatement(out var stmt8))
+                        if (!ParseExecuteStatement(out ExecuteAsStatement stmt8))
                         {
                             return false;
                         }
@@ -191,7 +191,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt16;
                             break;
                         case TokenId.Deallocate:
-                            if (!ParseVariableReference(out var stmt17))
+                            if (!ParseVariableReference(out FlaggedStatement2 stmt17))
                             {
                                 return false;
                             }
@@ -359,7 +359,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt36;
                             break;
                         case TokenId.Reconfigure:
-                            if (!ParseRowCount(out var stmt37))
+                            if (!ParseRowCount(out FlaggedStatement4 stmt37))
                             {
                                 return false;
                             }

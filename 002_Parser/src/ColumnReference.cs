@@ -9,10 +9,10 @@ internal sealed class ColumnReference : AstNode
     {
     }
 
-    private OwnedList<SqlExpression>? _axpd;
+    private OwnedList<SqlExpression>? _expressions;
 
     /// <summary>The expressions of a T-SQL column reference list, "(a, b + 1)" or a single "a", in source order.</summary>
-    internal OwnedList<SqlExpression> axpd => _axpd ??= new(this);
+    internal OwnedList<SqlExpression> Expressions => _expressions ??= new(this);
 
     public override string NodeName => nameof(ColumnReference);
 }

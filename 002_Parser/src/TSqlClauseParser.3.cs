@@ -612,7 +612,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
 
     /// <summary>
     /// Parses either a parenthesized, comma-separated list of one or more expressions or a single
-    /// unparenthesized expression, adding them to d.axpd in source order. For example, "(a, b+1)"
+    /// unparenthesized expression, adding them to d.Expressions in source order. For example, "(a, b+1)"
     /// yields two entries and "a" yields one.
     /// </summary>
     bool ParseColumnReference(out ColumnReference d) {
@@ -623,18 +623,18 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         if (GetLookAheadTokenKind() == TokenId.OpenParen) {
             Advance();
             if (!ParseOrExpression(out SqlExpression nr)) return false;
-            d.axpd.Add(nr)
+            d.Expressions.Add(nr)
             ;
             while (GetLookAheadTokenKind() == TokenId.Comma) {
                 Advance()
                 ;
                 if (!ParseOrExpression(out SqlExpression nrTail)) return false;
-                d.axpd.Add(nrTail);
+                d.Expressions.Add(nrTail);
             }
             if (!TryConsumeToken(TokenId.CloseParen)) return false;
         } else if (!AheadIsTokenSequence(TokenId.OpenParen)) {
             if (!ParseOrExpression(out SqlExpression nr)) return false;
-            d.axpd.Add(nr);
+            d.Expressions.Add(nr);
         } else return false;
 
         d.EndOffset = Token.EndOffset;

@@ -16,6 +16,19 @@ using Parser.TSQL.Base.Ast;
 internal abstract partial class TSqlSemanticLookahead
 {
     /// <summary>
+    /// The function and keyword name sets of TSqlSemanticLookahead.cs are spelled by hidden strings,
+    /// which are not decoded here: they start empty, so those names are told by token kind alone.
+    /// </summary>
+    static TSqlSemanticLookahead()
+    {
+        var empty = System.Collections.Frozen.FrozenSet.ToFrozenSet(System.Array.Empty<string>(), System.StringComparer.OrdinalIgnoreCase);
+        var lookup = empty.GetAlternateLookup<System.ReadOnlySpan<char>>();
+        ScalarFunctionNames = TableFunctionNames = RankingFunctionNames = TableHintNames = lookup;
+        StatementKeywordNames = ExpressionFunctionNames = ExpressionStartNames = lookup;
+        ValueFunctionNames = empty;
+    }
+
+    /// <summary>
     /// The statement keywords that end a statement read as text; the words an ALTER or CREATE body
     /// itself uses (SET, ADD, DROP, ALTER, WITH, ENABLE, DISABLE, MOVE, OPEN, CLOSE, GET, SEND, BEGIN)
     /// are not among them.

@@ -217,11 +217,12 @@ internal abstract partial class TSqlSemanticLookahead
     /// <summary>Same as _unaryExpressionStartFirst: what starts a signed value.</summary>
     protected static readonly byte[] CanStartSignedScalar = _unaryExpressionStartFirst;
 
-    /// <summary>Same as _unaryExpressionStartFirst, for the signed primary of the additive chain.</summary>
-    protected static readonly byte[] ayiq = _unaryExpressionStartFirst;
+    /// <summary>What starts a signed primary (ParseSignedPrimary): a sign or a numeric literal.</summary>
+    protected static readonly byte[] ayiq = Union(_unaryExpressionStartFirst, TokenSet(
+        TokenId.IntegerLiteral, TokenId.RealLiteral, TokenId.MoneyLiteral, TokenId.HexIntegerLiteral));
 
-    /// <summary>Same as _unaryExpressionStartFirst, where an expression is tested by its sign.</summary>
-    protected static readonly byte[] _expressionStartSymbols = _unaryExpressionStartFirst;
+    /// <summary>Same as ayiq, where an operand is tested for the signed primary route.</summary>
+    protected static readonly byte[] _expressionStartSymbols = ayiq;
 
     /// <summary>The additive operators: +, -, &amp;, |, ^.</summary>
     protected static readonly byte[] ayin = TokenSet(
