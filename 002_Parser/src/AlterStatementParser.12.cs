@@ -507,7 +507,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 case TokenId.Cube:
                     {
                         ColumnList3 cube;
-                        if (!ParseCubeSpecification(out cube))
+                        if (!ParseColumnReferenceList(out cube))
                         {
                             return false;
                         }

@@ -429,7 +429,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 		{
 			return false;
 		}
-		if (!this.ParseQueryOption(out QueryOptionNode queryOption))
+		if (!this.QueryOption(out QueryOptionNode queryOption))
 		{
 			return false;
 		}
@@ -437,7 +437,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 		while (this.GetLookAheadTokenKind() == TokenId.Comma)
 		{
 			this.Advance();
-			if (!this.ParseQueryOption(out QueryOptionNode nextOption))
+			if (!this.QueryOption(out QueryOptionNode nextOption))
 			{
 				return false;
 			}
@@ -1214,7 +1214,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 			this.Advance();
 			// The default goes through ParseConstantExpression rather than ParseOrExpression, so
 			// it is parsed by a narrower rule than the other values in this file.
-			if (!this.ParseConstantExpression(out SqlExpression defaultValue))
+			if (!this.ParseOrExpression(out SqlExpression defaultValue))
 			{
 				return false;
 			}
@@ -1432,7 +1432,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 				break;
 			case TokenId.Select:
 				{
-					if (!this.ParseQuerySpecification(out QuerySpecification query))
+					if (!this.SelectSpecification(out QuerySpecification query))
 					{
 						return false;
 					}

@@ -344,7 +344,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
                     TableHintClause firstTableHint;
-                    if (!TableHintWithOrIndexHint(out firstTableHint))
+                    if (!ParseTableHint(out firstTableHint))
                         return false;
                     result.Arguments.Add(firstTableHint);
                     // Each further comma must be followed by another table or index hint clause. A
@@ -353,7 +353,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     {
                         Advance();
                         TableHintClause nextTableHint;
-                        if (!TableHintWithOrIndexHint(out nextTableHint))
+                        if (!ParseTableHint(out nextTableHint))
                             return false;
                         result.Arguments.Add(nextTableHint);
                     }
@@ -686,14 +686,14 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 {
                     Advance();
                     SqlExpression firstArgument;
-                    if (!ParseArgumentExpression(out firstArgument))
+                    if (!ParseOrExpression(out firstArgument))
                         return false;
                     result.Arguments.Add(firstArgument);
                     while (GetLookAheadTokenKind() == TokenId.Comma)
                     {
                         Advance();
                         SqlExpression nextArgument;
-                        if (!ParseArgumentExpression(out nextArgument))
+                        if (!ParseOrExpression(out nextArgument))
                             return false;
                         result.Arguments.Add(nextArgument);
                     }
@@ -1113,7 +1113,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             // read. Its result is stored in Name.
             case TokenId.Wait_At_Low_Priority:
                 AbortAfterWaitStatement waitOption;
-                if (!WaitAtLowPriority(out waitOption))
+                if (!ParseWaitAtLowPriority(out waitOption))
                     return false;
                 result.Name = waitOption;
                 result.SetResumableOption(ResumableIndexOptionType.Wait);

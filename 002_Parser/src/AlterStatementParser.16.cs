@@ -707,7 +707,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         {
             case TokenId.Cast:
                 TypedPairNode castCall;
-                if (!ParseCastCall(out castCall))
+                if (!ParseCastExpression(out castCall))
                     return false;
                 n = castCall;
                 break;
@@ -773,7 +773,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.Right:
                 BinaryOperatorNode rightFunctionCall;
-                if (!ParseRightFunctionCall(out rightFunctionCall))
+                if (!ParenthesizedPair(out rightFunctionCall))
                     return false;
                 n = rightFunctionCall;
                 break;

@@ -206,7 +206,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Deallocate)
                 {
-                    if (!ParseDeallocateStatement(out var deallocate))
+                    if (!ParseExecuteStatement(out ComparisonStatement deallocate))
                     {
                         return false;
                     }
@@ -230,7 +230,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Break)
                 {
-                    if (!ParseKeyword(out PlainStatement2? breakStatement))
+                    if (!ParseBreakStatement(out PlainStatement2? breakStatement))
                     {
                         return false;
                     }
@@ -262,7 +262,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Raiserror)
                 {
-                    if (!ParseRaiseErrorStatement(out var raiseError))
+                    if (!RaiseErrorLegacyStatement(out var raiseError))
                     {
                         return false;
                     }
@@ -270,7 +270,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Go)
                 {
-                    if (!ParseKeywordOption(out var go))
+                    if (!ParseGoStatement(out var go))
                     {
                         return false;
                     }
@@ -307,7 +307,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                             obj = beginDialog;
                             break;
                         case TokenId.Distributed:
-                            if (!ParseTokenAssignment(out var beginDistributed))
+                            if (!TransactionStatement(out var beginDistributed))
                             {
                                 return false;
                             }
@@ -353,7 +353,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Rollback)
                 {
-                    if (!ParseRollbackStatement(out var rollback))
+                    if (!TransactionStatement(out var rollback))
                     {
                         return false;
                     }
@@ -409,7 +409,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Revert)
                 {
-                    if (!ParseRevertStatement(out var revert))
+                    if (!ReturnStatement(out var revert))
                     {
                         return false;
                     }
@@ -457,7 +457,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Enable)
                 {
-                    if (!ParseEnableStatement(out var enable))
+                    if (!ParseTriggerStatement(out TriggerStatement enable))
                     {
                         return false;
                     }
@@ -465,7 +465,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Disable)
                 {
-                    if (!ParseDisableStatement(out var disable))
+                    if (!ParseTriggerStatement(out TriggerStatement disable))
                     {
                         return false;
                     }
@@ -513,7 +513,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     switch (GetLookAheadTokenKind())
                     {
                         case TokenId.Query:
-                            if (!ParseKillQueryStatement(out var killQuery))
+                            if (!ParseKillQueryNotification(out var killQuery))
                             {
                                 return false;
                             }
@@ -584,7 +584,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     switch (GetLookAheadTokenKind())
                     {
                         case TokenId.Add:
-                            if (!ParseAddSignature(out var ret3))
+                            if (!ParseAddStatement(out var ret3))
                             {
                                 return false;
                             }
@@ -592,7 +592,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                             obj = ret3;
                             break;
                         case TokenId.Get:
-                            if (!ParseGetConversationGroup(out var getConversationGroup))
+                            if (!ParseGetConversationGroupStatement(out var getConversationGroup))
                             {
                                 return false;
                             }
@@ -942,7 +942,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     {
                         return false;
                     }
-                    if (!ParseAlgorithmName(out var algorithmName))
+                    if (!ParseEncryptionAlgorithm(out var algorithmName))
                     {
                         return false;
                     }

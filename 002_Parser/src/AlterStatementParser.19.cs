@@ -271,7 +271,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     {
         pElement = new TripleOperandNode(LookAheadToken.TextRange);
 
-        if (!ParseFunctionCall(out BinaryTypedNode qualifiedName)) return false;
+        if (!ParseQueryOptions(out QueryOptionsNode qualifiedName)) return false;
 
         pElement.Target = qualifiedName;
 
@@ -370,7 +370,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // as a method call with no operator.
         if (AheadIsExpressionStart())
         {
-            if (!ParseFunctionCall(out BinaryTypedNode functionCall)) return false;
+            if (!ParseQueryOptions(out QueryOptionsNode functionCall)) return false;
 
             pElement.Target = functionCall;
             pElement.SetUpdateSetItemType(UpdateSetItemType.MethodCall);
@@ -861,7 +861,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                             }
                         case TokenId.Receive:
                             {
-                                if (!ParseReceiveStatement(out var receiveStatement)) return false;
+                                if (!SelectGroupByClause(out var receiveStatement)) return false;
 
                                 pElement.Timeout = receiveStatement;
                                 pElement.SetWaitForType(WaitForType.Receive);
@@ -972,7 +972,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
         Advance();
 
-        if (!ParseColumnDefinition(out ExpressionQuadNode index)) return false;
+        if (!ParseWindowDefinition(out ColumnDefinitionNode index)) return false;
 
         pElement.Entries.Add(index!);
 
@@ -980,7 +980,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         {
             Advance();
 
-            if (!ParseColumnDefinition(out ExpressionQuadNode additionalIndex)) return false;
+            if (!ParseWindowDefinition(out ColumnDefinitionNode additionalIndex)) return false;
 
             pElement.Entries.Add(additionalIndex!);
         }

@@ -409,7 +409,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                             ResumableIndexOptionNode rio;
 
-                            if (!ParseResumableIndexOption(out rio))
+                            if (!ResumableIndexOption(out rio))
                                 return false;
 
                             a.Columns.Add(rio);
@@ -420,7 +420,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                                 ResumableIndexOptionNode rio1;
 
-                                if (!ParseResumableIndexOption(out rio1))
+                                if (!ResumableIndexOption(out rio1))
                                     return false;
 
                                 a.Columns.Add(rio1);

@@ -672,11 +672,11 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         // The block's leading keyword is skipped unchecked, so the caller must already have
         // matched it.
         Advance();
-        if (false == ParseQueryOption(out var Λ0)) return false;
+        if (false == ParseQueryOptions(out var Λ0)) return false;
         block.Statements.Add(Λ0);
         while (GetLookAheadTokenKind() == TokenId.Comma) {
             Advance();
-            if (false == ParseQueryOption(out var Λ1)) return false;
+            if (false == ParseQueryOptions(out var Λ1)) return false;
             block.Statements.Add(Λ1);
         }
         // The optional BY tail is a comma-separated expression list kept in Trailers, separate

@@ -354,7 +354,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             }
             else if (tokenId == TokenId.Default)
             {
-              if (!ParseDefaultValue(out SimpleNode defaultValue))
+              if (!ParseDefaultKeyword(out SimpleNode defaultValue))
                 return false;
 
               expression = defaultValue;
@@ -375,7 +375,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             }
             else if (AheadIsExpressionStart())
             {
-              if (!ParseQueryExpression(out QueryOptionsNode queryExpression))
+              if (!ParseQueryOptions(out QueryOptionsNode queryExpression))
                 return false;
 
               expression = queryExpression;
@@ -801,7 +801,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
           case TokenId.Trigger:
             {
-              if (!ParseCreateTriggerStatement(out CreateTriggerStatement trigger))
+              if (!ParseCreateTrigger(out CreateTriggerStatement trigger))
                 return false;
 
               statement = trigger;
@@ -1060,7 +1060,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Session:
                 {
-                  if (!ParseCreateEventSessionStatement(out MultiPartStatement eventSession))
+                  if (!ParseCreateEventSession(out MultiPartStatement eventSession))
                     return false;
 
                   statement = eventSession;
@@ -1332,7 +1332,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Security:
                 {
-                  if (!ParseCreateSecurityPolicyStatement(out CompoundStatement securityPolicy))
+                  if (!ParseCreateSecurityPolicy(out CompoundStatement securityPolicy))
                     return false;
 
                   statement = securityPolicy;
@@ -1380,7 +1380,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                         }
                         else if (AheadIsIdentifier())
                         {
-                          if (!ParseCreateServerAudit(out CreateServerAuditStatement serverAudit))
+                          if (!ParseCreateServerAuditStatement(out CreateServerAuditStatement serverAudit))
                             return false;
 
                           statement = serverAudit;
@@ -1411,7 +1411,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Service:
                 {
-                  if (!ParseCreateServiceStatement(out TsqlListStatement service))
+                  if (!ParseCreateService(out TsqlListStatement service))
                     return false;
 
                   statement = service;
@@ -1420,7 +1420,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Create:
                 {
-                  if (!ParseCreateNested(out CreateGenericStatement genericStatement))
+                  if (!ParseCreateGenericStatement(out CreateGenericStatement genericStatement))
                     return false;
 
                   statement = genericStatement;
@@ -1447,7 +1447,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Synonym:
                 {
-                  if (!ParseCreateSynonym(out CreateSynonymStatement synonym))
+                  if (!ParseCreateSynonymStatement(out CreateSynonymStatement synonym))
                     return false;
 
                   statement = synonym;

@@ -196,7 +196,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 return false;
             }
 
-            statement.TableOrConstraint = tableOrConstraint;
+            statement.Target = tableOrConstraint;
 
             if (!this.TryConsumeToken(TokenId.CloseParen))
             {

@@ -38,7 +38,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
             case TokenId.Checkcatalog:
                 if (!ParseCheckCatalog(out var checkCatalogOption))
                     return false;
-                ret.Option = checkCatalogOption;
+                ret.Option = new ChildAndListNode(checkCatalogOption.TextRange) { Single = checkCatalogOption.Value };
                 ret.SetDbccType(DbccType.CheckCatalog);
                 break;
             case TokenId.Checkconstraints:
@@ -555,7 +555,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     if (GetLookAheadTokenKind() == TokenId.As)
                         Advance();
 
-                    if (!ParseDeclareSetCursorOptions(out var cursorOption))
+                    if (!ParseDeclareCursorStatement(out var cursorOption))
                         return false;
 
                     ret.Value = cursorOption;

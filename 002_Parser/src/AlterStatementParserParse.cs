@@ -768,7 +768,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 if (!TryConsumeToken((Parser.TSQL.Base.TokenId)(short)39)) { return false; }
                 // LOGIN is parsed as a primary expression, so its value is not limited to a plain
                 // identifier.
-                if (!ParsePrimaryExpression(out OperandWrapperNode idPrimary5)) { return false; }
+                if (!ParseQualifiedName(out OperandWrapperNode idPrimary5)) { return false; }
                 node.Clause = idPrimary5;
                 break;
             case Parser.TSQL.Base.TokenId.Password:

@@ -10,4 +10,18 @@ internal sealed class AssignedIdentifierOption : AstNode
     }
 
     public override string NodeName => nameof(AssignedIdentifierOption);
+
+    /// <summary>The value after the equals sign.</summary>
+    [Child]
+    internal SqlExpression Value
+    {
+        get;
+        set { field = value; value?.SetParentNode(this); }
+    }
+
+    public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
+    {
+        if (Value != null) visitor.Visit(Value);
+        base.AcceptChildren(ref visitor);
+    }
 }

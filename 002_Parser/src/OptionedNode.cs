@@ -1,6 +1,8 @@
 /*
- * A table constraint with its two options: FirstOption holds a CHECK's condition (its Operand),
- * SecondOption a foreign key's columns, referenced table and referenced columns. The Sybase
+ * A table constraint with its options: FirstOption holds a CHECK's condition (its Operand),
+ * SecondOption a foreign key's columns, referenced table and referenced columns; a PRIMARY KEY or
+ * UNIQUE constraint keeps CLUSTERED in its flag, its index options in ClauseItems, WITH FILLFACTOR
+ * in ThirdOption and its ON storage clause in FourthOption. The Sybase
  * tree holds the same pair in ProcedureStatement (Name, Arguments).
  */
 using Parser.Base;
@@ -9,6 +11,9 @@ internal sealed class OptionedNode : TableConstraintNode
 {
     private FlaggedChildNode _firstOption;
     private ForeignKeyConstraint _secondOption;
+    private NumericLiteral _thirdOption;
+    private RangePairNode _fourthOption;
+    private bool _flag;
 
     public OptionedNode(TextRange textRange) : base(textRange)
     {
@@ -28,6 +33,31 @@ internal sealed class OptionedNode : TableConstraintNode
         set { _secondOption = value; value?.SetParentNode(this); }
     }
 
+    /// <summary>WITH FILLFACTOR = n of a key constraint.</summary>
+    [Child]
+    internal NumericLiteral ThirdOption
+    {
+        get => _thirdOption;
+        set { _thirdOption = value; value?.SetParentNode(this); }
+    }
+
+    /// <summary>The ON filegroup or partition scheme of a key constraint.</summary>
+    [Child]
+    internal RangePairNode FourthOption
+    {
+        get => _fourthOption;
+        set { _fourthOption = value; value?.SetParentNode(this); }
+    }
+
+    /// <summary>The WITH ( index option, ... ) list of a key constraint.</summary>
+    [Child]
+    internal OwnedList<EmptyNode3> ClauseItems => field ??= new OwnedList<EmptyNode3>(this);
+
+    /// <summary>True for CLUSTERED, false for NONCLUSTERED (and when neither is written).</summary>
+    internal bool GetFlag() => _flag;
+
+    internal void SetFlag(bool value) => _flag = value;
+
     public override string NodeName => nameof(OptionedNode);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
@@ -36,6 +66,12 @@ internal sealed class OptionedNode : TableConstraintNode
             visitor.Visit(FirstOption);
         if (SecondOption != null)
             visitor.Visit(SecondOption);
+        if (ThirdOption != null)
+            visitor.Visit(ThirdOption);
+        if (FourthOption != null)
+            visitor.Visit(FourthOption);
+        foreach (var item in ClauseItems)
+            visitor.Visit(item);
         base.AcceptChildren(ref visitor);
     }
 }

@@ -1044,7 +1044,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 // Only the function form stores into LeftOperand; the date, time and timestamp
                 // forms store their string in RightOperand.
-                if (!ParseOdbcFunctionCall(out QueryOptionsNode function))
+                if (!ParseQueryOptions(out QueryOptionsNode function))
                 {
                     return false;
                 }

@@ -567,7 +567,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                         || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
                     {
                         SqlExpression? primaryOperand;
-                        if (!ParsePrimaryExpression(out primaryOperand))
+                        if (!TryParseOperand(out primaryOperand))
                         {
                             return false;
                         }
@@ -586,7 +586,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     }
                 }
             }
-            else if (!ParsePrimaryExpression(out current))
+            else if (!TryParseOperand(out current))
             {
                 return false;
             }

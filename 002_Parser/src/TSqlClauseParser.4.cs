@@ -161,6 +161,46 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                             }
                             operand = sessionValue;
                         }
+                        else if (_specialFormFunctionTokens[(int) LookAheadToken.Id] != 0 && AheadTwoIs(TokenId.OpenParen))
+                        {
+                            // Built-in calls whose argument list is not a plain expression list
+                            // (CAST ... AS, CONVERT, TRIM ... FROM, EXISTS (query), ...) go to
+                            // their own parsers.
+                            if (!ParseFunctionExpression(out TypedNodeBase specialCall))
+                            {
+                                return false;
+                            }
+                            operand = specialCall;
+                        }
+                        else if (AheadIsIdentifier() || GetLookAheadTokenKind() is TokenId.Dot or TokenId.Left or TokenId.Right)
+                        {
+                            // A column reference (a, t.a, s.t.a) or a call (f(x), dbo.f(x), COUNT(*),
+                            // LEFT(s, 1)), with its OVER clause when one follows.
+                            if (!ParseNameOperand(out SqlExpression nameOperand))
+                            {
+                                return false;
+                            }
+                            operand = nameOperand;
+                        }
+                        else if (tokenId == TokenId.Case)
+                        {
+                            if (AheadTwoIs(TokenId.When))
+                            {
+                                if (!ParseSearchedCaseExpression(out ClauseListNode4 searchedCase))
+                                {
+                                    return false;
+                                }
+                                operand = searchedCase;
+                            }
+                            else
+                            {
+                                if (!ParseCaseExpression(out CaseExpression2 simpleCase))
+                                {
+                                    return false;
+                                }
+                                operand = simpleCase;
+                            }
+                        }
                         else if (AheadIsExpressionStart())
                         {
                             // Reached only after the simple-expression test fails; an
@@ -176,11 +216,24 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                             // The opening parenthesis is consumed here, so ParseComplexExpr starts
                             // on the first token of the inner expression.
                             Advance();
-                            if (!ParseComplexExpr(out SqlExpression innerExpression))
+                            if (GetLookAheadTokenKind() == TokenId.Select)
                             {
-                                return false;
+                                // A subquery: (SELECT ...), kept as the query node inside the
+                                // parenthesized wrapper below.
+                                if (!ParseSelectQueryBody(out QueryExpressionNode subquery))
+                                {
+                                    return false;
+                                }
+                                operand = subquery;
                             }
-                            operand = innerExpression;
+                            else
+                            {
+                                if (!ParseComplexExpr(out SqlExpression innerExpression))
+                                {
+                                    return false;
+                                }
+                                operand = innerExpression;
+                            }
 
                             // A missing closing parenthesis fails the whole operand even though
                             // the inner expression parsed.

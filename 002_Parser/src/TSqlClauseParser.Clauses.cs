@@ -12,107 +12,6 @@ using Parser.TSQL.Base.Ast;
 
 internal sealed partial class TSqlClauseParser
 {
-    /// <summary>Consumes a balanced parenthesized group; false when the look-ahead is not '(' or it is not closed.</summary>
-    private bool SkipParenthesizedGroup()
-    {
-        if (GetLookAheadTokenKind() != TokenId.OpenParen)
-            return false;
-        var depth = 0;
-        do
-        {
-            var kind = GetLookAheadTokenKind();
-            if (kind == TokenId.OpenParen) depth++;
-            else if (kind == TokenId.CloseParen) depth--;
-            Advance();
-        } while (depth > 0 && HasLookAheadToken);
-        return depth == 0;
-    }
-
-    /// <summary>Reads a parenthesized group as the node's text.</summary>
-    private bool ReadParenthesizedText<T>(T node, out T result) where T : AstNode
-    {
-        result = node;
-        if (!SkipParenthesizedGroup())
-            return false;
-        node.EndOffset = Token.EndOffset;
-        return true;
-    }
-
-    /// <summary>
-    /// Reads a call as text: its words up to the argument list, the list, and each OVER (...) or
-    /// WITHIN GROUP (...) that follows.
-    /// </summary>
-    private bool ReadCallText<T>(T node, out T result) where T : AstNode
-    {
-        result = node;
-        while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.OpenParen or TokenId.Comma
-                   or TokenId.CloseParen or TokenId.Semicolon))
-            Advance();
-        if (!SkipParenthesizedGroup())
-            return false;
-        while (GetLookAheadTokenKind() is TokenId.Over or TokenId.Within)
-        {
-            while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.OpenParen or TokenId.Comma
-                       or TokenId.CloseParen or TokenId.Semicolon))
-                Advance();
-            if (!SkipParenthesizedGroup())
-                return false;
-        }
-        node.EndOffset = Token.EndOffset;
-        return true;
-    }
-
-    /// <summary>
-    /// Reads a list item as text: at least one token, then all up to a comma, closing parenthesis
-    /// or semicolon at the item's own depth, or the end.
-    /// </summary>
-    private bool ReadItemText<T>(T node, out T result) where T : AstNode
-    {
-        result = node;
-        if (!HasLookAheadToken || GetLookAheadTokenKind() is TokenId.Comma or TokenId.CloseParen or TokenId.Semicolon)
-            return false;
-        while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.Comma or TokenId.CloseParen or TokenId.Semicolon))
-        {
-            if (GetLookAheadTokenKind() == TokenId.OpenParen)
-            {
-                if (!SkipParenthesizedGroup()) return false;
-            }
-            else
-                Advance();
-        }
-        node.EndOffset = Token.EndOffset;
-        return true;
-    }
-
-    /// <summary>Reads the keyword at the look-ahead and the parenthesized group that may follow it.</summary>
-    private bool ReadWordText<T>(T node, out T result) where T : AstNode
-    {
-        result = node;
-        if (!HasLookAheadToken) return false;
-        Advance();
-        if (GetLookAheadTokenKind() == TokenId.OpenParen && !SkipParenthesizedGroup())
-            return false;
-        node.EndOffset = Token.EndOffset;
-        return true;
-    }
-
-    /// <summary>Reads BEGIN ... END (the look-ahead word and the blocks nested in it) as text.</summary>
-    private bool ReadBlockText<T>(T node, out T result) where T : AstNode
-    {
-        result = node;
-        var depth = 0;
-        while (HasLookAheadToken)
-        {
-            var kind = GetLookAheadTokenKind();
-            if (kind is TokenId.Begin or TokenId.Case) depth++;
-            else if (kind == TokenId.End) depth--;
-            Advance();
-            if (depth <= 0) break;
-        }
-        node.EndOffset = Token.EndOffset;
-        return depth == 0;
-    }
-
     /// <summary>
     /// column_name data_type [ COLLATE name ] { NULL | NOT NULL | IDENTITY [ ( seed , increment ) ]
     /// | column constraint } ... ; a CREATE TABLE column definition.
@@ -288,7 +187,6 @@ internal sealed partial class TSqlClauseParser
     private bool ParseFullTextTableFunction(out FullTextSearchNode node) => ReadCallText(new FullTextSearchNode(LookAheadToken.TextRange), out node);
     private bool ParseRowsetFunction(out RowsetFunctionNode node) => ReadCallText(new RowsetFunctionNode(LookAheadToken.TextRange), out node);
     private bool ParseRowsetTableSource(out CompoundNode node) => ReadCallText(new CompoundNode(LookAheadToken.TextRange), out node);
-    private bool ParseQueryOptions(out QueryOptionsNode node) => ReadCallText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseXmlNamespaces(out ColumnListNode3 node) => ReadCallText(new ColumnListNode3(LookAheadToken.TextRange), out node);
     private bool ParseWithinGroupClause(out FlaggedListNode node) => ReadCallText(new FlaggedListNode(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSetsClause(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);
@@ -416,4 +314,132 @@ internal sealed partial class TSqlClauseParser
 
     /// <summary>OPEN SYMMETRIC KEY ... / OPEN ALL ..., read as statement text.</summary>
     private bool hri(out ChildStatement3 node) => ParseStatementText(new ChildStatement3(LookAheadToken.TextRange), false, out node);
+
+    /// <summary>
+    /// A name operand: a column reference (a, t.a, s.t.a, t.*) kept as a FullyQualifiedNameNode, or,
+    /// when "(" follows the name, a call. A call with an OVER clause and at most one argument is an
+    /// ExtendedStatement (name, argument, DISTINCT flag, window); any other call is a
+    /// QueryOptionsNode (name and arguments), the shapes AstConverter and the printer read.
+    /// </summary>
+    private bool ParseNameOperand(out SqlExpression operand)
+    {
+        operand = null;
+        var start = LookAheadToken.StartOffset;
+        FullyQualifiedNameNode name;
+        if (GetLookAheadTokenKind() is TokenId.Left or TokenId.Right)
+        {
+            // LEFT and RIGHT are reserved (join words) but name the string functions before "(".
+            if (!AheadTwoIs(TokenId.OpenParen)) return false;
+            Advance();
+            name = new FullyQualifiedNameNode(Token.TextRange) { ObjectIdentifier = new SimpleName(TokenText, Token.TextRange) };
+        }
+        else if (!ParseColumnReference(out name))
+        {
+            return false;
+        }
+
+        if (GetLookAheadTokenKind() != TokenId.OpenParen)
+        {
+            operand = name;
+            return true;
+        }
+
+        var call = new QueryOptionsNode(RangeFrom(start)) { Name = name };
+        if (!ParseFunctionArguments(call)) return false;
+        operand = call;
+        if (GetLookAheadTokenKind() == TokenId.Over && call.Options.Count <= 1 && name.SchemaIdentifier == null)
+        {
+            if (!ParseWindowSpecification(out FourPartNode window)) return false;
+            var windowed = new ExtendedStatement(RangeFrom(start)) { Left = name.ObjectIdentifier, Modifier = window };
+            if (call.Options.Count == 1)
+            {
+                windowed.Right = call.Options[0].Operand;
+                windowed.SetIsAll(call.Options[0].IsNegated());
+            }
+            operand = windowed;
+        }
+
+        operand.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// A call read on its own: name ( [DISTINCT] argument, ... ) into a QueryOptionsNode.
+    /// </summary>
+    private bool ParseQueryOptions(out QueryOptionsNode function)
+    {
+        function = new QueryOptionsNode(LookAheadToken.TextRange);
+        if (!ParseColumnReference(out FullyQualifiedNameNode name)) return false;
+        function.Name = name;
+        return GetLookAheadTokenKind() == TokenId.OpenParen && ParseFunctionArguments(function);
+    }
+
+    /// <summary>
+    /// The argument list of a call, from its "(" to its ")": each argument a WrappedNode6 whose
+    /// operand is the expression, or "*" (a SimpleNode) as in COUNT(*); DISTINCT before an argument
+    /// sets its flag, ALL is read and dropped.
+    /// </summary>
+    private bool ParseFunctionArguments(QueryOptionsNode function)
+    {
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        if (GetLookAheadTokenKind() != TokenId.CloseParen)
+        {
+            do
+            {
+                var argument = new WrappedNode6(LookAheadToken.TextRange);
+                if (TryConsumeToken(TokenId.Distinct))
+                    argument.SetNegated(true);
+                else
+                    TryConsumeToken(TokenId.All);
+
+                if (GetLookAheadTokenKind() == TokenId.Multiplication && AheadTwoIs(TokenId.CloseParen))
+                {
+                    Advance();
+                    argument.Operand = new SimpleNode(Token.TextRange);
+                }
+                else
+                {
+                    if (!ParseOrExpression(out SqlExpression value)) return false;
+                    argument.Operand = value;
+                }
+                argument.EndOffset = Token.EndOffset;
+                function.Options.Add(argument);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+        }
+
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        function.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// CASE WHEN condition THEN value ... [ELSE value] END into a ClauseListNode4: the conditions in
+    /// Items, the values in OtherItems (pairwise), the ELSE value in LeadItem.
+    /// </summary>
+    private bool ParseSearchedCaseExpression(out ClauseListNode4 node)
+    {
+        node = new ClauseListNode4(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Case)) return false;
+        do
+        {
+            if (!TryConsumeToken(TokenId.When)) return false;
+            if (!ParseOrExpression(out SqlExpression condition)) return false;
+            node.Items.Add(condition);
+            if (!TryConsumeToken(TokenId.Then)) return false;
+            if (!ParseOrExpression(out SqlExpression value)) return false;
+            node.OtherItems.Add(value);
+        }
+        while (GetLookAheadTokenKind() == TokenId.When);
+
+        if (TryConsumeToken(TokenId.Else))
+        {
+            if (!ParseOrExpression(out SqlExpression otherwise)) return false;
+            node.LeadItem = otherwise;
+        }
+
+        if (!TryConsumeToken(TokenId.End)) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

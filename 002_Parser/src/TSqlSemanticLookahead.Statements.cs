@@ -331,4 +331,108 @@ internal abstract partial class TSqlSemanticLookahead
         }
         return true;
     }
+
+    // Text readers shared by the dialects' clause parsers for the rare items read as text: the node
+    // covers the item's tokens and keeps no finer parts.
+
+    /// <summary>Consumes a balanced parenthesized group; false when the look-ahead is not '(' or it is not closed.</summary>
+    private protected bool SkipParenthesizedGroup()
+    {
+        if (GetLookAheadTokenKind() != TokenId.OpenParen)
+            return false;
+        var depth = 0;
+        do
+        {
+            var kind = GetLookAheadTokenKind();
+            if (kind == TokenId.OpenParen) depth++;
+            else if (kind == TokenId.CloseParen) depth--;
+            Advance();
+        } while (depth > 0 && HasLookAheadToken);
+        return depth == 0;
+    }
+
+    /// <summary>Reads a parenthesized group as the node's text.</summary>
+    private protected bool ReadParenthesizedText<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        if (!SkipParenthesizedGroup())
+            return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// Reads a call as text: its words up to the argument list, the list, and each OVER (...) or
+    /// WITHIN GROUP (...) that follows.
+    /// </summary>
+    private protected bool ReadCallText<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.OpenParen or TokenId.Comma
+                   or TokenId.CloseParen or TokenId.Semicolon))
+            Advance();
+        if (!SkipParenthesizedGroup())
+            return false;
+        while (GetLookAheadTokenKind() is TokenId.Over or TokenId.Within)
+        {
+            while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.OpenParen or TokenId.Comma
+                       or TokenId.CloseParen or TokenId.Semicolon))
+                Advance();
+            if (!SkipParenthesizedGroup())
+                return false;
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// Reads a list item as text: at least one token, then all up to a comma, closing parenthesis
+    /// or semicolon at the item's own depth, or the end.
+    /// </summary>
+    private protected bool ReadItemText<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        if (!HasLookAheadToken || GetLookAheadTokenKind() is TokenId.Comma or TokenId.CloseParen or TokenId.Semicolon)
+            return false;
+        while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.Comma or TokenId.CloseParen or TokenId.Semicolon))
+        {
+            if (GetLookAheadTokenKind() == TokenId.OpenParen)
+            {
+                if (!SkipParenthesizedGroup()) return false;
+            }
+            else
+                Advance();
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>Reads the keyword at the look-ahead and the parenthesized group that may follow it.</summary>
+    private protected bool ReadWordText<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        if (!HasLookAheadToken) return false;
+        Advance();
+        if (GetLookAheadTokenKind() == TokenId.OpenParen && !SkipParenthesizedGroup())
+            return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>Reads BEGIN ... END (the look-ahead word and the blocks nested in it) as text.</summary>
+    private protected bool ReadBlockText<T>(T node, out T result) where T : AstNode
+    {
+        result = node;
+        var depth = 0;
+        while (HasLookAheadToken)
+        {
+            var kind = GetLookAheadTokenKind();
+            if (kind is TokenId.Begin or TokenId.Case) depth++;
+            else if (kind == TokenId.End) depth--;
+            Advance();
+            if (depth <= 0) break;
+        }
+        node.EndOffset = Token.EndOffset;
+        return depth == 0;
+    }
 }

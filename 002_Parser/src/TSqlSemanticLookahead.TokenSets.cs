@@ -11,7 +11,7 @@ internal abstract partial class TSqlSemanticLookahead
     /// <summary>
     /// A table as long as the highest token id plus one, with a 1 at each listed id.
     /// </summary>
-    private static byte[] TokenSet(params TokenId[] ids)
+    private protected static byte[] TokenSet(params TokenId[] ids)
     {
         var max = 0;
         foreach (var id in System.Enum.GetValues<TokenId>())
@@ -180,7 +180,7 @@ internal abstract partial class TSqlSemanticLookahead
     protected static readonly byte[] TableElementLoopSet = Union(IndexOrConstraintStartSet, TokenSet(TokenId.Comma));
 
     /// <summary>A table marking the ids marked in either table.</summary>
-    private static byte[] Union(byte[] first, byte[] second)
+    private protected static byte[] Union(byte[] first, byte[] second)
     {
         var set = (byte[]) first.Clone();
         for (var i = 0; i < set.Length; i++)
@@ -389,4 +389,15 @@ internal abstract partial class TSqlSemanticLookahead
 
     /// <summary>What OPEN may name besides a cursor: MASTER KEY, SYMMETRIC KEY.</summary>
     protected static readonly byte[] aymi = TokenSet(TokenId.Master, TokenId.Symmetric);
+
+    /// <summary>
+    /// Built-in calls whose parenthesized part is not a plain argument list (CAST/CONVERT/PARSE with
+    /// AS or USING, TRIM ... FROM, NEXT VALUE FOR, EXISTS (query), the full-text table functions,
+    /// IDENTITY (type, ...), UPDATE (column), STRING_AGG ... WITHIN GROUP, $PARTITION.f(x)): the
+    /// keywords a T-SQL function-expression dispatch reads with a parser of its own.
+    /// </summary>
+    protected static readonly byte[] _specialFormFunctionTokens = TokenSet(
+        TokenId.Cast, TokenId.Try_Cast, TokenId.Convert, TokenId.Try_Convert, TokenId.Parse, TokenId.Try_Parse,
+        TokenId.Trim, TokenId.Exists, TokenId.Containstable, TokenId.Freetexttable, TokenId.Identity,
+        TokenId.Update, TokenId.String_Agg, TokenId.DollarPartition);
 }

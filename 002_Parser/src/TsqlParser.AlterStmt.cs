@@ -748,7 +748,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         node.Credential = eventSessionSpecServiceBroker;
       } else if (tokenId2 == TokenId.Database_Mirroring) {
         Advance();
-        if (!TryReadDatabaseMirroring(out ItemListNode14 databaseMirroring)) {
+        if (!ParseDatabaseMirroringOptions(out ItemListNode14 databaseMirroring)) {
           return false;
         }
         node.Errors = databaseMirroring;
@@ -996,7 +996,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
     // The same key is passed to the lookahead test and to AcceptSequence, so the words consumed
     // are the ones just matched.
     if (LookAheadIs(StringResolver.GetString(-322527940))) {
-      if (!AcceptSequence(StringResolver.GetString(-322527940))) {
+      if (!ConsumeKeywords(StringResolver.GetString(-322527940))) {
         return false;
       }
       if (!TryConsumeToken(TokenId.Column)) {
@@ -1019,7 +1019,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
     else if (LookAheadIs(StringResolver.GetString(-322649754))) {
       // This alternative consumes its words and leaves both children unset, so only the range on
       // the node records it.
-      if (!AcceptSequence(StringResolver.GetString(-322649754))) {
+      if (!ConsumeKeywords(StringResolver.GetString(-322649754))) {
         return false;
       }
     }

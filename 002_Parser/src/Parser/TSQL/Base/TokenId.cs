@@ -2225,5 +2225,9 @@ namespace Parser.TSQL.Base
         // Kinds the Synapse parser names and no lexer table yields (so its tests of them never hold).
         Special,
         EncryptionByPassPhrase,
+        // Kinds the Fabric warehouse parser names and no lexer table yields.
+        Triggers,
+        SecurityIdentifier,
+        NAryScalarFunction1,
     }
 }
