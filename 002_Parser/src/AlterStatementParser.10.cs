@@ -126,7 +126,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     {
                         return false;
                     }
-                    if (!ParsePrimaryExpression(out operand))
+                    if (!ParseOperand(out operand))
                     {
                         return false;
                     }
@@ -140,7 +140,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 unary.SetOperatorType(unaryOperator);
                 current = unary;
             }
-            else if (!ParsePrimaryExpression(out current))
+            else if (!ParseOperand(out current))
             {
                 return false;
             }
@@ -186,6 +186,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 // introduce NOT BETWEEN, NOT IN or NOT LIKE.
                 case TokenId.Between:
                 case TokenId.In:
+                case TokenId.Is:
                 case TokenId.Like:
                 case TokenId.Not:
                     precedence = 3;
@@ -641,6 +642,23 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                                         return false;
                                     }
                                     predicateLeft = inList;
+                                    break;
+                                }
+                            case TokenId.Is:
+                                {
+                                    // IS [NOT] NULL: the tested value in Operand and NOT as the
+                                    // negated flag of a NotExpression2 (as AstConverter reads it).
+                                    Advance();
+                                    NotExpression2 isNull = new NotExpression2(RangeFrom(start))
+                                    {
+                                        Operand = predicateLeft
+                                    };
+                                    isNull.SetNegated(TryConsumeToken(TokenId.Not));
+                                    if (!TryConsumeToken(TokenId.Null))
+                                    {
+                                        return false;
+                                    }
+                                    predicateLeft = isNull;
                                     break;
                                 }
                             default:

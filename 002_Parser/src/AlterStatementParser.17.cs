@@ -1388,7 +1388,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 if (tokenId == TokenId.OpenParen)
                 {
                     Advance();
-                    if (!ParseIndexOption(out EmptyNode3 firstIndexOption))
+                    if (!ParseIndexDefinition(out IndexDefinition firstIndexOption))
                     {
                         return false;
                     }
@@ -1396,7 +1396,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                     while (GetLookAheadTokenKind() == TokenId.Comma)
                     {
                         Advance();
-                        if (!ParseIndexOption(out EmptyNode3 nextIndexOption))
+                        if (!ParseIndexDefinition(out IndexDefinition nextIndexOption))
                         {
                             return false;
                         }

@@ -316,7 +316,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // passing an earlier test never reaches the column-definition branch.
         if (GetLookAheadTokenKind() == TokenId.Index)
         {
-            if (!ParseIndexDefinition(out IndexDefinition idx)) return false;
+            if (!ParseTableIndexDefinition(out TableIndexDefinition idx)) return false;
             // Each branch stores its child in a different property and tags the node with
             // SetItemType; consumers must read the item type to know which property holds the
             // child, since the others stay unset.
@@ -365,7 +365,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         item = new ColumnDefinitionNode4(this.LookAheadToken.TextRange);
         if (GetLookAheadTokenKind() == TokenId.Index)
         {
-            if (!ParseIndexDefinition(out IndexDefinition idx)) return false;
+            if (!ParseTableIndexDefinition(out TableIndexDefinition idx)) return false;
             item.Name = idx;
             item.SetItemType(TableItemType.Index);
         }

@@ -174,4 +174,175 @@ internal sealed partial class AlterStatementParser
         defaultValue.EndOffset = Token.EndOffset;
         return true;
     }
+
+    /// <summary>
+    /// CREATE [UNIQUE] [CLUSTERED | NONCLUSTERED] INDEX name ON table ( column [ASC | DESC], ... )
+    /// [INCLUDE ( column, ... )] [WHERE filter] [WITH ( option, ... )] [ON filegroup | ON
+    /// scheme ( column )], into the slots the SQL Server printer and the Omni converter read: the
+    /// index name in KeyLength, the table in FillFactor, the keys in KeyColumns, INCLUDE in
+    /// IncludeColumns, the filter in Options, the WITH options in Parameters (each read as its
+    /// text), ON filegroup in WithClause, ON scheme(column) in Filter and OnClause. A COLUMNSTORE
+    /// index is read as statement text.
+    /// </summary>
+    private bool ParseCreateIndex(out CreateIndexStatement4 index)
+    {
+        index = new CreateIndexStatement4(LookAheadToken.TextRange);
+        var unique = TryConsumeToken(TokenId.Unique);
+        index.SetUnique(unique);
+        index.SetIndexKind(unique ? IndexType.Unique : IndexType.Standard);
+        if (TryConsumeToken(TokenId.Clustered))
+            index.SetClustered(true);
+        else
+            TryConsumeToken(TokenId.Nonclustered);
+        if (GetLookAheadTokenKind() == TokenId.Columnstore)
+            return ParseStatementText(index, false, out index);
+
+        if (!TryConsumeToken(TokenId.Index)) return false;
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name)) return false;
+        index.KeyLength = name;
+        if (!TryConsumeToken(TokenId.On)) return false;
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode table)) return false;
+        index.FillFactor = table;
+
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            if (!ParseSortKey(out ConstraintEntry key)) return false;
+            index.KeyColumns.Add(key);
+        } while (TryConsumeToken(TokenId.Comma));
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+
+        if (TryConsumeToken(TokenId.Include))
+        {
+            if (!TryConsumeToken(TokenId.OpenParen)) return false;
+            do
+            {
+                if (!ParseIdentifier2(out SimpleName column)) return false;
+                index.IncludeColumns.Add(column);
+            } while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+
+        if (GetLookAheadTokenKind() == TokenId.Where)
+        {
+            if (!ParseWhereClause(out WhereClause2 filter)) return false;
+            index.Options = filter;
+        }
+
+        if (GetLookAheadTokenKind() == TokenId.With && AheadTwoIs(TokenId.OpenParen))
+        {
+            Advance(2);
+            do
+            {
+                if (!ParseIndexDefinition(out IndexDefinition option)) return false;
+                index.Parameters.Add(option);
+            } while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+
+        if (TryConsumeToken(TokenId.On))
+        {
+            if (!ParseIdentifier2(out SimpleName storage)) return false;
+            if (TryConsumeToken(TokenId.OpenParen))
+            {
+                index.Filter = storage;
+                if (!ParseIdentifier2(out SimpleName column)) return false;
+                index.OnClause = column;
+                if (!TryConsumeToken(TokenId.CloseParen)) return false;
+            }
+            else
+                index.WithClause = storage;
+        }
+
+        index.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// An inline index of CREATE TABLE (or of a table type): INDEX name [UNIQUE] [CLUSTERED |
+    /// NONCLUSTERED] [COLUMNSTORE] ( column [ASC | DESC], ... ) [INCLUDE ( column, ... )] [WHERE
+    /// filter] [WITH ( option, ... )] [ON filegroup | ON scheme ( column )]: the name in
+    /// IdentifierName, the kind as the index type, the keys in KeyColumns, INCLUDE in IncludeColumns,
+    /// the filter in Tail, the WITH options in Partitions (each read as its text), the storage in
+    /// Expression with its location type.
+    /// </summary>
+    private bool ParseTableIndexDefinition(out TableIndexDefinition index)
+    {
+        index = new TableIndexDefinition(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Index)) return false;
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name)) return false;
+        index.IdentifierName = name;
+
+        var kind = TryConsumeToken(TokenId.Unique) ? IndexType.Unique : IndexType.Standard;
+        if (TryConsumeToken(TokenId.Clustered))
+            kind = TryConsumeToken(TokenId.Columnstore) ? IndexType.ClusteredColumnstore : IndexType.Clustered;
+        else if (TryConsumeToken(TokenId.Nonclustered))
+            kind = TryConsumeToken(TokenId.Columnstore) ? IndexType.NonClusteredColumnstore : IndexType.NonClustered;
+        else if (TryConsumeToken(TokenId.Columnstore))
+            kind = IndexType.Columnstore;
+        index.SetIndexType(kind);
+
+        if (TryConsumeToken(TokenId.OpenParen))
+        {
+            do
+            {
+                if (kind is IndexType.Columnstore or IndexType.NonClusteredColumnstore)
+                {
+                    if (!ParseIdentifier2(out SimpleName column)) return false;
+                    index.IncludeColumns.Add(column);
+                }
+                else
+                {
+                    if (!ParseSortKey(out ConstraintEntry key)) return false;
+                    index.KeyColumns.Add(key);
+                }
+            } while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+
+        if (TryConsumeToken(TokenId.Include))
+        {
+            if (!TryConsumeToken(TokenId.OpenParen)) return false;
+            do
+            {
+                if (!ParseIdentifier2(out SimpleName column)) return false;
+                index.IncludeColumns.Add(column);
+            } while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+
+        if (TryConsumeToken(TokenId.Where))
+        {
+            if (!ParseOrExpression(out SqlExpression filter)) return false;
+            index.Tail = filter;
+        }
+
+        if (GetLookAheadTokenKind() == TokenId.With && AheadTwoIs(TokenId.OpenParen))
+        {
+            Advance(2);
+            do
+            {
+                if (!ParseIndexDefinition(out IndexDefinition option)) return false;
+                index.Partitions.Add(option);
+            } while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+
+        if (TryConsumeToken(TokenId.On))
+        {
+            if (!ParseIdentifier2(out SimpleName storage)) return false;
+            index.Expression = storage;
+            index.SetLocationType(TableIndexLocationType.Filegroup);
+            if (TryConsumeToken(TokenId.OpenParen))
+            {
+                index.SetLocationType(TableIndexLocationType.Partition);
+                if (!ParseIdentifier2(out SimpleName column)) return false;
+                index.FilterColumns.Add(column);
+                if (!TryConsumeToken(TokenId.CloseParen)) return false;
+            }
+        }
+
+        index.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

@@ -132,7 +132,6 @@ internal sealed partial class AlterStatementParser
     private bool ParseCreateDatabaseAuditSpecification(out ListStatement node) => ParseStatementText(new ListStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateDatabaseEncryptionKey(out PairStatement4 node) => ParseStatementText(new PairStatement4(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateSpatialIndex(out ControlStatement node) => ParseStatementText(new ControlStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseCreateFileStatement(out BulkInsertStatement2 node) => ParseStatementText(new BulkInsertStatement2(LookAheadToken.TextRange), false, out node);
     private bool ParseImplicitExecuteStatement(out ExecuteAsStatement node) => ParseStatementText(new ExecuteAsStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCloseSymmetricKey(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseAlterCertificate(out AlterCertificateStatement node) => ParseStatementText(new AlterCertificateStatement(LookAheadToken.TextRange), false, out node);
@@ -142,28 +141,7 @@ internal sealed partial class AlterStatementParser
     private bool ParseAlterSymmetricKey(out AlterSymmetricKeyStatement node) => ParseStatementText(new AlterSymmetricKeyStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseDropXmlSchemaCollection(out WrappedStatement node) => ParseStatementText(new WrappedStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseDropAvailabilityGroup(out NamedFlagStatement node) => ParseStatementText(new NamedFlagStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseCreateIndex(out CreateIndexStatement4 node) => ParseStatementText(new CreateIndexStatement4(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateType(out CreateTypeNode node) => ParseStatementText(new CreateTypeNode(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropResourcePool(out WrapperStatement7 node) => ParseStatementText(new WrapperStatement7(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropRole(out SkipStatementNode node) => ParseStatementText(new SkipStatementNode(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropRoute(out BodyStatement node) => ParseStatementText(new BodyStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropRule(out ListStatementNode node) => ParseStatementText(new ListStatementNode(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropSchema(out SingleExpressionStatement2 node) => ParseStatementText(new SingleExpressionStatement2(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropSecurityPolicy(out FlagStatement2 node) => ParseStatementText(new FlagStatement2(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropSequence(out TableListStatement node) => ParseStatementText(new TableListStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropServerAudit(out WrappedStatement9 node) => ParseStatementText(new WrappedStatement9(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropServerAuditSpecification(out ExpressionStatementNode node) => ParseStatementText(new ExpressionStatementNode(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropServerRole(out SingleNameStatement2 node) => ParseStatementText(new SingleNameStatement2(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropService(out WrapperStatement8 node) => ParseStatementText(new WrapperStatement8(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropStatistics(out ItemListStatement node) => ParseStatementText(new ItemListStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropSynonym(out OptionStatement4 node) => ParseStatementText(new OptionStatement4(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropTable(out DropStatement node) => ParseStatementText(new DropStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropTrigger(out DropTriggerStatement node) => ParseStatementText(new DropTriggerStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropType(out OptionalStatement2 node) => ParseStatementText(new OptionalStatement2(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropUser(out FlaggedStatement3 node) => ParseStatementText(new FlaggedStatement3(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropView(out OptionStatement node) => ParseStatementText(new OptionStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropWorkloadClassifier(out StatementWrapper2 node) => ParseStatementText(new StatementWrapper2(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropWorkloadGroup(out WrappedStatement5 node) => ParseStatementText(new WrappedStatement5(LookAheadToken.TextRange), false, out node);
 
     // ---- options and clauses read as text
     private bool ParseApproxPercentileFunction(out ApproxPercentileNode node) => ReadCallText(new ApproxPercentileNode(LookAheadToken.TextRange), out node);

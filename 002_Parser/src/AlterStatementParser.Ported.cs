@@ -237,28 +237,6 @@ internal sealed partial class AlterStatementParser
     private bool ParseBlock(out BlockNode node) => ReadParenthesizedText(new BlockNode(LookAheadToken.TextRange), out node);
 
 
-	// from AlterStatementParser2 (AlterStatementParser2.3.cs)
-	/// <summary>
-	/// Parses a block: an opening token consumed unchecked, a statement list, then a required END.
-	/// The caller is expected to have verified the opening keyword.
-	/// </summary>
-	private bool ParseBlockStatement(out StatementBlock3 node)
-	{
-		node = new StatementBlock3(LookAheadToken.TextRange);
-		Advance();
-		List<Statement> stmt;
-		if (!ParseStatementsUntilGo(out stmt))
-			return false;
-		node.Statements.AddRange(stmt);
-		// Reaching the end of input before END counts as failure, so an unterminated block is
-		// never accepted.
-		if (IsAtEnd)
-			return false;
-		if (!TryConsumeToken(TokenId.End))
-			return false;
-		node.EndOffset = Token.EndOffset;
-		return true;
-	}
 
 
 
@@ -542,56 +520,7 @@ internal sealed partial class AlterStatementParser
 
 
 
-	// from TSqlClauseParser (TSqlClauseParser.Clauses.cs); the name is read by ParseMultiPartIdentifier
-    /// <summary>
-    /// A call read on its own: name ( [DISTINCT] argument, ... ) into a QueryOptionsNode.
-    /// </summary>
-    private bool ParseQueryOptions(out QueryOptionsNode function)
-    {
-        function = new QueryOptionsNode(LookAheadToken.TextRange);
-        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name)) return false;
-        function.Name = name;
-        return GetLookAheadTokenKind() == TokenId.OpenParen && ParseFunctionArguments(function);
-    }
 
-    /// <summary>
-    /// The argument list of a call, from its "(" to its ")": each argument a WrappedNode6 whose
-    /// operand is the expression, or "*" (a SimpleNode) as in COUNT(*); DISTINCT before an argument
-    /// sets its flag, ALL is read and dropped.
-    /// </summary>
-    private bool ParseFunctionArguments(QueryOptionsNode function)
-    {
-        if (!TryConsumeToken(TokenId.OpenParen)) return false;
-        if (GetLookAheadTokenKind() != TokenId.CloseParen)
-        {
-            do
-            {
-                var argument = new WrappedNode6(LookAheadToken.TextRange);
-                if (TryConsumeToken(TokenId.Distinct))
-                    argument.SetNegated(true);
-                else
-                    TryConsumeToken(TokenId.All);
-
-                if (GetLookAheadTokenKind() == TokenId.Multiplication && AheadTwoIs(TokenId.CloseParen))
-                {
-                    Advance();
-                    argument.Operand = new SimpleNode(Token.TextRange);
-                }
-                else
-                {
-                    if (!ParseOrExpression(out SqlExpression value)) return false;
-                    argument.Operand = value;
-                }
-                argument.EndOffset = Token.EndOffset;
-                function.Options.Add(argument);
-            }
-            while (TryConsumeToken(TokenId.Comma));
-        }
-
-        if (!TryConsumeToken(TokenId.CloseParen)) return false;
-        function.EndOffset = Token.EndOffset;
-        return true;
-    }
 
     // from AlterStatementParser2 (AlterStatementParser2.ColumnOptions.cs)
     /// <summary>The size unit word after a number (KB, MB, GB, TB), consumed; null when none follows.</summary>
@@ -663,4 +592,57 @@ internal sealed partial class AlterStatementParser
         node.EndOffset = Token.EndOffset;
         return true;
     }
+
+	// from AlterStatementParser2 (AlterStatementParser2.3.cs, ParseServiceBindingStatement): BULK INSERT, the
+	// options read by this class's MatchBulkInsertOptionType
+	/// <summary>
+	/// Parses BULK INSERT target FROM 'source' followed by an optional WITH (item, item, …). For
+	/// example, BULK INSERT dbo.t FROM 'f.csv' WITH (a, b) sets Head to the multi-part name, sets
+	/// Tail to the string literal and adds two entries to Items.
+	/// </summary>
+	private bool ParseCreateFileStatement(out BulkInsertStatement2 node)
+	{
+		node = new BulkInsertStatement2(LookAheadToken.TextRange);
+		// The leading keyword is consumed unchecked. The caller must have matched it before
+		// calling.
+		Advance();
+		if (!TryConsumeToken(TokenId.Insert))
+			return false;
+		FullyQualifiedNameNode name;
+		if (!ParseMultiPartIdentifier(out name))
+			return false;
+		node.Head = name;
+		if (!TryConsumeToken(TokenId.From))
+			return false;
+		QuotedStringLiteral source;
+		if (!ParseStringLiteral(out source))
+			return false;
+		node.Tail = source;
+		// WITH is optional, but once present the parentheses and at least one item are required.
+		// An empty list or a missing ')' fails.
+		if (GetLookAheadTokenKind() == TokenId.With)
+		{
+			Advance();
+			if (!TryConsumeToken(TokenId.OpenParen))
+				return false;
+			BulkInsertStatement item;
+			if (!MatchBulkInsertOptionType(out item))
+				return false;
+			node.Items.Add(item);
+			// Items are separated by commas. A trailing comma fails because MatchBulkInsertOptionType is
+			// called again after each comma.
+			while (GetLookAheadTokenKind() == TokenId.Comma)
+			{
+				Advance();
+				BulkInsertStatement next;
+				if (!MatchBulkInsertOptionType(out next))
+					return false;
+				node.Items.Add(next);
+			}
+			if (!TryConsumeToken(TokenId.CloseParen))
+				return false;
+		}
+		node.EndOffset = Token.EndOffset;
+		return true;
+	}
 }

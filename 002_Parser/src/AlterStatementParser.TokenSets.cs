@@ -10,6 +10,23 @@ using Parser.TSQL.Base;
 
 internal sealed partial class AlterStatementParser
 {
+    /// <summary>
+    /// The words that start a statement in this class, as its IsStatementStart lists them
+    /// (AlterStatementParser.20.cs): the statement keywords, END, GO, TRAN/TRANSACTION, TRY and
+    /// ATOMIC after BEGIN, a label, a parenthesized query and an empty statement.
+    /// </summary>
+    private new static readonly byte[] StatementStartTokens = TokenSet(
+        TokenId.LabelName, TokenId.OpenParen, TokenId.Semicolon, TokenId.Add, TokenId.Alter, TokenId.Backup,
+        TokenId.Begin, TokenId.Break, TokenId.Bulk, TokenId.Checkpoint, TokenId.Close, TokenId.Commit,
+        TokenId.Continue, TokenId.Create, TokenId.Dbcc, TokenId.Deallocate, TokenId.Declare, TokenId.Delete,
+        TokenId.Deny, TokenId.Drop, TokenId.End, TokenId.Exec, TokenId.Execute, TokenId.Fetch, TokenId.Goto,
+        TokenId.Grant, TokenId.If, TokenId.Insert, TokenId.Kill, TokenId.Merge, TokenId.Open, TokenId.Print,
+        TokenId.Raiserror, TokenId.Reconfigure, TokenId.Restore, TokenId.Return, TokenId.Revert, TokenId.Revoke,
+        TokenId.Rollback, TokenId.Save, TokenId.Select, TokenId.Set, TokenId.Setuser, TokenId.Shutdown,
+        TokenId.Tran, TokenId.Transaction, TokenId.Truncate, TokenId.Update, TokenId.Use, TokenId.Waitfor,
+        TokenId.While, TokenId.With, TokenId.Atomic, TokenId.Disable, TokenId.Enable, TokenId.Get, TokenId.Go,
+        TokenId.Send, TokenId.Throw, TokenId.Try);
+
     // ---- names, values and expressions
 
     /// <summary>Tokens other than identifiers that start a (multi-part) name: #temp, @var, a leading dot.</summary>
@@ -39,8 +56,13 @@ internal sealed partial class AlterStatementParser
     /// <summary>The literal tokens.</summary>
     private static readonly byte[] LiteralTokens = LiteralFirstSet;
 
-    /// <summary>What starts a signed value: a literal, a sign or a variable.</summary>
-    private static readonly byte[] SignedOperandTokens = Union(SignedScalarFirstSet, TokenSet(TokenId.LocalVar));
+    /// <summary>
+    /// What starts a signed numeric value (ParseSignedOperand: a sign, then ParseLiteralExpression):
+    /// a sign or a numeric literal. Strings and variables have their own branches in the callers.
+    /// </summary>
+    private static readonly byte[] SignedOperandTokens = TokenSet(
+        TokenId.IntegerLiteral, TokenId.RealLiteral, TokenId.MoneyLiteral, TokenId.HexIntegerLiteral,
+        TokenId.Addition, TokenId.Subtraction, TokenId.BitwiseNot);
     private static readonly byte[] SignedOperandStartTokenSet = SignedOperandTokens;
     private static readonly byte[] SignedExpressionTokens = SignedOperandTokens;
     private static readonly byte[] SignedValueBitmap = SignedScalarFirstSet;
@@ -66,8 +88,11 @@ internal sealed partial class AlterStatementParser
     /// <summary>TOP without parentheses: a number or a variable.</summary>
     private static readonly byte[] TopLiteralTokens = TokenSet(TokenId.IntegerLiteral, TokenId.RealLiteral, TokenId.LocalVar);
 
-    /// <summary>The second and third parts of a key-value clause: a variable or a string.</summary>
-    private static readonly byte[] KeyValueTokens = TokenSet(TokenId.LocalVar, TokenId.StringLiteral);
+    /// <summary>
+    /// What makes THROW take its argument list (ParseKeyValueClause): a first argument, a signed
+    /// number or a variable (THROW 50000, 'message', 1).
+    /// </summary>
+    private static readonly byte[] KeyValueTokens = Union(SignedOperandTokens, TokenSet(TokenId.LocalVar));
 
     /// <summary>The words that name a user-defined function beyond identifiers (LEFT and RIGHT as functions).</summary>
     private static readonly byte[] FunctionNameTokens = TokenSet(TokenId.Left, TokenId.Right);
@@ -78,7 +103,11 @@ internal sealed partial class AlterStatementParser
     // ---- statements and bodies
 
     /// <summary>What starts a statement of a batch.</summary>
-    private static readonly byte[] StatementStartTokenSet = StatementStartTokens;
+    /// <summary>
+    /// What ParseStatement dispatches on at the top of a script: the statement words, and a
+    /// procedure name written without EXEC.
+    /// </summary>
+    private static readonly byte[] StatementStartTokenSet = Union(StatementStartTokens, TokenSet(TokenId.Identifier));
 
     /// <summary>What starts a module body written without BEGIN ... END: a statement.</summary>
     private static readonly byte[] ProcedureBodyTokens = StatementStartTokens;
@@ -203,8 +232,13 @@ internal sealed partial class AlterStatementParser
     // ---- cursors
 
     /// <summary>The DECLARE CURSOR options the option loop reads (also READ ONLY / FOR UPDATE).</summary>
-    private static readonly byte[] CursorOptionTokens = CursorOptionSet;
     private static readonly byte[] bakn = CursorOptionSet;
+
+    /// <summary>
+    /// The second word its only caller (ParseCursorOption, the SAVE statement) requires: TRAN or
+    /// TRANSACTION, as in SAVE TRAN name.
+    /// </summary>
+    private static readonly byte[] CursorOptionTokens = TokenSet(TokenId.Tran, TokenId.Transaction);
 
     /// <summary>CLOSE: what starts a cursor name besides an identifier (GLOBAL, a variable).</summary>
     private static readonly byte[] CloseCursorStartTokenSet = TokenSet(TokenId.Global, TokenId.LocalVar);

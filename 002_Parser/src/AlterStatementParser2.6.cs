@@ -51,7 +51,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 				return false;
 			}
 
-			result.Option = result_3;
+			result.Option = new ChildAndListNode(result_3.TextRange) { Single = result_3.Value };
 			result.SetDbccType(global::Parser.TSQL.Base.DbccType.CheckCatalog);
 			break;
 		}

@@ -627,7 +627,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             return false;
         }
-        node.axob = value;
+        node.Value = value;
         node.EndOffset = Token.EndOffset;
         return true;
     }

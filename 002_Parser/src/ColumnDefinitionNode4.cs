@@ -12,7 +12,7 @@ internal sealed class ColumnDefinitionNode4 : AstNode
     private TableItemType _itemType;
     private ColumnDefinitionNode2 _defaultValue;
     private TableConstraintNode _options;
-    private IndexDefinition _name;
+    private TableIndexDefinition _name;
     private ParenthesizedNode _nameNode;
     private PairNode10 _defaultNode;
 
@@ -39,7 +39,7 @@ internal sealed class ColumnDefinitionNode4 : AstNode
     }
 
     [Child]
-    internal IndexDefinition Name
+    internal TableIndexDefinition Name
     {
         get => _name;
         set { _name = value; value?.SetParentNode(this); }

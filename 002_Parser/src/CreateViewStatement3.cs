@@ -6,7 +6,7 @@
 using Parser.Base;
 using Parser.TSQL.Base.Ast;
 
-internal sealed class CreateViewStatement3 : Statement
+internal sealed class CreateViewStatement3 : Statement, AlterableStatement
 {
     private FullyQualifiedNameNode _name;
     private OwnedList<SimpleName> _options;

@@ -174,7 +174,7 @@ private bool ParseAlterIndex(out AlterIndexStatement node)
                     if (GetLookAheadTokenKind() == TokenId.Partition)
                     {
                         Advance(); // 'Partition'
-                        if (!TryConsumeToken(TokenId.Equal) ) // '='
+                        if (!TryConsumeToken(TokenId.Equality) ) // '='
                             return false;
 
                         var partitionKind = GetLookAheadTokenKind(); // Typ_Alter_Index_package
@@ -264,7 +264,7 @@ private bool ParseAlterIndex(out AlterIndexStatement node)
                         if (GetLookAheadTokenKind() == TokenId.Partition)
                         {
                             Advance(); // 'Partition'
-                            if (!TryConsumeToken(TokenId.Equal) ) // '='
+                            if (!TryConsumeToken(TokenId.Equality) ) // '='
                                 return false;
 
                             // The REORGANIZE partition number goes into ToPartition, whereas
@@ -500,7 +500,7 @@ private bool ParseLoginSetOption(out AlterLoginStatement2 node)
             // MUST_CHANGE and UNLOCK options, but not both.
             node.SetOptionType(AlterLoginSetOptionType.Password);
 
-            if (!TryConsumeToken(TokenId.Equal) ) // '='
+            if (!TryConsumeToken(TokenId.Equality) ) // '='
                 return false;
 
             // A hexadecimal literal must be followed by HASHED and is stored in KeyOption. A
@@ -534,7 +534,7 @@ private bool ParseLoginSetOption(out AlterLoginStatement2 node)
                 if (GetLookAheadTokenKind() == TokenId.Old_Password) // 'Old_Password'
                 {
                     Advance(); // 'Old_Password'
-                    if (!TryConsumeToken(TokenId.Equal) ) // '='
+                    if (!TryConsumeToken(TokenId.Equality) ) // '='
                         return false;
 
                     if (!ParseStringOperand(out var oldPassword) ) // string
@@ -572,7 +572,7 @@ private bool ParseLoginSetOption(out AlterLoginStatement2 node)
             Advance(); // 'Default_Database'
             node.SetOptionType(AlterLoginSetOptionType.DefaultDatabase);
 
-            if (!TryConsumeToken(TokenId.Equal) ) // '='
+            if (!TryConsumeToken(TokenId.Equality) ) // '='
                 return false;
 
             if (!ParseObjectNameToken(out SimpleName defaultDatabase) ) // complete_database_name
@@ -584,7 +584,7 @@ private bool ParseLoginSetOption(out AlterLoginStatement2 node)
             Advance(); // 'Default_Language'
             node.SetOptionType(AlterLoginSetOptionType.DefaultLanguage);
 
-            if (!TryConsumeToken(TokenId.Equal) ) // '='
+            if (!TryConsumeToken(TokenId.Equality) ) // '='
                 return false;
 
             if (!ParseObjectNameToken(out SimpleName defaultLanguage) )
@@ -596,7 +596,7 @@ private bool ParseLoginSetOption(out AlterLoginStatement2 node)
             Advance(); // 'Name'
             node.SetOptionType(AlterLoginSetOptionType.Name);
 
-            if (!TryConsumeToken(TokenId.Equal) ) // '='
+            if (!TryConsumeToken(TokenId.Equality) ) // '='
                 return false;
 
             if (!ParseObjectNameToken(out SimpleName newName) )
@@ -608,7 +608,7 @@ private bool ParseLoginSetOption(out AlterLoginStatement2 node)
             Advance(); // 'Check_Policy'
             node.SetOptionType(AlterLoginSetOptionType.CheckPolicy);
 
-            if (!TryConsumeToken(TokenId.Equal) ) // '='
+            if (!TryConsumeToken(TokenId.Equality) ) // '='
                 return false;
 
             // ParseOnOffOption reads the ON or OFF value after the equals sign.
@@ -621,7 +621,7 @@ private bool ParseLoginSetOption(out AlterLoginStatement2 node)
             Advance(); // 'Check_Expiration'
             node.SetOptionType(AlterLoginSetOptionType.CheckExpiration);
 
-            if (!TryConsumeToken(TokenId.Equal) ) // '='
+            if (!TryConsumeToken(TokenId.Equality) ) // '='
                 return false;
 
             if (!ParseOnOffOption(out OnOffOptionNode checkExpiration) ) // off_on
@@ -633,7 +633,7 @@ private bool ParseLoginSetOption(out AlterLoginStatement2 node)
             Advance(); // 'Credential'
             node.SetOptionType(AlterLoginSetOptionType.Credential);
 
-            if (!TryConsumeToken(TokenId.Equal) ) // '='
+            if (!TryConsumeToken(TokenId.Equality) ) // '='
                 return false;
 
             if (!ParseObjectNameToken(out SimpleName credential) ) // credential_name
@@ -921,7 +921,7 @@ private bool ParseAlterResourceGovernor(out AlterResourceGovernorStatement node)
                     case TokenId.Classifier_Function: // Alter_Resource_Governor_With: 'Classifier_Function' '=' complete_function_name | 'NULL'
                         Advance(); // 'Classifier_Function'
                         node.SetResourceGovernorType(AlterResourceGovernorType.WithClassifierFunction);
-                        if (!TryConsumeToken(TokenId.Equal) ) // '='
+                        if (!TryConsumeToken(TokenId.Equality) ) // '='
                             return false;
 
                         // A function name is accepted when its first token is in
@@ -948,7 +948,7 @@ private bool ParseAlterResourceGovernor(out AlterResourceGovernorStatement node)
                     case TokenId.Max_Outstanding_Io_Per_Volume: // Alter_Resource_Governor_With: 'Max_Outstanding_Io_Per_Volume' '=' BIG_INT
                         Advance(); // 'Max_Outstanding_Io_Per_Volume'
                         node.SetResourceGovernorType(AlterResourceGovernorType.WithMaxOutstandingIoPerVolume);
-                        if (!TryConsumeToken(TokenId.Equal) ) // '='
+                        if (!TryConsumeToken(TokenId.Equality) ) // '='
                             return false;
 
                         // The volume limit is parsed as a full expression through
@@ -1080,7 +1080,7 @@ private bool ParseAlterRole(out AlterRoleStatement node)
                 if (!TryConsumeToken(TokenId.Name) ) // 'Name'
                     return false;
                 node.SetRoleType(AlterRoleType.WithName);
-                if (!TryConsumeToken(TokenId.Equal) ) // '='
+                if (!TryConsumeToken(TokenId.Equality) ) // '='
                     return false;
 
                 if (!ParseObjectNameToken(out var newName) )
@@ -1146,7 +1146,7 @@ private bool ParseRouteItem(out AlterRouteNode node)
             case TokenId.Service_Name: // Typ_Route_Item_package: 'Service_Name' '=' string
                 Advance(); // 'Service_Name'
                 node.SetItemType(AlterRouteItemType.ServiceName);
-                if (!TryConsumeToken(TokenId.Equal) ) // '='
+                if (!TryConsumeToken(TokenId.Equality) ) // '='
                     return false;
 
                 if (!ParseStringOperand(out var serviceName) ) // string
@@ -1157,7 +1157,7 @@ private bool ParseRouteItem(out AlterRouteNode node)
             case TokenId.Broker_Instance: // Typ_Route_Item_package: 'Broker_Instance' '=' string
                 Advance(); // 'Broker_Instance'
                 node.SetItemType(AlterRouteItemType.BrokerInstance);
-                if (!TryConsumeToken(TokenId.Equal) ) // '='
+                if (!TryConsumeToken(TokenId.Equality) ) // '='
                     return false;
 
                 if (!ParseStringOperand(out var brokerInstance) ) // string
@@ -1168,7 +1168,7 @@ private bool ParseRouteItem(out AlterRouteNode node)
             case TokenId.Lifetime: // Typ_Route_Item_package: 'Lifetime' '=' BIG_INT
                 Advance(); // 'Lifetime'
                 node.SetItemType(AlterRouteItemType.Lifetime);
-                if (!TryConsumeToken(TokenId.Equal) ) // '='
+                if (!TryConsumeToken(TokenId.Equality) ) // '='
                     return false;
 
                 // LIFETIME takes a full expression through ParseOrExpression, while every other
@@ -1181,7 +1181,7 @@ private bool ParseRouteItem(out AlterRouteNode node)
             case TokenId.Address: // Typ_Route_Item_package: 'Address' '=' string
                 Advance(); // 'Address'
                 node.SetItemType(AlterRouteItemType.Address);
-                if (!TryConsumeToken(TokenId.Equal) ) // '='
+                if (!TryConsumeToken(TokenId.Equality) ) // '='
                     return false;
 
                 if (!ParseStringOperand(out var address) ) // string
@@ -1192,7 +1192,7 @@ private bool ParseRouteItem(out AlterRouteNode node)
             case TokenId.Mirror_Address: // Typ_Route_Item_package: 'Mirror_Address' '=' string
                 Advance(); // 'Mirror_Address'
                 node.SetItemType(AlterRouteItemType.MirrorAddress);
-                if (!TryConsumeToken(TokenId.Equal) ) // '='
+                if (!TryConsumeToken(TokenId.Equality) ) // '='
                     return false;
 
                 if (!ParseStringOperand(out var mirrorAddress) ) // string
@@ -1225,7 +1225,7 @@ private bool ParseSearchPropertyItem(out SearchPropertyAlter node)
             case TokenId.Property_Set_Guid: // Typ_Alter_Search_Property_List_package
                 Advance(); // 'Property_Set_Guid'
                 node.SetAlterType(AlterSearchPropertyListAddItemType.SetGuid);
-                if (!TryConsumeToken(TokenId.Equal) ) // '='
+                if (!TryConsumeToken(TokenId.Equality) ) // '='
                     return false;
 
                 if (!ParseStringOperand(out var propertySetGuid) ) // string
@@ -1236,7 +1236,7 @@ private bool ParseSearchPropertyItem(out SearchPropertyAlter node)
             case TokenId.Property_Int_Id: // Typ_Alter_Search_Property_List_package
                 Advance(); // 'Property_Int_Id'
                 node.SetAlterType(AlterSearchPropertyListAddItemType.IntId);
-                if (!TryConsumeToken(TokenId.Equal) ) // '='
+                if (!TryConsumeToken(TokenId.Equality) ) // '='
                     return false;
 
                 if (!ParseIdentifierToken(out var propertyIntId) )
@@ -1247,7 +1247,7 @@ private bool ParseSearchPropertyItem(out SearchPropertyAlter node)
             case TokenId.Property_Description: // Typ_Alter_Search_Property_List_package
                 Advance(); // 'Property_Description'
                 node.SetAlterType(AlterSearchPropertyListAddItemType.Description);
-                if (!TryConsumeToken(TokenId.Equal) ) // '='
+                if (!TryConsumeToken(TokenId.Equality) ) // '='
                     return false;
 
                 if (!ParseStringOperand(out var propertyDescription) ) // string

@@ -51,7 +51,7 @@ internal sealed class OptionedNode : TableConstraintNode
 
     /// <summary>The WITH ( index option, ... ) list of a key constraint.</summary>
     [Child]
-    internal OwnedList<EmptyNode3> ClauseItems => field ??= new OwnedList<EmptyNode3>(this);
+    internal OwnedList<IndexDefinition> ClauseItems => field ??= new OwnedList<IndexDefinition>(this);
 
     /// <summary>True for CLUSTERED, false for NONCLUSTERED (and when neither is written).</summary>
     internal bool GetFlag() => _flag;

@@ -493,7 +493,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         // Hints may come before the alias, as in t WITH (NOLOCK) AS x, or after the alias and
         // TABLESAMPLE, which is checked further below.
         var kind = GetLookAheadTokenKind();
-        if (kind == TokenId.OpenParen || kind == TokenId.With)
+        if (kind == TokenId.OpenParen || kind == TokenId.With && AheadTwoIs(TokenId.OpenParen))
         {
             if (!ParseOptionalWithNameList(out var leadingHints))
                 return false;
@@ -542,7 +542,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         }
 
         kind = GetLookAheadTokenKind();
-        if (kind == TokenId.OpenParen || kind == TokenId.With)
+        if (kind == TokenId.OpenParen || kind == TokenId.With && AheadTwoIs(TokenId.OpenParen))
         {
             if (!ParseOptionalWithNameList(out var trailingHints))
                 return false;

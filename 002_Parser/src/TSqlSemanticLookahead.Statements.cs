@@ -158,7 +158,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterTrigger(out TriggerStatement2 node) => ParseStatementText(new TriggerStatement2(LookAheadToken.TextRange), true, out node);
 
-    protected bool ParseAlterView(out FlaggedStatement5 node) => ParseStatementText(new FlaggedStatement5(LookAheadToken.TextRange), true, out node);
 
     protected bool ParseAlterXmlSchemaCollection(out AssignmentStatement3 node) => ParseStatementText(new AssignmentStatement3(LookAheadToken.TextRange), false, out node);
 
@@ -250,7 +249,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateTrigger(out CreateTriggerStatement node) => ParseStatementText(new CreateTriggerStatement(LookAheadToken.TextRange), true, out node);
 
-    protected bool ParseCreateView(out CreateViewStatement3 node) => ParseStatementText(new CreateViewStatement3(LookAheadToken.TextRange), true, out node);
 
     protected bool ParseCreateWorkloadGroup(out MultiPartStatement3 node) => ParseStatementText(new MultiPartStatement3(LookAheadToken.TextRange), false, out node);
 
@@ -260,7 +258,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseDenseRankCall(out PlaceholderNode7 node) => ParseStatementText(new PlaceholderNode7(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseDenyStatement(out PrivilegeStatement2 node) => ParseStatementText(new PrivilegeStatement2(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseDropAssembly(out ConditionalBlockStatement2 node) => ParseStatementText(new ConditionalBlockStatement2(LookAheadToken.TextRange), false, out node);
 
@@ -292,7 +289,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseGetStatement(out TwoPartStatement2 node) => ParseStatementText(new TwoPartStatement2(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseGrantStatement(out PrivilegeStatement3 node) => ParseStatementText(new PrivilegeStatement3(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseIdentityOption(out SingleChildStatement5 node) => ParseStatementText(new SingleChildStatement5(LookAheadToken.TextRange), false, out node);
 
@@ -308,7 +304,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseRestoreStatement(out RestoreStatement node) => ParseStatementText(new RestoreStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseRevokeStatement(out GrantStatement3 node) => ParseStatementText(new GrantStatement3(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseRowNumberCall(out AliasedNode node) => ParseStatementText(new AliasedNode(LookAheadToken.TextRange), false, out node);
 
@@ -316,7 +311,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseSetStatement(out WrapperStatementNode node) => ParseStatementText(new WrapperStatementNode(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseTruncateStatement(out CompoundStatement2 node) => ParseStatementText(new CompoundStatement2(LookAheadToken.TextRange), false, out node);
 
     /// <summary>
     /// Consumes the words of text (separated by spaces) as the next tokens, comparing each token's

@@ -317,11 +317,11 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
         // A name with no WITH and no parenthesis after it falls through to the final true.
         if (ContainsId((TokenId) token.Id, [With, OpenParen]))
         {
-            // WITH takes one extra step, so both WITH ( and a bare ( end up with endpoint on the
-            // first token inside the parenthesis.
+            // WITH after the name (and alias) is a table's: its WITH ( hints ) or a clause after
+            // the table (a view's WITH CHECK OPTION); only a bare ( needs its first word looked at.
             if (IsToken(token, With))
             {
-                endpoint++;
+                return true;
             }
 
             // Skips the token taken as the opening parenthesis; depth starts at 1 to count it.
@@ -375,16 +375,18 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
     }
 
     /// <summary>
-    /// True only when the lookahead token is Multiplication.
+    /// True when the lookahead token is an opening parenthesis (a column list follows, as in
+    /// INSERT INTO t (a, b); the callers tell it from a query with AheadIsPairStart).
     /// </summary>
     protected bool AheadIsIdentifierAlias()
-        => AheadIsTokenSequence(Multiplication);
+        => AheadIsTokenSequence(OpenParen);
 
     /// <summary>
-    /// Requires Multiplication as the lookahead token with Period right behind it.
+    /// An opening parenthesis with SELECT right behind it: a parenthesized query (the callers read
+    /// a subquery here, INSERT ... (SELECT ...) or IN ((SELECT ...))).
     /// </summary>
     protected bool AheadIsPairStart()
-        => AheadIsTokenSequence(Multiplication, Period);
+        => AheadIsTokenSequence(OpenParen, Select);
 
     protected bool AheadIsStatementKeyword()
         => AheadAnyOf(StatementKeywordNames);

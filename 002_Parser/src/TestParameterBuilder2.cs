@@ -306,17 +306,17 @@ internal static class TestParameterBuilder2
 	private static Meta.ColumnType? ToColumnType(DataType dataType)
 		=> dataType switch
 		{
-			DataType.TinyInt => Meta.ColumnType.TinyInt,
-			DataType.SmallInt => Meta.ColumnType.SmallInt,
-			DataType.Int => Meta.ColumnType.Int,
-			DataType.BigInt => Meta.ColumnType.BigInt,
-			DataType.Decimal or DataType.Money or DataType.SmallMoney => Meta.ColumnType.Decimal,
-			DataType.Date => Meta.ColumnType.Date,
-			DataType.DateTime or DataType.DateTime2 or DataType.DateTimeOffset or DataType.SmallDateTime or DataType.Time => Meta.ColumnType.DateTime,
-			DataType.Binary or DataType.Bit => Meta.ColumnType.Binary,
-			DataType.UniqueIdentifier => Meta.ColumnType.UniqueIdentifier,
-			DataType.Char or DataType.Geography or DataType.Geometry or DataType.NChar or DataType.NText or DataType.NVarchar or DataType.NVarcharMax or DataType.SqlVariant or DataType.SysName or DataType.Text or DataType.Varchar or DataType.VarcharMax or DataType.Xml => Meta.ColumnType.Nvarchar,
-			DataType.HierarchyId => Meta.ColumnType.ClrUdt,
+			DataType.TinyInt => Meta.ColumnType.UI1,
+			DataType.SmallInt => Meta.ColumnType.I2,
+			DataType.Int => Meta.ColumnType.I4,
+			DataType.BigInt => Meta.ColumnType.I8,
+			DataType.Decimal or DataType.Money or DataType.SmallMoney => Meta.ColumnType.DECIMAL,
+			DataType.Date => Meta.ColumnType.DATE,
+			DataType.DateTime or DataType.DateTime2 or DataType.DateTimeOffset or DataType.SmallDateTime or DataType.Time => Meta.ColumnType.DATETIME,
+			DataType.Binary or DataType.Bit => Meta.ColumnType.BINARY,
+			DataType.UniqueIdentifier => Meta.ColumnType.GUID,
+			DataType.Char or DataType.Geography or DataType.Geometry or DataType.NChar or DataType.NText or DataType.NVarchar or DataType.NVarcharMax or DataType.SqlVariant or DataType.SysName or DataType.Text or DataType.Varchar or DataType.VarcharMax or DataType.Xml => Meta.ColumnType.NVARCHAR,
+			DataType.HierarchyId => Meta.ColumnType.AssemblyType,
 			_ => null,
 		};
 }

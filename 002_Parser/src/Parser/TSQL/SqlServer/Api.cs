@@ -43,7 +43,7 @@ public static class Api {
         unit = parser.Parse();
 
         if (unit.SyntaxErrors.Count != 0)
-            return ResultTuple.Failure(Helper.DescribeFirstError(unit.SyntaxErrors, sql), "Unexpected token");
+            return ResultTuple.Failure(Parser.Base.Helper.DescribeFirstError(unit.SyntaxErrors, sql), "Unexpected token");
 
         return ResultTuple.Success;
     }

@@ -201,6 +201,9 @@ namespace Parser.TSQL.Synapse
                 case GrantStatement3 grantStatement:
                     PrintGrantStatement(grantStatement);
                     break;
+                case PrivilegeStatement2 denyStatement:
+                    PrintPrivilegeStatement(denyStatement);
+                    break;
                 case FlaggedStatement4 flaggedStatement:
                     PrintFlaggedStatement(flaggedStatement);
                     break;
