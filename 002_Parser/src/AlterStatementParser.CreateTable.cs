@@ -72,8 +72,11 @@ internal sealed partial class AlterStatementParser
     private bool ParseCreateTableStatement(out CreateTableStatement7 table) => ParseCreateTable(out table);
 
     /// <summary>
-    /// column_name data_type [ COLLATE name ] { NULL | NOT NULL | IDENTITY [ ( seed , increment ) ]
-    /// | ROWGUIDCOL | SPARSE | column_constraint } ...
+    /// column_name { data_type | AS computed_expression [PERSISTED] } [ COLLATE name ] { NULL | NOT
+    /// NULL | IDENTITY [ ( seed , increment ) ] | ROWGUIDCOL | SPARSE | column_constraint } ..., in
+    /// the slots the T-SQL printer and the Omni converter read: a computed column's expression in
+    /// Collation (with no DataType), the collation name in ComputedExpression, IDENTITY's seed and
+    /// increment in Extra.
     /// </summary>
     private bool ParseColumnDefinition(out ColumnDefinitionNode2 column)
     {
@@ -81,8 +84,18 @@ internal sealed partial class AlterStatementParser
         column.SetNullability(NullabilityType.NotSpecified);
         if (!ParseIdentifier2(out SimpleName name)) return false;
         column.Name = name;
-        if (!ParseDataType(out DataTypeSpecifier? type)) return false;
-        column.DataType = type;
+        if (TryConsumeToken(TokenId.As))
+        {
+            if (!ParseOrExpression(out SqlExpression computed)) return false;
+            column.Collation = computed;
+            if (TryConsumeToken(TokenId.Persisted))
+                column.SetIsPersisted(true);
+        }
+        else
+        {
+            if (!ParseDataType(out DataTypeSpecifier? type)) return false;
+            column.DataType = type;
+        }
 
         while (true)
         {
@@ -91,7 +104,7 @@ internal sealed partial class AlterStatementParser
             {
                 Advance();
                 if (!ParseIdentifier2(out SimpleName collation)) return false;
-                column.Collation = collation;
+                column.ComputedExpression = collation;
             }
             else if (kind == TokenId.Null)
             {
@@ -107,14 +120,19 @@ internal sealed partial class AlterStatementParser
             {
                 Advance();
                 column.SetIsIdentity(true);
+                var identity = new FramePair(Token.TextRange);
                 if (GetLookAheadTokenKind() == TokenId.OpenParen)
                 {
                     Advance();
-                    if (!ParseOrExpression(out SqlExpression _)) return false;
+                    if (!ParseOrExpression(out SqlExpression seed)) return false;
+                    identity.LowerBound = seed;
                     if (!TryConsumeToken(TokenId.Comma)) return false;
-                    if (!ParseOrExpression(out SqlExpression _)) return false;
+                    if (!ParseOrExpression(out SqlExpression increment)) return false;
+                    identity.UpperBound = increment;
                     if (!TryConsumeToken(TokenId.CloseParen)) return false;
                 }
+                identity.EndOffset = Token.EndOffset;
+                column.Extra = identity;
             }
             else if (kind == TokenId.Rowguidcol)
                 Advance();
@@ -212,16 +230,7 @@ internal sealed partial class AlterStatementParser
         } while (TryConsumeToken(TokenId.Comma));
         if (!TryConsumeToken(TokenId.CloseParen)) return false;
 
-        if (TryConsumeToken(TokenId.Include))
-        {
-            if (!TryConsumeToken(TokenId.OpenParen)) return false;
-            do
-            {
-                if (!ParseIdentifier2(out SimpleName column)) return false;
-                index.IncludeColumns.Add(column);
-            } while (TryConsumeToken(TokenId.Comma));
-            if (!TryConsumeToken(TokenId.CloseParen)) return false;
-        }
+        if (TryConsumeToken(TokenId.Include) && !ParseNameList(index.IncludeColumns)) return false;
 
         if (GetLookAheadTokenKind() == TokenId.Where)
         {
@@ -229,16 +238,7 @@ internal sealed partial class AlterStatementParser
             index.Options = filter;
         }
 
-        if (GetLookAheadTokenKind() == TokenId.With && AheadTwoIs(TokenId.OpenParen))
-        {
-            Advance(2);
-            do
-            {
-                if (!ParseIndexDefinition(out IndexDefinition option)) return false;
-                index.Parameters.Add(option);
-            } while (TryConsumeToken(TokenId.Comma));
-            if (!TryConsumeToken(TokenId.CloseParen)) return false;
-        }
+        if (!ParseIndexOptions(index.Parameters)) return false;
 
         if (TryConsumeToken(TokenId.On))
         {
@@ -300,16 +300,7 @@ internal sealed partial class AlterStatementParser
             if (!TryConsumeToken(TokenId.CloseParen)) return false;
         }
 
-        if (TryConsumeToken(TokenId.Include))
-        {
-            if (!TryConsumeToken(TokenId.OpenParen)) return false;
-            do
-            {
-                if (!ParseIdentifier2(out SimpleName column)) return false;
-                index.IncludeColumns.Add(column);
-            } while (TryConsumeToken(TokenId.Comma));
-            if (!TryConsumeToken(TokenId.CloseParen)) return false;
-        }
+        if (TryConsumeToken(TokenId.Include) && !ParseNameList(index.IncludeColumns)) return false;
 
         if (TryConsumeToken(TokenId.Where))
         {
@@ -317,16 +308,7 @@ internal sealed partial class AlterStatementParser
             index.Tail = filter;
         }
 
-        if (GetLookAheadTokenKind() == TokenId.With && AheadTwoIs(TokenId.OpenParen))
-        {
-            Advance(2);
-            do
-            {
-                if (!ParseIndexDefinition(out IndexDefinition option)) return false;
-                index.Partitions.Add(option);
-            } while (TryConsumeToken(TokenId.Comma));
-            if (!TryConsumeToken(TokenId.CloseParen)) return false;
-        }
+        if (!ParseIndexOptions(index.Partitions)) return false;
 
         if (TryConsumeToken(TokenId.On))
         {
@@ -344,5 +326,154 @@ internal sealed partial class AlterStatementParser
 
         index.EndOffset = Token.EndOffset;
         return true;
+    }
+
+    /// <summary>( name [, name ...] ) into names.</summary>
+    private bool ParseNameList(OwnedList<SimpleName> names)
+    {
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            if (!ParseIdentifier2(out SimpleName name)) return false;
+            names.Add(name);
+        } while (TryConsumeToken(TokenId.Comma));
+        return TryConsumeToken(TokenId.CloseParen);
+    }
+
+    /// <summary>An index's WITH ( option [, option ...] ), when WITH ( follows; each option read as its text.</summary>
+    private bool ParseIndexOptions(OwnedList<IndexDefinition> options)
+    {
+        if (GetLookAheadTokenKind() != TokenId.With || !AheadTwoIs(TokenId.OpenParen))
+            return true;
+        Advance(2);
+        do
+        {
+            if (!ParseIndexDefinition(out IndexDefinition option)) return false;
+            options.Add(option);
+        } while (TryConsumeToken(TokenId.Comma));
+        return TryConsumeToken(TokenId.CloseParen);
+    }
+
+    /// <summary>
+    /// One index option of WITH ( ... ), NAME = value, into the slot the T-SQL printer reads for its
+    /// kind: the ON/OFF value of PAD_INDEX in Compression, IGNORE_DUP_KEY in Filegroup,
+    /// ALLOW_ROW_LOCKS in Partition, ALLOW_PAGE_LOCKS in PrimaryKey, SORT_IN_TEMPDB in Sort,
+    /// STATISTICS_NORECOMPUTE in Padding, STATISTICS_INCREMENTAL in Fillfactor,
+    /// OPTIMIZE_FOR_SEQUENTIAL_KEY in Filestream, XML_COMPRESSION in IgnoreDup (its ON PARTITIONS
+    /// list in IncludeColumns), DROP_EXISTING in Rebuild and ONLINE in LockOption; the number of
+    /// COMPRESSION_DELAY, FILLFACTOR, MAXDOP and MAX_DURATION in Table; DATA_COMPRESSION as the
+    /// compression type with its ON PARTITIONS list in Columns. Any other option is read as its
+    /// text.
+    /// </summary>
+    private bool ParseIndexDefinition(out IndexDefinition option)
+    {
+        option = new IndexDefinition(LookAheadToken.TextRange);
+        var kind = GetLookAheadTokenKind();
+        IndexOptionType type = kind switch
+        {
+            TokenId.Pad_Index => IndexOptionType.PadIndex,
+            TokenId.Ignore_Dup_Key => IndexOptionType.IgnoreDupKey,
+            TokenId.Allow_Row_Locks => IndexOptionType.AllowRowLocks,
+            TokenId.Allow_Page_Locks => IndexOptionType.AllowPageLocks,
+            TokenId.Sort_In_Tempdb => IndexOptionType.SortInTempDB,
+            TokenId.Statistics_Norecompute => IndexOptionType.StatisticsNoRecompute,
+            TokenId.Statistics_Incremental => IndexOptionType.StatisticsIncremental,
+            TokenId.Optimize_For_Sequential_Key => IndexOptionType.OptimizeForSequentialKey,
+            TokenId.Xml_Compression => IndexOptionType.XmlCompression,
+            TokenId.Drop_Existing => IndexOptionType.DropExisting,
+            TokenId.Online => IndexOptionType.Online,
+            TokenId.Compression_Delay => IndexOptionType.CompressionDelay,
+            TokenId.Fillfactor => IndexOptionType.FillFactor,
+            TokenId.Maxdop => IndexOptionType.MaxDop,
+            TokenId.Max_Duration => IndexOptionType.MaxDuration,
+            TokenId.Data_Compression => IndexOptionType.DataCompression,
+            _ => IndexOptionType.Invalid,
+        };
+        if (type == IndexOptionType.Invalid || !AheadTwoIs(TokenId.Equality))
+            return ReadItemText(option, out option);
+
+        Advance(2);
+        option.SetOptionType(type);
+        switch (type)
+        {
+            case IndexOptionType.CompressionDelay:
+            case IndexOptionType.FillFactor:
+            case IndexOptionType.MaxDop:
+            case IndexOptionType.MaxDuration:
+            {
+                if (!ParseOrExpression(out SqlExpression value)) return false;
+                option.Table = value;
+                TryConsumeToken(TokenId.Minutes);
+                break;
+            }
+            case IndexOptionType.DataCompression:
+            {
+                DataCompressionType compression = GetLookAheadTokenKind() switch
+                {
+                    TokenId.None => DataCompressionType.None,
+                    TokenId.Row => DataCompressionType.Row,
+                    TokenId.Page => DataCompressionType.Page,
+                    TokenId.Columnstore => DataCompressionType.Columnstore,
+                    TokenId.Columnstore_Archive => DataCompressionType.ColumnstoreArchive,
+                    _ => DataCompressionType.Invalid,
+                };
+                if (compression == DataCompressionType.Invalid) return false;
+                Advance();
+                option.SetCompressionType(compression);
+                if (!ParseCompressionPartitions(option.Columns)) return false;
+                break;
+            }
+            default:
+            {
+                if (!ParseOnOffOption(out OnOffOptionNode value)) return false;
+                switch (type)
+                {
+                    case IndexOptionType.PadIndex: option.Compression = value; break;
+                    case IndexOptionType.IgnoreDupKey: option.Filegroup = value; break;
+                    case IndexOptionType.AllowRowLocks: option.Partition = value; break;
+                    case IndexOptionType.AllowPageLocks: option.PrimaryKey = value; break;
+                    case IndexOptionType.SortInTempDB: option.Sort = value; break;
+                    case IndexOptionType.StatisticsNoRecompute: option.Padding = value; break;
+                    case IndexOptionType.StatisticsIncremental: option.Fillfactor = value; break;
+                    case IndexOptionType.OptimizeForSequentialKey: option.Filestream = value; break;
+                    case IndexOptionType.DropExisting: option.Rebuild = value; break;
+                    case IndexOptionType.Online: option.LockOption = value; break;
+                    case IndexOptionType.XmlCompression:
+                        option.IgnoreDup = value;
+                        if (!ParseCompressionPartitions(option.IncludeColumns)) return false;
+                        break;
+                }
+                break;
+            }
+        }
+
+        option.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// The optional ON PARTITIONS ( n | n TO m [, ...] ) of a compression option: each number or
+    /// range a PairNode11 (First, and Second for the end of a range).
+    /// </summary>
+    private bool ParseCompressionPartitions(OwnedList<PairNode11> partitions)
+    {
+        if (!AheadIsTokenSequence(TokenId.On, TokenId.Partitions))
+            return true;
+        Advance(2);
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            var range = new PairNode11(LookAheadToken.TextRange);
+            if (!ParseOrExpression(out SqlExpression first)) return false;
+            range.First = first;
+            if (TryConsumeToken(TokenId.To))
+            {
+                if (!ParseOrExpression(out SqlExpression last)) return false;
+                range.Second = last;
+            }
+            range.EndOffset = Token.EndOffset;
+            partitions.Add(range);
+        } while (TryConsumeToken(TokenId.Comma));
+        return TryConsumeToken(TokenId.CloseParen);
     }
 }

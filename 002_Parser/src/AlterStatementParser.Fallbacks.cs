@@ -157,7 +157,6 @@ internal sealed partial class AlterStatementParser
     private bool ParseSqlPerfOption(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
     private bool ParseFileShrinkOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
     private bool ParsePageCheckOption(out EmptyNode6 node) => ReadItemText(new EmptyNode6(LookAheadToken.TextRange), out node);
-    private bool ParseIndexDefinition(out IndexDefinition node) => ReadItemText(new IndexDefinition(LookAheadToken.TextRange), out node);
     private bool ParseLedgerOption(out ItemListNode13 node) => ReadItemText(new ItemListNode13(LookAheadToken.TextRange), out node);
     private bool ParseRelationalIndexOption(out RebuildIndexStatement node) => ReadItemText(new RebuildIndexStatement(LookAheadToken.TextRange), out node);
     private bool ParseRemoteDataArchiveOption(out OnOffOptionsNode node) => ReadItemText(new OnOffOptionsNode(LookAheadToken.TextRange), out node);

@@ -48,18 +48,8 @@ internal partial class AlterStatementParser2
 
         if (GetLookAheadTokenKind() == TokenId.With)
         {
-            Advance();
-            if (!TryConsumeToken(TokenId.OpenParen)) return false;
-            node.IdentityOption = new ItemListNode5(Token.TextRange);
-            do
-            {
-                if (!ParseWarehouseTableOption(out WarehouseTableOptions option)) return false;
-                node.IdentityOption.Items.Add(option);
-            }
-            while (TryConsumeToken(TokenId.Comma));
-
-            if (!TryConsumeToken(TokenId.CloseParen)) return false;
-            node.IdentityOption.EndOffset = Token.EndOffset;
+            if (!ParseWarehouseTableOptions(out ItemListNode5 options)) return false;
+            node.IdentityOption = options;
         }
 
         if (GetLookAheadTokenKind() == TokenId.As)
@@ -366,6 +356,66 @@ internal partial class AlterStatementParser2
         node = new PlaceholderNode2(LookAheadToken.TextRange);
         if (!TryConsumeToken(TokenId.Location) || !TryConsumeToken(TokenId.Equality) || !ParseIdentifier(out _)) return false;
         node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// A column added by ALTER TABLE ... ADD (ParseTableItem): name and type in NameNode and
+    /// SchemaNode, the slots the printer and the Omni converter read; [NOT] NULL is read and not
+    /// kept (the node has no slot for it).
+    /// </summary>
+    private bool ParseColumnDefinition(out ClauseListNode2 column)
+    {
+        column = new ClauseListNode2(LookAheadToken.TextRange);
+        if (!ParseIdentifier(out SimpleName name)) return false;
+        column.NameNode = name;
+        if (!ParseDataType(out DataTypeReference type)) return false;
+        column.SchemaNode = type;
+        if (GetLookAheadTokenKind() == TokenId.Null)
+        {
+            Advance();
+        }
+        else if (AheadIsTokenSequence(TokenId.Not, TokenId.Null))
+        {
+            Advance();
+            Advance();
+        }
+        column.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>WITH ( warehouse option, ... ) of CREATE TABLE; the look-ahead is WITH.</summary>
+    private bool ParseWarehouseTableOptions(out ItemListNode5 options)
+    {
+        Advance();
+        options = null;
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        options = new ItemListNode5(Token.TextRange);
+        do
+        {
+            if (!ParseWarehouseTableOption(out WarehouseTableOptions option)) return false;
+            options.Items.Add(option);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        options.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// For the partition analyzer (Partitions.GetPartitionTextRange): reads CREATE TABLE name and
+    /// then only the WITH ( warehouse option, ... ) list that follows the name; false when there
+    /// is none or it does not parse. What comes after the list is not read.
+    /// </summary>
+    internal bool IsWithOption(out ItemListNode5? options)
+    {
+        options = null;
+        if (!TryConsumeToken(TokenId.Create) || !TryConsumeToken(TokenId.Table)) return false;
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode _)) return false;
+        if (GetLookAheadTokenKind() != TokenId.With) return false;
+        if (!ParseWarehouseTableOptions(out ItemListNode5 list)) return false;
+        options = list;
         return true;
     }
 }

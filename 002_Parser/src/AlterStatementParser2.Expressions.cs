@@ -384,4 +384,70 @@ internal partial class AlterStatementParser2
         function.EndOffset = Token.EndOffset;
         return true;
     }
+
+    /// <summary>
+    /// One named window of the WINDOW clause: name AS ( [PARTITION BY ...] [ORDER BY ...] [ROWS|RANGE
+    /// frame] ), in the slots AstConverter reads for it: the name in ColumnName, PARTITION BY in
+    /// DataType, ORDER BY in Collation and the frame in DefaultValue (the parts of ParseOverClause).
+    /// </summary>
+    private bool ParseWindowDefinition(out ColumnDefinitionNode window)
+    {
+        window = new ColumnDefinitionNode(LookAheadToken.TextRange);
+        if (!ParseIdentifier(out SimpleName name)) return false;
+        window.ColumnName = name;
+        if (!TryConsumeToken(TokenId.As) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        if (GetLookAheadTokenKind() == TokenId.Partition)
+        {
+            if (!ParsePartitionByClause(out ExpressionList2 partition)) return false;
+            window.DataType = partition;
+        }
+        if (GetLookAheadTokenKind() == TokenId.Order)
+        {
+            if (!ParseOrderByClause(out SetClauseNode2 order)) return false;
+            window.Collation = order;
+        }
+        if (GetLookAheadTokenKind() is TokenId.Rows or TokenId.Range)
+        {
+            if (!ParseWindowFrame(out RowRangeClause frame)) return false;
+            window.DefaultValue = frame;
+        }
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        window.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// XMLNAMESPACES ( 'uri' AS prefix | DEFAULT 'uri' , ... ) of a WITH clause: each declaration a
+    /// FlaggedPairNode3 with the URI in Left, the prefix in Right and DEFAULT as the negated flag,
+    /// as the printer and AstConverter read them.
+    /// </summary>
+    private bool ParseXmlNamespaceList(out ColumnListNode3 list)
+    {
+        list = new ColumnListNode3(LookAheadToken.TextRange);
+        Advance();
+        if (!TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            var item = new FlaggedPairNode3(LookAheadToken.TextRange);
+            if (TryConsumeToken(TokenId.Default))
+            {
+                item.SetNegated(true);
+            }
+            if (GetLookAheadTokenKind() != TokenId.StringLiteral) return false;
+            if (!ParseStringLiteralOperand(out QuotedStringLiteral uri)) return false;
+            item.Left = uri;
+            if (!item.IsNegated())
+            {
+                if (!TryConsumeToken(TokenId.As)) return false;
+                if (!ParseIdentifier(out SimpleName prefix)) return false;
+                item.Right = prefix;
+            }
+            item.EndOffset = Token.EndOffset;
+            list.Columns.Add(item);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        list.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

@@ -801,7 +801,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         // instead of the switch, whose default would reject them.
         if (id == TokenId.OpenParen || id == TokenId.Select)
         {
-            if (!ParseQueryExpression(out QueryExpressionNode queryExpression))
+            if (!ParseQueryExpressionClauses(out QueryExpressionNode queryExpression))
                 return false;
 
             result.Part1 = queryExpression;

@@ -280,7 +280,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             // fails the parse.
                             if (!TryConsumeToken(Parser.TSQL.Base.TokenId.OpenParen)) return false;
 
-                            if (!ParseQueryExpression(out QueryExpressionNode subquery))
+                            if (!ParseQueryExpressionClauses(out QueryExpressionNode subquery))
                                 return false;
                             else
                                 quantified.Subquery = subquery;
@@ -372,7 +372,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             // is read into Operands.
                             if (AheadIsTokenSequence(Parser.TSQL.Base.TokenId.Select) || AheadIsPairStart())
                             {
-                                if (!ParseQueryExpression(out QueryExpressionNode inQuery))
+                                if (!ParseQueryExpressionClauses(out QueryExpressionNode inQuery))
                                     return false;
                                 else
                                     inPredicate.Operator = inQuery;

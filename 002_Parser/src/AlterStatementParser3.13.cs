@@ -641,12 +641,12 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     {
         statement = new IfElseStatement(LookAheadToken.TextRange);
         Advance();
-        if (!ParseScalarExpressionWithOffset(out SqlExpression condition))
+        if (!ParseBooleanExpression(out SqlExpression condition))
         {
             return false;
         }
         statement.Condition = condition;
-        if (!ParseStatement(out Statement thenStatement))
+        if (!ParseStmt(out Statement thenStatement))
         {
             return false;
         }
@@ -654,7 +654,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         if (GetLookAheadTokenKind() == TokenId.Else)
         {
             Advance();
-            if (!ParseStatement(out Statement elseStatement))
+            if (!ParseStmt(out Statement elseStatement))
             {
                 return false;
             }
@@ -677,7 +677,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         int startOffset = LookAheadToken.StartOffset;
         if (AheadIsTokenSequence(TokenId.Select))
         {
-            if (!ParseQueryExpression(out QueryExpressionNode query))
+            if (!ParseQueryExpressionClauses(out QueryExpressionNode query))
             {
                 return false;
             }
@@ -974,7 +974,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             default:
                 return false;
         }
-        if (!ParseQueryExpression(out QueryExpressionNode source))
+        if (!ParseQueryExpressionClauses(out QueryExpressionNode source))
         {
             return false;
         }
@@ -1012,7 +1012,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             || joinType == TableJoinType.FullOuterJoin || joinType == TableJoinType.RightOuterJoin)
         {
             Advance();
-            if (!ParseScalarExpressionWithOffset(out condition))
+            if (!ParseBooleanExpression(out condition))
             {
                 return false;
             }

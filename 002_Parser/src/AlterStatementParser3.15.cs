@@ -1011,7 +1011,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
             case TokenId.Row_Number:
             {
-                if (!ParseRowNumberFunction(out var rowNumber))
+                if (!ParseRowNumberCall(out var rowNumber))
                 {
                     return false;
                 }
@@ -1020,7 +1020,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             }
             case TokenId.Rank:
             {
-                if (!ParseRankFunction(out var rank))
+                if (!ParseRankCall(out var rank))
                 {
                     return false;
                 }
@@ -1029,7 +1029,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             }
             case TokenId.Dense_Rank:
             {
-                if (!ParseDenseRankFunction(out var denseRank))
+                if (!ParseDenseRankCall(out var denseRank))
                 {
                     return false;
                 }
@@ -1126,7 +1126,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     return false;
                 }
-                if (!ParseQueryExpression(out var query))
+                if (!ParseQueryExpressionClauses(out var query))
                 {
                     return false;
                 }

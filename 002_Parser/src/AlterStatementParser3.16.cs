@@ -142,7 +142,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt9;
                             break;
                         case TokenId.Set:
-                            if (!ParseSetStmt(out var stmt10))
+                            if (!ParseSetStatement(out WrapperStatementNode stmt10))
                             {
                                 return false;
                             }
@@ -271,14 +271,14 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                                 // CONVERSATION, DIALOG and DISTRIBUTED each have their own parser.
                                 // Any other token after BEGIN is tried as the start of a block.
                                 case TokenId.Conversation:
-                                    if (!ParseBeginConversationStmt(out var stmt27))
+                                    if (!ParseBeginConversation(out var stmt27))
                                     {
                                         return false;
                                     }
                                     stmt = stmt27;
                                     break;
                                 case TokenId.Dialog:
-                                    if (!ParseBeginDialogStmt(out var stmt28))
+                                    if (!ParseBeginDialog(out var stmt28))
                                     {
                                         return false;
                                     }
@@ -300,7 +300,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                                                        (AheadIsTokenSequence(TokenId.Identifier) && HasNoTrailingStatement());
                                     if (startsBlock)
                                     {
-                                        if (!ParseBeginEndStmt(out var stmt30))
+                                        if (!ParseBeginEndBlock(out StatementBlock3 stmt30))
                                         {
                                             return false;
                                         }
@@ -317,14 +317,14 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             break;
                         }
                         case TokenId.Send:
-                            if (!ParseSendOnStmt(out var stmt31))
+                            if (!ParseSendStatement(out var stmt31))
                             {
                                 return false;
                             }
                             stmt = stmt31;
                             break;
                         case TokenId.Commit:
-                            if (!ParseCommitTransactionStmt(out var stmt32))
+                            if (!ParseCommitStatement(out var stmt32))
                             {
                                 return false;
                             }
@@ -338,21 +338,21 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt33;
                             break;
                         case TokenId.Grant:
-                            if (!ParseGrantPermissionStmt(out var stmt34))
+                            if (!ParseGrantStatement(out PrivilegeStatement3 stmt34))
                             {
                                 return false;
                             }
                             stmt = stmt34;
                             break;
                         case TokenId.Deny:
-                            if (!ParseDenyPermissionStmt(out var stmt35))
+                            if (!ParseDenyStatement(out var stmt35))
                             {
                                 return false;
                             }
                             stmt = stmt35;
                             break;
                         case TokenId.Revoke:
-                            if (!ParseRevokePermissionStmt(out var stmt36))
+                            if (!ParseRevokeStatement(out var stmt36))
                             {
                                 return false;
                             }
@@ -373,7 +373,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt38;
                             break;
                         case TokenId.Restore:
-                            if (!ParseRestoreStmt(out var stmt39))
+                            if (!ParseRestoreStatement(out var stmt39))
                             {
                                 return false;
                             }
@@ -394,7 +394,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt41;
                             break;
                         case TokenId.Truncate:
-                            if (!ParseTruncateTableStmt(out var stmt42))
+                            if (!ParseTruncateStatement(out var stmt42))
                             {
                                 return false;
                             }
@@ -456,7 +456,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt49;
                             break;
                         case TokenId.Backup:
-                            if (!ParseBackupStmt(out var stmt50))
+                            if (!ParseBackupStatement(out var stmt50))
                             {
                                 return false;
                             }
@@ -470,7 +470,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             switch (tokenId)
                             {
                                 case TokenId.Query:
-                                    if (!ParseKillQueryNotificationStmt(out var stmt51))
+                                    if (!ParseKillQueryNotification(out var stmt51))
                                     {
                                         return false;
                                     }
@@ -522,7 +522,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             // this point from there.
                             if (AheadIsTokenSequence(TokenId.End) && AheadTwoIs(TokenId.Conversation))
                             {
-                                if (!ParseEndConversationStmt(out var stmt55))
+                                if (!ParseEndConversation(out var stmt55))
                                 {
                                     return false;
                                 }
@@ -551,7 +551,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                                 }
                                 else if (tokenId == TokenId.Get)
                                 {
-                                    if (!ParseGetConversationGroupStmt(out var stmt58))
+                                    if (!ParseGetConversationGroupStatement(out var stmt58))
                                     {
                                         return false;
                                     }

@@ -1033,7 +1033,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             // Advance steps past the token after the right operand, the ON keyword
                             // in join syntax, before the condition is parsed.
                             Advance();
-                            if (!ParseScalarExpressionWithOffset(out condition))
+                            if (!ParseBooleanExpression(out condition))
                             {
                                 return false;
                             }

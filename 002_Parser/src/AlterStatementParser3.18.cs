@@ -284,7 +284,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         {
             Advance();
 
-            if (!ParseQuotedString(out var culture))
+            if (!ParseStringLiteral(out var culture))
                 return false;
 
             result.JoinCondition = culture;
@@ -1052,7 +1052,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
         result.Condition = condition;
 
-        if (!ParseStatement(out var statement))
+        if (!ParseStmt(out var statement))
             return false;
 
         result.ThenStatement = statement;

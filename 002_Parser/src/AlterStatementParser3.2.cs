@@ -960,7 +960,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             else if (StatementListStart[(int)LookAheadToken.Id] != 0 || AheadIsTokenSequence(Parser.TSQL.Base.TokenId.Exec) && HasNoTrailingStatement())
             {
                 System.Collections.Generic.List<Parser.TSQL.Base.Ast.Statement> t10;
-                if (!ParseStatementList(out t10))
+                if (!ParseStmtBlock(out t10))
                 {
                     return false;
                 }
@@ -1036,7 +1036,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             // is required after WITH.
             result.SetAlterQueueType(Parser.TSQL.Base.AlterQueueType.Settings);
             QueueSettingsNode t1;
-            if (!ParseQueueSetting(out t1))
+            if (!ParseQueueSettings(out t1))
             {
                 return false;
             }
@@ -1045,7 +1045,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 Advance();
                 QueueSettingsNode t2;
-                if (!ParseQueueSetting(out t2))
+                if (!ParseQueueSettings(out t2))
                 {
                     return false;
                 }
@@ -1222,7 +1222,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 return false;
             }
             ResourcePoolDefinition t1;
-            if (!ParseResourcePoolOption(out t1))
+            if (!ParseResourcePoolDefinition(out t1))
             {
                 return false;
             }
@@ -1231,7 +1231,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 Advance();
                 ResourcePoolDefinition t2;
-                if (!ParseResourcePoolOption(out t2))
+                if (!ParseResourcePoolDefinition(out t2))
                 {
                     return false;
                 }

@@ -1102,7 +1102,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             if (kind == TokenId.Foreign || kind == TokenId.References)
             {
                 ForeignKeyConstraint foreignKey;
-                if (!ParseForeignKeyReference(out foreignKey))
+                if (!ParseForeignKeyConstraint(out foreignKey))
                 {
                     return false;
                 }
@@ -1209,7 +1209,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             // other tokens go straight to the skip path.
             if (StatementFirstSet[(int)LookAheadToken.Id] != 0 || (AheadIsTokenSequence(TokenId.Semicolon) && HasNoTrailingStatement()))
             {
-                if (ParseStatement(out statement))
+                if (ParseStmt(out statement))
                 {
                     // Pending error state is flushed after each successful statement, before that
                     // statement is added to the unit.

@@ -776,7 +776,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 						break;
 
 					case Parser.TSQL.Base.TokenId.Encryption:
-						if (!ParseCreateDatabaseEncryptionKey(out NamePairNode2 databaseEncryptionKeyStmnt)) return false;
+						if (!ParseCreateDatabaseEncryptionKey(out PairStatement4 databaseEncryptionKeyStmnt)) return false;
 						statement = databaseEncryptionKeyStmnt;
 						break;
 
@@ -904,7 +904,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				// therefore always parsed as an index definition, even if a case below names it.
 				if (IndexStartSet[(int)LookAheadToken.Id] != 0)
 				{
-					if (!ParseCreateIndex(out IndexDefinition3 function)) return false;
+					if (!ParseCreateIndex(out CreateIndexStatement4 function)) return false;
 					statement = function;
 					break;
 				}

@@ -505,7 +505,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     return false;
                 }
-                if (!ParseQuotedString(out QuotedStringLiteral location))
+                if (!ParseStringLiteral(out QuotedStringLiteral location))
                 {
                     return false;
                 }
@@ -520,7 +520,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     return false;
                 }
-                if (!ParseQuotedString(out QuotedStringLiteral firstOption))
+                if (!ParseStringLiteral(out QuotedStringLiteral firstOption))
                 {
                     return false;
                 }
@@ -529,7 +529,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 while (GetLookAheadTokenKind() == TokenId.Comma)
                 {
                     Advance();
-                    if (!ParseQuotedString(out QuotedStringLiteral nextOption))
+                    if (!ParseStringLiteral(out QuotedStringLiteral nextOption))
                     {
                         return false;
                     }
@@ -636,7 +636,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     return false;
                 }
-                if (!ParseQuotedString(out QuotedStringLiteral compression))
+                if (!ParseStringLiteral(out QuotedStringLiteral compression))
                 {
                     return false;
                 }
@@ -1168,7 +1168,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 }
                 else if (passwordKind == TokenId.StringLiteral)
                 {
-                    if (!ParseQuotedString(out QuotedStringLiteral strLit))
+                    if (!ParseStringLiteral(out QuotedStringLiteral strLit))
                     {
                         return false;
                     }
@@ -1611,7 +1611,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 // Each statement from ParseStatementList is appended to Statements; the empty-body
                 // ";" case also comes through here.
-                if (!ParseStatementList(out List<Statement> statements))
+                if (!ParseStmtBlock(out List<Statement> statements))
                 {
                     return false;
                 }

@@ -305,14 +305,14 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 		// the statement ends successfully right after WITH.
 		if (KeyOptionTokens[(int)this.LookAheadToken.Id] != 0) {
 			SymmetricKeyStatement option;
-			if (!this.ParseKeyOption(out option)) return false;
+			if (!this.ParseSymmetricKeyOption(out option)) return false;
 			node.WhenClauses.Add(option);
 
 			while (this.GetLookAheadTokenKind() == TokenId.Comma) {
 				this.Advance();
 				SymmetricKeyStatement option2;
 
-				if (!this.ParseKeyOption(out option2)) return false;
+				if (!this.ParseSymmetricKeyOption(out option2)) return false;
 				node.WhenClauses.Add(option2);
 			}
 

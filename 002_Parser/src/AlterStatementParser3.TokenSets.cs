@@ -8,36 +8,16 @@ using Parser.TSQL.Base;
 
 internal sealed partial class AlterStatementParser3
 {
-    private static byte[] Tokens(params TokenId[] ids)
-    {
-        var max = 0;
-        foreach (var id in System.Enum.GetValues<TokenId>())
-            if ((int) id > max) max = (int) id;
-        var set = new byte[max + 1];
-        foreach (var id in ids)
-            set[(int) id] = 1;
-        return set;
-    }
-
-    private static byte[] Join(params byte[][] sets)
-    {
-        var set = (byte[]) sets[0].Clone();
-        foreach (var other in sets)
-            for (var i = 0; i < set.Length; i++)
-                set[i] |= other[i];
-        return set;
-    }
-
     // ---- operators
 
     /// <summary>The operators of the additive level (+, -, and the bitwise AND that shares it).</summary>
-    private static readonly byte[] AdditiveOperatorSet = Tokens(TokenId.Addition, TokenId.Subtraction, TokenId.BitwiseAnd);
+    private static readonly byte[] AdditiveOperatorSet = TokenSet(TokenId.Addition, TokenId.Subtraction, TokenId.BitwiseAnd);
 
     /// <summary>The operators of the multiplicative level (*, /, %).</summary>
-    private static readonly byte[] MultiplicativeOperatorSet = Tokens(TokenId.Multiplication, TokenId.Division, TokenId.PercentageSign);
+    private static readonly byte[] MultiplicativeOperatorSet = TokenSet(TokenId.Multiplication, TokenId.Division, TokenId.PercentageSign);
 
     /// <summary>The sign operators of a unary expression (+, -, ~).</summary>
-    private static readonly byte[] UnaryOperatorStartSet = Tokens(TokenId.Addition, TokenId.Subtraction, TokenId.BitwiseNot);
+    private static readonly byte[] UnaryOperatorStartSet = TokenSet(TokenId.Addition, TokenId.Subtraction, TokenId.BitwiseNot);
 
     /// <summary>Same signs as UnaryOperatorStartSet.</summary>
     private static readonly byte[] UnaryExpressionTokens = UnaryOperatorStartSet;
@@ -46,7 +26,7 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] UnaryOperandFirstSet = UnaryOperatorStartSet;
 
     /// <summary>The assignment operators of SET @v op= value.</summary>
-    private static readonly byte[] VariableAssignmentTokens = Tokens(TokenId.Equality, TokenId.AdditionAssignment, TokenId.SubtractionAssignment, TokenId.MultiplicationAssignment,
+    private static readonly byte[] VariableAssignmentTokens = TokenSet(TokenId.Equality, TokenId.AdditionAssignment, TokenId.SubtractionAssignment, TokenId.MultiplicationAssignment,
         TokenId.DivisionAssignment, TokenId.ModuloAssignment, TokenId.AndAssignment, TokenId.XorAssignment, TokenId.OrAssignment);
 
     // ---- names, values and expressions
@@ -76,13 +56,13 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] InsertTargetStartTokens = ObjectNameStartTokens;
 
     /// <summary>WITH: what starts a common table expression besides a name (XMLNAMESPACES).</summary>
-    private static readonly byte[] CommonTableExpressionStartTokens = Join(ObjectNameStartTokens, Tokens(TokenId.Xmlnamespaces));
+    private static readonly byte[] CommonTableExpressionStartTokens = Union(ObjectNameStartTokens, TokenSet(TokenId.Xmlnamespaces));
 
     /// <summary>EXEC: what starts a procedure name besides an identifier.</summary>
     private static readonly byte[] ProcedureCallStartSet = ObjectNameStartTokens;
 
     /// <summary>A transaction name after TRAN: a name or a variable.</summary>
-    private static readonly byte[] TransactionNameStartTokens = Tokens(TokenId.Identifier, TokenId.BracketedIdentifier, TokenId.LocalVar);
+    private static readonly byte[] TransactionNameStartTokens = TokenSet(TokenId.Identifier, TokenId.BracketedIdentifier, TokenId.LocalVar);
 
     /// <summary>What starts an expression besides identifiers and calls.</summary>
     private static readonly byte[] ExpressionFirstSet = ExpressionStartTokens;
@@ -97,23 +77,23 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] GroupByStartTokens = ExpressionStartTokens;
 
     /// <summary>The number literals.</summary>
-    private static readonly byte[] NumericLiteralFirstSet = Tokens(TokenId.IntegerLiteral, TokenId.RealLiteral, TokenId.MoneyLiteral, TokenId.HexIntegerLiteral);
+    private static readonly byte[] NumericLiteralFirstSet = TokenSet(TokenId.IntegerLiteral, TokenId.RealLiteral, TokenId.MoneyLiteral, TokenId.HexIntegerLiteral);
 
     /// <summary>As NumericLiteralFirstSet.</summary>
     private static readonly byte[] NumericLiteralTokens = NumericLiteralFirstSet;
 
     /// <summary>RAISERROR severity and state: a signed literal or a variable.</summary>
-    private static readonly byte[] RaiseErrorValueStartTokens = Join(SignedScalarFirstSet, Tokens(TokenId.LocalVar));
+    private static readonly byte[] RaiseErrorValueStartTokens = Union(SignedScalarFirstSet, TokenSet(TokenId.LocalVar));
 
     /// <summary>The niladic system values written as keywords.</summary>
-    private static readonly byte[] NiladicFunctionFirstSet = Tokens(
+    private static readonly byte[] NiladicFunctionFirstSet = TokenSet(
         TokenId.Current_Timestamp, TokenId.Current_User, TokenId.Session_User, TokenId.System_User, TokenId.User);
 
     /// <summary>As NiladicFunctionFirstSet.</summary>
     private static readonly byte[] SystemFunctionFirstSet = NiladicFunctionFirstSet;
 
     /// <summary>The rowset functions that stand as a table source.</summary>
-    private static readonly byte[] FunctionTableTokens = Tokens(
+    private static readonly byte[] FunctionTableTokens = TokenSet(
         TokenId.Openrowset, TokenId.Opendatasource, TokenId.Openquery, TokenId.Openxml, TokenId.Openjson,
         TokenId.String_Split, TokenId.Generate_Series, TokenId.Predict);
 
@@ -135,7 +115,7 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] BeginBlockTokens = StatementStartTokens;
 
     /// <summary>The object kinds CREATE may take OR ALTER before (OR marks the form).</summary>
-    private static readonly byte[] CreateOrAlterFirstSet = Tokens(
+    private static readonly byte[] CreateOrAlterFirstSet = TokenSet(
         TokenId.Or, TokenId.Function, TokenId.Trigger, TokenId.View, TokenId.Procedure, TokenId.Proc);
 
     /// <summary>EXEC and EXECUTE.</summary>
@@ -148,16 +128,16 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] OutputDirectionTokens = OutputKeywordSet;
 
     /// <summary>TRAN and TRANSACTION.</summary>
-    private static readonly byte[] TransactionKeywordTokens = Tokens(TokenId.Tran, TokenId.Transaction);
+    private static readonly byte[] TransactionKeywordTokens = TokenSet(TokenId.Tran, TokenId.Transaction);
 
     /// <summary>CREATE ... INDEX: the index kinds.</summary>
-    private static readonly byte[] IndexStartSet = Tokens(
+    private static readonly byte[] IndexStartSet = TokenSet(
         TokenId.Unique, TokenId.Clustered, TokenId.Nonclustered, TokenId.Index, TokenId.Columnstore);
 
     // ---- tables, columns and types
 
     /// <summary>The built-in type keywords.</summary>
-    private static readonly byte[] DataTypeFirstSet = Tokens(
+    private static readonly byte[] DataTypeFirstSet = TokenSet(
         TokenId.Bigint, TokenId.Int, TokenId.Integer, TokenId.Smallint, TokenId.Tinyint, TokenId.Bit, TokenId.Decimal,
         TokenId.Dec, TokenId.Numeric, TokenId.Money, TokenId.Smallmoney, TokenId.Float, TokenId.Real, TokenId.Datetime,
         TokenId.Smalldatetime, TokenId.Datetime2, TokenId.Datetimeoffset, TokenId.Date, TokenId.Time, TokenId.Char,
@@ -175,14 +155,14 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] IntTokens = IntTypeTokens;
 
     /// <summary>The column options.</summary>
-    private static readonly byte[] ColumnOptionFirstSet = Tokens(
+    private static readonly byte[] ColumnOptionFirstSet = TokenSet(
         TokenId.Collate, TokenId.Identity, TokenId.Not, TokenId.Null, TokenId.Rowguidcol, TokenId.Encrypted,
         TokenId.Filestream, TokenId.Masked, TokenId.Sparse, TokenId.Constraint, TokenId.Default, TokenId.Primary,
         TokenId.Unique, TokenId.Check, TokenId.Foreign, TokenId.References, TokenId.Generated, TokenId.Hidden,
         TokenId.Index);
 
     /// <summary>What starts a column constraint.</summary>
-    private static readonly byte[] ColumnConstraintFirstSet = Tokens(TokenId.Constraint, TokenId.Primary, TokenId.Unique, TokenId.Foreign, TokenId.References, TokenId.Check, TokenId.Default);
+    private static readonly byte[] ColumnConstraintFirstSet = TokenSet(TokenId.Constraint, TokenId.Primary, TokenId.Unique, TokenId.Foreign, TokenId.References, TokenId.Check, TokenId.Default);
 
     /// <summary>What starts a table constraint.</summary>
     private static readonly byte[] ConstraintFirstSet = TableConstraintStartTokens;
@@ -197,7 +177,7 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] TableElementStartTokens = IndexOrConstraintStartSet;
 
     /// <summary>The relational index options.</summary>
-    private static readonly byte[] IndexOptionFirstSet = Tokens(
+    private static readonly byte[] IndexOptionFirstSet = TokenSet(
         TokenId.Pad_Index, TokenId.Fillfactor, TokenId.Sort_In_Tempdb, TokenId.Ignore_Dup_Key, TokenId.Statistics_Norecompute,
         TokenId.Statistics_Incremental, TokenId.Drop_Existing, TokenId.Online, TokenId.Allow_Row_Locks,
         TokenId.Allow_Page_Locks, TokenId.Optimize_For_Sequential_Key, TokenId.Maxdop, TokenId.Data_Compression,
@@ -207,26 +187,26 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] RebuildIndexOptionStart = IndexOptionFirstSet;
 
     /// <summary>ALTER INDEX: the actions.</summary>
-    private static readonly byte[] AlterIndexActionStart = Tokens(
+    private static readonly byte[] AlterIndexActionStart = TokenSet(
         TokenId.Rebuild, TokenId.Disable, TokenId.Reorganize, TokenId.Set, TokenId.Resume, TokenId.Pause, TokenId.Abort);
 
     /// <summary>The memory-optimized table options.</summary>
-    private static readonly byte[] MemoryTableOptionTokens = Tokens(TokenId.Memory_Optimized, TokenId.Durability);
+    private static readonly byte[] MemoryTableOptionTokens = TokenSet(TokenId.Memory_Optimized, TokenId.Durability);
 
     /// <summary>ASC and DESC.</summary>
-    private static readonly byte[] OrderDirectionTokens = Tokens(TokenId.Asc, TokenId.Desc);
+    private static readonly byte[] OrderDirectionTokens = TokenSet(TokenId.Asc, TokenId.Desc);
 
     /// <summary>CHANGE_RETENTION units.</summary>
-    private static readonly byte[] RetentionUnitSet = Tokens(TokenId.Days, TokenId.Hours, TokenId.Minutes);
+    private static readonly byte[] RetentionUnitSet = TokenSet(TokenId.Days, TokenId.Hours, TokenId.Minutes);
 
     /// <summary>ON and OFF.</summary>
-    private static readonly byte[] AutoCleanupValueSet = Tokens(TokenId.On, TokenId.Off);
+    private static readonly byte[] AutoCleanupValueSet = TokenSet(TokenId.On, TokenId.Off);
 
     /// <summary>The sequence options.</summary>
     private static readonly byte[] SequenceOptionStart = SequenceOptionStartTokens;
 
     /// <summary>The statistics options.</summary>
-    private static readonly byte[] StatisticsOptionTokens = Tokens(
+    private static readonly byte[] StatisticsOptionTokens = TokenSet(
         TokenId.Fullscan, TokenId.Sample, TokenId.Norecompute, TokenId.Incremental, TokenId.Maxdop, TokenId.Auto_Drop,
         TokenId.Persist_Sample_Percent, TokenId.Stats_Stream, TokenId.Rowcount, TokenId.Pagecount, TokenId.Columns,
         TokenId.All, TokenId.Index, TokenId.Comma);
@@ -234,7 +214,7 @@ internal sealed partial class AlterStatementParser3
     // ---- from clause
 
     /// <summary>The words that continue a table source with a join.</summary>
-    private static readonly byte[] JoinTokens = Tokens(
+    private static readonly byte[] JoinTokens = TokenSet(
         TokenId.Inner, TokenId.Left, TokenId.Right, TokenId.Full, TokenId.Cross, TokenId.Join, TokenId.Outer);
 
     /// <summary>LEFT, RIGHT and FULL.</summary>
@@ -244,7 +224,7 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] JoinHintTokens = JoinHintFirstTokens;
 
     /// <summary>The table hints of WITH (...).</summary>
-    private static readonly byte[] TableHintTokens = Tokens(
+    private static readonly byte[] TableHintTokens = TokenSet(
         TokenId.Index, TokenId.Forceseek, TokenId.Forcescan, TokenId.Holdlock, TokenId.Nolock, TokenId.Nowait,
         TokenId.Paglock, TokenId.Readcommitted, TokenId.Readpast, TokenId.Readuncommitted, TokenId.Repeatableread,
         TokenId.Rowlock, TokenId.Serializable, TokenId.Snapshot, TokenId.Tablock, TokenId.Tablockx, TokenId.Updlock,
@@ -255,14 +235,14 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] TableHintLimitedTokens = TableHintTokens;
 
     /// <summary>The query hints of OPTION (...).</summary>
-    private static readonly byte[] QueryHintStartTokens = Tokens(
+    private static readonly byte[] QueryHintStartTokens = TokenSet(
         TokenId.Hash, TokenId.Order, TokenId.Concat, TokenId.Merge, TokenId.Loop, TokenId.Force, TokenId.Keep,
         TokenId.Keepfixed, TokenId.Expand, TokenId.Fast, TokenId.Maxdop, TokenId.Maxrecursion, TokenId.Optimize,
         TokenId.Parameterization, TokenId.Recompile, TokenId.Robust, TokenId.Use, TokenId.Table, TokenId.Ignore_Nonclustered_Columnstore_Index,
         TokenId.Max_Grant_Percent, TokenId.Min_Grant_Percent, TokenId.No_Performance_Spool, TokenId.Querytraceon);
 
     /// <summary>The frame bounds before PRECEDING / FOLLOWING.</summary>
-    private static readonly byte[] WindowFramePrecedingTokens = Tokens(TokenId.Unbounded, TokenId.Current, TokenId.IntegerLiteral);
+    private static readonly byte[] WindowFramePrecedingTokens = TokenSet(TokenId.Unbounded, TokenId.Current, TokenId.IntegerLiteral);
 
     /// <summary>FETCH orientations.</summary>
     private static readonly byte[] FetchOrientationTokens = bcyb;
@@ -285,17 +265,17 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] LoginSourceTokens = UserSourceKindSet;
 
     /// <summary>What may follow a login password.</summary>
-    private static readonly byte[] LoginPasswordSuffixStart = Tokens(TokenId.Old_Password, TokenId.Must_Change, TokenId.Unlock);
+    private static readonly byte[] LoginPasswordSuffixStart = TokenSet(TokenId.Old_Password, TokenId.Must_Change, TokenId.Unlock);
 
     /// <summary>The word WINDOWS may take after it.</summary>
-    private static readonly byte[] WindowsSuffixTokens = Tokens(TokenId.Identifier, TokenId.StringLiteral);
+    private static readonly byte[] WindowsSuffixTokens = TokenSet(TokenId.Identifier, TokenId.StringLiteral);
 
     /// <summary>CREATE SYMMETRIC KEY ... WITH: the key options.</summary>
-    private static readonly byte[] KeyOptionTokens = Tokens(
+    private static readonly byte[] KeyOptionTokens = TokenSet(
         TokenId.Key_Source, TokenId.Algorithm, TokenId.Identity_Value, TokenId.Provider_Key_Name, TokenId.Creation_Disposition);
 
     /// <summary>CONTAINMENT = NONE | PARTIAL.</summary>
-    private static readonly byte[] ContainmentOptionTokens = Tokens(TokenId.None, TokenId.Partial);
+    private static readonly byte[] ContainmentOptionTokens = TokenSet(TokenId.None, TokenId.Partial);
 
     /// <summary>The size units.</summary>
     private static readonly byte[] SizeUnitFirstSet = SizeUnitTokens;
@@ -310,7 +290,7 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] SizeOptionTokens = ShrinkOptionTokens;
 
     /// <summary>The repair mode in the third place of a page-check call.</summary>
-    private static readonly byte[] TrailingOptionTokenFlags = Tokens(TokenId.Repair_Allow_Data_Loss, TokenId.Repair_Fast, TokenId.Repair_Rebuild);
+    private static readonly byte[] TrailingOptionTokenFlags = TokenSet(TokenId.Repair_Allow_Data_Loss, TokenId.Repair_Fast, TokenId.Repair_Rebuild);
 
     /// <summary>The STATE values of an endpoint.</summary>
     private static readonly byte[] StateValueTokens = EndpointStateTokens;
@@ -319,18 +299,18 @@ internal sealed partial class AlterStatementParser3
     private static readonly byte[] ImportanceFirstSet = ImportanceTokens;
 
     /// <summary>CLUSTER_TYPE = WSFC | EXTERNAL | NONE.</summary>
-    private static readonly byte[] ClusterTypeTokens = Tokens(TokenId.Wsfc, TokenId.External, TokenId.None);
+    private static readonly byte[] ClusterTypeTokens = TokenSet(TokenId.Wsfc, TokenId.External, TokenId.None);
 
     /// <summary>ALTER QUEUE: the single actions.</summary>
-    private static readonly byte[] QueueActionStart = Tokens(TokenId.Rebuild, TokenId.Reorganize, TokenId.Move);
+    private static readonly byte[] QueueActionStart = TokenSet(TokenId.Rebuild, TokenId.Reorganize, TokenId.Move);
 
     /// <summary>External table options: the reject options.</summary>
-    private static readonly byte[] RejectOptionTokens = Tokens(
+    private static readonly byte[] RejectOptionTokens = TokenSet(
         TokenId.Reject_Type, TokenId.Reject_Value, TokenId.Reject_Sample_Value, TokenId.Rejected_Row_Location);
 
     /// <summary>The time units after a threshold.</summary>
-    private static readonly byte[] TimeUnitTokens = Tokens(TokenId.Days, TokenId.Hours, TokenId.Minutes, TokenId.Seconds);
+    private static readonly byte[] TimeUnitTokens = TokenSet(TokenId.Days, TokenId.Hours, TokenId.Minutes, TokenId.Seconds);
 
     /// <summary>CREATE / ALTER SERVER AUDIT: the clauses after the name.</summary>
-    private static readonly byte[] AuditItemFirstSet = Tokens(TokenId.To, TokenId.With, TokenId.Where);
+    private static readonly byte[] AuditItemFirstSet = TokenSet(TokenId.To, TokenId.With, TokenId.Where);
 }

@@ -327,7 +327,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     else { return false; }
                     break;
                 }
-                case Parser.TSQL.Base.TokenId.Symmetric: { AlterSymmetricKeyStatement symmetricKey; if (!ParseAlterSymmetricKey(out symmetricKey)) { return false; } result = symmetricKey; break; }
+                case Parser.TSQL.Base.TokenId.Symmetric: { AssignmentNode7 symmetricKey; if (!ParseAlterSymmetricKey(out symmetricKey)) { return false; } result = symmetricKey; break; }
                 case Parser.TSQL.Base.TokenId.User: { BlockStatement5 user; if (!ParseAlterUser(out user)) { return false; } result = user; break; }
                 // WORKLOAD is routed to ParseCreateWorkloadGroup, and its IfStatement2 becomes the
                 // result.

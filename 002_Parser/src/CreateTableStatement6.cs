@@ -19,6 +19,7 @@ using Parser.Base.Binding;
 using Parser.Base.Interfaces.Ast;
 using Parser.TSQL.Base;
 using Parser.TSQL.Synapse;
+using StringOutput = Parser.TSQL.Synapse.StringOutput;
 using Util;
 
 internal sealed class CreateTableStatement6 : Parser.TSQL.Base.Ast.Statement, ICreateTable, IObjectDeclaration, IStatement, ITableDescriptor

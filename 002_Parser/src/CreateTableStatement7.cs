@@ -187,7 +187,7 @@ internal sealed class CreateTableStatement7 : Statement, ICreateTable, IObjectDe
     {
         // A new StringOutput on each call keeps results independent; SerializeNoConstrains writes
         // this statement into it and ToString returns the collected text.
-        StringOutput p = new StringOutput();
+        Parser.TSQL.SqlServer.StringOutput p = new Parser.TSQL.SqlServer.StringOutput();
         p.SerializeNoConstrains(this);
 
         return p.ToString();
@@ -228,7 +228,7 @@ internal sealed class CreateTableStatement7 : Statement, ICreateTable, IObjectDe
                                 // uses a single ConstraintEntry that names this column, and has no
                                 // referenced or foreign-key columns. The statement targets this
                                 // table and is scripted to text by itself.
-                                string single = StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(this.TableName!, [ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(cd.GetConstraintType() == ColumnConstraintType.PrimaryKey ? AlterTableConstraintType.PrimaryKey : AlterTableConstraintType.Unique, cd.Expression?.ObjectIdentifier, null, true), new SingleItemList<ConstraintEntry>(ConstraintEntry.Create(FullyQualifiedNameNode.CreateFromObject(col.Name.Name), false)), Array.Empty<SimpleName>(), Array.Empty<SimpleName>())], AlterTableType.Constraint)));
+                                string single = Parser.TSQL.SqlServer.StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(this.TableName!, [ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(cd.GetConstraintType() == ColumnConstraintType.PrimaryKey ? AlterTableConstraintType.PrimaryKey : AlterTableConstraintType.Unique, cd.Expression?.ObjectIdentifier, null, true), new SingleItemList<ConstraintEntry>(ConstraintEntry.Create(FullyQualifiedNameNode.CreateFromObject(col.Name.Name), false)), Array.Empty<SimpleName>(), Array.Empty<SimpleName>())], AlterTableType.Constraint)));
                                 var kind = cd.GetConstraintType() == ColumnConstraintType.PrimaryKey
     ? Meta.Model.ConstraintType.PrimaryKey
     : Meta.Model.ConstraintType.Unique;
@@ -257,19 +257,19 @@ internal sealed class CreateTableStatement7 : Statement, ICreateTable, IObjectDe
                                 // The foreign-key statement has no ConstraintEntry list; the
                                 // referenced table, ReferencedColumns and ForeignKeyColumns all
                                 // come from SecondOption and are passed in that order.
-                                string tor = StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(this.TableName!, [ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(AlterTableConstraintType.ForeignKey, fk.Expression?.ObjectIdentifier, fk.SecondOption.ReferencedTable, true), Array.Empty<ConstraintEntry>(), fk.SecondOption.ReferencedColumns, fk.SecondOption.Columns)], AlterTableType.Constraint)));
+                                string tor = Parser.TSQL.SqlServer.StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(this.TableName!, [ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(AlterTableConstraintType.ForeignKey, fk.Expression?.ObjectIdentifier, fk.SecondOption.ReferencedTable, true), Array.Empty<ConstraintEntry>(), fk.SecondOption.ReferencedColumns, fk.SecondOption.Columns)], AlterTableType.Constraint)));
                                 list.Add((tor, Meta.Model.ConstraintType.ForeignKey));
                                 break;
                             case TableConstraintType.PrimaryKey:
                                 // The table-level key keeps its own Columns list, so a composite
                                 // key on (a, b) stays one statement over both columns.
-                                string stor = StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(this.TableName!, [ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(AlterTableConstraintType.PrimaryKey, ctcA.Expression?.ObjectIdentifier, null, true), ctcA.Columns, Array.Empty<SimpleName>(), Array.Empty<SimpleName>())], AlterTableType.Constraint)));
+                                string stor = Parser.TSQL.SqlServer.StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(this.TableName!, [ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(AlterTableConstraintType.PrimaryKey, ctcA.Expression?.ObjectIdentifier, null, true), ctcA.Columns, Array.Empty<SimpleName>(), Array.Empty<SimpleName>())], AlterTableType.Constraint)));
                                 list.Add((stor, Meta.Model.ConstraintType.PrimaryKey));
                                 break;
                             case TableConstraintType.UniqueKey:
                                 // Built the same way as the primary key, with only the constraint
                                 // type and the returned kind changed.
-                                string ttor = StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(this.TableName!, [ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(AlterTableConstraintType.Unique, ctcA.Expression?.ObjectIdentifier, null, true), ctcA.Columns, Array.Empty<SimpleName>(), Array.Empty<SimpleName>())], AlterTableType.Constraint)));
+                                string ttor = Parser.TSQL.SqlServer.StringOutput.ScriptStatements(new SingleItemList<IStatement>(AlterTableStatement3.Create(this.TableName!, [ConstraintNode2.CreateConstraint(AlterTableConstraint.CreateForeignKey(AlterTableConstraintType.Unique, ctcA.Expression?.ObjectIdentifier, null, true), ctcA.Columns, Array.Empty<SimpleName>(), Array.Empty<SimpleName>())], AlterTableType.Constraint)));
                                 list.Add((ttor, Meta.Model.ConstraintType.Unique));
                                 break;
                         }
@@ -313,7 +313,7 @@ internal sealed class CreateTableStatement7 : Statement, ICreateTable, IObjectDe
                             if (cd.GetConstraintType() == ColumnConstraintType.Check
                                 && cd is ColumnConstraint3 { ConstraintName.Operand: { } be })
                             {
-                                var chk = Parser.Omni.CheckConstraintResolver.Resolve(Api.AsParsed(be), col.Name.FullName2.AsQualified());
+                                var chk = Parser.Omni.CheckConstraintResolver.Resolve(Api.TranslateExpression(be), col.Name.FullName2.AsQualified());
                                 if (chk is { HasConstraint: true })
                                 {
                                     result.Add(new Meta.Seeder.TableDescriptor { Type = Meta.Model.ConstraintType.Check, CheckConstraint = chk, ForeignKeyColumns = [], ReferencedColumns = [], PrimaryKeyColumns = [], UniqueColumns = [] } );
@@ -354,7 +354,7 @@ internal sealed class CreateTableStatement7 : Statement, ICreateTable, IObjectDe
                     // returns a result with HasConstraint.
                     if (item.Options != null && item.Options.GetConstraintType() == TableConstraintType.Check && item.Options is OptionedNode ccd && ccd.FirstOption is { Operand: { } expr })
                     {
-                        var chk = Parser.Omni.CheckConstraintResolver.ResolveTableLevel(Api.AsParsed(expr));
+                        var chk = Parser.Omni.CheckConstraintResolver.ResolveTableLevel(Api.TranslateExpression(expr));
                         if (chk != null && chk.HasConstraint)
                         {
                             result.Add(new Meta.Seeder.TableDescriptor { Type = Meta.Model.ConstraintType.Check, CheckConstraint = chk, ForeignKeyColumns = [], ReferencedColumns = [], PrimaryKeyColumns = [], UniqueColumns = [] });

@@ -187,7 +187,7 @@ private bool ParseAlterIndex(out AlterIndexStatement node)
                                 Advance(); // 'All'
                                 break;
                             case TokenId.IntegerLiteral: // Typ_Alter_Index_package
-                                if (!ParseIdentifierToken(out var partition) )
+                                if (!ParseIdentifierToken(out NumericLiteral partition) )
                                     return false;
 
                                 node.FromPartition = partition;
@@ -366,7 +366,7 @@ private bool ParseAlterIndex(out AlterIndexStatement node)
         {
             Advance(); // 'With'
 
-            if (!TryConsumeToken(TokenId.XmlNamespaces) ) // 'XMLNAMESPACES'
+            if (!TryConsumeToken(TokenId.Xmlnamespaces) ) // 'XMLNAMESPACES'
                 return false;
 
             node.SetAlterIndexType(AlterIndexType.XmlNamespaces);
@@ -670,7 +670,7 @@ private bool ParseAlterProcedure(out CompoundStatement8 node)
     {
         // Unlike the other routines, the first token is checked against a keyword set and the
         // routine fails before consuming anything if it does not match.
-        if (AlterProcedureKeywordSet[(int)LookAheadToken.Id] != 0)
+        if (GetLookAheadTokenKind() is TokenId.Proc or TokenId.Procedure)
         {
             Advance();
         }
@@ -768,7 +768,7 @@ private bool ParseAlterProcedure(out CompoundStatement8 node)
 
     // If none of these tests holds, no body is parsed and the statement still succeeds, ending at
     // AS.
-    if (ProcedureBodyFirstSet[(int)LookAheadToken.Id] != 0 || atomicBlockAhead || blockAhead || emptyBodyAhead)
+    if (ProcedureBodyStartTokens[(int)LookAheadToken.Id] != 0 || atomicBlockAhead || blockAhead || emptyBodyAhead)
     {
         // BEGIN ATOMIC has to be tested before plain BEGIN, because blockAhead is also true for
         // BEGIN ATOMIC. Swapping the two tests would send atomic blocks to ParseStatementBlock.
@@ -786,7 +786,7 @@ private bool ParseAlterProcedure(out CompoundStatement8 node)
 
             node.Statements.Add(block);
         }
-        else if (StatementListFirstSet[(int)LookAheadToken.Id] != 0
+        else if (StatementStartTokens[(int)LookAheadToken.Id] != 0
             || AheadIsTokenSequence(TokenId.Semicolon) && HasNoTrailingStatement())
         {
             if (!ParseStatementList(out List<Parser.TSQL.Base.Ast.Statement> statements) )
@@ -850,14 +850,14 @@ private bool ParseAlterQueue(out AlterQueueStatement node)
     {
         Advance(); // With
         node.SetAlterQueueType(AlterQueueType.Settings);
-        if (!ParseQueueSetting(out QueueSettingsNode setting) ) // queue_setting
+        if (!ParseQueueSettingText(out QueueSettingsNode setting) ) // queue_setting
             return false;
 
         node.QueueOptions.Add(setting);
         while (GetLookAheadTokenKind() == TokenId.Comma) // ','
         {
             Advance(); // ','
-            if (!ParseQueueSetting(out QueueSettingsNode nextSetting) ) // queue_setting
+            if (!ParseQueueSettingText(out QueueSettingsNode nextSetting) ) // queue_setting
                 return false;
 
             node.QueueOptions.Add(nextSetting);
@@ -1239,7 +1239,7 @@ private bool ParseSearchPropertyItem(out SearchPropertyAlter node)
                 if (!TryConsumeToken(TokenId.Equality) ) // '='
                     return false;
 
-                if (!ParseIdentifierToken(out var propertyIntId) )
+                if (!ParseIdentifierToken(out NumericLiteral propertyIntId) )
                     return false;
 
                 node.Property = propertyIntId;
@@ -1300,4 +1300,36 @@ private bool ParseAlterSequence(out ConstraintListStatement node)
     return true;
 }
 #endregion
+
+    // ---- written: the sets and the rare option items the ALTER parsers above read and no file held.
+    // The option items are read as text (the node covers the item); the sets are the first words
+    // of the branches they guard.
+
+    private static readonly byte[] AlterIndexActionFirstSet = TokenSet(
+        TokenId.Rebuild, TokenId.Disable, TokenId.Reorganize, TokenId.Set, TokenId.Resume, TokenId.Pause, TokenId.Abort);
+
+    private static readonly byte[] RebuildIndexOptionFirstSet = TokenSet(
+        TokenId.Pad_Index, TokenId.Fillfactor, TokenId.Sort_In_Tempdb, TokenId.Ignore_Dup_Key, TokenId.Statistics_Norecompute,
+        TokenId.Statistics_Incremental, TokenId.Online, TokenId.Allow_Row_Locks, TokenId.Allow_Page_Locks, TokenId.Maxdop,
+        TokenId.Data_Compression, TokenId.Xml_Compression, TokenId.Resumable, TokenId.Max_Duration);
+
+    /// <summary>What may follow a login's PASSWORD = value: HASHED, MUST_CHANGE, UNLOCK, OLD_PASSWORD.</summary>
+    private static readonly byte[] LoginPasswordSuffixFirstSet = TokenSet(
+        TokenId.Hashed, TokenId.Must_Change, TokenId.Unlock, TokenId.Old_Password);
+
+    /// <summary>The queue actions: REBUILD, REORGANIZE, MOVE TO.</summary>
+    private static readonly byte[] QueueActionFirstSet = TokenSet(TokenId.Rebuild, TokenId.Reorganize, TokenId.Move);
+
+    /// <summary>A classifier function name may also open with a bracketed name or a dot.</summary>
+    private static readonly byte[] ClassifierFunctionFirstSet = TokenSet(TokenId.BracketedIdentifier, TokenId.Dot);
+
+    /// <summary>The sequence options: RESTART, INCREMENT, MINVALUE, MAXVALUE, NO ..., CYCLE, CACHE.</summary>
+    private static readonly byte[] SequenceOptionFirstSet = TokenSet(
+        TokenId.Restart, TokenId.Increment, TokenId.Minvalue, TokenId.Maxvalue, TokenId.No, TokenId.Cycle, TokenId.Cache);
+
+    private bool ParseRebuildIndexOption(out RebuildIndexStatement node) => ReadItemText(new RebuildIndexStatement(LookAheadToken.TextRange), out node);
+    private bool ParseIndexOption(out SetIndexOptionsNode node) => ReadItemText(new SetIndexOptionsNode(LookAheadToken.TextRange), out node);
+    private bool ParseQueueAction(out QueueAlterStatement node) => ReadItemText(new QueueAlterStatement(LookAheadToken.TextRange), out node);
+    private bool ParseQueueSettingText(out QueueSettingsNode node) => ReadItemText(new QueueSettingsNode(LookAheadToken.TextRange), out node);
+    private bool ParseResourcePoolOption(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
 }

@@ -345,13 +345,13 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
     private bool ParseParenthesizedOperand(out WrappedNode2 result)
     {
         // The range starts at the current lookahead, and Advance then consumes that token whatever
-        // it is, so the caller must already have checked it. The token after it must be NVar,
+        // it is, so the caller must already have checked it. The token after it must be an opening parenthesis,
         // followed by a query expression and a close parenthesis.
         result = new WrappedNode2(LookAheadToken.TextRange);
         Advance();
 
-        if (!TryConsumeToken(TokenId.NVar)) { return false; }
-        if (!ParseQueryExpression(out var tmp0)) { return false; }
+        if (!TryConsumeToken(TokenId.OpenParen)) { return false; }
+        if (!ParseQueryExpressionClauses(out var tmp0)) { return false; }
         result.Inner2 = tmp0;
         if (!TryConsumeToken(TokenId.CloseParen)) { return false; }
 

@@ -797,20 +797,20 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Consumes a leading keyword, then reads one or more comma-separated column definitions; a
-    /// comma must be followed by another definition or the parse fails.
+    /// Consumes a leading keyword (WINDOW), then reads one or more comma-separated named window
+    /// definitions; a comma must be followed by another definition or the parse fails.
     /// </summary>
     private bool ParseVariableList(out EntryListNode2? output)
     {
         output = new EntryListNode2(LookAheadToken.TextRange);
         Advance();
-        if (!ParseColumnDefinition(out var firstEntry)) { return false; }
+        if (!ParseWindowDefinition(out var firstEntry)) { return false; }
         output.Entries.Add(firstEntry);
 
         while (GetLookAheadTokenKind() == TokenId.Comma)
         {
             Advance();
-            if (!ParseColumnDefinition(out var nextEntry)) { return false; }
+            if (!ParseWindowDefinition(out var nextEntry)) { return false; }
             output.Entries.Add(nextEntry);
         }
 
@@ -977,7 +977,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             if (GetLookAheadTokenKind() == TokenId.Xmlnamespaces)
             {
-                if (!ParseColumnList(out var namespaces)) { return false; }
+                if (!ParseXmlNamespaceList(out var namespaces)) { return false; }
                 output.Head = namespaces;
 
                 // Only the first item after the namespace declaration is read here; the loop below
@@ -1095,7 +1095,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 Advance();
                 if (!TryConsumeToken(TokenId.Equality)) { return false; }
                 if (!ParseNameLiteral(out var requiredSecondaries)) { return false; }
-                output.RequiredSynchronizedSecondariesToCommit = requiredSecondaries;
+                output.RequiredSynchronizedSecondaries = requiredSecondaries;
                 break;
             case TokenId.Cluster_Type:
                 Advance();

@@ -1119,7 +1119,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 		
 		if(LookAheadIs(StringResolver.GetString(-322527940)))
 		{
-			if(!ExpectKeyword(StringResolver.GetString(-322527940))){return false;}
+			if(!ConsumeKeywords(StringResolver.GetString(-322527940))){return false;}
 			if(!TryConsumeToken(TokenId.Column)){return false;}
 			
 			SimpleName tempColumn;
@@ -1142,7 +1142,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 		{
 			// This form stores nothing, so both children stay unset and only the node's range
 			// records it.
-			if(!ExpectKeyword(StringResolver.GetString(-322649754))){return false;}
+			if(!ConsumeKeywords(StringResolver.GetString(-322649754))){return false;}
 		}
 		else {return false;}
 		

@@ -56,8 +56,8 @@ internal sealed class SqlToOmniConverter : AstConverter
         // needs a new arm here.
         string name = a.GetPercentileFunctionType() switch
         {
-            TSQL.SqlServer.ApproxPercentileFunctionType.ApproxPercentileCont => CreateRoutine.BuiltIn.APPROX_PERCENTILE_CONT,
-            TSQL.SqlServer.ApproxPercentileFunctionType.ApproxPercentileDisc => CreateRoutine.BuiltIn.APPROX_PERCENTILE_DISC,
+            TSQL.SqlServer.ApproxPercentileFunctionType.ApproxPercentileCont => "APPROX_PERCENTILE_CONT",
+            TSQL.SqlServer.ApproxPercentileFunctionType.ApproxPercentileDisc => "APPROX_PERCENTILE_DISC",
             _                                                                => throw new ArgumentOutOfRangeException(nameof(a), a.GetPercentileFunctionType(), null)
         };
         // A missing operand is reported as a TranspilationException, which the statement entry
@@ -278,11 +278,11 @@ internal sealed class SqlToOmniConverter : AstConverter
     /// </summary>
     internal ExecuteStatement[]             ToTsqlCreateDatabase(CreateDatabase a) => new []{new ExecuteStatement(a.TextRange)
     {
-        Source=ToTsqlIdentifier(a.Name)
+        Source=ToInternalFullName(a.Name)
     }};
     internal CreateDatabase                ToOmniCreateDatabase(ExecuteStatement a) => new (a.TextRange)
     {
-        Name    = ToOmniIdentifier(a.Source)
+        Name    = ToOmniFullName(a.Source)
     };
     /// <summary>
     /// Each WHEN clause's first operand becomes one indexed column on the target table. The result
@@ -344,7 +344,7 @@ internal sealed class SqlToOmniConverter : AstConverter
             },
             OnTable                 = ToOmniFullName(a.FillFactor),
             OnColumns               = a.IncludeClause is {} include ? [WrapAsDescendableExpression(include)] : a.KeyColumns.Select(ToOmniSortItem).ToArray(),
-            WhereExpression         = ToOmniExpression(a.Options?.Condition)
+            WhereExpression         = ToOmniExpression(a.Options?.Expression)
         };
         return ret;
     }
@@ -368,7 +368,7 @@ internal sealed class SqlToOmniConverter : AstConverter
         // Locality comes from the table name's prefix. A name starting with the global prefix
         // string is Global; otherwise one starting with the local prefix string is Local and marks
         // IsTemporary; anything else is Default.
-        string tableName = a.TableName.ObjectName.Name;
+        string tableName = a.TableName.ObjectIdentifier.Name;
         bool isGlobalTemporary = tableName.StartsWith("GLOBAL_TEMPORARY_PREFIX");
         bool isTemporary = tableName.StartsWith("LOCAL_TEMPORARY_PREFIX");
         // The Omni table is always Standard with IfNotExists false. Items of kind
@@ -584,7 +584,9 @@ internal sealed class SqlToOmniConverter : AstConverter
                 FunctionDefinition  fund => new CreateFunction(fund.TextRange)
                 {
                     Name                = PackageToArg(packageName, fund.Name),
-                    Type                = fund.Type,
+                    // A package function returns its ReturnDataType (FunctionDefinition.Type is the
+                    // creation form, OR REPLACE and the like, which CreateFunction does not carry).
+                    Type                = Parser.Omni.CreateFunctionType.ReturnsType,
                     ReturnType          = new DataTypeDefinition(fund.ReturnDataType?.TextRange ?? TextRange.Empty){Type = fund.ReturnDataType?.Type ?? OmniType.Invalid, UserTypeName = fund.ReturnDataType?.Name, SuffixCast = fund.ReturnDataType?.CastType},
                     Parameters          = fund.ParameterDeclarations,
                     BodyStatements      = fund.BodyStatements

@@ -530,7 +530,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 						}
 						case TokenId.Pool:
 						{
-							if (!ParseAlterResourcePool(out var resourcePool))
+							if (!ParseAlterResourcePool(out ValueListStatement resourcePool))
 								return false;
 							ret = resourcePool;
 							break;

@@ -1439,7 +1439,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     {
         statement = new FlaggedPairNode4(LookAheadToken.TextRange);
 
-        if (!ParseScalarExpression(out SqlExpression value))
+        if (!ParseBooleanExpression(out SqlExpression value))
             return false;
 
         statement.Left = value;

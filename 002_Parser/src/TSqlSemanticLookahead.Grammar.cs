@@ -3,7 +3,10 @@
  * node's members (the members the printers, binders and AstConverter read), in place of the text
  * fallback of TSqlSemanticLookahead.Statements.cs: CREATE/ALTER VIEW (name, columns, attributes,
  * the query, WITH CHECK OPTION), TRUNCATE TABLE (name, partitions), GRANT/DENY/REVOKE (permissions,
- * target, principals, grant option). Names are read here; expressions and the view's query come
+ * target, principals, grant option), SET (variable assignment, ON/OFF options, IDENTITY_INSERT,
+ * TRANSACTION ISOLATION LEVEL, ROWCOUNT, DATEFIRST, DATEFORMAT, LANGUAGE, LOCK_TIMEOUT, CONTEXT_INFO,
+ * DEADLOCK_PRIORITY, STATISTICS ...), ALTER PARTITION FUNCTION (name, SPLIT/MERGE RANGE value) and the
+ * DROP forms no parser class holds (the object names). Names are read here; expressions and the view's query come
  * from the parser class through MatchExpression and MatchStatement, so each dialect uses its own
  * expression and SELECT grammar.
  */
@@ -328,6 +331,331 @@ internal abstract partial class TSqlSemanticLookahead
             node.Securable = new SimpleName(TextOf(securableClass), securableClass.TextRange);
         if (!ReadPrincipals(node.Grantees)) return false;
         TryConsumeToken(TokenId.Cascade);
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // ---------------------------------------------------------------- SET
+
+    private bool ReadOnOff(out OnOffOptionNode onOff)
+    {
+        onOff = new OnOffOptionNode(LookAheadToken.TextRange);
+        if (TryConsumeToken(TokenId.On)) onOff.SetOnOff(OnOffType.On);
+        else if (TryConsumeToken(TokenId.Off)) onOff.SetOnOff(OnOffType.Off);
+        else return false;
+        return true;
+    }
+
+    /// <summary>The enum member spelled by the look-ahead word with its underscores dropped.</summary>
+    private bool AheadIsEnumWord<TEnum>(out TEnum value) where TEnum : struct, Enum
+        => Enum.TryParse(TextOf(LookAheadToken).Replace("_", "").Replace("DFLT", "DEFAULT", StringComparison.OrdinalIgnoreCase), true, out value)
+           && !value.Equals(default(TEnum)) && IsNamePart(LookAheadToken);
+
+    /// <summary>
+    /// SET @variable { = | += | -= | *= | /= | %= | &amp;= | ^= | |= } expression,
+    /// SET @variable.property = expression, SET @variable.method ( arguments ),
+    /// SET option [, option ...] { ON | OFF }, SET IDENTITY_INSERT table { ON | OFF },
+    /// SET TRANSACTION ISOLATION LEVEL ..., SET ROWCOUNT | DATEFIRST | LANGUAGE | LOCK_TIMEOUT |
+    /// CONTEXT_INFO value, SET DATEFORMAT format, SET DEADLOCK_PRIORITY { LOW | NORMAL | HIGH },
+    /// SET STATISTICS { IO | TIME | PROFILE | XML } { ON | OFF }. Other SET forms are read as text.
+    /// </summary>
+    protected bool ParseSetStatement(out WrapperStatementNode node)
+    {
+        node = new WrapperStatementNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Set)) return false;
+        var kind = GetLookAheadTokenKind();
+        var isSetWord = AheadIsEnumWord(out SetType wordKind);
+        SqlExpression value;
+        OnOffOptionNode onOff;
+
+        if (kind == TokenId.LocalVar)
+        {
+            Advance();
+            node.LanguageLiteral = new SimpleName(TokenText, Token.TextRange);
+            if (TryConsumeToken(TokenId.Dot))
+            {
+                if (!IsNamePart(LookAheadToken)) return false;
+                Advance();
+                node.Literal = new SimpleName(TokenText, Token.TextRange);
+                if (TryConsumeToken(TokenId.Equality))
+                {
+                    if (!ReadExpression(out value)) return false;
+                    node.AnsiNullsOption = value;
+                    node.SetSetKind(SetType.LocalVarPropertyAssignment);
+                }
+                else
+                {
+                    if (!TryConsumeToken(TokenId.OpenParen)) return false;
+                    if (GetLookAheadTokenKind() != TokenId.CloseParen)
+                    {
+                        do
+                        {
+                            if (!ReadExpression(out value)) return false;
+                            node.Options.Add(value);
+                        }
+                        while (TryConsumeToken(TokenId.Comma));
+                    }
+                    if (!TryConsumeToken(TokenId.CloseParen)) return false;
+                    node.SetSetKind(SetType.LocalVarMutatorMethod);
+                }
+            }
+            else
+            {
+                var op = GetLookAheadTokenKind() == TokenId.Equality ? AssignmentOperatorType.Assignment
+                    : Enum.TryParse(GetLookAheadTokenKind().ToString(), out AssignmentOperatorType compound) ? compound
+                    : AssignmentOperatorType.Invalid;
+                if (op == AssignmentOperatorType.Invalid) return false;
+                Advance();
+                node.SetAssignmentKind(op);
+                if (!ReadExpression(out value)) return false;
+                node.AnsiNullsOption = value;
+                node.SetSetKind(SetType.LocalVarOperation);
+            }
+        }
+        else if (kind == TokenId.Identity_Insert)
+        {
+            Advance();
+            if (!ReadObjectName(out var table) || !ReadOnOff(out onOff)) return false;
+            node.Body = table;
+            node.Target = onOff;
+            node.SetSetKind(SetType.IdentityInsert);
+        }
+        else if (kind == TokenId.Transaction)
+        {
+            Advance();
+            if (!TryConsumeToken(TokenId.Isolation) || !TryConsumeToken(TokenId.Level)) return false;
+            var words = new System.Text.StringBuilder();
+            while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.Semicolon or TokenId.Go) && words.Length < 16
+                   && StatementStartTokens[(int) LookAheadToken.Id] == 0)
+            {
+                words.Append(TextOf(LookAheadToken));
+                Advance();
+                if (Enum.TryParse(words.ToString(), true, out TransactionIsolation isolation) && isolation != TransactionIsolation.Invalid)
+                {
+                    node.SetIsolationLevel(isolation);
+                    break;
+                }
+            }
+            if (node.GetIsolationLevel() == TransactionIsolation.Invalid) return false;
+            node.SetSetKind(SetType.TransactionIsolationLevel);
+        }
+        else if (kind is TokenId.Rowcount || isSetWord && wordKind is SetType.DateFirst
+                     or SetType.Language or SetType.LockTimeout or SetType.ContextInfo)
+        {
+            var setKind = kind == TokenId.Rowcount ? SetType.RowCount : wordKind;
+            Advance();
+            if (!ReadExpression(out value)) return false;
+            switch (setKind)
+            {
+                case SetType.RowCount: node.FormatOnlyOption = value; break;
+                case SetType.DateFirst: node.QuotedIdentifierOption = value; break;
+                case SetType.Language: node.RowcountOption = value; break;
+                case SetType.LockTimeout: node.NoCountOption = value; break;
+                default: node.ArithAbortOption = value; break;
+            }
+            node.SetSetKind(setKind);
+        }
+        else if (isSetWord && wordKind == SetType.DateFormat)
+        {
+            Advance();
+            if (!AheadIsEnumWord(out DateFormatType format)) return false;
+            Advance();
+            node.SetDateFormat(format);
+            node.SetSetKind(SetType.DateFormat);
+        }
+        else if (isSetWord && wordKind == SetType.DeadlockPriority)
+        {
+            Advance();
+            if (!AheadIsEnumWord(out DeadlockPriorityType priority) || priority == DeadlockPriorityType.Expression) return false;
+            Advance();
+            node.SetDeadlockPriority(priority);
+            node.SetSetKind(SetType.DeadlockPriority);
+        }
+        else if (kind == TokenId.Statistics)
+        {
+            Advance();
+            if (!Enum.TryParse("Statistics" + TextOf(LookAheadToken), true, out SetType statistics)) return false;
+            Advance();
+            if (!ReadOnOff(out onOff)) return false;
+            node.VariableDesignator = onOff;
+            node.SetSetKind(statistics);
+        }
+        else if (AheadIsEnumWord(out SetOnOffItemType _))
+        {
+            do
+            {
+                if (!AheadIsEnumWord(out SetOnOffItemType itemType)) return false;
+                var item = new SetOnOffOption(LookAheadToken.TextRange);
+                item.SetItemType(itemType);
+                Advance();
+                node.Items.Add(item);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+            if (!ReadOnOff(out onOff)) return false;
+            node.VariableDesignator = onOff;
+            node.SetSetKind(SetType.OnOffItems);
+        }
+        else
+        {
+            // the rarer options (FIPS_FLAGGER, OFFSETS, QUERY_GOVERNOR_COST_LIMIT, TEXTSIZE, ...)
+            var result = ParseStatementText(node, false, out node);
+            return result;
+        }
+
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // ---------------------------------------------------------------- ALTER PARTITION FUNCTION, DROP
+
+    /// <summary>FUNCTION name ( ) { SPLIT | MERGE } RANGE ( value ).</summary>
+    protected bool ParseAlterPartitionFunction(out AlterPartitionFunctionNode node)
+    {
+        node = new AlterPartitionFunctionNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Function) || !IsNamePart(LookAheadToken)) return false;
+        Advance();
+        node.Name = new SimpleName(TokenText, Token.TextRange);
+        if (!TryConsumeToken(TokenId.OpenParen) || !TryConsumeToken(TokenId.CloseParen)) return false;
+        if (TryConsumeToken(TokenId.Split)) node.SetAlterType(AlterPartitionFunctionType.SplitRange);
+        else if (TryConsumeToken(TokenId.Merge)) node.SetAlterType(AlterPartitionFunctionType.MergeRange);
+        else return false;
+        if (!TryConsumeToken(TokenId.Range) || !TryConsumeToken(TokenId.OpenParen) || !ReadExpression(out var value)
+            || !TryConsumeToken(TokenId.CloseParen)) return false;
+        node.Value = value;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// The object-kind words of a DROP (the look-ahead is the first of them) and an optional IF
+    /// EXISTS; then the caller reads the name.
+    /// </summary>
+    private bool ReadDropKind(params TokenId[] words)
+    {
+        foreach (var word in words)
+            if (!TryConsumeToken(word)) return false;
+        if (AheadIsTokenSequence(TokenId.If, TokenId.Exists))
+        {
+            Advance();
+            Advance();
+        }
+        return true;
+    }
+
+    private bool ReadSimpleName(out SimpleName name)
+    {
+        name = null;
+        if (!IsNamePart(LookAheadToken) || GetLookAheadTokenKind() == TokenId.Multiplication) return false;
+        Advance();
+        name = new SimpleName(TokenText, Token.TextRange);
+        return true;
+    }
+
+    /// <summary>DROP ASSEMBLY [IF EXISTS] name, ... [WITH NO DEPENDENTS].</summary>
+    protected bool ParseDropAssembly(out ConditionalBlockStatement2 node)
+    {
+        node = new ConditionalBlockStatement2(LookAheadToken.TextRange);
+        if (!ReadDropKind(TokenId.Assembly)) return false;
+        do
+        {
+            if (!ReadSimpleName(out var name)) return false;
+            node.Blocks.Add(name);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+        if (AheadIsTokenSequence(TokenId.With, TokenId.No))
+        {
+            Advance();
+            Advance();
+            if (!TryConsumeToken(TokenId.Dependents)) return false;
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>DROP ASYMMETRIC KEY name [REMOVE PROVIDER KEY].</summary>
+    protected bool ParseDropAsymmetricKey(out OptionalStatement node)
+    {
+        node = new OptionalStatement(LookAheadToken.TextRange);
+        if (!ReadDropKind(TokenId.Asymmetric, TokenId.Key) || !ReadSimpleName(out var name)) return false;
+        node.Body = name;
+        if (TryConsumeToken(TokenId.Remove) && !(TryConsumeToken(TokenId.Provider) && TryConsumeToken(TokenId.Key))) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>DROP SYMMETRIC KEY name [REMOVE PROVIDER KEY].</summary>
+    protected bool ParseDropSymmetricKey(out FlaggedStatement node)
+    {
+        node = new FlaggedStatement(LookAheadToken.TextRange);
+        if (!ReadDropKind(TokenId.Symmetric, TokenId.Key) || !ReadSimpleName(out var name)) return false;
+        node.Content = name;
+        if (TryConsumeToken(TokenId.Remove) && !(TryConsumeToken(TokenId.Provider) && TryConsumeToken(TokenId.Key))) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>DROP AVAILABILITY GROUP name.</summary>
+    protected bool ParseDropAvailabilityGroup(out NamedFlagStatement node)
+    {
+        node = new NamedFlagStatement(LookAheadToken.TextRange);
+        if (!ReadDropKind(TokenId.Availability, TokenId.Group) || !ReadSimpleName(out var name)) return false;
+        node.NameNode = name;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>DROP EVENT SESSION name ON { SERVER | DATABASE }.</summary>
+    protected bool ParseDropEventSession(out WrappedStatement10 node)
+    {
+        node = new WrappedStatement10(LookAheadToken.TextRange);
+        if (!ReadDropKind(TokenId.Event, TokenId.Session) || !ReadSimpleName(out var name)) return false;
+        node.Body = name;
+        if (!TryConsumeToken(TokenId.On) || !(TryConsumeToken(TokenId.Server) || TryConsumeToken(TokenId.Database))) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>DROP REMOTE SERVICE BINDING name.</summary>
+    protected bool ParseDropRemoteServiceBinding(out TargetStatement node)
+    {
+        node = new TargetStatement(LookAheadToken.TextRange);
+        if (!ReadDropKind(TokenId.Remote, TokenId.Service, TokenId.Binding) || !ReadSimpleName(out var name)) return false;
+        node.Target = name;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>DROP SEARCH PROPERTY LIST name.</summary>
+    protected bool ParseDropSearchPropertyList(out SingleOperandStatement node)
+    {
+        node = new SingleOperandStatement(LookAheadToken.TextRange);
+        if (!ReadDropKind(TokenId.Search, TokenId.Property, TokenId.List) || !ReadSimpleName(out var name)) return false;
+        node.Operand = name;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>DROP SENSITIVITY CLASSIFICATION FROM column, ... (each a qualified column name).</summary>
+    protected bool ParseDropSensitivityClassification(out StatementBlock node)
+    {
+        node = new StatementBlock(LookAheadToken.TextRange);
+        if (!ReadDropKind(TokenId.Sensitivity, TokenId.Classification) || !TryConsumeToken(TokenId.From)) return false;
+        do
+        {
+            if (!ReadObjectName(out var column)) return false;
+            node.Lines.Add(column);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>DROP XML SCHEMA COLLECTION [schema.]name.</summary>
+    protected bool ParseDropXmlSchemaCollection(out WrappedStatement node)
+    {
+        node = new WrappedStatement(LookAheadToken.TextRange);
+        if (!ReadDropKind(TokenId.Xml, TokenId.Schema, TokenId.Collection) || !ReadObjectName(out var name)) return false;
+        node.Name = name;
         node.EndOffset = Token.EndOffset;
         return true;
     }

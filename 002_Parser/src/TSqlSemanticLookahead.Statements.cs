@@ -90,9 +90,9 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterAvailabilityGroup(out AlterAvailabilityGroupStatement node) => ParseStatementText(new AlterAvailabilityGroupStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterBroker(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+    protected bool ParseAlterBroker(out BrokerStatement node) => ParseStatementText(new BrokerStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterCertificate(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+    protected bool ParseAlterCertificate(out AlterCertificateStatement node) => ParseStatementText(new AlterCertificateStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterColumnEncryptionKey(out AlterColumnEncryptionKeyStatement node) => ParseStatementText(new AlterColumnEncryptionKeyStatement(LookAheadToken.TextRange), false, out node);
 
@@ -100,7 +100,7 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterDatabase(out AlterDatabaseStatement node) => ParseStatementText(new AlterDatabaseStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterDatabaseAuditSpec(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+    protected bool ParseAlterDatabaseAuditSpec(out Parser.TSQL.Base.MultiPartStatement2 node) => ParseStatementText(new Parser.TSQL.Base.MultiPartStatement2(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterDatabaseEncryptionKey(out PairStatement2 node) => ParseStatementText(new PairStatement2(LookAheadToken.TextRange), false, out node);
 
@@ -108,7 +108,7 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterExternalLibrary(out CaseNode node) => ParseStatementText(new CaseNode(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterFulltextCatalog(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+    protected bool ParseAlterFulltextCatalog(out Parser.Db2.Ast.AlterFulltextCatalogStatement node) => ParseStatementText(new Parser.Db2.Ast.AlterFulltextCatalogStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterFulltextIndex(out BlockStatement2 node) => ParseStatementText(new BlockStatement2(LookAheadToken.TextRange), false, out node);
 
@@ -118,13 +118,12 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterIndex(out AlterIndexStatement node) => ParseStatementText(new AlterIndexStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterLogin(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+    protected bool ParseAlterLogin(out AlterLoginStatement node) => ParseStatementText(new AlterLoginStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterMasterKey(out AlterMasterKeyStatement node) => ParseStatementText(new AlterMasterKeyStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterMessageType(out AlterMessageTypeValidationStatement node) => ParseStatementText(new AlterMessageTypeValidationStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterPartitionFunction(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterPartitionScheme(out SetStatement3 node) => ParseStatementText(new SetStatement3(LookAheadToken.TextRange), false, out node);
 
@@ -142,9 +141,9 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterSchema(out SchemaTransferStatement node) => ParseStatementText(new SchemaTransferStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterSearchProperty(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+    protected bool ParseAlterSearchProperty(out AlterSearchPropertyListStatement node) => ParseStatementText(new AlterSearchPropertyListStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterSecurityPolicy(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
+    protected bool ParseAlterSecurityPolicy(out UpdateStatement node) => ParseStatementText(new UpdateStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterSequence(out ConstraintListStatement node) => ParseStatementText(new ConstraintListStatement(LookAheadToken.TextRange), false, out node);
 
@@ -259,25 +258,16 @@ internal abstract partial class TSqlSemanticLookahead
     protected bool ParseDenseRankCall(out PlaceholderNode7 node) => ParseStatementText(new PlaceholderNode7(LookAheadToken.TextRange), false, out node);
 
 
-    protected bool ParseDropAssembly(out ConditionalBlockStatement2 node) => ParseStatementText(new ConditionalBlockStatement2(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseDropAsymmetricKey(out OptionalStatement node) => ParseStatementText(new OptionalStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseDropAvailabilityGroup(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseDropEventSession(out WrappedStatement10 node) => ParseStatementText(new WrappedStatement10(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseDropRemoteServiceBinding(out TargetStatement node) => ParseStatementText(new TargetStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseDropSearchPropertyList(out SingleOperandStatement node) => ParseStatementText(new SingleOperandStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseDropSensitivityClassification(out StatementBlock node) => ParseStatementText(new StatementBlock(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseDropSignature(out ClauseNode3 node) => ParseStatementText(new ClauseNode3(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseDropSymmetricKey(out FlaggedStatement node) => ParseStatementText(new FlaggedStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseDropXmlSchemaCollection(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseEndConversation(out DeleteStatementNode node) => ParseStatementText(new DeleteStatementNode(LookAheadToken.TextRange), false, out node);
 
@@ -309,7 +299,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseSendStatement(out ConditionalListStatement node) => ParseStatementText(new ConditionalListStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseSetStatement(out WrapperStatementNode node) => ParseStatementText(new WrapperStatementNode(LookAheadToken.TextRange), false, out node);
 
 
     /// <summary>

@@ -508,7 +508,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     {
         node = new WrapperStatement3(LookAheadToken.TextRange);
         Advance();
-        if (!ParseStatement(out Statement statement)) return false;
+        if (!ParseStmt(out Statement statement)) return false;
         node.Body = statement;
         if (!TryConsumeToken(TokenId.CloseParen)) return false;
         node.EndOffset = Token.EndOffset;

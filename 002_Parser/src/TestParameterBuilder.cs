@@ -202,11 +202,7 @@ internal static class TestParameterBuilder
 
         if (startName != null && endName != null)
         {
-            var between = data.Clone();
-            between.Type = ParameterOperatorType.Between;
-            between.Start = startName;
-            between.End = endName;
-            return between;
+            return data with { Type = ParameterOperatorType.Between, Start = startName, End = endName };
         }
 
         return data;
@@ -257,15 +253,15 @@ internal static class TestParameterBuilder
         return type switch
         {
             DataType.BigInt or DataType.Decimal or DataType.Int or DataType.Money
-                or DataType.SmallInt or DataType.SmallMoney or DataType.TinyInt => ColumnType.IntegerType,
+                or DataType.SmallInt or DataType.SmallMoney or DataType.TinyInt => ColumnType.DECIMAL,
             DataType.Date or DataType.DateTime or DataType.DateTime2 or DataType.DateTimeOffset
-                or DataType.SmallDateTime or DataType.Time => ColumnType.DateTimeType,
-            DataType.Binary or DataType.Bit => ColumnType.BooleanType,
+                or DataType.SmallDateTime or DataType.Time => ColumnType.DATETIME,
+            DataType.Binary or DataType.Bit => ColumnType.BIT,
             DataType.Char or DataType.NChar or DataType.NText or DataType.NVarchar or DataType.NVarcharMax
                 or DataType.SqlVariant or DataType.SysName or DataType.Text or DataType.UniqueIdentifier
                 or DataType.Varchar or DataType.VarcharMax or DataType.Geography or DataType.Geometry
-                or DataType.Xml => ColumnType.StringType,
-            DataType.HierarchyId => ColumnType.HierarchyIdType,
+                or DataType.Xml => ColumnType.VARCHAR,
+            DataType.HierarchyId => ColumnType.HIERARCHYID,
             _ => null
         };
     }

@@ -121,7 +121,7 @@ namespace Parser.TSQL.Base
             // whether a text part is written. Line feeds are replaced with spaces so the whole
             // message stays on one output line; for example, target text "a\nb" is written as "a
             // b".
-            string text = (a.Target?.ygs() ?? string.Empty).Replace(StringResolver.GetString(-322463929), StringResolver.GetString(-322508315)).Replace('\n', ' ');
+            string text = (a.Target?.LiteralValue() ?? string.Empty).Replace(StringResolver.GetString(-322463929), StringResolver.GetString(-322508315)).Replace('\n', ' ');
             Out(StringResolver.GetString(-322466731));
             // The type suffix is skipped for the enum's default value. Other values are written as
             // their enum member name, upper-cased with the invariant culture so the output does
@@ -445,9 +445,9 @@ namespace Parser.TSQL.Base
                 Space();
                 PrintIdentifier(a.Option);
             }
-            // The value is printed only inside this branch, so a set Value without a.abiy()
+            // The value is printed only inside this branch, so a set Value without a.WithOverride
             // returning true produces no output.
-            if (a.abiy())
+            if (a.WithOverride)
             {
                 KeywordSpaceBefore(StringResolver.GetString(-322471826));
                 if (a.Value != null)

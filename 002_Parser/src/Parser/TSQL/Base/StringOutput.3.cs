@@ -630,7 +630,7 @@ public partial class StringOutput : BaseStringOutput
             // for these types. Each item goes to PrintTableItem, which writes its own ADD, so
             // every list entry carries its own ADD keyword.
             case AlterTableType.Constraint: {
-                    PrintCommaSeparatedList<ConstraintNode2>(input.ConstraintItems!, PrintTableItem, newLines: false);
+                    PrintCommaSeparatedList<ConstraintNode2>(input.ConstraintItems!, PrintTableItem, false);
                     break;
                 }
             // For this type only Storage is read; ConstraintItems plays no part.
@@ -745,12 +745,12 @@ public partial class StringOutput : BaseStringOutput
             case AlterTableConstraintType.ForeignKey:
                 KeywordSpaceBoth("FOREIGN KEY");
                 PrintOpenParen();
-                PrintCommaSeparatedList<SimpleName>(input.ColumnList!, PrintIdentifier, newLines: false);
+                PrintCommaSeparatedList<SimpleName>(input.ColumnList!, PrintIdentifier, false);
                 PrintCloseParen();
                 KeywordSpaceBoth("REFERENCES");
                 WriteMultiPartName(input.ReferencedTable);
                 PrintOpenParen();
-                PrintCommaSeparatedList<SimpleName>(input.ReferencedColumns!, PrintIdentifier, newLines: false);
+                PrintCommaSeparatedList<SimpleName>(input.ReferencedColumns!, PrintIdentifier, false);
                 PrintCloseParen();
                 break;
             // The parentheses written here enclose whatever the expression node prints, so the
@@ -791,7 +791,7 @@ public partial class StringOutput : BaseStringOutput
 
         // The parentheses are written regardless of how many entries the list holds.
         PrintOpenParen();
-        PrintCommaSeparatedList<ConstraintEntry>(input.IndexOptions!, WriteAliasedExpression, newLines: false);
+        PrintCommaSeparatedList<ConstraintEntry>(input.IndexOptions!, WriteAliasedExpression, false);
         PrintCloseParen();
     }
     

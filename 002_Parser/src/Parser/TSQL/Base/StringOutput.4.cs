@@ -1139,14 +1139,14 @@ namespace Parser.TSQL.Base
 			{
 				this.Space();
 				this.KeywordSpace(StringResolver.GetString(-322443997));
-				if (column.Extra.Seed != null)
+				if (column.Extra.LowerBound != null)
 				{
 					this.PrintOpenParen();
-					this.PrintNode(column.Extra.Seed);
-					if (column.Extra.Increment != null)
+					this.PrintNode(column.Extra.LowerBound);
+					if (column.Extra.UpperBound != null)
 					{
 						this.CommaSpace();
-						this.PrintNode(column.Extra.Increment);
+						this.PrintNode(column.Extra.UpperBound);
 					}
 					this.PrintCloseParen();
 				}

@@ -37,7 +37,7 @@ public partial class StringOutput : BaseStringOutput
 		IncreaseLevel();
 		// A missing select clause, or one with a null Select list, is written as a bare star,
 		// giving "SELECT *".
-		var columns = context.SelectClause?.Select;
+		var columns = context.SelectClause?.Nodes;
 		if (columns is not null)
 			PrintCommaNewLineSeparatedList(columns, select =>
 			{
@@ -269,12 +269,12 @@ public partial class StringOutput : BaseStringOutput
 				// STRING_SPLIT(@s, ',') or, when EnableOrdinal is set, STRING_SPLIT(@s, ',', 1).
 				KeywordSpaceBefore("STRING_SPLIT");
 				PrintOpenParen();
-				PrintNode(from.AnnotationNode.Expression);
+				PrintNode(from.AnnotationNode.First);
 				CommaSpace();
-				PrintNode(from.AnnotationNode.Separator);
-				if (from.AnnotationNode.EnableOrdinal is not null) {
+				PrintNode(from.AnnotationNode.Second);
+				if (from.AnnotationNode.Third is not null) {
 					CommaSpace();
-					PrintNode(from.AnnotationNode.EnableOrdinal);
+					PrintNode(from.AnnotationNode.Third);
 				}
 				PrintCloseParen();
 				break;
@@ -385,7 +385,7 @@ public partial class StringOutput : BaseStringOutput
 	private void PrintFullTextSearchFunction(FullTextSearchNode from)
 	{
 		string keyword;
-		switch (from.FullTextSearchFunctionType())
+		switch (from.GetFunctionType())
 		{
 			case FullTextSearchFunctionType.ContainsTable:
 				keyword = "CONTAINSTABLE";
@@ -394,7 +394,7 @@ public partial class StringOutput : BaseStringOutput
 				keyword = "FREETEXTTABLE";
 				break;
 			default:
-				throw new SwitchExpressionException(from.FullTextSearchFunctionType());
+				throw new SwitchExpressionException(from.GetFunctionType());
 		}
 		Keyword(keyword);
 		PrintOpenParen();
@@ -725,7 +725,7 @@ public partial class StringOutput : BaseStringOutput
 	internal string FormatNode(DataTypeReference context)
 	{
 		Builder.Length = 0;
-		PrintQualityAssuranceAction(context);
+		PrintDataType(context);
 		return Builder.ToString();
 	}
 

@@ -1174,7 +1174,7 @@ namespace Parser.TSQL.Base
             {
                 KeywordSpace(StringResolver.GetString(-322464176));
             }
-            IEnumerableExtensions.ForEach<RangeNode>(statement.Items, PrintDeclareItem);
+            Util.Extensions.IEnumerableExtensions.ForEach<RangeNode>(statement.Items, PrintDeclareItem);
         }
 
         /// <summary>

@@ -1,6 +1,6 @@
 /*
  * Entry points for this SQL dialect. ParseScript lexes and parses a script and reports its first
- * syntax error, either as a result value or as a thrown exception. AsOmni and FromOmni move
+ * syntax error, either as a result value or as a thrown exception. AsOmni and FromOmni (Api.Omni.cs) move
  * statements to and from the shared syntax tree through a single transformer per call. Cleanup
  * runs after conversion and marks primary key columns declared in ALTER TABLE statements as NOT
  * NULL on the matching CREATE TABLE. It builds a name index first, so statement order in the list
@@ -20,7 +20,7 @@ using Omni = Parser.Omni.Ast;
 
 namespace Parser.TSQL.FabricWarehouse
 {
-    public static class Api
+    public static partial class Api
     {
         public static BaseCompilationUnit ParseScript(string sql)
         {
@@ -63,39 +63,7 @@ namespace Parser.TSQL.FabricWarehouse
 
         public static TestRunContext GetTestRunContext(Base.Ast.Statement statement)
         {
-            return TestParameterBuilder.Build(statement);
-        }
-
-        public static IReadOnlyList<Omni.Ast.Statement> AsOmni(IEnumerable<Base.Ast.Statement> statements)
-        {
-            FabricWarehouseTransformer transformer = new();
-            List<Omni.Ast.Statement> ret = new();
-            foreach (Base.Ast.Statement s in statements)
-            {
-                // Statements that convert to null are dropped, so the result can be shorter than
-                // the input.
-                Omni.Ast.Statement? converted = transformer.ConvertToOmniStatement(s);
-                if (converted is not null)
-                {
-                    ret.Add(converted);
-                }
-            }
-
-            return ret;
-        }
-
-        public static TranslationResult FromOmni(IEnumerable<Omni.Ast.Statement?> omniStatements)
-        {
-            FabricWarehouseTransformer transformer = new();
-            List<Base.Ast.Statement> ret = new();
-            foreach (Omni.Ast.Statement? s in omniStatements)
-            {
-                // One shared-tree statement may expand to several statements of this dialect,
-                // hence AddRange; null entries are still passed to the transformer.
-                ret.AddRange(transformer.ConvertStatements(s));
-            }
-
-            return TranslationResult.Build(ret);
+            return TestParameterBuilder.TryGetExecInfoFromParameterizedSelect(statement);
         }
 
         /// <summary>

@@ -67,7 +67,7 @@ public class StringOutput : Base.StringOutput
     /// </summary>
     internal override void WriteErrorMessage(CommentStatement2 comment)
     {
-        var prefix = comment.Target?.GetArgument();
+        var prefix = comment.Target?.LiteralValue();
         var commentPrefix = prefix?.Length > 0 ? "!!" + prefix : "!!#";
 
         var ctx = comment.Text2;
@@ -684,7 +684,7 @@ public class StringOutput : Base.StringOutput
                 KeywordSpace("WITH");
                 Keyword("FILLFACTOR");
                 Eq();
-                PrintNode(con.IndexName);
+                PrintNode((SqlExpression)con.IndexName);
             }
 
             if (con.ConstraintColumns.Any)

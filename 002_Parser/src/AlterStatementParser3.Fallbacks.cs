@@ -1,0 +1,101 @@
+/*
+ * Text fallbacks of the Sybase parser: rare DDL statements and options (certificates, audits,
+ * endpoints, mirroring, resource pools, temporal/ledger/stretch table options, DBCC options, ...)
+ * and a few rare calls, read as the text they span into the node the caller expects (the base
+ * class's ParseStatementText / Read*Text readers). Statements read to their end; clause items to
+ * the next comma or closing parenthesis; calls through their parenthesized arguments.
+ */
+using Parser.TSQL.Base;
+using Parser.TSQL.Base.Ast;
+
+internal sealed partial class AlterStatementParser3
+{
+    private bool ParseAlterDatabaseAudit(out Parser.TSQL.Base.MultiPartStatement2 node) => ParseStatementText(new Parser.TSQL.Base.MultiPartStatement2(LookAheadToken.TextRange), false, out node);
+    private bool ParseAlterDatabaseEncryption(out PairStatement2 node) => ParseStatementText(new PairStatement2(LookAheadToken.TextRange), false, out node);
+    private bool ParseAlterDatabaseKeyword(out WrappedStatement8 node) => ParseStatementText(new WrappedStatement8(LookAheadToken.TextRange), false, out node);
+    private bool ParseAlterEventSession(out AlterEventSessionStatement node) => ParseStatementText(new AlterEventSessionStatement(LookAheadToken.TextRange), false, out node);
+    private bool ParseAlterFulltextCatalogClause(out Parser.Db2.Ast.AlterFulltextCatalogStatement node) => ParseStatementText(new Parser.Db2.Ast.AlterFulltextCatalogStatement(LookAheadToken.TextRange), false, out node);
+    private bool ParseCreateAssemblyStatement(out CreateAssemblyStatement node) => ParseStatementText(new CreateAssemblyStatement(LookAheadToken.TextRange), false, out node);
+    private bool ParseCreateDatabaseAuditSpecification(out CreateQueueStatementNode node) => ParseStatementText(new CreateQueueStatementNode(LookAheadToken.TextRange), false, out node);
+    private bool ParseCreateDatabaseEncryptionKey(out PairStatement4 node) => ParseStatementText(new PairStatement4(LookAheadToken.TextRange), false, out node);
+    private bool ParseCreateFullTextCatalog(out RowSourceStatement node) => ParseStatementText(new RowSourceStatement(LookAheadToken.TextRange), false, out node);
+    private bool ParseCreateFullTextIndex(out ExecuteStatement2 node) => ParseStatementText(new ExecuteStatement2(LookAheadToken.TextRange), false, out node);
+    private bool ParseCreateRouteDefinition(out MergeStatement3 node) => ParseStatementText(new MergeStatement3(LookAheadToken.TextRange), false, out node);
+    private bool ParseCreateTriggerDefinition(out CreateTriggerStatement node) => ParseStatementText(new CreateTriggerStatement(LookAheadToken.TextRange), false, out node);
+    private bool ParseCreateType(out AlterColumnStatement node) => ParseStatementText(new AlterColumnStatement(LookAheadToken.TextRange), false, out node);
+    private bool ParseSchemaElementStatement(out SchemaElementStatement node) => ParseStatementText(new SchemaElementStatement(LookAheadToken.TextRange), false, out node);
+    private bool ParseMergeStatement(out MergeStatement8 node) => ParseStatementText(new MergeStatement8(LookAheadToken.TextRange), false, out node);
+    private bool ParseAddDropSignatureStmt(out ClauseNode3 node) => ParseStatementText(new ClauseNode3(LookAheadToken.TextRange), false, out node);
+    private bool ParseKeyStatement2(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
+    private bool ParseTokenWithOptionalValue(out PrintStatement node) => ParseStatementText(new PrintStatement(LookAheadToken.TextRange), false, out node);
+    private bool ParseSymmetricKeyStatement(out ChildStatement3 node) => ParseStatementText(new ChildStatement3(LookAheadToken.TextRange), false, out node);
+    private bool ParseAuditOption(out AuditOptionClause node) => ReadItemText(new AuditOptionClause(LookAheadToken.TextRange), out node);
+    private bool ParseColumnSet(out UnaryWrapperNode node) => ReadItemText(new UnaryWrapperNode(LookAheadToken.TextRange), out node);
+    private bool ParseComputedColumn(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
+    private bool ParseContractMessage(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
+    private bool ParseDataCompressionOption(out DataCompressionNode node) => ReadItemText(new DataCompressionNode(LookAheadToken.TextRange), out node);
+    private bool ParseDataDeletionOption(out TemporalRetentionClause node) => ReadItemText(new TemporalRetentionClause(LookAheadToken.TextRange), out node);
+    private bool ParseDatabaseMirroringOptions(out ItemListNode14 node) => ReadParenthesizedText(new ItemListNode14(LookAheadToken.TextRange), out node);
+    private bool ParseMirroringOptions(out ItemListNode14 node) => ReadParenthesizedText(new ItemListNode14(LookAheadToken.TextRange), out node);
+    private bool ParseDatabaseOption(out CreateDatabaseStatement node) => ReadItemText(new CreateDatabaseStatement(LookAheadToken.TextRange), out node);
+    private bool ParseDatabaseSetOption(out CreateTableStatement node) => ReadItemText(new CreateTableStatement(LookAheadToken.TextRange), out node);
+    private bool ParseDbccDllNameFree(out DbccDllNameFreeOption node) => ReadCallText(new DbccDllNameFreeOption(LookAheadToken.TextRange), out node);
+    private bool ParseSqlPerf(out WrapperNode7 node) => ReadItemText(new WrapperNode7(LookAheadToken.TextRange), out node);
+    private bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
+    private bool ParseProtocolOptions(out QueryExpression3 node) => ReadParenthesizedText(new QueryExpression3(LookAheadToken.TextRange), out node);
+    private bool ParseServiceBrokerOptions(out ListNode3 node) => ReadParenthesizedText(new ListNode3(LookAheadToken.TextRange), out node);
+    private bool ParseExternalLanguageFileSpec(out ClauseNode node) => ReadParenthesizedText(new ClauseNode(LookAheadToken.TextRange), out node);
+    private bool ParseHistogramOption(out EmptyNode6 node) => ReadItemText(new EmptyNode6(LookAheadToken.TextRange), out node);
+    private bool ParseLedgerOption(out ItemListNode13 node) => ReadItemText(new ItemListNode13(LookAheadToken.TextRange), out node);
+    private bool ParseMemoryTableOption(out MemoryTableOptionsClause node) => ReadItemText(new MemoryTableOptionsClause(LookAheadToken.TextRange), out node);
+    private bool ParseRemoteDataArchiveOption(out OnOffOptionsNode node) => ReadItemText(new OnOffOptionsNode(LookAheadToken.TextRange), out node);
+    private bool ParseSystemVersioningOption(out ItemListNode7 node) => ReadItemText(new ItemListNode7(LookAheadToken.TextRange), out node);
+    private bool ParseQueueAction(out QueueAlterStatement node) => ReadItemText(new QueueAlterStatement(LookAheadToken.TextRange), out node);
+    private bool ParseRebuildIndexOption(out RebuildIndexStatement node) => ReadItemText(new RebuildIndexStatement(LookAheadToken.TextRange), out node);
+    private bool ParseResourcePoolDefinition(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
+    private bool ParseStatisticsOption(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
+    private bool ParseUpdateUsageOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
+    private bool ParseWaitAtLowPriority(out AbortAfterWaitStatement node) => ReadWordText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
+    private bool ParseAbortAfterWait(out AbortAfterWaitStatement node) => ReadCallText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
+    private bool ParsePeriodDefinition(out PairNode10 node) => ReadCallText(new PairNode10(LookAheadToken.TextRange), out node);
+    private bool ParsePeriodForSystemTime(out PairNode10 node) => ReadCallText(new PairNode10(LookAheadToken.TextRange), out node);
+    private bool ParseSystemTimePeriod(out SystemTimePeriod node) => ReadItemText(new SystemTimePeriod(LookAheadToken.TextRange), out node);
+    private bool ParseTableIndex(out TableIndexDefinition node) => ReadItemText(new TableIndexDefinition(LookAheadToken.TextRange), out node);
+    private bool ParseColumnOption(out AlterColumnNode node) => ReadItemText(new AlterColumnNode(LookAheadToken.TextRange), out node);
+    private bool ParseColumnConstraint(out AlterColumnNode2 node) => ReadItemText(new AlterColumnNode2(LookAheadToken.TextRange), out node);
+    private bool ParseIndexReference(out PairNode node) => ReadItemText(new PairNode(LookAheadToken.TextRange), out node);
+    private bool ParseTableHint(out TableHintClause node) => ReadItemText(new TableHintClause(LookAheadToken.TextRange), out node);
+    private bool ParseGroupingSetsClause(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
+    private bool ParseGroupingSets(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);
+    private bool ParseCubeOrRollupGroup(out FlaggedChildListNode node) => ReadCallText(new FlaggedChildListNode(LookAheadToken.TextRange), out node);
+    private bool ParseExpressionListClause(out ItemListNode11 node) => ReadParenthesizedText(new ItemListNode11(LookAheadToken.TextRange), out node);
+    private bool ParseWindowFrameClause(out RowRangeClause node) => ReadItemText(new RowRangeClause(LookAheadToken.TextRange), out node);
+    private bool ParseWithClause(out WithClauseNode node) => ReadCallText(new WithClauseNode(LookAheadToken.TextRange), out node);
+    private bool ParseWithinGroupClause(out FlaggedListNode node) => ReadCallText(new FlaggedListNode(LookAheadToken.TextRange), out node);
+    private bool ParseXmlNamespaces(out ColumnListNode3 node) => ReadCallText(new ColumnListNode3(LookAheadToken.TextRange), out node);
+    private bool ParseBlock(out BlockNode node) => ReadParenthesizedText(new BlockNode(LookAheadToken.TextRange), out node);
+    private bool ParseAtomicBlock(out StatementAndBlockNode node) => ReadBlockText(new StatementAndBlockNode(LookAheadToken.TextRange), out node);
+    private bool ParseRowsetFunction(out RowsetFunctionNode node) => ReadCallText(new RowsetFunctionNode(LookAheadToken.TextRange), out node);
+    private bool ParseRowsetFunctionWithAlias(out CompoundNode node) => ReadItemText(new CompoundNode(LookAheadToken.TextRange), out node);
+    private bool ParseOpenRowsetClause(out TableOptionsNode5 node) => ReadCallText(new TableOptionsNode5(LookAheadToken.TextRange), out node);
+    private bool ParseStringSplitFunction(out AssignmentNode3 node) => ReadCallText(new AssignmentNode3(LookAheadToken.TextRange), out node);
+    private bool ParseApproxPercentileFunction(out ApproxPercentileNode node) => ReadCallText(new ApproxPercentileNode(LookAheadToken.TextRange), out node);
+    private bool ParsePercentileFunction(out PercentileFunction node) => ReadCallText(new PercentileFunction(LookAheadToken.TextRange), out node);
+    private bool ParseCumeDistFunction(out SingleChildNode4 node) => ReadCallText(new SingleChildNode4(LookAheadToken.TextRange), out node);
+    private bool ParsePercentRankFunction(out ParenthesizedNode2 node) => ReadCallText(new ParenthesizedNode2(LookAheadToken.TextRange), out node);
+    private bool ParseRankingFunctionCall(out ChildQuadNode node) => ReadCallText(new ChildQuadNode(LookAheadToken.TextRange), out node);
+    private bool ParseStringAggFunction(out ChildFiveNode node) => ReadCallText(new ChildFiveNode(LookAheadToken.TextRange), out node);
+    private bool ParseJsonObjectFunction(out QueryOptionsNode node) => ReadCallText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
+    private bool ParseNextValueFor(out ExpressionPairNode node) => ReadCallText(new ExpressionPairNode(LookAheadToken.TextRange), out node);
+    private bool ParseGetConversationGroup(out TwoPartStatement2 node) => ReadCallText(new TwoPartStatement2(LookAheadToken.TextRange), out node);
+    private bool ParseSystemFunctionValue(out WrappedExpressionNode node) => ReadWordText(new WrappedExpressionNode(LookAheadToken.TextRange), out node);
+    private bool ParseMergeUsingClause(out DeclaredTypeNode node) => ReadItemText(new DeclaredTypeNode(LookAheadToken.TextRange), out node);
+    private bool ParseCreateIndex(out CreateIndexStatement4 node) => ParseStatementText(new CreateIndexStatement4(LookAheadToken.TextRange), false, out node);
+    private bool ParseFileSpec(out SizeOptionsNode node) => ReadParenthesizedText(new SizeOptionsNode(LookAheadToken.TextRange), out node);
+    private bool ParseFileSpec(out SizeSpecNode2 node) => ReadParenthesizedText(new SizeSpecNode2(LookAheadToken.TextRange), out node);
+    private bool ParseQueryOption(out QueryOptionsNode node) => ReadItemText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
+    private bool ParseQueueSettings(out QueueSettingsNode node) => ReadItemText(new QueueSettingsNode(LookAheadToken.TextRange), out node);
+    private bool ParseIndexOption(out IndexDefinition node) => ReadItemText(new IndexDefinition(LookAheadToken.TextRange), out node);
+    private bool ParseCheckConstraint(out FlaggedChildNode node) => ReadCallText(new FlaggedChildNode(LookAheadToken.TextRange), out node);
+    private bool ParseConstraintDefinition(out AlterTableConstraint node) => ReadItemText(new AlterTableConstraint(LookAheadToken.TextRange), out node);
+}
