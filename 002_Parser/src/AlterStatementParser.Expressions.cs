@@ -1,7 +1,7 @@
 /*
  * The operand of the SQL Server expression parser (ParseExpression(int) in AlterStatementParser.10.cs)
  * for what its literal-and-name primary (ParsePrimaryExpression) does not read: column references
- * (a, t.a, s.t.a, t.*), calls (f(x), dbo.f(x), COUNT(*), with an OVER clause), the built-in calls
+ * (a, t.a, s.t.a, t.*), calls (f(x), dbo.f(x), COUNT(*), COALESCE(a, b), with an OVER clause), the built-in calls
  * this class parses by keyword (ParseFunctionCall(out TypedNodeBase): CAST, CONVERT, LEFT, RIGHT,
  * the ranking and offset functions, EXISTS, NEXT VALUE FOR, ...), CASE, and parenthesized
  * subqueries and expressions. The node shapes are the ones the sibling parsers build and
@@ -45,6 +45,15 @@ internal sealed partial class AlterStatementParser
         {
             if (!ParseFunctionCall(out TypedNodeBase sequenceValue)) return false;
             operand = sequenceValue;
+        }
+        else if (kind is TokenId.Coalesce or TokenId.Nullif && AheadTwoIs(TokenId.OpenParen))
+        {
+            // Reserved words that name ordinary functions: a call by that name.
+            Advance();
+            var name = new FullyQualifiedNameNode(Token.TextRange) { ObjectIdentifier = new SimpleName(TokenText, Token.TextRange) };
+            var call = new QueryOptionsNode(RangeFrom(start)) { Name = name };
+            if (!ParseFunctionArguments(call)) return false;
+            operand = call;
         }
         else if (kind == TokenId.Case)
         {

@@ -10,22 +10,6 @@ using Parser.TSQL.Base.Ast;
 
 internal sealed partial class AlterStatementParser
 {
-    /// <summary>
-    /// Reads a comma-separated list of items as text up to the closing parenthesis at its own
-    /// depth, which is left for the caller.
-    /// </summary>
-    private bool ReadListText<T>(T node, out T result) where T : AstNode
-    {
-        if (!ReadItemText(node, out result))
-            return false;
-        while (GetLookAheadTokenKind() == TokenId.Comma)
-        {
-            Advance();
-            if (!ReadItemText(node, out result))
-                return false;
-        }
-        return true;
-    }
 
     /// <summary>Consumes the next token, a number, as a NumericLiteral holding its text.</summary>
     private bool ParseNumberLiteral(out NumericLiteral literal)
@@ -134,13 +118,7 @@ internal sealed partial class AlterStatementParser
     private bool ParseCreateSpatialIndex(out ControlStatement node) => ParseStatementText(new ControlStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseImplicitExecuteStatement(out ExecuteAsStatement node) => ParseStatementText(new ExecuteAsStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCloseSymmetricKey(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseAlterCertificate(out AlterCertificateStatement node) => ParseStatementText(new AlterCertificateStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseAlterFulltextCatalog(out Parser.Db2.Ast.AlterFulltextCatalogStatement node) => ParseStatementText(new Parser.Db2.Ast.AlterFulltextCatalogStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseAlterPartitionFunction(out AlterPartitionFunctionNode node) => ParseStatementText(new AlterPartitionFunctionNode(LookAheadToken.TextRange), false, out node);
-    private bool ParseAlterSecurityPolicy(out UpdateStatement node) => ParseStatementText(new UpdateStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseAlterSymmetricKey(out AlterSymmetricKeyStatement node) => ParseStatementText(new AlterSymmetricKeyStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropXmlSchemaCollection(out WrappedStatement node) => ParseStatementText(new WrappedStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseDropAvailabilityGroup(out NamedFlagStatement node) => ParseStatementText(new NamedFlagStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateType(out CreateTypeNode node) => ParseStatementText(new CreateTypeNode(LookAheadToken.TextRange), false, out node);
 
     // ---- options and clauses read as text
@@ -161,8 +139,6 @@ internal sealed partial class AlterStatementParser
     private bool ParseRelationalIndexOption(out RebuildIndexStatement node) => ReadItemText(new RebuildIndexStatement(LookAheadToken.TextRange), out node);
     private bool ParseRemoteDataArchiveOption(out OnOffOptionsNode node) => ReadItemText(new OnOffOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseResourcePoolItem(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
-    private bool ParseWaitAtLowPriority(out AbortAfterWaitStatement node) => ReadWordText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
-    private bool ParseXmlNamespaces(out ColumnListNode3 node) => ReadWordText(new ColumnListNode3(LookAheadToken.TextRange), out node);
     private bool TryReadEventDeclarationStatement(out QueryExpression3 node) => ReadItemText(new QueryExpression3(LookAheadToken.TextRange), out node);
     private bool TryReadEventSessionSpecServiceBroker(out ListNode3 node) => ReadItemText(new ListNode3(LookAheadToken.TextRange), out node);
     private bool TryReadExternalLanguageFileOption(out ClauseNode node) => ReadItemText(new ClauseNode(LookAheadToken.TextRange), out node);
@@ -252,8 +228,4 @@ internal sealed partial class AlterStatementParser
         return true;
     }
 
-    // ALTER TABLE ... ADD items of the WrapperNode3 form (ParseTableItem(out WrapperNode3)), read as
-    // text as in the sibling parsers; the ALTER TABLE statement itself is read by the base.
-    private bool ParseTableConstraint(out AlterTableConstraint node) => ReadItemText(new AlterTableConstraint(LookAheadToken.TextRange), out node);
-    private bool ParseColumnDefinition(out ClauseListNode2 node) => ReadItemText(new ClauseListNode2(LookAheadToken.TextRange), out node);
 }

@@ -230,6 +230,10 @@ internal sealed partial class AlterStatementParser
         // only partly filled when false is returned, starting at the FOREIGN token's range.
         var lt = LookAheadToken;
         a = new ForeignKeyConstraint(lt.TextRange);
+        // No ON DELETE / ON UPDATE written is Undefined, the value the printer and the converters
+        // test for (the node's zero value is Invalid).
+        a.SetDeleteAction(Parser.TSQL.Base.ForeignKeyAction.Undefined);
+        a.SetUpdateAction(Parser.TSQL.Base.ForeignKeyAction.Undefined);
 
         if (GetLookAheadTokenKind() != Parser.TSQL.Base.TokenId.References)
         {

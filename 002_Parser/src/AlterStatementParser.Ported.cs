@@ -11,14 +11,6 @@ using Parser.TSQL.Base.Ast;
 
 internal sealed partial class AlterStatementParser
 {
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>WAIT_AT_LOW_PRIORITY ( MAX_DURATION = n [MINUTES], ABORT_AFTER_WAIT = ... ): the list inside the parentheses.</summary>
-    private bool ParseAbortAfterWaitStatement(out AbortAfterWaitStatement node) => ReadListText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
-
-
-	// from TSqlClauseParser (TSqlClauseParser.Clauses.cs)
-    private bool ParseAlterColumnItem(out AlterColumnNode2 node) => ReadWordText(new AlterColumnNode2(LookAheadToken.TextRange), out node);
-
 
 	// from AlterStatementParser2 (AlterStatementParser2.ColumnOptions.cs)
     /// <summary>
@@ -109,7 +101,6 @@ internal sealed partial class AlterStatementParser
         return true;
     }
 
-
 	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
     /// <summary>
     /// ALTER SEARCH PROPERTY LIST as the statement the dispatch assigns: read by the parser of its
@@ -124,12 +115,6 @@ internal sealed partial class AlterStatementParser
         node.EndOffset = Token.EndOffset;
         return true;
     }
-
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>BEGIN ATOMIC WITH ( ... ) ... END, read to its END.</summary>
-    private bool ParseAtomicBlock(out StatementAndBlockNode node) => ReadBlockText(new StatementAndBlockNode(LookAheadToken.TextRange), out node);
-
 
 	// from AlterStatementParser2 (AlterStatementParser2.3.cs)
 	/// <summary>
@@ -192,7 +177,6 @@ internal sealed partial class AlterStatementParser
 		return true;
 	}
 
-
 	// from AlterStatementParser2 (AlterStatementParser2.3.cs)
 	private bool ParseBackupDevice(out BackupDeviceNode node)
 	{
@@ -230,44 +214,6 @@ internal sealed partial class AlterStatementParser
 		node.EndOffset = Token.EndOffset;
 		return true;
 	}
-
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>The parenthesized part of a table source (PIVOT/UNPIVOT body).</summary>
-    private bool ParseBlock(out BlockNode node) => ReadParenthesizedText(new BlockNode(LookAheadToken.TextRange), out node);
-
-
-
-
-
-
-	// from TSqlClauseParser (TSqlClauseParser.Clauses.cs)
-    private bool ParseCharIndexCall(out ChildFiveNode node) => ReadCallText(new ChildFiveNode(LookAheadToken.TextRange), out node);
-
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>A computed column of a table element list (name AS expression [PERSISTED ...]).</summary>
-    private bool ParseComputedColumn(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
-
-
-
-
-
-
-
-
-	// from TSqlClauseParser (TSqlClauseParser.Clauses.cs)
-    private bool ParseCumeDistCall(out SingleChildNode4 node) => ReadCallText(new SingleChildNode4(LookAheadToken.TextRange), out node);
-
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>An endpoint's FOR DATABASE_MIRRORING ( ... ) options.</summary>
-    private bool ParseDatabaseMirroringOptions(out ItemListNode14 node) => ReadParenthesizedText(new ItemListNode14(LookAheadToken.TextRange), out node);
-
-
-
-
-
 
 	// from AlterStatementParser3 (TSQLParser.Statements.cs)
     /// <summary>
@@ -350,13 +296,6 @@ internal sealed partial class AlterStatementParser
         return true;
     }
 
-
-
-
-
-
-
-
 	// from TSqlClauseParser (TSqlClauseParser.Clauses.cs)
     /// <summary>NEXT VALUE FOR sequence_name [ OVER ( ... ) ], read as text.</summary>
     private bool ParseNextValueFor(out ExpressionPairNode node)
@@ -372,16 +311,6 @@ internal sealed partial class AlterStatementParser
         node.EndOffset = Token.EndOffset;
         return true;
     }
-
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>OPENDATASOURCE ( provider, init_string ).</summary>
-    private bool ParseOpenDataSource(out ComparisonNode node) => ReadCallText(new ComparisonNode(LookAheadToken.TextRange), out node);
-
-
-	// from TSqlClauseParser (TSqlClauseParser.Clauses.cs)
-    private bool ParsePercentRankCall(out ParenthesizedNode2 node) => ReadCallText(new ParenthesizedNode2(LookAheadToken.TextRange), out node);
-
 
 	// from AlterStatementParser2 (AlterStatementParser2.ColumnOptions.cs)
     /// <summary>
@@ -435,41 +364,6 @@ internal sealed partial class AlterStatementParser
         return true;
     }
 
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>PERIOD FOR SYSTEM_TIME ( start, end ).</summary>
-    private bool ParsePeriodForSystemTime(out PairNode10 node) => ReadCallText(new PairNode10(LookAheadToken.TextRange), out node);
-
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>An endpoint's AS TCP ( ... ) options, after TCP.</summary>
-    private bool ParseProtocolOptions(out QueryExpression3 node) => ReadParenthesizedText(new QueryExpression3(LookAheadToken.TextRange), out node);
-
-
-
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>One action of ALTER QUEUE (REBUILD [WITH (...)], REORGANIZE [WITH (...)], MOVE TO ...).</summary>
-    private bool ParseQueueAction(out QueueAlterStatement node) => ReadItemText(new QueueAlterStatement(LookAheadToken.TextRange), out node);
-
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>One setting of ALTER QUEUE ... WITH (STATUS = ..., RETENTION = ..., ACTIVATION (...), ...).</summary>
-    private bool ParseQueueSettings(out QueueSettingsNode node) => ReadItemText(new QueueSettingsNode(LookAheadToken.TextRange), out node);
-
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>One option of CREATE/ALTER RESOURCE POOL ... WITH ( ... ).</summary>
-    private bool ParseResourcePoolDefinition(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
-
-
-
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>An endpoint's FOR SERVICE_BROKER ( ... ) options.</summary>
-    private bool ParseServiceBrokerOptions(out ListNode3 node) => ReadParenthesizedText(new ListNode3(LookAheadToken.TextRange), out node);
-
-
 	// from TSqlClauseParser (TSqlClauseParser.AuditAction12.cs)
     /// <summary>
     /// Consumes the block's opening token without checking it, parses the enclosed statements, then
@@ -509,34 +403,7 @@ internal sealed partial class AlterStatementParser
         return true;
     }
 
-
-	// from AlterStatementParser2 (AlterStatementParser2.Fallbacks.cs)
-    /// <summary>One option of CREATE STATISTICS ... WITH (FULLSCAN, SAMPLE n PERCENT, NORECOMPUTE, ...).</summary>
-    private bool ParseStatisticsOption(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
-
-
-	// from TSqlClauseParser (TSqlClauseParser.Clauses.cs)
-    private bool ParseWithinGroupClause(out FlaggedListNode node) => ReadCallText(new FlaggedListNode(LookAheadToken.TextRange), out node);
-
-
-
-
-
     // from AlterStatementParser2 (AlterStatementParser2.ColumnOptions.cs)
-    /// <summary>The size unit word after a number (KB, MB, GB, TB), consumed; null when none follows.</summary>
-    private SizeUnit? ParseSizeUnit()
-    {
-        SizeUnit? unit = GetLookAheadTokenKind() switch
-        {
-            TokenId.Kb => SizeUnit.kB,
-            TokenId.Mb => SizeUnit.MB,
-            TokenId.Gb => SizeUnit.GB,
-            TokenId.Tb => SizeUnit.TB,
-            _ => null,
-        };
-        if (unit is not null) Advance();
-        return unit;
-    }
 
     /// <summary>
     /// A database file spec: ( NAME = logical_name, FILENAME = 'path', SIZE = n [unit],

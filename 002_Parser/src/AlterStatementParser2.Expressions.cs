@@ -450,4 +450,155 @@ internal partial class AlterStatementParser2
         list.EndOffset = Token.EndOffset;
         return true;
     }
+
+    /// <summary>
+    /// GROUP BY GROUPING SETS ( set, ... ) as the whole clause: one GroupingSetsList per set, each
+    /// holding the set's GroupingSetItem ( (a, b), a, (), CUBE (...) or ROLLUP (...) ), as the
+    /// printer and AstConverter read them. The look-ahead is GROUPING.
+    /// </summary>
+    private bool ParseGroupingSetsClause(out OptionListNode clause)
+    {
+        clause = new OptionListNode(LookAheadToken.TextRange);
+        Advance();
+        if (!TryConsumeToken(TokenId.Sets) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            var set = new GroupingSetsList(LookAheadToken.TextRange);
+            if (!ParseGroupingSetItem(out GroupingSetItem item)) return false;
+            set.Items.Add(item);
+            set.EndOffset = Token.EndOffset;
+            clause.Items.Add(set);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        clause.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// GROUPING SETS ( set, ... ) as one item of a GROUP BY list: one ItemListNode6 per set with
+    /// the set's columns as one ExpressionListNode6 ( (a, b) gives a and b, a gives a, () none),
+    /// the shape AstConverter maps to Omni grouping sets. The look-ahead is GROUPING.
+    /// </summary>
+    private bool ParseGroupingSetsItem(out CompositeNode node)
+    {
+        node = new CompositeNode(LookAheadToken.TextRange);
+        Advance();
+        if (!TryConsumeToken(TokenId.Sets) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            var set = new ItemListNode6(LookAheadToken.TextRange);
+            var columns = new ExpressionListNode6(LookAheadToken.TextRange);
+            if (TryConsumeToken(TokenId.OpenParen))
+            {
+                if (GetLookAheadTokenKind() != TokenId.CloseParen)
+                {
+                    do
+                    {
+                        if (!ParseOrExpression(out SqlExpression column)) return false;
+                        columns.Items.Add(column);
+                    }
+                    while (TryConsumeToken(TokenId.Comma));
+                }
+                if (!TryConsumeToken(TokenId.CloseParen)) return false;
+            }
+            else
+            {
+                if (!ParseOrExpression(out SqlExpression column)) return false;
+                columns.Items.Add(column);
+            }
+            columns.EndOffset = Token.EndOffset;
+            set.Items.Add(columns);
+            set.EndOffset = Token.EndOffset;
+            node.Items.Add(set);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// BEGIN ATOMIC WITH ( option, ... ) statements END, the body of a natively compiled routine:
+    /// each option a SetOptionsStatement in Blocks (kind in the atomic option type; LANGUAGE's value
+    /// in Name, DATEFIRST's in Language, DELAYED_DURABILITY's ON/OFF in Options, as the binders
+    /// read them), the statements in Statements, which AstConverter turns into Omni BeginAtomic.
+    /// </summary>
+    private bool ParseAtomicBlock(out StatementAndBlockNode block)
+    {
+        block = new StatementAndBlockNode(LookAheadToken.TextRange);
+        Advance();
+        if (!TryConsumeToken(TokenId.Atomic)) return false;
+        if (!TryConsumeToken(TokenId.With) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        do
+        {
+            if (!ParseAtomicBlockOption(out SetOptionsStatement option)) return false;
+            block.Blocks.Add(option);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        TryConsumeToken(TokenId.Semicolon);
+        if (!ParseStatementList(out System.Collections.Generic.List<Parser.TSQL.Base.Ast.Statement> statements)) return false;
+        block.Statements.AddRange(statements);
+        if (!TryConsumeToken(TokenId.End)) return false;
+        block.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// One option of BEGIN ATOMIC WITH ( ... ): TRANSACTION ISOLATION LEVEL = SNAPSHOT | REPEATABLE
+    /// READ | SERIALIZABLE, LANGUAGE = value, DATEFIRST = value, DATEFORMAT = dmy|mdy|..., or
+    /// DELAYED_DURABILITY = ON | OFF.
+    /// </summary>
+    private bool ParseAtomicBlockOption(out SetOptionsStatement option)
+    {
+        option = new SetOptionsStatement(LookAheadToken.TextRange);
+        switch (GetLookAheadTokenKind())
+        {
+            case TokenId.Transaction:
+                Advance();
+                if (!TryConsumeToken(TokenId.Isolation) || !TryConsumeToken(TokenId.Level) || !TryConsumeToken(TokenId.Equality)) return false;
+                option.SetAtomicSetOption(AtomicSetOptionType.TransactionIsolationLevel);
+                if (TryConsumeToken(TokenId.Snapshot))
+                    option.SetTransactionIsolation(Parser.TSQL.Base.TransactionIsolation.Snapshot);
+                else if (TryConsumeToken(TokenId.Serializable))
+                    option.SetTransactionIsolation(Parser.TSQL.Base.TransactionIsolation.Serializable);
+                else if (TryConsumeToken(TokenId.Repeatable) && TryConsumeToken(TokenId.Read))
+                    option.SetTransactionIsolation(Parser.TSQL.Base.TransactionIsolation.RepeatableRead);
+                else
+                    return false;
+                break;
+            case TokenId.Language:
+                Advance();
+                if (!TryConsumeToken(TokenId.Equality) || !ParseOrExpression(out SqlExpression language)) return false;
+                option.SetAtomicSetOption(AtomicSetOptionType.Language);
+                option.Name = language;
+                break;
+            case TokenId.Datefirst:
+                Advance();
+                if (!TryConsumeToken(TokenId.Equality) || !ParseOrExpression(out SqlExpression dateFirst)) return false;
+                option.SetAtomicSetOption(AtomicSetOptionType.DateFirst);
+                option.Language = dateFirst;
+                break;
+            case TokenId.Dateformat:
+                Advance();
+                if (!TryConsumeToken(TokenId.Equality)) return false;
+                // The format is a bare word named as the DateFormatType member (dmy, mdy, ...).
+                if (!System.Enum.TryParse(LookAheadTokenText, true, out DateFormatType format) || format == DateFormatType.Invalid) return false;
+                Advance();
+                option.SetAtomicSetOption(AtomicSetOptionType.DateFormat);
+                option.SetDateFormat(format);
+                break;
+            case TokenId.Delayed_Durability:
+                Advance();
+                if (!TryConsumeToken(TokenId.Equality) || !ParseOnOffOption(out OnOffOptionNode onOff)) return false;
+                option.SetAtomicSetOption(AtomicSetOptionType.DelayedDurability);
+                option.Options = onOff;
+                break;
+            default:
+                return false;
+        }
+        option.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

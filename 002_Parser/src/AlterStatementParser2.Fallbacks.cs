@@ -119,19 +119,7 @@ internal partial class AlterStatementParser2
     /// <summary>One option of CREATE STATISTICS ... WITH (FULLSCAN, SAMPLE n PERCENT, NORECOMPUTE, ...).</summary>
     private bool ParseStatisticsOption(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
 
-    /// <summary>A computed column of a table element list (name AS expression [PERSISTED ...]).</summary>
-    private bool ParseComputedColumn(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
-
-    /// <summary>A table constraint of a table element list.</summary>
-    private bool ParseTableConstraint(out AlterTableConstraint node) => ReadItemText(new AlterTableConstraint(LookAheadToken.TextRange), out node);
-
-    /// <summary>One set of GROUPING SETS ( ... ).</summary>
-    private bool ParseGroupingSetsItem(out CompositeNode node) => ReadItemText(new CompositeNode(LookAheadToken.TextRange), out node);
-
     // ---- calls (words, their argument list, and any OVER / WITHIN GROUP)
-
-    /// <summary>GROUPING SETS ( ... ).</summary>
-    private bool ParseGroupingSetsClause(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
 
     /// <summary>PERIOD FOR SYSTEM_TIME ( start, end ).</summary>
     private bool ParsePeriodForSystemTime(out PairNode10 node) => ReadCallText(new PairNode10(LookAheadToken.TextRange), out node);
@@ -146,9 +134,6 @@ internal partial class AlterStatementParser2
     private bool ParseWithClause(out WithClauseNode node) => ReadCallText(new WithClauseNode(LookAheadToken.TextRange), out node);
 
     // ---- blocks and statements
-
-    /// <summary>BEGIN ATOMIC WITH ( ... ) ... END, read to its END.</summary>
-    private bool ParseAtomicBlock(out StatementAndBlockNode node) => ReadBlockText(new StatementAndBlockNode(LookAheadToken.TextRange), out node);
 
     /// <summary>ALTER FULLTEXT CATALOG name ..., read as statement text.</summary>
     private bool ParseAlterFulltextCatalogStatement(out Parser.Db2.Ast.AlterFulltextCatalogStatement node) =>

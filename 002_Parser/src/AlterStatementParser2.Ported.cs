@@ -472,32 +472,4 @@ internal partial class AlterStatementParser2
         result.EndOffset = Token.EndOffset;
         return true;
     }
-
-    // ported from AlterStatementParser (AlterStatementParser.3.cs)
-    private bool ParseColumnReference(out ColumnReference reference)
-    {
-        reference = new ColumnReference(LookAheadToken.TextRange);
-        // A leading "(" starts a list of one or more expressions: (a, b + 1) adds two entries.
-        if (GetLookAheadTokenKind() == TokenId.OpenParen)
-        {
-            Advance();
-            if (!ParseOrExpression(out var first)) return false;
-            reference.Expressions.Add(first);
-            while (GetLookAheadTokenKind() == TokenId.Comma)
-            {
-                Advance();
-                if (!ParseOrExpression(out var next)) return false;
-                reference.Expressions.Add(next);
-            }
-            if (!TryConsumeToken(TokenId.CloseParen)) return false;
-        }
-        else
-        {
-            // The bare form is a single expression in a one-element list.
-            if (!ParseOrExpression(out var single)) return false;
-            reference.Expressions.Add(single);
-        }
-        reference.EndOffset = Token.EndOffset;
-        return true;
-    }
 }

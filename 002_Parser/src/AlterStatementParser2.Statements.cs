@@ -41,19 +41,133 @@ internal partial class AlterStatementParser2
 
     private bool ParseSymmetricKeyStatement(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
 
-    private bool TryParseCopyIntoStatement(out TableDefinitionStatement node) => ParseStatementText(new TableDefinitionStatement(LookAheadToken.TextRange), false, out node);
+    /// <summary>
+    /// COPY INTO table [(column [DEFAULT value] [field_number], ...)] FROM 'source' [, ...]
+    /// [WITH (option = value, ...)], in the slots PrintCopyInto reads: the column names in
+    /// Statements, the sources in Literals, the options in References. An option's kind is the
+    /// CopyIntoOptionType member its word names (FILE_TYPE is FileType); FIRSTROW and MAXERRORS
+    /// keep a number in OptionValue, the others a string in OptionName; CREDENTIAL's
+    /// parenthesized list is kept as one literal of its text.
+    /// </summary>
+    private bool TryParseCopyIntoStatement(out TableDefinitionStatement node)
+    {
+        node = new TableDefinitionStatement(LookAheadToken.TextRange);
+        Advance();
+        if (!TryConsumeToken(TokenId.Into)) return false;
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode table)) return false;
+        node.TableName = table;
+        if (TryConsumeToken(TokenId.OpenParen))
+        {
+            do
+            {
+                if (!ParseIdentifier(out SimpleName column)) return false;
+                node.Statements.Add(column);
+                if (TryConsumeToken(TokenId.Default) && !ParseOrExpression(out SqlExpression _)) return false;
+                TryConsumeToken(TokenId.IntegerLiteral);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+        if (!TryConsumeToken(TokenId.From)) return false;
+        bool parenthesized = TryConsumeToken(TokenId.OpenParen);
+        do
+        {
+            if (GetLookAheadTokenKind() != TokenId.StringLiteral) return false;
+            if (!ParseStringLiteralOperand(out QuotedStringLiteral source)) return false;
+            node.Literals.Add(source);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+        if (parenthesized && !TryConsumeToken(TokenId.CloseParen)) return false;
+        if (TryConsumeToken(TokenId.With))
+        {
+            if (!TryConsumeToken(TokenId.OpenParen)) return false;
+            do
+            {
+                if (!ParseCopyIntoOption(out CopyIntoOption option)) return false;
+                node.References.Add(option);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    private bool ParseCopyIntoOption(out CopyIntoOption option)
+    {
+        option = new CopyIntoOption(LookAheadToken.TextRange);
+        if (!System.Enum.TryParse(LookAheadTokenText.Replace("_", ""), true, out Parser.TSQL.FabricWarehouse.CopyIntoOptionType type)
+            || type == Parser.TSQL.FabricWarehouse.CopyIntoOptionType.Invalid)
+            return false;
+        Advance();
+        option.SetOptionType(type);
+        if (!TryConsumeToken(TokenId.Equality)) return false;
+        switch (type)
+        {
+            case Parser.TSQL.FabricWarehouse.CopyIntoOptionType.FirstRow:
+            case Parser.TSQL.FabricWarehouse.CopyIntoOptionType.MaxErrors:
+                if (GetLookAheadTokenKind() != TokenId.IntegerLiteral || !ParseNameLiteral(out NumericLiteral number)) return false;
+                option.OptionValue = number;
+                break;
+            case Parser.TSQL.FabricWarehouse.CopyIntoOptionType.Credential:
+                if (!TryConsumeToken(TokenId.OpenParen)) return false;
+                int start = LookAheadToken.StartOffset;
+                int depth = 0;
+                while (HasLookAheadToken && (depth > 0 || GetLookAheadTokenKind() != TokenId.CloseParen))
+                {
+                    if (GetLookAheadTokenKind() == TokenId.OpenParen) depth++;
+                    else if (GetLookAheadTokenKind() == TokenId.CloseParen) depth--;
+                    Advance();
+                }
+                var inner = new TextRange(start, Token.EndOffset);
+                option.OptionName = new QuotedStringLiteral(GetText(inner), inner);
+                if (!TryConsumeToken(TokenId.CloseParen)) return false;
+                break;
+            default:
+                if (GetLookAheadTokenKind() != TokenId.StringLiteral || !ParseStringLiteralOperand(out QuotedStringLiteral value)) return false;
+                option.OptionName = value;
+                break;
+        }
+        option.EndOffset = Token.EndOffset;
+        return true;
+    }
 
     private bool TryParseSetOnOffStatement(out WrappedNode3 node) => ParseStatementText(new WrappedNode3(LookAheadToken.TextRange), false, out node);
 
     /// <summary>
-    /// BEGIN has been consumed by the dispatch; the rest (TRAN[SACTION] [name] [WITH MARK ...]) is
-    /// read as the statement's text.
+    /// BEGIN has been consumed by the dispatch; the rest is [DISTRIBUTED] TRAN[SACTION] [name |
+    /// @name] [WITH MARK ['description']]: the name in Option, WITH MARK as WithOverride and the
+    /// description in Value, where AstConverter reads them for Omni BeginTran.
     /// </summary>
     private bool BeginTransactionStatement(out Statement statement)
     {
-        bool ok = ParseStatementText(new BoolOptionStatement(Token.TextRange), false, out BoolOptionStatement node);
+        var node = new BoolOptionStatement(Token.TextRange);
         statement = node;
-        return ok;
+        TryConsumeToken(TokenId.Distributed);
+        if (!TryConsumeToken(TokenId.Tran) && !TryConsumeToken(TokenId.Transaction)) return false;
+        if (GetLookAheadTokenKind() == TokenId.LocalVar)
+        {
+            Advance();
+            node.Option = new SimpleName(TokenText, Token.TextRange);
+        }
+        else if (AheadIsIdentifier() && !AheadIsTokenSequence(TokenId.With))
+        {
+            if (!ParseIdentifier(out SimpleName name)) return false;
+            node.Option = name;
+        }
+        if (AheadIsTokenSequence(TokenId.With, TokenId.Mark))
+        {
+            Advance();
+            Advance();
+            node.WithOverride = true;
+            if (GetLookAheadTokenKind() == TokenId.StringLiteral)
+            {
+                if (!ParseStringLiteralOperand(out QuotedStringLiteral description)) return false;
+                node.Value = description;
+            }
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
     }
 
     private bool ParseExecuteStatement(out ExecuteAsStatement node)

@@ -141,6 +141,14 @@ internal partial class AlterStatementParser2
     /// <summary>The prefix signs TryParseSignedSimple reads: +, - and ~.</summary>
     private static readonly byte[] SignedSimpleStartTokens = UnaryOperatorTokens;
 
+    /// <summary>
+    /// The statement starts of the shared set plus the ones only this dialect's dispatch
+    /// (ParseStatement) reads: COPY (INTO), RENAME, ADD and "(" of a parenthesized SELECT. Declared
+    /// before the sets below that are defined from it.
+    /// </summary>
+    private static new readonly byte[] StatementStartTokens = Union(
+        TSqlSemanticLookahead.StatementStartTokens, TokenSet(TokenId.Copy, TokenId.Rename, TokenId.Add, TokenId.OpenParen));
+
     /// <summary>What may start a statement of a statement list.</summary>
     private static readonly byte[] StatementListStartSet = StatementStartTokens;
 

@@ -195,7 +195,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             return false;
         }
-        if (!ParseColumnReference(out ColumnReference grouping_set))
+        if (!ParseExpressionList(out ColumnReference grouping_set))
         {
             return false;
         }
@@ -203,7 +203,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         while (GetLookAheadTokenKind() == TokenId.Comma)
         {
             Advance();
-            if (!ParseColumnReference(out grouping_set))
+            if (!ParseExpressionList(out grouping_set))
             {
                 return false;
             }

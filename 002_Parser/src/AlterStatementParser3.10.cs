@@ -39,7 +39,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         case TokenId.Checkcatalog:
             if (!ParseCheckCatalog(out ValueNode checkCatalog))
                 return false;
-            result.Option = checkCatalog;
+            result.Option = new ChildAndListNode(checkCatalog.TextRange) { Single = checkCatalog.Value };
             result.SetDbccType(DbccType.CheckCatalog);
             break;
         case TokenId.Checkconstraints:

@@ -757,7 +757,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         node = new SingleChildNode5(LookAheadToken.TextRange);
         Advance();
         if (!TryConsumeToken(TokenId.Equality)) return false;
-        if (!ParseVariableReference(out ComparisonStatement variable)) return false;
+        if (!ParseVariableReference(out SimpleName variable)) return false;
         node.Operand = variable;
         node.EndOffset = Token.EndOffset;
         return true;
@@ -1154,7 +1154,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
             if (TransactionNameStartTokens[(int)LookAheadToken.Id] != 0 && !AheadIsNameAndColon())
             {
-                if (!ParseVariableReference(out ComparisonStatement name)) return false;
+                if (!ParseVariableReference(out SimpleName name)) return false;
                 node.Expression = name;
             }
         }

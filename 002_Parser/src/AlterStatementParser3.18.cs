@@ -1072,7 +1072,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
         Advance();
 
-        if (!ParseColumnDefinition(out var definition))
+        if (!ParseColumnDefinition(out ColumnDefinitionNode definition))
             return false;
 
         result.Entries.Add(definition);
@@ -1386,7 +1386,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 if (!ParseTokenValue(out var failureLevel))
                     return false;
 
-                result.FailureLevel = failureLevel;
+                result.FailureConditionLevel = failureLevel;
 
                 break;
 
@@ -1399,7 +1399,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 if (!ParseTokenValue(out var milliseconds))
                     return false;
 
-                result.HealthCheckInMilliseconds = milliseconds;
+                result.HealthCheckTimeout = milliseconds;
                 break;
 
             case TokenId.Db_Failover:
@@ -1413,7 +1413,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 if (!ParseOnOffOption(out var failoverModeResult))
                     return false;
 
-                result.FailoverModeResult = failoverModeResult;
+                result.DbFailover = failoverModeResult;
                 break;
 
             case TokenId.Dtc_Support:
@@ -1464,7 +1464,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 if (!ParseTokenValue(out var synchronousSecondaries))
                     return false;
 
-                result.RequiredSynchronousSecondaries = synchronousSecondaries;
+                result.RequiredSynchronizedSecondaries = synchronousSecondaries;
                 break;
 
             case TokenId.Cluster_Type:

@@ -1272,7 +1272,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 return false;
             }
-            operands.Operands.Add(first);
+            operands.Expressions.Add(first);
             while (GetLookAheadTokenKind() == TokenId.Comma)
             {
                 Advance();
@@ -1281,7 +1281,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     return false;
                 }
-                operands.Operands.Add(next);
+                operands.Expressions.Add(next);
             }
             if (!TryConsumeToken(TokenId.CloseParen))
             {
@@ -1297,7 +1297,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             {
                 return false;
             }
-            operands.Operands.Add(single);
+            operands.Expressions.Add(single);
         }
         else
         {

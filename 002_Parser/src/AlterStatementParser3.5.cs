@@ -133,7 +133,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Uses the same dispatch as ParseLiteral but has no string case, so quoted text returns false
 	/// here without being consumed.
 	/// </summary>
-	private bool ParseNumericLiteral(out SqlExpression scalarLiteral)
+	private bool ParseNumericLiteral(out NamedNode scalarLiteral)
 	{
 		scalarLiteral = null;
 
@@ -452,12 +452,12 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 		query.FirstOperand = condition;
 
-		// The optional second condition must follow a comma and then the TransferedTerm token. A
+		// The optional second condition must follow a comma and then LANGUAGE. A
 		// comma without that token fails the predicate.
 		if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Comma)
 		{
 			Advance();
-			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.TransferedTerm)) return false;
+			if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Language)) return false;
 			if (!ParseBooleanExpression(out condition)) return false;
 			query.SecondOperand = condition;
 		}
@@ -904,7 +904,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				// therefore always parsed as an index definition, even if a case below names it.
 				if (IndexStartSet[(int)LookAheadToken.Id] != 0)
 				{
-					if (!ParseCreateIndex(out CreateIndexStatement4 function)) return false;
+					if (!ParseCreateIndex(out IndexDefinition3 function)) return false;
 					statement = function;
 					break;
 				}
@@ -1007,12 +1007,12 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 						switch (GetLookAheadTokenKind())
 						{
 							case Parser.TSQL.Base.TokenId.Audit:
-								// After SERVER AUDIT, the OptionOptimize token sequence selects
+								// After SERVER AUDIT, SPECIFICATION selects
 								// the audit specification parser and a plain identifier selects
 								// the audit parser. Both sub-parsers start after AUDIT, which is
 								// consumed here.
 								Advance();
-								if (AheadIsTokenSequence(Parser.TSQL.Base.TokenId.OptionOptimize))
+								if (AheadIsTokenSequence(Parser.TSQL.Base.TokenId.Specification))
 								{
 									if (!ParseCreateServerAuditSpecification(out MergeStatement6 auditSpecStatement)) return false;
 									statement = auditSpecStatement;

@@ -752,7 +752,7 @@ internal sealed partial class AlterStatementParser3
         if (!TryConsumeToken(TokenId.OpenParen))
             return false;
 
-        if (!ParseVariableOrIdentifier(out var column))
+        if (!ParseIdentifier2(out var column))
             return false;
         constraint.Columns.Add(column);
         // The local column list needs at least one entry. Each comma must be followed by another
@@ -761,7 +761,7 @@ internal sealed partial class AlterStatementParser3
         {
             if (!TryConsumeToken(TokenId.Comma))
                 return false;
-            if (!ParseVariableOrIdentifier(out var nextColumn))
+            if (!ParseIdentifier2(out var nextColumn))
                 return false;
             constraint.Columns.Add(nextColumn);
         }
@@ -773,7 +773,7 @@ internal sealed partial class AlterStatementParser3
 
         // The referenced table is parsed as a column reference, so it may be a multi-part name
         // such as dbo.Orders.
-        if (!ParseColumnReference(out FullyQualifiedNameNode referencedTable))
+        if (!ParseMultipartName(out FullyQualifiedNameNode referencedTable))
             return false;
         constraint.ReferencedTable = referencedTable;
 
@@ -782,14 +782,14 @@ internal sealed partial class AlterStatementParser3
         {
             if (!TryConsumeToken(TokenId.OpenParen))
                 return false;
-            if (!ParseVariableOrIdentifier(out var referencedColumn))
+            if (!ParseIdentifier2(out var referencedColumn))
                 return false;
             constraint.ReferencedColumns.Add(referencedColumn);
             while (GetLookAheadTokenKind() == TokenId.Comma)
             {
                 if (!TryConsumeToken(TokenId.Comma))
                     return false;
-                if (!ParseVariableOrIdentifier(out var nextReferencedColumn))
+                if (!ParseIdentifier2(out var nextReferencedColumn))
                     return false;
                 constraint.ReferencedColumns.Add(nextReferencedColumn);
             }
@@ -899,6 +899,142 @@ internal sealed partial class AlterStatementParser3
 
         // Token is the last consumed token at this point, so the node ends after the final keyword
         // or parenthesis that was read.
+        constraint.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+
+    // ported from AlterStatementParser (AlterStatementParser.3.cs)
+    private bool ParseTableConstraint(out ColumnConstraint3 constraint) {
+        // The optional CONSTRAINT name is read first and stored in Expression. The constraint kind
+        // is then picked from the next token: PRIMARY KEY or UNIQUE, FOREIGN KEY or REFERENCES,
+        // CHECK, or DEFAULT.
+        constraint = new ColumnConstraint3(LookAheadToken.TextRange);
+        if (GetLookAheadTokenKind() == TokenId.Constraint) {
+            Advance();
+            if (false == ParseMultipartName(out var constraintName)) return false;
+            constraint.Expression = constraintName;
+        }
+        var kind = GetLookAheadTokenKind();
+        if (kind == TokenId.Primary || kind == TokenId.Unique) {
+            switch (kind) {
+                case TokenId.Primary:
+                    Advance();
+                    // PRIMARY must be followed by KEY, while UNIQUE stands alone. For example,
+                    // PRIMARY alone fails and UNIQUE (a) succeeds.
+                    if (false == TryConsumeToken(TokenId.Key)) return false;
+                    constraint.SetConstraintType(ColumnConstraintType.PrimaryKey);
+                    break;
+                case TokenId.Unique:
+                    Advance();
+                    constraint.SetConstraintType(ColumnConstraintType.UniqueKey);
+                    break;
+                default:
+                    return false;
+            }
+            kind = GetLookAheadTokenKind();
+            // CLUSTERED or NONCLUSTERED is optional. When neither appears, the clustered type is
+            // left as the node's default.
+            if (kind == TokenId.Clustered) {
+                Advance();
+                constraint.SetKeyClusteredType(KeyClusteredType.Clustered);
+            } else if (kind == TokenId.Nonclustered) {
+                Advance();
+                constraint.SetKeyClusteredType(KeyClusteredType.NonClustered);
+            }
+            // The HASH keyword only sets a flag here. Its bucket count, if any, is read from the
+            // WITH clause below.
+            if (GetLookAheadTokenKind() == TokenId.Hash) {
+                Advance();
+                constraint.SetKeyFlag(true);
+            }
+            // The column list is optional for key constraints. When present, each entry is a sort
+            // key, so a list such as (id DESC, code) keeps its ordering directions.
+            if (GetLookAheadTokenKind() == TokenId.OpenParen) {
+                Advance();
+                if (false == ParseSortKey(out var firstKey)) return false;
+                constraint.ColumnEntries.Add(firstKey);
+                while (GetLookAheadTokenKind() == TokenId.Comma) {
+                    Advance();
+                    if (false == ParseSortKey(out var nextKey)) return false;
+                    constraint.ColumnEntries.Add(nextKey);
+                }
+                if (false == TryConsumeToken(TokenId.CloseParen)) return false;
+            }
+            // WITH takes one of two shapes. A parenthesised group holds either BUCKET_COUNT = n or
+            // a comma-separated list of index options, while bare FILLFACTOR = n needs no
+            // parentheses. Any other token after WITH fails the constraint.
+            if (GetLookAheadTokenKind() == TokenId.With) {
+                Advance();
+                kind = GetLookAheadTokenKind();
+                if (kind == TokenId.OpenParen) {
+                    Advance();
+                    if (GetLookAheadTokenKind() == TokenId.Bucket_Count) {
+                        Advance();
+                        if (false == TryConsumeToken(TokenId.Equality)) return false;
+                        if (false == ParseTokenValue(out NumericLiteral bucketCount)) return false;
+                        constraint.ForeignKey = bucketCount;
+                    } else if (IndexOptionFirstSet[(int)LookAheadToken.Id] != 0) {
+                        if (false == ParseIndexOption(out IndexDefinition firstOption)) return false;
+                        constraint.ConstraintColumns.Add(firstOption);
+                        while (GetLookAheadTokenKind() == TokenId.Comma) {
+                            Advance();
+                            if (false == ParseIndexOption(out IndexDefinition nextOption)) return false;
+                            constraint.ConstraintColumns.Add(nextOption);
+                        }
+                    } else {
+                        return false;
+                    }
+                    if (false == TryConsumeToken(TokenId.CloseParen)) return false;
+                } else if (kind == TokenId.Fillfactor) {
+                    Advance();
+                    if (false == TryConsumeToken(TokenId.Equality)) return false;
+                    if (false == ParseTokenValue(out NumericLiteral fillFactor)) return false;
+                    constraint.IndexName = fillFactor;
+                } else {
+                    return false;
+                }
+            }
+            // ON name sets FileGroup. If "(" follows, the name is taken as a partition scheme: it
+            // moves to DefaultValue, FileGroup is cleared, and the parenthesised identifier goes
+            // to PartitionScheme. ON ps(col) thus leaves FileGroup null.
+            if (GetLookAheadTokenKind() == TokenId.On) {
+                Advance();
+                if (false == ParseIdentifier2(out var fileGroup)) return false;
+                constraint.FileGroup = fileGroup;
+                if (GetLookAheadTokenKind() == TokenId.OpenParen) {
+                    Advance();
+                    constraint.DefaultValue = constraint.FileGroup;
+                    constraint.FileGroup = null;
+                    if (false == ParseIdentifier2(out var partitionColumn)) return false;
+                    constraint.PartitionScheme = partitionColumn;
+                    if (false == TryConsumeToken(TokenId.CloseParen)) return false;
+                }
+            }
+        } else if (kind == TokenId.Foreign || kind == TokenId.References) {
+            // Both FOREIGN KEY and a bare REFERENCES are handed to the foreign key parser, whose
+            // node is stored in CheckExpression before the type is set.
+            if (false == ParseForeignKeyConstraint(out ForeignKeyConstraint foreignKey)) return false;
+            constraint.CheckExpression = foreignKey;
+            constraint.SetConstraintType(ColumnConstraintType.ForeignKey);
+        } else {
+            // CHECK and DEFAULT are left for their own parsers to consume, so the keyword is not
+            // advanced past here.
+            switch (kind) {
+                case TokenId.Check:
+                    if (false == ParseCheckConstraint(out FlaggedChildNode check)) return false;
+                    constraint.ConstraintName = check;
+                    constraint.SetConstraintType(ColumnConstraintType.Check);
+                    break;
+                case TokenId.Default:
+                    if (false == ParseDefaultConstraint(out var defaultValue)) return false;
+                    constraint.Reference = defaultValue;
+                    constraint.SetConstraintType(ColumnConstraintType.Default);
+                    break;
+                default:
+                    return false;
+            }
+        }
         constraint.EndOffset = Token.EndOffset;
         return true;
     }

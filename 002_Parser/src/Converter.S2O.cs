@@ -150,7 +150,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                     : default);
                 result.Identity = foreignKey;
                 var referencedColumn = new SimpleName(a.References.ReferencedColumn.TextRange);
-                referencedColumn.SetName(a.References.ReferencedColumn.Name);
+                referencedColumn.Name = a.References.ReferencedColumn.Name;
                 result.Identity.ReferencedColumns.Add(referencedColumn);
                 break;
 
@@ -186,7 +186,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
 
         // Only key, foreign-key and check constraints have a body to convert. Default and
         // Nullability still map to an Omni type above, but they throw here. That is why
-        // ToOmniColumnDefinition3 filters Default out before calling this.
+        // ToOmniColumnDefinition filters Default out before calling this.
         switch (a.GetConstraintType())
         {
             case Parser.TSQL.Base.ColumnConstraintType.PrimaryKey:
@@ -201,25 +201,25 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 result.Columns = a.Constraints
                     .Select(ToOmniSortItem)
                     .ToArray();
+                // A delete action equal to the enum default is treated as "not specified" and left
+                // null. The update action follows the same rule.
                 result.References = new Parser.Omni.Ast.ColumnReferencesClause(foreignKey.TextRange)
                 {
                     ReferencedTable = ToOmniFullName(foreignKey.ReferencedTable),
-                    ReferencedColumn = ToOmniIdentifier(foreignKey.ReferencedColumns.First())
+                    ReferencedColumn = ToOmniIdentifier(foreignKey.ReferencedColumns.First()),
+                    DeleteAction = (foreignKey.GetDeleteAction() == default)
+                        ? null
+                        : new Parser.Omni.Ast.ForeignKeyAction(foreignKey.TextRange)
+                        {
+                            Type = ToOmniReferentialActionType(foreignKey.GetDeleteAction())
+                        },
+                    UpdateAction = (foreignKey.GetUpdateAction() == default)
+                        ? null
+                        : new Parser.Omni.Ast.ForeignKeyAction(foreignKey.TextRange)
+                        {
+                            Type = ToOmniReferentialActionType(foreignKey.GetUpdateAction())
+                        }
                 };
-                // A delete action equal to the enum default is treated as "not specified" and left
-                // null. The update action below follows the same rule.
-                result.References.DeleteAction = (foreignKey.GetDeleteAction() == default)
-                    ? null
-                    : new Parser.Omni.Ast.ForeignKeyAction(foreignKey.TextRange)
-                    {
-                        Type = ToOmniReferentialActionType(foreignKey.GetDeleteAction())
-                    };
-                result.References.UpdateAction = (foreignKey.GetUpdateAction() == default)
-                    ? null
-                    : new Parser.Omni.Ast.ForeignKeyAction(foreignKey.TextRange)
-                    {
-                        Type = ToOmniReferentialActionType(foreignKey.GetUpdateAction())
-                    };
                 break;
             case Parser.TSQL.Base.ColumnConstraintType.Check:
                 // Reads the check expression from DataType.Operand, where ToTsqlColumnConstraint
@@ -239,7 +239,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
     /// explicit NULL or NOT NULL adds a Nullability constraint, and Extra adds an Identity
     /// attribute.
     /// </summary>
-    protected override Parser.Omni.Ast.ColumnDefinition ToOmniColumnDefinition3(ColumnDefinitionNode2 a)
+    protected override Parser.Omni.Ast.ColumnDefinition ToOmniColumnDefinition(ColumnDefinitionNode2 a)
     {
         List<Parser.Omni.Ast.ColumnConstraint> constraints = a.Options
             .Where(x => x.GetConstraintType() != Parser.TSQL.Base.ColumnConstraintType.Default)
@@ -306,7 +306,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
     internal ProcedureDefinition2[] ToTsqlCreateDatabase(Parser.Omni.Ast.CreateDatabase a)
     {
         var database = new ProcedureDefinition2(a.TextRange);
-        database.Block = ToTsqlIdentifier(a.Name);
+        database.Block = ToInternalFullName(a.Name);
         return [database];
     }
 
@@ -314,7 +314,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
     {
         return new Parser.Omni.Ast.CreateDatabase(a.TextRange)
         {
-            Name = ToOmniIdentifier(a.Block)
+            Name = ToOmniFullName(a.Block)
         };
     }
 
@@ -363,6 +363,42 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
     }
 
     /// <summary>
+    /// Converts an Omni CREATE TABLE into one Sybase table node: each column becomes a
+    /// ColumnDefinition item (ToTsqlColumnDefinition) and each PRIMARY KEY or UNIQUE constraint a
+    /// Constraint item holding a ProcedureStatement, the shapes ToOmniCreateTable reads back.
+    /// Indexes and other table constraints have no Sybase translation here and throw.
+    /// </summary>
+    internal CreateTableStatement4[] ToTsqlCreateTable(Parser.Omni.Ast.CreateTable a)
+    {
+        var table = new CreateTableStatement4(a.TextRange) { Name = ToInternalFullName(a.Name) };
+        table.SetIsTemporary(a.TableCreationFlags?.IsTemporary ?? false);
+        foreach (var item in a.Items)
+        {
+            if (item.Type == Parser.Omni.CreateTableItemType.Column)
+            {
+                table.Columns.Add(ToTsqlColumnDefinition(item.Column));
+                continue;
+            }
+            var constraint = item.TableConstraint;
+            if (item.Type != Parser.Omni.CreateTableItemType.TableConstraint
+                || constraint.Type is not (Parser.Omni.TableConstraintType.PrimaryKey or Parser.Omni.TableConstraintType.Unique))
+                throw new TranspilationNotImplementedException($"CREATE TABLE item {item.Type}");
+            var key = new ProcedureStatement(constraint.TextRange)
+            {
+                Expression = constraint.Name is null ? null : NodeExtensions.ToIdentifier(ToTsqlIdentifier(constraint.Name))
+            };
+            key.SetConstraintType(constraint.Type == Parser.Omni.TableConstraintType.PrimaryKey
+                ? Parser.TSQL.Base.TableConstraintType.PrimaryKey
+                : Parser.TSQL.Base.TableConstraintType.UniqueKey);
+            key.Columns.AddRange(constraint.KeyColumns.Select(ToBaseSortItem));
+            var wrapped = new TableColumnDefinition(constraint.TextRange) { Options = key };
+            wrapped.SetItemType(Parser.TSQL.Base.TableItemType.Constraint);
+            table.Columns.Add(wrapped);
+        }
+        return [table];
+    }
+
+    /// <summary>
     /// Converts a Sybase index node back to Omni. The name is read from LowBoundary and the table
     /// from HighBoundary. A partition-scheme expression, when present, becomes the WHERE filter.
     /// </summary>
@@ -395,7 +431,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
 
     internal Parser.Omni.Ast.CreateTable ToOmniCreateTable(CreateTableStatement4 a)
     {
-        string name = a.Name.Name.Name;
+        string name = a.Name.ObjectIdentifier.Name;
 
         bool variable = name.StartsWith("@");
         bool temporary = name.StartsWith("#");
@@ -411,9 +447,9 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 IfNotExists = false,
                 IsUnlogged = false,
                 IsTemporary = temporary,
-                Locality = variable
+                Locality = variable || temporary
                     ? Parser.Omni.LocalityType.Local
-                    : temporary ? Parser.Omni.LocalityType.Temp : Parser.Omni.LocalityType.Global
+                    : Parser.Omni.LocalityType.Global
             },
         };
     }
@@ -460,7 +496,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
             new AlterColumnStatement(a.TextRange)
             {
                 NameNode = ToInternalFullName(a.Name),
-                Definition = ToTsqlDataType(a.BaseType),
+                Definition = ToBaseDataType(a.BaseType),
             }
         ];
     }
@@ -485,7 +521,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
             TableItems = a.GetTypeKind() == Parser.TSQL.Base.TypeType.Table ?
                 a.Attributes.Select(ToOmniCreateTableItem).ToArray() :
                 [],
-            BaseType = ToOmniDataTypeDescriptor(a.Definition),
+            BaseType = ToOmniDataType(a.Definition),
             NotNull = a.GetNullable()
         };
     }
@@ -499,7 +535,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
     /// XML types carry a schema collection plus the content and document flags. Every other type
     /// carries precision, an optional scale and a user type name.
     /// </summary>
-    protected override DataTypeSpec ToTsqlDataType(Parser.Omni.Ast.DataTypeDefinition a)
+    protected override DataTypeSpec ToBaseDataType(Parser.Omni.Ast.DataTypeDefinition a)
     {
         DataTypeSpec result = new DataTypeSpec(a.TextRange);
         result.SetDataType(ConvertDataType(a.Type));
@@ -539,7 +575,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
     /// Accepts only DataTypeSpec references; any other reference type makes the cast throw
     /// InvalidCastException. A null reference yields null.
     /// </summary>
-    protected override Parser.Omni.Ast.DataTypeDefinition ToOmniDataTypeDescriptor(DataTypeReference a)
+    protected override Parser.Omni.Ast.DataTypeDefinition ToOmniDataType(DataTypeReference a)
     {
         return ToOmniDataTypeSpec((DataTypeSpec)a);
     }
@@ -574,7 +610,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 break;
 
             case Parser.TSQL.Base.DataType.Xml:
-                // The flag pairing mirrors ToTsqlDataType: flag two holds "content" and flag one
+                // The flag pairing mirrors ToBaseDataType: flag two holds "content" and flag one
                 // holds "document".
                 result.XmlIsContent = a.GetFlagTwo();
                 result.XmlIsDocument = a.GetFlagOne();

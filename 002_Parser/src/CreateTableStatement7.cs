@@ -185,10 +185,10 @@ internal sealed class CreateTableStatement7 : Statement, ICreateTable, IObjectDe
 
     public string ToDdlNoConstraints()
     {
-        // A new StringOutput on each call keeps results independent; SerializeNoConstrains writes
+        // A new StringOutput on each call keeps results independent; PrintCreateTable (table constraints left out) writes
         // this statement into it and ToString returns the collected text.
         Parser.TSQL.SqlServer.StringOutput p = new Parser.TSQL.SqlServer.StringOutput();
-        p.SerializeNoConstrains(this);
+        p.PrintCreateTable(this);
 
         return p.ToString();
     }

@@ -1329,7 +1329,6 @@ private bool ParseAlterSequence(out ConstraintListStatement node)
 
     private bool ParseRebuildIndexOption(out RebuildIndexStatement node) => ReadItemText(new RebuildIndexStatement(LookAheadToken.TextRange), out node);
     private bool ParseIndexOption(out SetIndexOptionsNode node) => ReadItemText(new SetIndexOptionsNode(LookAheadToken.TextRange), out node);
-    private bool ParseQueueAction(out QueueAlterStatement node) => ReadItemText(new QueueAlterStatement(LookAheadToken.TextRange), out node);
     private bool ParseQueueSettingText(out QueueSettingsNode node) => ReadItemText(new QueueSettingsNode(LookAheadToken.TextRange), out node);
     private bool ParseResourcePoolOption(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
 }

@@ -9,5 +9,20 @@ internal sealed class NameNode : AstNode
     {
     }
 
+    private SimpleName _reference;
+
+    /// <summary>The name the option gives: PRIMARY or a column name.</summary>
+    internal SimpleName Reference
+    {
+        get => _reference;
+        set { _reference = value; value?.SetParentNode(this); }
+    }
+
     public override string NodeName => nameof(NameNode);
+
+    public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
+    {
+        if (Reference != null) visitor.Visit(Reference);
+        base.AcceptChildren(ref visitor);
+    }
 }

@@ -806,7 +806,10 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         // A type is recognized either through a token-kind table or through the
         // AheadIsDataTypeName lookahead, so type names that are not keyword tokens also count.
         // When neither test matches, the method goes straight to the options.
-        if (TypeNameStartTokens[(int)ai.Id] != 0 || AheadIsDataTypeName())
+        // A type lexed as a keyword or a user type passes as an identifier that starts no column
+        // option.
+        if (TypeNameStartTokens[(int)ai.Id] != 0 || AheadIsDataTypeName()
+            || AheadIsIdentifier() && AlterColumnOptionStartTokens[(int)ai.Id] == 0)
         {
             if (!ParseTypeName(out typeName))
             {
@@ -1003,7 +1006,9 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 return false;
             }
 
-            bool hasDataType = AheadIsDataTypeName();
+            // The type-name set does not hold every type (types lexed as keywords, user types), so
+            // a name not followed by AS (the computed column's mark) also counts as a column.
+            bool hasDataType = AheadIsDataTypeName() || GetLookAheadTokenKind() != global::Parser.TSQL.Base.TokenId.As;
 
             // Without this rewind, the column and computed-column parsers would start after the
             // name and miss it.

@@ -279,25 +279,24 @@ sealed class CreateTableStatement4 : Parser.TSQL.Base.Ast.Statement, ICreateTabl
                             var t = c2.GetConstraintType();
                             if (t is ColumnConstraintType.PrimaryKey or ColumnConstraintType.UniqueKey)
                             {
-                                // Column-level keys have no foreign side, so the foreign and
-                                // referenced column lists are empty and the referenced table keeps
-                                // its default.
+                                // Exactly one of the two lists receives the column. For id PRIMARY
+                                // KEY, PrimaryKeyColumns holds id and UniqueColumns is empty; for
+                                // code UNIQUE it is the reverse. Column-level keys have no foreign
+                                // side, so the foreign and referenced column lists are empty and the
+                                // referenced table keeps its default.
                                 var desc = new TableDescriptor
                                 {
                                     ForeignKeyColumns = Array.Empty<QualifiedName>(),
                                     ReferencedColumns = Array.Empty<QualifiedName>(),
                                     ReferencedTable = default,
-                                };
-                                // Exactly one of the two lists receives the column. For id PRIMARY
-                                // KEY, PrimaryKeyColumns holds id and UniqueColumns is empty; for
-                                // code UNIQUE it is the reverse.
-                                desc.PrimaryKeyColumns = c2.GetConstraintType() == ColumnConstraintType.PrimaryKey ? new SingleItemList<QualifiedName>(c.Name.FullName2.AsQualified()) : Array.Empty<QualifiedName>();
-                                desc.UniqueColumns = c2.GetConstraintType() == ColumnConstraintType.UniqueKey ? new SingleItemList<QualifiedName>(c.Name.FullName2.AsQualified()) : Array.Empty<QualifiedName>();
-                                desc.Type = c2.GetConstraintType() switch
-                                {
-                                    ColumnConstraintType.ForeignKey => ConstraintType.ForeignKey,
-                                    ColumnConstraintType.PrimaryKey => ConstraintType.PrimaryKey,
-                                    _ => ConstraintType.UniqueKey
+                                    PrimaryKeyColumns = c2.GetConstraintType() == ColumnConstraintType.PrimaryKey ? new SingleItemList<QualifiedName>(c.Name.FullName2.AsQualified()) : Array.Empty<QualifiedName>(),
+                                    UniqueColumns = c2.GetConstraintType() == ColumnConstraintType.UniqueKey ? new SingleItemList<QualifiedName>(c.Name.FullName2.AsQualified()) : Array.Empty<QualifiedName>(),
+                                    Type = c2.GetConstraintType() switch
+                                    {
+                                        ColumnConstraintType.ForeignKey => ConstraintType.ForeignKey,
+                                        ColumnConstraintType.PrimaryKey => ConstraintType.PrimaryKey,
+                                        _ => ConstraintType.UniqueKey
+                                    },
                                 };
                                 results.Add(desc);
                             }

@@ -600,6 +600,22 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         // token that is not an operator or whose level is below minPrecedence.
         while (true)
         {
+            // expression IS [NOT] NULL, a predicate of the LIKE/IN level (3), kept as NotExpression2
+            // (Operand, negated for IS NOT NULL), the node AstConverter and the printers read.
+            if (minPrecedence <= 3 && GetLookAheadTokenKind() == TokenId.Is)
+            {
+                Advance();
+                var isNull = new NotExpression2(RangeFrom(startOffset)) { Operand = current };
+                isNull.SetNegated(TryConsumeToken(TokenId.Not));
+                if (!TryConsumeToken(TokenId.Null))
+                {
+                    return false;
+                }
+                isNull.EndOffset = Token.EndOffset;
+                current = isNull;
+                continue;
+            }
+
             int operatorPrecedence;
             // Maps the lookahead to a level; 0 means the token ends the expression. For example, *
             // is 6, + is 5, = is 4, LIKE is 3 and AND is 1.

@@ -164,35 +164,74 @@ internal sealed partial class TSqlClauseParser
         return result;
     }
 
+    /// <summary>
+    /// The statement after BEGIN (already read): TRAN | TRANSACTION [name | @variable] [WITH MARK
+    /// ['description']] (BoolOptionStatement), TRY statements END TRY BEGIN CATCH statements END
+    /// CATCH (BlockStatement: Body, Handler), or a block of statements up to END (StatementBlock3).
+    /// </summary>
     private bool ParseBeginStatement(out Statement statement)
     {
-        var result = ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out var begin);
-        statement = begin;
-        return result;
+        statement = null;
+        var start = Token.StartOffset;
+        if (GetLookAheadTokenKind() is TokenId.Tran or TokenId.Transaction)
+        {
+            var begin = new BoolOptionStatement(RangeFrom(start));
+            Advance();
+            if (GetLookAheadTokenKind() == TokenId.LocalVar || AheadIsIdentifier())
+            {
+                Advance();
+                begin.Option = new SimpleName(TokenText, Token.TextRange);
+            }
+            if (AheadIsTokenSequence(TokenId.With, TokenId.Mark))
+            {
+                Advance();
+                Advance();
+                begin.WithOverride = true;
+                if (GetLookAheadTokenKind() == TokenId.StringLiteral)
+                {
+                    if (!ParseStringOperand(out QuotedStringLiteral description)) return false;
+                    begin.Value = description;
+                }
+            }
+            begin.EndOffset = Token.EndOffset;
+            statement = begin;
+            return true;
+        }
+
+        if (TryConsumeToken(TokenId.Try))
+        {
+            var tryCatch = new BlockStatement(RangeFrom(start));
+            if (!ParseStatementList(out var body) || !TryConsumeToken(TokenId.End) || !TryConsumeToken(TokenId.Try)) return false;
+            tryCatch.Body.AddRange(body);
+            if (!TryConsumeToken(TokenId.Begin) || !TryConsumeToken(TokenId.Catch)) return false;
+            if (!ParseStatementList(out var handler) || !TryConsumeToken(TokenId.End) || !TryConsumeToken(TokenId.Catch)) return false;
+            tryCatch.Handler.AddRange(handler);
+            tryCatch.EndOffset = Token.EndOffset;
+            statement = tryCatch;
+            return true;
+        }
+
+        var block = new StatementBlock3(RangeFrom(start));
+        if (!ParseStatementList(out var statements) || !TryConsumeToken(TokenId.End)) return false;
+        block.Statements.AddRange(statements);
+        block.EndOffset = Token.EndOffset;
+        statement = block;
+        return true;
     }
 
-    private bool ParseAtomicBlock(out StatementAndBlockNode node) => ReadBlockText(new StatementAndBlockNode(LookAheadToken.TextRange), out node);
-    private bool ParseBlock(out BlockNode node) => ReadParenthesizedText(new BlockNode(LookAheadToken.TextRange), out node);
 
     // built-in calls, read as text
     private bool ParseCastExpression(out BinaryOperatorNode node) => ReadCallText(new BinaryOperatorNode(LookAheadToken.TextRange), out node);
     private bool ParseCastFunctionCall(out TypedPairNode node) => ReadCallText(new TypedPairNode(LookAheadToken.TextRange), out node);
-    private bool ParseCharIndexCall(out ChildFiveNode node) => ReadCallText(new ChildFiveNode(LookAheadToken.TextRange), out node);
     private bool ParseCountAggregate(out PercentileFunction node) => ReadCallText(new PercentileFunction(LookAheadToken.TextRange), out node);
-    private bool ParseCumeDistCall(out SingleChildNode4 node) => ReadCallText(new SingleChildNode4(LookAheadToken.TextRange), out node);
-    private bool ParsePercentRankCall(out ParenthesizedNode2 node) => ReadCallText(new ParenthesizedNode2(LookAheadToken.TextRange), out node);
     private bool ParseTableValuedFunctionCall(out ComparisonNode2 node) => ReadCallText(new ComparisonNode2(LookAheadToken.TextRange), out node);
     private bool ParseFreeTextFunction(out FreeTextFunctionNode node) => ReadCallText(new FreeTextFunctionNode(LookAheadToken.TextRange), out node);
     private bool ParseSemanticTableFunction(out TableOptionsNode3 node) => ReadCallText(new TableOptionsNode3(LookAheadToken.TextRange), out node);
     private bool ParseFullTextTableFunction(out FullTextSearchNode node) => ReadCallText(new FullTextSearchNode(LookAheadToken.TextRange), out node);
     private bool ParseRowsetFunction(out RowsetFunctionNode node) => ReadCallText(new RowsetFunctionNode(LookAheadToken.TextRange), out node);
     private bool ParseRowsetTableSource(out CompoundNode node) => ReadCallText(new CompoundNode(LookAheadToken.TextRange), out node);
-    private bool ParseXmlNamespaces(out ColumnListNode3 node) => ReadCallText(new ColumnListNode3(LookAheadToken.TextRange), out node);
-    private bool ParseWithinGroupClause(out FlaggedListNode node) => ReadCallText(new FlaggedListNode(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSetsClause(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSetsSpecification(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
-    private bool ParsePeriodForSystemTime(out PairNode10 node) => ReadCallText(new PairNode10(LookAheadToken.TextRange), out node);
-    private bool ParseWaitAtLowPriority(out AbortAfterWaitStatement node) => ReadCallText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
     private bool ParseDistributionClause(out DistributionClause node) => ReadCallText(new DistributionClause(LookAheadToken.TextRange), out node);
     private bool ParseExternalTableOptions(out ItemListNode10 node) => ReadCallText(new ItemListNode10(LookAheadToken.TextRange), out node);
     private bool ParseDbccSqlPerfClause(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
@@ -214,39 +253,31 @@ internal sealed partial class TSqlClauseParser
     }
 
     // parenthesized option groups, read as text
-    private bool ParseDatabaseMirroringOptions(out ItemListNode14 node) => ReadParenthesizedText(new ItemListNode14(LookAheadToken.TextRange), out node);
-    private bool ParseServiceBrokerOptions(out ListNode3 node) => ReadParenthesizedText(new ListNode3(LookAheadToken.TextRange), out node);
     private bool ParseEndpointProtocolOptions(out QueryExpression3 node) => ReadParenthesizedText(new QueryExpression3(LookAheadToken.TextRange), out node);
     private bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
     private bool ParseExternalLanguageFileClause(out ClauseNode node) => ReadParenthesizedText(new ClauseNode(LookAheadToken.TextRange), out node);
 
     // list items, read as text
-    private bool ParseAlterColumnItem(out AlterColumnNode2 node) => ReadWordText(new AlterColumnNode2(LookAheadToken.TextRange), out node);
     private bool ParseAlterColumnOption(out AlterColumnNode node) => ReadItemText(new AlterColumnNode(LookAheadToken.TextRange), out node);
     private bool ParseAssignmentSetClause(out AssignmentNode5 node) => ReadItemText(new AssignmentNode5(LookAheadToken.TextRange), out node);
     private bool ParseBackupOptions(out BackupOptionsNode node) => ReadItemText(new BackupOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseColumnConstraint(out ColumnConstraintNode node) => ReadItemText(new ColumnConstraintNode(LookAheadToken.TextRange), out node);
     private bool ParseComputedColumnDefinition(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
     private bool ParseContractMessage(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
-    private bool ParseKeyValueItem(out KeyValueNode node) => ReadItemText(new KeyValueNode(LookAheadToken.TextRange), out node);
     private bool ParseOnlineIndexOption(out AbortAfterWaitStatement node) => ReadItemText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
-    private bool ParseResourcePoolDefinition(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
     private bool ParseStatisticsItem(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
     private bool ParseTableHintClause(out TableHintClause node) => ReadItemText(new TableHintClause(LookAheadToken.TextRange), out node);
     private bool ParseWindowFrameClause(out RowRangeClause node) => ReadItemText(new RowRangeClause(LookAheadToken.TextRange), out node);
     private bool ParseSetTermination(out CreateTableStatement node) => ReadItemText(new CreateTableStatement(LookAheadToken.TextRange), out node);
     private bool ParseTableConstraint(out TableConstraintNode node) => ReadItemText(new TableConstraintNode(LookAheadToken.TextRange), out node);
-    private bool ParseTableConstraint(out AlterTableConstraint node) => ReadItemText(new AlterTableConstraint(LookAheadToken.TextRange), out node);
     private bool ParseTableIndexDefinition(out TableIndexDefinition node) => ReadItemText(new TableIndexDefinition(LookAheadToken.TextRange), out node);
     private bool ParseColumnNameEntry(out ColumnReference node) => ReadItemText(new ColumnReference(LookAheadToken.TextRange), out node);
-    private bool ParseStatisticsOption(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
     private bool ParseDbccSeedOption(out EmptyNode6 node) => ReadItemText(new EmptyNode6(LookAheadToken.TextRange), out node);
     private bool ParseDbccMoveOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
 
     // column definitions of other statements (OPENJSON WITH, table types, ALTER TABLE), read as text
     private bool ParseColumnDefinition(out ColumnDefinitionNode7 node) => ReadItemText(new ColumnDefinitionNode7(LookAheadToken.TextRange), out node);
     private bool ParseColumnDefinition(out ColumnDefinitionNode node) => ReadItemText(new ColumnDefinitionNode(LookAheadToken.TextRange), out node);
-    private bool ParseColumnDefinition(out ClauseListNode2 node) => ReadItemText(new ClauseListNode2(LookAheadToken.TextRange), out node);
     private bool ParseColumnDefinition(out ExpressionQuadNode node) => ReadItemText(new ExpressionQuadNode(LookAheadToken.TextRange), out node);
 
     /// <summary>A file specification: ( NAME = ..., FILENAME = ..., SIZE = ... ) or a single option, read as text.</summary>
@@ -330,7 +361,7 @@ internal sealed partial class TSqlClauseParser
     private bool hri(out ChildStatement3 node) => ParseStatementText(new ChildStatement3(LookAheadToken.TextRange), false, out node);
 
     /// <summary>
-    /// A name operand: a column reference (a, t.a, s.t.a, t.*) kept as a FullyQualifiedNameNode, or,
+    /// A name operand: a column reference (a, t.a, s.t.a, t.*, *) kept as a FullyQualifiedNameNode, or,
     /// when "(" follows the name, a call. A call with an OVER clause and at most one argument is an
     /// ExtendedStatement (name, argument, DISTINCT flag, window); any other call is a
     /// QueryOptionsNode (name and arguments), the shapes AstConverter and the printer read.
@@ -340,6 +371,13 @@ internal sealed partial class TSqlClauseParser
         operand = null;
         var start = LookAheadToken.StartOffset;
         FullyQualifiedNameNode name;
+        if (GetLookAheadTokenKind() == TokenId.Multiplication)
+        {
+            // SELECT *: the star as the name's object part, as t.* keeps it.
+            Advance();
+            operand = new FullyQualifiedNameNode(Token.TextRange) { ObjectIdentifier = new SimpleName(TokenText, Token.TextRange) };
+            return true;
+        }
         if (GetLookAheadTokenKind() is TokenId.Left or TokenId.Right)
         {
             // LEFT and RIGHT are reserved (join words) but name the string functions before "(".
@@ -755,6 +793,183 @@ internal sealed partial class TSqlClauseParser
         node.Schema = parts.ExternalClass;
         node.Options = parts.ExternalMethod;
         node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// ALTER TABLE name (TABLE already read): ADD column definitions and table constraints
+    /// (ConstraintItems: a column as a ColumnDefinition item whose Options hold name, type, NULL /
+    /// NOT NULL and DEFAULT; a constraint as a Constraint item whose Definition is read as text),
+    /// DROP [COLUMN | CONSTRAINT] [IF EXISTS] name, ... (PartitionItems), ALTER COLUMN name type
+    /// [NULL | NOT NULL] (Storage), the members AstConverter reads. Any other action (SWITCH, SET,
+    /// ENABLE/DISABLE TRIGGER, REBUILD, WITH CHECK ...) is read as text into the node.
+    /// </summary>
+    private new bool ParseAlterTable(out AlterTableStatement3 node)
+    {
+        node = new AlterTableStatement3(LookAheadToken.TextRange);
+        if (!ParseColumnReference(out FullyQualifiedNameNode table)) return false;
+        node.TableName = table;
+
+        if (TryConsumeToken(TokenId.Add))
+        {
+            node.SetAlterType(AlterTableType.Add);
+            do
+            {
+                var item = new ConstraintNode2(LookAheadToken.TextRange);
+                if (TableConstraintStartTokens[(int) LookAheadToken.Id] != 0)
+                {
+                    if (!ParseTableConstraint(out AlterTableConstraint constraint)) return false;
+                    item.Definition = constraint;
+                    item.SetTableItemType(TableItemType.Constraint);
+                }
+                else
+                {
+                    if (!ReadAddedColumn(out ClauseListNode2 column)) return false;
+                    item.Options = column;
+                    item.SetTableItemType(TableItemType.ColumnDefinition);
+                }
+                item.EndOffset = Token.EndOffset;
+                node.ConstraintItems.Add(item);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+        }
+        else if (TryConsumeToken(TokenId.Drop))
+        {
+            node.SetAlterType(AlterTableType.Drop);
+            var dropType = AlterTableDropItemType.DropConstraint;
+            do
+            {
+                var item = new AlterTableDropStatement(LookAheadToken.TextRange);
+                if (TryConsumeToken(TokenId.Column)) dropType = AlterTableDropItemType.DropColumn;
+                else if (TryConsumeToken(TokenId.Constraint)) dropType = AlterTableDropItemType.DropConstraint;
+                if (AheadIsTokenSequence(TokenId.If, TokenId.Exists))
+                {
+                    Advance();
+                    Advance();
+                    item.SetIfExists(true);
+                }
+                if (!ParseObjectNameToken(out SimpleName name)) return false;
+                item.SetDropItemType(dropType);
+                if (dropType == AlterTableDropItemType.DropColumn)
+                    item.DropItems.Add(new FullyQualifiedNameNode(name.TextRange) { ObjectIdentifier = name });
+                else
+                    item.Action = name;
+                item.EndOffset = Token.EndOffset;
+                node.PartitionItems.Add(item);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+        }
+        else if (AheadIsTokenSequence(TokenId.Alter, TokenId.Column))
+        {
+            Advance();
+            Advance();
+            node.SetAlterType(AlterTableType.AlterColumn);
+            var column = new AlterColumnPrecisionNode(LookAheadToken.TextRange);
+            if (!ParseObjectNameToken(out SimpleName name)) return false;
+            column.OldTypeNode = name;
+            var typeStart = LookAheadToken;
+            if (!ParseDataType(out DataTypeReference type)) return false;
+            column.NewTypeNode = new SimpleName(Lex.GetText(typeStart.TextRange), typeStart.TextRange);
+            column.PrecisionNode = type.FirstChild;
+            column.ScaleNode = type.SecondChild;
+            if (GetLookAheadTokenKind() is TokenId.Null or TokenId.Not)
+            {
+                var nullability = new ColumnConstraint3(LookAheadToken.TextRange);
+                nullability.SetConstraintType(ColumnConstraintType.Nullability);
+                nullability.SetClustered(TryConsumeToken(TokenId.Not));
+                if (!TryConsumeToken(TokenId.Null)) return false;
+                nullability.EndOffset = Token.EndOffset;
+                column.Defaults.Add(nullability);
+            }
+            column.EndOffset = Token.EndOffset;
+            node.Storage = column;
+        }
+        else
+        {
+            // the rarer actions, read as text from the action word on
+            while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.Semicolon or TokenId.Go))
+            {
+                if (GetLookAheadTokenKind() == TokenId.OpenParen) { if (!SkipParenthesizedGroup()) return false; }
+                else if (StatementStartTokens[(int) LookAheadToken.Id] != 0 && Token.Id != (short) TokenId.With) break;
+                else Advance();
+            }
+        }
+
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// An added column: name type [COLLATE c] { NULL | NOT NULL | DEFAULT value | IDENTITY [(s, i)] }
+    /// ..., into a ClauseListNode2 (NameNode, SchemaNode, OptionsNode = the default, HeaderItems =
+    /// nullability and identity items).
+    /// </summary>
+    private bool ReadAddedColumn(out ClauseListNode2 column)
+    {
+        column = new ClauseListNode2(LookAheadToken.TextRange);
+        if (!ParseObjectNameToken(out SimpleName name)) return false;
+        column.NameNode = name;
+        if (!ParseDataType(out DataTypeReference type)) return false;
+        column.SchemaNode = type;
+        while (HasLookAheadToken)
+        {
+            var item = new AlterColumnNode(LookAheadToken.TextRange);
+            if (TryConsumeToken(TokenId.Null))
+                item.SetAlterItemType(AlterTableColumnDefinitionItemType.Null);
+            else if (AheadIsTokenSequence(TokenId.Not, TokenId.Null))
+            {
+                Advance();
+                Advance();
+                item.SetAlterItemType(AlterTableColumnDefinitionItemType.NotNull);
+            }
+            else if (TryConsumeToken(TokenId.Default))
+            {
+                if (!ParseOrExpression(out SqlExpression value)) return false;
+                column.OptionsNode = value;
+                continue;
+            }
+            else if (TryConsumeToken(TokenId.Identity))
+            {
+                if (GetLookAheadTokenKind() == TokenId.OpenParen && !SkipParenthesizedGroup()) return false;
+                item.SetAlterItemType(AlterTableColumnDefinitionItemType.Identity);
+            }
+            else if (TryConsumeToken(TokenId.Collate))
+            {
+                if (!ParseObjectNameToken(out SimpleName collation)) return false;
+                continue;
+            }
+            else
+                break;
+            item.EndOffset = Token.EndOffset;
+            column.HeaderItems.Add(item);
+        }
+        column.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// A common table expression: name [ ( column, ... ) ] AS ( query ), the name in Key, the
+    /// columns in Extras and the query in Value (the WITH clause's items).
+    /// </summary>
+    private bool ParseKeyValueItem(out KeyValueNode cte)
+    {
+        cte = new KeyValueNode(LookAheadToken.TextRange);
+        if (!ParseObjectNameToken(out SimpleName name)) return false;
+        cte.Key = name;
+        if (TryConsumeToken(TokenId.OpenParen))
+        {
+            do
+            {
+                if (!ParseObjectNameToken(out SimpleName column)) return false;
+                cte.Extras.Add(column);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+        if (!TryConsumeToken(TokenId.As) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        if (!ParseSelectQueryBody(out QueryExpressionNode query) || !TryConsumeToken(TokenId.CloseParen)) return false;
+        cte.Value = query;
+        cte.EndOffset = Token.EndOffset;
         return true;
     }
 }

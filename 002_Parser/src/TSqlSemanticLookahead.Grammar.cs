@@ -660,5 +660,185 @@ internal abstract partial class TSqlSemanticLookahead
         return true;
     }
 
+    // ---------------------------------------------------------------- ranking calls
+
+    /// <summary>
+    /// OVER ( [ PARTITION BY expression, ... ] [ ORDER BY expression [ASC | DESC], ... ] ) or OVER
+    /// window_name: the partition list in Source, the ordering in Condition (DESC sets an item's
+    /// flag), the window name in Target. A ROWS/RANGE frame is not read here.
+    /// </summary>
+    private bool ReadOverClause(out FourPartNode over)
+    {
+        over = new FourPartNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Over)) return false;
+        if (GetLookAheadTokenKind() != TokenId.OpenParen)
+        {
+            if (!IsNamePart(LookAheadToken)) return false;
+            Advance();
+            over.Target = new SimpleName(TokenText, Token.TextRange);
+            over.EndOffset = Token.EndOffset;
+            return true;
+        }
+        Advance();
+        if (GetLookAheadTokenKind() == TokenId.Partition)
+        {
+            var partition = new ExpressionList2(LookAheadToken.TextRange);
+            Advance();
+            if (!TryConsumeToken(TokenId.By)) return false;
+            do
+            {
+                if (!ReadExpression(out var item)) return false;
+                partition.Items.Add(item);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+            partition.EndOffset = Token.EndOffset;
+            over.Source = partition;
+        }
+        if (GetLookAheadTokenKind() == TokenId.Order)
+        {
+            var order = new SetClauseNode2(LookAheadToken.TextRange);
+            Advance();
+            if (!TryConsumeToken(TokenId.By)) return false;
+            do
+            {
+                var item = new OptionalClause2(LookAheadToken.TextRange);
+                if (!ReadExpression(out var key)) return false;
+                item.Clause = key;
+                if (TryConsumeToken(TokenId.Desc)) item.SetEnabled(true);
+                else TryConsumeToken(TokenId.Asc);
+                item.EndOffset = Token.EndOffset;
+                order.Assignments.Add(item);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+            order.EndOffset = Token.EndOffset;
+            over.Condition = order;
+        }
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        over.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>NAME ( ) OVER ( ... ): the window in the node's Body.</summary>
+    private bool ReadRankingCall<T>(T node, out T result) where T : SingleBodyStatement
+    {
+        result = node;
+        Advance();
+        if (!TryConsumeToken(TokenId.OpenParen) || !TryConsumeToken(TokenId.CloseParen) || !ReadOverClause(out var over)) return false;
+        node.Body = over;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    protected bool ParseRowNumberCall(out AliasedNode node) => ReadRankingCall(new AliasedNode(LookAheadToken.TextRange), out node);
+
+    protected bool ParseRankCall(out AstLeafNode node) => ReadRankingCall(new AstLeafNode(LookAheadToken.TextRange), out node);
+
+    protected bool ParseDenseRankCall(out PlaceholderNode7 node) => ReadRankingCall(new PlaceholderNode7(LookAheadToken.TextRange), out node);
+
+    // ---------------------------------------------------------------- COMMIT / ROLLBACK
+
+    /// <summary>The transaction word and name after COMMIT or ROLLBACK: [TRAN | TRANSACTION | WORK] [name | @variable].</summary>
+    private bool ReadTransactionName(out CommitTranType type, out SimpleName name)
+    {
+        type = CommitTranType.Invalid;
+        name = null;
+        if (TryConsumeToken(TokenId.Tran) || TryConsumeToken(TokenId.Transaction))
+            type = CommitTranType.Transaction;
+        else if (TryConsumeToken(TokenId.Work))
+            return true;
+        if (type == CommitTranType.Transaction && (GetLookAheadTokenKind() == TokenId.LocalVar || IsNamePart(LookAheadToken))
+            && GetLookAheadTokenKind() is not (TokenId.With or TokenId.Go) && GetLookAheadTokenKind() != TokenId.Multiplication)
+        {
+            Advance();
+            name = new SimpleName(TokenText, Token.TextRange);
+        }
+        return true;
+    }
+
+    /// <summary>COMMIT [TRAN | TRANSACTION | WORK] [name] [WITH (DELAYED_DURABILITY = ON | OFF)].</summary>
+    protected bool ParseCommitStatement(out CommitTransaction node)
+    {
+        node = new CommitTransaction(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Commit)) return false;
+        var work = GetLookAheadTokenKind() == TokenId.Work;
+        if (!ReadTransactionName(out var type, out var name)) return false;
+        node.SetTranType(work ? CommitTranType.Work : type);
+        node.Name = name;
+        if (AheadIsTokenSequence(TokenId.With, TokenId.OpenParen))
+        {
+            Advance();
+            Advance();
+            if (!TryConsumeToken(TokenId.Delayed_Durability) || !TryConsumeToken(TokenId.Equality) || !ReadOnOff(out var option)
+                || !TryConsumeToken(TokenId.CloseParen)) return false;
+            node.Option = option;
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>ROLLBACK [TRAN | TRANSACTION | WORK] [name | @variable]: the name in Expression.</summary>
+    protected bool ParseFunctionCall(out PrintStatement node)
+    {
+        node = new PrintStatement(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Rollback) || !ReadTransactionName(out _, out var name)) return false;
+        node.Expression = name;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // ---------------------------------------------------------------- CREATE INDEX
+
+    /// <summary>
+    /// [CLUSTERED | NONCLUSTERED] [COLUMNSTORE] INDEX name ON table [ ( column [ASC | DESC], ... ) ]
+    /// [WITH ( DROP_EXISTING = ON | OFF )] (CREATE already read): the index name in Table, the table
+    /// in Source, the key columns in IncludedColumns (DESC flagged), or, for a clustered columnstore
+    /// index, the column names in Columns; DROP_EXISTING in Options.
+    /// </summary>
+    protected bool ParseCreateColumnstoreIndex(out CreateIndexStatement2 node)
+    {
+        node = new CreateIndexStatement2(LookAheadToken.TextRange);
+        var clustered = TryConsumeToken(TokenId.Clustered) || TryConsumeToken(TokenId.Cluster);
+        var nonclustered = !clustered && TryConsumeToken(TokenId.Nonclustered);
+        var columnstore = TryConsumeToken(TokenId.Columnstore);
+        node.SetIndexType(clustered ? columnstore ? IndexType.ClusteredColumnstore : IndexType.Clustered
+            : nonclustered ? columnstore ? IndexType.NonClusteredColumnstore : IndexType.NonClustered
+            : columnstore ? IndexType.Columnstore : IndexType.Invalid);
+        if (!TryConsumeToken(TokenId.Index) || !ReadObjectName(out var name)) return false;
+        node.Table = name;
+        if (!TryConsumeToken(TokenId.On) || !ReadObjectName(out var table)) return false;
+        node.Source = table;
+        if (TryConsumeToken(TokenId.OpenParen))
+        {
+            do
+            {
+                if (node.GetIndexType() == IndexType.ClusteredColumnstore)
+                {
+                    if (!ReadSimpleName(out var column)) return false;
+                    node.Columns.Add(column);
+                    continue;
+                }
+                var entry = new ConstraintEntry(LookAheadToken.TextRange);
+                if (!ReadObjectName(out var key)) return false;
+                entry.Constraint = key;
+                if (TryConsumeToken(TokenId.Desc)) entry.SetFlagged(true);
+                else TryConsumeToken(TokenId.Asc);
+                entry.EndOffset = Token.EndOffset;
+                node.IncludedColumns.Add(entry);
+            }
+            while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+        if (AheadIsTokenSequence(TokenId.With, TokenId.OpenParen))
+        {
+            Advance();
+            Advance();
+            if (!TryConsumeToken(TokenId.Drop_Existing) || !TryConsumeToken(TokenId.Equality) || !ReadOnOff(out var dropExisting)
+                || !TryConsumeToken(TokenId.CloseParen)) return false;
+            node.Options = dropExisting;
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
     private string TextOf(Token token) => Lex.GetText(token.TextRange);
 }

@@ -168,7 +168,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCheckpointStatement(out CheckpointStatement node) => ParseStatementText(new CheckpointStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseCommitStatement(out CommitTransaction node) => ParseStatementText(new CommitTransaction(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateAggregate(out CaseStatement2 node) => ParseStatementText(new CaseStatement2(LookAheadToken.TextRange), false, out node);
 
@@ -188,7 +187,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateColumnMasterKey(out NameListStatement node) => ParseStatementText(new NameListStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseCreateColumnstoreIndex(out CreateIndexStatement2 node) => ParseStatementText(new CreateIndexStatement2(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateCredential(out BinaryStatement node) => ParseStatementText(new BinaryStatement(LookAheadToken.TextRange), false, out node);
 
@@ -255,7 +253,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateXmlSchemaCollection(out ControlStatement node) => ParseStatementText(new ControlStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseDenseRankCall(out PlaceholderNode7 node) => ParseStatementText(new PlaceholderNode7(LookAheadToken.TextRange), false, out node);
 
 
 
@@ -273,7 +270,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseFileSpec(out SizeSpecification node) => ParseStatementText(new SizeSpecification(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseFunctionCall(out PrintStatement node) => ParseStatementText(new PrintStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseGetConversationGroupStatement(out TwoPartStatement2 node) => ParseStatementText(new TwoPartStatement2(LookAheadToken.TextRange), false, out node);
 
@@ -290,12 +286,10 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParsePredictFunction(out QuadPartNode node) => ParseStatementText(new QuadPartNode(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseRankCall(out AstLeafNode node) => ParseStatementText(new AstLeafNode(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseRestoreStatement(out RestoreStatement node) => ParseStatementText(new RestoreStatement(LookAheadToken.TextRange), false, out node);
 
 
-    protected bool ParseRowNumberCall(out AliasedNode node) => ParseStatementText(new AliasedNode(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseSendStatement(out ConditionalListStatement node) => ParseStatementText(new ConditionalListStatement(LookAheadToken.TextRange), false, out node);
 

@@ -165,7 +165,7 @@ internal abstract partial class TSqlSemanticLookahead
         TokenId.Backup, TokenId.Restore, TokenId.Dbcc, TokenId.Checkpoint, TokenId.Readtext,
         TokenId.Writetext, TokenId.Updatetext, TokenId.Bulk, TokenId.Enable, TokenId.Disable, TokenId.Get,
         TokenId.Send, TokenId.Receive, TokenId.Reconfigure, TokenId.Shutdown, TokenId.Setuser,
-        TokenId.Revert, TokenId.Move, TokenId.Semicolon, TokenId.LabelName);
+        TokenId.Revert, TokenId.Move, TokenId.Semicolon, TokenId.LabelName, TokenId.Go);
 
     /// <summary>Same words as TableConstraintStartTokens, in a table element list.</summary>
     protected static readonly byte[] ConstraintStartSet = TableConstraintStartTokens;
@@ -205,8 +205,8 @@ internal abstract partial class TSqlSemanticLookahead
     // the branch it guards (the cases or the parser called under it).
 
     /// <summary>The words after BEGIN that start a statement: TRAN/TRANSACTION, DISTRIBUTED, TRY, ATOMIC.</summary>
-    protected static readonly byte[] BeginStatementTokens = TokenSet(
-        TokenId.Tran, TokenId.Transaction, TokenId.Distributed, TokenId.Try, TokenId.Atomic);
+    protected static readonly byte[] BeginStatementTokens = Union(StatementStartTokens, TokenSet(
+        TokenId.Tran, TokenId.Transaction, TokenId.Distributed, TokenId.Try, TokenId.Atomic, TokenId.End));
 
     /// <summary>What may start a statement in a script: the statement keywords, or a parenthesized SELECT.</summary>
     protected static readonly byte[] ayig = Union(StatementStartTokens, TokenSet(TokenId.OpenParen));
@@ -334,8 +334,11 @@ internal abstract partial class TSqlSemanticLookahead
     /// <summary>An argument's leading words besides an expression: DEFAULT, OUTPUT.</summary>
     protected static readonly byte[] ArgumentStartSet = TokenSet(TokenId.Default, TokenId.Out, TokenId.Output);
 
-    /// <summary>A function argument's quantifier: ALL, DISTINCT.</summary>
-    protected static readonly byte[] ArgumentStartTokens = TokenSet(TokenId.All, TokenId.Distinct);
+    /// <summary>
+    /// What starts an argument (EXECUTE arguments, call arguments): a quantifier (ALL, DISTINCT),
+    /// DEFAULT, or the first token of a value (literal, variable, sign, parenthesis, NULL, CASE, ...).
+    /// </summary>
+    protected static readonly byte[] ArgumentStartTokens = Union(TermStartTokens, TokenSet(TokenId.All, TokenId.Distinct, TokenId.Default));
 
     /// <summary>What starts an EXECUTE module call besides a name: a variable holding the module.</summary>
     protected static readonly byte[] ModuleCallStartTokens = TokenSet(TokenId.LocalVar);
@@ -358,7 +361,7 @@ internal abstract partial class TSqlSemanticLookahead
     protected static readonly byte[] ClusterTypeValueTokens = TokenSet(TokenId.Hash, TokenId.Round_Robin, TokenId.Replicate);
 
     /// <summary>CLUSTERED or NONCLUSTERED before an index kind.</summary>
-    protected static readonly byte[] _clStartSymbols = TokenSet(TokenId.Clustered, TokenId.Nonclustered);
+    protected static readonly byte[] _clStartSymbols = TokenSet(TokenId.Clustered, TokenId.Nonclustered, TokenId.Index);
 
     /// <summary>The modules CREATE OR ALTER / CREATE may name: function, procedure, trigger, view.</summary>
     protected static readonly byte[] _createOrReplaceStartSymbols = TokenSet(

@@ -531,12 +531,13 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
         => AheadIsIdentifier() && AheadTwoIs(Colon);
 
     /// <summary>
-    /// Besides the four named kinds, every id strictly between 245 and 1771 counts as an
-    /// identifier.
+    /// Besides the four named kinds, every non-reserved keyword (strictly between
+    /// NonReservedKeywordStart and NonReservedKeywordEnd) counts as an identifier, except GO, the
+    /// batch separator (taken as a name it became the alias of the statement before it).
     /// </summary>
     private static bool IsIdentifierToken(TokenId identifier)
         => identifier is BracketedIdentifier or DollarIdentifier or Identifier or TempVar
-           || (short) identifier is > 245 and < 1771;
+           || identifier is > NonReservedKeywordStart and < NonReservedKeywordEnd and not Go;
 
     protected bool AheadIsIdentifier()
         => IsIdentifierToken((TokenId) LookAheadToken.Id);

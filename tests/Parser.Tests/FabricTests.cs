@@ -1,42 +1,115 @@
-using System;
-using System.IO;
 using System.Linq;
+using Meta.Partitioning.Descriptors;
 using Parser.Base;
 using Parser.TSQL.Base;
 using Xunit;
 
 namespace Parser.Tests;
 
+// The warehouse dialect: FabricWarehouseLexer + AlterStatementParser2 (issue 7).
 public class FabricTests
 {
     [Fact]
-    public void Probe()
+    public void ParseScript_reads_a_create_table_a_select_with_a_join_and_an_insert_with_a_column_list()
     {
-        var sql = File.ReadAllText("/tmp/h002f3/probe.sql");
-        var r = Parser.TSQL.FabricWarehouse.Api.ParseScript(sql, out _, out var unit);
-        var sb = new System.Text.StringBuilder();
-        sb.AppendLine("failed=" + r.Failed + " " + r.ErrorMessage + " errs=" + unit!.SyntaxErrors.Count + " stmts=" + unit.Statements.Count);
-        foreach (var s in unit!.Statements)
-        {
-            sb.AppendLine("STMT " + s.GetType().Name);
-            foreach (var n in s.GetAllChildrenRecursivelyOfType<AstNode>())
-                sb.AppendLine("  " + n.GetType().Name + (n is SimpleName sn ? " " + sn.Name : ""));
-        }
-        foreach (var ddl in File.ReadAllLines("/tmp/h002f3/part.sql"))
-        {
-            try {
-            var d = Parser.TSQL.FabricWarehouse.Analyzer.Partitions.AnalyzePartitions(ddl);
-            sb.AppendLine("PART " + d.GetType().Name + " def=" + d.Definition);
-            sb.AppendLine("VALID '" + Parser.TSQL.FabricWarehouse.Analyzer.Partitions.ValidateTableOptions(ddl) + "'");
-            } catch (Exception e) { sb.AppendLine("EXC " + e.GetType().Name + " " + e.Message); }
-        }
-        var tr = Parser.TSQL.FabricWarehouse.Analyzer.Partitions.GetPartitionTextRange("WITH (PARTITION (id RANGE RIGHT FOR VALUES (1, 2)))");
-        sb.AppendLine("RANGE " + tr.ToString());
-        foreach (var bad in new[] { "SELECT", "CREATE TABLE t (", "SELECT a FROM" })
-        {
-            try { Parser.TSQL.FabricWarehouse.Api.ParseScript(bad); sb.AppendLine("BAD ok?? " + bad); }
-            catch (Exception e) { sb.AppendLine("BAD " + e.GetType().Name + " " + e.Message); }
-        }
-        File.WriteAllText("/tmp/h002f3/probe.out", sb.ToString());
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "CREATE TABLE dbo.t1 (id INT NOT NULL, name VARCHAR(20) NULL);\n"
+            + "SELECT a.id, COUNT(*) FROM dbo.t1 a INNER JOIN t2 b ON a.id = b.id WHERE a.id > 1;\n"
+            + "INSERT INTO dbo.t1 (id, name) VALUES (1, 'x');");
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal(3, unit.Statements.Count);
+
+        var table = Assert.IsType<CreateTableStatement3>(unit.Statements[0]);
+        Assert.Equal(("dbo", "t1"), (table.TableName.SchemaIdentifier.Name, table.TableName.ObjectIdentifier.Name));
+        var columns = table.Columns.Select(c => c.DefaultValue).ToList();
+        Assert.Equal(["id", "name"], columns.Select(c => c.Name.Name));
+        Assert.Equal([NullabilityType.NotNull, NullabilityType.Null], columns.Select(c => c.GetNullability()));
+
+        var query = Assert.IsType<SelectStatement>(unit.Statements[1]).SelectClause.Body.Query;
+        var items = query.SelectClause.Nodes.Cast<AssignmentNode2>().Select(n => n.Value).ToList();
+        var column = Assert.IsType<FullyQualifiedNameNode>(items[0]);
+        Assert.Equal(("a", "id"), (column.SchemaIdentifier.Name, column.ObjectIdentifier.Name));
+        Assert.Equal("COUNT", Assert.IsType<QueryOptionsNode>(items[1]).Name.ObjectIdentifier.Name);
+        var join = Assert.Single(query.GroupByClause.TableSources).JoinedTable;
+        Assert.Equal(TableJoinType.InnerJoin, join.Modifier.GetJoinType());
+        var right = Assert.IsType<NamedObjectReference>(join.Right.TableReference);
+        Assert.Equal(("t2", "b"), (right.Name.ObjectIdentifier.Name, right.Alias.Name));
+        Assert.Equal(OperatorType.Equality, Assert.IsType<BinaryExpression2>(join.Target).GetOperatorType());
+
+        var insert = Assert.IsType<InsertStatement>(unit.Statements[2]);
+        Assert.Equal("t1", insert.TableName.ObjectIdentifier.Name);
+        Assert.Equal(["id", "name"], insert.Columns.Select(c => c.ObjectIdentifier.Name));
+        Assert.Equal(2, Assert.Single(insert.Values).Entries.Count);
+    }
+
+    [Theory]
+    [InlineData("SELECT a FROM t WHERE")]
+    [InlineData("CREATE TABLE t (id")]
+    [InlineData("INSERT INTO t (a) VALUES (")]
+    public void ParseScript_of_a_malformed_script_throws_the_parser_error(string sql)
+    {
+        Assert.Throws<TranspilationException>(() => Parser.TSQL.FabricWarehouse.Api.ParseScript(sql));
+    }
+
+    [Fact]
+    public void AnalyzePartitions_reads_the_range_partition_of_a_create_table()
+    {
+        var integral = Assert.IsType<ExplicitIntegralPartitioning>(Parser.TSQL.FabricWarehouse.Analyzer.Partitions.AnalyzePartitions(
+            "CREATE TABLE dbo.s (id INT NOT NULL, amount DECIMAL(10,2)) WITH (PARTITION (id RANGE RIGHT FOR VALUES (100, 200)))"));
+        Assert.True(integral.IsRight);
+        Assert.Equal("PARTITION (id RANGE RIGHT FOR VALUES (100, 200))", integral.Definition);
+
+        var dates = Assert.IsType<DatePartitioning>(Parser.TSQL.FabricWarehouse.Analyzer.Partitions.AnalyzePartitions(
+            "CREATE TABLE dbo.s (d DATE) WITH (PARTITION (d RANGE LEFT FOR VALUES ('2020-01-01', '2021-01-01')))"));
+        Assert.False(dates.IsRight);
+
+        Assert.IsType<NoPartitioning>(Parser.TSQL.FabricWarehouse.Analyzer.Partitions.AnalyzePartitions("CREATE TABLE dbo.s (id INT)"));
+    }
+
+    [Fact]
+    public void Group_by_grouping_sets_keeps_one_set_per_parenthesized_list()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript("SELECT a, b, SUM(c) FROM t GROUP BY GROUPING SETS ((a, b), (a), ())");
+
+        var groupBy = Assert.IsType<SelectStatement>(Assert.Single(unit.Statements)).SelectClause.Body.Query.OrderByClause;
+        Assert.Equal(GroupByClauseType.GroupingSets, groupBy.GetClauseType());
+        var sets = Assert.IsType<OptionListNode>(groupBy.HavingClause).Items;
+        Assert.Equal([2, 1, 0], sets.Select(s => Assert.Single(s.Items).Members.Count));
+    }
+
+    [Fact]
+    public void Cleanup_makes_the_column_of_a_primary_key_added_by_alter_table_not_null()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "CREATE TABLE dbo.t1 (id INT, name VARCHAR(20));\n"
+            + "ALTER TABLE DBO.T1 ADD CONSTRAINT pk1 PRIMARY KEY NONCLUSTERED (id) NOT ENFORCED;\n"
+            + "ALTER TABLE dbo.t1 DROP COLUMN name;");
+        var statements = unit.Statements.Where(s => s is not EmptyStatement).ToList();
+
+        var add = Assert.IsType<AlterTableStatement3>(statements[1]);
+        Assert.Equal(AlterTableType.Add, add.GetAlterType());
+        var key = Assert.Single(add.ConstraintItems).Definition;
+        Assert.Equal((AlterTableConstraintType.PrimaryKey, "pk1"), (key.GetConstraintType(), key.ColumnRef.Name));
+        var drop = Assert.IsType<AlterTableStatement3>(statements[2]);
+        Assert.Equal(AlterTableDropItemType.DropColumn, Assert.Single(drop.PartitionItems).GetDropItemType());
+
+        Parser.TSQL.FabricWarehouse.Api.Cleanup(statements.Cast<Parser.Base.Interfaces.Ast.IStatement>().ToList());
+
+        var columns = Assert.IsType<CreateTableStatement3>(statements[0]).Columns.Select(c => c.DefaultValue).ToList();
+        Assert.Equal([NullabilityType.NotNull, NullabilityType.NotSpecified], columns.Select(c => c.GetNullability()));
+    }
+
+    [Fact]
+    public void An_atomic_block_keeps_its_options_and_statements()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "CREATE PROCEDURE p WITH NATIVE_COMPILATION, SCHEMABINDING AS BEGIN ATOMIC WITH "
+            + "(TRANSACTION ISOLATION LEVEL = SNAPSHOT, LANGUAGE = N'us_english') SELECT 1; SELECT 2; END");
+
+        var block = Assert.IsType<StatementAndBlockNode>(unit.GetAllChildrenRecursivelyOfType<StatementAndBlockNode>().Single());
+        Assert.Equal([AtomicSetOptionType.TransactionIsolationLevel, AtomicSetOptionType.Language], block.Blocks.Select(b => b.GetAtomicSetOption()));
+        Assert.Equal(TransactionIsolation.Snapshot, block.Blocks[0].GetTransactionIsolation());
+        Assert.Equal(2, block.Statements.Count(s => s is SelectStatement));
     }
 }

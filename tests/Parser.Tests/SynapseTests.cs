@@ -84,4 +84,74 @@ public class SynapseTests
         Assert.DoesNotContain(-1, names);
         Assert.Equal(names.OrderBy(i => i), names);
     }
+
+    [Fact]
+    public void ParseScript_reads_module_definitions_into_their_parts()
+    {
+        var unit = Parser.TSQL.Synapse.Api.ParseScript(
+            "CREATE VIEW dbo.v (a, b) WITH SCHEMABINDING AS SELECT x, y FROM dbo.t WITH CHECK OPTION\nGO\n"
+            + "ALTER PROCEDURE dbo.p @id INT, @name VARCHAR(10) = 'x' AS SELECT @id; UPDATE t SET name = @name WHERE id = @id\nGO\n"
+            + "CREATE TRIGGER tr ON dbo.t AFTER INSERT, UPDATE AS BEGIN SELECT 1; SELECT 2 END\nGO\n"
+            + "CREATE FUNCTION dbo.f (@a INT) RETURNS TABLE AS RETURN (SELECT x FROM t WHERE id = @a)");
+
+        var statements = unit.Statements.Where(s => s is not PassThroughStatement).ToList();
+        var view = Assert.IsType<CreateViewStatement3>(statements[0]);
+        Assert.Equal("v", view.Name.ObjectIdentifier.Name);
+        Assert.Equal(["a", "b"], view.Options.Select(o => o.Name));
+        Assert.Equal(ViewAttributeType.SchemaBinding, Assert.Single(view.ColumnSpec.Entries).GetAttributeType());
+        Assert.Equal(2, view.Select.SelectClause.Body.Query.SelectClause.Nodes.Count);
+        Assert.True(view.GetIsWithCheck());
+
+        var procedure = Assert.IsType<CompoundStatement8>(statements[1]);
+        Assert.Equal(["@id", "@name"], procedure.Clauses.Select(c => c.Target.Name));
+        Assert.Collection(procedure.Statements, s => Assert.IsType<SelectStatement>(s), s => Assert.IsType<UpdateStatement2>(s));
+
+        var trigger = Assert.IsType<CreateTriggerStatement>(statements[2]);
+        Assert.Equal(("tr", "t", TriggerType.After), (trigger.Name.ObjectIdentifier.Name, trigger.Owner.ObjectIdentifier.Name, trigger.GetTriggerType()));
+        Assert.Equal(2, trigger.Attributes.Count);
+        Assert.Equal(2, trigger.BodyStatements.Count);
+
+        var function = Assert.IsType<CreateFunctionStatement>(statements[3]);
+        Assert.Equal(FunctionType.Select, function.GetFunctionType());
+        Assert.Equal("@a", Assert.Single(function.Parameters).Target.Name);
+        Assert.NotNull(function.Declaration);
+    }
+
+    [Fact]
+    public void ParseScript_reads_grant_truncate_set_and_alter_table()
+    {
+        var unit = Parser.TSQL.Synapse.Api.ParseScript(
+            "GRANT SELECT, INSERT ON dbo.t TO u1, u2 WITH GRANT OPTION;"
+            + "TRUNCATE TABLE dbo.t WITH (PARTITIONS (1, 3 TO 5));"
+            + "SET NOCOUNT, XACT_ABORT ON;"
+            + "SET @total += 1;"
+            + "ALTER TABLE dbo.t ADD c1 INT NOT NULL DEFAULT 0;"
+            + "ALTER TABLE dbo.t DROP COLUMN a, b;"
+            + "ALTER TABLE dbo.t ALTER COLUMN a DECIMAL(10,2) NULL");
+
+        var grant = Assert.IsType<PrivilegeStatement3>(unit.Statements[0]);
+        Assert.Equal([PermissionType.Select, PermissionType.Insert], grant.Columns.Select(p => p.GetPermission()));
+        Assert.Equal("t", grant.Grantor.ObjectIdentifier.Name);
+        Assert.Equal(["u1", "u2"], grant.Grantees.Select(g => g.ObjectIdentifier.Name));
+        Assert.True(grant.GetWithGrantOption());
+
+        var truncate = Assert.IsType<CompoundStatement2>(unit.Statements[1]);
+        Assert.Equal([TruncateItemType.PartitionNumberExpression, TruncateItemType.Range], truncate.Statements.Select(i => i.GetItemType()));
+
+        var options = Assert.IsType<WrapperStatementNode>(unit.Statements[2]);
+        Assert.Equal(SetType.OnOffItems, options.GetSetKind());
+        Assert.Equal([SetOnOffItemType.NoCount, SetOnOffItemType.XactAbort], options.Items.Select(i => i.GetItemType()));
+        Assert.Equal(OnOffType.On, options.VariableDesignator.GetOnOff());
+        var assignment = Assert.IsType<WrapperStatementNode>(unit.Statements[3]);
+        Assert.Equal((SetType.LocalVarOperation, AssignmentOperatorType.AdditionAssignment), (assignment.GetSetKind(), assignment.GetAssignmentKind()));
+
+        var add = Assert.IsType<AlterTableStatement3>(unit.Statements[4]);
+        var column = Assert.Single(add.ConstraintItems).Options;
+        Assert.Equal(("c1", AlterTableColumnDefinitionItemType.NotNull), (column.NameNode.Name, Assert.Single(column.HeaderItems).GetAlterItemType()));
+        var drop = Assert.IsType<AlterTableStatement3>(unit.Statements[5]);
+        Assert.Equal(["a", "b"], drop.PartitionItems.Select(i => i.DropItems[0].ObjectIdentifier.Name));
+        var alter = Assert.IsType<AlterTableStatement3>(unit.Statements[6]);
+        Assert.Equal(AlterTableType.AlterColumn, alter.GetAlterType());
+        Assert.Equal(("a", "10", "2"), (alter.Storage.OldTypeNode.Name, alter.Storage.PrecisionNode.GetName(), alter.Storage.ScaleNode.GetName()));
+    }
 }

@@ -590,12 +590,12 @@ namespace Parser.TSQL.Base
         }
 
         /// <summary>
-        /// Writes the GROUP BY keyword, raises Level and starts a new line. It then writes either
+        /// Writes the filter clause keyword, raises Level and starts a new line. It then writes either
         /// the Extra branch or Expression, never both, and restores Level.
         /// </summary>
         internal void PrintCheckConstraintBody(WhereClause2 node)
         {
-            KeywordSpace("GROUP BY");
+            KeywordSpace(StringResolver.GetString(-322481723));
             // Raised directly and lowered through DecreaseLevel, so the pair stays balanced.
             // DecreaseLevel's zero check cannot fire here unless Level was already negative on
             // entry.
@@ -999,7 +999,7 @@ namespace Parser.TSQL.Base
         }
 
         /// <summary>
-        /// When writeOrderPhrase is false, the VALUES keyword starts on a new line and the items
+        /// When writeOrderPhrase is false, the ordering keyword starts on a new line and the items
         /// are indented one level deeper, and Level is lowered again at the end. When it is true,
         /// Level is not changed, so the caller's indentation is used.
         /// </summary>
@@ -1008,13 +1008,13 @@ namespace Parser.TSQL.Base
             if (!writeOrderPhrase)
                 NewLine();
 
-            KeywordSpace("VALUES");
+            KeywordSpace(StringResolver.GetString(-322482161));
             if (!writeOrderPhrase)
             {
                 Level++;
                 NewLine();
             }
-            // Each assignment's Clause is written with an optional ROW after it, followed by a
+            // Each assignment's Clause is written with an optional descending keyword after it, followed by a
             // comma separator. The one TrimPosition after the loop comes before any OFFSET text.
             foreach (var orderByClause in node.Assignments)
             {
@@ -1022,7 +1022,7 @@ namespace Parser.TSQL.Base
                 if (orderByClause.GetEnabled())
                 {
                     Space();
-                    Keyword("ROW");
+                    Keyword(StringResolver.GetString(-322466815));
                 }
                 ListCommaSpace();
             }

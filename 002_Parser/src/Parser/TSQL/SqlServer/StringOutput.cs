@@ -15,6 +15,10 @@ using Parser.Base;
 using Parser.Base.Interfaces.Ast;
 using Parser.Omni;
 using Parser.TSQL.Base;
+using ColumnConstraintType = Parser.TSQL.Base.ColumnConstraintType;
+using IndexType = Parser.TSQL.Base.IndexType;
+using KeyClusteredType = Parser.TSQL.Base.KeyClusteredType;
+using TableConstraintType = Parser.TSQL.Base.TableConstraintType;
 
 namespace Parser.TSQL.SqlServer;
 

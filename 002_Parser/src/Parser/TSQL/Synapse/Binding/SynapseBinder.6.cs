@@ -17,7 +17,6 @@ using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
 using Parser.TSQL.Synapse.Ast;
 using static Parser.TSQL.Base.BaseTSqlSemanticEngine;
-using AffectedObject = Parser.Base.Binding.AffectedObject;
 using CompilationUnit = Parser.TSQL.Synapse.Ast.CompilationUnit;
 using ContextInfo = Parser.Base.Binding.ContextInfo;
 using System.Diagnostics.CodeAnalysis;

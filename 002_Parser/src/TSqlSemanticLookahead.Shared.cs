@@ -1,0 +1,68 @@
+/*
+ * Helpers and text fallbacks that two or more T-SQL parser classes held with the same bodies and
+ * node types, kept once here (a class's own method of the same name and signature hides one).
+ * The fallbacks read a rare clause as text (the node covers its tokens, no finer parts): list
+ * items, parenthesized option groups, calls, BEGIN ... END blocks. ParseSizeUnit reads the unit
+ * word after a size.
+ */
+using Parser.Base;
+using Parser.TSQL.Base;
+using Parser.TSQL.Base.Ast;
+
+internal abstract partial class TSqlSemanticLookahead
+{
+    /// <summary>
+    /// Reads a comma-separated list of items as text up to the closing parenthesis at its own
+    /// depth, which is left for the caller.
+    /// </summary>
+    private protected bool ReadListText<T>(T node, out T result) where T : AstNode
+    {
+        if (!ReadItemText(node, out result))
+            return false;
+        while (GetLookAheadTokenKind() == TokenId.Comma)
+        {
+            Advance();
+            if (!ReadItemText(node, out result))
+                return false;
+        }
+        return true;
+    }
+
+    /// <summary>The size unit word after a number (KB, MB, GB, TB), consumed; null when none follows.</summary>
+    private protected SizeUnit? ParseSizeUnit()
+    {
+        SizeUnit? unit = GetLookAheadTokenKind() switch
+        {
+            TokenId.Kb => SizeUnit.kB,
+            TokenId.Mb => SizeUnit.MB,
+            TokenId.Gb => SizeUnit.GB,
+            TokenId.Tb => SizeUnit.TB,
+            _ => null,
+        };
+        if (unit is not null) Advance();
+        return unit;
+    }
+
+    private protected bool ParseAbortAfterWaitStatement(out AbortAfterWaitStatement node) => ReadListText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
+    private protected bool ParseAlterColumnItem(out AlterColumnNode2 node) => ReadWordText(new AlterColumnNode2(LookAheadToken.TextRange), out node);
+    private protected bool ParseAtomicBlock(out StatementAndBlockNode node) => ReadBlockText(new StatementAndBlockNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseBlock(out BlockNode node) => ReadParenthesizedText(new BlockNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseCharIndexCall(out ChildFiveNode node) => ReadCallText(new ChildFiveNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseComputedColumn(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseCumeDistCall(out SingleChildNode4 node) => ReadCallText(new SingleChildNode4(LookAheadToken.TextRange), out node);
+    private protected bool ParseDatabaseMirroringOptions(out ItemListNode14 node) => ReadParenthesizedText(new ItemListNode14(LookAheadToken.TextRange), out node);
+    private protected bool ParseOpenDataSource(out ComparisonNode node) => ReadCallText(new ComparisonNode(LookAheadToken.TextRange), out node);
+    private protected bool ParsePercentRankCall(out ParenthesizedNode2 node) => ReadCallText(new ParenthesizedNode2(LookAheadToken.TextRange), out node);
+    private protected bool ParsePeriodForSystemTime(out PairNode10 node) => ReadCallText(new PairNode10(LookAheadToken.TextRange), out node);
+    private protected bool ParseProtocolOptions(out QueryExpression3 node) => ReadParenthesizedText(new QueryExpression3(LookAheadToken.TextRange), out node);
+    private protected bool ParseQueueAction(out QueueAlterStatement node) => ReadItemText(new QueueAlterStatement(LookAheadToken.TextRange), out node);
+    private protected bool ParseQueueSettings(out QueueSettingsNode node) => ReadItemText(new QueueSettingsNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseResourcePoolDefinition(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
+    private protected bool ParseServiceBrokerOptions(out ListNode3 node) => ReadParenthesizedText(new ListNode3(LookAheadToken.TextRange), out node);
+    private protected bool ParseStatisticsOption(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseWithinGroupClause(out FlaggedListNode node) => ReadCallText(new FlaggedListNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseWaitAtLowPriority(out AbortAfterWaitStatement node) => ReadWordText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
+    private protected bool ParseTableConstraint(out AlterTableConstraint node) => ReadItemText(new AlterTableConstraint(LookAheadToken.TextRange), out node);
+    private protected bool ParseColumnDefinition(out ClauseListNode2 node) => ReadItemText(new ClauseListNode2(LookAheadToken.TextRange), out node);
+    private protected bool ParseXmlNamespaces(out ColumnListNode3 node) => ReadCallText(new ColumnListNode3(LookAheadToken.TextRange), out node);
+}

@@ -1,0 +1,133 @@
+using System.Linq;
+using Parser.Base;
+using Parser.TSQL.Base;
+using Xunit;
+
+namespace Parser.Tests;
+
+// The SQL Server dialect: TSqlLexer2 + AlterStatementParser (issue 7).
+public class SqlServerTests
+{
+    [Fact]
+    public void ParseScript_gives_a_create_table_with_its_columns_types_and_constraints()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "CREATE TABLE dbo.Orders (\n"
+            + "  Id INT NOT NULL PRIMARY KEY,\n"
+            + "  CustomerId INT NOT NULL,\n"
+            + "  Name NVARCHAR(100) NULL DEFAULT 'x',\n"
+            + "  Amount DECIMAL(10, 2) CHECK (Amount > 0),\n"
+            + "  CONSTRAINT FK_Orders_Customers FOREIGN KEY (CustomerId) REFERENCES dbo.Customers (Id)\n"
+            + ");");
+
+        var table = Assert.IsType<CreateTableStatement7>(Assert.Single(unit.Statements));
+        Assert.Equal(("dbo", "Orders"), (table.TableName.SchemaIdentifier.Name, table.TableName.ObjectIdentifier.Name));
+
+        var columns = table.GetColumns();
+        Assert.Equal(["Id", "CustomerId", "Name", "Amount"], columns.Select(c => c.Name.Name));
+        Assert.Equal([DataType.Int, DataType.Int, DataType.NVarchar, DataType.Decimal], columns.Select(c => c.DataType.GetDataType()));
+        Assert.Equal([NullabilityType.NotNull, NullabilityType.NotNull, NullabilityType.Null, NullabilityType.NotSpecified],
+            columns.Select(c => c.GetNullability()));
+        Assert.Equal(("10", "2"), (columns[3].DataType.FirstChild.GetName(), columns[3].DataType.SecondChild.GetName()));
+
+        Assert.Equal(ColumnConstraintType.PrimaryKey, Assert.Single(columns[0].Options).GetConstraintType());
+        var defaultValue = Assert.Single(columns[2].Options).Reference;
+        Assert.Equal("'x'", Assert.IsType<QuotedStringLiteral>(defaultValue.Option).GetName());
+        var check = Assert.IsType<ColumnConstraint3>(Assert.Single(columns[3].Options));
+        Assert.Equal(OperatorType.GreaterThan, Assert.IsType<BinaryExpression2>(check.ConstraintName.Operand).GetOperatorType());
+
+        var foreignKey = Assert.Single(table.GetConstraints());
+        Assert.Equal(TableConstraintType.ForeignKey, foreignKey.GetConstraintType());
+        Assert.Equal("FK_Orders_Customers", foreignKey.Expression.ObjectIdentifier.Name);
+        Assert.Equal("Customers", foreignKey.SecondOption.ReferencedTable.ObjectIdentifier.Name);
+        Assert.Equal(("CustomerId", "Id"), (Assert.Single(foreignKey.SecondOption.Columns).Name, Assert.Single(foreignKey.SecondOption.ReferencedColumns).Name));
+    }
+
+    [Fact]
+    public void ParseScript_gives_a_select_with_a_join_and_an_insert_with_a_column_list()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "SELECT a.id, COUNT(*) FROM dbo.t1 a INNER JOIN t2 b ON a.id = b.id;\n"
+            + "INSERT INTO dbo.t1 (id, name) VALUES (1, 'x');");
+
+        Assert.Equal(2, unit.Statements.Count);
+        var select = Assert.IsType<SelectStatement>(unit.Statements[0]);
+        var query = select.SelectClause.Body.Query;
+        var items = query.SelectClause.Nodes.Cast<AssignmentNode2>().Select(n => n.Value).ToList();
+        var column = Assert.IsType<FullyQualifiedNameNode>(items[0]);
+        Assert.Equal(("a", "id"), (column.SchemaIdentifier.Name, column.ObjectIdentifier.Name));
+        var count = Assert.IsType<QueryOptionsNode>(items[1]);
+        Assert.Equal("COUNT", count.Name.ObjectIdentifier.Name);
+        Assert.IsType<SimpleNode>(Assert.Single(count.Options).Operand);
+
+        var join = Assert.Single(query.GroupByClause.TableSources).JoinedTable;
+        Assert.Equal(TableJoinType.InnerJoin, join.Modifier.GetJoinType());
+        var left = Assert.IsType<NamedObjectReference>(join.Left.TableReference);
+        var right = Assert.IsType<NamedObjectReference>(join.Right.TableReference);
+        Assert.Equal(("dbo", "t1", "a"), (left.Name.SchemaIdentifier.Name, left.Name.ObjectIdentifier.Name, left.Alias.Name));
+        Assert.Equal(("t2", "b"), (right.Name.ObjectIdentifier.Name, right.Alias.Name));
+        var on = Assert.IsType<BinaryExpression2>(join.Target);
+        Assert.Equal(OperatorType.Equality, on.GetOperatorType());
+
+        var insert = Assert.IsType<InsertStatement>(unit.Statements[1]);
+        Assert.Equal("t1", insert.TableName.ObjectIdentifier.Name);
+        Assert.Equal(["id", "name"], insert.Columns.Select(c => c.ObjectIdentifier.Name));
+        Assert.Equal(2, Assert.Single(insert.Values).Entries.Count);
+    }
+
+    [Fact]
+    public void ParseScript_of_a_malformed_script_gives_the_parser_error()
+    {
+        Assert.Throws<TranspilationException>(() => Parser.TSQL.SqlServer.Api.ParseScript("CREATE TABLE t (id INT,, x);"));
+
+        var result = Parser.TSQL.SqlServer.Api.ParseScript("SELECT 1; SELECT FROM WHERE;", out _, out var unit);
+        Assert.True(result.Failed);
+        Assert.Single(unit.SyntaxErrors);
+        Assert.IsType<SelectStatement>(unit.Statements[0]);
+    }
+
+    [Fact]
+    public void Is_null_tests_and_begin_end_blocks_parse_as_their_nodes()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "IF @x IS NOT NULL BEGIN PRINT 'a'; SELECT b FROM t WHERE c IS NULL; END");
+
+        var ifElse = Assert.IsType<IfElseStatement>(Assert.Single(unit.Statements));
+        var notNull = Assert.IsType<NotExpression2>(ifElse.Condition);
+        Assert.True(notNull.IsNegated());
+        var block = Assert.IsType<StatementBlock3>(ifElse.ThenStatement);
+        Assert.Equal(2, block.Statements.Count);
+        var where = Assert.IsType<SelectStatement>(block.Statements[1]).SelectClause.Body.Query.HavingClause;
+        Assert.False(Assert.IsType<NotExpression2>(where.Expression).IsNegated());
+    }
+
+    [Fact]
+    public void GetMetadata_of_a_parsed_create_table_gives_its_key_and_check_constraints()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "CREATE TABLE dbo.o (id INT NOT NULL PRIMARY KEY, cid INT, qty INT CHECK (qty > 0), "
+            + "CONSTRAINT fk FOREIGN KEY (cid) REFERENCES dbo.c (id));");
+
+        var metadata = Assert.IsType<CreateTableStatement7>(Assert.Single(unit.Statements)).GetMetadata();
+
+        Assert.Equal([Meta.Model.ConstraintType.PrimaryKey, Meta.Model.ConstraintType.Check, Meta.Model.ConstraintType.ForeignKey],
+            metadata.Select(d => d.Type));
+        Assert.Equal(["id"], metadata[0].PrimaryKeyColumns.Select(c => c.ToString()));
+        Assert.NotNull(metadata[1].CheckConstraint);
+        Assert.Equal("cid", Assert.Single(metadata[2].ForeignKeyColumns).ToString());
+        Assert.Equal("id", Assert.Single(metadata[2].ReferencedColumns).ToString());
+    }
+
+    [Fact]
+    public void AsOmni_gives_the_omni_statements_of_a_parsed_script()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "CREATE TABLE t (id INT IDENTITY(1, 1) NOT NULL, name NVARCHAR(20)); SELECT id FROM t;");
+
+        var omni = Parser.TSQL.SqlServer.Api.AsOmni(unit.Statements.Cast<Parser.TSQL.Base.Ast.Statement>());
+
+        var table = Assert.IsType<Parser.Omni.Ast.CreateTable>(omni[0]);
+        Assert.Equal(["id", "name"], table.Items.Select(i => i.Column.Name.Name));
+        Assert.IsType<Parser.Omni.Ast.Select>(omni[1]);
+    }
+}
