@@ -14,15 +14,11 @@ using Parser.TSQL.Base.Ast;
 
 internal sealed partial class AlterStatementParser
 {
-    /// <summary>
-    /// The keywords ParseFunctionCall(out TypedNodeBase) dispatches on; ROW_NUMBER, RANK and
-    /// DENSE_RANK are left out while the base reads those calls as statement text, so they are
-    /// read as windowed calls by ParseNameOperand.
-    /// </summary>
+    /// <summary>The keywords ParseFunctionCall(out TypedNodeBase) dispatches on.</summary>
     private static readonly byte[] BuiltInCallTokens = Union(_specialFormFunctionTokens, TokenSet(
         TokenId.Contains, TokenId.Freetext, TokenId.Left, TokenId.Right, TokenId.Charindex,
         TokenId.Percentile_Cont, TokenId.Percentile_Disc, TokenId.Approx_Percentile_Cont,
-        TokenId.Approx_Percentile_Disc, TokenId.Ntile,
+        TokenId.Approx_Percentile_Disc, TokenId.Row_Number, TokenId.Rank, TokenId.Dense_Rank, TokenId.Ntile,
         TokenId.Cume_Dist, TokenId.First_Value, TokenId.Lag, TokenId.Last_Value, TokenId.Lead,
         TokenId.Percent_Rank, TokenId.Isjson, TokenId.Json_Object));
 

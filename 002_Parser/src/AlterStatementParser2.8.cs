@@ -277,6 +277,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 				case TokenId.Between:
 				case TokenId.In:
+				case TokenId.Is:
 				case TokenId.Like:
 				case TokenId.Not:
 					newBindingPower = 3;
@@ -617,7 +618,21 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 						// tested value.
 						SqlExpression booleanLeftExpression = leftExpression;
 
-						if (GetLookAheadTokenKind() == TokenId.Between
+						// IS [NOT] NULL: the tested value in Operand and NOT as the negated flag of
+						// a NotExpression2, as AstConverter and the printer read it.
+						if (GetLookAheadTokenKind() == TokenId.Is)
+						{
+							Advance();
+							NotExpression2 isNull = new NotExpression2(RangeFrom(startOffset))
+							{
+								Operand = booleanLeftExpression
+							};
+							isNull.SetNegated(TryConsumeToken(TokenId.Not));
+							if (!TryConsumeToken(TokenId.Null))
+								return false;
+							booleanLeftExpression = isNull;
+						}
+						else if (GetLookAheadTokenKind() == TokenId.Between
 							|| GetLookAheadTokenKind() == TokenId.In
 							|| GetLookAheadTokenKind() == TokenId.Like
 							|| GetLookAheadTokenKind() == TokenId.Not)

@@ -228,12 +228,18 @@ internal partial class AlterStatementParser2
                     return false;
                 }
 
-                if (!AheadIsIdentifier() && GetLookAheadTokenKind() is not (TokenId.Dot or TokenId.TempVar))
+                FullyQualifiedNameNode name;
+                if (GetLookAheadTokenKind() is TokenId.Coalesce or TokenId.Nullif && AheadTwoIs(TokenId.OpenParen))
+                {
+                    // COALESCE and NULLIF are reserved words called as plain functions by name.
+                    Advance();
+                    name = FullyQualifiedNameNode.CreateFromObject(TokenText);
+                }
+                else if (!AheadIsIdentifier() && GetLookAheadTokenKind() is not (TokenId.Dot or TokenId.TempVar))
                 {
                     return false;
                 }
-
-                if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name)) return false;
+                else if (!ParseMultiPartIdentifier(out name)) return false;
                 if (GetLookAheadTokenKind() != TokenId.OpenParen)
                 {
                     expr = name;

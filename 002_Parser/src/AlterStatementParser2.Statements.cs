@@ -31,7 +31,77 @@ internal partial class AlterStatementParser2
 
     private bool ParseCreateGeneric(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
 
-    private bool ParseCreateIndex(out AlterIndexStatement2 node) => ParseStatementText(new AlterIndexStatement2(LookAheadToken.TextRange), false, out node);
+    /// <summary>
+    /// CREATE [UNIQUE] [CLUSTERED | NONCLUSTERED] [COLUMNSTORE] INDEX name ON table [( column
+    /// [ASC | DESC], ... )] [WITH ( option, ... )], in the slots the printer and the binder read:
+    /// the index name in Table, the table in Source, the kind in the index type, the columns of a
+    /// clustered columnstore index in Columns and the key columns of the others in IncludedColumns
+    /// (descending flagged); DROP_EXISTING = ON | OFF in Options, other WITH options read and not
+    /// kept. CREATE has been consumed.
+    /// </summary>
+    private bool ParseCreateIndex(out AlterIndexStatement2 node)
+    {
+        node = new AlterIndexStatement2(LookAheadToken.TextRange);
+        bool unique = TryConsumeToken(TokenId.Unique);
+        var type = IndexType.Invalid;
+        if (TryConsumeToken(TokenId.Clustered))
+            type = TryConsumeToken(TokenId.Columnstore) ? IndexType.ClusteredColumnstore : IndexType.Clustered;
+        else if (TryConsumeToken(TokenId.Nonclustered))
+            type = TryConsumeToken(TokenId.Columnstore) ? IndexType.NonClusteredColumnstore : IndexType.NonClustered;
+        else if (TryConsumeToken(TokenId.Columnstore))
+            type = IndexType.Columnstore;
+        else if (unique)
+            type = IndexType.Unique;
+        node.SetIndexType(type);
+        if (!TryConsumeToken(TokenId.Index)) return false;
+        if (!ParseIdentifier(out SimpleName indexName)) return false;
+        node.Table = FullyQualifiedNameNode.CreateFromObject(indexName.Name);
+        if (!TryConsumeToken(TokenId.On)) return false;
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode table)) return false;
+        node.Source = table;
+        if (TryConsumeToken(TokenId.OpenParen))
+        {
+            do
+            {
+                if (!ParseIdentifier(out SimpleName column)) return false;
+                bool descending = GetLookAheadTokenKind() == TokenId.Desc;
+                if (GetLookAheadTokenKind() is TokenId.Asc or TokenId.Desc)
+                    Advance();
+                if (type == IndexType.ClusteredColumnstore)
+                    node.Columns.Add(column);
+                else
+                    node.IncludedColumns.Add(ConstraintEntry.Create(FullyQualifiedNameNode.CreateFromObject(column.Name), descending));
+            }
+            while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+        if (TryConsumeToken(TokenId.With))
+        {
+            if (!TryConsumeToken(TokenId.OpenParen)) return false;
+            do
+            {
+                if (AheadIsTokenSequence(TokenId.Drop_Existing, TokenId.Equality))
+                {
+                    Advance();
+                    Advance();
+                    if (!ParseOnOffOption(out OnOffOptionNode dropExisting)) return false;
+                    node.Options = dropExisting;
+                    continue;
+                }
+                int depth = 0;
+                while (HasLookAheadToken && (depth > 0 || GetLookAheadTokenKind() is not (TokenId.Comma or TokenId.CloseParen)))
+                {
+                    if (GetLookAheadTokenKind() == TokenId.OpenParen) depth++;
+                    else if (GetLookAheadTokenKind() == TokenId.CloseParen) depth--;
+                    Advance();
+                }
+            }
+            while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
 
     private bool ParseDropAvailabilityGroup(out NamedFlagStatement node) => ParseStatementText(new NamedFlagStatement(LookAheadToken.TextRange), false, out node);
 

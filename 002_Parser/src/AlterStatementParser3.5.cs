@@ -340,6 +340,16 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 									break;
 								}
 
+								// A column reference (a name not followed by an opening parenthesis) or a
+								// call: ParseNameOperand reads the name and, when "(" follows, the
+								// arguments.
+								if (AheadIsIdentifier())
+								{
+									if (!ParseNameOperand(out SqlExpression nameOperand)) return false;
+									constant = nameOperand;
+									break;
+								}
+
 								if (AheadIsExpressionStart())
 								{
 									if (!ParseQueryOptions(out QueryOptionsNode numericScalarFunction))

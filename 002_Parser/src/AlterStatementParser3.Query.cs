@@ -75,15 +75,44 @@ internal sealed partial class AlterStatementParser3
     }
 
     /// <summary>
-    /// A function call: name ( [ * | argument [ , ... ] ] ), the name in Name and each argument
-    /// (ALL or DISTINCT, then DEFAULT or an expression, read by ParseAggregateArgument) in Options;
-    /// the "*" of COUNT(*) becomes a SimpleNode operand.
+    /// A function call: name ( [ * | argument [ , ... ] ] ), the name in Name and the arguments in
+    /// Options (ParseCallArguments).
     /// </summary>
     private bool ParseQueryOptions(out QueryOptionsNode function)
     {
         function = new QueryOptionsNode(LookAheadToken.TextRange);
         if (!ParseMultipartName(out FullyQualifiedNameNode name)) return false;
         function.Name = name;
+        return ParseCallArguments(function);
+    }
+
+    /// <summary>
+    /// A name in an expression: a column reference (the multi-part name itself) or, when "("
+    /// follows, a call (QueryOptionsNode) whose arguments ParseCallArguments reads.
+    /// </summary>
+    private bool ParseNameOperand(out SqlExpression operand)
+    {
+        operand = null;
+        var start = LookAheadToken.StartOffset;
+        if (!ParseMultipartName(out FullyQualifiedNameNode name)) return false;
+        if (GetLookAheadTokenKind() != TokenId.OpenParen)
+        {
+            operand = name;
+            return true;
+        }
+        var call = new QueryOptionsNode(RangeFrom(start)) { Name = name };
+        if (!ParseCallArguments(call)) return false;
+        operand = call;
+        return true;
+    }
+
+    /// <summary>
+    /// A call's ( [ * | argument [ , ... ] ] ): each argument (ALL or DISTINCT, then DEFAULT or an
+    /// expression, read by ParseAggregateArgument) in Options; the "*" of COUNT(*) becomes a
+    /// SimpleNode operand.
+    /// </summary>
+    private bool ParseCallArguments(QueryOptionsNode function)
+    {
         if (!TryConsumeToken(TokenId.OpenParen)) return false;
         if (GetLookAheadTokenKind() == TokenId.Multiplication && AheadTwoIs(TokenId.CloseParen))
         {

@@ -22,8 +22,12 @@ internal sealed partial class AlterStatementParser3
     /// <summary>Same signs as UnaryOperatorStartSet.</summary>
     private static readonly byte[] UnaryExpressionTokens = UnaryOperatorStartSet;
 
-    /// <summary>Same signs as UnaryOperatorStartSet.</summary>
-    private static readonly byte[] UnaryOperandFirstSet = UnaryOperatorStartSet;
+    /// <summary>
+    /// A signed number (ParseUnaryOperand2: an optional sign, then the literal ParseNumericLiteral
+    /// reads): the signs and the integer, real and hex literals.
+    /// </summary>
+    private static readonly byte[] UnaryOperandFirstSet = Union(UnaryOperatorStartSet,
+        TokenSet(TokenId.IntegerLiteral, TokenId.RealLiteral, TokenId.HexIntegerLiteral));
 
     /// <summary>The assignment operators of SET @v op= value.</summary>
     private static readonly byte[] VariableAssignmentTokens = TokenSet(TokenId.Equality, TokenId.AdditionAssignment, TokenId.SubtractionAssignment, TokenId.MultiplicationAssignment,

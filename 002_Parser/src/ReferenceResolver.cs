@@ -184,7 +184,7 @@ internal static class ReferenceResolver
         // Every binary expression in the whole statement is collected, and they are checked in
         // list order. The first one with the parameter on either side and a resolved column on the
         // other wins; later ones are ignored.
-        OwnedList<BinaryExpression2> binComparisonExprs = node.GetAllChildrenRecursivelyOfType<BinaryExpression2>();
+        var binComparisonExprs = node.GetAllChildrenRecursivelyOfType<BinaryExpression2>();
         foreach (BinaryExpression2 expr in binComparisonExprs.Where(a => a.Left.IsEqual(name) || a.Right.IsEqual(name)))
         {
             ReferenceData? result = GetComparison(expr, name);
@@ -205,7 +205,7 @@ internal static class ReferenceResolver
     {
         // Same first-match scan as the binary search, but over ternary expressions, where the
         // parameter may sit in any of the three operands.
-        OwnedList<TernaryExpression> betweenExprs = node.GetAllChildrenRecursivelyOfType<TernaryExpression>();
+        var betweenExprs = node.GetAllChildrenRecursivelyOfType<TernaryExpression>();
         foreach (TernaryExpression expr in betweenExprs.Where(a => a.HasAnyMatch(name)))
         {
             ReferenceData? result = GetComparison(expr, name);
@@ -343,15 +343,15 @@ internal static class ReferenceResolver
             or DataType.Decimal
             or DataType.Int
             or DataType.SmallInt
-            or DataType.TinyInt       => ColumnType.Number,
+            or DataType.TinyInt       => ColumnType.DECIMAL,
                DataType.Bit
-            or DataType.Binary        => ColumnType.Bool,
+            or DataType.Binary        => ColumnType.BOOLEAN,
                DataType.Date
             or DataType.DateTime
             or DataType.DateTime2
             or DataType.DateTimeOffset
             or DataType.SmallDateTime
-            or DataType.Time          => ColumnType.Date,
+            or DataType.Time          => ColumnType.DATETIME,
                DataType.SysName
             or DataType.Text
             or DataType.Varchar
@@ -364,8 +364,8 @@ internal static class ReferenceResolver
             or DataType.NVarchar
             or DataType.NVarcharMax
             or DataType.SqlVariant
-            or DataType.Xml           => ColumnType.Character,
-               DataType.HierarchyId   => ColumnType.HierarchyId,
+            or DataType.Xml           => ColumnType.NVARCHAR,
+               DataType.HierarchyId   => ColumnType.HIERARCHYID,
                _                      => null
            };
 }

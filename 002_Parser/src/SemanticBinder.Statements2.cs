@@ -71,11 +71,11 @@ internal sealed partial class TSqlClauseParser
         {
             Advance();
 
-            // After WITH, a name is chosen when the aylm table has a nonzero entry for the
+            // After WITH, a name is chosen when the ObjectNameStartTokens table has a nonzero entry for the
             // lookahead id or the lookahead is an identifier. Otherwise an opening parenthesis
             // starts a column list. Any other token fails even though WITH has already been
             // consumed.
-            if (aylm[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+            if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
             {
                 if (!ParseColumnReference(out FullyQualifiedNameNode tableName))
                 {
@@ -294,10 +294,10 @@ internal sealed partial class TSqlClauseParser
         }
         result.Clause = intExpr;
 
-        // The ayji table gates the modifier check. If it flags a token that is not Asc, Desc or
+        // The SortDirectionTokens table gates the modifier check. If it flags a token that is not Asc, Desc or
         // Using, the item fails instead of ending, so the table and the switch below must stay in
         // agreement.
-        if (ayji[(int)LookAheadToken.Id] != 0)
+        if (SortDirectionTokens[(int)LookAheadToken.Id] != 0)
         {
             switch (GetLookAheadTokenKind())
             {
@@ -420,7 +420,7 @@ internal sealed partial class TSqlClauseParser
                 }
                 result.Lead = variableRef;
             }
-            else if (aylm[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+            else if (ObjectNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
             {
                 if (!ParseColumnReference(out FullyQualifiedNameNode columnRef))
                 {
@@ -671,7 +671,7 @@ internal sealed partial class TSqlClauseParser
     }
 
     /// <summary>
-    /// Skips the leading token and requires JOIN right after it. The node from ics is stored in
+    /// Skips the leading token and requires JOIN right after it. The node from ParseQueryOptions is stored in
     /// Subquery.
     /// </summary>
     private bool ParseOwnerClause(out SubqueryStatement result)
@@ -684,7 +684,7 @@ internal sealed partial class TSqlClauseParser
             return false;
         }
 
-        if (!ics(out var tableReference))
+        if (!ParseQueryOptions(out var tableReference))
         {
             return false;
         }
@@ -807,7 +807,7 @@ internal sealed partial class TSqlClauseParser
     }
 
     /// <summary>
-    /// Skips the leading token, reads the target through igq into Target, and then requires an
+    /// Skips the leading token, reads the target through ParseAliasedTarget into Target, and then requires an
     /// alias name in Condition. AS is optional, but unlike the alias in ParseOpenRowset the name
     /// itself is mandatory.
     /// </summary>
@@ -816,7 +816,7 @@ internal sealed partial class TSqlClauseParser
         result = new ThreePartNode2(LookAheadToken.TextRange);
         Advance();
 
-        if (!igq(out var what))
+        if (!ParseAliasedTarget(out var what))
         {
             return false;
         }
@@ -1055,11 +1055,11 @@ internal sealed partial class TSqlClauseParser
             }
         }
 
-        // The default value after "=" is parsed through hrt and stored in Value.
+        // The default value after "=" is parsed through ParseOrExpression and stored in Value.
         if (GetLookAheadTokenKind() == TokenId.Equality)
         {
             Advance();
-            if (!hrt(out var defaultExpr))
+            if (!ParseOrExpression(out var defaultExpr))
             {
                 return false;
             }
@@ -1181,9 +1181,9 @@ internal sealed partial class TSqlClauseParser
                 }
                 result.SecondOperand = threshold;
 
-                // The threshold also needs one trailing token whose ayla entry is nonzero. That
+                // The threshold also needs one trailing token whose RetentionUnitTokens entry is nonzero. That
                 // token is consumed but not stored, and its absence fails the whole filter.
-                if (ayla[(int)LookAheadToken.Id] != 0)
+                if (RetentionUnitTokens[(int)LookAheadToken.Id] != 0)
                 {
                     Advance();
                 }
@@ -1282,12 +1282,12 @@ internal sealed partial class TSqlClauseParser
                     return false;
                 }
 
-                // After a closing parenthesis, a dot introduces a further reference parsed by ics
+                // After a closing parenthesis, a dot introduces a further reference parsed by ParseQueryOptions
                 // and stored in OrderBy.
                 if (GetLookAheadTokenKind() == TokenId.Dot)
                 {
                     Advance();
-                    if (!ics(out var tableRef))
+                    if (!ParseQueryOptions(out var tableRef))
                     {
                         return false;
                     }
@@ -1301,10 +1301,10 @@ internal sealed partial class TSqlClauseParser
             }
         }
 
-        // Set operators keep being appended to Clauses while the aylq table flags the lookahead
+        // Set operators keep being appended to Clauses while the SetOperatorTokens table flags the lookahead
         // token. The loop ends only on an unflagged token or a failure, so each successful
         // ParseSetOperator call must consume tokens.
-        while (aylq[(int)LookAheadToken.Id] != 0)
+        while (SetOperatorTokens[(int)LookAheadToken.Id] != 0)
         {
             if (!ParseSetOperator(out var join))
             {

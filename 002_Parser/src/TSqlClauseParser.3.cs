@@ -255,8 +255,8 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
 
     /// <summary>
     /// Parses one change-retention setting. AUTO_CLEANUP = accepts any single token whose id has a
-    /// nonzero entry in aync. CHANGE_RETENTION = reads a numeric literal into k.Child and then
-    /// requires a following token with a nonzero aylb entry. Both trailing tokens are consumed by a
+    /// nonzero entry in ChangeTrackingOptionTokens. CHANGE_RETENTION = reads a numeric literal into k.Child and then
+    /// requires a following token with a nonzero ChangeTrackingOptionTokens entry. Both trailing tokens are consumed by a
     /// bare Advance and are not stored in the node.
     /// </summary>
     bool ParseChangeRetentionOption(out SingleChildNode2 k) {
@@ -269,7 +269,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
                 if (!TryConsumeToken(TokenId.Equality)) return false;
                 // The table is indexed by the lookahead token's id; a zero entry rejects that
                 // token without consuming it.
-                if (0 == aync[(int)LookAheadToken.Id]) return false;
+                if (0 == ChangeTrackingOptionTokens[(int)LookAheadToken.Id]) return false;
                 Advance();
                 break;
             }
@@ -278,7 +278,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
                 if (!TryConsumeToken(TokenId.Equality)) return false;
                 if (!ParseIdentifierToken(out NumericLiteral eLit)) return false;
                 k.Child = eLit;
-                if (0 == aylb[(int)LookAheadToken.Id]) return false;
+                if (0 == ChangeTrackingOptionTokens[(int)LookAheadToken.Id]) return false;
                 Advance();
                 break;
             }
@@ -358,7 +358,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
 
     /// <summary>
     /// Dispatches an OPEN statement on the token after OPEN. MASTER goes to ParseOpenMasterKey, ALL
-    /// or SYMMETRIC go to hri, and a token with a nonzero aymi entry or an identifier goes to
+    /// or SYMMETRIC go to ParseOpenKeyStatement, and a token with a nonzero OpenKeyKindTokens entry or an identifier goes to
     /// ParseOpenCursor. The ALL/SYMMETRIC test runs before the cursor test, so those two tokens
     /// never reach ParseOpenCursor. Every successful path assigns c, so the EndOffset update always
     /// has a node.
@@ -383,9 +383,9 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
                 result = false;
             }
             if (result) {
-                if (!hri(out ChildStatement3 aLit)) return false;
+                if (!ParseOpenKeyStatement(out ChildStatement3 aLit)) return false;
                 c = aLit;
-            } else if ((0 != aymi[(int)LookAheadToken.Id]) || AheadIsIdentifier()) {
+            } else if ((0 != OpenKeyKindTokens[(int)LookAheadToken.Id]) || AheadIsIdentifier()) {
                 if (!ParseOpenCursor(out FlaggedStatement2 aLit)) return false;
                 c = aLit;
             } else {
@@ -579,10 +579,10 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         int recoverStart = -1;
         int errorEnd = -1;
         while (!IsAtEnd) {
-            // Statement parsing is tried when the lookahead id has a nonzero ayig entry, or when
+            // Statement parsing is tried when the lookahead id has a nonzero ScriptStatementStartTokens entry, or when
             // the input continues with OPEN and HasNoTrailingStatement holds. Because && binds
             // tighter than ||, the HasNoTrailingStatement test applies only to the OPEN case.
-            if ((0 != ayig[(int)LookAheadToken.Id]) || AheadIsTokenSequence(TokenId.Open) && HasNoTrailingStatement()) {
+            if ((0 != ScriptStatementStartTokens[(int)LookAheadToken.Id]) || AheadIsTokenSequence(TokenId.Open) && HasNoTrailingStatement()) {
                 if (ParseStatement(out a)) {
                     // Pending skipped input is flushed into c before the statement is added, so it
                     // comes before that statement.
@@ -643,7 +643,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
 
 
     /// <summary>
-    /// After consuming the leading keyword, reads one or more comma-separated items with ics into
+    /// After consuming the leading keyword, reads one or more comma-separated items with ParseQueryOptions into
     /// x.Statements. An optional BY may follow with one or more comma-separated expressions, stored
     /// in x.Trailers; without BY, Trailers stays empty.
     /// </summary>
@@ -651,11 +651,11 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         x = new StatementBlock7(LookAheadToken.TextRange);
 
         Advance();
-        if (!ics(out QueryOptionsNode nFirst)) return false;
+        if (!ParseQueryOptions(out QueryOptionsNode nFirst)) return false;
         x.Statements.Add(nFirst);
         while (GetLookAheadTokenKind() == TokenId.Comma) {
             Advance();
-            if (!ics(out QueryOptionsNode nNext)) return false;
+            if (!ParseQueryOptions(out QueryOptionsNode nNext)) return false;
             x.Statements.Add(nNext);
         }
         if (GetLookAheadTokenKind() == TokenId.By) {
@@ -690,10 +690,10 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
 
         if (!ParseMultiplicativeExpression(out SqlExpression n)) return false;
         f = n;
-        // The loop runs while the lookahead id has a nonzero ayin entry. A token in that table
+        // The loop runs while the lookahead id has a nonzero AdditiveOperatorTokens entry. A token in that table
         // other than +, - or & reaches the default case, which returns false even though f already
         // holds the left operand.
-        while ((0 != ayin[(int)LookAheadToken.Id]))
+        while ((0 != AdditiveOperatorTokens[(int)LookAheadToken.Id]))
         {
         var r1 = GetLookAheadTokenKind();
         switch (r1) {
@@ -729,9 +729,9 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
 
     /// <summary>
     /// Parses the innermost expression forms, checked in order. The order is: NULL, any token with
-    /// a nonzero ayiq entry (via ParseSignedPrimary), local variables, string literals, TRUE/FALSE,
-    /// DEFAULT, an ODBC '{' escape, a token with a nonzero aykv entry, a parenthesized expression,
-    /// and last an identifier. A token accepted by the ayiq test never reaches the later cases.
+    /// a nonzero SignedPrimaryStartTokens entry (via ParseSignedPrimary), local variables, string literals, TRUE/FALSE,
+    /// DEFAULT, an ODBC '{' escape, a token with a nonzero NiladicDateFunctionTokens entry, a parenthesized expression,
+    /// and last an identifier. A token accepted by the SignedPrimaryStartTokens test never reaches the later cases.
     /// </summary>
     private bool ParsePrimaryExpression(out SqlExpression e)
     {
@@ -744,7 +744,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
             Advance();
             // NULL becomes an EmptyTypedNode whose range covers only the NULL token.
             e = new EmptyTypedNode(Token.TextRange);
-        } else if ((0 != ayiq[(int)LookAheadToken.Id])) {
+        } else if ((0 != SignedPrimaryStartTokens[(int)LookAheadToken.Id])) {
             if (!ParseSignedPrimary(out SqlExpression r0)) return false;
             e = r0;
         } else {
@@ -784,7 +784,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
             } else if (r7 == TokenId.OpenBrace) {
                 if (!ParseOdbcEscape(out OdbcExpressionNode aLit)) return false;
                 e = aLit;
-            } else if ((0 != aykv[(int)LookAheadToken.Id])) {
+            } else if ((0 != NiladicDateFunctionTokens[(int)LookAheadToken.Id])) {
                 if (!ParseDateFunction(out WrappedExpressionNode aLit)) return false;
                 e = aLit;
             } else if (GetLookAheadTokenKind() == TokenId.OpenParen) {
@@ -813,7 +813,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
     /// <summary>
     /// Maps one of six parameterless date/time keywords to a node. Each branch consumes the keyword
     /// and fills Inner9 by calling SimpleName.ReadIdentifier on this parser. Any other token fails
-    /// without being consumed, so a token that passes the aykv test in ParsePrimaryExpression also
+    /// without being consumed, so a token that passes the NiladicDateFunctionTokens test in ParsePrimaryExpression also
     /// needs a case here.
     /// </summary>
     bool ParseDateFunction(out WrappedExpressionNode y) {
@@ -903,7 +903,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
 
     /// <summary>
     /// Has the same shape as ParseAdditiveExpression one level lower. The left side is an operand
-    /// from TryParseOperand, the loop runs while the lookahead has a nonzero ayll entry, and the
+    /// from TryParseOperand, the loop runs while the lookahead has a nonzero MultiplicativeOperatorTokens entry, and the
     /// right side is a recursive call to this method. For example, "8 % 3" gives a Modulo
     /// BinaryExpression2 with Left=8 and Right=3.
     /// </summary>
@@ -918,7 +918,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
 
         if (!TryParseOperand(out SqlExpression n)) return false;
         a = n;
-        while ((0 != ayll[(int)LookAheadToken.Id]))
+        while ((0 != MultiplicativeOperatorTokens[(int)LookAheadToken.Id]))
         {
         var r1 = GetLookAheadTokenKind();
         switch (r1) {
@@ -986,7 +986,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
 
 
     /// <summary>
-    /// Parses a restricted value: NULL, a token with a nonzero aymk entry read by ParseLiteral,
+    /// Parses a restricted value: NULL, a token with a nonzero LiteralOrNullStartTokens entry read by ParseLiteral,
     /// TRUE/FALSE, a parenthesized additive expression, or a string literal. Unlike
     /// ParsePrimaryExpression, it has no identifier, variable or function branch of its own.
     /// </summary>
@@ -999,7 +999,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         if (GetLookAheadTokenKind() == TokenId.Null) {
             Advance();
             d = new EmptyTypedNode(Token.TextRange);
-        } else if ((0 != aymk[(int)LookAheadToken.Id])) {
+        } else if ((0 != LiteralOrNullStartTokens[(int)LookAheadToken.Id])) {
             if (!ParseLiteral(out NamedNode nr)) return false;
             d = nr;
         } else {

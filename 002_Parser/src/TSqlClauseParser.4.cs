@@ -172,7 +172,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                             }
                             operand = specialCall;
                         }
-                        else if (AheadIsIdentifier() || GetLookAheadTokenKind() is TokenId.Dot or TokenId.Left or TokenId.Right or TokenId.Multiplication)
+                        else if (AheadIsIdentifier() || GetLookAheadTokenKind() is TokenId.Dot or TokenId.Left or TokenId.Right or TokenId.Coalesce or TokenId.Nullif or TokenId.Multiplication)
                         {
                             // A column reference (a, t.a, s.t.a) or a call (f(x), dbo.f(x), COUNT(*),
                             // LEFT(s, 1)), with its OVER clause when one follows.

@@ -222,7 +222,6 @@ internal sealed partial class TSqlClauseParser
 
     // built-in calls, read as text
     private bool ParseCastExpression(out BinaryOperatorNode node) => ReadCallText(new BinaryOperatorNode(LookAheadToken.TextRange), out node);
-    private bool ParseCastFunctionCall(out TypedPairNode node) => ReadCallText(new TypedPairNode(LookAheadToken.TextRange), out node);
     private bool ParseCountAggregate(out PercentileFunction node) => ReadCallText(new PercentileFunction(LookAheadToken.TextRange), out node);
     private bool ParseTableValuedFunctionCall(out ComparisonNode2 node) => ReadCallText(new ComparisonNode2(LookAheadToken.TextRange), out node);
     private bool ParseFreeTextFunction(out FreeTextFunctionNode node) => ReadCallText(new FreeTextFunctionNode(LookAheadToken.TextRange), out node);
@@ -259,7 +258,6 @@ internal sealed partial class TSqlClauseParser
 
     // list items, read as text
     private bool ParseAlterColumnOption(out AlterColumnNode node) => ReadItemText(new AlterColumnNode(LookAheadToken.TextRange), out node);
-    private bool ParseAssignmentSetClause(out AssignmentNode5 node) => ReadItemText(new AssignmentNode5(LookAheadToken.TextRange), out node);
     private bool ParseBackupOptions(out BackupOptionsNode node) => ReadItemText(new BackupOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseColumnConstraint(out ColumnConstraintNode node) => ReadItemText(new ColumnConstraintNode(LookAheadToken.TextRange), out node);
     private bool ParseComputedColumnDefinition(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
@@ -348,17 +346,13 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    /// <summary>A table-valued source read by name and call (the set-operator and table-reference operand), as text.</summary>
-    private bool ics(out QueryOptionsNode node) => ParseQueryOptions(out node);
 
     /// <summary>The target of an aliased item, read as a call.</summary>
-    private bool igq(out WithClauseNode node) => ReadCallText(new WithClauseNode(LookAheadToken.TextRange), out node);
+    private bool ParseAliasedTarget(out WithClauseNode node) => ReadCallText(new WithClauseNode(LookAheadToken.TextRange), out node);
 
-    /// <summary>A parameter's default value.</summary>
-    private bool hrt(out SqlExpression node) => ParseOrExpression(out node);
 
     /// <summary>OPEN SYMMETRIC KEY ... / OPEN ALL ..., read as statement text.</summary>
-    private bool hri(out ChildStatement3 node) => ParseStatementText(new ChildStatement3(LookAheadToken.TextRange), false, out node);
+    private bool ParseOpenKeyStatement(out ChildStatement3 node) => ParseStatementText(new ChildStatement3(LookAheadToken.TextRange), false, out node);
 
     /// <summary>
     /// A name operand: a column reference (a, t.a, s.t.a, t.*, *) kept as a FullyQualifiedNameNode, or,
@@ -378,9 +372,9 @@ internal sealed partial class TSqlClauseParser
             operand = new FullyQualifiedNameNode(Token.TextRange) { ObjectIdentifier = new SimpleName(TokenText, Token.TextRange) };
             return true;
         }
-        if (GetLookAheadTokenKind() is TokenId.Left or TokenId.Right)
+        if (GetLookAheadTokenKind() is TokenId.Left or TokenId.Right or TokenId.Coalesce or TokenId.Nullif)
         {
-            // LEFT and RIGHT are reserved (join words) but name the string functions before "(".
+            // LEFT and RIGHT (join words), COALESCE and NULLIF are reserved but name functions before "(".
             if (!AheadTwoIs(TokenId.OpenParen)) return false;
             Advance();
             name = new FullyQualifiedNameNode(Token.TextRange) { ObjectIdentifier = new SimpleName(TokenText, Token.TextRange) };
@@ -970,6 +964,41 @@ internal sealed partial class TSqlClauseParser
         if (!ParseSelectQueryBody(out QueryExpressionNode query) || !TryConsumeToken(TokenId.CloseParen)) return false;
         cte.Value = query;
         cte.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>CAST ( expression AS type ): the value in Key, the type in Value.</summary>
+    private bool ParseCastFunctionCall(out TypedPairNode cast)
+    {
+        cast = new TypedPairNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Cast) || !TryConsumeToken(TokenId.OpenParen)) return false;
+        if (!ParseOrExpression(out SqlExpression value) || !TryConsumeToken(TokenId.As)) return false;
+        cast.Key = value;
+        if (!ParseDataType(out DataTypeReference type) || !TryConsumeToken(TokenId.CloseParen)) return false;
+        cast.Value = type;
+        cast.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// A SET item of MERGE ... UPDATE: column { = | += | -= | *= | /= | %= | &amp;= | ^= | |= } value
+    /// (ported from the warehouse parser's ParseVariableAssignment): the column in Target, the
+    /// operator kind, the value in Value.
+    /// </summary>
+    private bool ParseAssignmentSetClause(out AssignmentNode5 node)
+    {
+        node = new AssignmentNode5(LookAheadToken.TextRange);
+        if (!ParseColumnReference(out FullyQualifiedNameNode column)) return false;
+        node.Target = column;
+        var kind = GetLookAheadTokenKind();
+        var op = kind == TokenId.Equality ? AssignmentOperatorType.Assignment
+            : System.Enum.TryParse(kind.ToString(), out AssignmentOperatorType compound) ? compound : AssignmentOperatorType.Invalid;
+        if (op == AssignmentOperatorType.Invalid) return false;
+        Advance();
+        node.SetOperatorType(op);
+        if (!ParseOrExpression(out SqlExpression value)) return false;
+        node.Value = value;
+        node.EndOffset = Token.EndOffset;
         return true;
     }
 }

@@ -18,10 +18,10 @@ using System.Runtime.CompilerServices;
 internal class TSqlLexer : BaseLexer
 {
 	/// <summary>
-	/// The keyword lookup that ParseLetter consults: KeywordMap's here. The lexers of the other
-	/// T-SQL dialects (TSqlLexer2 and those derived from it) take TSqlKeywordTable's.
+	/// The keyword lookup that ParseLetter consults: TSqlKeywordTable's, the keywords spelled from
+	/// the TokenId names (KeywordMap's keys are hidden strings and match no source word).
 	/// </summary>
-	private protected virtual FrozenDictionary<string, TokenId>.AlternateLookup<ReadOnlySpan<char>> KeywordLookup => KeywordMap.SpanKeywordLookup;
+	private protected virtual FrozenDictionary<string, TokenId>.AlternateLookup<ReadOnlySpan<char>> KeywordLookup => TSqlKeywordTable.KeywordSpanLookup;
 
 	/// <summary>
 	/// When true, a double quote opens a string literal parsed like '...'. When false, it opens a

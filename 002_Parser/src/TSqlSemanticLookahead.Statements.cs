@@ -139,7 +139,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterRoute(out AlterIndexStatement3 node) => ParseStatementText(new AlterIndexStatement3(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterSchema(out SchemaTransferStatement node) => ParseStatementText(new SchemaTransferStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterSearchProperty(out AlterSearchPropertyListStatement node) => ParseStatementText(new AlterSearchPropertyListStatement(LookAheadToken.TextRange), false, out node);
 
@@ -166,7 +165,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseBeginDialog(out ConditionalRoutineStatement node) => ParseStatementText(new ConditionalRoutineStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseCheckpointStatement(out CheckpointStatement node) => ParseStatementText(new CheckpointStatement(LookAheadToken.TextRange), false, out node);
 
 
     protected bool ParseCreateAggregate(out CaseStatement2 node) => ParseStatementText(new CaseStatement2(LookAheadToken.TextRange), false, out node);
@@ -226,7 +224,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateRemoteServiceBinding(out DeclarationStatement node) => ParseStatementText(new DeclarationStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseCreateRole(out TwoBranchStatement node) => ParseStatementText(new TwoBranchStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateRoute(out MergeStatement3 node) => ParseStatementText(new MergeStatement3(LookAheadToken.TextRange), false, out node);
 

@@ -209,7 +209,7 @@ internal abstract partial class TSqlSemanticLookahead
         TokenId.Tran, TokenId.Transaction, TokenId.Distributed, TokenId.Try, TokenId.Atomic, TokenId.End));
 
     /// <summary>What may start a statement in a script: the statement keywords, or a parenthesized SELECT.</summary>
-    protected static readonly byte[] ayig = Union(StatementStartTokens, TokenSet(TokenId.OpenParen));
+    protected static readonly byte[] ScriptStatementStartTokens = Union(StatementStartTokens, TokenSet(TokenId.OpenParen));
 
     /// <summary>A unary operator: +, - or ~.</summary>
     protected static readonly byte[] _unaryExpressionStartFirst = TokenSet(TokenId.Addition, TokenId.Subtraction, TokenId.BitwiseNot);
@@ -218,24 +218,24 @@ internal abstract partial class TSqlSemanticLookahead
     protected static readonly byte[] CanStartSignedScalar = _unaryExpressionStartFirst;
 
     /// <summary>What starts a signed primary (ParseSignedPrimary): a sign or a numeric literal.</summary>
-    protected static readonly byte[] ayiq = Union(_unaryExpressionStartFirst, TokenSet(
+    protected static readonly byte[] SignedPrimaryStartTokens = Union(_unaryExpressionStartFirst, TokenSet(
         TokenId.IntegerLiteral, TokenId.RealLiteral, TokenId.MoneyLiteral, TokenId.HexIntegerLiteral));
 
-    /// <summary>Same as ayiq, where an operand is tested for the signed primary route.</summary>
-    protected static readonly byte[] _expressionStartSymbols = ayiq;
+    /// <summary>Same as SignedPrimaryStartTokens, where an operand is tested for the signed primary route.</summary>
+    protected static readonly byte[] _expressionStartSymbols = SignedPrimaryStartTokens;
 
     /// <summary>The additive operators: +, -, &amp;, |, ^.</summary>
-    protected static readonly byte[] ayin = TokenSet(
+    protected static readonly byte[] AdditiveOperatorTokens = TokenSet(
         TokenId.Addition, TokenId.Subtraction, TokenId.BitwiseAnd, TokenId.BitwiseOr, TokenId.BitwiseXor);
 
     /// <summary>The multiplicative operators: *, /, %.</summary>
-    protected static readonly byte[] ayll = TokenSet(TokenId.Multiplication, TokenId.Division, TokenId.PercentageSign);
+    protected static readonly byte[] MultiplicativeOperatorTokens = TokenSet(TokenId.Multiplication, TokenId.Division, TokenId.PercentageSign);
 
     /// <summary>The literals ParseLiteral reads: numbers, money, binary, strings and NULL.</summary>
-    protected static readonly byte[] aymk = Union(LiteralFirstSet, TokenSet(TokenId.Null));
+    protected static readonly byte[] LiteralOrNullStartTokens = Union(LiteralFirstSet, TokenSet(TokenId.Null));
 
     /// <summary>The niladic date and time functions.</summary>
-    protected static readonly byte[] aykv = TokenSet(
+    protected static readonly byte[] NiladicDateFunctionTokens = TokenSet(
         TokenId.Getdate, TokenId.Getutcdate, TokenId.Sysdatetime, TokenId.Sysdatetimeoffset, TokenId.Sysutcdatetime,
         TokenId.Current_Timezone, TokenId.Current_Timestamp);
 
@@ -264,8 +264,6 @@ internal abstract partial class TSqlSemanticLookahead
     /// <summary>Same as ObjectNameStartTokens, for an identifier.</summary>
     protected static readonly byte[] IdentifierStartSet = ObjectNameStartTokens;
 
-    /// <summary>Same as ObjectNameStartTokens, for a name in a list.</summary>
-    protected static readonly byte[] aylm = ObjectNameStartTokens;
 
     /// <summary>Same as ObjectNameStartTokens, for a key or stoplist name.</summary>
     protected static readonly byte[] KeyNameStartTokens = ObjectNameStartTokens;
@@ -316,20 +314,16 @@ internal abstract partial class TSqlSemanticLookahead
     protected static readonly byte[] PrecedingFrameBoundStartTokens = TokenSet(
         TokenId.Unbounded, TokenId.Current, TokenId.IntegerLiteral);
 
-    /// <summary>The set operators that continue a query.</summary>
-    protected static readonly byte[] aylq = SetOperatorTokens;
 
     /// <summary>ASC or DESC after an ordering expression.</summary>
-    protected static readonly byte[] ayji = TokenSet(TokenId.Asc, TokenId.Desc);
+    protected static readonly byte[] SortDirectionTokens = TokenSet(TokenId.Asc, TokenId.Desc);
 
     /// <summary>The time units after a retention threshold.</summary>
-    protected static readonly byte[] ayla = TokenSet(TokenId.Days, TokenId.Hours, TokenId.Minutes);
+    protected static readonly byte[] RetentionUnitTokens = TokenSet(TokenId.Days, TokenId.Hours, TokenId.Minutes);
 
     /// <summary>The change tracking options.</summary>
-    protected static readonly byte[] aync = TokenSet(TokenId.Change_Retention, TokenId.Auto_Cleanup);
+    protected static readonly byte[] ChangeTrackingOptionTokens = TokenSet(TokenId.Change_Retention, TokenId.Auto_Cleanup);
 
-    /// <summary>Same as aync.</summary>
-    protected static readonly byte[] aylb = aync;
 
     /// <summary>An argument's leading words besides an expression: DEFAULT, OUTPUT.</summary>
     protected static readonly byte[] ArgumentStartSet = TokenSet(TokenId.Default, TokenId.Out, TokenId.Output);
@@ -391,7 +385,7 @@ internal abstract partial class TSqlSemanticLookahead
     protected static readonly byte[] AuditItemStartTokens = TokenSet(TokenId.Add, TokenId.Drop);
 
     /// <summary>What OPEN may name besides a cursor: MASTER KEY, SYMMETRIC KEY.</summary>
-    protected static readonly byte[] aymi = TokenSet(TokenId.Master, TokenId.Symmetric);
+    protected static readonly byte[] OpenKeyKindTokens = TokenSet(TokenId.Master, TokenId.Symmetric);
 
     /// <summary>
     /// Built-in calls whose parenthesized part is not a plain argument list (CAST/CONVERT/PARSE with

@@ -1,7 +1,7 @@
 /*
  * Added (issue 11): the CompareData work item of a worker (DataContext). Both tables are read in
  * the order of the comparison key, each side's values converted to the target's types
- * (TransformingReader), and the engine's diff (004's DataReaderDiff) walks both in one merge pass:
+ * (TransformingReader), and this part's diff (DiffTableRunner) walks both in one merge pass:
  * rows only in the source are added, rows only in the target deleted, rows whose values differ
  * changed. The rows go to the diff files under the project's diff folder (read back by the review
  * screens through DiffDataReader, and by a synchronization that applies them), the counts to the
@@ -85,10 +85,10 @@ public static class DataComparer
         using (IDataReader targetRows = await target.GetReaderAsync(targetSql, cancellation: context.GetCancellationToken()))
         using (var sourceReader = new TransformingReader(sourceRows, mapping, source, target, (name, message) => context.ReportWarning($"{name}: {message}")))
         using (var targetReader = new TransformingReader(targetRows, targetMapping, target, target))
-        using (var diff = new DataReaderDiff(diffPath, metadata, false))
+        using (var diff = new DiffTableRunner(diffPath, metadata, false))
         {
             File.WriteAllText(DiffFileWriter.GetBasePath(diffPath, sourceName, null) + ".md", metadata.ToJson());
-            diff.Compare(sourceReader, targetReader, context.GetCancellationToken());
+            diff.Run(sourceReader, targetReader, context.GetCancellationToken());
             foreach (string message in diff.GetMessages())
             {
                 context.hiv(message, null);

@@ -11,8 +11,8 @@ internal static class DataLoadWorkflow
     internal static async Task<ResultTuple> ExecuteDataLoad(ExportContext context)
     {
         // Get data load items
-        WorkItem2[] loadItems = (await context.WorkQueue.GetWorkItemsAsync(new[] { ReplicationEngine.WorkItems.WorkItemType.LoadTableData })).ToArray();
-        context.WorkQueue.SetItemCount(loadItems.Length);
+        WorkItem2[] loadItems = (await context.WorkQueue(new[] { ReplicationEngine.WorkItems.WorkItemType.LoadTableData })).ToArray();
+        context.pfh(loadItems.Length);
 
         // Create cleanup items
         int generation = -1;
@@ -27,11 +27,11 @@ internal static class DataLoadWorkflow
             cleanupItem.SetGeneration(++generation);
             cleanupItem.Cleanup = cleanup;
 
-            context.Enqueue(cleanupItem);
+            context.pfl(cleanupItem);
         }
 
         // Run queued work items
-        await context.RunQueueAsync();
+        await context.pfp();
         
         return ResultTuple.Success;    
     }

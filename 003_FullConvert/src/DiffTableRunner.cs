@@ -1,8 +1,8 @@
 /*
  * Performs a sorted merge comparison of a source and a target row stream and routes each row to a
- * deleted, added or changed output writer while updating running counts in status. Run reads both
- * streams in lockstep through the inherited rowBuffer, using keyComparer to order keys and
- * valueComparer to compare row values. A shared DiffReaderState carries the readers, the current
+ * deleted, added or changed output writer while updating running counts in stats. Run reads both
+ * streams in lockstep through the inherited rowBuffer, using rowComparer to order keys and
+ * keyComparer to compare row values. A shared DiffReaderState carries the readers, the current
  * has-row flags and the cancellation token between Run, the two read helpers and
  * HandleRemainingRecords. Once either stream runs out, HandleRemainingRecords writes the leftover
  * rows of the other stream. WriteRow offers a direct path that sends one row to a writer chosen by
@@ -18,19 +18,19 @@ using ReplicationEngine.Options;
 /// Writer for data comparison results. Writes added, deleted, and changed records
 /// to separate output writers based on the comparison mode.
 /// </summary>
-internal sealed class DiffTableRunner : DataBatchWriter
+internal sealed class DiffTableRunner : DiffOperation
 {
     // Writer instances for each mode
-    private readonly DataBatchOutputWriter _deleteWriter;
+    private readonly DiffFileWriter _deleteWriter;
     /// <summary>
     /// Any of the three writers may be null when a single diffMode was requested in the
     /// constructor.
     /// </summary>
-    private readonly DataBatchOutputWriter _addWriter;
-    private readonly DataBatchOutputWriter _updateWriter;
+    private readonly DiffFileWriter _addWriter;
+    private readonly DiffFileWriter _updateWriter;
 
     /// <summary>
-    /// Makes Dispose2 run its cleanup only once, however often it is called.
+    /// Makes DisposeCore run its cleanup only once, however often it is called.
     /// </summary>
     private bool _disposed;
 
@@ -57,26 +57,26 @@ internal sealed class DiffTableRunner : DataBatchWriter
             switch (diffMode.Value)
             {
                 case DiffMode.Deleted:
-                    _deleteWriter = DataBatchOutputWriter.Create(name, tableMetadata, DiffMode.Deleted, includeWriteProcedure, selectedMode);
+                    _deleteWriter = DiffFileWriter.CreateForWrite(name, tableMetadata, DiffMode.Deleted, includeWriteProcedure, selectedMode);
                     break;
 
                 case DiffMode.Added:
-                    _addWriter = DataBatchOutputWriter.Create(name, tableMetadata, DiffMode.Added, includeWriteProcedure, selectedMode);
+                    _addWriter = DiffFileWriter.CreateForWrite(name, tableMetadata, DiffMode.Added, includeWriteProcedure, selectedMode);
                     break;
 
                 case DiffMode.Changed:
                     // The changed writer is always built without a write procedure and without a
                     // selected mode, whatever the caller passed.
-                    _updateWriter = DataBatchOutputWriter.Create(name, tableMetadata, DiffMode.Changed, includeWriteProcedure: false, selectedMode: null);
+                    _updateWriter = DiffFileWriter.CreateForWrite(name, tableMetadata, DiffMode.Changed, bufferData: false, contextLabel: null);
                     break;
             }
             return;
         }
 
         // Initialize all writers
-        _deleteWriter = DataBatchOutputWriter.Create(name, tableMetadata, DiffMode.Deleted, includeWriteProcedure, selectedMode);
-        _addWriter = DataBatchOutputWriter.Create(name, tableMetadata, DiffMode.Added, includeWriteProcedure, selectedMode);
-        _updateWriter = DataBatchOutputWriter.Create(name, tableMetadata, DiffMode.Changed, includeWriteProcedure: false, selectedMode: null);
+        _deleteWriter = DiffFileWriter.CreateForWrite(name, tableMetadata, DiffMode.Deleted, includeWriteProcedure, selectedMode);
+        _addWriter = DiffFileWriter.CreateForWrite(name, tableMetadata, DiffMode.Added, includeWriteProcedure, selectedMode);
+        _updateWriter = DiffFileWriter.CreateForWrite(name, tableMetadata, DiffMode.Changed, bufferData: false, contextLabel: null);
     }
 
     /// <summary>
@@ -88,21 +88,21 @@ internal sealed class DiffTableRunner : DataBatchWriter
     {
         // The buffer is filled before the switch so the chosen writer receives these values tagged
         // with the mode. A mode outside the three cases still fills the buffer but writes nothing.
-        rowBuffer.SetValues(values, mode, false);
+        rowBuffer.AssignValues(values, mode, false);
 
         // Write to appropriate writer based on mode
         switch (mode)
         {
             case DiffMode.Deleted:
-                _deleteWriter!.AddBatch(rowBuffer);
+                _deleteWriter!.WriteRow(rowBuffer);
                 break;
 
             case DiffMode.Added:
-                _addWriter!.AddBatch(rowBuffer);
+                _addWriter!.WriteRow(rowBuffer);
                 break;
 
             case DiffMode.Changed:
-                _updateWriter!.AddBatch(rowBuffer);
+                _updateWriter!.WriteRow(rowBuffer);
                 break;
         }
     }
@@ -129,30 +129,30 @@ internal sealed class DiffTableRunner : DataBatchWriter
 
         try
         {
-            DataComparisonOptions comparisonOptions = options.ComparisonOptions;
+            DataComparisonOptions comparisonOptions = tableMetadata.ComparisonOptions;
             bool shouldDetectDeletes = comparisonOptions.DetectDeletes;
             bool shouldDetectInserts = comparisonOptions.DetectInserts;
             bool shouldDetectUpdates = comparisonOptions.DetectUpdates;
-            // Column-level tracking is used only when updates are requested and IsEqual on the
-            // update writer's table metadata returns false. Otherwise a single whole-row equality
+            // Column-level tracking is used only when updates are requested and HasWholeRows on the
+            // update writer's file header returns false. Otherwise a single whole-row equality
             // check decides whether the row changed.
-            bool shouldDetectColumnChanges = shouldDetectUpdates && !_updateWriter!.GetTableMetadata().IsEqual();
+            bool shouldDetectColumnChanges = shouldDetectUpdates && !_updateWriter!.GetFileHeader().HasWholeRows();
 
             // Initial data load
             if (TryReadSource(ref readers) & TryReadTarget(ref readers))
             {
-                rowBuffer.LoadBoth(readers.leftReader, readers.rightReader);
+                rowBuffer.LoadValues(readers.leftReader, readers.rightReader);
 
                 while (!readers.cancellationToken.IsCancellationRequested)
                 {
                     try
                     {
-                        // Both streams must be sorted in the order keyComparer uses. For example,
+                        // Both streams must be sorted in the order rowComparer uses. For example,
                         // with source keys 1,2,4 and target keys 1,3,4: 1 equals 1 and the values
                         // are compared; 2 is less than 3, so 2 is added and the source advances to
                         // 4; 4 is greater than 3, so 3 is deleted and the target advances to 4; 4
                         // equals 4 and the values are compared.
-                        int comparison = keyComparer.Compare(rowBuffer.LeftValues, rowBuffer.RightValues);
+                        int comparison = rowComparer.Compare(rowBuffer.CurrentValues, rowBuffer.OtherValues);
 
                         if (comparison == 0)
                         {
@@ -163,16 +163,16 @@ internal sealed class DiffTableRunner : DataBatchWriter
                                 // CompareColumns returns one flag per column. The flags are stored
                                 // in the buffer before it is written, so the changed output can
                                 // tell which columns differ.
-                                Span<bool> changedColumns = valueComparer.CompareColumns(rowBuffer.LeftValues.AsSpan(), rowBuffer.RightValues.AsSpan(), out bool hasDifferences);
+                                Span<bool> changedColumns = keyComparer.CompareRowsAndReport(rowBuffer.CurrentValues.AsSpan(), rowBuffer.OtherValues.AsSpan(), out bool hasDifferences);
                                 dataEqual = !hasDifferences;
                                 if (!dataEqual)
                                 {
-                                    rowBuffer.MarkChangedColumns(changedColumns);
+                                    rowBuffer.SetColumnMask(changedColumns);
                                 }
                             }
                             else
                             {
-                                dataEqual = valueComparer.Equals(rowBuffer.LeftValues.AsSpan(), rowBuffer.RightValues.AsSpan());
+                                dataEqual = keyComparer.Equals(rowBuffer.CurrentValues.AsSpan(), rowBuffer.OtherValues.AsSpan());
                             }
 
                             if (!dataEqual)
@@ -181,19 +181,19 @@ internal sealed class DiffTableRunner : DataBatchWriter
                                 // updates are not requested.
                                 if (shouldDetectUpdates)
                                 {
-                                    _updateWriter!.AddBatch(rowBuffer);
-                                    status.ChangedRecords++;
+                                    _updateWriter!.WriteRow(rowBuffer);
+                                    stats.ChangedRecords++;
                                 }
                             }
                             else
                             {
-                                status.EqualRecords++;
+                                stats.EqualRecords++;
                             }
 
                             // Advance both readers
                             if (TryReadSource(ref readers) & TryReadTarget(ref readers))
                             {
-                                rowBuffer.LoadBoth(readers.leftReader, readers.rightReader);
+                                rowBuffer.LoadValues(readers.leftReader, readers.rightReader);
                                 // The non-short-circuit & advances both readers even when the
                                 // source has run out, so both has-row flags stay accurate for the
                                 // leftover-row step after the loop.
@@ -207,13 +207,13 @@ internal sealed class DiffTableRunner : DataBatchWriter
                         {
                             if (shouldDetectInserts)
                             {
-                                _addWriter!.AddBatch(rowBuffer);
-                                status.AddedRecords++;
+                                _addWriter!.WriteRow(rowBuffer);
+                                stats.AddedRecords++;
                             }
 
                             if (TryReadSource(ref readers))
                             {
-                                rowBuffer.LoadLeft(readers.leftReader);
+                                rowBuffer.LoadCurrentValues(readers.leftReader);
                                 continue;
                             }
                             // If the source runs out here, the unmatched target row still in the
@@ -227,14 +227,14 @@ internal sealed class DiffTableRunner : DataBatchWriter
                         {
                             // Reaching this point means the source key is greater than the target
                             // key, so the target row has no match in the source.
-                            _deleteWriter!.AddBatch(rowBuffer);
-                            status.DeletedRecords++;
+                            _deleteWriter!.WriteRow(rowBuffer);
+                            stats.DeletedRecords++;
                         }
 
                         // Advance target only
                         if (TryReadTarget(ref readers))
                         {
-                            rowBuffer.LoadRight(readers.rightReader);
+                            rowBuffer.LoadOtherValues(readers.rightReader);
                         }
                         else
                         {
@@ -246,21 +246,21 @@ internal sealed class DiffTableRunner : DataBatchWriter
                         // A failure on one row pair is logged and counted without stopping the
                         // comparison. Both readers are then advanced, and the buffer is reloaded
                         // only for the sides that still have a row.
-                        status.FailedRecords++;
-                        GetErrors().Add(ex.Message);
+                        stats.FailedRecords++;
+                        GetMessages().Add(ex.Message);
 
                         // Advance both readers
                         if (TryReadSource(ref readers) & TryReadTarget(ref readers))
                         {
-                            rowBuffer.LoadBoth(readers.leftReader, readers.rightReader);
+                            rowBuffer.LoadValues(readers.leftReader, readers.rightReader);
                         }
                         else if (readers.leftHasRow)
                         {
-                            rowBuffer.LoadLeft(readers.leftReader);
+                            rowBuffer.LoadCurrentValues(readers.leftReader);
                         }
                         else if (readers.rightHasRow)
                         {
-                            rowBuffer.LoadRight(readers.rightReader);
+                            rowBuffer.LoadOtherValues(readers.rightReader);
                         }
                         else
                         {
@@ -293,8 +293,8 @@ internal sealed class DiffTableRunner : DataBatchWriter
         {
             // Anything thrown outside the per-row handler, such as during the first reads or the
             // leftover-row step, adds one failure and ends the run.
-            status.FailedRecords++;
-            GetErrors().Add(ex.Message);
+            stats.FailedRecords++;
+            GetMessages().Add(ex.Message);
         }
     }
 
@@ -316,7 +316,7 @@ internal sealed class DiffTableRunner : DataBatchWriter
         public CancellationToken cancellationToken;
     }
 
-    protected override void Dispose2(bool disposing)
+    protected override void DisposeCore(bool disposing)
     {
         if (_disposed)
             return;
@@ -332,11 +332,11 @@ internal sealed class DiffTableRunner : DataBatchWriter
         }
 
         _disposed = true;
-        base.Dispose2(disposing);
+        base.DisposeCore(disposing);
     }
 
     /// <summary>
-    /// Advances the source reader, updating status. 
+    /// Advances the source reader, updating stats. 
     /// Returns true if the new record should be processed, false if the stream is exhausted.
     /// </summary>
     private bool TryReadSource(ref DiffReaderState readers)
@@ -345,7 +345,7 @@ internal sealed class DiffTableRunner : DataBatchWriter
         readers.leftHasRow = readers.leftReader.Read();
 
         if (readers.leftHasRow)
-            status.RecordsProcessed++;
+            stats.RecordsProcessed++;
 
         return readers.leftHasRow;
     }
@@ -379,25 +379,25 @@ internal sealed class DiffTableRunner : DataBatchWriter
             {
                 if (isSourceReader)
                 {
-                    rowBuffer.LoadLeft(reader);
-                    _addWriter!.AddBatch(rowBuffer);
-                    status.AddedRecords++;
+                    rowBuffer.LoadCurrentValues(reader);
+                    _addWriter!.WriteRow(rowBuffer);
+                    stats.AddedRecords++;
                     hasData = TryReadSource(ref readers);
                 }
                 else
                 {
-                    rowBuffer.LoadRight(reader);
-                    _deleteWriter!.AddBatch(rowBuffer);
-                    status.DeletedRecords++;
+                    rowBuffer.LoadOtherValues(reader);
+                    _deleteWriter!.WriteRow(rowBuffer);
+                    stats.DeletedRecords++;
                     hasData = TryReadTarget(ref readers);
                 }
             }
             catch (Exception ex)
             {
                 if (isSourceReader)
-                    status.FailedRecords++;
+                    stats.FailedRecords++;
 
-                GetErrors().Add(ex.Message);
+                GetMessages().Add(ex.Message);
                 // The same reader is advanced after a failure so that the failing row is not
                 // processed again, and draining continues until that stream is empty or
                 // cancellation is requested.

@@ -4,7 +4,7 @@
  * DatabaseEngine.Objects, ComparisonRunner): the planner hands in its own members as delegates, so a
  * helper queues work items (pfl; pfm for the second queue a forced refresh uses), sets the step
  * total (pfh), reports a message or an error under a table's id (pfr, pfq), queues imports (pfo) and
- * waits until the queue is idle (pfp).
+ * waits until the queue is idle (pfp). DataLoadWorkflow reads the run's queued items of given types (WorkQueue).
  */
 #nullable disable
 
@@ -30,4 +30,7 @@ public sealed class ExportContext
 
     /// <summary>Completes when every queued work item has been carried out.</summary>
     public Func<Task> pfp;
+
+    /// <summary>The work items of the given types queued so far in the run, in queue order.</summary>
+    public Func<ReplicationEngine.WorkItems.WorkItemType[], Task<IEnumerable<WorkItem2>>> WorkQueue;
 }

@@ -65,7 +65,8 @@ public sealed partial class ReplicationPlanner
             pfh = Notifier.SetCounter,
             pfr = ReportMessage,
             pfq = ReportError,
-            pfp = WaitForIdleAsync
+            pfp = WaitForIdleAsync,
+            WorkQueue = GetQueuedItemsAsync
         };
     }
 
@@ -87,6 +88,9 @@ public sealed partial class ReplicationPlanner
     /// WaitForIdleAsync sends one numbered clone of each to every worker through the item handler.
     /// </summary>
     private ConcurrentQueue<WorkItem2> EveryWorkerQueue { get; } = new();
+
+    /// <summary>Every item queued in the run, in queue order (the run's work queue that ExportContext.WorkQueue reads).</summary>
+    private ConcurrentQueue<WorkItem2> QueuedItems { get; } = new();
 
     /// <summary>Completed by OnWorkerCompleted when the last pending item is done.</summary>
     private TaskCompletionSource Completion { get; set; }
@@ -156,6 +160,7 @@ public sealed partial class ReplicationPlanner
         Interlocked.Increment(ref processedCount);
         // Every item runs with the planner's execution options, also the ones the job helpers build.
         item.Context ??= GetStorage();
+        QueuedItems.Enqueue(item);
         if (item.Type is ReplicationEngine.WorkItems.WorkItemType.Connect or ReplicationEngine.WorkItems.WorkItemType.Disconnect)
         {
             // One clone per worker, each counted back by OnWorkerCompleted.
@@ -166,6 +171,10 @@ public sealed partial class ReplicationPlanner
 
         WorkerQueue.Enqueue((item, WorkerConnectivity.SourceAndTarget));
     }
+
+    /// <summary>The items of the given types queued so far in the run.</summary>
+    private Task<IEnumerable<WorkItem2>> GetQueuedItemsAsync(ReplicationEngine.WorkItems.WorkItemType[] types) =>
+        Task.FromResult<IEnumerable<WorkItem2>>(QueuedItems.Where(item => types.Contains(item.Type)).ToArray());
 
     /// <summary>Called by the runner once for every item a worker finished, cancelled or not.</summary>
     public void OnWorkerCompleted()

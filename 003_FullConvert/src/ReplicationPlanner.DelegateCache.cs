@@ -34,8 +34,8 @@ public sealed partial class ReplicationPlanner
 
         internal void SelectTable(TableReplicationConfig table) => table.SetIsSelected(true);
 
-        /// <summary>A load run takes the tables the user selected.</summary>
-        internal void SelectTableForLoad(TableReplicationConfig table) => table.SetIsSelected(table.GetIsSelected());
+        /// <summary>A load run with no table selected takes every table: each is marked selected (foreign keys link selected tables only).</summary>
+        internal void SelectTableForLoad(TableReplicationConfig table) => table.SetIsSelected(true);
 
         internal bool HasTargetName(QualifiedName name) => QualifiedNameExtensions.HasContent(name);
 

@@ -85,6 +85,8 @@ public sealed partial class ReplicationPlanner
             : ComparisonRunner.RunComparisonAsync(GetTables(), GetContext()),
         ProgressStage.DataValidationFetch => ReplicationValidator.RunValidationAsync(Catalog, GetTables(), GetContext()),
         ProgressStage.DataValidationCompare => TableProcessor.ProcessTablesAsync(GetPrimaryDatabase(), GetTables(), GetContext()),
+        // Cleanup before a retry: the rows each queued table load wrote are removed (no stage planner here adds this stage).
+        ProgressStage.CleanupFailedRunTasks => DataLoadWorkflow.ExecuteDataLoad(GetContext()),
         _ => Task.FromResult(ResultTuple.Success)
     };
 

@@ -2,10 +2,13 @@
  * Reads up to two SQL script files and queues each non-empty one as a RunScript work item, first
  * the non-target script and then the target script. useAltPaths chooses which plan getters supply
  * the paths, and plan flags can turn each step off. context.pfp is awaited after each step.
- * Missing or empty files are reported through context.pfr and are not queued.
+ * Missing or empty files are reported through context.pfr and are not queued. A worker carries out
+ * a queued script with RunScriptAsync (added, issue 11).
  */
+using Meta.Interfaces;
 using ReplicationEngine.WorkItems;
 using System.IO;
+using System.Linq;
 using System.Threading.Tasks;
 using Util;
 using Util.Extensions;
@@ -83,5 +86,25 @@ internal static class ScriptRunner
         {
             context.pfr(null, message);
         }
+    }
+
+    /// <summary>
+    /// The RunScript item of a worker (DataContext): the script runs on the target, or on each
+    /// source; the first database that fails it ends the item with that failure.
+    /// </summary>
+    internal static async Task<ResultTuple> RunScriptAsync(DataContext context, ScriptPayload script, ExecutionOptions options)
+    {
+        IDatabase[] databases = script.IsTarget ? [context.pem] : context.hij().ToArray();
+        foreach (IDatabase database in databases)
+        {
+            context.hiy(script.pbz, 0, 0);
+            ResultTuple result = options.SkipValidation ? ResultTuple.Success : await database.ExecuteSqlSafeAsync(script.pbz);
+            if (result.Failed)
+            {
+                return result;
+            }
+        }
+
+        return ResultTuple.Success;
     }
 }

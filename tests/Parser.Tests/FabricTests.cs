@@ -112,4 +112,21 @@ public class FabricTests
         Assert.Equal(TransactionIsolation.Snapshot, block.Blocks[0].GetTransactionIsolation());
         Assert.Equal(2, block.Statements.Count(s => s is SelectStatement));
     }
+
+    [Fact]
+    public void Copy_into_keeps_columns_sources_and_typed_options()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "COPY INTO dbo.t1 (id, name DEFAULT 'x' 2) FROM 'https://a/b.csv', 'https://a/c.csv' "
+            + "WITH (FILE_TYPE = 'CSV', FIRSTROW = 2, CREDENTIAL = (IDENTITY = 'Shared Access Signature', SECRET = 'k'))");
+
+        var copy = Assert.IsType<TableDefinitionStatement>(Assert.Single(unit.Statements));
+        Assert.Equal("t1", copy.TableName.ObjectIdentifier.Name);
+        Assert.Equal(["id", "name"], copy.Statements.Select(c => c.Name));
+        Assert.Equal(2, copy.Literals.Count);
+        Assert.Equal(
+            [Parser.TSQL.FabricWarehouse.CopyIntoOptionType.FileType, Parser.TSQL.FabricWarehouse.CopyIntoOptionType.FirstRow, Parser.TSQL.FabricWarehouse.CopyIntoOptionType.Credential],
+            copy.References.Select(o => o.GetOptionType()));
+        Assert.NotNull(copy.References[1].OptionValue);
+    }
 }

@@ -154,4 +154,24 @@ public class SynapseTests
         Assert.Equal(AlterTableType.AlterColumn, alter.GetAlterType());
         Assert.Equal(("a", "10", "2"), (alter.Storage.OldTypeNode.Name, alter.Storage.PrecisionNode.GetName(), alter.Storage.ScaleNode.GetName()));
     }
+
+    [Fact]
+    public void ParseScript_reads_blocks_predicates_and_merge()
+    {
+        var unit = Parser.TSQL.Synapse.Api.ParseScript(
+            "BEGIN TRY IF @x IS NOT NULL BEGIN SELECT 1; SELECT 2 END END TRY BEGIN CATCH ROLLBACK TRAN END CATCH;"
+            + "MERGE INTO t USING s ON t.id = s.id WHEN MATCHED THEN UPDATE SET t.a = s.a "
+            + "WHEN NOT MATCHED THEN INSERT (id, a) VALUES (s.id, s.a);");
+
+        var tryCatch = Assert.IsType<BlockStatement>(unit.Statements[0]);
+        var test = Assert.IsType<IfElseStatement>(Assert.Single(tryCatch.Body));
+        Assert.True(Assert.IsType<NotExpression2>(test.Condition).IsNegated());
+        Assert.Equal(2, Assert.IsType<StatementBlock3>(test.ThenStatement).Statements.Count);
+        Assert.IsType<PrintStatement>(Assert.Single(tryCatch.Handler));
+
+        var merge = Assert.IsType<MergeStatement8>(unit.Statements[1]);
+        Assert.Equal(2, merge.Actions.Count);
+        var update = Assert.IsType<AssignmentNode5>(Assert.Single(Assert.Single(merge.Actions[0].MatchedActions).Actions));
+        Assert.Equal(("a", "a"), (update.Target.ObjectIdentifier.Name, Assert.IsType<FullyQualifiedNameNode>(update.Value).ObjectIdentifier.Name));
+    }
 }

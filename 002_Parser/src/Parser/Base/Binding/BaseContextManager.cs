@@ -134,7 +134,7 @@ public partial class BaseContextManager
     /// The construct (the declaring statement) of the object the name finds, when it is a T; null
     /// when the name finds nothing or something else.
     /// </summary>
-    private T? FindObjectConstruct<T>( FullyQualifiedName name ) where T : class
+    protected T? FindObjectConstruct<T>( FullyQualifiedName name ) where T : class
         => FindObject( name )?.Construct as T;
 
     public void SetDefaultSchema( string schema ) => _defaultSchema = schema;

@@ -147,13 +147,13 @@ namespace Parser.TSQL.Base
                         {
                             // A fixed precision with a fixed scale gives exactly one reference.
                             var iscale = scale == StringResolver.GetString(-322505900) ? -1 : Convert.ToInt32(scale);
-                            storedType.Add(DataTypeReference.Create(actor.GetDataType(), NumericLiteral.Create(ip), NumericLiteral.Create(iscale)));
+                            storedType.Add(DataTypeReference.Create(actor.GetDataType(), NumericLiteral.FromValue(ip), NumericLiteral.FromValue(iscale)));
                             return storedType;
                         }
 
                         // A fixed precision with a scale range varies the second child; precision
                         // 10 with scale 2 to 4 gives three references, with scales 2, 3 and 4.
-                        var dataTypePair = DataTypeReference.Create(actor.GetDataType(), NumericLiteral.Create(ip), null);
+                        var dataTypePair = DataTypeReference.Create(actor.GetDataType(), NumericLiteral.FromValue(ip), null);
                         NestedLoopThroughDataType(false, mp, dataTypePair, ref storedType);
                         return storedType;
                     }
@@ -172,11 +172,11 @@ namespace Parser.TSQL.Base
                         if (mp.Length == 1)
                         {
                             var iScale = mp[0] == StringResolver.GetString(-322505900) ? -1 : Convert.ToInt32(mp[0]);
-                            storedType.Add(DataTypeReference.Create(actor.GetDataType(), NumericLiteral.Create(bi), NumericLiteral.Create(iScale)));
+                            storedType.Add(DataTypeReference.Create(actor.GetDataType(), NumericLiteral.FromValue(bi), NumericLiteral.FromValue(iScale)));
                             continue;
                         }
 
-                        NestedLoopThroughDataType(false, mp, DataTypeReference.Create(actor.GetDataType(), NumericLiteral.Create(bi), null), ref storedType);
+                        NestedLoopThroughDataType(false, mp, DataTypeReference.Create(actor.GetDataType(), NumericLiteral.FromValue(bi), null), ref storedType);
                     }
                     return storedType;
                 }
@@ -190,7 +190,7 @@ namespace Parser.TSQL.Base
                     // For example, nvarchar(50) gives one reference with first child 50 and no
                     // second child.
                     var iPrecision = typePrecision == StringResolver.GetString(-322505900) ? -1 : Convert.ToInt32(typePrecision);
-                    storedType.Add(DataTypeReference.Create(actor.GetDataType(), NumericLiteral.Create(iPrecision), null));
+                    storedType.Add(DataTypeReference.Create(actor.GetDataType(), NumericLiteral.FromValue(iPrecision), null));
                     return storedType;
                 }
                 // A length range fills the first child, with one reference per value.
@@ -264,11 +264,11 @@ namespace Parser.TSQL.Base
                 var dataTypePair = DataTypeReference.Create(actor.GetDataType(), actor.FirstChild, actor.SecondChild);
                 if (icp)
                 {
-                    dataTypePair.FirstChild = NumericLiteral.Create(bi);
+                    dataTypePair.FirstChild = NumericLiteral.FromValue(bi);
                 }
                 else
                 {
-                    dataTypePair.SecondChild = NumericLiteral.Create(bi);
+                    dataTypePair.SecondChild = NumericLiteral.FromValue(bi);
                 }
                 storedType.Add(dataTypePair);
             }

@@ -88,11 +88,11 @@ public class BaseTSqlTransformations
 		DataTypeReference type = DataTypeReference.Create(sequence.Options?.GetDataType() ?? DataType.Int);
 		DeclareVariableStatement declaration = new DeclareVariableStatement(TextRange.Empty);
 		declaration.SetDeclareType(DeclareType.Variables);
-		declaration.Declarations.Add(DeclaredTypeNode.Create(StringResolver.GetString(-322464833), type, sequence.OptionList.FirstOrDefault((SequenceOptions option) => option.GetItemKind() == SequenceItemType.StartWith)?.Increment ?? NumericLiteral.Create(0)));
-		declaration.Declarations.Add(DeclaredTypeNode.Create(StringResolver.GetString(-322464854), type, sequence.OptionList.FirstOrDefault((SequenceOptions option) => option.GetItemKind() == SequenceItemType.MinValue)?.MaxValue ?? NumericLiteral.Create(int.MinValue)));
-		declaration.Declarations.Add(DeclaredTypeNode.Create(StringResolver.GetString(-322464805), type, sequence.OptionList.FirstOrDefault((SequenceOptions option) => option.GetItemKind() == SequenceItemType.MaxValue)?.MinValue ?? NumericLiteral.Create(int.MaxValue)));
-		declaration.Declarations.Add(DeclaredTypeNode.Create(StringResolver.GetString(-322464824), type, sequence.OptionList.FirstOrDefault((SequenceOptions option) => option.GetItemKind() == SequenceItemType.Increment)?.StartValue ?? NumericLiteral.Create(1)));
-		declaration.Declarations.Add(DeclaredTypeNode.Create(StringResolver.GetString(-322464775), type, (sequence.OptionList.FirstOrDefault((SequenceOptions option) => option.GetItemKind() == SequenceItemType.Cycle) != null) ? NumericLiteral.Create(1) : NumericLiteral.Create(0)));
+		declaration.Declarations.Add(DeclaredTypeNode.Create(StringResolver.GetString(-322464833), type, sequence.OptionList.FirstOrDefault((SequenceOptions option) => option.GetItemKind() == SequenceItemType.StartWith)?.Increment ?? NumericLiteral.FromValue(0)));
+		declaration.Declarations.Add(DeclaredTypeNode.Create(StringResolver.GetString(-322464854), type, sequence.OptionList.FirstOrDefault((SequenceOptions option) => option.GetItemKind() == SequenceItemType.MinValue)?.MaxValue ?? NumericLiteral.FromValue(int.MinValue)));
+		declaration.Declarations.Add(DeclaredTypeNode.Create(StringResolver.GetString(-322464805), type, sequence.OptionList.FirstOrDefault((SequenceOptions option) => option.GetItemKind() == SequenceItemType.MaxValue)?.MinValue ?? NumericLiteral.FromValue(int.MaxValue)));
+		declaration.Declarations.Add(DeclaredTypeNode.Create(StringResolver.GetString(-322464824), type, sequence.OptionList.FirstOrDefault((SequenceOptions option) => option.GetItemKind() == SequenceItemType.Increment)?.StartValue ?? NumericLiteral.FromValue(1)));
+		declaration.Declarations.Add(DeclaredTypeNode.Create(StringResolver.GetString(-322464775), type, (sequence.OptionList.FirstOrDefault((SequenceOptions option) => option.GetItemKind() == SequenceItemType.Cycle) != null) ? NumericLiteral.FromValue(1) : NumericLiteral.FromValue(0)));
 		return declaration;
 	}
 
@@ -121,7 +121,7 @@ public class BaseTSqlTransformations
 		NodeListNode columns = new NodeListNode(TextRange.Empty);
 		AssignmentNode2 selectColumn = new AssignmentNode2(TextRange.Empty)
 		{
-			Value = NumericLiteral.Create(1)
+			Value = NumericLiteral.FromValue(1)
 		};
 		selectColumn.SetColumnKind(ColumnExpressionType.Standard);
 		columns.Nodes.Add(selectColumn);
@@ -188,7 +188,7 @@ public class BaseTSqlTransformations
 			GroupByClause = TableSourceList.FromTableName(sequence.SequenceName),
 			FromClause = new ToggleOptionNode(TextRange.Empty)
 			{
-				Condition = NumericLiteral.Create(1)
+				Condition = NumericLiteral.FromValue(1)
 			}
 		};
 		query.Body = queryExpression;
@@ -278,7 +278,7 @@ public class BaseTSqlTransformations
 		TypedPairNode castFunction = new TypedPairNode(TextRange.Empty)
 		{
 			Key = FullyQualifiedNameNode.CreateFromObject(StringResolver.GetString(-322444857)),
-			Value = DataTypeReference.Create(DataType.Varchar, NumericLiteral.Create(10), null)
+			Value = DataTypeReference.Create(DataType.Varchar, NumericLiteral.FromValue(10), null)
 		};
 		QueryOptionsNode parenthesisExpression = new QueryOptionsNode(TextRange.Empty)
 		{
@@ -376,7 +376,7 @@ public class BaseTSqlTransformations
 		parenthesisExpression.Name = FullyQualifiedNameNode.CreateFromSchemaObject(column.GetSchemaName4(), StringResolver.GetString(-322465102) + column.GetObjectName4());
 		parenthesisExpression.Options.Add(new WrappedNode6(TextRange.Empty)
 		{
-			Operand = (value ?? NumericLiteral.Create(defaultValue))
+			Operand = (value ?? NumericLiteral.FromValue(defaultValue))
 		});
 		return parenthesisExpression;
 	}
@@ -392,7 +392,7 @@ public class BaseTSqlTransformations
 		functionCall.Options = FullyQualifiedNameNode.CreateFromSchemaObject(name.Parent, StringResolver.GetString(-322547402) + name.Name);
 		functionCall.Arguments.Add(new FlaggedPairNode4(TextRange.Empty)
 		{
-			Left = (value ?? NumericLiteral.Create(defaultValue))
+			Left = (value ?? NumericLiteral.FromValue(defaultValue))
 		});
 		return functionCall;
 	}
@@ -412,7 +412,7 @@ public class BaseTSqlTransformations
 		selectColumn.SetColumnKind(ColumnExpressionType.VarOperation);
 		selectColumn.Name = SimpleName.Create(StringResolver.GetString(-322465010));
 		selectColumn.SetOperatorKind(AssignmentOperatorType.Assignment);
-		selectColumn.Value = BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322465021)), OperatorType.Addition, DelegatingExpression.Wrap(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464824)), OperatorType.Multiplication, DelegatingExpression.Wrap(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322465120)), OperatorType.Subtraction, NumericLiteral.Create(1))))));
+		selectColumn.Value = BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322465021)), OperatorType.Addition, DelegatingExpression.Wrap(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464824)), OperatorType.Multiplication, DelegatingExpression.Wrap(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322465120)), OperatorType.Subtraction, NumericLiteral.FromValue(1))))));
 		NodeListNode columns = new NodeListNode(TextRange.Empty);
 		columns.Nodes.Add(selectColumn);
 		SelectStatement select = new SelectStatement(TextRange.Empty);
@@ -424,7 +424,7 @@ public class BaseTSqlTransformations
 			GroupByClause = TableSourceList.FromTableName(sequence.SequenceName),
 			FromClause = new ToggleOptionNode(TextRange.Empty)
 			{
-				Condition = NumericLiteral.Create(1)
+				Condition = NumericLiteral.FromValue(1)
 			}
 		};
 		query.Body = queryExpression;
@@ -432,13 +432,13 @@ public class BaseTSqlTransformations
 		// Above the maximum, a cycle flag of 0 assigns a fixed resolved name to the result.
 		// Otherwise the result wraps to the StartWith variable plus result minus the MaxValue
 		// variable. For example, with start 1, max 10 and result 12, it becomes 1 + 12 - 10 = 3.
-		IfElseStatement overflowCheck = IfElseStatement.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464775)), OperatorType.Equality, NumericLiteral.Create(0)), CreateAssignment<TSet>(SimpleName.Create(StringResolver.GetString(-322465068)), StringResolver.GetString(-322465010)));
+		IfElseStatement overflowCheck = IfElseStatement.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464775)), OperatorType.Equality, NumericLiteral.FromValue(0)), CreateAssignment<TSet>(SimpleName.Create(StringResolver.GetString(-322465068)), StringResolver.GetString(-322465010)));
 		overflowCheck.ElseStatement = CreateAssignment<TSet>(BinaryExpression2.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464833)), OperatorType.Addition, SimpleName.Create(StringResolver.GetString(-322465010))), OperatorType.Subtraction, SimpleName.Create(StringResolver.GetString(-322464805))), StringResolver.GetString(-322465010));
 		IfElseStatement maxCheck = IfElseStatement.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322465010)), OperatorType.GreaterThan, SimpleName.Create(StringResolver.GetString(-322464805))), StatementBlock3.FromStatements(new Parser.TSQL.Base.Ast.Statement[1] { overflowCheck }));
 		// Below the minimum, a cycle flag of 0 assigns the same fixed name. Otherwise the result
 		// becomes start - (min - result). For example, with start 10, min 1 and result -2, it
 		// becomes 10 - 3 = 7.
-		IfElseStatement underflowCheck = IfElseStatement.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464775)), OperatorType.Equality, NumericLiteral.Create(0)), CreateAssignment<TSet>(SimpleName.Create(StringResolver.GetString(-322465068)), StringResolver.GetString(-322465010)));
+		IfElseStatement underflowCheck = IfElseStatement.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464775)), OperatorType.Equality, NumericLiteral.FromValue(0)), CreateAssignment<TSet>(SimpleName.Create(StringResolver.GetString(-322465068)), StringResolver.GetString(-322465010)));
 		underflowCheck.ElseStatement = CreateAssignment<TSet>(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464833)), OperatorType.Subtraction, DelegatingExpression.Wrap(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464854)), OperatorType.Subtraction, SimpleName.Create(StringResolver.GetString(-322465010))))), StringResolver.GetString(-322465010));
 		IfElseStatement minCheck = IfElseStatement.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322465010)), OperatorType.LessThan, SimpleName.Create(StringResolver.GetString(-322464854))), StatementBlock3.FromStatements(new Parser.TSQL.Base.Ast.Statement[1] { underflowCheck }));
 		// When the result is still empty after the table read, it falls back to the next-value
@@ -514,7 +514,7 @@ public class BaseTSqlTransformations
 	private static IfElseStatement BuildSequenceBoundsCheck<TSet>() where TSet : SetStatement
 	{
 		BinaryExpression2 valid_check1 = BinaryExpression2.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322465010)), OperatorType.GreaterThan, SimpleName.Create(StringResolver.GetString(-322464805))), OperatorType.Or, DelegatingExpression.Wrap(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322465010)), OperatorType.LessThan, SimpleName.Create(StringResolver.GetString(-322464854)))));
-		IfElseStatement ifStatement = IfElseStatement.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464775)), OperatorType.Equality, NumericLiteral.Create(0)), StatementBlock3.FromStatements(new Parser.TSQL.Base.Ast.Statement[1] { DelimitedStatement.CreateDelimited(StringResolver.GetString(-322465077), 5001, 1) }));
+		IfElseStatement ifStatement = IfElseStatement.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464775)), OperatorType.Equality, NumericLiteral.FromValue(0)), StatementBlock3.FromStatements(new Parser.TSQL.Base.Ast.Statement[1] { DelimitedStatement.CreateDelimited(StringResolver.GetString(-322465077), 5001, 1) }));
 		// The wrap above the maximum is start + next - max, the same shape as in
 		// BuildSequenceFunction but based on the counter instead of the stored result.
 		SetStatement assignmentSetClause = CreateAssignment<TSet>(BinaryExpression2.Create(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464833)), OperatorType.Addition, DelegatingExpression.Wrap(BuildNextValueExpression(StringResolver.GetString(-322464795)))), OperatorType.Subtraction, SimpleName.Create(StringResolver.GetString(-322464805))), StringResolver.GetString(-322465010));
@@ -533,7 +533,7 @@ public class BaseTSqlTransformations
 	/// </summary>
 	private static BinaryExpression2 BuildNextValueExpression(string name)
 	{
-		return BinaryExpression2.Create(SimpleName.Create(name), OperatorType.Addition, DelegatingExpression.Wrap(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464824)), OperatorType.Multiplication, DelegatingExpression.Wrap(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322465120)), OperatorType.Subtraction, NumericLiteral.Create(1))))));
+		return BinaryExpression2.Create(SimpleName.Create(name), OperatorType.Addition, DelegatingExpression.Wrap(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322464824)), OperatorType.Multiplication, DelegatingExpression.Wrap(BinaryExpression2.Create(SimpleName.Create(StringResolver.GetString(-322465120)), OperatorType.Subtraction, NumericLiteral.FromValue(1))))));
 	}
 	#endregion
 #region TVFDateTypeRectification
@@ -1071,7 +1071,7 @@ public class BaseTSqlTransformations
 		List<(SimpleName, SqlExpression, int)> list = Enumerable.ToList(Enumerable.Where(Enumerable.Select((IEnumerable<T>)items, delegate(T item, int index)
 		{
 			SimpleName name = item.DefaultValue?.Name;
-			SqlExpression defaultValue = item?.DefaultValue?.Options?.FirstOrDefault((ColumnConstraintNode c) => c.GetConstraintType() == ColumnConstraintType.Default)?.Reference?.Expression;
+			SqlExpression defaultValue = item?.DefaultValue?.Options?.FirstOrDefault((ColumnConstraintNode c) => c.GetConstraintType() == ColumnConstraintType.Default)?.Reference?.Option;
 			return (name, defaultValue, index);
 		}),
 			(
@@ -1085,7 +1085,7 @@ public class BaseTSqlTransformations
 		for (int j = 0; j < entries.Length; j++)
 		{
 			(SimpleName, SqlExpression) locals = entries[j];
-			int num = Enumerable.FirstOrDefault(Enumerable.Select((IEnumerable<T>)items, (T a, int b) => new Pair2<T, int>(a, b)), (Pair2<T, int> a) => a.GetFirst().DefaultValue != null && a.GetFirst().DefaultValue.Name.FullName2.Equals(locals.Item1.FullName2))?.GetSecond() ?? (-1);
+			int num = ((IEnumerable<T>)items).Select((T a, int b) => (Item: a, Index: b)).Where(a => a.Item.DefaultValue != null && a.Item.DefaultValue.Name.FullName2.Equals(locals.Item1.FullName2)).Select(a => a.Index).DefaultIfEmpty(-1).First();
 			if (num != -1)
 			{
 				list.Add((locals.Item1, locals.Item2, num));
@@ -1528,34 +1528,34 @@ public class BaseTSqlTransformations
 	internal static bool CanRewriteSequence(AstNode[] a, SimpleName f, bool requireReference, TransformationContext i)
 	{
 		FullyQualifiedName fqn = f.FullName2;
-		Pair3<InsertStatement, IReadOnlyList<FullyQualifiedNameNode>>[] inserts = Enumerable.Select(Enumerable.OfType<InsertStatement>(a), (InsertStatement e) => new Pair3<InsertStatement, IReadOnlyList<FullyQualifiedNameNode>>(e, e.GetAllChildrenRecursivelyOfType<FullyQualifiedNameNode>())).Where((Pair3<InsertStatement, IReadOnlyList<FullyQualifiedNameNode>> col) => col.GetSecond().Any((FullyQualifiedNameNode c) => c.FullName2.Equals(fqn))).ToArray();
+		(InsertStatement Statement, IReadOnlyList<FullyQualifiedNameNode> Names)[] inserts = Enumerable.Select(Enumerable.OfType<InsertStatement>(a), (InsertStatement e) => (Statement: e, Names: (IReadOnlyList<FullyQualifiedNameNode>)e.GetAllChildrenRecursivelyOfType<FullyQualifiedNameNode>().ToList())).Where(col => col.Names.Any((FullyQualifiedNameNode c) => c.FullName2.Equals(fqn))).ToArray();
 		bool flag = false;
-		foreach (Pair3<InsertStatement, IReadOnlyList<FullyQualifiedNameNode>> insert in inserts)
+		foreach (var insert in inserts)
 		{
 			// Being an INSERT with a query source is recorded, but the loop keeps going, because a
 			// later INSERT can still block the rewrite.
-			if (insert.GetFirst().Top?.SelectClause?.Body?.Query?.GroupByClause != null)
+			if (insert.Statement.Top?.SelectClause?.Body?.Query?.GroupByClause != null)
 			{
 				flag = true;
 			}
-			if (ReferencesBuiltInOrTempTable(insert.GetSecond(), fqn, i))
+			if (ReferencesBuiltInOrTempTable(insert.Names, fqn, i))
 			{
 				return false;
 			}
 		}
-		Pair5<SelectStatement, IReadOnlyList<FullyQualifiedNameNode>>[] selects = Enumerable.Select(Enumerable.OfType<SelectStatement>(a), (SelectStatement s) => new Pair5<SelectStatement, IReadOnlyList<FullyQualifiedNameNode>>(s, s.GetAllChildrenRecursivelyOfType<FullyQualifiedNameNode>())).Where((Pair5<SelectStatement, IReadOnlyList<FullyQualifiedNameNode>> col) => col.Second().Any((FullyQualifiedNameNode c) => c.FullName2.Equals(fqn))).ToArray();
+		(SelectStatement Statement, IReadOnlyList<FullyQualifiedNameNode> Names)[] selects = Enumerable.Select(Enumerable.OfType<SelectStatement>(a), (SelectStatement s) => (Statement: s, Names: (IReadOnlyList<FullyQualifiedNameNode>)s.GetAllChildrenRecursivelyOfType<FullyQualifiedNameNode>().ToList())).Where(col => col.Names.Any((FullyQualifiedNameNode c) => c.FullName2.Equals(fqn))).ToArray();
 		if ((inserts == null || inserts.Length <= 0) && (selects == null || selects.Length <= 0))
 		{
 			return true;
 		}
 		bool found = false;
-		foreach (Pair5<SelectStatement, IReadOnlyList<FullyQualifiedNameNode>> select in selects)
+		foreach (var select in selects)
 		{
-			if (ReferencesBuiltInOrTempTable(select.Second(), fqn, i))
+			if (ReferencesBuiltInOrTempTable(select.Names, fqn, i))
 			{
 				return false;
 			}
-			if (ReferencesVariableOrTempSource(select.Second(), fqn, i))
+			if (ReferencesVariableOrTempSource(select.Names, fqn, i))
 			{
 				found = true;
 			}
@@ -1689,7 +1689,7 @@ public class BaseTSqlTransformations
 		TypedPairNode castFn = c;
 		DataTypeReference ast = new DataTypeReference(TextRange.Empty);
 		ast.SetDataType(DataType.Varchar);
-		ast.FirstChild = NumericLiteral.Create(50);
+		ast.FirstChild = NumericLiteral.FromValue(50);
 		castFn.Value = ast;
 		return c;
 	}
@@ -1717,7 +1717,7 @@ public class BaseTSqlTransformations
 		string name = id?.Name;
 		if (name != null && name.Length > 0 && !name.StartsWith('@') && lookup.Contains(name))
 		{
-			id.SetName(StringResolver.GetString(-322441981) + name);
+			id.Name = StringResolver.GetString(-322441981) + name;
 		}
 	}
 

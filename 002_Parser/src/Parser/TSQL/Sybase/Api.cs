@@ -35,7 +35,7 @@ public static class Api
         // Any syntax error counts as failure, but only the first one is described, using the
         // original sql text.
         if (unit.SyntaxErrors.Count > 0)
-            return ResultTuple.Failure(Helper.DescribeFirstError(unit.SyntaxErrors, sql), StringResolver.GetString(-322511616));
+            return ResultTuple.Failure(Parser.Base.Helper.DescribeFirstError(unit.SyntaxErrors, sql), StringResolver.GetString(-322511616));
 
         return ResultTuple.Success;
     }

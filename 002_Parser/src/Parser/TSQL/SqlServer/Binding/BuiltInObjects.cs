@@ -2682,9 +2682,9 @@ public class BuiltInObjects
 	/// </summary>
 	private static void AddRow(FullyQualifiedName builtInGroup, string[] strings, ref ContextBag builtInObjects)
 	{
-		// The group name goes in unchanged and is tagged Schema and Context. The fourth argument
+		// The group name goes in unchanged and is tagged as a built-in schema. The fourth argument
 		// is null for parents and children alike.
-		ContextInfo contextInfo = new ContextInfo(builtInGroup, Schema, Context, null);
+		ContextInfo contextInfo = new ContextInfo(builtInGroup, ResolvedKind.BuiltIn, ContextType.Schema, null);
 		// No filtering or de-duplication happens here, so a key that repeats within an array, as
 		// in Group186, Group269 and Group327, is offered to AddItem once per occurrence.
 		foreach (string name in strings)
@@ -2692,7 +2692,7 @@ public class BuiltInObjects
 			// Each entry becomes a fresh single-part name with false as the second argument and is
 			// tagged BuiltIn and Function. The arrays carry no per-entry kind, so every child in
 			// every row gets this same pair.
-			ContextInfo item = new ContextInfo(new FullyQualifiedName(name, false), BuiltIn, Function, null);
+			ContextInfo item = new ContextInfo(new FullyQualifiedName(name, false), ResolvedKind.BuiltIn, ContextType.Function, null);
 			contextInfo.AddItem(item);
 		}
 		// Runs only after every child has been attached. If AddItem throws, this row is never

@@ -940,7 +940,7 @@ public partial class SqlServerBinder : BaseBinder
 
     private void VisitDbccCheckConstraints(CheckConstraintsStatement statement)
     {
-        BindNode(statement.TableOrConstraintName);
+        BindNode(statement.Target);
     }
 
     private void VisitDbccCheckCatalog(ValueNode statement)

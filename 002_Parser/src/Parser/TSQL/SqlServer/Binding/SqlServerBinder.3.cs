@@ -334,7 +334,7 @@ public partial class SqlServerBinder:BaseBinder
 		BindWithClause(a.Source);
 		if(x!=null)
 		{
-			AssignmentNode2[] xItems = a.Source.Query.Body.Specification.SelectList.Items
+			AssignmentNode2[] xItems = a.Source.SelectClause.Body.Query.SelectClause.Nodes
 				.ToArray();
 			// Target items are paired with select-list items by position only when the counts are
 			// equal; for example, 3 target items and 3 select items link item 0 to item 0, while 3

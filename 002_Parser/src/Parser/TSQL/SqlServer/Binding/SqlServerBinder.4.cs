@@ -442,7 +442,7 @@ public partial class SqlServerBinder : BaseBinder
         switch (function.GetFunctionType())
         {
             case FunctionType.BeginAtomic:
-                BindStatementBodies(function.ReturnTable.AtomicBody);
+                BindStatementBodies(function.ReturnTable.Statements);
                 return;
 
             case FunctionType.Block:
@@ -489,7 +489,7 @@ public partial class SqlServerBinder : BaseBinder
         switch (function.GetFunctionType())
         {
             case FunctionType.BeginAtomic:
-                BindStatementBodies(function.Body.AtomicBody);
+                BindStatementBodies(function.Body.Statements);
                 return;
 
             case FunctionType.Block:
@@ -851,7 +851,7 @@ public partial class SqlServerBinder : BaseBinder
             case TableOptionType.DataCompression:
             {
                 // Each compression partition entry binds both of its operands.
-                foreach (TwoOperandNode2 partition in option.Durability.PartitionOption)
+                foreach (TwoOperandNode2 partition in option.Durability.Partitions)
                 {
                     BindNode(partition.First);
                     BindNode(partition.Second);
@@ -983,11 +983,11 @@ public partial class SqlServerBinder : BaseBinder
         // body has none; with neither, no columns are linked.
         if (query.Query != null)
         {
-            assignmentColumns = query.Query.SelectList.Elements.ToArray();
+            assignmentColumns = query.Query.SelectClause.Nodes.ToArray();
         }
         else if (query.Inner4.Query != null)
         {
-            assignmentColumns = query.Inner4.Query.SelectList.Elements.ToArray();
+            assignmentColumns = query.Inner4.Query.SelectClause.Nodes.ToArray();
         }
         else
         {

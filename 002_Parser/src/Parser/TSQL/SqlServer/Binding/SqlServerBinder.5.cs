@@ -1066,7 +1066,7 @@ public partial class SqlServerBinder : BaseBinder
 	/// </summary>
 	private void BindJoinByType(ContextMergeNode a)
 	{
-		switch (a.Modifier.pre())
+		switch (a.Modifier.GetJoinType())
 		{
 			case TableJoinType.CrossApply:
 			case TableJoinType.CrossJoin:

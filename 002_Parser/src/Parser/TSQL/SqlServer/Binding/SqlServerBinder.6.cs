@@ -19,6 +19,7 @@ using Parser.Base.Interfaces.Ast;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
 using Parser.TSQL.SqlServer.Ast;
+using Util.Extensions;
 namespace Parser.TSQL.SqlServer.Binding;
 
 public partial class SqlServerBinder : BaseBinder
@@ -909,14 +910,14 @@ public partial class SqlServerBinder : BaseBinder
 	internal SemanticError[] GetSemanticErrors()
 	{
 		// Returns a separate array, so errors added after the call do not appear in the result.
-		var list = ardu.ToArray();
+		var list = errors.ToArray();
 
 		return list;
 	}
 
 	private void AddSemanticError(SemanticError parserError)
 	{
-		ardu.Add(parserError);
+		errors.Add(parserError);
 	}
 
 	public override void EnterChildContext()

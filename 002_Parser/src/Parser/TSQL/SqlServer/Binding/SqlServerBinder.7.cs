@@ -15,6 +15,7 @@ using Parser.Base;
 using Parser.Base.Binding;
 using Parser.Omni;
 using Parser.TSQL.Base;
+using TypeType = Parser.Omni.TypeType;
 using Parser.TSQL.Base.Ast;
 using Util.Extensions;
 
@@ -327,10 +328,10 @@ public partial class SqlServerBinder : BaseBinder
     }
 
     /// <summary>
-    /// Returns ardv.Value instead of building a collection in this method.
+    /// Returns the built-in objects, built once (BuiltInObjects.Populate) on first use.
     /// </summary>
     public static IReadOnlyCollection<ContextInfo> BuildMasterContext()
-        => ardv.Value;
+        => builtInObjects.Value;
 
     /// <summary>
     /// Appends exactly one output column context to state.Contexts for each select assignment,

@@ -14,6 +14,10 @@ using Meta;
 using Parser.Base;
 using Parser.Base.Binding;
 using Parser.TSQL.Base;
+using ColumnConstraintType = Parser.TSQL.Base.ColumnConstraintType;
+using IndexType = Parser.TSQL.Base.IndexType;
+using TableConstraintType = Parser.TSQL.Base.TableConstraintType;
+using TypeType = Parser.Omni.TypeType;
 using Parser.TSQL.Base.Ast;
 using Parser.Omni;
 using Util.Extensions;
@@ -308,7 +312,7 @@ public partial class SqlServerBinder
                 break;
 
             case TableConstraintType.Check:
-                BindNode( a.FirstOption.Expression);
+                BindNode( a.FirstOption.Operand);
                 break;
             default:
                 throw new ArgumentOutOfRangeException();
@@ -412,10 +416,10 @@ public partial class SqlServerBinder
                 BindForeignKey( a.CheckExpression);
                 break;
             case ColumnConstraintType.Check:
-                BindNode( a.ConstraintName.Expression);
+                BindNode( a.ConstraintName.Operand);
                 break;
             case ColumnConstraintType.Default:
-                BindNode( a.Reference.Value);
+                BindNode( a.Reference.Option);
                 break;
             case ColumnConstraintType.Nullability:
             case ColumnConstraintType.PrimaryKey:
@@ -563,7 +567,7 @@ public partial class SqlServerBinder
                 }
             }
 
-            var groupingSets = a.OrderByClause.GroupingSets;
+            var groupingSets = a.OrderByClause.HavingClause;
             if( groupingSets != null)
             {
                 foreach( var set in groupingSets.Items)
@@ -588,7 +592,7 @@ public partial class SqlServerBinder
             }
         }
         BindNode( a.ComputeClause);
-        foreach( var item in a.SelectClause.Items)
+        foreach( var item in a.SelectClause.Nodes)
             BindAliasedColumn( item, ContextType.ColumnAlias);
 
         // WhereClause is used here as a target table name. A name with no parent that starts with
@@ -602,7 +606,7 @@ public partial class SqlServerBinder
             var type = IsTemporaryTableName( name) ? ContextType.TemporaryTable : ContextType.Table;
             ( Scope.Find( name) ?? GetTargetScope().Declare( into.ObjectIdentifier, type, null)).AddItems( GetContextsFromQuerySpecification( a));
         }
-        BindNode( a.FromClause?.Expression);
+        BindNode( a.FromClause?.Condition);
     }
 
     /// <summary>

@@ -19,6 +19,9 @@ using Parser.Base.Binding;
 using Parser.Base.Interfaces;
 using Parser.Omni;
 using Parser.TSQL.Base;
+using DerivedTableType = Parser.TSQL.Base.DerivedTableType;
+using TableJoinType = Parser.TSQL.Base.TableJoinType;
+using TypeType = Parser.Omni.TypeType;
 using Parser.TSQL.Base.Ast;
 
 
@@ -115,7 +118,7 @@ public partial class SqlServerBinder : BaseBinder
         var ctx = new SqlServerContextManager(
             new SqlServerSemanticSqlEngine());
 
-        ctx.SetDatabaseName(SQL.SHARED_MASTERDB);
+        ctx.SetDatabaseName("master");
 
         ctx.AddObjects(
             BuildMasterContext());
@@ -132,7 +135,7 @@ public partial class SqlServerBinder : BaseBinder
     #region BindQueryStatement(s)
 
     private static readonly Lazy<IReadOnlyCollection<ContextInfo>>
-        builtInObjects = new(BuildBuiltInObjects);
+        builtInObjects = new(BuiltInObjects.Populate);
     
 
     /// <summary>
@@ -178,12 +181,12 @@ public partial class SqlServerBinder : BaseBinder
         QuerySpecification node)
     {
         QueryState state = default;
-        state.Specification = node;
+        state.Query = node;
         state.Binder = this;
-        state.Columns = new List<ContextInfo>();
-        state.Ordinal = 1;
+        state.Contexts = new List<ContextInfo>();
+        state.Counter = 1;
 
-        foreach (AssignmentNode2 item in state.Specification.SelectClause.Items)
+        foreach (AssignmentNode2 item in state.Query.SelectClause.Nodes)
         {
             // An item counts as named when it has a target name or a data-type literal, and that
             // text becomes the column name.
@@ -218,7 +221,7 @@ public partial class SqlServerBinder : BaseBinder
                     if (item.Value is INameNode { IsResolved: true } nameNode)
                         member.MakeReferenceTo(nameNode.Info);
 
-                    state.Columns.Add(member);
+                    state.Contexts.Add(member);
                 }
             }
             else
@@ -228,7 +231,7 @@ public partial class SqlServerBinder : BaseBinder
             }
         }
 
-        return state.Columns.ToArray();
+        return state.Contexts.ToArray();
     }
 
     #endregion BindQueryStatement
@@ -385,13 +388,13 @@ public partial class SqlServerBinder : BaseBinder
         if (!isTableNamedCte)
         {
             // A scope entry with the full name wins, and its items are returned as aliases through
-            // ToAlias rather than as the original contexts.
+            // the contexts they refer to (EndReference) where set, as the Sybase binder does.
             var instance = Scope.Find(tableNameAlias.Name.FullName2);
             if (instance != null)
             {
                 return instance
                     .Items
-                    .Select(static item => item.ToAlias())
+                    .Select(static item => item.EndReference ?? item)
                     .ToArray();
             }
         }
@@ -594,7 +597,7 @@ public partial class SqlServerBinder : BaseBinder
             name == StringResolver.GetString(-322439146) ||
             name == StringResolver.GetString(-322444977) ||
             name == StringResolver.GetString(-322443730))
-            return ResolveMetaDataType(function.Options[0].Expression);
+            return ResolveMetaDataType(function.Options[0].Operand);
 
         // These calls return a fixed Varchar of length 255.
         if (name == StringResolver.GetString(-322550968) ||
@@ -627,13 +630,13 @@ public partial class SqlServerBinder : BaseBinder
 
         // This call takes its type from its second argument.
         if (name == StringResolver.GetString(-322561889))
-            return ResolveMetaDataType(function.Options[1].Expression);
+            return ResolveMetaDataType(function.Options[1].Operand);
 
         if (name == StringResolver.GetString(-322567829) ||
             name == StringResolver.GetString(-322440597) ||
             name == StringResolver.GetString(-322441949) ||
             name == StringResolver.GetString(-322566353))
-            return ResolveMetaDataType(function.Options[0].Expression);
+            return ResolveMetaDataType(function.Options[0].Operand);
 
         // An unrecognised call returns null, which sends a select item down the
         // BuildMemberContexts path.
@@ -657,11 +660,10 @@ public partial class SqlServerBinder : BaseBinder
         var result = new MetaDataType
         {
             Type = AstConverter.ToOmniType(dataType.GetDataType()),
-            UserDefinedName = specifier.TypeName?.FullName2
+            UserDefinedName = specifier.TypeName?.FullName2,
+            Precision = (int?)dataType.FirstChild?.AsDecimalValue(),
+            Scale = (int?)dataType.SecondChild?.AsDecimalValue()
         };
-    
-        result.Precision = (int?)dataType.FirstChild?.AsDecimalValue(); 
-        result.Scale     = (int?)dataType.SecondChild?.AsDecimalValue();
         
         return result;
     }

@@ -563,7 +563,7 @@ public partial class SynapseBinder: BaseBinder
 
         BindSelectStatement(a.Source);
 
-        AssignmentNode2[] sourceColumns = a.Source.Query.Body.Specification.SelectList.Columns.ToArray();
+        AssignmentNode2[] sourceColumns = a.Source.Query.Body.Specification.SelectClause.Nodes.ToArray();
 
         // Columns are matched by position, so linking happens only when the counts agree. For
         // example, four target columns against a three-column select list return here without

@@ -25,36 +25,36 @@ public partial class SynapseBinder
 
     /// <summary>
     /// Each Resolve…Reference wrapper forwards to ResolveObjectReference with a fixed ContextType
-    /// and heat: false. The second argument is the node that holds the reference.
+    /// and isRuntime: false. The second argument is the node that holds the reference.
     /// </summary>
     private ContextInfo ResolveViewReference(FullyQualifiedNameNode a, AstNode b)
     {
-        return ResolveObjectReference(a, ContextType.View, b, heat: false);
+        return ResolveObjectReference(a, ContextType.View, b, isRuntime: false);
     }
 
     private ContextInfo ResolveProcedureReference(FullyQualifiedNameNode a, AstNode b)
     {
-        return ResolveObjectReference(a, ContextType.Procedure, b, heat: false);
+        return ResolveObjectReference(a, ContextType.Procedure, b, isRuntime: false);
     }
 
     private ContextInfo ResolveFunctionReference(FullyQualifiedNameNode a, AstNode b)
     {
-        return ResolveObjectReference(a, ContextType.Function, b, heat: false);
+        return ResolveObjectReference(a, ContextType.Function, b, isRuntime: false);
     }
 
     private ContextInfo ResolveTriggerReference(FullyQualifiedNameNode a, AstNode b)
     {
-        return ResolveObjectReference(a, ContextType.Trigger, b, heat: false);
+        return ResolveObjectReference(a, ContextType.Trigger, b, isRuntime: false);
     }
 
     private ContextInfo ResolveSequenceReference(FullyQualifiedNameNode a, AstNode b)
     {
-        return ResolveObjectReference(a, ContextType.Sequence, b, heat: false);
+        return ResolveObjectReference(a, ContextType.Sequence, b, isRuntime: false);
     }
 
     private ContextInfo ResolveSynonymReference(FullyQualifiedNameNode a, AstNode b)
     {
-        return ResolveObjectReference(a, ContextType.Synonym, b, heat: false);
+        return ResolveObjectReference(a, ContextType.Synonym, b, isRuntime: false);
     }
 
     /// <summary>
@@ -500,7 +500,7 @@ public partial class SynapseBinder
             BindSelectStatement(a.CollationOption);
             // Because of the null-conditional chain, a statement without a simple query body adds
             // no select columns.
-            var list = a.CollationOption?.SelectClause?.Body?.Query?.SelectList.Assignments;
+            var list = a.CollationOption?.SelectClause?.Body?.Query?.SelectClause.Nodes;
 
             if (list is { Count: > 0 })
             {
@@ -632,10 +632,10 @@ public partial class SynapseBinder
 
         if (o.Query != null)
         {
-            columns = o.Query.SelectList.Assignments.ToArray();
+            columns = o.Query.SelectClause.Nodes.ToArray();
         }
         else if (o.Inner4.Query != null)
-            columns = o.Inner4.Query.SelectList.Assignments.ToArray();
+            columns = o.Inner4.Query.SelectClause.Nodes.ToArray();
 
         if (columns == null)
         {
@@ -681,10 +681,10 @@ public partial class SynapseBinder
 
         if (o.Query != null)
         {
-            columns = o.Query.SelectList.Assignments.ToArray();
+            columns = o.Query.SelectClause.Nodes.ToArray();
         }
         else if (o.Inner4.Query != null)
-            columns = o.Inner4.Query.SelectList.Assignments.ToArray();
+            columns = o.Inner4.Query.SelectClause.Nodes.ToArray();
 
         if (columns == null)
         {

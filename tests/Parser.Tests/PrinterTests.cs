@@ -1,0 +1,75 @@
+using System.Linq;
+using Parser.Base;
+using Xunit;
+
+namespace Parser.Tests;
+
+/// <summary>
+/// The SQL Server printer (Parser.TSQL.SqlServer.StringOutput over the shared T-SQL printer) writes
+/// a parsed script back. Keywords are hidden words: the printer writes their placeholders ("#" + id)
+/// and the base writer's separators by name, so the tests look for identifiers, literals and the
+/// placeholders in their order.
+/// </summary>
+public class PrinterTests
+{
+    private static string Print(string sql)
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(sql);
+        return new Parser.TSQL.SqlServer.StringOutput().Script(unit.Statements.Cast<AstNode>());
+    }
+
+    private static void InOrder(string text, params string[] parts)
+    {
+        var at = 0;
+        foreach (var part in parts)
+        {
+            var next = text.IndexOf(part, at, System.StringComparison.Ordinal);
+            Assert.True(next >= 0, $"'{part}' missing after position {at} in: {text}");
+            at = next + part.Length;
+        }
+    }
+
+    [Fact]
+    public void StringOutput_prints_a_parsed_create_table_select_with_join_and_insert_back()
+    {
+        var text = Print(
+            "CREATE TABLE dbo.Orders (Id INT NOT NULL PRIMARY KEY, Amount DECIMAL(10, 2) CHECK (Amount > 0));\n"
+            + "SELECT a.id, COUNT(*) AS n FROM dbo.t1 a INNER JOIN t2 b ON a.id = b.id WHERE a.id > 1 GROUP BY a.id;\n"
+            + "INSERT INTO dbo.t1 (id, name) VALUES (1, 'x');");
+
+        var dot = "#-322504098";
+        InOrder(text, "dbo" + dot + "Orders", "Id", "Amount", "(10Comma2)", "Amount");
+        InOrder(text, "a" + dot + "id", "COUNT", "n", "dbo" + dot + "t1", "a", "t2", "b",
+            "a" + dot + "id", "b" + dot + "id",
+            "#-322481723", "a" + dot + "id", "1",   // the filter clause, then its condition
+            "a" + dot + "id");
+        InOrder(text, "dbo" + dot + "t1", "id", "name", "1", "'x'");
+    }
+
+    [Fact]
+    public void A_window_and_an_order_by_print_their_order_keyword_and_the_descending_flag()
+    {
+        var text = Print("SELECT ROW_NUMBER() OVER (PARTITION BY a ORDER BY b DESC) FROM t ORDER BY a DESC;");
+
+        const string orderKeyword = "#-322482161", descending = "#-322466815";
+        InOrder(text, "#-322481387", "(", "a", orderKeyword, "b", descending, ")", "t", orderKeyword, "a", descending);
+    }
+
+    [Fact]
+    public void A_SQL_Server_script_translated_to_Omni_and_back_prints_as_the_parsed_one()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "CREATE TABLE dbo.Orders (Id INT NOT NULL PRIMARY KEY, Name NVARCHAR(100) NULL);\n"
+            + "SELECT a.id, b.name FROM dbo.t1 a INNER JOIN dbo.t2 b ON a.id = b.id WHERE a.id > 1;\n"
+            + "INSERT INTO dbo.t1 (id, name) VALUES (1, 'x');");
+        var statements = unit.Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
+
+        var omni = Parser.TSQL.SqlServer.Api.AsOmni(statements);
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(omni);
+
+        Assert.Equal(["CreateTable", "Select", "Insert"], omni.Select(o => o.GetType().Name));
+        Assert.Equal(statements.Select(s => s.GetType()), back.Statements.Select(s => s.GetType()));
+        Assert.Equal(new Parser.TSQL.SqlServer.StringOutput().Script(statements.Cast<AstNode>()),
+            new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()));
+    }
+}
