@@ -476,4 +476,54 @@ internal sealed partial class AlterStatementParser
         } while (TryConsumeToken(TokenId.Comma));
         return TryConsumeToken(TokenId.CloseParen);
     }
+
+    /// <summary>
+    /// CREATE TYPE (the look-ahead is TYPE): name FROM base_type [NULL | NOT NULL] (the base type in
+    /// Parameters, NOT NULL as a true nullability flag, as the printer and the Omni converter read
+    /// it), name AS TABLE ( table items ) (the items in Members), or name EXTERNAL NAME
+    /// assembly.class (First and Second).
+    /// </summary>
+    private bool ParseCreateType(out CreateTypeNode type)
+    {
+        type = new CreateTypeNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Type)) return false;
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name)) return false;
+        type.Name = name;
+
+        if (TryConsumeToken(TokenId.From))
+        {
+            type.SetTypeKind(TypeType.BaseTypeDerivation);
+            if (!ParseDataType(out DataTypeSpecifier? baseType)) return false;
+            type.Parameters = baseType;
+            if (TryConsumeToken(TokenId.Null))
+                type.SetNullable(false);
+            else if (TryConsumeTokenSequence(TokenId.Not, TokenId.Null))
+                type.SetNullable(true);
+        }
+        else if (TryConsumeTokenSequence(TokenId.As, TokenId.Table))
+        {
+            type.SetTypeKind(TypeType.Table);
+            if (!TryConsumeToken(TokenId.OpenParen)) return false;
+            do
+            {
+                if (GetLookAheadTokenKind() == TokenId.CloseParen) break;
+                if (!ParseTableItem(out ColumnDefinitionNode4 member)) return false;
+                type.Members.Add(member);
+            } while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
+        else if (TryConsumeTokenSequence(TokenId.External, TokenId.Name))
+        {
+            type.SetTypeKind(TypeType.ExternalClass);
+            if (!ParseIdentifier2(out SimpleName assembly)) return false;
+            type.First = assembly;
+            if (!TryConsumeToken(TokenId.Dot) || !ParseIdentifier2(out SimpleName className)) return false;
+            type.Second = className;
+        }
+        else
+            return false;
+
+        type.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

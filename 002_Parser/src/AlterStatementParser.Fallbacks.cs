@@ -116,10 +116,8 @@ internal sealed partial class AlterStatementParser
     private bool ParseCreateDatabaseAuditSpecification(out ListStatement node) => ParseStatementText(new ListStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateDatabaseEncryptionKey(out PairStatement4 node) => ParseStatementText(new PairStatement4(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateSpatialIndex(out ControlStatement node) => ParseStatementText(new ControlStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseImplicitExecuteStatement(out ExecuteAsStatement node) => ParseStatementText(new ExecuteAsStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCloseSymmetricKey(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseAlterSymmetricKey(out AlterSymmetricKeyStatement node) => ParseStatementText(new AlterSymmetricKeyStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseCreateType(out CreateTypeNode node) => ParseStatementText(new CreateTypeNode(LookAheadToken.TextRange), false, out node);
 
     // ---- options and clauses read as text
     private bool ParseApproxPercentileFunction(out ApproxPercentileNode node) => ReadCallText(new ApproxPercentileNode(LookAheadToken.TextRange), out node);

@@ -1,8 +1,7 @@
 /*
  * Parse methods the SQL Server parser calls and its class did not hold, taken from the sibling
  * T-SQL parser classes (AlterStatementParser2, AlterStatementParser3, TSqlClauseParser) where one
- * holds the same method; each notes where it comes from. Rare items the siblings read as text
- * (the node covers the item's tokens) are read the same way here.
+ * holds the same method, adapted to this class's names and nodes; each notes where it comes from.
  */
 using Parser.Base;
 using Parser.Base.Interfaces.Ast;

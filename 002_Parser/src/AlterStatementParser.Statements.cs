@@ -4,7 +4,8 @@
  * nodes AstConverter and the printers read: BEGIN TRAN[SACTION] [name [WITH MARK ['description']]]
  * as a BoolOptionStatement (the name in Option, WITH MARK in WithOverride, the description in
  * Value); BEGIN TRY ... END TRY BEGIN CATCH ... END CATCH as a BlockStatement (Body and Handler);
- * BEGIN [ATOMIC [WITH ( options )]] statements END as a StatementBlock3.
+ * BEGIN [ATOMIC [WITH ( options )]] statements END as a StatementBlock3. Also the procedure call
+ * written without EXEC (ParseImplicitExecuteStatement).
  */
 using System.Collections.Generic;
 using Parser.Base;
@@ -70,6 +71,36 @@ internal sealed partial class AlterStatementParser
         }
 
         statement.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// A procedure call written without EXEC as the first statement of a batch: name [argument, ...]
+    /// [WITH option, ...], into the ExecuteAsStatement slots ParseExecuteStatement fills for
+    /// EXEC name ... (the name in Options, the arguments in Arguments, the options in Clauses).
+    /// </summary>
+    private bool ParseImplicitExecuteStatement(out ExecuteAsStatement execute)
+    {
+        execute = new ExecuteAsStatement(LookAheadToken.TextRange);
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name)) return false;
+        execute.Options = name;
+        if (HasLookAheadToken && StatementStartTokens[(int) LookAheadToken.Id] == 0 && GetLookAheadTokenKind() != TokenId.With)
+        {
+            do
+            {
+                if (!ParseExecuteArgument(out FlaggedPairNode4 argument)) return false;
+                execute.Arguments.Add(argument);
+            } while (TryConsumeToken(TokenId.Comma));
+        }
+        if (TryConsumeToken(TokenId.With))
+        {
+            do
+            {
+                if (!ParseExecuteOption(out ExecuteOptionsNode option)) return false;
+                execute.Clauses.Add(option);
+            } while (TryConsumeToken(TokenId.Comma));
+        }
+        execute.EndOffset = Token.EndOffset;
         return true;
     }
 }

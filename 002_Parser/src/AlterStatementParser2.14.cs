@@ -227,6 +227,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             case TokenId.Begin:
               // BEGIN is consumed here so that the next token can choose the sub-parser. Every
               // sub-parser below therefore starts at the token after BEGIN.
+              int beginOffset = this.Offset;
               this.Advance();
               id1 = this.GetLookAheadTokenKind();
               switch (id1)
@@ -253,8 +254,24 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                   // In the default case, BEGIN is accepted only if the next token has a nonzero
                   // entry in BeginTransactionTokens, or is an identifier for which
                   // HasNoTrailingStatement holds. Any other token makes the whole statement fail.
+                  // BEGIN TRY ... END TRY BEGIN CATCH ... END CATCH, and a plain BEGIN ... END
+                  // block (read from BEGIN again by ParseBlockStatement), are the other BEGIN
+                  // statements.
+                  if (id1 == TokenId.Try)
+                  {
+                    if (!this.ParseTryCatchBlock(out BlockStatement tryCatch))
+                      return false;
+                    statement = tryCatch;
+                    break;
+                  }
                   if (BeginTransactionTokens[(int) this.LookAheadToken.Id] == 0 && (!this.AheadIsTokenSequence(TokenId.Identifier) || !this.HasNoTrailingStatement()))
-                    return false;
+                  {
+                    this.GoToOffset(beginOffset);
+                    if (!this.ParseBlockStatement(out StatementBlock3 block))
+                      return false;
+                    statement = block;
+                    break;
+                  }
                   Statement result16;
                   if (!this.BeginTransactionStatement(out result16))
                     return false;

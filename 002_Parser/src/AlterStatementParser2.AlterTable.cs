@@ -78,7 +78,7 @@ internal partial class AlterStatementParser2
             do
             {
                 if (!ParseIdentifier(out SimpleName column)) return false;
-                item.DropItems.Add(FullyQualifiedNameNode.CreateFromObject(column.Name));
+                item.DropItems.Add(new FullyQualifiedNameNode(column.TextRange) { ObjectIdentifier = column });
             }
             while (AheadIsTokenSequence(TokenId.Comma) && !AheadSecondIsAnyOf([TokenId.Column, TokenId.Constraint]) && TryConsumeToken(TokenId.Comma));
         }

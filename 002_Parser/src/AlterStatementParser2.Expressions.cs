@@ -233,7 +233,7 @@ internal partial class AlterStatementParser2
                 {
                     // COALESCE and NULLIF are reserved words called as plain functions by name.
                     Advance();
-                    name = FullyQualifiedNameNode.CreateFromObject(TokenText);
+                    name = new FullyQualifiedNameNode(Token.TextRange) { ObjectIdentifier = new SimpleName(TokenText, Token.TextRange) };
                 }
                 else if (!AheadIsIdentifier() && GetLookAheadTokenKind() is not (TokenId.Dot or TokenId.TempVar))
                 {
@@ -259,7 +259,8 @@ internal partial class AlterStatementParser2
     private bool TryParseWithStatement(out Parser.TSQL.Base.Ast.Statement statement)
     {
         statement = null;
-        if (!TryConsumeToken(TokenId.With) || !ParseXmlNamespaces(out ListNode? ctes)) return false;
+        // ParseXmlNamespaces consumes the WITH itself.
+        if (GetLookAheadTokenKind() != TokenId.With || !ParseXmlNamespaces(out ListNode? ctes)) return false;
         if (!ParseQueryStatement(out SelectStatement select)) return false;
         select.WithClause = ctes;
         statement = select;

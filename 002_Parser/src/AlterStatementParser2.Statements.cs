@@ -55,7 +55,7 @@ internal partial class AlterStatementParser2
         node.SetIndexType(type);
         if (!TryConsumeToken(TokenId.Index)) return false;
         if (!ParseIdentifier(out SimpleName indexName)) return false;
-        node.Table = FullyQualifiedNameNode.CreateFromObject(indexName.Name);
+        node.Table = new FullyQualifiedNameNode(indexName.TextRange) { ObjectIdentifier = indexName };
         if (!TryConsumeToken(TokenId.On)) return false;
         if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode table)) return false;
         node.Source = table;
@@ -70,7 +70,7 @@ internal partial class AlterStatementParser2
                 if (type == IndexType.ClusteredColumnstore)
                     node.Columns.Add(column);
                 else
-                    node.IncludedColumns.Add(ConstraintEntry.Create(FullyQualifiedNameNode.CreateFromObject(column.Name), descending));
+                    node.IncludedColumns.Add(ConstraintEntry.Create(new FullyQualifiedNameNode(column.TextRange) { ObjectIdentifier = column }, descending));
             }
             while (TryConsumeToken(TokenId.Comma));
             if (!TryConsumeToken(TokenId.CloseParen)) return false;
@@ -202,7 +202,11 @@ internal partial class AlterStatementParser2
         return true;
     }
 
-    private bool TryParseSetOnOffStatement(out WrappedNode3 node) => ParseStatementText(new WrappedNode3(LookAheadToken.TextRange), false, out node);
+    /// <summary>
+    /// A SET statement, read by the shared SET grammar (ParseSetStatement) into the node this
+    /// dialect's printer and binder read.
+    /// </summary>
+    private bool TryParseSetOnOffStatement(out WrappedNode3 node) => ParseSetStatement(new WrappedNode3(LookAheadToken.TextRange), out node);
 
     /// <summary>
     /// BEGIN has been consumed by the dispatch; the rest is [DISTRIBUTED] TRAN[SACTION] [name |
@@ -269,6 +273,26 @@ internal partial class AlterStatementParser2
         }
 
         node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// BEGIN TRY statements END TRY BEGIN CATCH statements END CATCH (BEGIN consumed by the
+    /// dispatch): the TRY statements in Body and the CATCH statements in Handler, as AstConverter
+    /// reads them for Omni BeginTryCatch.
+    /// </summary>
+    private bool ParseTryCatchBlock(out BlockStatement block)
+    {
+        block = new BlockStatement(Token.TextRange);
+        if (!TryConsumeToken(TokenId.Try)) return false;
+        if (!ParseStatementList(out System.Collections.Generic.List<Statement> body)) return false;
+        block.Body.AddRange(body);
+        if (!TryConsumeToken(TokenId.End) || !TryConsumeToken(TokenId.Try)) return false;
+        if (!TryConsumeToken(TokenId.Begin) || !TryConsumeToken(TokenId.Catch)) return false;
+        if (!ParseStatementList(out System.Collections.Generic.List<Statement> handler)) return false;
+        block.Handler.AddRange(handler);
+        if (!TryConsumeToken(TokenId.End) || !TryConsumeToken(TokenId.Catch)) return false;
+        block.EndOffset = Token.EndOffset;
         return true;
     }
 }

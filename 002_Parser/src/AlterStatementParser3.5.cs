@@ -343,7 +343,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 								// A column reference (a name not followed by an opening parenthesis) or a
 								// call: ParseNameOperand reads the name and, when "(" follows, the
 								// arguments.
-								if (AheadIsIdentifier())
+								if (AheadIsIdentifier() || GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Multiplication)
 								{
 									if (!ParseNameOperand(out SqlExpression nameOperand)) return false;
 									constant = nameOperand;

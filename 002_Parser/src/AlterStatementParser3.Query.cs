@@ -1,13 +1,37 @@
 /*
  * The statement-level query readers of the Sybase parser that no sibling holds under the shape
  * its callers use: a SELECT statement (query expression with its clauses, then an optional
- * OPTION clause), a common table expression of a WITH list, and a WITH-led statement.
+ * OPTION clause), a common table expression of a WITH list, a WITH-led statement, the name
+ * operands and calls of expressions, a VALUES row, and the IStatement/IExpression adapters.
  */
+using Parser.Base.Interfaces.Ast;
 using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
 
 internal sealed partial class AlterStatementParser3
 {
+    /// <summary>
+    /// Adapts the concrete Statement from ParseStmt to the IStatement interface; the out value is
+    /// whatever ParseStmt produced, assigned even when the result is false.
+    /// </summary>
+    public override bool MatchStatement(out IStatement statement)
+    {
+        bool result = ParseStmt(out Statement parsedStatement);
+        statement = parsedStatement;
+        return result;
+    }
+
+    /// <summary>
+    /// Same adaptation for expressions: ParseBooleanExpression's SqlExpression is handed back as
+    /// IExpression, whether or not parsing succeeded.
+    /// </summary>
+    public override bool MatchExpression(out IExpression expression)
+    {
+        bool result = ParseBooleanExpression(out SqlExpression parsedExpression);
+        expression = parsedExpression;
+        return result;
+    }
+
     /// <summary>
     /// A SELECT statement: the query with ORDER BY, set operators and FOR (ParseQueryExpressionClauses)
     /// in SelectClause, then an OPTION clause in QueryOption when OPTION follows.
@@ -87,13 +111,20 @@ internal sealed partial class AlterStatementParser3
     }
 
     /// <summary>
-    /// A name in an expression: a column reference (the multi-part name itself) or, when "("
-    /// follows, a call (QueryOptionsNode) whose arguments ParseCallArguments reads.
+    /// A name in an expression: a column reference (the multi-part name itself), the "*" of a
+    /// select list (a name whose one part is "*"), or, when "(" follows, a call (QueryOptionsNode)
+    /// whose arguments ParseCallArguments reads.
     /// </summary>
     private bool ParseNameOperand(out SqlExpression operand)
     {
         operand = null;
         var start = LookAheadToken.StartOffset;
+        if (GetLookAheadTokenKind() == TokenId.Multiplication)
+        {
+            Advance();
+            operand = new FullyQualifiedNameNode(Token.TextRange) { ObjectIdentifier = new SimpleName(TokenText, Token.TextRange) };
+            return true;
+        }
         if (!ParseMultipartName(out FullyQualifiedNameNode name)) return false;
         if (GetLookAheadTokenKind() != TokenId.OpenParen)
         {

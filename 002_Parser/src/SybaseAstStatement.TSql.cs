@@ -15,6 +15,7 @@ using Util;
 using Meta;
 using Meta.Model;
 using Meta.Seeder;
+using StringOutput = Parser.TSQL.Sybase.StringOutput;
 
 /// <summary>
 /// Table creation node. Column definitions and table-level constraints share the Columns list and

@@ -360,8 +360,12 @@ internal abstract partial class TSqlSemanticLookahead
     /// SET STATISTICS { IO | TIME | PROFILE | XML } { ON | OFF }. Other SET forms are read as text.
     /// </summary>
     protected bool ParseSetStatement(out WrapperStatementNode node)
+        => ParseSetStatement(new WrapperStatementNode(LookAheadToken.TextRange), out node);
+
+    /// <summary>The same SET grammar into a SetStatement node of the caller's kind.</summary>
+    private protected bool ParseSetStatement<T>(T node, out T result) where T : SetStatement
     {
-        node = new WrapperStatementNode(LookAheadToken.TextRange);
+        result = node;
         if (!TryConsumeToken(TokenId.Set)) return false;
         var kind = GetLookAheadTokenKind();
         var isSetWord = AheadIsEnumWord(out SetType wordKind);
@@ -498,8 +502,7 @@ internal abstract partial class TSqlSemanticLookahead
         else
         {
             // the rarer options (FIPS_FLAGGER, OFFSETS, QUERY_GOVERNOR_COST_LIMIT, TEXTSIZE, ...)
-            var result = ParseStatementText(node, false, out node);
-            return result;
+            return ParseStatementText(node, false, out result);
         }
 
         node.EndOffset = Token.EndOffset;

@@ -1,7 +1,7 @@
 /*
  * Added (issue 11): one worker of TableReplicator, written from its callers (TableReplicator, the
  * work-item handlers in this part: DatabaseConnector2, SqlExecution, ShutdownHelper, TableCreator,
- * BoundaryQuery, CounterIncrement, ScriptRunner; and the ones added for the jobs: MetadataReader, TableDataLoader,
+ * BoundaryQuery, CounterIncrement, ScriptRunner, DdlFetcher; and the ones added for the jobs: MetadataReader, TableDataLoader,
  * TargetObjectCreator, DataComparer, DataSynchronizer). A Connect item gives the worker its own connections: the
  * sources by alias (him) and the target (pem). hit carries out one WorkItem2 with the handler of its
  * type and turns every outcome into a ResultTuple; the worker's log lines go to the run through the
@@ -149,6 +149,7 @@ public sealed class DataContext
                 WorkItemType.Connect => DatabaseConnector2.ConnectDatabasesAsync(this, item.GetSchedule(), item.Context),
                 WorkItemType.Disconnect => ShutdownHelper.ShutdownAsync(this),
                 WorkItemType.RunScript => ScriptRunner.RunScriptAsync(this, item.GetTransfer(), item.Context),
+                WorkItemType.FetchDdl => DdlFetcher.FetchDdlAsync(this, item.DdlFetch, gateway),
                 WorkItemType.TruncateTable => TableCreator.CreateTableAsync(this, item.GetTruncation(), item.Context, gateway),
                 WorkItemType.CleanupDataLoad => SqlExecution.ExecuteRelationalSqlAsync(this, item.Cleanup, item.Context),
                 WorkItemType.CompareByRowVersion => BoundaryQuery.ComputeBoundariesAsync(this, item.Policy, item.Context, gateway),

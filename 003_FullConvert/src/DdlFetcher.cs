@@ -1,6 +1,6 @@
 /*
  * For every database that can parse DDL, queues one schema-fetch job per DDL kind. It then flushes
- * the context's queue and waits for it.
+ * the context's queue and waits for it. A worker carries out a job with FetchDdlAsync (added, issue 11).
  */
 using static Meta.Interfaces.IDatabase;
 using Meta;
@@ -50,5 +50,44 @@ internal static class DdlFetcher
         {
             Helper.DebugLog(e, null, $"[{nameof(CreateFetchDdlItems)}]");
         }
+    }
+
+    /// <summary>
+    /// The FetchDdl item of a worker (DataContext): the views, procedures or functions of the
+    /// worker's connection to the database the key names are read with their DDL and handed to the
+    /// run, which puts them on the project's database (ReplicationRunner.ApplyDdl). Tables have no
+    /// DDL fetch of their own (the metadata read carries them).
+    /// </summary>
+    internal static async Task<ResultTuple> FetchDdlAsync(DataContext context, DdlTargetKey key, StoreGateway gateway)
+    {
+        IDatabase database = key.IsTarget ? context.pem : context.GetSourceDatabase(key.Label);
+        if(database is not IParsingDatabase db)
+        {
+            return ResultTuple.Failure($"Database {database?.Name} isn't {nameof(IParsingDatabase)}", nameof(FetchDdlAsync));
+        }
+
+        var request = new ValidationRequest { IsTarget = key.IsTarget };
+        request.SetDatabaseName(key.Label);
+        request.SetDdlType(key.DdlType);
+        switch(key.DdlType)
+        {
+            case DdlType.Views:
+                await db.FetchViewsDdl();
+                request.SetViews(db.Views.Select(static view => (MetaAdapter.Base.Model.ViewModel)view).ToArray());
+                break;
+            case DdlType.Procedures:
+                await db.FetchProceduresDdl();
+                request.SetProcedures(db.Procedures.Select(static procedure => (MetaAdapter.Base.Model.ProcedureModel)procedure).ToArray());
+                break;
+            case DdlType.Functions:
+                await db.FetchFunctionsDdl();
+                request.SetFunctions(db.Functions.Select(static function => (MetaAdapter.Base.Model.FunctionModel)function).ToArray());
+                break;
+            default:
+                return ResultTuple.Success;
+        }
+
+        await gateway.ApplyDdl(request);
+        return ResultTuple.Success;
     }
 }

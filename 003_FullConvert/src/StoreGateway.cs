@@ -29,6 +29,9 @@ public sealed class StoreGateway : IReportWriter
 
     public Task ResolveName(QualifiedName k) => runner.MarkTableForDrop(k);
 
+    /// <summary>The views, procedures or functions a worker read, for the project's database.</summary>
+    public Task ApplyDdl(ValidationRequest k) => runner.ApplyDdl(k);
+
     public Task LoadTable(TableSizeSet k) => handler.NotifyTable(k);
 
     public Task ApplyFilter(ObjectReference k) => runner.ApplyWhereClauses(k);

@@ -129,4 +129,25 @@ public class FabricTests
             copy.References.Select(o => o.GetOptionType()));
         Assert.NotNull(copy.References[1].OptionValue);
     }
+
+    [Fact]
+    public void Control_flow_statements_and_ctes_get_their_own_nodes()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "SET NOCOUNT ON;\n"
+            + "IF EXISTS (SELECT 1 FROM t WHERE c IS NOT NULL) BEGIN SELECT 1; END ELSE BEGIN SELECT 2; END\n"
+            + "BEGIN TRY SELECT 1; END TRY BEGIN CATCH SELECT 2; END CATCH\n"
+            + "WHILE @x > 0 BEGIN SET @x = @x - 1; END\n"
+            + "BEGIN TRAN t1;\n"
+            + "WITH c (x) AS (SELECT id FROM t) SELECT x FROM c;");
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal(
+            [typeof(WrappedNode3), typeof(IfElseStatement), typeof(BlockStatement), typeof(ConditionalStatement7), typeof(BoolOptionStatement), typeof(SelectStatement)],
+            unit.Statements.Where(s => s is not EmptyStatement).Select(s => s.GetType()));
+        var isNotNull = Assert.Single(unit.Statements[1].GetAllChildrenRecursivelyOfType<NotExpression2>());
+        Assert.True(isNotNull.IsNegated());
+        Assert.IsType<StatementBlock3>(((IfElseStatement)unit.Statements.First(s => s is IfElseStatement)).ElseStatement);
+        Assert.NotNull(((SelectStatement)unit.Statements.Last(s => s is SelectStatement)).WithClause);
+    }
 }

@@ -130,4 +130,20 @@ public class SqlServerTests
         Assert.Equal(["id", "name"], table.Items.Select(i => i.Column.Name.Name));
         Assert.IsType<Parser.Omni.Ast.Select>(omni[1]);
     }
+
+    [Fact]
+    public void Alter_table_add_constraint_gives_the_constraint_items_the_omni_converter_reads()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "ALTER TABLE dbo.o WITH CHECK ADD CONSTRAINT fk FOREIGN KEY (cid) REFERENCES dbo.c (id) ON DELETE CASCADE;");
+
+        var alter = Assert.IsType<AlterTableStatement3>(Assert.Single(unit.Statements));
+        Assert.Equal(AlterTableType.Add, alter.GetAlterType());
+        var constraint = Assert.Single(alter.ConstraintItems).Definition;
+        Assert.Equal(AlterTableConstraintType.ForeignKey, constraint.GetConstraintType());
+        Assert.Equal(("fk", "c", ForeignKeyAction.Cascade), (constraint.ColumnRef.Name, constraint.ReferencedTable.ObjectIdentifier.Name, constraint.GetDeleteAction()));
+
+        var omni = Assert.IsType<Parser.Omni.Ast.AlterTable>(Assert.Single(Parser.TSQL.SqlServer.Api.AsOmni([alter])));
+        Assert.Equal("fk", Assert.Single(omni.Items).Constraint.Name.Name);
+    }
 }

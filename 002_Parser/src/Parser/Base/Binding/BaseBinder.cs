@@ -272,6 +272,19 @@ public abstract class BaseBinder : IBinder
 		return newContext;
 	}
 
+    /// <summary>
+    /// The same as DeclareObjectAndEnterScope above for a context of a given kind (a type, ...):
+    /// maker builds the info from the qualified name, the resolved kind and the declaring node.
+    /// </summary>
+    protected TContextInfo DeclareObjectAndEnterScope<TContextInfo>(IFullName nameDeclaration, IObjectDeclaration declaration,
+        Func<QualifiedName, ResolvedKind, AstNode?, TContextInfo> maker) where TContextInfo : ContextInfo
+	{
+		var newContext = Context.DeclareQualifiedObject(nameDeclaration, (QualifiedName)FullyQualifiedName(nameDeclaration.FullName2), declaration, maker);
+		declaration.AssignScope(this.Scope.Enter((AstNode)declaration));
+		this.Scope = declaration.Scope;
+		return newContext;
+	}
+
 	/// <summary>
 	/// Finds reference to an object
 	/// </summary>

@@ -73,7 +73,7 @@ namespace Parser.TSQL.Base
             }
             catch (Exception e)
             {
-                Helper.DebugLog(e, null, StringResolver.GetString(-322463889));
+                e.DebugLog(null, StringResolver.GetString(-322463889));
             }
 
             return typeMappingList;

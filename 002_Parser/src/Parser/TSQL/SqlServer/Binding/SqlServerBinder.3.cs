@@ -595,15 +595,20 @@ public partial class SqlServerBinder:BaseBinder
 	}
 
 	/// <summary>
-	/// A new BatchBindingContext per statement carries the binder and statement, and each item is
-	/// bound through its BindIndexTarget.
+	/// Each DROP INDEX item names the index (Start) ON its table (End): the table is resolved, and
+	/// the index name is linked to the table's item of that name when the table holds one.
 	/// </summary>
 	void BindBatchStatement(DropIndexStatement a)
 	{
-		BatchBindingContext b = new BatchBindingContext();
-		b.Binder = this;
-		b.Statement = a;
-		b.Statement.Items.ForEach(b.BindIndexTarget);
+		foreach (RangeNode item in a.Items)
+		{
+			if (item.End == null) continue;
+			ContextInfo table = ResolveObjectReference(item.End, ContextType.Table, a);
+			if (item.Start != null && table?.FindItem(item.Start.GetObjectName4()) is { } index)
+			{
+				DefineReference(item.Start, ContextType.Index, a, index);
+			}
+		}
 	}
 
 	/// <summary>
@@ -1054,7 +1059,7 @@ public partial class SqlServerBinder:BaseBinder
 	}
 
 	/// <summary>
-	/// Each name gets its own ChildNameMatcher, and the first context in b that MatchesNameOnly
+	/// Each unresolved, unqualified name is linked to the first context in b whose name matches;
 	/// accepts is linked; an empty array returns at once.
 	/// </summary>
 	void ResolveChildNamesInList(AstNode a,ContextInfo[] b)
@@ -1063,14 +1068,11 @@ public partial class SqlServerBinder:BaseBinder
 		FullyQualifiedNameNode[] names = a.GetAllChildrenRecursivelyOfType<FullyQualifiedNameNode>().ToArray();
 		foreach(FullyQualifiedNameNode name in names)
 		{
-			ChildNameMatcher matcher = new ChildNameMatcher();
-			matcher.Binder = this;
-			matcher.Node = name;
-			if(matcher.Node.IsResolved||matcher.Node.HasSchema()) continue;
-			ContextInfo c = b.FirstOrDefault(matcher.MatchesNameOnly);
+			if(name.IsResolved||name.HasSchema()) continue;
+			ContextInfo c = b.FirstOrDefault(x => MatchesName(x, name));
 			if(c != null)
 			{
-				DefineReference(matcher.Node,ContextType.ColumnReference,Master,c);
+				DefineReference(name,ContextType.ColumnReference,Master,c);
 			}
 		}
 	}

@@ -555,7 +555,7 @@ public partial class SqlServerBinder : BaseBinder
     {
         Parser.Omni.TypeType typeKind = typeNode.GetTypeKind() == TypeType.Table
             ? Parser.Omni.TypeType.Table
-            : Parser.Omni.TypeType.Scalar;
+            : Parser.Omni.TypeType.BaseTypeDerivation;
 
         DataTypeSpecifier dimensions = typeNode.Parameters;
         // Without a Parameters node, omniType stays null.
@@ -564,7 +564,7 @@ public partial class SqlServerBinder : BaseBinder
             : null;
 
         TypeContextInfo typeInfo = DeclareObjectAndEnterScope<TypeContextInfo>(typeNode.Name, typeNode,
-            (qualifiedName, _, _) => new TypeContextInfo(omniType, typeKind, qualifiedName));
+            (qualifiedName, kind, node) => new TypeContextInfo(new Meta.FullyQualifiedName(qualifiedName), kind, typeKind, dataType: omniType, construct: (AstNode)node));
 
         try
         {
@@ -639,17 +639,17 @@ public partial class SqlServerBinder : BaseBinder
             }
 
             foreach (TableIndexDefinition index in typeNode.Members
-                         .Where(static item => item.GetItemType() == TableItemType.TableIndex).Select(static item =>
+                         .Where(static item => item.GetItemType() == TableItemType.Index).Select(static item =>
                              item.Name))
             {
-                BindIndex(columns.Select(static column => column.Info).ToArray(), index);
+                BindIndex(columns.Select(static column => column.Name.Info).ToArray(), index);
             }
 
             foreach (OptionedNode constraint in typeNode.Members.Where(static item =>
-                         item.GetItemType() == TableItemType.TableConstraint).Select(static item =>
+                         item.GetItemType() == TableItemType.Constraint).Select(static item =>
                          item.Options))
             {
-                BindTableConstraint(columns.Select(static column => column.Info).ToArray(), constraint);
+                BindTableConstraint(columns.Select(static column => column.Name.Info).ToArray(), constraint);
             }
         }
         finally
@@ -743,24 +743,24 @@ public partial class SqlServerBinder : BaseBinder
             }
 
             foreach (OptionedNode constraint in table.TableItems.Where(static item =>
-                         item.GetItemType() == TableItemType.TableConstraint).Select(static item =>
+                         item.GetItemType() == TableItemType.Constraint).Select(static item =>
                          item.Options))
             {
-                BindTableConstraint(columnsInfo.Select(static column => column.Info).ToArray(), constraint);
+                BindTableConstraint(columnsInfo.Select(static column => column.Name.Info).ToArray(), constraint);
             }
 
             foreach (PairNode10 period in table.TableItems.Where(static item =>
                          item.GetItemType() == TableItemType.PeriodForSystemTime).Select(static item =>
-                         item.PeriodForSystemTime))
+                         item.DefaultNode))
             {
                 BindPeriodColumns(period, tableInfo);
             }
 
             // Both the index column lists and the index's SchemaName part are resolved against
             // these column contexts.
-            ContextInfo[] columnContexts = columnsInfo.Select(static column => column.Info).ToArray();
+            ContextInfo[] columnContexts = columnsInfo.Select(static column => column.Name.Info).ToArray();
             foreach (TableIndexDefinition index in table.TableItems.Where(static item =>
-                         item.GetItemType() == TableItemType.TableIndex).Select(static item => item.Name))
+                         item.GetItemType() == TableItemType.Index).Select(static item => item.Name))
             {
                 BindIndex(columnContexts, index);
                 // When present, names under index.SchemaName are first matched to the table's

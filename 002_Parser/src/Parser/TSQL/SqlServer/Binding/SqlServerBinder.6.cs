@@ -447,9 +447,10 @@ public partial class SqlServerBinder : BaseBinder
 		{
 			case DerivedTableType.Subquery:
 				// For a subquery, the alias receives the output columns of the inner query. Each
-				// entry of the explicit column list is then declared through DeclareScopeItem.
+				// entry of the explicit column list is then declared as a derived column of the alias.
 				derivedTable.Part7.Info.AddItems(GetContextsFromQueryStatement(derivedTable.Part1));
-				derivedTable.Items.ForEach(item => DeclareScopeItem(derivedTable, item));
+				derivedTable.Items.ForEach(item =>
+					                           aliasInfo.AddItem(new ContextInfo(item, ResolvedKind.Name, ContextType.DerivedColumn)));
 
 				break;
 			case DerivedTableType.Values:
@@ -980,7 +981,7 @@ public partial class SqlServerBinder : BaseBinder
 	{
 		// The statement must implement IObjectDeclaration, or the cast throws. Its own name is
 		// used below to leave out self-references.
-		var name = ((IObjectDeclaration)stmt).DeclaredName.FQN;
+		var name = ((IObjectDeclaration)stmt).DeclaredName.FullName2;
 
 		// The query is lazy and runs each time the result is enumerated. It keeps resolved name
 		// nodes whose info is a table, view, procedure or function, drops duplicate infos and the
@@ -989,10 +990,10 @@ public partial class SqlServerBinder : BaseBinder
 		                .Where(x => x.IsResolved)
 		                .Select(x => x.Info)
 		                .Where(a => a!.Type is ContextType.Table or ContextType.View or ContextType.Procedure or ContextType.Function)
-		                .Where(x => x.IsResolved)
+		                .Where(x => x.ResolvedAs != ResolvedKind.Unresolved)
 		                .Distinct()
 		                .Where(a => a.Name != name) // Remove this object
-		                .Select(info => new TypedQualifiedName(info.ReferenceTo!, info.Type));
+		                .Select(info => new TypedQualifiedName { Name = info.ReferenceTo!.Name, Type = info.Type });
 		// Convert named nodes to their referenced info
 
 		return nodes;
@@ -1065,7 +1066,7 @@ public partial class SqlServerBinder : BaseBinder
 
 	private void BindAonColumns(OptionStatement2 statement)
 	{
-		statement.Options.ForEach(BindOptionIdentifier);
+		statement.Options.ForEach(BindNode);
 	}
 
 	private static void SkipBgrNode(ItemListStatement2 statement)
@@ -1122,8 +1123,8 @@ public partial class SqlServerBinder : BaseBinder
 
 	private void BindArvSource(BlockStatement4 statement)
 	{
-		// Each item is resolved with the block statement passed as its context.
-		statement.Statements.ForEach(item => ResolveNameItem(statement, item));
+		// Each name is bound as an expression.
+		statement.Statements.ForEach(BindNode);
 	}
 
 	private static void SkipBgkNode(SingleNameStatement statement)

@@ -579,13 +579,13 @@ public partial class SqlServerBinder
                         if( expression != null)
                         {
                             foreach( var column in expression.Items)
-                                BindAllNodes( column.Parts);
+                                BindAllNodes( column.Expressions);
                         }
                         var alias = i.Alias;
                         if( alias != null)
                         {
                             foreach( var column in alias.Names)
-                                BindAllNodes( column.Parts);
+                                BindAllNodes( column.Expressions);
                         }
                     }
                 }

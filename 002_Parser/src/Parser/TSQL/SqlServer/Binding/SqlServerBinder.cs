@@ -116,7 +116,8 @@ public partial class SqlServerBinder : BaseBinder
     private static SqlServerContextManager CreateMasterContext()
     {
         var ctx = new SqlServerContextManager(
-            new SqlServerSemanticSqlEngine());
+            new SqlServerSemanticSqlEngine(),
+            Meta.IdentifierComparisonMode.AlwaysInsensitive);
 
         ctx.SetDatabaseName("master");
 
@@ -414,7 +415,7 @@ public partial class SqlServerBinder : BaseBinder
 
         // Only inner, left, right, full outer and cross joins are bound, and any other join type
         // yields no columns.
-        var joinType = joinedTable.Modifier.Evaluate();
+        var joinType = joinedTable.Modifier.GetJoinType();
         if ((joinType == TableJoinType.InnerJoin) ||
             (joinType == TableJoinType.LeftOuterJoin) ||
             (joinType == TableJoinType.FullOuterJoin) ||

@@ -1,0 +1,80 @@
+using System.Linq;
+using Parser.Base;
+using Parser.TSQL.Base;
+using Xunit;
+
+namespace Parser.Tests;
+
+// The Sybase dialect: TSqlLexer + AlterStatementParser3 (issue 7).
+public class SybaseTests
+{
+    [Fact]
+    public void ParseScript_gives_a_create_table_with_its_columns_types_and_constraints()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE TABLE dbo.orders (\n"
+            + "  id INT NOT NULL PRIMARY KEY,\n"
+            + "  name VARCHAR(20) NULL,\n"
+            + "  qty INT CHECK (qty > 0)\n"
+            + ")");
+
+        var table = Assert.IsType<CreateTableStatement4>(Assert.Single(unit.Statements));
+        Assert.Equal(("dbo", "orders"), (table.Name.SchemaIdentifier.Name, table.Name.ObjectIdentifier.Name));
+        var columns = table.GetColumnDefinitions();
+        Assert.Equal(["id", "name", "qty"], columns.Select(c => c.Name.Name));
+        Assert.Equal([DataType.Int, DataType.Varchar, DataType.Int], columns.Select(c => c.DataType.GetDataType()));
+        Assert.Equal([NullabilityType.NotNull, NullabilityType.Null, NullabilityType.NotSpecified], columns.Select(c => c.GetNullability()));
+        Assert.Equal("20", columns[1].DataType.FirstChild.GetName());
+        Assert.Equal(ColumnConstraintType.PrimaryKey, Assert.Single(columns[0].Options).GetConstraintType());
+        Assert.Equal(ColumnConstraintType.Check, Assert.Single(columns[2].Options).GetConstraintType());
+
+        var key = Assert.Single(table.GetMetadata());
+        Assert.Equal(Meta.Model.ConstraintType.PrimaryKey, key.Type);
+        Assert.Equal(["id"], key.PrimaryKeyColumns.Select(c => c.ToString()));
+    }
+
+    [Fact]
+    public void ParseScript_gives_a_select_with_a_join_and_an_insert_with_a_column_list()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "SELECT a.id, COUNT(*) FROM dbo.t1 a JOIN t2 b ON a.id = b.id WHERE a.id > 1\n"
+            + "GO\n"
+            + "INSERT INTO t1 (id, name) VALUES (1, 'x')");
+
+        Assert.Equal(2, unit.Statements.Count(s => s is SelectStatement or InsertStatement));
+        var select = Assert.IsType<SelectStatement>(unit.Statements[0]);
+        var query = select.SelectClause.Body.Query;
+        var items = query.SelectClause.Nodes.Cast<AssignmentNode2>().Select(n => n.Value).ToList();
+        var column = Assert.IsType<FullyQualifiedNameNode>(items[0]);
+        Assert.Equal(("a", "id"), (column.SchemaIdentifier.Name, column.ObjectIdentifier.Name));
+        var count = Assert.IsType<QueryOptionsNode>(items[1]);
+        Assert.Equal("COUNT", count.Name.ObjectIdentifier.Name);
+        Assert.IsType<SimpleNode>(Assert.Single(count.Options).Operand);
+
+        var join = Assert.Single(query.GroupByClause.TableSources).JoinedTable;
+        var left = Assert.IsType<NamedObjectReference>(join.Left.TableReference);
+        var right = Assert.IsType<NamedObjectReference>(join.Right.TableReference);
+        Assert.Equal(("t1", "a"), (left.Name.ObjectIdentifier.Name, left.Alias.Name));
+        Assert.Equal(("t2", "b"), (right.Name.ObjectIdentifier.Name, right.Alias.Name));
+        Assert.Equal(OperatorType.Equality, Assert.IsType<BinaryExpression2>(join.Target).GetOperatorType());
+        Assert.Equal(OperatorType.GreaterThan, Assert.IsType<BinaryExpression2>(query.HavingClause.Expression).GetOperatorType());
+
+        var insert = Assert.IsType<InsertStatement>(unit.Statements.Last());
+        Assert.Equal("t1", insert.TableName.ObjectIdentifier.Name);
+        Assert.Equal(["id", "name"], insert.Columns.Select(c => c.ObjectIdentifier.Name));
+        var row = Assert.Single(insert.Values);
+        Assert.IsType<NumericLiteral>(row.Entries[0]);
+        Assert.IsType<QuotedStringLiteral>(row.Entries[1]);
+    }
+
+    [Fact]
+    public void ParseScript_of_a_malformed_script_gives_the_parser_error()
+    {
+        Assert.Throws<TranspilationException>(() => Parser.TSQL.Sybase.Api.ParseScript("CREATE TABLE t (id INT,, x)"));
+
+        var result = Parser.TSQL.Sybase.Api.ParseScript("SELECT 1 SELECT FROM WHERE", out _, out var unit);
+        Assert.True(result.Failed);
+        Assert.NotEmpty(unit.SyntaxErrors);
+        Assert.IsType<SelectStatement>(unit.Statements[0]);
+    }
+}
