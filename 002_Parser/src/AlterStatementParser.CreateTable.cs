@@ -5,7 +5,9 @@
  * scheme (kept in Partition), TEXTIMAGE_ON (read past) and WITH ( table_option [ , ... ] ).
  * The column definition fills the ColumnDefinitionNode2 that CreateTableStatement7 reads back
  * (name, type, collation, nullability, IDENTITY, ROWGUIDCOL, SPARSE and the column constraints),
- * and the CHECK and DEFAULT constraints the column and table constraint parsers call.
+ * and the CHECK and DEFAULT constraints the column and table constraint parsers call. Also CREATE
+ * INDEX, the inline table INDEX (TableIndexDefinition), the index options of WITH ( ... )
+ * (IndexDefinition) and CREATE TYPE.
  */
 using Parser.Base;
 using Parser.TSQL.Base;

@@ -221,21 +221,6 @@ internal partial class AlterStatementParser2
         return true;
     }
 
-    /// <summary>The size unit word after a number (KB, MB, GB, TB), consumed; null when none follows.</summary>
-    private SizeUnit? ParseSizeUnit()
-    {
-        SizeUnit? unit = GetLookAheadTokenKind() switch
-        {
-            TokenId.Kb => SizeUnit.kB,
-            TokenId.Mb => SizeUnit.MB,
-            TokenId.Gb => SizeUnit.GB,
-            TokenId.Tb => SizeUnit.TB,
-            _ => null,
-        };
-        if (unit is not null) Advance();
-        return unit;
-    }
-
     /// <summary>
     /// A database file spec: ( NAME = logical_name, FILENAME = 'path', SIZE = n [unit],
     /// MAXSIZE = n [unit] | UNLIMITED, FILEGROWTH = n [unit | %] ), the items in any order.

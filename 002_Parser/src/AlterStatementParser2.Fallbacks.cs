@@ -14,23 +14,6 @@ using Parser.TSQL.Base.Ast;
 internal partial class AlterStatementParser2
 {
     /// <summary>
-    /// Reads a comma-separated list of items as text up to the closing parenthesis at its own
-    /// depth, which is left for the caller.
-    /// </summary>
-    private bool ReadListText<T>(T node, out T result) where T : AstNode
-    {
-        if (!ReadItemText(node, out result))
-            return false;
-        while (GetLookAheadTokenKind() == TokenId.Comma)
-        {
-            Advance();
-            if (!ReadItemText(node, out result))
-                return false;
-        }
-        return true;
-    }
-
-    /// <summary>
     /// Reads tokens as text up to WITH, a semicolon or the end, skipping parenthesized groups
     /// (BACKUP ... TO DISK = '...', DISK = '...' before its WITH options).
     /// </summary>
@@ -54,32 +37,14 @@ internal partial class AlterStatementParser2
 
     // ---- lists of options inside parentheses
 
-    /// <summary>WAIT_AT_LOW_PRIORITY ( MAX_DURATION = n [MINUTES], ABORT_AFTER_WAIT = ... ): the list inside the parentheses.</summary>
-    private bool ParseAbortAfterWaitStatement(out AbortAfterWaitStatement node) => ReadListText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
-
-    /// <summary>WAIT_AT_LOW_PRIORITY ( ... ): the keyword and its parenthesized options.</summary>
-    private bool ParseWaitAtLowPriority(out AbortAfterWaitStatement node) => ReadWordText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
-
     /// <summary>WITHIN GROUP ( ORDER BY ... ) after an ordered-set call.</summary>
     private bool TryParseWithinGroupClause(out FlaggedListNode node) => ReadCallText(new FlaggedListNode(LookAheadToken.TextRange), out node);
-
-    /// <summary>An endpoint's FOR DATABASE_MIRRORING ( ... ) options.</summary>
-    private bool ParseDatabaseMirroringOptions(out ItemListNode14 node) => ReadParenthesizedText(new ItemListNode14(LookAheadToken.TextRange), out node);
-
-    /// <summary>An endpoint's FOR SERVICE_BROKER ( ... ) options.</summary>
-    private bool ParseServiceBrokerOptions(out ListNode3 node) => ReadParenthesizedText(new ListNode3(LookAheadToken.TextRange), out node);
 
     /// <summary>An endpoint's AS TCP | HTTP ( ... ): the protocol word and its options.</summary>
     private bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
 
-    /// <summary>An endpoint's AS TCP ( ... ) options, after TCP.</summary>
-    private bool ParseProtocolOptions(out QueryExpression3 node) => ReadParenthesizedText(new QueryExpression3(LookAheadToken.TextRange), out node);
-
     /// <summary>The ( CONTENT = ..., FILE_NAME = ..., PLATFORM = ... ) file of ALTER EXTERNAL LANGUAGE ... SET | ADD.</summary>
     private bool ParseExternalLanguageFile(out ClauseNode node) => ReadParenthesizedText(new ClauseNode(LookAheadToken.TextRange), out node);
-
-    /// <summary>The parenthesized part of a table source (PIVOT/UNPIVOT body).</summary>
-    private bool ParseBlock(out BlockNode node) => ReadParenthesizedText(new BlockNode(LookAheadToken.TextRange), out node);
 
     // ---- single list items
 
@@ -101,31 +66,13 @@ internal partial class AlterStatementParser2
     /// <summary>DBCC SQLPERF ( ... ).</summary>
     private bool ParseSqlPerfOptions(out WrapperNode7 node) => ReadWordText(new WrapperNode7(LookAheadToken.TextRange), out node);
 
-    /// <summary>One action of ALTER QUEUE (REBUILD [WITH (...)], REORGANIZE [WITH (...)], MOVE TO ...).</summary>
-    private bool ParseQueueAction(out QueueAlterStatement node) => ReadItemText(new QueueAlterStatement(LookAheadToken.TextRange), out node);
-
-    /// <summary>One setting of ALTER QUEUE ... WITH (STATUS = ..., RETENTION = ..., ACTIVATION (...), ...).</summary>
-    private bool ParseQueueSettings(out QueueSettingsNode node) => ReadItemText(new QueueSettingsNode(LookAheadToken.TextRange), out node);
-
     /// <summary>One option of ALTER INDEX ... REBUILD WITH ( ... ).</summary>
     private bool ParseRebuildIndexItem(out RebuildIndexStatement node) => ReadItemText(new RebuildIndexStatement(LookAheadToken.TextRange), out node);
-
-    /// <summary>One option of CREATE/ALTER RESOURCE POOL ... WITH ( ... ).</summary>
-    private bool ParseResourcePoolDefinition(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
 
     /// <summary>One option of INSERT ... WITH statistics-style hints (the loop skips the commas).</summary>
     private bool ParseStatistics(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
 
-    /// <summary>One option of CREATE STATISTICS ... WITH (FULLSCAN, SAMPLE n PERCENT, NORECOMPUTE, ...).</summary>
-    private bool ParseStatisticsOption(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
-
     // ---- calls (words, their argument list, and any OVER / WITHIN GROUP)
-
-    /// <summary>PERIOD FOR SYSTEM_TIME ( start, end ).</summary>
-    private bool ParsePeriodForSystemTime(out PairNode10 node) => ReadCallText(new PairNode10(LookAheadToken.TextRange), out node);
-
-    /// <summary>OPENDATASOURCE ( provider, init_string ).</summary>
-    private bool ParseOpenDataSource(out ComparisonNode node) => ReadCallText(new ComparisonNode(LookAheadToken.TextRange), out node);
 
     /// <summary>PREDICT ( MODEL = ..., DATA = ... ) [WITH ( ... )].</summary>
     private bool ParsePredict(out QuadPartNode node) => ReadCallText(new QuadPartNode(LookAheadToken.TextRange), out node);

@@ -3,7 +3,7 @@
  * constraints, inline indexes, read by ParseTableElement into the statement's Columns), then an
  * optional ON segment. A column reads its name, data type (TryParseDataType) or computed
  * expression, and its options: COLLATE, NULL / NOT NULL, IDENTITY, and column constraints
- * (ParseTableConstraint into Options), in the slots of ColumnDefinitionNode2 the T-SQL printers
+ * (the class's ParseTableConstraint into Options), in the slots of ColumnDefinitionNode2 the T-SQL printers
  * and binders read.
  */
 using Parser.Base;
@@ -103,7 +103,7 @@ internal sealed partial class AlterStatementParser3
             else if (kind is TokenId.Constraint or TokenId.Primary or TokenId.Unique or TokenId.Foreign
                      or TokenId.References or TokenId.Check or TokenId.Default)
             {
-                if (!ParseTableConstraint(out ColumnConstraint3 constraint)) return false;
+                if (!ParseTableConstraint(out ColumnDefinition2 constraint)) return false;
                 column.Options.Add(constraint);
             }
             else
@@ -132,17 +132,6 @@ internal sealed partial class AlterStatementParser3
         check.Operand = condition;
         if (!TryConsumeToken(TokenId.CloseParen)) return false;
         check.EndOffset = Token.EndOffset;
-        return true;
-    }
-
-    /// <summary>DEFAULT constant_expression, DEFAULT ahead: the value in Option.</summary>
-    private bool ParseDefaultConstraint(out NotForReplicationClause defaultValue)
-    {
-        defaultValue = new NotForReplicationClause(LookAheadToken.TextRange);
-        if (!TryConsumeToken(TokenId.Default)) return false;
-        if (!ParseBooleanExpression(out SqlExpression value)) return false;
-        defaultValue.Option = value;
-        defaultValue.EndOffset = Token.EndOffset;
         return true;
     }
 

@@ -6,7 +6,7 @@
 using Parser.Base;
 using Parser.TSQL.Base.Ast;
 
-internal sealed class CreateViewStatement3 : Statement, AlterableStatement
+internal sealed class CreateViewStatement3 : Statement, AlterableStatement, Parser.Base.Interfaces.Ast.IObjectDeclaration
 {
     private FullyQualifiedNameNode _name;
     private OwnedList<SimpleName> _options;
@@ -45,6 +45,11 @@ internal sealed class CreateViewStatement3 : Statement, AlterableStatement
     internal bool GetIsWithCheck() => _isWithCheck;
 
     internal void SetIsWithCheck(bool value) => _isWithCheck = value;
+
+    // The binder declares the view under its name, as a view object.
+    Parser.Base.Interfaces.Ast.IFullName Parser.Base.Interfaces.Ast.IObjectDeclaration.DeclaredName => Name;
+
+    Meta.MetadataObjectType Parser.Base.Interfaces.Ast.IObjectDeclaration.ObjectType => Meta.MetadataObjectType.View;
 
     public override string NodeName => nameof(CreateViewStatement3);
 

@@ -77,4 +77,18 @@ public class SybaseTests
         Assert.NotEmpty(unit.SyntaxErrors);
         Assert.IsType<SelectStatement>(unit.Statements[0]);
     }
+
+    [Fact]
+    public void AsOmni_gives_the_omni_statements_of_a_parsed_script()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE TABLE t (id INT NOT NULL PRIMARY KEY, name VARCHAR(20))\nGO\nSELECT id FROM t WHERE name = 'a'");
+
+        var omni = Parser.TSQL.Sybase.Api.AsOmni(unit.Statements.OfType<Parser.TSQL.Base.Ast.Statement>()
+            .Where(s => s is CreateTableStatement4 or SelectStatement));
+
+        var table = Assert.IsType<Parser.Omni.Ast.CreateTable>(omni[0]);
+        Assert.Equal(["id", "name"], table.Items.Select(i => i.Column.Name.Name));
+        Assert.IsType<Parser.Omni.Ast.Select>(omni[1]);
+    }
 }

@@ -124,7 +124,7 @@ public static class SynapseAnalyzer {
     /// </summary>
     static IEnumerable<string> DetectSchemaBinding(CreateViewStatement3 createView) {
         if (createView.ColumnSpec == null
-            || !createView.ColumnSpec.Attributes.Any(a => a.GetAttributeType() == ViewAttributeType.SchemaBinding))
+            || !createView.ColumnSpec.Entries.Any(a => a.GetAttributeType() == ViewAttributeType.SchemaBinding))
             return [];
         else
             return ["ERROR: View schema binding is not supported"];

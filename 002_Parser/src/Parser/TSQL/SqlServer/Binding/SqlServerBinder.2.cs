@@ -606,7 +606,7 @@ public partial class SqlServerBinder : BaseBinder
                 VisitDbccDbReindex(statement.Column);
                 break;
             case DbccType.DllNameFree:
-                VisitDbccDllNameFree(statement.Status);
+                VisitDbccDllNameFree((DbccDllNameFreeOption)statement.Status);
                 break;
             case DbccType.DropCleanBuffers:
                 VisitDbccDropCleanBuffers(statement.Result);
@@ -651,7 +651,7 @@ public partial class SqlServerBinder : BaseBinder
                 VisitDbccShrinkFile(statement.SecurityTarget);
                 break;
             case DbccType.SqlPerf:
-                VisitDbccSqlPerf(statement.SecurityFilter);
+                VisitDbccSqlPerf((WrapperNode7)statement.SecurityFilter);
                 break;
             case DbccType.TraceOff:
                 VisitDbccTraceOff(statement.SecurityRole);
@@ -943,9 +943,9 @@ public partial class SqlServerBinder : BaseBinder
         BindNode(statement.Target);
     }
 
-    private void VisitDbccCheckCatalog(ValueNode statement)
+    private void VisitDbccCheckCatalog(ChildAndListNode statement)
     {
-        BindNode(statement.Value);
+        BindNode(statement?.Single);
     }
 
     private void VisitDbccCheckAlloc(SingleChildNode statement)

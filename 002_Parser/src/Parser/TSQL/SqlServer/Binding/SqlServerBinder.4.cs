@@ -679,7 +679,7 @@ public partial class SqlServerBinder : BaseBinder
                          item.GetItemType() == TableItemType.ColumnSet))
             {
                 // A column set without a name is skipped and adds no column.
-                SimpleName columnSetName = columnSet.NameNode?.XmlCollectionName;
+                SimpleName columnSetName = columnSet.NameNode?.Inner;
                 if (columnSetName != null)
                 {
                     tableInfo.AddItem(new ContextInfo(columnSetName, ResolvedKind.Declared, ContextType.Column, columnSetName));

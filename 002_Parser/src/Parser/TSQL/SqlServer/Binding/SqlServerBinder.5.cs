@@ -864,7 +864,7 @@ public partial class SqlServerBinder : BaseBinder
 			if (TryResolveInScope(a, v, false)) return;
 		}
 
-		LogUnknown(new(a.Name, false), a, InvalidReferenceType.Column);
+		LogUnknown(new Meta.FullyQualifiedName(a.Name, false), a, InvalidReferenceType.Column);
 	}
 
 	private void BindWhenClauses(ClauseListNode4 a)
@@ -902,7 +902,8 @@ public partial class SqlServerBinder : BaseBinder
 			{
 				var fqn = a.TypeName.FullName2;
 				if (!fqn.HasParent() && HasDefaultSchema) fqn = fqn.WithParent(DefaultSchema);
-				if (FindObject(fqn) is { } k && k.Type == ContextType.Type) DefineReference(a.TypeName, ContextType.Type, a, k);
+				var k = FindObject(fqn);
+				if (k != null && k.Type == ContextType.Type) DefineReference(a.TypeName, ContextType.Type, a, k);
 				else if (!a.TypeName.IsResolved) _ = new ContextInfo(a.TypeName, ResolvedKind.Reference, ContextType.Type);
 				return k;
 			}

@@ -112,7 +112,7 @@ public partial class SqlServerBinder : BaseBinder
 
 	/// <summary>
 	/// Binds both call arguments first. When an output alias exists, it gets exactly one implicit
-	/// column named by IdentifierOrdinal.Value, which qualified column references through that
+	/// column named value (spelled from its token name), which qualified column references through that
 	/// alias can resolve to.
 	/// </summary>
 	private void BindStringSplit(AssignmentNode3 stringSplit)
@@ -127,7 +127,7 @@ public partial class SqlServerBinder : BaseBinder
 			var scope = Scope.Declare(output, ContextType.TableAlias);
 
 			scope.AddItem(new
-				ContextInfo(new FullyQualifiedName(IdentifierOrdinal.Value, false), ResolvedKind.Implicit, ContextType.Column));
+				ContextInfo(new FullyQualifiedName(nameof(TokenId.Value).ToLowerInvariant(), false), ResolvedKind.Implicit, ContextType.Column));
 		}
 	}
 
