@@ -377,7 +377,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                 // The equals sign is mandatory, so MAXDOP 4 fails. The value is kept as a parsed
                 // expression, with no range applied here.
-                if (!this.TryConsumeToken(TokenId.Equals))
+                if (!this.TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -503,7 +503,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Maxdop:
                 this.Advance();
 
-                if (!this.TryConsumeToken(TokenId.Equals))
+                if (!this.TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -733,7 +733,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             case TokenId.Maxdop:
                 this.Advance();
 
-                if (!this.TryConsumeToken(TokenId.Equals))
+                if (!this.TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }

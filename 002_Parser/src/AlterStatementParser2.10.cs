@@ -447,7 +447,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Port:
                 Advance();
                 result.SetOptionType(Base.ModifyListenerOptionType.Port);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 NumericLiteral port;
@@ -1006,7 +1006,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
                 {
                     case Base.TokenId.Formatfile:
                         Advance();
-                        if (!TryConsumeToken(Base.TokenId.Equals)) {
+                        if (!TryConsumeToken(Base.TokenId.Equality)) {
                             return false;
                         }
                         QuotedStringLiteral formatFile;
@@ -1065,7 +1065,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Datasource:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.Datasource);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 QuotedStringLiteral dataSource;
@@ -1077,7 +1077,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Errorfile:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.Errorfile);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 QuotedStringLiteral errorFile;
@@ -1089,7 +1089,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Errorfile_Data_Source:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.ErrorfileDataSource);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 QuotedStringLiteral errorFileDataSource;
@@ -1101,7 +1101,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Maxerrors:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.Maxerrors);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 SqlExpression maxErrors;
@@ -1113,7 +1113,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Firstrow:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.Firstrow);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 SqlExpression firstRow;
@@ -1125,7 +1125,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Lastrow:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.Lastrow);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 SqlExpression lastRow;
@@ -1137,7 +1137,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Rows_Per_Batch:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.RowsPerBatch);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 SqlExpression rowsPerBatch;
@@ -1178,7 +1178,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Codepage:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.Codepage);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 QuotedStringLiteral codepage;
@@ -1190,7 +1190,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Format:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.Format);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 QuotedStringLiteral format;
@@ -1202,7 +1202,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Fieldquote:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.FieldQuote);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 QuotedStringLiteral fieldQuote;
@@ -1214,7 +1214,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Formatfile:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.FormatFile);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 QuotedStringLiteral formatFile;
@@ -1226,7 +1226,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead {
             case Base.TokenId.Formatfile_Data_Source:
                 Advance();
                 result.SetBulkOption(Base.OpenRowsetBulkOptionType.FormatFileDataSource);
-                if (!TryConsumeToken(Base.TokenId.Equals)) {
+                if (!TryConsumeToken(Base.TokenId.Equality)) {
                     return false;
                 }
                 QuotedStringLiteral formatFileDataSource;

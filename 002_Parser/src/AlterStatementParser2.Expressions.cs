@@ -261,6 +261,30 @@ internal partial class AlterStatementParser2
         statement = null;
         // ParseXmlNamespaces consumes the WITH itself.
         if (GetLookAheadTokenKind() != TokenId.With || !ParseXmlNamespaces(out ListNode? ctes)) return false;
+        // The WITH list goes to the slot each statement's printer and AstConverter read it from.
+        switch (GetLookAheadTokenKind())
+        {
+            case TokenId.Insert:
+                if (!ParseInsertStatement(out InsertStatement insert)) return false;
+                insert.Target = ctes;
+                statement = insert;
+                return true;
+            case TokenId.Update:
+                if (!ParseUpdateStatement(out UpdateStatement2? update)) return false;
+                update!.Sources = ctes;
+                statement = update;
+                return true;
+            case TokenId.Delete:
+                if (!ParseDelete(out DeleteStatement delete)) return false;
+                delete.Target = ctes;
+                statement = delete;
+                return true;
+            case TokenId.Merge:
+                if (!ParseMergeStatement(out MergeStatement8 merge)) return false;
+                merge.Target = ctes;
+                statement = merge;
+                return true;
+        }
         if (!ParseQueryStatement(out SelectStatement select)) return false;
         select.WithClause = ctes;
         statement = select;
@@ -606,6 +630,31 @@ internal partial class AlterStatementParser2
                 return false;
         }
         option.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// WITHIN GROUP ( ORDER BY expression [ASC | DESC], ... ) after an ordered-set call such as
+    /// STRING_AGG: the expressions in Items and DESC as the one flag of the list (the node keeps a
+    /// single direction, as AstConverter reads and writes it).
+    /// </summary>
+    private bool TryParseWithinGroupClause(out FlaggedListNode node)
+    {
+        node = new FlaggedListNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.Within) || !TryConsumeToken(TokenId.Group)) return false;
+        if (!TryConsumeToken(TokenId.OpenParen) || !TryConsumeToken(TokenId.Order) || !TryConsumeToken(TokenId.By)) return false;
+        do
+        {
+            if (!ParseOrExpression(out SqlExpression item)) return false;
+            node.Items.Add(item);
+            if (TryConsumeToken(TokenId.Desc))
+                node.SetFlag(true);
+            else
+                TryConsumeToken(TokenId.Asc);
+        }
+        while (TryConsumeToken(TokenId.Comma));
+        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        node.EndOffset = Token.EndOffset;
         return true;
     }
 }

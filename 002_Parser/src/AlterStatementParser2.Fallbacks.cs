@@ -37,9 +37,6 @@ internal partial class AlterStatementParser2
 
     // ---- lists of options inside parentheses
 
-    /// <summary>WITHIN GROUP ( ORDER BY ... ) after an ordered-set call.</summary>
-    private bool TryParseWithinGroupClause(out FlaggedListNode node) => ReadCallText(new FlaggedListNode(LookAheadToken.TextRange), out node);
-
     /// <summary>An endpoint's AS TCP | HTTP ( ... ): the protocol word and its options.</summary>
     private bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
 

@@ -50,10 +50,11 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             }
             stmt = stmt0;
         }
-        else if (AheadIsTokenSequence(TokenId.Create, TokenId.Index))
+        else if (AheadIsTokenSequence(TokenId.Update, TokenId.Statistics))
         {
-            // This needs two tokens to match, so a CREATE followed by any other keyword reaches
-            // the Create case in the switch below.
+            // UPDATE STATISTICS (ParseTableSourceWithHints skips UPDATE and requires STATISTICS).
+            // This needs two tokens to match, so an UPDATE followed by any other word reaches the
+            // Update case in the switch below.
             if (!ParseTableSourceWithHints(out var stmt0))
             {
                 return false;
@@ -284,6 +285,16 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                                     }
                                     stmt = stmt28;
                                     break;
+                                case TokenId.Tran:
+                                case TokenId.Transaction:
+                                    // BEGIN TRAN [name]: the same reader as BEGIN DISTRIBUTED TRAN,
+                                    // at BEGIN's place (the word it skips is BEGIN itself).
+                                    if (!ParseBeginTransaction(out PrintStatement beginTransaction))
+                                    {
+                                        return false;
+                                    }
+                                    stmt = beginTransaction;
+                                    break;
                                 case TokenId.Distributed:
                                     if (!ParseTokenWithOptionalValue(out var stmt29))
                                     {
@@ -300,7 +311,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                                                        (AheadIsTokenSequence(TokenId.Identifier) && HasNoTrailingStatement());
                                     if (startsBlock)
                                     {
-                                        if (!ParseBeginEndBlock(out StatementBlock3 stmt30))
+                                        if (!ParseBeginEndStmt(out StatementBlock3 stmt30))
                                         {
                                             return false;
                                         }

@@ -343,6 +343,23 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 								// A column reference (a name not followed by an opening parenthesis) or a
 								// call: ParseNameOperand reads the name and, when "(" follows, the
 								// arguments.
+								// CASE: the searched form (CASE WHEN ...) or the simple one (CASE input
+								// WHEN ...).
+								if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Case)
+								{
+									if (AheadTwoIs(Parser.TSQL.Base.TokenId.When))
+									{
+										if (!ParseCaseExpression(out ClauseListNode4 searchedCase)) return false;
+										constant = searchedCase;
+									}
+									else
+									{
+										if (!ParseSimpleCaseExpression(out CaseExpression2 simpleCase)) return false;
+										constant = simpleCase;
+									}
+									break;
+								}
+
 								if (AheadIsIdentifier() || GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Multiplication)
 								{
 									if (!ParseNameOperand(out SqlExpression nameOperand)) return false;

@@ -27,7 +27,6 @@ internal sealed partial class AlterStatementParser3
     private bool ParseMergeStatement(out MergeStatement8 node) => ParseStatementText(new MergeStatement8(LookAheadToken.TextRange), false, out node);
     private bool ParseAddDropSignatureStmt(out ClauseNode3 node) => ParseStatementText(new ClauseNode3(LookAheadToken.TextRange), false, out node);
     private bool ParseKeyStatement2(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseTokenWithOptionalValue(out PrintStatement node) => ParseStatementText(new PrintStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseSymmetricKeyStatement(out ChildStatement3 node) => ParseStatementText(new ChildStatement3(LookAheadToken.TextRange), false, out node);
     private bool ParseAuditOption(out AuditOptionClause node) => ReadItemText(new AuditOptionClause(LookAheadToken.TextRange), out node);
     private bool ParseColumnSet(out UnaryWrapperNode node) => ReadItemText(new UnaryWrapperNode(LookAheadToken.TextRange), out node);

@@ -904,4 +904,104 @@ internal sealed partial class AlterStatementParser3
     }
 
 
+
+    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+  /// <summary>
+  /// Skips the CASE keyword unchecked and reads the searched form: at least one WHEN ... THEN pair,
+  /// an optional ELSE and the closing END. Conditions go to Items and results go to OtherItems, so
+  /// the two lists always have equal length and index i of one pairs with index i of the other. For
+  /// CASE WHEN a THEN 1 WHEN b THEN 2 ELSE 3 END, Items is [a, b], OtherItems is [1, 2] and
+  /// LeadItem is 3.
+  /// </summary>
+  private bool ParseCaseExpression(out ClauseListNode4 ast) {
+    ast = new ClauseListNode4(LookAheadToken.TextRange);
+    Advance();
+    // WHEN must directly follow the skipped keyword, so a CASE with an input expression before its
+    // first WHEN fails here.
+    if (!TryConsumeToken(TokenId.When)) {
+      return false;
+    }
+    if (!ParseBooleanExpression(out SqlExpression expr)) {
+      return false;
+    }
+    ast.Items.Add(expr);
+    if (!TryConsumeToken(TokenId.Then)) {
+      return false;
+    }
+    if (!ParseBooleanExpression(out SqlExpression expr2)) {
+      return false;
+    }
+    ast.OtherItems.Add(expr2);
+    while (GetLookAheadTokenKind() == TokenId.When) {
+      Advance();
+      if (!ParseBooleanExpression(out SqlExpression expr3)) {
+        return false;
+      }
+      ast.Items.Add(expr3);
+      if (!TryConsumeToken(TokenId.Then)) {
+        return false;
+      }
+      if (!ParseBooleanExpression(out SqlExpression expr4)) {
+        return false;
+      }
+      ast.OtherItems.Add(expr4);
+    }
+    // Without ELSE, LeadItem is left unset.
+    if (GetLookAheadTokenKind() == TokenId.Else) {
+      Advance();
+      if (!ParseBooleanExpression(out SqlExpression expr5)) {
+        return false;
+      }
+      ast.LeadItem = expr5;
+    }
+    if (!TryConsumeToken(TokenId.End)) {
+      return false;
+    }
+    ast.EndOffset = Token.EndOffset;
+    return true;
+  }
+
+
+    // ported from AlterStatementParser (AlterStatementParser.14.cs)
+    private bool ParseTokenWithOptionalValue(out PrintStatement result)
+    {
+        var token = LookAheadToken;
+        // Consumes the leading keyword and then an optional TRAN or TRANSACTION. A name is looked
+        // for only after one of those two words, so a name directly after the first keyword is not
+        // consumed here.
+        result = new PrintStatement(token.TextRange);
+        Advance();
+        var transactionKeyword = GetLookAheadTokenKind();
+        bool hasTransactionKeyword;
+        if (transactionKeyword == TokenId.Tran || transactionKeyword == TokenId.Transaction)
+            hasTransactionKeyword = true;
+        else
+            hasTransactionKeyword = false;
+        if (hasTransactionKeyword)
+        {
+            token = LookAheadToken;
+            // TransactionKeywordTokens is indexed by the token id, and the word is consumed only
+            // when its entry is nonzero. Otherwise the method fails without consuming the word.
+            if (TransactionKeywordTokens[(int)token.Id] != 0)
+                Advance();
+            else
+                return false;
+            token = LookAheadToken;
+            // A name is taken only when TransactionNameStartTokens marks the token and the tokens ahead are
+            // not a name followed by a colon. For a leading keyword followed by TRAN t1, t1 is
+            // stored in Expression.
+            if (TransactionNameStartTokens[(int)token.Id] != 0 && !AheadIsNameAndColon())
+            {
+                SimpleName transactionName;
+                if (!ParseVariableReference(out transactionName))
+                    return false;
+                result.Expression = transactionName;
+            }
+        }
+        var statement = result;
+        token = Token;
+        statement.EndOffset = token.EndOffset;
+        return true;
+    }
+
 }

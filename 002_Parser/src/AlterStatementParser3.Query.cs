@@ -181,4 +181,36 @@ internal sealed partial class AlterStatementParser3
         row.EndOffset = Token.EndOffset;
         return true;
     }
+
+    /// <summary>
+    /// The statements of a BEGIN ... END block, BEGIN already consumed by the statement dispatch:
+    /// the statements up to END (ParseStmtBlock) in Statements, then END.
+    /// </summary>
+    private bool ParseBeginEndStmt(out StatementBlock3 block)
+    {
+        block = new StatementBlock3(Token.TextRange);
+        if (!ParseStmtBlock(out var statements)) return false;
+        block.Statements.AddRange(statements);
+        if (!TryConsumeToken(TokenId.End)) return false;
+        block.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// BEGIN TRAN | TRANSACTION [ name ], BEGIN already consumed: the optional transaction name (a
+    /// name or variable not followed by a colon) in Expression.
+    /// </summary>
+    private bool ParseBeginTransaction(out PrintStatement statement)
+    {
+        statement = new PrintStatement(Token.TextRange);
+        if (TransactionKeywordTokens[(int)LookAheadToken.Id] == 0) return false;
+        Advance();
+        if (TransactionNameStartTokens[(int)LookAheadToken.Id] != 0 && !AheadIsNameAndColon())
+        {
+            if (!ParseVariableReference(out SimpleName name)) return false;
+            statement.Expression = name;
+        }
+        statement.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

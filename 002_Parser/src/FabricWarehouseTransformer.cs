@@ -158,7 +158,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
             Name = ToTsqlIdentifier(c.Name),
             DataType = ToBaseDataType(c.DataType),
             Collation = TranslateExpression(c.ComputedExpression),
-            Constraints = ToTsqlIdentifier(c.Index),
+            Constraints = ToBaseColumnIndex(c.Index),
         };
 
         // Constraints that TranspileToConstraint maps to null are dropped here. Nullability is
@@ -224,7 +224,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
         // unspecified.
         if (c.Constraints?.FirstOrDefault(p => p.Type == Omni.ColumnConstraintType.Nullability) is { } nt)
         {
-            item.SetNullability(nt.NotNull ? NullabilityType.NotNull : NullabilityType.Nullable);
+            item.SetNullability(nt.NotNull ? NullabilityType.NotNull : NullabilityType.Null);
         }
 
         return item;
@@ -444,7 +444,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
                         // this one column.
                         AlterTableConstraintType constraintType = pk.GetConstraintType() == ColumnConstraintType.PrimaryKey
                             ? AlterTableConstraintType.PrimaryKey
-                            : AlterTableConstraintType.UniqueKey;
+                            : AlterTableConstraintType.Unique;
 
                         statements.Add(AlterTableStatement3.Create(targetTable.TableName,
                             [
@@ -1031,6 +1031,8 @@ internal sealed class FabricWarehouseTransformer : AstConverter
         {
             Declare = ds,
             Statements = stmts,
+            CatchStatements = null,
+            ExceptionHandler = null,
         };
 
         return [block];
@@ -1102,7 +1104,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
         SqlExpression step = range.Step == null ? NumericLiteral.FromValue(1) : TranslateExpression(range.Step);
 
         var createIterator = BaseTSqlTransformations.CreateVariableDeclaration(iterand, DataTypeReference.Create(DataType.Int), reverse ? upper : lower);
-        var loopCondition = BinaryExpression2.Create(FullyQualifiedNameNode.CreateFromObject(iterand), reverse ? OperatorType.GreaterOrEqual : OperatorType.LessOrEqual, reverse ? lower : upper);
+        var loopCondition = BinaryExpression2.Create(FullyQualifiedNameNode.CreateFromObject(iterand), reverse ? OperatorType.GreaterThanOrEqual : OperatorType.LessThanOrEqual, reverse ? lower : upper);
 
         StatementBlock3 body = new(s.TextRange);
 
@@ -1114,7 +1116,7 @@ internal sealed class FabricWarehouseTransformer : AstConverter
         var increment = new WrappedNode3(s.TextRange)
         {
             LanguageLiteral = SimpleName.Create(iterand),
-            AnsiNullsOption = BinaryExpression2.Create(FullyQualifiedNameNode.CreateFromObject(iterand), reverse ? OperatorType.Subtract : OperatorType.Add, step),
+            AnsiNullsOption = BinaryExpression2.Create(FullyQualifiedNameNode.CreateFromObject(iterand), reverse ? OperatorType.Subtraction : OperatorType.Addition, step),
         };
         increment.SetSetKind(SetType.LocalVarOperation);
         increment.SetAssignmentKind(AssignmentOperatorType.Assignment);

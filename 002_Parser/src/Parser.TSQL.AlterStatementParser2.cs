@@ -144,7 +144,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
             Advance();
             gdeo.SetGenerateNewKeysDateOptionsType(GenerateNewKeysDateOptionsType.StartDate);
-            if (! TryConsumeToken(TokenId.Equals))
+            if (! TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -160,7 +160,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         {
             Advance();
             gdeo.SetGenerateNewKeysDateOptionsType(GenerateNewKeysDateOptionsType.ExpiryDate);
-            if (! TryConsumeToken(TokenId.Equals))
+            if (! TryConsumeToken(TokenId.Equality))
             {
                 return false;
             }
@@ -1629,7 +1629,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         lvo = new BlockNode2(LookAheadToken.TextRange);
         Advance();
 
-        if (! TryConsumeToken(TokenId.Equals))
+        if (! TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -1703,7 +1703,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
         }
 
-        if (! TryConsumeToken(TokenId.Equals))
+        if (! TryConsumeToken(TokenId.Equality))
         {
             return false;
         }

@@ -149,5 +149,9 @@ public class FabricTests
         Assert.True(isNotNull.IsNegated());
         Assert.IsType<StatementBlock3>(((IfElseStatement)unit.Statements.First(s => s is IfElseStatement)).ElseStatement);
         Assert.NotNull(((SelectStatement)unit.Statements.Last(s => s is SelectStatement)).WithClause);
+
+        var insert = Assert.IsType<InsertStatement>(Assert.Single(Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "WITH c AS (SELECT id FROM t) INSERT INTO u SELECT id FROM c").Statements));
+        Assert.Equal("c", Assert.Single(insert.Target.Items).Key.Name);
     }
 }

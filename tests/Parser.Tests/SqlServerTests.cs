@@ -146,4 +146,64 @@ public class SqlServerTests
         var omni = Assert.IsType<Parser.Omni.Ast.AlterTable>(Assert.Single(Parser.TSQL.SqlServer.Api.AsOmni([alter])));
         Assert.Equal("fk", Assert.Single(omni.Items).Constraint.Name.Name);
     }
+
+    [Fact]
+    public void Create_function_create_trigger_and_alter_table_add_column_give_their_parts()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "CREATE FUNCTION dbo.f (@a INT, @b NVARCHAR(10) = 'x') RETURNS INT WITH SCHEMABINDING AS\n"
+            + "BEGIN DECLARE @r INT; SET @r = @a + 1; RETURN @r; END\nGO\n"
+            + "CREATE TRIGGER dbo.tr ON dbo.t AFTER INSERT, UPDATE AS\n"
+            + "BEGIN UPDATE dbo.t SET n = 1; INSERT INTO dbo.log (id) VALUES (1); END\nGO\n"
+            + "ALTER TABLE dbo.t ADD c1 INT NOT NULL DEFAULT 0, c2 VARCHAR(20) NULL;\n"
+            + "ALTER TABLE dbo.t ALTER COLUMN c2 VARCHAR(50) NOT NULL;");
+        var statements = unit.Statements.Where(s => s is not PassThroughStatement).ToList(); // the GO separators
+
+        var function = Assert.IsType<CreateFunctionStatement>(statements[0]);
+        Assert.Equal(("dbo", "f"), (function.FunctionName.SchemaIdentifier.Name, function.FunctionName.ObjectIdentifier.Name));
+        Assert.Equal(["@a", "@b"], function.Parameters.Select(p => p.Target.Name));
+        Assert.Equal([DataType.Int, DataType.NVarchar], function.Parameters.Select(p => p.Source.GetDataType()));
+        Assert.NotNull(function.Parameters[1].Value);
+        Assert.Equal(DataType.Int, function.ReturnType.GetDataType());
+        Assert.Equal(FunctionOptionType.SchemaBinding, Assert.Single(function.ReturnColumns).GetOption());
+        Assert.Equal(FunctionType.Block, function.GetFunctionType());
+        Assert.Equal(3, function.FunctionOptions.Statements.Count);
+
+        var trigger = Assert.IsType<CreateTriggerStatement>(statements[1]);
+        Assert.Equal(("tr", "t"), (trigger.Name.ObjectIdentifier.Name, trigger.Owner.ObjectIdentifier.Name));
+        Assert.Equal(TriggerType.After, trigger.GetTriggerType());
+        Assert.Equal([TriggerEventType.Insert, TriggerEventType.Update], trigger.Attributes.Select(e => e.GetEventType()));
+        Assert.IsType<UpdateStatement2>(trigger.BodyStatements[0]);
+        Assert.IsType<InsertStatement>(trigger.BodyStatements[1]);
+
+        var add = Assert.IsType<AlterTableStatement3>(statements[2]);
+        Assert.Equal(AlterTableType.Add, add.GetAlterType());
+        var columns = add.ConstraintItems.Select(i => i.Options).ToList();
+        Assert.Equal(["c1", "c2"], columns.Select(c => c.NameNode.Name));
+        Assert.Equal([AlterTableColumnDefinitionItemType.NotNull, AlterTableColumnDefinitionItemType.Default],
+            columns[0].HeaderItems.Select(i => i.GetAlterItemType()));
+        var omni = Assert.IsType<Parser.Omni.Ast.AlterTable>(Assert.Single(Parser.TSQL.SqlServer.Api.AsOmni([add])));
+        Assert.Equal(["c1", "c2"], omni.Items.Select(i => i.Column.Name.Name));
+        Assert.Equal(Parser.Omni.ColumnAttributeType.Default, Assert.Single(omni.Items[0].Column.Attributes).Type);
+
+        var alter = Assert.IsType<AlterTableStatement3>(statements[3]);
+        Assert.Equal(AlterTableType.AlterColumn, alter.GetAlterType());
+        Assert.Equal(("c2", "50"), (alter.Storage.OldTypeNode.Name, alter.Storage.PrecisionNode.GetName()));
+    }
+
+    [Fact]
+    public void Alter_table_check_constraint_and_disable_trigger_give_their_alter_types()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "ALTER TABLE t NOCHECK CONSTRAINT ALL; ALTER TABLE dbo.t DISABLE TRIGGER tr1, tr2;");
+
+        var noCheck = Assert.IsType<AlterTableStatement3>(unit.Statements[0]);
+        Assert.Equal((AlterTableType.Constraint, true), (noCheck.GetAlterType(), noCheck.IsCheckSuppressed()));
+        var disable = Assert.IsType<AlterTableStatement3>(unit.Statements[1]);
+        Assert.Equal(AlterTableType.DisableTrigger, disable.GetAlterType());
+        Assert.Equal(["tr1", "tr2"], disable.ColumnItems.Select(n => n.Name));
+
+        var omni = Parser.TSQL.SqlServer.Api.AsOmni([noCheck, disable]);
+        Assert.Equal("t", Assert.IsType<Parser.Omni.Ast.DisableTrigger>(omni[1]).OnObject.Obj.Name);
+    }
 }

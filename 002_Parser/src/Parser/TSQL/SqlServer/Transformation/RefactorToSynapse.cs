@@ -88,7 +88,7 @@ public class RefactorToSynapse {
 			return [];
 		}
 		var so = new StringOutput();
-		so.Output(td.Parameters);
+		so.PrintDataType(td.Parameters);
 		// The type's parameter list, as printed by StringOutput, replaces the specifier, and the
 		// original specifier text follows it, wrapped.
 		return new SingleItemList<(string, TextRange)>(FragText(ds.TextRange, so.ToString()));

@@ -55,7 +55,7 @@ public partial class SynapseBinder : BaseBinder
         // makes to its fields, including Results and Index, carries over to later columns of the
         // same select list.
         BindingState state = default;
-        state.Specification = spec;
+        state.Query = spec;
         state.Binder = this;
         state.Results = new List<ContextInfo>();
 
@@ -63,11 +63,11 @@ public partial class SynapseBinder : BaseBinder
 
         // Index starts at 1 and this method never changes it; any advance per column happens
         // inside BindNameReference through the ref.
-        state.Index = 1;
+        state.UnnamedIndex = 1;
 
         // Entries are visited in select-list order, so Results keeps that order for assignment
         // targets and for whatever BindNameReference appends.
-        foreach (AssignmentNode2 column in state.Specification.SelectClause.Columns)
+        foreach (AssignmentNode2 column in state.Query.SelectClause.Columns)
         {
             // Entries with an assignment target keep that target as their own ContextInfo.
             if (column.Target is { } assignmentTarget)
@@ -173,12 +173,12 @@ public partial class SynapseBinder : BaseBinder
 
         // True only for a multi-part name whose schema differs from DefaultSchema; a one-part
         // name, or one qualified with the default schema, counts as not explicit.
-        var isSchemaExplicit = namedTable.Name.IsMultiPart() &&
-            namedTable.Name.GetSchemaName() != DefaultSchema;
+        var isSchemaExplicit = namedTable.Name.HasSchema() &&
+            namedTable.Name.GetSchemaName4() != DefaultSchema;
 
         // No prefix, schema-qualified or differently named — look in the scope first
         if ((!aliasPrefix.HasContent() || isSchemaExplicit ||
-            !namedTable.Name.GetIdentity().EqualsSimple(aliasPrefix)) &&
+            !namedTable.Name.GetObjectName4().EqualsSimple(aliasPrefix)) &&
             Scope.Find(namedTable.Name.FullName2) is { } info)
         {
             return info.Items;
@@ -199,7 +199,7 @@ public partial class SynapseBinder : BaseBinder
     {
         // Only these five join kinds are descended into; any other kind returns an empty
         // collection without looking at either side.
-        if (joinedTable.Modifier.ToTableJoinType() is TableJoinType.LeftOuterJoin
+        if (joinedTable.Modifier.GetJoinType() is TableJoinType.LeftOuterJoin
             or TableJoinType.InnerJoin or TableJoinType.FullOuterJoin or TableJoinType.CrossJoin
             or TableJoinType.RightOuterJoin)
         {
@@ -233,9 +233,9 @@ public partial class SynapseBinder : BaseBinder
     {
         var ctx = new SynapseContextManager(
             new SynapseSemanticSqlEngine(),
-            Meta.IdentifierComparisonMode.InvariantCultureIgnoreCase);
+            Meta.IdentifierComparisonMode.AlwaysInsensitive);
 
-        ctx.SetDatabaseName(SynapseBinderExtensions.SynapseDatabaseName);
+        ctx.SetDatabaseName("master");
 
         ctx.AddObjects(BuildMasterContext());
 
@@ -359,53 +359,53 @@ public partial class SynapseBinder : BaseBinder
                     case NamedFlagStatement namedFlagStatement:
                         BindSetValue(namedFlagStatement); break;
                     case WrappedStatement3 wrappedStatement3:
-                        BindWrappedStatement3(wrappedStatement3); break;
+                        NoOpBind(wrappedStatement3); break;
                     case WrappedValueStatement wrappedValueStatement:
-                        BindWrappedValueStatement(wrappedValueStatement); break;
+                        NoOpBind(wrappedValueStatement); break;
                     case ClauseStatement clauseStatement:
-                        BindClauseStatement(clauseStatement); break;
+                        NoOpBind(clauseStatement); break;
                     case ContentStatement contentStatement:
-                        BindContentStatement(contentStatement); break;
+                        NoOpBind(contentStatement); break;
                     case WrappedStatement6 wrappedStatement6:
-                        BindWrappedStatement6(wrappedStatement6); break;
+                        NoOpBind(wrappedStatement6); break;
                     case WrapperStatement2 wrapperStatement2:
-                        BindWrapperStatement2(wrapperStatement2); break;
+                        NoOpBind(wrapperStatement2); break;
                     case WrapperStatement6 wrapperStatement6:
-                        BindWrapperStatement6(wrapperStatement6); break;
+                        NoOpBind(wrapperStatement6); break;
                     case WrappedStatement4 wrappedStatement4:
-                        BindWrappedStatement4(wrappedStatement4); break;
+                        NoOpBind(wrappedStatement4); break;
                     case ChildStatement childStatement:
-                        BindChildStatement(childStatement); break;
+                        NoOpBind(childStatement); break;
                     case OptionStatement3 optionStatement3:
-                        BindOptionStatement3(optionStatement3); break;
+                        NoOpBind(optionStatement3); break;
                     case OptionStatement2 optionStatement2:
-                        BindOptionStatement2(optionStatement2); break;
+                        ResolveDatabaseOptions(optionStatement2); break;
                     case ItemListStatement2 itemListStatement2:
-                        BindItemListStatement2(itemListStatement2); break;
+                        NoOpBind(itemListStatement2); break;
                     case StatementHolderNode statementHolderNode:
-                        BindStatementHolder(statementHolderNode); break;
+                        NoOpBind(statementHolderNode); break;
                     case ReturnStatementNode returnStatementNode:
-                        BindReturnStatement(returnStatementNode); break;
+                        NoOpBind(returnStatementNode); break;
                     case SingleChildStatement3 singleChildStatement3:
-                        BindSingleChildStatement3(singleChildStatement3); break;
+                        NoOpBind(singleChildStatement3); break;
                     case ExpressionStatement expressionStatement:
-                        BindExpressionStatement(expressionStatement); break;
+                        NoOpBind(expressionStatement); break;
                     case CompoundStatement7 compoundStatement7:
-                        BindCompoundStatement7(compoundStatement7); break;
+                        NoOpBind(compoundStatement7); break;
                     case WrapperStatement4 wrapperStatement4:
-                        BindWrapperStatement4(wrapperStatement4); break;
+                        NoOpBind(wrapperStatement4); break;
                     case SingleChildStatement singleChildStatement:
-                        BindSingleChildStatement(singleChildStatement); break;
+                        NoOpBind(singleChildStatement); break;
                     case DropEventNotificationStatement dropEventNotificationStatement:
-                        BindDropEventNotification(dropEventNotificationStatement); break;
+                        NoOpBind(dropEventNotificationStatement); break;
                     case WrappedStatement10 wrappedStatement10:
-                        BindWrappedStatement10(wrappedStatement10); break;
+                        NoOpBind(wrappedStatement10); break;
                     case ContractStatement contractStatement:
-                        BindContractStatement(contractStatement); break;
+                        NoOpBind(contractStatement); break;
                     case TsqlWrapperStatement tsqlWrapperStatement:
-                        BindTsqlWrapperStatement(tsqlWrapperStatement); break;
+                        NoOpBind(tsqlWrapperStatement); break;
                     case WrapperStatement9 wrapperStatement9:
-                        BindWrapperStatement9(wrapperStatement9); break;
+                        NoOpBind(wrapperStatement9); break;
                     case BlockStatement4 blockStatement4:
                         ResolveRuntimeNames(blockStatement4); break;
                     case DropIndexStatement dropIndexStatement:
@@ -413,51 +413,51 @@ public partial class SynapseBinder : BaseBinder
                     case SingleNameStatement singleNameStatement:
                         NoOpBind(singleNameStatement); break;
                     case EmptyStatement3 emptyStatement3:
-                        BindEmptyStatement3(emptyStatement3); break;
+                        NoOpBind(emptyStatement3); break;
                     case WrappedStatement2 wrappedStatement2:
-                        BindWrappedStatement2(wrappedStatement2); break;
+                        NoOpBind(wrappedStatement2); break;
                     case OtherSingleChildStatement otherSingleChildStatement:
                         ResolvePartitionFunction(otherSingleChildStatement); break;
                     case SingleOperandStatement2 singleOperandStatement2:
-                        BindSingleOperandStatement2(singleOperandStatement2); break;
+                        NoOpBind(singleOperandStatement2); break;
                     case ItemListStatement3 itemListStatement3:
                         ResolveProcedureNames(itemListStatement3); break;
                     case SingleChildStatement2 singleChildStatement2:
-                        BindSingleChildStatement2(singleChildStatement2); break;
+                        NoOpBind(singleChildStatement2); break;
                     case TargetStatement targetStatement:
-                        BindTargetStatement(targetStatement); break;
+                        NoOpBind(targetStatement); break;
                     case WrapperStatement7 wrapperStatement7:
-                        BindWrapperStatement7(wrapperStatement7); break;
+                        NoOpBind(wrapperStatement7); break;
                     case SkipStatementNode skipStatementNode:
-                        BindSkipStatement(skipStatementNode); break;
+                        NoOpBind(skipStatementNode); break;
                     case BodyStatement bodyStatement:
-                        BindBodyStatement(bodyStatement); break;
+                        NoOpBind(bodyStatement); break;
                     case ListStatementNode listStatementNode:
-                        BindListStatement(listStatementNode); break;
+                        NoOpBind(listStatementNode); break;
                     case SingleExpressionStatement2 singleExpressionStatement2:
-                        BindSingleExpressionStatement2(singleExpressionStatement2); break;
+                        NoOpBind(singleExpressionStatement2); break;
                     case SingleOperandStatement singleOperandStatement:
-                        BindSingleOperandStatement(singleOperandStatement); break;
+                        NoOpBind(singleOperandStatement); break;
                     case FlagStatement2 flagStatement2:
-                        BindFlagStatement2(flagStatement2); break;
+                        NoOpBind(flagStatement2); break;
                     case StatementBlock statementBlock:
-                        BindStatementBlock(statementBlock); break;
+                        NoOpBind(statementBlock); break;
                     case TableListStatement tableListStatement:
-                        BindTableListStatement(tableListStatement); break;
+                        NoOpBind(tableListStatement); break;
                     case ExpressionStatementNode expressionStatementNode:
-                        BindExpressionStatementNode(expressionStatementNode); break;
+                        NoOpBind(expressionStatementNode); break;
                     case WrappedStatement9 wrappedStatement9:
-                        BindWrappedStatement9(wrappedStatement9); break;
+                        NoOpBind(wrappedStatement9); break;
                     case SingleNameStatement2 singleNameStatement2:
-                        BindSingleNameStatement2(singleNameStatement2); break;
+                        NoOpBind(singleNameStatement2); break;
                     case WrapperStatement8 wrapperStatement8:
-                        BindWrapperStatement8(wrapperStatement8); break;
+                        NoOpBind(wrapperStatement8); break;
                     case ClauseNode3 clauseNode3:
-                        BindClauseNode3(clauseNode3); break;
+                        NoOpBind(clauseNode3); break;
                     case ItemListStatement itemListStatement:
-                        BindItemListStatement(itemListStatement); break;
+                        NoOpBind(itemListStatement); break;
                     case FlaggedStatement flaggedStatement:
-                        BindFlaggedStatement(flaggedStatement); break;
+                        NoOpBind(flaggedStatement); break;
                     case OptionStatement4 optionStatement4:
                         BindTriggerTarget(optionStatement4); break;
                     case DropStatement dropStatement:
@@ -465,17 +465,17 @@ public partial class SynapseBinder : BaseBinder
                     case DropTriggerStatement dropTriggerStatement:
                         ResolveTriggerNames(dropTriggerStatement); break;
                     case OptionalStatement2 optionalStatement2:
-                        BindOptionalStatement2(optionalStatement2); break;
+                        NoOpBind(optionalStatement2); break;
                     case FlaggedStatement3 flaggedStatement3:
-                        BindFlaggedStatement3(flaggedStatement3); break;
+                        NoOpBind(flaggedStatement3); break;
                     case OptionStatement optionStatement:
                         BindSynonymTargets(optionStatement); break;
                     case StatementWrapper2 statementWrapper2:
-                        BindStatementWrapper2(statementWrapper2); break;
+                        NoOpBind(statementWrapper2); break;
                     case WrappedStatement5 wrappedStatement5:
                         NoOpBind(wrappedStatement5); break;
                     case WrappedStatement wrappedStatement:
-                        BindWrappedStatement(wrappedStatement); break;
+                        NoOpBind(wrappedStatement); break;
                     case CompoundStatement2 compoundStatement2:
                         BindObjectReference(compoundStatement2); break;
                     case CreateTriggerStatement createTriggerStatement:
@@ -562,7 +562,7 @@ public partial class SynapseBinder : BaseBinder
                 break;
             case RenameType.Table:
                 ResolveObjectReference2(node.TargetName, node);
-                node.SourceName.ResolveName(ResolvedKind.Reference, ContextType.Table);
+                node.SourceName.ResolveObject(ResolvedKind.Reference, ContextType.Table);
                 break;
             case RenameType.TableColumn:
                 ResolveObjectReference2(node.Comment, node);

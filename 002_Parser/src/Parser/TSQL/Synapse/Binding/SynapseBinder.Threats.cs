@@ -587,7 +587,7 @@ public partial class SynapseBinder
             case TableConstraintType.UniqueKey:
                 foreach (var name in b.Columns)
                 {
-                    var first = a.Where(p => p.Name == name.Constraint.Name).FirstOrDefault();
+                    var first = a.Where(p => MatchesName(p, name.Constraint)).FirstOrDefault();
 
                     if (first is null)
                     {
@@ -1010,7 +1010,7 @@ public partial class SynapseBinder
             case IndexType.Xml:
                 foreach (var name in b.KeyColumns)
                 {
-                    var first = a.Where(p => p.Name == name.Constraint.Name).FirstOrDefault();
+                    var first = a.Where(p => MatchesName(p, name.Constraint)).FirstOrDefault();
 
                     if (first is null)
                     {
@@ -1026,7 +1026,7 @@ public partial class SynapseBinder
             case IndexType.NonClusteredColumnstore:
                 foreach (var name in b.IncludeColumns)
                 {
-                    var first = a.Where(p => p.Name == name.Name).FirstOrDefault();
+                    var first = a.Where(p => MatchesName(p, name)).FirstOrDefault();
 
                     if (first is null)
                     {

@@ -3,11 +3,12 @@
  * the T-SQL base.
  */
 using Meta;
+using Parser.Base.Interfaces;
 using Parser.TSQL.Base;
 
 namespace Parser.TSQL.Synapse.Binding
 {
-public sealed class SynapseSemanticSqlEngine : BaseTSqlSemanticEngine
+public sealed class SynapseSemanticSqlEngine : BaseTSqlSemanticEngine, ISemanticSqlEngine
 	{
 		public override EngineType Type
 		{

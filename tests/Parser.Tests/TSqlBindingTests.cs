@@ -1,0 +1,34 @@
+using System.Linq;
+using Parser.Base;
+using Parser.Base.Binding;
+using Parser.Base.Interfaces.Ast;
+using Xunit;
+
+namespace Parser.Tests;
+
+// Binding (issue 8) on SQL Server scripts: SqlServerBinder over the SQL Server parser's tree.
+public class TSqlBindingTests
+{
+    [Fact]
+    public void SqlServerBinder_lists_the_unresolved_columns_and_tables_of_a_script()
+    {
+        const string sql = "CREATE TABLE dbo.orders (id INT NOT NULL, amount DECIMAL(10, 2));\n"
+                         + "SELECT o.id, o.amount, discount FROM dbo.orders o WHERE o.id > 1;\n"
+                         + "UPDATE dbo.orders SET amount = 0 WHERE id = 2;\n"
+                         + "SELECT x FROM dbo.missing_table;";
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(sql);
+        var binder = new Parser.TSQL.SqlServer.Binding.SqlServerBinder();
+
+        Assert.True(binder.Bind(unit));
+        Assert.Equal(0, binder.SuppressedBindFailures);
+        var unresolved = binder.GetUnresolvedReferences(unit.Statements.Cast<IStatement>().ToArray());
+
+        // The declared table's columns (qualified, bare and in UPDATE) resolve; the unknown column,
+        // the unknown table and the column read from it do not.
+        Assert.Equal(
+            [("discount", InvalidReferenceType.Column, "discount"),
+             ("missing_table.x", InvalidReferenceType.Column, "x"),
+             ("dbo.missing_table", InvalidReferenceType.Object, "dbo.missing_table")],
+            unresolved.Select(u => (u.Reference.ToString(), u.Type, sql.Substring(u.Range.Offset, u.Range.Length))));
+    }
+}
