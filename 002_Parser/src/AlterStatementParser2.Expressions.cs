@@ -24,7 +24,11 @@
  * TryParseWithStatement reads WITH [XMLNAMESPACES (...),] name [(column, ...)] AS (query), ... (the
  * list through ParseXmlNamespaces, each common table expression through ParseKeyValue) and the
  * SELECT it prefixes, whose WithClause keeps them (ListNode of KeyValueNode: name in Key, query in
- * Value, column names in Extras, as AstConverter and the analyzers read them).
+ * Value, column names in Extras, as AstConverter and the analyzers read them), or the INSERT,
+ * UPDATE, DELETE or MERGE it prefixes, in the ListNode slot of each that the converter reads.
+ * Also here, each written from the readers of its node: the named windows of the WINDOW clause,
+ * WITH XMLNAMESPACES, GROUPING SETS (as the whole GROUP BY and as one item of it), BEGIN ATOMIC
+ * WITH ( ... ) ... END and WITHIN GROUP ( ORDER BY ... ).
  */
 using Parser.TSQL.Base;
 

@@ -5,7 +5,9 @@
  * finer than their text. Each is read as text the way the Synapse parser reads the same clauses
  * (TSqlClauseParser.Clauses.cs): the node covers the clause's tokens and keeps no finer parts.
  * A list item ends at a comma or closing parenthesis at its own depth; a call ends with its
- * parenthesized argument list.
+ * parenthesized argument list. The text readers all dialects share (endpoint, queue, resource
+ * pool, statistics, WAIT_AT_LOW_PRIORITY, PERIOD FOR SYSTEM_TIME, OPENDATASOURCE, PIVOT body) are
+ * in TSqlSemanticLookahead.Shared.cs.
  */
 using Parser.Base;
 using Parser.TSQL.Base;

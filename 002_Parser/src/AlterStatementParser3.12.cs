@@ -112,7 +112,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
                 Advance();
                 RealObjectField.SetOption(Parser.TSQL.Base.ExternalTableOptionType.DataSource);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -127,7 +127,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
                 Advance();
                 RealObjectField.SetOption(Parser.TSQL.Base.ExternalTableOptionType.FileFormat);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -142,7 +142,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
                 Advance();
                 RealObjectField.SetOption(Parser.TSQL.Base.ExternalTableOptionType.Location);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -259,7 +259,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Reject_Type:
 
                 Advance();
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -288,7 +288,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Reject_Value:
 
                 Advance();
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -304,7 +304,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Reject_Sample_Value:
 
                 Advance();
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -318,7 +318,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Rejected_Row_Location:
 
                 Advance();
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -515,7 +515,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 RealObjectField.SetFileType(Parser.TSQL.Base.FileOrFilegroupType.File);
 
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -531,7 +531,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 Advance();
                 RealObjectField.SetFileType(Parser.TSQL.Base.FileOrFilegroupType.Filegroup);
 
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -562,7 +562,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 
         Advance();
-        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
         {
             return false;
         }
@@ -587,7 +587,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 
         Advance();
-        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
         {
             return false;
         }
@@ -611,7 +611,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 
         Advance();
-        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
         {
             return false;
         }
@@ -636,7 +636,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 
         Advance();
-        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
         {
             return false;
         }
@@ -660,7 +660,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
 
         Advance();
-        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
         {
             return false;
         }

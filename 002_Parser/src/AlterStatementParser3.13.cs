@@ -107,7 +107,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 options.SetGenerateNewKeysDateOptionsType(GenerateNewKeysDateOptionsType.StartDate);
                 // After the keyword is consumed, the equals sign and the string literal are both
                 // required; a bare START_DATE fails.
-                if (!TryConsumeToken(TokenId.Equals))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -120,7 +120,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Expiry_Date:
                 Advance();
                 options.SetGenerateNewKeysDateOptionsType(GenerateNewKeysDateOptionsType.ExpiryDate);
-                if (!TryConsumeToken(TokenId.Equals))
+                if (!TryConsumeToken(TokenId.Equality))
                 {
                     return false;
                 }
@@ -1320,7 +1320,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     {
         clause = new BlockNode2(LookAheadToken.TextRange);
         Advance();
-        if (!TryConsumeToken(TokenId.Equals))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }
@@ -1383,7 +1383,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             default:
                 return false;
         }
-        if (!TryConsumeToken(TokenId.Equals))
+        if (!TryConsumeToken(TokenId.Equality))
         {
             return false;
         }

@@ -192,7 +192,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt16;
                             break;
                         case TokenId.Deallocate:
-                            if (!ParseVariableReference(out FlaggedStatement2 stmt17))
+                            if (!ParseVariableReference(out ComparisonStatement stmt17))
                             {
                                 return false;
                             }

@@ -188,7 +188,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     else
                     {
                         Advance();
-                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                         {
                             return false;
                         }
@@ -299,7 +299,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     else
                     {
                         Advance();
-                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                         {
                             return false;
                         }
@@ -575,7 +575,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Password:
                 Advance();
                 result.SetOptionType(Parser.TSQL.Base.AlterLoginSetOptionType.Password);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -623,7 +623,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Old_Password)
                     {
                         Advance();
-                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                         {
                             return false;
                         }
@@ -689,7 +689,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 // EnableOption, CHECK_EXPIRATION to DisableOption, and CREDENTIAL to Certificate.
                 // Each requires = before its value.
                 result.SetOptionType(Parser.TSQL.Base.AlterLoginSetOptionType.DefaultDatabase);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -703,7 +703,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Default_Language:
                 Advance();
                 result.SetOptionType(Parser.TSQL.Base.AlterLoginSetOptionType.DefaultLanguage);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -717,7 +717,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Name:
                 Advance();
                 result.SetOptionType(Parser.TSQL.Base.AlterLoginSetOptionType.Name);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -731,7 +731,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Check_Policy:
                 Advance();
                 result.SetOptionType(Parser.TSQL.Base.AlterLoginSetOptionType.CheckPolicy);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -747,7 +747,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Check_Expiration:
                 Advance();
                 result.SetOptionType(Parser.TSQL.Base.AlterLoginSetOptionType.CheckExpiration);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -761,7 +761,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Credential:
                 Advance();
                 result.SetOptionType(Parser.TSQL.Base.AlterLoginSetOptionType.Credential);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1119,7 +1119,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     case Parser.TSQL.Base.TokenId.Classifier_Function:
                         Advance();
                         result.SetResourceGovernorType(Parser.TSQL.Base.AlterResourceGovernorType.WithClassifierFunction);
-                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                         {
                             return false;
                         }
@@ -1152,7 +1152,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     case Parser.TSQL.Base.TokenId.Max_Outstanding_Io_Per_Volume:
                         Advance();
                         result.SetResourceGovernorType(Parser.TSQL.Base.AlterResourceGovernorType.WithMaxOutstandingIoPerVolume);
-                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                         {
                             return false;
                         }
@@ -1306,7 +1306,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 // For WITH, the type is set only after NAME is matched. The new name after = is
                 // stored in FourthPart.
                 result.SetRoleType(Parser.TSQL.Base.AlterRoleType.WithName);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1378,7 +1378,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Service_Name:
                 Advance();
                 result.SetItemType(Parser.TSQL.Base.AlterRouteItemType.ServiceName);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1394,7 +1394,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Broker_Instance:
                 Advance();
                 result.SetItemType(Parser.TSQL.Base.AlterRouteItemType.BrokerInstance);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1408,7 +1408,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Lifetime:
                 Advance();
                 result.SetItemType(Parser.TSQL.Base.AlterRouteItemType.Lifetime);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1424,7 +1424,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Address:
                 Advance();
                 result.SetItemType(Parser.TSQL.Base.AlterRouteItemType.Address);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1438,7 +1438,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Mirror_Address:
                 Advance();
                 result.SetItemType(Parser.TSQL.Base.AlterRouteItemType.MirrorAddress);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1470,7 +1470,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Property_Set_Guid:
                 Advance();
                 result.SetAlterType(Parser.TSQL.Base.AlterSearchPropertyListAddItemType.SetGuid);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1484,7 +1484,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Property_Int_Id:
                 Advance();
                 result.SetAlterType(Parser.TSQL.Base.AlterSearchPropertyListAddItemType.IntId);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -1498,7 +1498,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Property_Description:
                 Advance();
                 result.SetAlterType(Parser.TSQL.Base.AlterSearchPropertyListAddItemType.Description);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }

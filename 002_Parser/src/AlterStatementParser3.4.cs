@@ -52,7 +52,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     option.SetOptionType(BulkInsertOptionType.BatchSize);
                     // A missing "=" fails the whole option, and the keyword already consumed by
                     // Advance is not given back.
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -83,7 +83,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.CodePage);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -99,7 +99,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.DataFileType);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -115,7 +115,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.DataSource);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -131,7 +131,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.ErrorFile);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -147,7 +147,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.ErrorFileDataSource);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -163,7 +163,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FirstRow);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -185,7 +185,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FormatFileDataSource);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -213,7 +213,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.KilobytesPerBatch);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -229,7 +229,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.LastRow);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -245,7 +245,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.MaxErrors);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -298,7 +298,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.RowsPerBatch);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -320,7 +320,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.Format);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -336,7 +336,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FieldQuote);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -352,7 +352,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FormatFile);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -368,7 +368,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FieldTerminator);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -384,7 +384,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.RowTerminator);
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -470,7 +470,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Auto_Cleanup:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -490,7 +490,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case TokenId.Change_Retention:
                 {
                     Advance();
-                    if (!TryConsumeToken(TokenId.Equals))
+                    if (!TryConsumeToken(TokenId.Equality))
                     {
                         return false;
                     }
@@ -1002,7 +1002,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             if (GetLookAheadTokenKind() == TokenId.Bucket_Count)
                             {
                                 Advance();
-                                if (!TryConsumeToken(TokenId.Equals))
+                                if (!TryConsumeToken(TokenId.Equality))
                                 {
                                     return false;
                                 }
@@ -1047,7 +1047,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     case TokenId.Fillfactor:
                         {
                             Advance();
-                            if (!TryConsumeToken(TokenId.Equals))
+                            if (!TryConsumeToken(TokenId.Equality))
                             {
                                 return false;
                             }

@@ -26,7 +26,7 @@ internal sealed partial class AlterStatementParser3
     private bool ParseSchemaElementStatement(out SchemaElementStatement node) => ParseStatementText(new SchemaElementStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseMergeStatement(out MergeStatement8 node) => ParseStatementText(new MergeStatement8(LookAheadToken.TextRange), false, out node);
     private bool ParseAddDropSignatureStmt(out ClauseNode3 node) => ParseStatementText(new ClauseNode3(LookAheadToken.TextRange), false, out node);
-    private bool ParseKeyStatement2(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
+    private bool ParseMasterKeyStatement(out MasterKeyStatement node) => ParseStatementText(new MasterKeyStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseSymmetricKeyStatement(out ChildStatement3 node) => ParseStatementText(new ChildStatement3(LookAheadToken.TextRange), false, out node);
     private bool ParseAuditOption(out AuditOptionClause node) => ReadItemText(new AuditOptionClause(LookAheadToken.TextRange), out node);
     private bool ParseColumnSet(out UnaryWrapperNode node) => ReadItemText(new UnaryWrapperNode(LookAheadToken.TextRange), out node);

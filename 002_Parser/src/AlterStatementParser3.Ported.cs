@@ -1004,4 +1004,118 @@ internal sealed partial class AlterStatementParser3
         return true;
     }
 
+
+    // ported from AlterStatementParser (Semantic.Statements.cs)
+    /// <summary>
+    /// Consumes the leading keyword, then dispatches on the next token. MASTER and SYMMETRIC go to
+    /// their own parsers, which are entered with the cursor still on that keyword. Anything else is
+    /// handed to ParseSecurityStatement when the token is marked in SecurityNameStartTokens or is
+    /// an identifier.
+    /// </summary>
+    private bool ParseKeyStatement2(out Statement stmt)
+    {
+        stmt = null;
+
+        Advance();
+
+        switch (GetLookAheadTokenKind())
+        {
+            case TokenId.Master:
+                if (!ParseMasterKeyStatement(out MasterKeyStatement masterKey))
+                {
+                    return false;
+                }
+
+                stmt = masterKey;
+                break;
+            case TokenId.Symmetric:
+                if (!ParseOpenSymmetricKey(out DecryptionClauseStatement symmetricKey))
+                {
+                    return false;
+                }
+
+                stmt = symmetricKey;
+                break;
+            default:
+                // SecurityNameStartTokens is indexed by token id; a nonzero entry marks a token
+                // that may begin a security name, and those are checked alongside plain
+                // identifiers.
+                if (SecurityNameStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+                {
+                    if (!ParseSecurityStatement(out NegatableStatement security))
+                    {
+                        return false;
+                    }
+
+                    stmt = security;
+                }
+                else
+                {
+                    return false;
+                }
+
+                break;
+        }
+
+        // Every path that reaches this line has assigned stmt, so it is non-null here.
+        stmt.EndOffset = Token.EndOffset;
+
+        return true;
+    }
+
+    // ported from AlterStatementParser (Semantic.Statements.cs)
+    /// <summary>
+    /// Parses an optional GLOBAL followed by a name, which can be an identifier, a LocalVar token
+    /// or a TempVar token. The name is stored in Body, and GLOBAL is recorded through
+    /// SetNegated(true).
+    /// </summary>
+    private bool ParseSecurityStatement(out NegatableStatement ns)
+    {
+        ns = new NegatableStatement(LookAheadToken.TextRange);
+
+        if (GetLookAheadTokenKind() == TokenId.Global)
+        {
+            Advance();
+            ns.SetNegated(true);
+        }
+
+        // Identifiers are tried before the switch, so the LocalVar and TempVar cases only apply to
+        // tokens that AheadIsIdentifier rejects.
+        if (AheadIsIdentifier())
+        {
+            if (!ParseIdentifier2(out SimpleName name))
+            {
+                return false;
+            }
+
+            ns.Body = name;
+        }
+        else
+        {
+            switch (GetLookAheadTokenKind())
+            {
+                case TokenId.LocalVar:
+                    if (!ParseTextKeyword(out SimpleName variable))
+                    {
+                        return false;
+                    }
+
+                    ns.Body = variable;
+                    break;
+                case TokenId.TempVar:
+                    Advance();
+                    // A TempVar token is consumed and wrapped in a SimpleName from its text and
+                    // range, without a separate parser.
+                    ns.Body = new SimpleName(TokenText, Token.TextRange);
+                    break;
+                default:
+                    return false;
+            }
+        }
+
+        ns.EndOffset = Token.EndOffset;
+
+        return true;
+    }
+
 }

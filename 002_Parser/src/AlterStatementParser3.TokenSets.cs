@@ -131,6 +131,9 @@ internal sealed partial class AlterStatementParser3
     /// <summary>OUT and OUTPUT.</summary>
     private static readonly byte[] OutputDirectionTokens = OutputKeywordSet;
 
+    /// <summary>OPEN: the variable forms of a cursor name (a name otherwise).</summary>
+    private static readonly byte[] SecurityNameStartTokens = TokenSet(TokenId.LocalVar, TokenId.TempVar);
+
     /// <summary>TRAN and TRANSACTION.</summary>
     private static readonly byte[] TransactionKeywordTokens = TokenSet(TokenId.Tran, TokenId.Transaction);
 

@@ -5,7 +5,7 @@
 using Parser.Base;
 using Parser.TSQL.Base.Ast;
 
-internal sealed class CreateViewStatement : Statement
+internal sealed class CreateViewStatement : Statement, Parser.Base.Interfaces.Ast.IObjectDeclaration
 {
     private FullyQualifiedNameNode _viewName;
     private DistributionClause _query;
@@ -35,6 +35,10 @@ internal sealed class CreateViewStatement : Statement
         get => _viewColumns;
         set { _viewColumns = value; value?.SetParentNode(this); }
     }
+
+    Parser.Base.Interfaces.Ast.IFullName Parser.Base.Interfaces.Ast.IObjectDeclaration.DeclaredName => ViewName;
+
+    Meta.MetadataObjectType Parser.Base.Interfaces.Ast.IObjectDeclaration.ObjectType => Meta.MetadataObjectType.View;
 
     public override string NodeName => nameof(CreateViewStatement);
 

@@ -61,16 +61,16 @@ internal static class DataTypeNormalizer
             }
             // Precision and scale carry over unchanged, so decimal(18, 4) becomes numeric(18, 4).
             case DataType.Decimal:
-                return DataTypeReference.Create(DataType.Numeric, NumericLiteral.FromInt32(length), NumericLiteral.FromInt32(scale));
+                return DataTypeReference.Create(DataType.Numeric, NumericLiteral.FromValue(length), NumericLiteral.FromValue(scale));
             // Character counts are doubled into byte counts and clamped to the range 0 to 8000. So
             // nchar(10) gives char(20), while nchar(4000) and nchar(5000) both give char(8000).
             case DataType.NChar:
                 length = Math.Clamp(length * 2, 0, 8000);
-                return Build(DataType.Char, NumericLiteral.FromInt32(length));
+                return Build(DataType.Char, NumericLiteral.FromValue(length));
             // Same doubling as NChar, so nvarchar(100) gives varchar(200).
             case DataType.NVarchar:
                 length = Math.Clamp(length * 2, 0, 8000);
-                return Build(DataType.Varchar, NumericLiteral.FromInt32(length));
+                return Build(DataType.Varchar, NumericLiteral.FromValue(length));
             // Becomes a Varchar with a fixed length literal, whatever the source arguments.
             case DataType.HierarchyId:
                 return Build(DataType.Varchar, new NumericLiteral(StringResolver.GetString(-322571751), TextRange.Empty));
@@ -85,7 +85,7 @@ internal static class DataTypeNormalizer
             // The length carries over, so binary(16) gives varbinary(16) and a bare binary gives
             // varbinary(1).
             case DataType.Binary:
-                return Build(DataType.VarBinary, NumericLiteral.FromInt32(length));
+                return Build(DataType.VarBinary, NumericLiteral.FromValue(length));
             // All of these collapse to VarcharMax with no length, whatever their source arguments.
             case DataType.Geography:
             case DataType.Geometry:

@@ -43,6 +43,25 @@ internal sealed class DataTypeSpec : DataTypeReference
     [Child]
     internal OwnedList<TableColumnDefinition> Columns => _columns ??= new OwnedList<TableColumnDefinition>(this);
 
+    /// <summary>
+    /// Builds a node with TextRange.Empty, as DataTypeReference.Create does; either literal may be null.
+    /// </summary>
+    internal static DataTypeSpec Create2(Parser.TSQL.Base.DataType dataType, NumericLiteral firstChild, NumericLiteral secondChild)
+    {
+        var toReturn = new DataTypeSpec(TextRange.Empty)
+        {
+            FirstChild = firstChild,
+            SecondChild = secondChild,
+        };
+        toReturn.SetDataType(dataType);
+        return toReturn;
+    }
+
+    /// <summary>
+    /// Create2 with both literals null.
+    /// </summary>
+    internal static DataTypeSpec Create3(Parser.TSQL.Base.DataType dataType) => Create2(dataType, null, null);
+
     public override string NodeName => nameof(DataTypeSpec);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)

@@ -9,7 +9,7 @@ using Parser.Base.Binding;
 using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
 
-internal sealed class IdentifierNode : Parser.Teradata.Ast.Expression, IIdentifier, INameNode
+internal class IdentifierNode : Parser.Teradata.Ast.Expression, IIdentifier, INameNode
 {
     public IdentifierNode(string name, TextRange textRange) : base(textRange)
     {

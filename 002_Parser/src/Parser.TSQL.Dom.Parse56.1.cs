@@ -822,7 +822,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 // The kind is recorded before '=' is checked, so a false return still hands back a
                 // node that names the option that failed.
                 option.SetOption(Parser.TSQL.Base.DropClusteredConstraintOptionType.MaxDop);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -838,7 +838,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Online:
                 Advance();
                 option.SetOption(Parser.TSQL.Base.DropClusteredConstraintOptionType.Online);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -920,7 +920,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Maxdop:
                 Advance();
                 option.SetOptionType(Parser.TSQL.Base.DropClusteredIndexOptionType.MaxDop);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }
@@ -936,7 +936,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             case Parser.TSQL.Base.TokenId.Online:
                 Advance();
                 option.SetOptionType(Parser.TSQL.Base.DropClusteredIndexOptionType.Online);
-                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equals))
+                if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Equality))
                 {
                     return false;
                 }

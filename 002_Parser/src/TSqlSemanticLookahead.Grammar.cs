@@ -499,6 +499,14 @@ internal abstract partial class TSqlSemanticLookahead
             node.VariableDesignator = onOff;
             node.SetSetKind(SetType.OnOffItems);
         }
+        else if (isSetWord && wordKind == SetType.ResultSetCaching)
+        {
+            // SET RESULT_SET_CACHING { ON | OFF }, which the limitation analyzers look for
+            Advance();
+            if (!ReadOnOff(out onOff)) return false;
+            node.VariableDesignator = onOff;
+            node.SetSetKind(SetType.ResultSetCaching);
+        }
         else
         {
             // the rarer options (FIPS_FLAGGER, OFFSETS, QUERY_GOVERNOR_COST_LIMIT, TEXTSIZE, ...)

@@ -8,7 +8,7 @@ using System.Linq;
 internal static class WorkspaceExtensions
 {
     internal static TableSourceNode[] ToArray(this SelectStatement statement)
-        => Enumerable.ToArray(statement.SelectClause.Query.FromClause.TableSource.Items);
+        => Enumerable.ToArray(statement.SelectClause.Body.Query.GroupByClause.TableSources);
 
     internal static TableSourceNode Single(this SelectStatement statement)
     {

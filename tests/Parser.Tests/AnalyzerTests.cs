@@ -56,6 +56,17 @@ public class AnalyzerTests
     }
 
     [Fact]
+    public void FabricWarehouse_limitations_of_a_synapse_script_name_local_temp_tables()
+    {
+        var limitations = Parser.TSQL.Synapse.Analyzer.FabricWarehouseAnalyzer.DetectLimitations(
+            "CREATE TABLE #orders (id INT);\n"
+            + "CREATE TABLE dbo.orders (id INT);\n"
+            + "CREATE TABLE #lines (id INT);");
+
+        Assert.Equal([StringResolver.GetString(-322485582)], limitations);
+    }
+
+    [Fact]
     public void Assessment_of_a_sql_server_script_gives_high_cost_statements_grants_and_sequence_settings()
     {
         var unit = Parser.TSQL.SqlServer.Api.ParseScript(

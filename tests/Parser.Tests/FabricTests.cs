@@ -154,4 +154,28 @@ public class FabricTests
             "WITH c AS (SELECT id FROM t) INSERT INTO u SELECT id FROM c").Statements));
         Assert.Equal("c", Assert.Single(insert.Target.Items).Key.Name);
     }
+
+    [Fact]
+    public void DetectLimitations_reports_result_set_caching_in_a_procedure_and_nothing_for_a_syntax_error()
+    {
+        Assert.Contains("Unsupported on calls: RESULT_SET_CACHING", Parser.TSQL.FabricWarehouse.Analyzer.FabricWarehouseAnalyzer.DetectLimitations(
+            Parser.TSQL.FabricWarehouse.Api.ParseScript("CREATE PROCEDURE p AS BEGIN SET RESULT_SET_CACHING ON; SELECT 1; END")));
+        Parser.TSQL.FabricWarehouse.Api.ParseScript("SET RESULT_SET_CACHING ON; SELECT a FROM t WHERE", out _, out var broken);
+        Assert.Empty(Parser.TSQL.FabricWarehouse.Analyzer.FabricWarehouseAnalyzer.DetectLimitations(broken!));
+    }
+
+    [Fact]
+    public void Create_function_keeps_parameters_return_type_and_body()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "CREATE FUNCTION dbo.f (@a INT, @b VARCHAR(10)) RETURNS TABLE AS RETURN (SELECT a FROM t WHERE b = @a);\n"
+            + "CREATE FUNCTION dbo.g (@a INT) RETURNS INT WITH SCHEMABINDING AS BEGIN RETURN @a + 1 END");
+        var functions = unit.Statements.OfType<CreateFunctionStatement>().ToList();
+
+        Assert.Equal(2, functions.Count);
+        Assert.Equal(("f", 2, FunctionType.Select), (functions[0].FunctionName.ObjectIdentifier.Name, functions[0].Parameters.Count, functions[0].GetFunctionType()));
+        Assert.NotNull(functions[0].Declaration);
+        Assert.Equal((FunctionType.Block, FunctionOptionType.SchemaBinding), (functions[1].GetFunctionType(), Assert.Single(functions[1].ReturnColumns).GetOption()));
+        Assert.IsType<SingleExpressionStatement>(Assert.Single(functions[1].FunctionOptions.Statements));
+    }
 }

@@ -91,4 +91,23 @@ public class SybaseTests
         Assert.Equal(["id", "name"], table.Items.Select(i => i.Column.Name.Name));
         Assert.IsType<Parser.Omni.Ast.Select>(omni[1]);
     }
+
+    [Fact]
+    public void Transaction_cursor_and_block_statements_parse_as_their_nodes()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "BEGIN TRAN t1\n"
+            + "DECLARE c1 CURSOR FOR SELECT id FROM t1\n"
+            + "OPEN c1\n"
+            + "IF @x > 1 BEGIN FETCH c1 INTO @id END ELSE SELECT CASE WHEN id > 1 THEN 'a' ELSE 'b' END FROM t1\n"
+            + "DEALLOCATE c1\n"
+            + "COMMIT TRAN");
+
+        Assert.Equal("t1", Assert.IsType<SimpleName>(Assert.IsType<PrintStatement>(unit.Statements[0]).Expression).Name);
+        Assert.Equal("c1", Assert.IsType<SimpleName>(Assert.IsType<NegatableStatement>(unit.Statements[2]).Body).Name);
+        var ifElse = Assert.IsType<IfElseStatement>(unit.Statements[3]);
+        Assert.IsType<FetchStatement>(Assert.Single(Assert.IsType<StatementBlock3>(ifElse.ThenStatement).Statements));
+        Assert.Equal("c1", Assert.IsType<ComparisonStatement>(unit.Statements[4]).Left.Name);
+        Assert.Equal(6, unit.Statements.Count);
+    }
 }

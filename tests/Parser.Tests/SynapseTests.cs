@@ -174,4 +174,25 @@ public class SynapseTests
         var update = Assert.IsType<AssignmentNode5>(Assert.Single(Assert.Single(merge.Actions[0].MatchedActions).Actions));
         Assert.Equal(("a", "a"), (update.Target.ObjectIdentifier.Name, Assert.IsType<FullyQualifiedNameNode>(update.Value).ObjectIdentifier.Name));
     }
+
+    [Fact]
+    public void SynapseBinder_lists_the_unresolved_columns_of_a_script()
+    {
+        const string sql = "CREATE TABLE dbo.orders (id INT NOT NULL, amount DECIMAL(10, 2));\n"
+                         + "SELECT o.id, o.amount, discount FROM dbo.orders o WHERE o.id > 1;\n"
+                         + "UPDATE dbo.orders SET amount = 0 WHERE idx = 2;";
+        var unit = Parser.TSQL.Synapse.Api.ParseScript(sql);
+        var binder = new Parser.TSQL.Synapse.Binding.SynapseBinder();
+
+        Assert.True(binder.Bind(unit));
+        Assert.Equal(0, binder.SuppressedBindFailures);
+        var unresolved = binder.GetUnresolvedReferences(unit.Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>().ToArray());
+
+        // The declared table's columns (qualified, bare and in UPDATE) resolve; the unknown ones do not
+        // (a bare one in UPDATE is named under the target table).
+        Assert.Equal(
+            [("discount", Parser.Base.Binding.InvalidReferenceType.Column, "discount"),
+             ("dbo.orders.idx", Parser.Base.Binding.InvalidReferenceType.Column, "idx")],
+            unresolved.Select(u => (u.Reference.ToString(), u.Type, sql.Substring(u.Range.Offset, u.Range.Length))));
+    }
 }

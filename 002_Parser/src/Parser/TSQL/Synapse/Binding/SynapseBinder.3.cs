@@ -67,7 +67,7 @@ public partial class SynapseBinder : BaseBinder
 
         // Entries are visited in select-list order, so Results keeps that order for assignment
         // targets and for whatever BindNameReference appends.
-        foreach (AssignmentNode2 column in state.Query.SelectClause.Columns)
+        foreach (AssignmentNode2 column in state.Query.SelectClause.Nodes)
         {
             // Entries with an assignment target keep that target as their own ContextInfo.
             if (column.Target is { } assignmentTarget)

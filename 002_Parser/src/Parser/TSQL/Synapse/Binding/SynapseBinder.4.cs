@@ -42,7 +42,7 @@ public partial class SynapseBinder: BaseBinder
             case DbccType.CleanTable: BindCleanTable(a.Table); break;
             case DbccType.CloneDatabase: BindCloneDatabase(a.SecondaryIndex); break;
             case DbccType.DbReindex: BindDbReindex(a.Column); break;
-            case DbccType.DllNameFree: BindDllNameFree(a.Status); break;
+            case DbccType.DllNameFree: BindDllNameFree((DbccDllNameFreeOption)a.Status); break;
             case DbccType.DropCleanBuffers: BindDropCleanBuffers(a.Result); break;
             case DbccType.FreeProcCache: BindFreeProcCache(a.Trace); break;
             case DbccType.FreeSessionCache: BindFreeSessionCache(a.Row); break;
@@ -57,7 +57,7 @@ public partial class SynapseBinder: BaseBinder
             case DbccType.ShowStatistics: BindShowStatistics(a.Filter); break;
             case DbccType.ShrinkDatabase: BindShrinkDatabase(a.Group); break;
             case DbccType.ShrinkFile: BindShrinkFile(a.SecurityTarget); break;
-            case DbccType.SqlPerf: BindSqlPerf(a.SecurityFilter); break;
+            case DbccType.SqlPerf: BindSqlPerf((WrapperNode7)a.SecurityFilter); break;
             case DbccType.TraceOff: BindTraceOff(a.SecurityRole); break;
             case DbccType.TraceOn: BindTraceOn(a.SecurityPredicate); break;
             case DbccType.TraceStatus: BindTraceStatus(a.SecurityAction); break;
@@ -288,12 +288,12 @@ public partial class SynapseBinder: BaseBinder
 
     private void BindCheckConstraints(CheckConstraintsStatement a)
     {
-        BindNode(a.Expression);
+        BindNode(a.Target);
     }
 
-    private void BindCheckCatalog(ValueNode a)
+    private void BindCheckCatalog(ChildAndListNode a)
     {
-        BindNode(a.Value);
+        BindNode(a?.Single);
     }
 
     private void BindCheckAlloc(SingleChildNode a)
@@ -563,7 +563,7 @@ public partial class SynapseBinder: BaseBinder
 
         BindSelectStatement(a.Source);
 
-        AssignmentNode2[] sourceColumns = a.Source.Query.Body.Specification.SelectClause.Nodes.ToArray();
+        AssignmentNode2[] sourceColumns = a.Source.SelectClause.Body.Query.SelectClause.Nodes.ToArray();
 
         // Columns are matched by position, so linking happens only when the counts agree. For
         // example, four target columns against a three-column select list return here without

@@ -45,7 +45,7 @@ namespace Parser.TSQL.Synapse.Binding
 			switch(constraint.GetConstraintType())
 			{
 				case ColumnConstraintType.Default:
-					BindNode(constraint.Reference.Definition);
+					BindNode(constraint.Reference.Option);
 					break;
 				case ColumnConstraintType.Check:
 				case ColumnConstraintType.ForeignKey:
@@ -189,7 +189,7 @@ namespace Parser.TSQL.Synapse.Binding
 
 			BindNode(query.ComputeClause);
 
-			foreach(var column in query.SelectClause.Columns)
+			foreach(var column in query.SelectClause.Nodes)
 				BindNamedColumn(column, ContextType.ColumnAlias);
 
 			// A non-null WhereClause supplies a target name. If no declaration with that name
@@ -206,7 +206,7 @@ namespace Parser.TSQL.Synapse.Binding
 				targetInfo.AddItems(CollectFromSpecification(query));
 			}
 
-			BindNode(query.FromClause?.Expression);
+			BindNode(query.FromClause?.Condition);
 		}
 
 		private Scope GetDeclarationScope()

@@ -975,7 +975,7 @@ namespace Parser.TSQL.Synapse.Binding
                                 ResolvedKind.BuiltInFunction)
                     .Distinct()
                     .Where(a => a.Name != name)
-                    .Select(a => new TypedQualifiedName(a.Name, a.Type));
+                    .Select(a => new TypedQualifiedName { Name = a.Name, Type = a.Type });
         }
 
         /// <summary>

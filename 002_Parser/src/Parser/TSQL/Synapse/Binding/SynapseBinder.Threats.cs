@@ -82,7 +82,6 @@ public partial class SynapseBinder
             case InsertTargetType.Object:
             case InsertTargetType.RowsetFunction:
                 break;
-            case InsertTargetType.Builtin:
             default:
                 throw new ArgumentOutOfRangeException();
         }
@@ -290,7 +289,6 @@ public partial class SynapseBinder
                 var info = CollectSelectContexts(a.Declaration.SelectClause);
                 a.FunctionName.Info.AddItems(info);
                 break;
-            case FunctionType.Forward:
             default:
                 throw new ArgumentOutOfRangeException();
         }
@@ -385,14 +383,14 @@ public partial class SynapseBinder
         switch (a.GetTableOptionType())
         {
             case TableOptionType.Clustering:
-                a.First.Hints.ForEach(BindTableHint);
+                a.First.Options.ForEach(BindTableHint);
                 a.First.Columns.ForEach(BindIdentifier);
                 break;
             case TableOptionType.Distribution:
-                BindIdentifier(a.Second.Column);
+                BindIdentifier(a.Second.DistributionTarget);
                 break;
             case TableOptionType.Partition:
-                BindIdentifier(a.Third.Column);
+                BindIdentifier(a.Third.Boundary);
                 BindNodes(a.Third.Values);
                 break;
             case TableOptionType.Location:
@@ -542,12 +540,12 @@ public partial class SynapseBinder
         // Options are bound after the columns, and constraints are bound last.
         BindTableOptions(a.WithClause);
 
-        var definitionContexts = a.TableItems.Where(nr => nr.GetItemType() == TableItemType.Constraint).Select(x => x.TableConstraint)
+        var definitionContexts = a.TableItems.Where(nr => nr.GetItemType() == TableItemType.Constraint).Select(x => x.Options).OfType<FlaggedNode2>()
             .ToArray();
 
         foreach (var definitionContext in definitionContexts)
         {
-            BindTableConstraint(definitionColumns.Select(p => p.ColumnInfo).ToArray(), definitionContext);
+            BindTableConstraint(definitionColumns.Select(p => p.Name.Info).ToArray(), definitionContext);
         }
     }
 
@@ -789,7 +787,7 @@ public partial class SynapseBinder
                     continue;
                 }
 
-                var column = a.Query.DistributionColumns.FirstOrDefault(qc => qc.Name == info.Name);
+                var column = a.Query.Columns.FirstOrDefault(qc => MatchesName(info, qc));
 
                 if (column == null)
                 {
