@@ -18,6 +18,11 @@ internal sealed class EmptyTypedNode : TypedNodeBase
         set { _inner = value; value?.SetParentNode(this); }
     }
 
+    /// <summary>
+    /// A node with no source text: the empty (NULL) default of a nullable column.
+    /// </summary>
+    internal static EmptyTypedNode CreateEmptyNode() => new EmptyTypedNode(TextRange.Empty);
+
     public override string NodeName => nameof(EmptyTypedNode);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)

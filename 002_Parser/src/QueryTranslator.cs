@@ -54,7 +54,7 @@ internal static class QueryTranslator
 			|| returnType is not DataTypeSpecifier tableType
 			|| function.Declaration != null
 			|| function.ExecuteAs == null
-			|| rowSources.SelectMany(_ => _.GetItems()).Any(_ => _.ObjectType is { } type && type.GetDataType() == DataType.Table))
+			|| rowSources.SelectMany(_ => _.GetItems()).Any(_ => _.GetDataType() is { } type && type.GetDataType() == DataType.Table))
 		{
 			return new SingleItemList<TranslatedStatement>(TranslatedStatement.Build(name, objectType, sql));
 		}
@@ -108,7 +108,7 @@ internal static class QueryTranslator
 		{
 			var next = WrapJoinedSelect(selects[index]);
 			current.Clause = null;
-			current.Body.Joins.Add(JoinClause2.Create(next.SelectClause, QueryJoinType.UnionAll));
+			current.Body.Clauses.Add(JoinClause2.Create(next.SelectClause, QueryJoinType.UnionAll));
 			current = next.SelectClause;
 			ApplyConditionFilter(function.ExecuteAs.FullName2, next);
 			AssignColumnTargets(next, columns);
@@ -172,7 +172,7 @@ internal static class QueryTranslator
 
 			// Any table-typed variable or parameter makes the function unsupported, matching the
 			// guard in TranslateSelectStatement.
-			if (references.Any(_ => _.ObjectType is { } type && type.GetDataType() == DataType.Table))
+			if (references.Any(_ => _.GetDataType() is { } type && type.GetDataType() == DataType.Table))
 				return (Array.Empty<LabeledRange>(), Array.Empty<(string, TextRange)>(), true);
 
 			// Nothing declared and no parameters: there is nothing to bind and nothing
@@ -473,7 +473,7 @@ internal static class QueryTranslator
 	/// </summary>
 	private static SelectStatement WrapJoinedSelect(SelectStatement select)
 	{
-		var joins = select.SelectClause.Body.Joins;
+		var joins = select.SelectClause.Body.Clauses;
 		if (joins == null || joins.Count <= 0)
 			return select;
 
@@ -514,7 +514,7 @@ internal static class QueryTranslator
 	/// </summary>
 	private static void ApplyConditionFilter(Meta.FullyQualifiedName executeAsName, SelectStatement select)
 	{
-		var specification = select.SelectClause?.Body?.Specification;
+		var specification = select.SelectClause?.Body?.Query;
 		if (specification == null)
 			return;
 
@@ -601,7 +601,7 @@ internal static class QueryTranslator
 	/// </summary>
 	private static void AssignColumnTargets(SelectStatement select, ArgumentSpec[] columns)
 	{
-		var items = select.SelectClause.Body.Specification.SelectClause.Nodes;
+		var items = select.SelectClause.Body.Query.SelectClause.Nodes;
 		if (items != null && items.Count == 1
 			&& items[0]?.Value is FullyQualifiedNameNode star
 			&& star.GetObjectName4() == StringResolver.GetString(-322505900))
@@ -673,7 +673,7 @@ internal static class QueryTranslator
 			top.WithClause = insert.Target;
 			var queries = new List<QueryExpressionNode> { top.SelectClause };
 			// Every union member of the reused select is rewired, not only the first.
-			queries.AddRange(top.SelectClause.Body.Joins.Select(_ => _.Source));
+			queries.AddRange(top.SelectClause.Body.Clauses.Select(_ => _.Source));
 			RewireColumns(queries.ToArray());
 			return new[] { top };
 		}
@@ -699,7 +699,7 @@ internal static class QueryTranslator
 
 			foreach (var query in queries)
 			{
-				var specification = query.Body.Specification;
+				var specification = query.Body.Query;
 				var items = new List<AssignmentNode2>();
 				items.AddRange(specification.SelectClause.Nodes);
 
@@ -816,7 +816,7 @@ internal static class QueryTranslator
 	{
 		// ToDictionary throws on repeated names; BuildRowSourceGroups merges references by name
 		// before calling this.
-		var typesByName = references.ToDictionary(_ => _.GetReference().FullName2, _ => _.ObjectType?.GetDataType());
+		var typesByName = references.ToDictionary(_ => _.GetReference().FullName2, _ => _.GetDataType()?.GetDataType());
 
 		var valuesByName = function
 			.GetAllChildrenRecursivelyWhere(node => node is DeclaredTypeNode declared
@@ -963,7 +963,7 @@ internal static class QueryTranslator
 			throw new TranspilationException(StringResolver.GetString(-322617723));
 
 		var value = ConvertAppendAssignment(assignment, typesByName);
-		parsed.SelectClause.Body.Specification.SelectClause = NodeListNode.CreateFrom(new[] { AssignmentNode2.CreateAssignment(value) });
+		parsed.SelectClause.Body.Query.SelectClause = NodeListNode.CreateFrom(new[] { AssignmentNode2.CreateAssignment(value) });
 
 		var wrapped = DelegatingExpression.Wrap(parsed.SelectClause);
 		wrapped.StartOffset = select.StartOffset;
@@ -1046,7 +1046,7 @@ internal static class QueryTranslator
 	{
 		var value = column.Options
 			.FirstOrDefault(_ => _.GetConstraintType() == ColumnConstraintType.Default)
-			?.Reference?.Value;
+			?.Reference?.Option;
 		if (value != null)
 			return value;
 

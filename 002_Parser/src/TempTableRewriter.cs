@@ -153,12 +153,12 @@ internal static class TempTableRewriter
        )
       {
         // Each SELECT is attached as a UNION ALL join to the previous one, so three SELECTs nest
-        // as head, then second, then third through Body.bcly rather than as three joins on the
+        // as head, then second, then third through Body.Clauses rather than as three joins on the
         // head. Conditions and names are applied per member because each INSERT may sit under
         // different IF branches.
         SelectStatement next = WrapUnion( selects[ index ] );
         current.Clause = null;
-        current.Body.bcly.Add(
+        current.Body.Clauses.Add(
           JoinClause2.Create( next.SelectClause, QueryJoinType.UnionAll )
         );
         current = next.SelectClause;
@@ -627,7 +627,7 @@ internal static class TempTableRewriter
 
     DelegatingExpression query =
       DelegatingExpression.Wrap(
-        QueryExpressionNode.lby(
+        QueryExpressionNode.Create(
           NodeListNode.CreateFrom(
             new AssignmentNode2[] {
               AssignmentNode2.CreateAssignment( (SqlExpression)ToTempVariableName( reference ) )
@@ -663,12 +663,12 @@ internal static class TempTableRewriter
   }
 
   /// <summary>
-  /// Returns a SELECT with no joins in Body.bcly unchanged. Any other SELECT is wrapped in an outer
+  /// Returns a SELECT with no joins in Body.Clauses unchanged. Any other SELECT is wrapped in an outer
   /// SELECT of a single resolved item over it, under a resolved alias.
   /// </summary>
   private static SelectStatement WrapUnion( SelectStatement select )
   {
-    OwnedList<JoinClause2> joins = select.SelectClause.Body.bcly;
+    OwnedList<JoinClause2> joins = select.SelectClause.Body.Clauses;
     if( joins == null ||
         joins.Count <= 0
       )
@@ -708,7 +708,7 @@ internal static class TempTableRewriter
       foreach( TokenRecord batch in batches )
         {
           QueryExpressionNode query =
-            QueryExpressionNode.lby(
+            QueryExpressionNode.Create(
               NodeListNode.CreateFrom(
                 batch.GetTokens()
                      .Select(
@@ -732,13 +732,13 @@ internal static class TempTableRewriter
   }
 
   /// <summary>
-  /// Only a query with a Body.bclv specification gets a filter. The returned table's name is passed
+  /// Only a query with a Body.Query specification gets a filter. The returned table's name is passed
   /// along so a condition that reads it throws.
   /// </summary>
   private static void ApplyConditions( FullyQualifiedName tableName, SelectStatement select )
   {
     Parser.TSQL.Base.Ast.QuerySpecification specification =
-      select.SelectClause?.Body?.bclv;
+      select.SelectClause?.Body?.Query;
     if( specification == null )
       return;
     AddHavingCondition( specification, select, tableName );
@@ -844,7 +844,7 @@ internal static class TempTableRewriter
                                        , ValueRecord[]   columns
                                        )
   {
-    OwnedList<AssignmentNode2> items = select.SelectClause.Body.bclv.SelectClause.Nodes;
+    OwnedList<AssignmentNode2> items = select.SelectClause.Body.Query.SelectClause.Nodes;
     if( items is { Count: 1 } &&
         items[ 0 ]?.Value is FullyQualifiedNameNode star &&
         star.GetObjectName4() == StringResolver.GetString( -322505900 )
@@ -939,11 +939,11 @@ internal static class TempTableRewriter
         // The insert's Target becomes the SELECT's WITH clause, and TranslateStatement later moves
         // its entries outward.
         source.WithClause = insert.Target;
-        // The first query and every UNION member in Body.bcly are named, since each member's items
+        // The first query and every UNION member in Body.Clauses are named, since each member's items
         // map to columns by position.
         var queries = new List<QueryExpressionNode> { source.SelectClause };
         queries.AddRange(
-          source.SelectClause.Body.bcly.Select( i => i.Source )
+          source.SelectClause.Body.Clauses.Select( i => i.Source )
         );
         AttachColumnNames( queries.ToArray() );
         return new[] { source };
@@ -978,7 +978,7 @@ internal static class TempTableRewriter
 
       foreach( QueryExpressionNode query in queries )
         {
-          Parser.TSQL.Base.Ast.QuerySpecification specification = query.Body.bclv;
+          Parser.TSQL.Base.Ast.QuerySpecification specification = query.Body.Query;
           var items = new List<AssignmentNode2>();
           items.AddRange( specification.SelectClause.Nodes );
 
@@ -1358,7 +1358,7 @@ internal static class TempTableRewriter
 
     SqlExpression value = TranslateAssignmentValue( assignment, dataTypes );
 
-    copy.SelectClause.Body.bclv.SelectClause =
+    copy.SelectClause.Body.Query.SelectClause =
       NodeListNode.CreateFrom( new AssignmentNode2[] { AssignmentNode2.CreateAssignment( value ) } );
     DelegatingExpression query = DelegatingExpression.Wrap( copy.SelectClause );
     // The original's offsets and parent are copied, so range ordering and the IF-condition walk
@@ -1456,7 +1456,7 @@ internal static class TempTableRewriter
     SqlExpression value =
       column.Options
             .FirstOrDefault( i => i.GetConstraintType() == ColumnConstraintType.Default )
-            ?.Reference?.ayru;
+            ?.Reference?.Option;
     if( value != null )
       return value;
     if( column.GetNullability() != NullabilityType.NotNull )

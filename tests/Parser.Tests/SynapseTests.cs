@@ -195,4 +195,24 @@ public class SynapseTests
              ("dbo.orders.idx", Parser.Base.Binding.InvalidReferenceType.Column, "idx")],
             unresolved.Select(u => (u.Reference.ToString(), u.Type, sql.Substring(u.Range.Offset, u.Range.Length))));
     }
+
+    [Fact]
+    public void RefactorToFabricWarehouse_rewrites_unicode_columns_and_drops_distribution()
+    {
+        const string create = "CREATE TABLE dbo.t (id INT NOT NULL, name NVARCHAR(20)) WITH (DISTRIBUTION = HASH(id));";
+        const string selects = "SELECT TOP 5 id FROM dbo.t;\nSELECT name FROM dbo.t;";
+        var ddl = Parser.TSQL.Synapse.Transformation.RefactorToFabricWarehouse.Transform(create + "\n" + selects);
+
+        // The edits' keywords and comment marks are hidden strings, so the test checks where the edits
+        // land: NVARCHAR(20) gets a type of twice the length put before it, the WITH clause is set aside
+        // (its text kept), the other columns and the queries stay as written.
+        var lines = ddl.Split('\n');
+        var table = lines[0];
+        Assert.StartsWith("CREATE TABLE dbo.t (id INT NOT NULL, name ", table);
+        var before = table[..table.IndexOf("NVARCHAR(20)")]["CREATE TABLE dbo.t (id INT NOT NULL, name ".Length..];
+        Assert.Contains("40", before);
+        Assert.Contains("WITH (DISTRIBUTION = HASH(id))", table);
+        Assert.NotEqual(create, table);
+        Assert.Equal(selects, string.Join("\n", lines.Skip(1).SkipWhile(l => l.Trim().Length == 0)));
+    }
 }

@@ -31,4 +31,19 @@ public class TSqlBindingTests
              ("dbo.missing_table", InvalidReferenceType.Object, "dbo.missing_table")],
             unresolved.Select(u => (u.Reference.ToString(), u.Type, sql.Substring(u.Range.Offset, u.Range.Length))));
     }
+
+    [Fact]
+    public void RefactorToSynapse_edits_only_the_query_hints_synapse_lacks()
+    {
+        const string sql = "CREATE PROCEDURE dbo.p AS BEGIN SELECT id FROM dbo.orders WHERE id > 1 OPTION (MAXDOP 1); SELECT id FROM dbo.orders OPTION (HASH JOIN) END;";
+        var ddl = Parser.TSQL.SqlServer.Transformation.RefactorToSynapse.Transform(sql, new Parser.TSQL.SqlServer.Binding.SqlServerBinder());
+        // Synapse keeps HASH JOIN but not MAXDOP: only the MAXDOP clause is wrapped (the wrapping words are
+        // hidden strings, so the test checks where the edit lands: the text around the clause stays as written).
+        const string dropped = "OPTION (MAXDOP 1)";
+        var at = sql.IndexOf(dropped);
+        Assert.NotEqual(sql, ddl);
+        Assert.StartsWith(sql[..at], ddl);
+        Assert.EndsWith(sql[(at + dropped.Length)..], ddl);
+        Assert.Contains(dropped, ddl);
+    }
 }

@@ -34,6 +34,9 @@ namespace Parser.TSQL.Synapse.Transformation
     {
         internal RefactorToFabricWarehouse(BaseLexer lexer) : base(lexer) { }
 
+        // The context types of a table-like reference, whose database part a rewritable name may carry.
+        private static readonly HashSet<ContextType> TableContextTypes = [ContextType.Table, ContextType.TemporaryTable, ContextType.View];
+
         /// <summary>
         /// Module names, compared ignoring case. IsUnsupportedStatement turns EXECUTE statements of
         /// these modules into comments, and IsRewriteCandidate admits the same executions so the
@@ -127,7 +130,7 @@ namespace Parser.TSQL.Synapse.Transformation
             unit = Api.ParseScript(definition, out lexer);
             if (unit.HasSyntaxErrors)
             {
-                throw new TranspilationException(Helper.DescribeFirstError(unit.SyntaxErrors, definition));
+                throw new TranspilationException(Parser.Base.Helper.DescribeFirstError(unit.SyntaxErrors, definition));
             }
             // Binding runs only when a binder is configured. IsRewritableName,
             // ModifyStoredProcedure and TransformRename read its results through the Info of name
@@ -598,7 +601,7 @@ namespace Parser.TSQL.Synapse.Transformation
                 BaseCompilationUnit comparison = Api.ParseScript(text, out _);
                 var columnDefaults = comparison.Statements.OfType<AlterTableStatement3>().SelectMany(a => a.ConstraintItems).Where(
                     b => b.GetTableItemType() == TableItemType.Constraint && b.Definition.GetConstraintType() == AlterTableConstraintType.Default
-                   ).Select(c => (c.Definition.ColumnName, c.Definition.DefaultExpression)).ToArray();
+                   ).Select(c => (c.Definition.ColumnRef, c.Definition.DefaultExpression)).ToArray();
                 var createTable = comparison.Statements.OfType<CreateTableStatement6>().FirstOrDefault();
                 if (createTable == null) return;
                 if (identity == null && !context.NonDistributedTempTableNames.Contains(insert.TableName.FullName2) && !insert.TableName.GetObjectName4().StartsWith(StringResolver.GetString(-322441981)))
@@ -612,8 +615,8 @@ namespace Parser.TSQL.Synapse.Transformation
             // both 1, and the insert does not list the identity column itself. The lower bound is
             // used as the seed and the upper bound as the increment, as in BuildIdentitySeed and
             // AddIdentityValues.
-            bool addIdentity = identity?.GetTarget() != null
-                && !(identity.GetLowerBound() == 1 && identity.GetUpperBound() == 1)
+            bool addIdentity = identity?.Target != null
+                && !(identity.LowerBound == 1 && identity.UpperBound == 1)
                 && !insert.Columns.Any(MatchesIdentityColumn);
             // Defaults for columns that the insert already names are dropped. With three defaults
             // and one of their columns listed, two remain.
@@ -624,9 +627,9 @@ namespace Parser.TSQL.Synapse.Transformation
             // is inserted before the INSERT, and then each row gets its own value.
             if (addIdentity)
             {
-                AddIdentityColumn(insert, identity!.GetTarget(), identity.GetPosition(), edits);
-                context.AdditionalVars.TryAdd(StringResolver.GetString(-322571459));
-                Statement[] seed = BuildIdentitySeed(insert.TableName, FullyQualifiedNameNode.CreateFromObject(identity.GetTarget().Name), identity.GetLowerBound(), identity.GetUpperBound());
+                AddIdentityColumn(insert, identity!.Target, identity.Position, edits);
+                context.AdditionalVars.Add(StringResolver.GetString(-322571459));
+                Statement[] seed = BuildIdentitySeed(insert.TableName, FullyQualifiedNameNode.CreateFromObject(identity.Target.Name), identity.LowerBound, identity.UpperBound);
                 string script = new StringOutput().Script((IEnumerable<AstNode>)seed).TrimEnd();
                 edits.Add((script + StringResolver.GetString(-322508315) + Environment.NewLine, new TextRange(insert.StartOffset, insert.StartOffset)));
                 AddIdentityValues(insert, identity, edits);
@@ -636,7 +639,7 @@ namespace Parser.TSQL.Synapse.Transformation
                 AddDefaultValues(missingDefaults, insert, context, edits);
             }
 
-            bool MatchesIdentityColumn(FullyQualifiedNameNode column) => column.GetObjectName4().Equals(identity?.GetTarget().Name, StringComparison.OrdinalIgnoreCase);
+            bool MatchesIdentityColumn(FullyQualifiedNameNode column) => column.GetObjectName4().Equals(identity?.Target.Name, StringComparison.OrdinalIgnoreCase);
 
             bool IsMissingColumn((SimpleName, SqlExpression, int) item)
             {
@@ -674,7 +677,7 @@ namespace Parser.TSQL.Synapse.Transformation
         /// </summary>
         private void AddIdentityValues(InsertStatement insert, BoundedRange identity, List<(string, TextRange)> edits)
         {
-            long? upper = identity.GetUpperBound();
+            long? upper = identity.UpperBound;
             if (!upper.HasValue) return;
             long step = upper.Value;
             OperatorType operation = step < 0L ? OperatorType.Subtraction : OperatorType.Addition;
@@ -690,19 +693,19 @@ namespace Parser.TSQL.Synapse.Transformation
                 increment.SetOperatorType(operation);
                 StringOutput text = new();
                 text.WriteExpression(increment);
-                AssignmentNode2 anchor = query.SelectClause.Nodes.ElementAt(Math.Min(identity.GetPosition(), query.SelectClause.Nodes.Count - 1));
+                AssignmentNode2 anchor = query.SelectClause.Nodes.ElementAt(Math.Min(identity.Position, query.SelectClause.Nodes.Count - 1));
                 SimpleName? target = anchor.Target;
                 // The value is given a fixed alias text that names the identity column, unless the
                 // select item already at that position targets that column.
-                if (target == null || !target.FullName2.Equals(identity.GetTarget().FullName2))
+                if (target == null || !target.FullName2.Equals(identity.Target.FullName2))
                 {
-                    if (identity.GetPosition() <= query.SelectClause.Nodes.Count - 1)
+                    if (identity.Position <= query.SelectClause.Nodes.Count - 1)
                     {
-                        edits.Add((text.ToString() + StringResolver.GetString(-322571399) + identity.GetTarget().Name + StringResolver.GetString(-322571411) + StringResolver.GetString(-322571439) + StringResolver.GetString(-322502845),
+                        edits.Add((text.ToString() + StringResolver.GetString(-322571399) + identity.Target.Name + StringResolver.GetString(-322571411) + StringResolver.GetString(-322571439) + StringResolver.GetString(-322502845),
                             new TextRange(anchor.StartOffset, anchor.StartOffset)));
                         return;
                     }
-                    edits.Add((StringResolver.GetString(-322508515) + text.ToString() + StringResolver.GetString(-322571399) + identity.GetTarget().Name + StringResolver.GetString(-322571411) + StringResolver.GetString(-322571439) + StringResolver.GetString(-322508315),
+                    edits.Add((StringResolver.GetString(-322508515) + text.ToString() + StringResolver.GetString(-322571399) + identity.Target.Name + StringResolver.GetString(-322571411) + StringResolver.GetString(-322571439) + StringResolver.GetString(-322508315),
                         new TextRange(anchor.EndOffset, anchor.EndOffset)));
                 }
             }
@@ -718,8 +721,8 @@ namespace Parser.TSQL.Synapse.Transformation
                     value.SetOperatorType(operation);
                     StringOutput text = new();
                     text.WriteExpression(value);
-                    SqlExpression anchor = values.Entries.ElementAt(Math.Min(identity.GetPosition(), values.Entries.Count - 1));
-                    if (identity.GetPosition() <= values.Entries.Count - 1)
+                    SqlExpression anchor = values.Entries.ElementAt(Math.Min(identity.Position, values.Entries.Count - 1));
+                    if (identity.Position <= values.Entries.Count - 1)
                     {
                         edits.Add((text.ToString() + StringResolver.GetString(-322571478), new TextRange(anchor.StartOffset, anchor.StartOffset)));
                     }
@@ -1067,7 +1070,7 @@ namespace Parser.TSQL.Synapse.Transformation
             // gathered in RewriteStatement.
             bool skip = dataType == null
                 || owner != null
-                   && dataType.GetDataType() is DataType.NChar or DataType.NVarChar or DataType.NText
+                   && dataType.GetDataType() is DataType.NChar or DataType.NVarchar or DataType.NText
                    && tempTableNames.Contains(owner.FullName2);
             if (skip)
             {
@@ -1107,7 +1110,7 @@ namespace Parser.TSQL.Synapse.Transformation
             }
             // The existing TOP value, when there is one, decides between rewriting that value and
             // adding a new limit clause.
-            SqlExpression? top = select.SelectClause?.Clause?.Top?.Value;
+            SqlExpression? top = select.SelectClause?.Body?.Query?.FromClause?.Condition;
             if (top != null)
             {
                 edits.AddRange(RewriteTopExpression(select, top, rowCount, context.AdditionalVars));
@@ -1257,7 +1260,7 @@ namespace Parser.TSQL.Synapse.Transformation
             }
             if (dynamic)
             {
-                additionalVars.TryAdd(StringResolver.GetString(-322571606));
+                additionalVars.Add(StringResolver.GetString(-322571606));
                 Statement assignment = CreateAssignment<WrapperStatementNode>(BuildRowCountCase(rowCount, top), StringResolver.GetString(-322571606));
                 return (assignment, SimpleName.Create(StringResolver.GetString(-322571606)));
             }
