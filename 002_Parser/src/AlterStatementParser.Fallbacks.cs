@@ -111,31 +111,23 @@ internal sealed partial class AlterStatementParser
     }
 
     // ---- statements read as text (rare DDL)
-    private bool ParseAlterDatabaseAudit(out Parser.TSQL.Base.MultiPartStatement2 node) => ParseStatementText(new Parser.TSQL.Base.MultiPartStatement2(LookAheadToken.TextRange), false, out node);
     private bool ParseAlterNestedDatabase(out WrappedStatement8 node) => ParseStatementText(new WrappedStatement8(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateDatabaseAuditSpecification(out ListStatement node) => ParseStatementText(new ListStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseCreateDatabaseEncryptionKey(out PairStatement4 node) => ParseStatementText(new PairStatement4(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateSpatialIndex(out ControlStatement node) => ParseStatementText(new ControlStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCloseSymmetricKey(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseAlterSymmetricKey(out AlterSymmetricKeyStatement node) => ParseStatementText(new AlterSymmetricKeyStatement(LookAheadToken.TextRange), false, out node);
 
     // ---- options and clauses read as text
-    private bool ParseApproxPercentileFunction(out ApproxPercentileNode node) => ReadCallText(new ApproxPercentileNode(LookAheadToken.TextRange), out node);
     private bool ParseJsonObjectCall(out EntryListNode node) => ReadCallText(new EntryListNode(LookAheadToken.TextRange), out node);
     private bool ParseColumnModification(out ColumnConstraint3 node) => ReadItemText(new ColumnConstraint3(LookAheadToken.TextRange), out node);
     private bool ParseColumnSet(out ParenthesizedNode node) => ReadItemText(new ParenthesizedNode(LookAheadToken.TextRange), out node);
     private bool ParseContractItem(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
-    private bool ParseDataCompressionOption(out DataCompressionNode node) => ReadItemText(new DataCompressionNode(LookAheadToken.TextRange), out node);
-    private bool ParseDataDeletionOption(out TemporalRetentionClause node) => ReadItemText(new TemporalRetentionClause(LookAheadToken.TextRange), out node);
     private bool ParseDatabaseOption(out CreateDatabaseOptions node) => ReadItemText(new CreateDatabaseOptions(LookAheadToken.TextRange), out node);
-    private bool ParseDatabaseSetOption(out CreateTableStatement node) => ReadItemText(new CreateTableStatement(LookAheadToken.TextRange), out node);
     private bool ParseDllNameFreeOption(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
     private bool ParseSqlPerfOption(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
     private bool ParseFileShrinkOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
     private bool ParsePageCheckOption(out EmptyNode6 node) => ReadItemText(new EmptyNode6(LookAheadToken.TextRange), out node);
-    private bool ParseLedgerOption(out ItemListNode13 node) => ReadItemText(new ItemListNode13(LookAheadToken.TextRange), out node);
     private bool ParseRelationalIndexOption(out RebuildIndexStatement node) => ReadItemText(new RebuildIndexStatement(LookAheadToken.TextRange), out node);
-    private bool ParseRemoteDataArchiveOption(out OnOffOptionsNode node) => ReadItemText(new OnOffOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseResourcePoolItem(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
     private bool TryReadEventDeclarationStatement(out QueryExpression3 node) => ReadItemText(new QueryExpression3(LookAheadToken.TextRange), out node);
     private bool TryReadEventSessionSpecServiceBroker(out ListNode3 node) => ReadItemText(new ListNode3(LookAheadToken.TextRange), out node);

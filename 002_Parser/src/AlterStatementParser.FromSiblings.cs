@@ -39,37 +39,6 @@ internal sealed partial class AlterStatementParser
         return result;
     }
 
-	// from AlterStatementParser2 (AlterStatementParser2.Statements.cs)
-    private bool ParseAlterBrokerPriority(out BrokerStatement node) => ParseStatementText(new BrokerStatement(LookAheadToken.TextRange), false, out node);
-
-	// from AlterStatementParser2 (AlterStatementParser2.Statements.cs)
-    private bool ParseAlterEventSession(out AlterEventSessionStatement node) => ParseStatementText(new AlterEventSessionStatement(LookAheadToken.TextRange), false, out node);
-
-	// from AlterStatementParser2 (AlterStatementParser2.3.cs)
-	/// <summary>
-	/// Accepts only TRUE or FALSE and produces a GenericNode carrying the keyword's source text.
-	/// The node first built from the lookahead is replaced by one built from the consumed token, so
-	/// the text and range come from the token that was actually read.
-	/// </summary>
-	private bool ParseBooleanLiteral(out GenericNode node)
-	{
-		string text = LookAheadTokenText;
-		node = new GenericNode(text, LookAheadToken.TextRange);
-		switch (GetLookAheadTokenKind())
-		{
-		case TokenId.False: Advance(); { string rule = TokenText; node = new GenericNode(rule, Token.TextRange); } break;
-		case TokenId.True: Advance(); { string rule = TokenText; node = new GenericNode(rule, Token.TextRange); } break;
-		default:
-			return false;
-		}
-
-		node.EndOffset = Token.EndOffset;
-		return true;
-	}
-
-	// from AlterStatementParser2 (AlterStatementParser2.Statements.cs)
-    private bool ParseMasterKeyStatement(out MasterKeyStatement node) => ParseStatementText(new MasterKeyStatement(LookAheadToken.TextRange), false, out node);
-
 	// from AlterStatementParser3 (TSQLParser.Statements.cs)
     /// <summary>
     /// Skips one leading keyword and stores one identifier as Name.
@@ -175,9 +144,6 @@ internal sealed partial class AlterStatementParser
         output.EndOffset = Token.EndOffset;
         return true;
     }
-
-	// from AlterStatementParser2 (AlterStatementParser2.Statements.cs)
-    private bool ParseSymmetricKeyStatement(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
 
 	// from AlterStatementParser3 (ParseTextToken, under the name this class's literal dispatch uses)
     /// <summary>

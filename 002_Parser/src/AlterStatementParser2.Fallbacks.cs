@@ -5,9 +5,9 @@
  * finer than their text. Each is read as text the way the Synapse parser reads the same clauses
  * (TSqlClauseParser.Clauses.cs): the node covers the clause's tokens and keeps no finer parts.
  * A list item ends at a comma or closing parenthesis at its own depth; a call ends with its
- * parenthesized argument list. The text readers all dialects share (endpoint, queue, resource
- * pool, statistics, WAIT_AT_LOW_PRIORITY, PERIOD FOR SYSTEM_TIME, OPENDATASOURCE, PIVOT body) are
- * in TSqlSemanticLookahead.Shared.cs.
+ * parenthesized argument list. The text readers all dialects share (endpoint, contract message,
+ * queue, resource pool, statistics, WAIT_AT_LOW_PRIORITY, PERIOD FOR SYSTEM_TIME, OPENDATASOURCE,
+ * an aliased source's WITH part) are in TSqlSemanticLookahead.Shared.cs.
  */
 using Parser.Base;
 using Parser.TSQL.Base;
@@ -39,9 +39,6 @@ internal partial class AlterStatementParser2
 
     // ---- lists of options inside parentheses
 
-    /// <summary>An endpoint's AS TCP | HTTP ( ... ): the protocol word and its options.</summary>
-    private bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
-
     /// <summary>The ( CONTENT = ..., FILE_NAME = ..., PLATFORM = ... ) file of ALTER EXTERNAL LANGUAGE ... SET | ADD.</summary>
     private bool ParseExternalLanguageFile(out ClauseNode node) => ReadParenthesizedText(new ClauseNode(LookAheadToken.TextRange), out node);
 
@@ -49,9 +46,6 @@ internal partial class AlterStatementParser2
 
     /// <summary>The destinations of BACKUP LOG before its WITH options (TO DISK = '...', ...).</summary>
     private bool ParseBackupOptions(out BackupOptionsNode node) => ReadTextBeforeWith(new BackupOptionsNode(LookAheadToken.TextRange), out node);
-
-    /// <summary>One message of CREATE CONTRACT ( name SENT BY ... ).</summary>
-    private bool ParseContractMessage(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
 
     /// <summary>One file argument of a DBCC command.</summary>
     private bool ParseDbccFileOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
@@ -75,9 +69,6 @@ internal partial class AlterStatementParser2
 
     /// <summary>PREDICT ( MODEL = ..., DATA = ... ) [WITH ( ... )].</summary>
     private bool ParsePredict(out QuadPartNode node) => ReadCallText(new QuadPartNode(LookAheadToken.TextRange), out node);
-
-    /// <summary>The WITH ( ... ) part of an aliased source.</summary>
-    private bool ParseWithClause(out WithClauseNode node) => ReadCallText(new WithClauseNode(LookAheadToken.TextRange), out node);
 
     // ---- blocks and statements
 

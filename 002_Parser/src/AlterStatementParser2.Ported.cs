@@ -442,9 +442,6 @@ internal partial class AlterStatementParser2
 		return true;
 	}
 
-    /// <summary>One entry of a parenthesized column name list, read as text (as the Synapse parser reads it).</summary>
-    private bool ParseColumnNameEntry(out ColumnReference node) => ReadItemText(new ColumnReference(LookAheadToken.TextRange), out node);
-
     // ported from AlterStatementParser3 (ParseExec.Sql.cs); the set and literal reader are this class's
     /// <summary>
     /// EXEC | EXECUTE AS CALLER | SELF | OWNER | 'principal' (a module's or trigger's option). Only

@@ -15,13 +15,9 @@ using Parser.TSQL.Base.Ast;
 
 internal partial class AlterStatementParser2
 {
-    private bool ParseAlterBrokerPriority(out BrokerStatement node) => ParseStatementText(new BrokerStatement(LookAheadToken.TextRange), false, out node);
-
     private bool ParseAlterDatabaseAuditSpecification(out MultiPartStatement2 node) => ParseStatementText(new MultiPartStatement2(LookAheadToken.TextRange), false, out node);
 
     private bool ParseAlterDatabaseSet(out WrappedStatement8 node) => ParseStatementText(new WrappedStatement8(LookAheadToken.TextRange), false, out node);
-
-    private bool ParseAlterEventSession(out AlterEventSessionStatement node) => ParseStatementText(new AlterEventSessionStatement(LookAheadToken.TextRange), false, out node);
 
     private bool ParseAlterPartitionFunction(out AlterPartitionFunctionNode node) => ParseStatementText(new AlterPartitionFunctionNode(LookAheadToken.TextRange), false, out node);
 
@@ -106,10 +102,6 @@ internal partial class AlterStatementParser2
     private bool ParseDropAvailabilityGroup(out NamedFlagStatement node) => ParseStatementText(new NamedFlagStatement(LookAheadToken.TextRange), false, out node);
 
     private bool ParseDropXmlSchemaCollection(out WrappedStatement node) => ParseStatementText(new WrappedStatement(LookAheadToken.TextRange), false, out node);
-
-    private bool ParseMasterKeyStatement(out MasterKeyStatement node) => ParseStatementText(new MasterKeyStatement(LookAheadToken.TextRange), false, out node);
-
-    private bool ParseSymmetricKeyStatement(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
 
     /// <summary>
     /// COPY INTO table [(column [DEFAULT value] [field_number], ...)] FROM 'source' [, ...]

@@ -10,14 +10,11 @@ using Parser.TSQL.Base.Ast;
 
 internal sealed partial class AlterStatementParser3
 {
-    private bool ParseAlterDatabaseAudit(out Parser.TSQL.Base.MultiPartStatement2 node) => ParseStatementText(new Parser.TSQL.Base.MultiPartStatement2(LookAheadToken.TextRange), false, out node);
     private bool ParseAlterDatabaseEncryption(out PairStatement2 node) => ParseStatementText(new PairStatement2(LookAheadToken.TextRange), false, out node);
     private bool ParseAlterDatabaseKeyword(out WrappedStatement8 node) => ParseStatementText(new WrappedStatement8(LookAheadToken.TextRange), false, out node);
-    private bool ParseAlterEventSession(out AlterEventSessionStatement node) => ParseStatementText(new AlterEventSessionStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseAlterFulltextCatalogClause(out Parser.Db2.Ast.AlterFulltextCatalogStatement node) => ParseStatementText(new Parser.Db2.Ast.AlterFulltextCatalogStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateAssemblyStatement(out CreateAssemblyStatement node) => ParseStatementText(new CreateAssemblyStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateDatabaseAuditSpecification(out CreateQueueStatementNode node) => ParseStatementText(new CreateQueueStatementNode(LookAheadToken.TextRange), false, out node);
-    private bool ParseCreateDatabaseEncryptionKey(out PairStatement4 node) => ParseStatementText(new PairStatement4(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateFullTextCatalog(out RowSourceStatement node) => ParseStatementText(new RowSourceStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateFullTextIndex(out ExecuteStatement2 node) => ParseStatementText(new ExecuteStatement2(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateRouteDefinition(out MergeStatement3 node) => ParseStatementText(new MergeStatement3(LookAheadToken.TextRange), false, out node);
@@ -26,24 +23,16 @@ internal sealed partial class AlterStatementParser3
     private bool ParseSchemaElementStatement(out SchemaElementStatement node) => ParseStatementText(new SchemaElementStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseMergeStatement(out MergeStatement8 node) => ParseStatementText(new MergeStatement8(LookAheadToken.TextRange), false, out node);
     private bool ParseAddDropSignatureStmt(out ClauseNode3 node) => ParseStatementText(new ClauseNode3(LookAheadToken.TextRange), false, out node);
-    private bool ParseMasterKeyStatement(out MasterKeyStatement node) => ParseStatementText(new MasterKeyStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseSymmetricKeyStatement(out ChildStatement3 node) => ParseStatementText(new ChildStatement3(LookAheadToken.TextRange), false, out node);
     private bool ParseAuditOption(out AuditOptionClause node) => ReadItemText(new AuditOptionClause(LookAheadToken.TextRange), out node);
     private bool ParseColumnSet(out UnaryWrapperNode node) => ReadItemText(new UnaryWrapperNode(LookAheadToken.TextRange), out node);
-    private bool ParseContractMessage(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
-    private bool ParseDataCompressionOption(out DataCompressionNode node) => ReadItemText(new DataCompressionNode(LookAheadToken.TextRange), out node);
-    private bool ParseDataDeletionOption(out TemporalRetentionClause node) => ReadItemText(new TemporalRetentionClause(LookAheadToken.TextRange), out node);
     private bool ParseMirroringOptions(out ItemListNode14 node) => ReadParenthesizedText(new ItemListNode14(LookAheadToken.TextRange), out node);
     private bool ParseDatabaseOption(out CreateDatabaseStatement node) => ReadItemText(new CreateDatabaseStatement(LookAheadToken.TextRange), out node);
-    private bool ParseDatabaseSetOption(out CreateTableStatement node) => ReadItemText(new CreateTableStatement(LookAheadToken.TextRange), out node);
     private bool ParseDbccDllNameFree(out DbccDllNameFreeOption node) => ReadCallText(new DbccDllNameFreeOption(LookAheadToken.TextRange), out node);
     private bool ParseSqlPerf(out WrapperNode7 node) => ReadItemText(new WrapperNode7(LookAheadToken.TextRange), out node);
-    private bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
     private bool ParseExternalLanguageFileSpec(out ClauseNode node) => ReadParenthesizedText(new ClauseNode(LookAheadToken.TextRange), out node);
     private bool ParseHistogramOption(out EmptyNode6 node) => ReadItemText(new EmptyNode6(LookAheadToken.TextRange), out node);
-    private bool ParseLedgerOption(out ItemListNode13 node) => ReadItemText(new ItemListNode13(LookAheadToken.TextRange), out node);
     private bool ParseMemoryTableOption(out MemoryTableOptionsClause node) => ReadItemText(new MemoryTableOptionsClause(LookAheadToken.TextRange), out node);
-    private bool ParseRemoteDataArchiveOption(out OnOffOptionsNode node) => ReadItemText(new OnOffOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseSystemVersioningOption(out ItemListNode7 node) => ReadItemText(new ItemListNode7(LookAheadToken.TextRange), out node);
     private bool ParseRebuildIndexOption(out RebuildIndexStatement node) => ReadItemText(new RebuildIndexStatement(LookAheadToken.TextRange), out node);
     private bool ParseUpdateUsageOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
@@ -59,13 +48,9 @@ internal sealed partial class AlterStatementParser3
     private bool ParseGroupingSets(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);
     private bool ParseCubeOrRollupGroup(out FlaggedChildListNode node) => ReadCallText(new FlaggedChildListNode(LookAheadToken.TextRange), out node);
     private bool ParseExpressionListClause(out ItemListNode11 node) => ReadParenthesizedText(new ItemListNode11(LookAheadToken.TextRange), out node);
-    private bool ParseWindowFrameClause(out RowRangeClause node) => ReadItemText(new RowRangeClause(LookAheadToken.TextRange), out node);
-    private bool ParseWithClause(out WithClauseNode node) => ReadCallText(new WithClauseNode(LookAheadToken.TextRange), out node);
-    private bool ParseRowsetFunction(out RowsetFunctionNode node) => ReadCallText(new RowsetFunctionNode(LookAheadToken.TextRange), out node);
     private bool ParseRowsetFunctionWithAlias(out CompoundNode node) => ReadItemText(new CompoundNode(LookAheadToken.TextRange), out node);
     private bool ParseOpenRowsetClause(out TableOptionsNode5 node) => ReadCallText(new TableOptionsNode5(LookAheadToken.TextRange), out node);
     private bool ParseStringSplitFunction(out AssignmentNode3 node) => ReadCallText(new AssignmentNode3(LookAheadToken.TextRange), out node);
-    private bool ParseApproxPercentileFunction(out ApproxPercentileNode node) => ReadCallText(new ApproxPercentileNode(LookAheadToken.TextRange), out node);
     private bool ParsePercentileFunction(out PercentileFunction node) => ReadCallText(new PercentileFunction(LookAheadToken.TextRange), out node);
     private bool ParseCumeDistFunction(out SingleChildNode4 node) => ReadCallText(new SingleChildNode4(LookAheadToken.TextRange), out node);
     private bool ParsePercentRankFunction(out ParenthesizedNode2 node) => ReadCallText(new ParenthesizedNode2(LookAheadToken.TextRange), out node);
@@ -81,6 +66,4 @@ internal sealed partial class AlterStatementParser3
     private bool ParseQueryOption(out QueryOptionsNode node) => ReadItemText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseIndexOption(out IndexDefinition node) => ReadItemText(new IndexDefinition(LookAheadToken.TextRange), out node);
     private bool ParseConstraintDefinition(out AlterTableConstraint node) => ReadItemText(new AlterTableConstraint(LookAheadToken.TextRange), out node);
-    private bool ParseColumnDefinition(out ExpressionQuadNode node) => ReadItemText(new ExpressionQuadNode(LookAheadToken.TextRange), out node);
-    private bool ParseColumnDefinition(out ColumnDefinitionNode node) => ReadItemText(new ColumnDefinitionNode(LookAheadToken.TextRange), out node);
 }

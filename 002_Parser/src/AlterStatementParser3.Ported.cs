@@ -714,28 +714,6 @@ internal sealed partial class AlterStatementParser3
 	}
 
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
-	/// <summary>
-	/// Accepts only TRUE or FALSE and produces a GenericNode carrying the keyword's source text.
-	/// The node first built from the lookahead is replaced by one built from the consumed token, so
-	/// the text and range come from the token that was actually read.
-	/// </summary>
-	private bool ParseBooleanLiteral(out GenericNode node)
-	{
-		string text = LookAheadTokenText;
-		node = new GenericNode(text, LookAheadToken.TextRange);
-		switch (GetLookAheadTokenKind())
-		{
-		case TokenId.False: Advance(); { string rule = TokenText; node = new GenericNode(rule, Token.TextRange); } break;
-		case TokenId.True: Advance(); { string rule = TokenText; node = new GenericNode(rule, Token.TextRange); } break;
-		default:
-			return false;
-		}
-
-		node.EndOffset = Token.EndOffset;
-		return true;
-	}
-
     // ported from TSqlClauseParser (TSqlClauseParser.13.cs)
     /// <summary>Parses FOREIGN KEY ( column [ ,...n ] ) REFERENCES table [ ( column [ ,...n ] ) ] [ ON { DELETE | UPDATE } action ]... [ NOT FOR REPLICATION ]</summary>
     private bool ParseForeignKeyConstraint(out ForeignKeyConstraint constraint)

@@ -227,7 +227,6 @@ internal sealed partial class TSqlClauseParser
     private bool ParseFreeTextFunction(out FreeTextFunctionNode node) => ReadCallText(new FreeTextFunctionNode(LookAheadToken.TextRange), out node);
     private bool ParseSemanticTableFunction(out TableOptionsNode3 node) => ReadCallText(new TableOptionsNode3(LookAheadToken.TextRange), out node);
     private bool ParseFullTextTableFunction(out FullTextSearchNode node) => ReadCallText(new FullTextSearchNode(LookAheadToken.TextRange), out node);
-    private bool ParseRowsetFunction(out RowsetFunctionNode node) => ReadCallText(new RowsetFunctionNode(LookAheadToken.TextRange), out node);
     private bool ParseRowsetTableSource(out CompoundNode node) => ReadCallText(new CompoundNode(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSetsClause(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSetsSpecification(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
@@ -253,7 +252,6 @@ internal sealed partial class TSqlClauseParser
 
     // parenthesized option groups, read as text
     private bool ParseEndpointProtocolOptions(out QueryExpression3 node) => ReadParenthesizedText(new QueryExpression3(LookAheadToken.TextRange), out node);
-    private bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
     private bool ParseExternalLanguageFileClause(out ClauseNode node) => ReadParenthesizedText(new ClauseNode(LookAheadToken.TextRange), out node);
 
     // list items, read as text
@@ -261,22 +259,17 @@ internal sealed partial class TSqlClauseParser
     private bool ParseBackupOptions(out BackupOptionsNode node) => ReadItemText(new BackupOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseColumnConstraint(out ColumnConstraintNode node) => ReadItemText(new ColumnConstraintNode(LookAheadToken.TextRange), out node);
     private bool ParseComputedColumnDefinition(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
-    private bool ParseContractMessage(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
     private bool ParseOnlineIndexOption(out AbortAfterWaitStatement node) => ReadItemText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
     private bool ParseStatisticsItem(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
     private bool ParseTableHintClause(out TableHintClause node) => ReadItemText(new TableHintClause(LookAheadToken.TextRange), out node);
-    private bool ParseWindowFrameClause(out RowRangeClause node) => ReadItemText(new RowRangeClause(LookAheadToken.TextRange), out node);
     private bool ParseSetTermination(out CreateTableStatement node) => ReadItemText(new CreateTableStatement(LookAheadToken.TextRange), out node);
     private bool ParseTableConstraint(out TableConstraintNode node) => ReadItemText(new TableConstraintNode(LookAheadToken.TextRange), out node);
     private bool ParseTableIndexDefinition(out TableIndexDefinition node) => ReadItemText(new TableIndexDefinition(LookAheadToken.TextRange), out node);
-    private bool ParseColumnNameEntry(out ColumnReference node) => ReadItemText(new ColumnReference(LookAheadToken.TextRange), out node);
     private bool ParseDbccSeedOption(out EmptyNode6 node) => ReadItemText(new EmptyNode6(LookAheadToken.TextRange), out node);
     private bool ParseDbccMoveOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
 
     // column definitions of other statements (OPENJSON WITH, table types, ALTER TABLE), read as text
     private bool ParseColumnDefinition(out ColumnDefinitionNode7 node) => ReadItemText(new ColumnDefinitionNode7(LookAheadToken.TextRange), out node);
-    private bool ParseColumnDefinition(out ColumnDefinitionNode node) => ReadItemText(new ColumnDefinitionNode(LookAheadToken.TextRange), out node);
-    private bool ParseColumnDefinition(out ExpressionQuadNode node) => ReadItemText(new ExpressionQuadNode(LookAheadToken.TextRange), out node);
 
     /// <summary>A file specification: ( NAME = ..., FILENAME = ..., SIZE = ... ) or a single option, read as text.</summary>
     private bool ParseFileSpec(out SizeSpecNode2 node)

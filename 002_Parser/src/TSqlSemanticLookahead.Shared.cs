@@ -2,8 +2,8 @@
  * Helpers and text fallbacks that two or more T-SQL parser classes held with the same bodies and
  * node types, kept once here (a class's own method of the same name and signature hides one).
  * The fallbacks read a rare clause as text (the node covers its tokens, no finer parts): list
- * items, parenthesized option groups, calls, BEGIN ... END blocks. ParseSizeUnit reads the unit
- * word after a size.
+ * items, parenthesized option groups, calls, BEGIN ... END blocks, and rare DDL statements to
+ * their end. ParseSizeUnit reads the unit word after a size, ParseBooleanLiteral TRUE | FALSE.
  */
 using Parser.Base;
 using Parser.TSQL.Base;
@@ -43,6 +43,27 @@ internal abstract partial class TSqlSemanticLookahead
         return unit;
     }
 
+    /// <summary>
+    /// Accepts only TRUE or FALSE and produces a GenericNode carrying the keyword's source text.
+    /// The node first built from the lookahead is replaced by one built from the consumed token, so
+    /// the text and range come from the token that was actually read.
+    /// </summary>
+    private protected bool ParseBooleanLiteral(out GenericNode node)
+    {
+        string text = LookAheadTokenText;
+        node = new GenericNode(text, LookAheadToken.TextRange);
+        switch (GetLookAheadTokenKind())
+        {
+            case TokenId.False: Advance(); { string rule = TokenText; node = new GenericNode(rule, Token.TextRange); } break;
+            case TokenId.True: Advance(); { string rule = TokenText; node = new GenericNode(rule, Token.TextRange); } break;
+            default:
+                return false;
+        }
+
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
     private protected bool ParseAbortAfterWaitStatement(out AbortAfterWaitStatement node) => ReadListText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
     private protected bool ParseAlterColumnItem(out AlterColumnNode2 node) => ReadWordText(new AlterColumnNode2(LookAheadToken.TextRange), out node);
     private protected bool ParseAtomicBlock(out StatementAndBlockNode node) => ReadBlockText(new StatementAndBlockNode(LookAheadToken.TextRange), out node);
@@ -65,4 +86,28 @@ internal abstract partial class TSqlSemanticLookahead
     private protected bool ParseTableConstraint(out AlterTableConstraint node) => ReadItemText(new AlterTableConstraint(LookAheadToken.TextRange), out node);
     private protected bool ParseColumnDefinition(out ClauseListNode2 node) => ReadItemText(new ClauseListNode2(LookAheadToken.TextRange), out node);
     private protected bool ParseXmlNamespaces(out ColumnListNode3 node) => ReadCallText(new ColumnListNode3(LookAheadToken.TextRange), out node);
+
+    // rare DDL statements read as text to their end
+    private protected bool ParseAlterBrokerPriority(out BrokerStatement node) => ParseStatementText(new BrokerStatement(LookAheadToken.TextRange), false, out node);
+    private protected bool ParseAlterDatabaseAudit(out MultiPartStatement2 node) => ParseStatementText(new MultiPartStatement2(LookAheadToken.TextRange), false, out node);
+    private protected bool ParseAlterEventSession(out AlterEventSessionStatement node) => ParseStatementText(new AlterEventSessionStatement(LookAheadToken.TextRange), false, out node);
+    private protected bool ParseCreateDatabaseEncryptionKey(out PairStatement4 node) => ParseStatementText(new PairStatement4(LookAheadToken.TextRange), false, out node);
+    private protected bool ParseMasterKeyStatement(out MasterKeyStatement node) => ParseStatementText(new MasterKeyStatement(LookAheadToken.TextRange), false, out node);
+    private protected bool ParseSymmetricKeyStatement(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
+
+    // options, list items and calls read as text
+    private protected bool ParseApproxPercentileFunction(out ApproxPercentileNode node) => ReadCallText(new ApproxPercentileNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseColumnDefinition(out ColumnDefinitionNode node) => ReadItemText(new ColumnDefinitionNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseColumnDefinition(out ExpressionQuadNode node) => ReadItemText(new ExpressionQuadNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseColumnNameEntry(out ColumnReference node) => ReadItemText(new ColumnReference(LookAheadToken.TextRange), out node);
+    private protected bool ParseContractMessage(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseDataCompressionOption(out DataCompressionNode node) => ReadItemText(new DataCompressionNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseDataDeletionOption(out TemporalRetentionClause node) => ReadItemText(new TemporalRetentionClause(LookAheadToken.TextRange), out node);
+    private protected bool ParseDatabaseSetOption(out CreateTableStatement node) => ReadItemText(new CreateTableStatement(LookAheadToken.TextRange), out node);
+    private protected bool ParseEndpointProtocol(out QueryExpression3 node) => ReadWordText(new QueryExpression3(LookAheadToken.TextRange), out node);
+    private protected bool ParseLedgerOption(out ItemListNode13 node) => ReadItemText(new ItemListNode13(LookAheadToken.TextRange), out node);
+    private protected bool ParseRemoteDataArchiveOption(out OnOffOptionsNode node) => ReadItemText(new OnOffOptionsNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseRowsetFunction(out RowsetFunctionNode node) => ReadCallText(new RowsetFunctionNode(LookAheadToken.TextRange), out node);
+    private protected bool ParseWindowFrameClause(out RowRangeClause node) => ReadItemText(new RowRangeClause(LookAheadToken.TextRange), out node);
+    private protected bool ParseWithClause(out WithClauseNode node) => ReadCallText(new WithClauseNode(LookAheadToken.TextRange), out node);
 }

@@ -46,4 +46,35 @@ public class TSqlBindingTests
         Assert.EndsWith(sql[(at + dropped.Length)..], ddl);
         Assert.Contains(dropped, ddl);
     }
+
+    [Fact]
+    public void RefactorToFabricWarehouse_caps_row_counts_and_rewrites_unicode_columns_of_a_sql_server_script()
+    {
+        const string table = "CREATE TABLE dbo.t (id INT NOT NULL, name NVARCHAR(20));";
+        const string proc = "CREATE PROCEDURE dbo.p AS BEGIN SET ROWCOUNT 5; SELECT TOP 10 id FROM dbo.t; SELECT id FROM dbo.t; END;";
+        var ddl = Parser.TSQL.FabricWarehouse.Transformation.RefactorToFabricWarehouse.Transform(table + "\n" + proc);
+
+        // The inserted keywords and comment marks are hidden strings, so the test checks where the edits land.
+        var lines = ddl.Split('\n').Select(l => l.TrimEnd('\r')).Where(l => l.Trim().Length > 0).ToArray();
+        Assert.Equal(2, lines.Length);
+        // NVARCHAR(20) gets a type of twice the length put before it; the other column stays as written.
+        const string head = "CREATE TABLE dbo.t (id INT NOT NULL, name ";
+        Assert.StartsWith(head, lines[0]);
+        Assert.Contains("40", lines[0][head.Length..lines[0].IndexOf("NVARCHAR(20)")]);
+        // SET ROWCOUNT 5 is set aside (its text kept between inserted marks), the TOP 10 of the next SELECT
+        // becomes TOP 5 (10 kept after it) and the SELECT with no TOP gets a limit inserted after SELECT.
+        var body = lines[1];
+        const string begin = "CREATE PROCEDURE dbo.p AS BEGIN ";
+        Assert.StartsWith(begin, body);
+        var set = body.IndexOf("SET ROWCOUNT 5;");
+        var top = body.IndexOf(" SELECT TOP 5");
+        Assert.True(set > begin.Length && top > set + "SET ROWCOUNT 5;".Length);
+        var ten = body.IndexOf("10", top);
+        var first = body.IndexOf(" id FROM dbo.t; SELECT", top);
+        Assert.True(ten > top && ten < first);
+        const string tail = " id FROM dbo.t; END;";
+        Assert.EndsWith(tail, body);
+        var second = body.LastIndexOf("SELECT") + "SELECT".Length;
+        Assert.True(body.Length - tail.Length > second);
+    }
 }

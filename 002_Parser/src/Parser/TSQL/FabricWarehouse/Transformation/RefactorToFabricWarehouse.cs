@@ -35,6 +35,9 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
 {
     internal RefactorToFabricWarehouse(BaseLexer lex) : base(lex) { }
 
+    // The context types of a table-like reference, whose database part a rewritable name may carry (as the Synapse sibling).
+    private static readonly HashSet<ContextType> TableContextTypes = [ContextType.Table, ContextType.TemporaryTable, ContextType.View];
+
     /// <summary>
     /// Procedure names whose execute statements are commented out in full; IsSkippedProcedureCall
     /// matches the called object name against this set without regard to case.
@@ -139,7 +142,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         {
             // No transformation is attempted on a script that fails to parse, and only the first
             // error is described.
-            throw new TranspilationException(Helper.DescribeFirstError(cu.SyntaxErrors, definition));
+            throw new TranspilationException(Parser.Base.Helper.DescribeFirstError(cu.SyntaxErrors, definition));
         }
         // Binding attaches the Info and EndReference data that ShouldRewriteName, redirection and
         // the insert handling read later.
@@ -617,7 +620,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
                 var cast = new TypedPairNode(TextRange.Empty)
                 {
                     Key = call,
-                    Value = DataTypeReference.Create(DataType.DateTime2, NumericLiteral.ahra(6), null)
+                    Value = DataTypeReference.Create(DataType.DateTime2, NumericLiteral.FromValue(6), null)
                 };
                 var output = new StringOutput();
                 output.FormatExpression(cast);
@@ -702,8 +705,8 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
                 var alterDefaults = cu.Statements.OfType<AlterTableStatement3>()
                     .SelectMany(x => x.ConstraintItems)
                     .Where(x => x.GetTableItemType() == TableItemType.Constraint &&
-                                x.Definition.xbx() == AlterTableConstraintType.Default)
-                    .Select<ConstraintNode2, (SimpleName, SqlExpression)>(x => (x.Definition.bblz, x.Definition.bbly))
+                                x.Definition.GetConstraintType() == AlterTableConstraintType.Default)
+                    .Select<ConstraintNode2, (SimpleName, SqlExpression)>(x => (x.Definition.ColumnRef, x.Definition.DefaultExpression))
                     .ToArray();
                 var createTable = cu.Statements.OfType<CreateTableStatement3>().FirstOrDefault();
                 if (createTable == null)
@@ -725,9 +728,9 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         // Identity is emulated only when three things hold: a target column exists, the bounds are
         // not exactly 1 and 1, and the insert's column list does not already name that column.
         // Explicitly supplied identity values are therefore left alone.
-        var addIdentity = identity?.GetTarget() != null &&
-                          !(identity.GetLowerBound() == 1 && identity.GetUpperBound() == 1) &&
-                          !insert.Columns.Any(c => c.GetObjectName4().Equals(identity?.GetTarget().Name, StringComparison.OrdinalIgnoreCase));
+        var addIdentity = identity?.Target != null &&
+                          !(identity.LowerBound == 1 && identity.UpperBound == 1) &&
+                          !insert.Columns.Any(c => c.GetObjectName4().Equals(identity?.Target.Name, StringComparison.OrdinalIgnoreCase));
 
         // A default is added only for a column the insert does not name; an insert without a
         // column list names nothing, so every default counts as unmatched.
@@ -747,12 +750,12 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             // and the seed variable name is recorded for later declaration. A seed assignment is
             // placed before the insert through a zero-width range at its start, and then the
             // per-row values are added.
-            AddIdentityColumn(insert, identity!.GetTarget(), identity.GetPosition(), edits);
-            context.AdditionalVars.TryAdd(StringResolver.GetString(-322571459));
+            AddIdentityColumn(insert, identity!.Target, identity.Position, edits);
+            context.AdditionalVars.Add(StringResolver.GetString(-322571459));
             var statements = BuildIdentitySeedStatements(insert.TableName,
-                FullyQualifiedNameNode.CreateFromObject(identity.GetTarget().Name),
-                identity.GetLowerBound(),
-                identity.GetUpperBound());
+                FullyQualifiedNameNode.CreateFromObject(identity.Target.Name),
+                identity.LowerBound,
+                identity.UpperBound);
             var script = new StringOutput().Script(statements).TrimEnd();
             edits.Add((script + StringResolver.GetString(-322508315) + Environment.NewLine,
                 new TextRange(insert.StartOffset, insert.StartOffset)));
@@ -799,7 +802,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
     /// </summary>
     private void AddIdentityValues(InsertStatement insert, BoundedRange identity, List<(string, TextRange)> edits)
     {
-        var upper = identity.GetUpperBound();
+        var upper = identity.UpperBound;
         if (!upper.HasValue)
         {
             return;
@@ -820,7 +823,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             var increment = new BinaryExpression2(TextRange.Empty)
             {
                 Left = DelegatingExpression.Wrap(CreateEmptySelect()),
-                Right = NumericLiteral.ahra(Math.Abs(step))
+                Right = NumericLiteral.FromValue(Math.Abs(step))
             };
             increment.SetOperatorType(OperatorType.Multiplication);
             valueExpression.Right = increment;
@@ -829,18 +832,18 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             var output = new StringOutput();
             output.FormatExpression(valueExpression);
 
-            var anchor = query.SelectClause.Nodes.ElementAt(Math.Min(identity.GetPosition(), query.SelectClause.Nodes.Count - 1));
+            var anchor = query.SelectClause.Nodes.ElementAt(Math.Min(identity.Position, query.SelectClause.Nodes.Count - 1));
             var target = anchor.Target;
-            if (target == null || !target.FullName2.Equals(identity.GetTarget().FullName2))
+            if (target == null || !target.FullName2.Equals(identity.Target.FullName2))
             {
-                if (identity.GetPosition() <= query.SelectClause.Nodes.Count - 1)
+                if (identity.Position <= query.SelectClause.Nodes.Count - 1)
                 {
-                    edits.Add(($"{output.ToString()}{StringResolver.GetString(-322571399)}{identity.GetTarget().Name}{StringResolver.GetString(-322571411)}{StringResolver.GetString(-322571439)}{StringResolver.GetString(-322502845)}",
+                    edits.Add(($"{output.ToString()}{StringResolver.GetString(-322571399)}{identity.Target.Name}{StringResolver.GetString(-322571411)}{StringResolver.GetString(-322571439)}{StringResolver.GetString(-322502845)}",
                         new TextRange(anchor.StartOffset, anchor.StartOffset)));
                     return;
                 }
 
-                edits.Add(($"{StringResolver.GetString(-322508515)}{output.ToString()}{StringResolver.GetString(-322571399)}{identity.GetTarget().Name}{StringResolver.GetString(-322571411)}{StringResolver.GetString(-322571439)}{StringResolver.GetString(-322508315)}",
+                edits.Add(($"{StringResolver.GetString(-322508515)}{output.ToString()}{StringResolver.GetString(-322571399)}{identity.Target.Name}{StringResolver.GetString(-322571411)}{StringResolver.GetString(-322571439)}{StringResolver.GetString(-322508315)}",
                     new TextRange(anchor.EndOffset, anchor.EndOffset)));
             }
         }
@@ -855,14 +858,14 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
                 {
                     Left = FullyQualifiedNameNode.CreateFromObject(StringResolver.GetString(-322571459))
                 };
-                valueExpression.Right = NumericLiteral.ahra(row++ * Math.Abs(step));
+                valueExpression.Right = NumericLiteral.FromValue(row++ * Math.Abs(step));
                 valueExpression.SetOperatorType(step < 0 ? OperatorType.Subtraction : OperatorType.Addition);
 
                 var output = new StringOutput();
                 output.FormatExpression(valueExpression);
 
-                var anchor = values.Entries.ElementAt(Math.Min(identity.GetPosition(), values.Entries.Count - 1));
-                if (identity.GetPosition() <= values.Entries.Count - 1)
+                var anchor = values.Entries.ElementAt(Math.Min(identity.Position, values.Entries.Count - 1));
+                if (identity.Position <= values.Entries.Count - 1)
                 {
                     edits.Add((output.ToString() + StringResolver.GetString(-322571478), new TextRange(anchor.StartOffset, anchor.StartOffset)));
                 }
@@ -1102,9 +1105,9 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
 
         constraints.AddRange(alterTables.Where(x => x.ConstraintItems.Any(c =>
             c.GetTableItemType() == TableItemType.Constraint &&
-            c.Definition.xbx() is AlterTableConstraintType.PrimaryKey
+            c.Definition.GetConstraintType() is AlterTableConstraintType.PrimaryKey
                 or AlterTableConstraintType.ForeignKey
-                or AlterTableConstraintType.UniqueKey)));
+                or AlterTableConstraintType.Unique)));
 
         if (constraints.Count > 0)
         {
@@ -1289,7 +1292,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
 
         var skip = type == null ||
                    name != null &&
-                   type.GetDataType() is DataType.NChar or DataType.NVarChar or DataType.NText &&
+                   type.GetDataType() is DataType.NChar or DataType.NVarchar or DataType.NText &&
                    executedNames.Contains(name.FullName2);
         if (skip)
         {
@@ -1330,7 +1333,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             return [];
         }
 
-        var top = select.SelectClause?.Clause?.azin?.bbbv;
+        var top = select.SelectClause?.Body?.Query?.FromClause?.Condition;
         if (top != null)
         {
             edits.AddRange(TransformTopClause(select, top, rowCount, context.AdditionalVars));
@@ -1501,7 +1504,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
 
         if (useVariable)
         {
-            vars.TryAdd(StringResolver.GetString(-322571606));
+            vars.Add(StringResolver.GetString(-322571606));
             return (CreateAssignment<WrappedNode3>(BuildRowLimitCase(limit, current), StringResolver.GetString(-322571606)),
                 SimpleName.Create(StringResolver.GetString(-322571606)));
         }
@@ -1517,13 +1520,13 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
     private static ClauseListNode4 BuildRowLimitCase(SqlExpression limit, SqlExpression? current)
     {
         var caseExpression = new ClauseListNode4(TextRange.Empty) { LeadItem = limit };
-        caseExpression.Items.Add(BinaryExpression2.Create(limit, OperatorType.Equality, NumericLiteral.ahra(0)));
+        caseExpression.Items.Add(BinaryExpression2.Create(limit, OperatorType.Equality, NumericLiteral.FromValue(0)));
         if (current != null)
         {
             caseExpression.Items.Add(BinaryExpression2.Create(limit, OperatorType.GreaterThan, current));
         }
 
-        caseExpression.OtherItems.Add(NumericLiteral.ahra(int.MaxValue));
+        caseExpression.OtherItems.Add(NumericLiteral.FromValue(int.MaxValue));
         if (current != null)
         {
             caseExpression.OtherItems.Add(current);
@@ -1735,7 +1738,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
                     }
                 }
             },
-            Right = NumericLiteral.ahra(100000)
+            Right = NumericLiteral.FromValue(100000)
         };
         modulo.SetOperatorType(OperatorType.Modulo);
 
@@ -1873,7 +1876,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         // A name is accepted when it is not a redirection key (or the statement is a CREATE TABLE)
         // and it resolves to a table column or to a non-alias table. It is also accepted when it
         // is a schema-qualified column or alias reference, a database-qualified name whose end
-        // type is in antz, or a schema-less reference to a dataset alias. A name equal to its end
+        // type is in TableContextTypes, or a schema-less reference to a dataset alias. A name equal to its end
         // reference's name but written differently as a string is accepted as well.
         bool ShouldRewriteName(FullyQualifiedNameNode name)
         {
@@ -1886,7 +1889,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             var isNotAlias = name.Info?.Type != ContextType.DatasetAlias;
 
             var isDatabaseQualified = name.DatabaseIdentifier != null && name.Info?.EndReference != null &&
-                                      antz.Contains(name.Info.EndReference.Type);
+                                      TableContextTypes.Contains(name.Info.EndReference.Type);
 
             var isSchemaQualifiedColumn = name.SchemaIdentifier != null &&
                                           name.Info?.EndReference?.Type is ContextType.TableColumn
