@@ -1204,6 +1204,71 @@ internal sealed class FabricWarehouseTransformer : AstConverter
     }
 
     /// <summary>
+    /// COPY INTO back to a bulk insert, the reverse of ConvertBulkInsert: the table, the first
+    /// source file and the FIRSTROW, MAXERRORS and FILE_TYPE options. The column list, further
+    /// files and other options have no Omni slot and are left out.
+    /// </summary>
+    internal Omni.Ast.Statement ConvertToOmniStatement(TableDefinitionStatement copyInto) => new Omni.Ast.BulkInsert(copyInto.TextRange)
+    {
+        TableOrViewName = ToOmniFullName(copyInto.TableName),
+        DataFile = copyInto.Literals.Count > 0 ? ToOmniStringLiteral(copyInto.Literals[0]) : null,
+        Options = copyInto.References.Select(o => o.GetOptionType() switch
+        {
+            FabricWarehouse.CopyIntoOptionType.FirstRow => new Omni.Ast.BulkInsertOption(o.TextRange) { Type = Omni.BulkInsertOptionType.FirstRow, FirstRow = ToOmniExpression(o.OptionValue) },
+            FabricWarehouse.CopyIntoOptionType.MaxErrors => new Omni.Ast.BulkInsertOption(o.TextRange) { Type = Omni.BulkInsertOptionType.MaxErrors, MaxErrors = ToOmniExpression(o.OptionValue) },
+            FabricWarehouse.CopyIntoOptionType.FileType => new Omni.Ast.BulkInsertOption(o.TextRange) { Type = Omni.BulkInsertOptionType.DataFileType, DataFileType = ToOmniStringLiteral(o.OptionName) },
+            _ => null,
+        }).Where(o => o != null).ToArray(),
+    };
+
+    /// <summary>
+    /// CREATE INDEX in the slots the parser fills: the index name in Table, the table in Source,
+    /// the key columns in IncludedColumns, or in Columns for a clustered columnstore index.
+    /// </summary>
+    internal Omni.Ast.Statement ConvertToOmniStatement(AlterIndexStatement2 index) => new Omni.Ast.CreateIndex(index.TextRange)
+    {
+        Name = ToOmniIdentifier(index.Table?.ObjectIdentifier),
+        Type = index.GetIndexType() switch
+        {
+            IndexType.Unique => Omni.IndexType.Unique,
+            IndexType.ClusteredColumnstore => Omni.IndexType.ClusteredColumnstore,
+            IndexType.NonClusteredColumnstore => Omni.IndexType.NonClusteredColumnstore,
+            _ => Omni.IndexType.Standard,
+        },
+        OnTable = ToOmniFullName(index.Source),
+        OnColumns = index.Columns.Count > 0 ? index.Columns.Select(WrapAsDescendableExpression).ToArray() : index.IncludedColumns.Select(ToOmniSortItem).ToArray(),
+    };
+
+    /// <summary>
+    /// CREATE DATABASE (its node keeps the name in CopyTargetNode), by name as the SQL Server converter does.
+    /// </summary>
+    internal Omni.Ast.Statement ConvertToOmniStatement(CopyIntoStatement database) => new Omni.Ast.CreateDatabase(database.TextRange)
+    {
+        Name = ToOmniFullName(database.CopyTargetNode),
+    };
+
+    /// <summary>
+    /// CREATE MATERIALIZED VIEW back to its Omni node, the reverse of ConvertCreateMaterializedView;
+    /// the distribution option has no Omni slot.
+    /// </summary>
+    internal Omni.Ast.Statement ConvertToOmniStatement(CreateViewStatement2 view) => new Omni.Ast.CreateMaterializedView(view.TextRange)
+    {
+        TableName = ToOmniFullName(view.Name),
+        Query = ToOmniSelect(view.Body)?.Subquery,
+    };
+
+    /// <summary>
+    /// RENAME OBJECT old TO new (the parser keeps the old name in NewName and the new one in
+    /// OldName). Omni has a node for table renames only: database and column renames throw.
+    /// </summary>
+    internal Omni.Ast.Statement ConvertToOmniStatement(RenameStatement2 rename) => rename.GetRenameKind() == FabricWarehouse.RenameType.Table
+        ? new Omni.Ast.RenameTable(rename.TextRange)
+        {
+            Items = [new Omni.Ast.RenameTableItem(rename.TextRange) { OldName = ToOmniFullName(rename.NewName), NewName = ToOmniFullName(rename.OldName) }],
+        }
+        : throw new TranspilationNotImplementedException(rename.NodeName, rename.TextRange, "Omni has no node for this rename");
+
+    /// <summary>
     /// Converts in the reverse direction, from warehouse statements back to the neutral tree, for
     /// the listed types, and hands all other types to the base. NotImplementedException and
     /// TranspilationException propagate unchanged. Any other exception is rewrapped with the node

@@ -178,4 +178,34 @@ public class FabricTests
         Assert.Equal((FunctionType.Block, FunctionOptionType.SchemaBinding), (functions[1].GetFunctionType(), Assert.Single(functions[1].ReturnColumns).GetOption()));
         Assert.IsType<SingleExpressionStatement>(Assert.Single(functions[1].FunctionOptions.Statements));
     }
+
+    [Fact]
+    public void AsOmni_gives_the_omni_index_views_bulk_insert_and_rename_of_a_script()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "CREATE INDEX ix ON dbo.t1 (id DESC, name);\n"
+            + "CREATE VIEW dbo.v AS SELECT id FROM dbo.t1;\n"
+            + "CREATE MATERIALIZED VIEW dbo.mv WITH (DISTRIBUTION = HASH(id)) AS SELECT id, COUNT(*) AS n FROM dbo.t1 GROUP BY id;\n"
+            + "COPY INTO dbo.t1 (id, name) FROM 'https://a/b.csv' WITH (FILE_TYPE = 'CSV', FIRSTROW = 2);\n"
+            + "RENAME OBJECT dbo.t1 TO t2;");
+        Assert.Empty(unit.SyntaxErrors);
+
+        var omni = Parser.TSQL.FabricWarehouse.Api.AsOmni(unit.Statements.OfType<Parser.TSQL.Base.Ast.Statement>().Where(s => s is not EmptyStatement));
+
+        var index = Assert.IsType<Parser.Omni.Ast.CreateIndex>(omni[0]);
+        Assert.Equal(("ix", "t1"), (index.Name.Name, index.OnTable.Obj.Name));
+        Assert.Equal([("id", true), ("name", false)], index.OnColumns.Select(c => (((Parser.Omni.Ast.FullName)c.GetSingleExpression()).Obj.Name, c.Descending)));
+        Assert.Equal("v", Assert.IsType<Parser.Omni.Ast.CreateView>(omni[1]).Name.Obj.Name);
+        var view = Assert.IsType<Parser.Omni.Ast.CreateMaterializedView>(omni[2]);
+        Assert.Equal("mv", view.TableName.Obj.Name);
+        Assert.NotNull(view.Query);
+        var copy = Assert.IsType<Parser.Omni.Ast.BulkInsert>(omni[3]);
+        Assert.Equal(("t1", "https://a/b.csv"), (copy.TableOrViewName.Obj.Name, copy.DataFile.LiteralValue()));
+        Assert.Equal([Parser.Omni.BulkInsertOptionType.DataFileType, Parser.Omni.BulkInsertOptionType.FirstRow], copy.Options.Select(o => o.Type));
+        var rename = Assert.Single(Assert.IsType<Parser.Omni.Ast.RenameTable>(omni[4]).Items);
+        Assert.Equal(("t1", "t2"), (rename.OldName.Obj.Name, rename.NewName.Obj.Name));
+
+        Assert.Throws<TranspilationNotImplementedException>(() => Parser.TSQL.FabricWarehouse.Api.AsOmni(
+            Parser.TSQL.FabricWarehouse.Api.ParseScript("RENAME OBJECT dbo.t1 COLUMN a TO b").Statements.OfType<Parser.TSQL.Base.Ast.Statement>().Where(s => s is not EmptyStatement)));
+    }
 }

@@ -331,7 +331,7 @@ public partial class SybaseBinder : BaseBinder
                 BindDbReindex(node.Column);
                 break;
             case DbccType.DllNameFree:
-                BindDllNameFree(node.Status);
+                BindDllNameFree((DbccDllNameFreeOption)node.Status);
                 break;
             case DbccType.DropCleanBuffers:
                 BindDropCleanBuffers(node.Result);
@@ -376,7 +376,7 @@ public partial class SybaseBinder : BaseBinder
                 BindShrinkFile(node.SecurityTarget);
                 break;
             case DbccType.SqlPerf:
-                BindSqlPerf(node.SecurityFilter);
+                BindSqlPerf((WrapperNode7)node.SecurityFilter);
                 break;
             case DbccType.TraceOff:
                 BindTraceOff(node.SecurityRole);
@@ -660,12 +660,12 @@ public partial class SybaseBinder : BaseBinder
 
     private void BindCheckConstraints(CheckConstraintsStatement node)
     {
-        BindNode(node.Constraints);
+        BindNode(node.Target);
     }
 
-    private void BindCheckCatalog(ValueNode node)
+    private void BindCheckCatalog(ChildAndListNode node)
     {
-        BindNode(node.Value);
+        BindNode(node?.Single);
     }
 
     private void BindCheckAlloc(SingleChildNode node)

@@ -19,6 +19,8 @@ using System;
 using System.Linq;
 using Util.Extensions;
 
+using SetType = Parser.TSQL.Base.SetType;
+using FunctionType = Parser.TSQL.Base.FunctionType;
 namespace Parser.TSQL.Sybase.Binding;
 
 /// <summary>
@@ -516,12 +518,12 @@ public partial class SybaseBinder : BaseBinder
     {
         // The dialect's table-or-scalar kind is mapped to the Omni TypeType, and OmniType is
         // derived only when a Definition exists; otherwise it is null.
-        var typeType = type.GetTypeKind() == Parser.TSQL.Base.TypeType.Table ? Parser.Omni.TypeType.Table : Parser.Omni.TypeType.Scalar;
+        var typeType = type.GetTypeKind() == Parser.TSQL.Base.TypeType.Table ? Parser.Omni.TypeType.Table : Parser.Omni.TypeType.BaseTypeDerivation;
         var sizes = type.Definition;
         OmniType? omniType = sizes is not null ? AstConverter.ToOmniType(sizes.GetDataType()) : null;
         // The factory lets the declare step build a TypeContextInfo that carries the kind,
         // OmniType and sizes node, instead of a plain ContextInfo.
-        var typeInfo = DeclareObjectAndEnterScope<TypeContextInfo>(type.NameNode, type, (name, kind, node) => new TypeContextInfo(name, kind, node, typeType, omniType, sizes));
+        var typeInfo = DeclareObjectAndEnterScope<TypeContextInfo>(type.NameNode, type, (name, kind, node) => new TypeContextInfo(new Meta.FullyQualifiedName(name), kind, typeType, dataType: omniType, construct: (AstNode)node));
         try
         {
             if (type.GetTypeKind() == Parser.TSQL.Base.TypeType.Table)

@@ -914,16 +914,16 @@ namespace Parser.TSQL.Sybase.Binding
             var references =
                 stmt
                     .GetAllChildrenRecursivelyOfType<FullyQualifiedNameNode>()
-                    .Where(BuiltinBinder.Instance.IsResolvedItem)
-                    .Select(BuiltinBinder.Instance.GetEndReference)
+                    .Where(x => x.IsResolved)
+                    .Select(x => x.Info)
                     .Where(p => p.Type == ContextType.Object
                                 || p.Type == ContextType.Function
                                 || p.Type == ContextType.Procedure
                                 || p.Type == ContextType.Operator)
-                    .Where(BuiltinBinder.Instance.IsNotBuiltInFunction)
+                    .Where(x => x.ResolvedAs != ResolvedKind.Unresolved)
                     .Distinct()
                     .Where(p => p.Name != stmtName)
-                    .Select(BuiltinBinder.Instance.ToTypedQualifiedName);
+                    .Select(info => new TypedQualifiedName { Name = info.ReferenceTo!.Name, Type = info.Type });
 
             return references;
         }
@@ -972,7 +972,7 @@ namespace Parser.TSQL.Sybase.Binding
         /// </summary>
         private void BindDependencyList(OptionStatement2 ctx)
         {
-            Util.Extensions.IEnumerableExtensions.ForEach(ctx.Options, BuiltinBinder.Instance.ResolveDatabaseName);
+            Util.Extensions.IEnumerableExtensions.ForEach(ctx.Options, BindNode);
         }
 
         private static void SkipConstraintStatement(ItemListStatement2 ast) { }
@@ -993,10 +993,7 @@ namespace Parser.TSQL.Sybase.Binding
         {
             // The resolver needs Binder and Statement set before ResolveItem runs over each nested
             // statement.
-            var resolver = new ObjectReferenceResolver();
-            resolver.Binder = this;
-            resolver.Statement = ctx;
-            Util.Extensions.IEnumerableExtensions.ForEach(ctx.Statements, resolver.ResolveItem);
+            Util.Extensions.IEnumerableExtensions.ForEach(ctx.Statements, BindNode);
         }
 
         private static void SkipRouteStatement(SingleNameStatement ast) { }

@@ -7,6 +7,7 @@
  * succeeds. AddMemberContext builds a query's column list one select item at a time, carrying the
  * members and a counter for unnamed expressions in a ProcessingState.
  */
+using TypeType = Parser.Omni.TypeType;
 namespace Parser.TSQL.Sybase.Binding
 {
     using System;

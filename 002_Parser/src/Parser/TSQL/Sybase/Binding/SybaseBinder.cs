@@ -20,6 +20,9 @@ using Parser.TSQL.Base;
 using Parser.TSQL.Base.Ast;
 using Util.Extensions;
 
+using TypeType = Parser.Omni.TypeType;
+using TableJoinType = Parser.TSQL.Base.TableJoinType;
+using DerivedTableType = Parser.TSQL.Base.DerivedTableType;
 namespace Parser.TSQL.Sybase.Binding;
 
 public partial class SybaseBinder : BaseBinder
@@ -77,7 +80,7 @@ public partial class SybaseBinder : BaseBinder
 
     private static SybaseContextManager CreateMasterContext()
     {
-        SybaseContextManager sqlMasterContext = new(new SybaseSemanticSqlEngine());
+        SybaseContextManager sqlMasterContext = new(new SybaseSemanticSqlEngine(), Meta.IdentifierComparisonMode.AlwaysInsensitive);
         sqlMasterContext.SetDatabaseName("master");
 
         // Objects are added before Freeze is called, so the master content is complete when it
@@ -93,7 +96,7 @@ public partial class SybaseBinder : BaseBinder
     /// MockSystemObjects is enumerated once, on first access, and copied into a collection, so
     /// later readers see a fixed snapshot.
     /// </summary>
-    private static readonly Lazy<IReadOnlyCollection<ContextInfo>> BuiltInContexts = new(() => [.. MockSystemObjects()], LazyThreadSafetyMode.ExecutionAndPublication);
+    private static readonly Lazy<IReadOnlyCollection<ContextInfo>> BuiltInContexts = new(() => [.. BuiltInObjects.Populate()], LazyThreadSafetyMode.ExecutionAndPublication);
 
     private ContextInfo[] BuildQueryContexts(QueryExpressionNode a)
     {
@@ -289,12 +292,12 @@ public partial class SybaseBinder : BaseBinder
     private IReadOnlyCollection<ContextInfo> ResolveJoinedTable(ContextMergeNode join, string alias)
     {
         List<ContextInfo> infos = [];
-        TableJoinType joinType = join.Modifier.ToJoinType();
+        TableJoinType joinType = join.Modifier.GetJoinType();
 
         // Only these five join kinds expose columns. Any other modifier makes the whole join
         // contribute nothing.
         if (joinType is TableJoinType.InnerJoin
-            or TableJoinType.OuterJoin
+            or TableJoinType.CrossJoin
             or TableJoinType.LeftOuterJoin
             or TableJoinType.FullOuterJoin
             or TableJoinType.RightOuterJoin)
