@@ -110,4 +110,30 @@ public class SybaseTests
         Assert.Equal("c1", Assert.IsType<ComparisonStatement>(unit.Statements[4]).Left.Name);
         Assert.Equal(6, unit.Statements.Count);
     }
+
+    [Fact]
+    public void SybaseBinder_lists_the_unresolved_columns_and_tables_of_a_script()
+    {
+        const string sql = "CREATE TABLE dbo.orders (id INT NOT NULL, amount DECIMAL(10, 2))\n"
+                         + "GO\n"
+                         + "SELECT o.id, o.amount, discount FROM dbo.orders o WHERE o.id > 1\n"
+                         + "GO\n"
+                         + "UPDATE dbo.orders SET amount = 0 WHERE id = 2\n"
+                         + "GO\n"
+                         + "SELECT x FROM dbo.missing_table";
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(sql);
+        var binder = new Parser.TSQL.Sybase.Binding.SybaseBinder();
+
+        Assert.True(binder.Bind(unit));
+        Assert.Equal(0, binder.SuppressedBindFailures);
+        var unresolved = binder.GetUnresolvedReferences(unit.Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>().ToArray());
+
+        // The declared table's columns (qualified, bare and in UPDATE) resolve; the unknown column,
+        // the unknown table and the column read from it do not.
+        Assert.Equal(
+            [("discount", Parser.Base.Binding.InvalidReferenceType.Column, "discount"),
+             ("missing_table.x", Parser.Base.Binding.InvalidReferenceType.Column, "x"),
+             ("dbo.missing_table", Parser.Base.Binding.InvalidReferenceType.Object, "dbo.missing_table")],
+            unresolved.Select(u => (u.Reference.ToString(), u.Type, sql.Substring(u.Range.Offset, u.Range.Length))));
+    }
 }

@@ -395,7 +395,7 @@ namespace Parser.TSQL.Sybase.Binding
             {
                 return;
             }
-            AssignmentNode2[] selectItems = statement.Source.Query.SelectSpec.QuerySpecification.SelectList.ToArray();
+            AssignmentNode2[] selectItems = statement.Source.SelectClause.Body.Query.SelectClause.Nodes.ToArray();
             // Links are made only when the counts match exactly. For example, a target with 3
             // columns and a select list of 2 items gets no links at all.
             if (target.Items.Count != selectItems.Length)
@@ -689,8 +689,15 @@ namespace Parser.TSQL.Sybase.Binding
         /// </summary>
         private void BindUpdateAssignments(DropIndexStatement statement)
         {
-            BindingStateForAssignments state = new BindingStateForAssignments { Binder = this, Statement = statement };
-            state.Statement.Items.ForEach(state.ResolveSubObjectReference);
+            foreach (RangeNode item in statement.Items)
+            {
+                if (item.End == null) continue;
+                ContextInfo table = ResolveObjectReference(item.End, ContextType.Table, statement);
+                if (item.Start != null && table?.FindItem(item.Start.GetObjectName4()) is { } index)
+                {
+                    DefineReference(item.Start, ContextType.Index, statement, index);
+                }
+            }
         }
         /// <summary>
         /// The cursor expression is optional. It is linked only when a Scope entry of that name
@@ -1224,15 +1231,15 @@ namespace Parser.TSQL.Sybase.Binding
             FullyQualifiedNameNode[] names = [.. node.GetAllChildrenRecursivelyOfType<FullyQualifiedNameNode>()];
             for (int index = 0; index < names.Length; index++)
             {
-                EngineNameMatcher matcher = new EngineNameMatcher { Binder = this, Item = names[index] };
-                if (matcher.Item.IsResolved || matcher.Item.HasSchema())
+                FullyQualifiedNameNode item = names[index];
+                if (item.IsResolved || item.HasSchema())
                 {
                     continue;
                 }
-                ContextInfo candidate = candidates.FirstOrDefault(matcher.IsEngineNameMatch);
+                ContextInfo candidate = candidates.FirstOrDefault(c => MatchesName(c, item));
                 if (candidate != null)
                 {
-                    BaseBinder.DefineReference(matcher.Item, ContextType.ParameterReference, Master, candidate);
+                    BaseBinder.DefineReference(item, ContextType.ParameterReference, Master, candidate);
                 }
             }
         }

@@ -581,13 +581,13 @@ public partial class SybaseBinder : BaseBinder
             {
                 BindTableColumns(col);
             }
-            foreach (var idx in type.Attributes.Where(n => n.GetItemType() == TableItemType.IndexDefinition).Select(n => n.Name))
+            foreach (var idx in type.Attributes.Where(n => n.GetItemType() == TableItemType.Index).Select(n => n.Name))
             {
                 BindIndex(columns.Select(n => n.Name.Info).ToArray(), idx);
             }
             // The explicit ProcedureStatement loop variable casts each Options node, so a
             // constraint of any other node type throws InvalidCastException.
-            foreach (ProcedureStatement con in type.Attributes.Where(n => n.GetItemType() == TableItemType.Constraint).Select(n => n.Options))
+            foreach (OptionedNode con in type.Attributes.Where(n => n.GetItemType() == TableItemType.Constraint).Select(n => n.Options))
             {
                 BindTableConstraint(columns.Select(n => n.Name.Info).ToArray(), con);
             }
@@ -613,7 +613,7 @@ public partial class SybaseBinder : BaseBinder
             }
             foreach (var col in table.Columns.Where(n => n.GetItemType() == TableItemType.ColumnSet))
             {
-                var newItem = col.ColumnName?.Name;
+                var newItem = col.ColumnName?.Operand;
                 if (newItem is not null)
                 {
                     created.AddItem(new ContextInfo(newItem, ResolvedKind.True, ContextType.TableColumn, newItem));
@@ -668,16 +668,16 @@ public partial class SybaseBinder : BaseBinder
             {
                 BindTableColumns(col);
             }
-            foreach (ProcedureStatement constraint in table.Columns.Where(n => n.GetItemType() == TableItemType.Constraint).Select(n => n.Options))
+            foreach (OptionedNode constraint in table.Columns.Where(n => n.GetItemType() == TableItemType.Constraint).Select(n => n.Options))
             {
                 BindTableConstraint(columnDecl.Select(n => n.Name.Info).ToArray(), constraint);
             }
-            foreach (var period in table.Columns.Where(n => n.GetItemType() == TableItemType.PeriodForSystemTime).Select(n => n.Period))
+            foreach (var period in table.Columns.Where(n => n.GetItemType() == TableItemType.PeriodForSystemTime).Select(n => n.ColumnType))
             {
                 BindPeriodForSystemTime(period, context);
             }
             var indexRefs = columnDecl.Select(n => n.Name.Info).ToArray();
-            foreach (var idx in table.Columns.Where(n => n.GetItemType() == TableItemType.IndexDefinition).Select(n => n.Name))
+            foreach (var idx in table.Columns.Where(n => n.GetItemType() == TableItemType.Index).Select(n => n.Name))
             {
                 BindIndex(indexRefs, idx);
                 if (idx.SchemaName is not null)
@@ -754,7 +754,7 @@ public partial class SybaseBinder : BaseBinder
         switch (option.GetTableOption())
         {
             case TableOptionType.DataCompression:
-                foreach (var pair in option.Storage.Items)
+                foreach (TwoOperandNode2 pair in option.Storage.Partitions)
                 {
                     BindNode(pair.First);
                     BindNode(pair.Second);
@@ -863,11 +863,11 @@ public partial class SybaseBinder : BaseBinder
         AssignmentNode2[] selectItems;
         if (query.Query is not null)
         {
-            selectItems = query.Query.SelectList.Items.ToArray();
+            selectItems = query.Query.SelectClause.Nodes.ToArray();
         }
         else if (query.Inner4.Query is not null)
         {
-            selectItems = query.Inner4.Query.SelectList.Items.ToArray();
+            selectItems = query.Inner4.Query.SelectClause.Nodes.ToArray();
         }
         else
         {

@@ -1201,7 +1201,7 @@ public partial class SybaseBinder : BaseBinder
     /// </summary>
     private void BindJoin(ContextMergeNode node)
     {
-        switch (node.Modifier.pre()) {
+        switch (node.Modifier.GetJoinType()) {
             case TableJoinType.CrossApply:
             case TableJoinType.CrossJoin:
             case TableJoinType.OuterApply:

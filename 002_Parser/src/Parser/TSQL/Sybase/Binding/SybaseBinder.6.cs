@@ -144,7 +144,7 @@ namespace Parser.TSQL.Sybase.Binding
         private void BindPredictArg(JoinNode column)
         {
             BindIdentifier(column.Left);
-            BindDataType(column.Alias);
+            BindDataType((DataTypeSpec)column.Alias);
             BindIdentifier(column.Right);
         }
 
@@ -299,7 +299,7 @@ namespace Parser.TSQL.Sybase.Binding
         {
             var column = new ContextInfo(colDef.Target, ResolvedKind.Operator, ContextType.TableColumn, null);
             Scope.Declare(column);
-            BindDataType(colDef.Source);
+            BindDataType((DataTypeSpec)colDef.Source);
         }
 
         /// <summary>
@@ -392,13 +392,9 @@ namespace Parser.TSQL.Sybase.Binding
                         var containees = BuildQueryContexts(ts.Part1);
                         ts.Part7.Info.AddItems(containees);
 
-                        // DerivedTableBinder needs Binder and Statement set before DeclareItem
-                        // runs over ts.Items. Without them, DeclareItem has no binder or statement
-                        // to work with.
-                        var binder = new DerivedTableBinder();
-                        binder.Binder = this;
-                        binder.Statement = ts;
-                        Util.Extensions.IEnumerableExtensions.ForEach(ts.Items, binder.DeclareItem);
+                        // Each entry of the explicit column list becomes a derived column of the alias.
+                        Util.Extensions.IEnumerableExtensions.ForEach(ts.Items, item =>
+                            container.AddItem(new ContextInfo(item, ResolvedKind.Name, ContextType.DerivedColumn)));
                         break;
 
                     case DerivedTableType.Values:
@@ -601,11 +597,7 @@ namespace Parser.TSQL.Sybase.Binding
             // left unbound.
             foreach (var entry in unpiv.Entries)
             {
-                // A new matcher is made for each entry because the predicate reads
-                // matcher.Identifier. One shared instance would have to be reset between entries.
-                var matcher = new IdentifierMatcher();
-                matcher.Identifier = entry;
-                var column = sourceColumns.FirstOrDefault(matcher.IsIdentifierIgnoreCase);
+                var column = sourceColumns.FirstOrDefault(x => MatchesNameIgnoreCase(entry, x));
                 if (column != null)
                     DefineReference(entry.ObjectIdentifier, ContextType.TableColumn, pv, column);
             }
@@ -834,12 +826,12 @@ namespace Parser.TSQL.Sybase.Binding
         {
             // Returns the errors collected through AddError. ClearErrors does not clear this
             // collection.
-            return atbj.ToArray();
+            return _errors.ToArray();
         }
 
         void AddError(SemanticError error)
         {
-            atbj.Add(error);
+            _errors.Add(error);
         }
 
         /// <summary>

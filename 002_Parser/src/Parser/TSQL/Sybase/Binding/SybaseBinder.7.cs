@@ -7,7 +7,6 @@
  * succeeds. AddMemberContext builds a query's column list one select item at a time, carrying the
  * members and a counter for unnamed expressions in a ProcessingState.
  */
-using TypeType = Parser.Omni.TypeType;
 namespace Parser.TSQL.Sybase.Binding
 {
     using System;
@@ -240,8 +239,8 @@ namespace Parser.TSQL.Sybase.Binding
         #pragma warning restore RCS1046 // Use asynchronous method name
         {
             // Only these four string functions are considered.
-            if (!a.Name.FullName2.NameIsAnyOf("CHARINDEX", "PATINDEX", "SOUNDEX",
-                "DIFFERENCE"))
+            if (!a.Name.FullName2.NameIsAnyOf(["CHARINDEX", "PATINDEX", "SOUNDEX",
+                "DIFFERENCE"]))
                 return false;
 
             var c = a.Name.FullName2.ShiftedRight();
@@ -296,7 +295,7 @@ namespace Parser.TSQL.Sybase.Binding
             if (d is SimpleName f)
             {
                 var h = TypeContextInfo.BuildFromMetadataType(GetMetaDataType(a.Value), null,
-                    TypeType.BaseTypeDerivation);
+                    Parser.Omni.TypeType.BaseTypeDerivation);
                 var i = new MemberContextInfo(
                     new FullyQualifiedName(b ?? f.Name, false),
                     ResolvedKind.Column, h, ContextType.Argument, null);
@@ -362,7 +361,7 @@ namespace Parser.TSQL.Sybase.Binding
              *  we cannot explicitly identify the result for.
              */
             var j = TypeContextInfo.BuildFromMetadataType(GetMetaDataType(a.Value), null,
-                TypeType.BaseTypeDerivation);
+                Parser.Omni.TypeType.BaseTypeDerivation);
 
             // Unnamed expressions are numbered in order: the first gets "$Node_0", the next
             // "$Node_1", since the counter post-increments.

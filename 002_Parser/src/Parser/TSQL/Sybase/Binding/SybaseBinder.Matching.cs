@@ -1,7 +1,8 @@
 /*
- * Name test the Sybase binder's column lookups share: a context matches a name node when the
- * engine's name rules (case, quoting) say their names are equal.
+ * Name tests the Sybase binder's lookups share: a context matches a name node when the engine's
+ * name rules (case, quoting) say their names are equal; the UNPIVOT column test ignores case.
  */
+using System;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces;
 
@@ -11,4 +12,7 @@ public partial class SybaseBinder
 {
     private bool MatchesName(ContextInfo info, INameNode name)
         => info != null && name != null && Engine.NamesMatch(info.Name, name.FullName2);
+
+    private static bool MatchesNameIgnoreCase(INameNode name, ContextInfo info)
+        => info != null && name != null && string.Equals(info.Name.Name, name.FullName2.Name, StringComparison.OrdinalIgnoreCase);
 }

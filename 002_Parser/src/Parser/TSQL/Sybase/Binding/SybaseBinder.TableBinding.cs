@@ -331,8 +331,9 @@ public partial class SybaseBinder
     /// </summary>
     ContextInfo BindTableDefinition( ContextInfo target, ColumnDefinitionNode2 c)
     {
-        var dataType = (DataTypeSpecifier)c.DataType;
-        ContextInfo columnType = ResolveDataType( dataType);
+        // The Sybase parser gives its column types as DataTypeSpec nodes.
+        var dataType = c.DataType as DataTypeSpec;
+        ContextInfo columnType = BindDataType( dataType);
         if( columnType is not TypeContextInfo)
         {
             MetaDataType metaType;
@@ -343,9 +344,9 @@ public partial class SybaseBinder
                 var omniType = AstConverter.ToOmniType( dataType.GetDataType());
                 // An absent child yields null precision or scale. The explicit cast to int? drops
                 // any fractional part.
-                int? precision = (int?)dataType.FirstChild?.AsDecimal();
-                int? scale = (int?)dataType.SecondChild?.AsDecimal();
-                metaType = new MetaDataType( omniType, precision, scale, dataType.TypeName?.FullName2);
+                int? precision = (int?)dataType.FirstChild?.AsDecimalValue();
+                int? scale = (int?)dataType.SecondChild?.AsDecimalValue();
+                metaType = new MetaDataType( omniType, precision, scale, dataType.FirstName?.FullName2);
             }
 
             // If no meta type results, columnType is null and the member is created untyped. The
@@ -462,12 +463,12 @@ public partial class SybaseBinder
     {
         if( a == null)
             return;
-        BindCteList( a.WithClause);
+        BindDataSets( a.WithClause);
         BindQueryOptions( a.QueryOption);
-        BindDataSets( a.SelectClause, true);
+        BindQueryBlock( a.SelectClause, true);
     }
 
-    void BindCteList( ListNode a)
+    void BindDataSets( ListNode a)
     {
         if( a == null)
             return;
@@ -488,7 +489,7 @@ public partial class SybaseBinder
         else
             cte.AddItems( BuildQueryContexts( a.Value));
         // The body is bound in a child scope whose declarations are discarded on leaving.
-        BindDataSets( a.Value, false);
+        BindQueryBlock( a.Value, false);
     }
 
     /// <summary>
@@ -496,7 +497,7 @@ public partial class SybaseBinder
     /// then gets its own fresh child of the same outer scope, so declarations from one term are not
     /// visible in the next. keepDeclarations applies only to the body's scope.
     /// </summary>
-    void BindDataSets( QueryExpressionNode a, bool keepDeclarations)
+    void BindQueryBlock( QueryExpressionNode a, bool keepDeclarations)
     {
         var outer = Scope;
         Scope = outer.Enter();
@@ -504,7 +505,7 @@ public partial class SybaseBinder
         {
             BindQueryBody( a.Body);
             if( a.Clause != null)
-                BindPredictArgs( a.Clause);
+                BindSelectItems( a.Clause);
         }
         finally
         {
@@ -525,7 +526,7 @@ public partial class SybaseBinder
     }
 
     void BindQueryTerm( JoinClause2 a)
-        => BindDataSets( a.Source, false);
+        => BindQueryBlock( a.Source, false);
 
     /// <summary>
     /// Recurses through Inner4 until a node with Query is found. Clauses are then bound as query
@@ -659,20 +660,20 @@ public partial class SybaseBinder
                         AddError( new SemanticError( $"{StringResolver.GetString( -322668014)}{declaration.Identifier}", declaration.TextRange));
 
                     var variable = Scope.Declare( declaration.Identifier, ContextType.Variable, declaration);
-                    var dataType = (DataTypeSpecifier)declaration.DataType;
+                    var dataType = (DataTypeSpec)declaration.DataType;
                     // A table-typed variable gets one item per ColumnDefinition argument, resolved
                     // from its DefaultValue. User-defined types add the type's items only when the
                     // name resolves to a Type context. Other data types add no items.
                     switch( dataType.GetDataType())
                     {
                         case DataType.Table:
-                            foreach( var column in dataType.Arguments
+                            foreach( var column in dataType.Columns
                                          .Where( item => item.GetItemType() == TableItemType.ColumnDefinition)
                                          .Select( item => item.DefaultValue))
                             {
                                 variable.AddItem( BindDeclaration( column));
                             }
-                            foreach( OptionedNode constraint in dataType.Arguments
+                            foreach( OptionedNode constraint in dataType.Columns
                                          .Where( item => item.GetItemType() == TableItemType.Constraint)
                                          .Select( item => item.Options))
                             {
@@ -683,10 +684,10 @@ public partial class SybaseBinder
                             }
                             break;
                         case DataType.UserDefined:
-                            var type = FindObjectByName( dataType.TypeName);
+                            var type = FindObjectByName( dataType.FirstName);
                             if( type != null && type.Type == ContextType.Type)
                             {
-                                DefineReference( dataType.TypeName, ContextType.Type, declaration, type);
+                                DefineReference( dataType.FirstName, ContextType.Type, declaration, type);
                                 variable.AddItems( type.Items);
                             }
                             break;
@@ -721,5 +722,15 @@ public partial class SybaseBinder
             Scope = outer;
         }
     }
+    /// <summary>
+    /// A constraint's ON clause: the file group is declared, and the partition column when given.
+    /// </summary>
+    void DeclareAliasPair( RangePairNode pair)
+    {
+        Scope.Declare( pair.Upper, ContextType.FileGroup);
+        if( pair.Lower != null)
+            Scope.Declare( pair.Lower, ContextType.PartitionColumn);
+    }
+
     #endregion DECLARATION BINDING
 }

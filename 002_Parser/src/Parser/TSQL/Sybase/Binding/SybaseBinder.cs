@@ -125,12 +125,12 @@ public partial class SybaseBinder : BaseBinder
     /// </summary>
     private ContextInfo[] BuildQuerySpecContexts(QuerySpecification a)
     {
-        List<ContextInfo> members = [];
-        // Passed by reference to AddMemberContext, so any change it makes carries over to the
+        // Passed by reference to AddMemberContext, so the unnamed-item counter carries over to the
         // following unnamed items instead of restarting at 1.
-        int anonymousCounter = 1;
+        ProcessingState state = new() { Members = [], Query = a, Binder = this, AnonymousCounter = 1 };
+        List<ContextInfo> members = state.Members;
 
-        foreach (AssignmentNode2 item in a.SelectClause.Items)
+        foreach (AssignmentNode2 item in a.SelectClause.Nodes)
         {
             if (item.Target != null || item.DataType != null)
             {
@@ -143,14 +143,12 @@ public partial class SybaseBinder : BaseBinder
                 // AddMemberContext rather than getting a base-type column here.
                 if (type == null || type.Type == OmniType.UserDefinedType)
                 {
-                    AddMemberContext(item, name, a, members, ref anonymousCounter);
+                    AddMemberContext(item, name, ref state);
                 }
                 else
                 {
                     TypeContextInfo typeInfo = TypeContextInfo.BuildFromMetadataType(type, null, TypeType.BaseTypeDerivation);
-                    // The SelectColumn values are converted through byte from the ResolvedKinds
-                    // and ContextTypes enums into the enum types the constructor takes.
-                    MemberContextInfo info = new(SimpleName.Create(name).FullName2, (ResolvedKind)(byte)ResolvedKinds.SelectColumn, typeInfo, (ContextType)(byte)ContextTypes.SelectColumn, null);
+                    MemberContextInfo info = new(SimpleName.Create(name).FullName2, ResolvedKind.Column, typeInfo, ContextType.Column, null, null);
 
                     // A resolved name is linked to its source info, so later lookups on this
                     // column can reach the original definition.
@@ -164,7 +162,7 @@ public partial class SybaseBinder : BaseBinder
             }
             else
             {
-                AddMemberContext(item, null, a, members, ref anonymousCounter);
+                AddMemberContext(item, null, ref state);
             }
         }
 
@@ -452,12 +450,12 @@ public partial class SybaseBinder : BaseBinder
                 {
                     // Functions in this group take the type of their first argument. An unlisted
                     // function name yields null, and AddMemberContext then handles the column.
-                    return GetMetaDataType(function.Options[0].Expression);
+                    return GetMetaDataType(function.Options[0].Operand);
                 }
 
                 if (Matches(-322561889))
                 {
-                    return GetMetaDataType(function.Options[1].Expression);
+                    return GetMetaDataType(function.Options[1].Operand);
                 }
 
                 if (Matches(-322550968, -322443282, -322551000, -322550950))
@@ -499,11 +497,11 @@ public partial class SybaseBinder : BaseBinder
 
         MetaDataType metaData = new()
         {
-            Type = AstConverter.ToOmniType(spec.GetDataType())
+            Type = AstConverter.ToOmniType(spec.GetDataType()),
+            UserDefinedName = spec.FirstName?.FullName2,
+            Precision = (int?)spec.FirstChild?.AsDecimalValue(),
+            Scale = (int?)spec.SecondChild?.AsDecimalValue()
         };
-        metaData.UserDefinedName = spec.FirstName?.FullName2;
-        metaData.Precision = (int?)spec.FirstChild?.AsDecimalValue();
-        metaData.Scale = (int?)spec.SecondChild?.AsDecimalValue();
 
         return metaData;
     }
