@@ -597,7 +597,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
     /// <summary>
     /// Reads statements until the input ends or a stop token is next. The stop tokens are AS, END
-    /// not followed by CONVERSATION, and BEGIN followed by PROCEDURE, FUNCTION or TRIGGER. Stop
+    /// not followed by CONVERSATION, GO (the batch separator) and BEGIN followed by PROCEDURE, FUNCTION or TRIGGER. Stop
     /// tokens are not consumed, so the caller can read them. The method always returns true, and a
     /// statement that fails to parse is skipped instead of ending the block.
     /// </summary>
@@ -613,6 +613,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             // Checking the stop tokens before ParseStmt keeps the enclosing construct's END, or
             // the next routine's BEGIN PROCEDURE, from being parsed as a statement.
             if (AheadIsTokenSequence(TokenId.As)
+                || AheadIsTokenSequence(TokenId.Go)
                 || (AheadIsTokenSequence(TokenId.End) && !AheadTwoIs(TokenId.Conversation))
                 || (AheadIsTokenSequence(TokenId.Begin) && AheadSecondIsAnyOf(new[]
                 {

@@ -18,10 +18,7 @@ internal sealed partial class AlterStatementParser3
     private bool ParseCreateFullTextCatalog(out RowSourceStatement node) => ParseStatementText(new RowSourceStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateFullTextIndex(out ExecuteStatement2 node) => ParseStatementText(new ExecuteStatement2(LookAheadToken.TextRange), false, out node);
     private bool ParseCreateRouteDefinition(out MergeStatement3 node) => ParseStatementText(new MergeStatement3(LookAheadToken.TextRange), false, out node);
-    private bool ParseCreateTriggerDefinition(out CreateTriggerStatement node) => ParseStatementText(new CreateTriggerStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseCreateType(out AlterColumnStatement node) => ParseStatementText(new AlterColumnStatement(LookAheadToken.TextRange), false, out node);
     private bool ParseSchemaElementStatement(out SchemaElementStatement node) => ParseStatementText(new SchemaElementStatement(LookAheadToken.TextRange), false, out node);
-    private bool ParseMergeStatement(out MergeStatement8 node) => ParseStatementText(new MergeStatement8(LookAheadToken.TextRange), false, out node);
     private bool ParseAddDropSignatureStmt(out ClauseNode3 node) => ParseStatementText(new ClauseNode3(LookAheadToken.TextRange), false, out node);
     private bool ParseSymmetricKeyStatement(out ChildStatement3 node) => ParseStatementText(new ChildStatement3(LookAheadToken.TextRange), false, out node);
     private bool ParseAuditOption(out AuditOptionClause node) => ReadItemText(new AuditOptionClause(LookAheadToken.TextRange), out node);
@@ -60,7 +57,6 @@ internal sealed partial class AlterStatementParser3
     private bool ParseNextValueFor(out ExpressionPairNode node) => ReadCallText(new ExpressionPairNode(LookAheadToken.TextRange), out node);
     private bool ParseGetConversationGroup(out TwoPartStatement2 node) => ReadCallText(new TwoPartStatement2(LookAheadToken.TextRange), out node);
     private bool ParseSystemFunctionValue(out WrappedExpressionNode node) => ReadWordText(new WrappedExpressionNode(LookAheadToken.TextRange), out node);
-    private bool ParseMergeUsingClause(out DeclaredTypeNode node) => ReadItemText(new DeclaredTypeNode(LookAheadToken.TextRange), out node);
     private bool ParseFileSpec(out SizeOptionsNode node) => ReadParenthesizedText(new SizeOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseFileSpec(out SizeSpecNode2 node) => ReadParenthesizedText(new SizeSpecNode2(LookAheadToken.TextRange), out node);
     private bool ParseQueryOption(out QueryOptionsNode node) => ReadItemText(new QueryOptionsNode(LookAheadToken.TextRange), out node);

@@ -136,4 +136,118 @@ public class SybaseTests
              ("dbo.missing_table", Parser.Base.Binding.InvalidReferenceType.Object, "dbo.missing_table")],
             unresolved.Select(u => (u.Reference.ToString(), u.Type, sql.Substring(u.Range.Offset, u.Range.Length))));
     }
+
+    [Fact]
+    public void ParseScript_reads_a_merge_into_its_target_source_and_when_clauses()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "MERGE INTO t1 AS d USING t2 s ON d.id = s.id\n"
+            + "WHEN MATCHED AND s.q > 0 THEN UPDATE SET d.q = s.q, d.n += 1\n"
+            + "WHEN NOT MATCHED THEN INSERT (id, q) VALUES (s.id, s.q)\n"
+            + "WHEN NOT MATCHED BY SOURCE THEN DELETE\n"
+            + "GO\n"
+            + "SELECT 1");
+
+        Assert.Equal(3, unit.Statements.Count);
+        var merge = Assert.IsType<MergeStatement8>(unit.Statements[0]);
+        Assert.Equal(("t1", "d"), (merge.Source.ObjectIdentifier.Name, merge.Subquery.Name));
+        Assert.Equal("t2", Assert.IsType<NamedObjectReference>(merge.Predicate.TableReference).Name.ObjectIdentifier.Name);
+        Assert.Equal(OperatorType.Equality, Assert.IsType<BinaryExpression2>(merge.Alias).GetOperatorType());
+        Assert.Equal([MergeMatchType.Matched, MergeMatchType.NotMatchedByTarget, MergeMatchType.NotMatchedBySource],
+            merge.Actions.Select(a => a.GetMatchType()));
+
+        var update = Assert.Single(merge.Actions[0].MatchedActions);
+        Assert.Equal([AssignmentOperatorType.Assignment, AssignmentOperatorType.AdditionAssignment],
+            update.Actions.Select(a => a.GetOperatorType()));
+        var insert = merge.Actions[1].Condition;
+        Assert.Equal(["id", "q"], insert.Columns.Select(c => c.ObjectIdentifier.Name));
+        Assert.Equal(2, insert.Actions.Count);
+        Assert.Equal(MergeMatchedType.Delete, Assert.Single(merge.Actions[2].NotMatchedActions).GetMatchedType());
+    }
+
+    [Fact]
+    public void ParseScript_reads_a_create_trigger_with_its_table_events_and_body()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE TRIGGER dbo.tr1 ON dbo.t1 FOR INSERT, UPDATE AS\n"
+            + "  UPDATE t1 SET q = 0 WHERE id = 1\n"
+            + "  SELECT 1\n"
+            + "GO\n"
+            + "CREATE TRIGGER tr2 ON t1 AFTER DELETE AS BEGIN SELECT 2 END");
+
+        var trigger = Assert.IsType<CreateTriggerStatement>(unit.Statements[0]);
+        Assert.Equal(("dbo", "tr1"), (trigger.Name.SchemaIdentifier.Name, trigger.Name.ObjectIdentifier.Name));
+        Assert.Equal("t1", trigger.Owner.ObjectIdentifier.Name);
+        Assert.Equal((TriggerOnType.Object, TriggerType.For), (trigger.GetTriggerOnType(), trigger.GetTriggerType()));
+        Assert.Equal([TriggerEventType.Insert, TriggerEventType.Update], trigger.Attributes.Select(e => e.GetEventType()));
+        Assert.Equal(2, trigger.BodyStatements.Count);
+        Assert.IsType<UpdateStatement2>(trigger.BodyStatements[0]);
+
+        // A body that is one BEGIN ... END block keeps the block's statements.
+        var second = Assert.IsType<CreateTriggerStatement>(unit.Statements[2]);
+        Assert.Equal(TriggerType.After, second.GetTriggerType());
+        Assert.IsType<SelectStatement>(Assert.Single(second.BodyStatements));
+    }
+
+    [Fact]
+    public void ParseScript_reads_a_create_type_from_a_base_type_and_as_a_table()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE TYPE dbo.amount FROM DECIMAL(10, 2) NOT NULL\n"
+            + "GO\n"
+            + "CREATE TYPE rows AS TABLE (id INT NOT NULL, name VARCHAR(10))");
+
+        var scalar = Assert.IsType<AlterColumnStatement>(unit.Statements[0]);
+        Assert.Equal("amount", scalar.NameNode.ObjectIdentifier.Name);
+        Assert.Equal((TypeType.BaseTypeDerivation, DataType.Decimal, true),
+            (scalar.GetTypeKind(), scalar.Definition.GetDataType(), scalar.GetNullable()));
+
+        var table = Assert.IsType<AlterColumnStatement>(unit.Statements[2]);
+        Assert.Equal(TypeType.Table, table.GetTypeKind());
+        Assert.Equal(2, table.Attributes.Count);
+    }
+
+    [Fact]
+    public void A_declare_ends_at_its_last_variable_before_go_or_the_next_statement()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "DECLARE @x INT, @y VARCHAR(10) = 'a'\n"
+            + "GO\n"
+            + "BEGIN\n"
+            + "  DECLARE @a INT\n"
+            + "  SELECT @a = 1\n"
+            + "END");
+
+        Assert.Equal(3, unit.Statements.Count);
+        var declare = Assert.IsType<DeclareVariableStatement>(unit.Statements[0]);
+        Assert.Equal(["@x", "@y"], declare.Declarations.Select(d => d.Identifier.Name));
+        Assert.IsType<QuotedStringLiteral>(declare.Declarations[1].Value);
+        var block = Assert.IsType<StatementBlock3>(unit.Statements[2]);
+        Assert.Equal(2, block.Statements.Count);
+        Assert.IsType<SelectStatement>(block.Statements[1]);
+    }
+
+    [Fact]
+    public void Go_ends_a_procedure_body()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("CREATE PROCEDURE p AS SELECT 1\nGO\nSELECT 2");
+
+        Assert.Equal(3, unit.Statements.Count);
+        Assert.Single(Assert.IsType<CreateProcedureStatement>(unit.Statements[0]).Statements);
+        Assert.IsType<SelectStatement>(unit.Statements[2]);
+    }
+
+    [Fact]
+    public void SybaseBinder_does_not_name_an_unknown_column_after_a_procedure_parameter()
+    {
+        const string sql = "CREATE PROCEDURE p2 @a INT AS SELECT id FROM t1 WHERE id = @a";
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(sql);
+        var binder = new Parser.TSQL.Sybase.Binding.SybaseBinder();
+
+        Assert.True(binder.Bind(unit));
+        var unresolved = binder.GetUnresolvedReferences(unit.Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>().ToArray());
+
+        // t1 is declared nowhere, so it and its column are unknown; the parameter @a resolves.
+        Assert.Equal(["id", "t1", "id"], unresolved.Select(u => u.Reference.ToString()));
+    }
 }

@@ -642,7 +642,8 @@ public abstract class BaseBinder : IBinder
 	/// <summary>
 	/// When a column cannot be found, it is attributed to the only entry in scope, or failing that
 	/// to the only CTE; e.g. a single alias "o" and column "x" logs "o.x", while two entries and
-	/// two CTEs log nothing and return false.
+	/// two CTEs log nothing and return false. Variables and parameters hold no columns and are
+	/// not counted.
 	/// </summary>
 	protected bool LogMissingAutomaticallyQualifiedColumn(IFullName fname)
 	{
@@ -654,6 +655,8 @@ public abstract class BaseBinder : IBinder
 
 		foreach (var info in this.Scope.EnumerateAll())
 		{
+			if (info.Type is ContextType.Variable or ContextType.Parameter)
+				continue;
 			count++;
 			if (count == 1)
 			{
