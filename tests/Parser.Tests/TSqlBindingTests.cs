@@ -33,6 +33,30 @@ public class TSqlBindingTests
     }
 
     [Fact]
+    public void FabricWarehouseBinder_lists_the_unresolved_columns_and_tables_of_a_script()
+    {
+        const string sql = "CREATE TABLE dbo.orders (id INT NOT NULL, amount DECIMAL(10, 2));\n"
+                         + "SELECT o.id, o.amount, discount FROM dbo.orders o WHERE o.id > 1;\n"
+                         + "UPDATE dbo.orders SET amount = 0 WHERE id = 2;\n"
+                         + "SELECT x FROM dbo.missing_table;\n"
+                         + "DELETE FROM dbo.missing_table;";
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(sql);
+        var binder = new Parser.TSQL.FabricWarehouse.Binding.FabricWarehouseBinder();
+
+        Assert.True(binder.Bind(unit));
+        Assert.Equal(0, binder.SuppressedBindFailures);
+        var unresolved = binder.GetUnresolvedReferences(unit.Statements.Cast<IStatement>().ToArray());
+
+        // The declared table's columns resolve; the unknown column does not, and the unknown table is named
+        // under the column read from it (a FROM source is declared whether found or not) and as the DELETE target.
+        Assert.Equal(
+            [("discount", InvalidReferenceType.Column, "discount"),
+             ("dbo.missing_table.x", InvalidReferenceType.Column, "x"),
+             ("dbo.missing_table", InvalidReferenceType.Reference, "dbo.missing_table")],
+            unresolved.Select(u => (u.Reference.ToString(), u.Type, sql.Substring(u.Range.Offset, u.Range.Length))));
+    }
+
+    [Fact]
     public void RefactorToSynapse_edits_only_the_query_hints_synapse_lacks()
     {
         const string sql = "CREATE PROCEDURE dbo.p AS BEGIN SELECT id FROM dbo.orders WHERE id > 1 OPTION (MAXDOP 1); SELECT id FROM dbo.orders OPTION (HASH JOIN) END;";

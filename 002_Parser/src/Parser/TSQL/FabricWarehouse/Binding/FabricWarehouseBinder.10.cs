@@ -54,7 +54,7 @@ public partial class FabricWarehouseBinder : BaseBinder
           return restrictions;
      }
 
-     public static IReadOnlyList<string> UnsupportedStatementKinds { get { return apcy; } }
+     public static IReadOnlyList<string> UnsupportedStatementKinds { get { return s_leftoverStatements; } }
 
      public static IReadOnlyList<string> SynapseLeftoverStatementKinds { get { return ReservedWordTexts; } }
 
@@ -93,7 +93,7 @@ public partial class FabricWarehouseBinder : BaseBinder
           // numbering runs across the whole select list.
           int randomIdGenerator = 1;
 
-          foreach (AssignmentNode2 assignment in querySpec.SelectClause.Items)
+          foreach (AssignmentNode2 assignment in querySpec.SelectClause.Nodes)
           {
                SimpleName target = assignment.Target;
 
@@ -379,7 +379,7 @@ public partial class FabricWarehouseBinder : BaseBinder
                // Unsupported kinds are checked before leftover kinds, so a name in both sets is
                // reported only as unsupported; the suggestion comes from ObjectNameRewrites and is
                // null when the kind has no entry.
-               if (UnsupportedStatementKindSet.Contains(kind))
+               if (s_unsupportedStatementKinds.Contains(kind))
                {
                     restrictions.Add(new FabricWarehouseRestriction(RestrictionKind.UnsupportedStatement, StringResolver.GetString(-322488238), node.TextRange,
                          kind + StringResolver.GetString(-322488249), ObjectNameRewrites.GetValueOrDefault(kind)));
@@ -464,16 +464,16 @@ public partial class FabricWarehouseBinder : BaseBinder
           private void AddTypeRestriction(SimpleName name, DataTypeReference type, TextRange range)
           {
                // A null type, or one in SupportedDataTypes, gives no finding; a missing name is
-               // replaced by fixed text, and the suggestion is null when DataTypeSuggestions has
+               // replaced by fixed text, and the suggestion is null when s_unsupportedDataTypeMessages has
                // none.
                if (type == null) { return; }
                if (SupportedDataTypes.Contains(type.GetDataType())) { return; }
 
                string columnName = name?.Name ?? StringResolver.GetString(-322487287);
 
-               restrictions.Add(new FabricWarehouseRestriction(RestrictionKind.UnsupportedDataType, StringResolver.GetString(-322487239), range,
+               restrictions.Add(new FabricWarehouseRestriction(RestrictionKind.UnsupportedColumnType, StringResolver.GetString(-322487239), range,
                     $"{StringResolver.GetString(-322487254)}{columnName}{StringResolver.GetString(-322487203)}{type.GetDataType()}{StringResolver.GetString(-322487217)}",
-                    DataTypeSuggestions.GetValueOrDefault(type.GetDataType())));
+                    s_unsupportedDataTypeMessages.GetValueOrDefault(type.GetDataType())));
           }
 
           private void AddDataTypeRestriction(AlterColumnPrecisionNode alter)
@@ -484,12 +484,12 @@ public partial class FabricWarehouseBinder : BaseBinder
                string typeName = alter.NewTypeNode?.Name;
 
                if (string.IsNullOrEmpty(typeName)) { return; }
-               if (SupportedDataTypeNames.Contains(typeName)) { return; }
+               if (s_supportedDataTypeNames.Contains(typeName)) { return; }
                if (!DataTypeByName.TryGetValue(typeName, out DataType dataType)) { return; }
 
-               restrictions.Add(new FabricWarehouseRestriction(RestrictionKind.UnsupportedDataType, StringResolver.GetString(-322487239), alter.TextRange,
+               restrictions.Add(new FabricWarehouseRestriction(RestrictionKind.UnsupportedColumnType, StringResolver.GetString(-322487239), alter.TextRange,
                     $"{StringResolver.GetString(-322486371)}{alter.OldTypeNode?.Name ?? StringResolver.GetString(-322487287)}{StringResolver.GetString(-322486394)}{typeName}{StringResolver.GetString(-322486345)}",
-                    DataTypeSuggestions.GetValueOrDefault(dataType)));
+                    s_unsupportedDataTypeMessages.GetValueOrDefault(dataType)));
           }
 
           private void AddFunctionRestriction(QueryOptionsNode options)
@@ -514,9 +514,9 @@ public partial class FabricWarehouseBinder : BaseBinder
                if (type == null) { return; }
                if (SupportedDataTypes.Contains(type.GetDataType())) { return; }
 
-               restrictions.Add(new FabricWarehouseRestriction(RestrictionKind.UnsupportedCast, StringResolver.GetString(-322486489), type.TextRange,
+               restrictions.Add(new FabricWarehouseRestriction(RestrictionKind.UnsupportedCastTarget, StringResolver.GetString(-322486489), type.TextRange,
                     $"{context}{StringResolver.GetString(-322486440)}{type.GetDataType()}{StringResolver.GetString(-322488249)}",
-                    DataTypeSuggestions.GetValueOrDefault(type.GetDataType())));
+                    s_unsupportedDataTypeMessages.GetValueOrDefault(type.GetDataType())));
           }
 
           private void AddTempTableRestriction(FullyQualifiedNameNode name)

@@ -24,17 +24,17 @@ public partial class FabricWarehouseBinder : BaseBinder
     /// <summary>
     /// Read access to the shared master context.
     /// </summary>
-    public static FabricWarehouseContextManager SharedMasterContext => aonm.Value;
+    public static FabricWarehouseContextManager SharedMasterContext => s_contextDefinitions.Value;
 
     /// <summary>
     /// Static factory that builds the context from scratch: a manager over a new semantic engine,
-    /// named from Util.DatabaseName, then filled with the objects BuildMasterContext returns. It
+    /// named master, then filled with the objects BuildMasterContext returns. It
     /// reads no binder state, so the result is the same whichever binder or thread asks for it.
     /// </summary>
     private static FabricWarehouseContextManager CreateMasterContext()
     {
         var cm = new FabricWarehouseContextManager(new FabricWarehouseSemanticSqlEngine(), default(IdentifierComparisonMode));
-        cm.SetDatabaseName(Util.DatabaseName);
+        cm.SetDatabaseName("master");
 
         cm.AddObjects(BuildMasterContext());
         // Freeze is called only after AddObjects has received the full set from
@@ -494,19 +494,19 @@ public partial class FabricWarehouseBinder : BaseBinder
         switch (statement.GetRenameKind())
         {
             case RenameType.Database:
-                statement.TableClause.Resolve(ResolvedKind.DatabaseName, ContextType.Database);
-                statement.ColumnClause.Resolve(ResolvedKind.DatabaseName, ContextType.Database);
+                ResolveNameAs(statement.TableClause, ResolvedKind.DatabaseName, ContextType.Database);
+                ResolveNameAs(statement.ColumnClause, ResolvedKind.DatabaseName, ContextType.Database);
                 break;
             case RenameType.Table:
                 // ResolveObjectName receives the whole statement along with the name, unlike the
-                // direct Resolve calls beside it, which get only a kind and a context type.
+                // direct ResolveNameAs calls beside it, which get only a kind and a context type.
                 ResolveObjectName(statement.NewName, statement);
-                statement.OldName.Resolve(ResolvedKind.Reference, ContextType.Table);
+                ResolveNameAs(statement.OldName, ResolvedKind.Reference, ContextType.Table);
                 break;
             case RenameType.TableColumn:
                 ResolveObjectName(statement.TargetName, statement);
-                statement.SchemaClause.Resolve(ResolvedKind.Reference, ContextType.TableColumn);
-                statement.ObjectTypeClause.Resolve(ResolvedKind.Reference, ContextType.TableColumn);
+                ResolveNameAs(statement.SchemaClause, ResolvedKind.Reference, ContextType.TableColumn);
+                ResolveNameAs(statement.ObjectTypeClause, ResolvedKind.Reference, ContextType.TableColumn);
                 break;
             // Any other kind throws before anything is resolved. BindStatementBody catches the
             // exception, so the statement is left with none of its names resolved.
@@ -657,7 +657,7 @@ public partial class FabricWarehouseBinder : BaseBinder
                 BindDbReindexStatement(statement.Column);
                 break;
             case DbccType.DllNameFree:
-                BindDllNameFreeStatement(statement.Status);
+                BindDllNameFreeStatement((DbccDllNameFreeOption)statement.Status);
                 break;
             case DbccType.DropCleanBuffers:
                 BindDropCleanBuffersStatement(statement.Result);
@@ -702,7 +702,7 @@ public partial class FabricWarehouseBinder : BaseBinder
                 BindShrinkFileStatement(statement.SecurityTarget);
                 break;
             case DbccType.SqlPerf:
-                BindSqlPerfStatement(statement.SecurityFilter);
+                BindSqlPerfStatement((WrapperNode7)statement.SecurityFilter);
                 break;
             case DbccType.TraceOff:
                 BindTraceOffStatement(statement.SecurityRole);

@@ -30,12 +30,12 @@ namespace Parser.TSQL.FabricWarehouse.Binding
     {
         private void BindSingleExpression(CheckConstraintsStatement node)
         {
-            BindNode(node.Expression);
+            BindNode(node.Target);
         }
 
-        private void BindValueExpression(ValueNode node)
+        private void BindValueExpression(ChildAndListNode node)
         {
-            BindNode(node.Value);
+            BindNode(node?.Single);
         }
 
         private void BindDefaultExpression(SingleChildNode node)
@@ -295,9 +295,9 @@ namespace Parser.TSQL.FabricWarehouse.Binding
             // even when the target turns out to be unknown.
             var target = FindObjectByName(statement.Target);
             BindSelectStatement(statement.Source);
-            // The chain from Source down to SelectList.Items is dereferenced without null checks,
-            // so the source must be a plain query with a specification.
-            var windowExpressions = statement.Source.Query.QueryBody.Specification.SelectList.Items.ToArray();
+            // The chain from Source down to the select list's Nodes is dereferenced without null
+            // checks, so the source must be a plain query with a specification.
+            var windowExpressions = statement.Source.SelectClause.Body.Query.SelectClause.Nodes.ToArray();
             if (target == null)
                 return;
 
@@ -342,12 +342,12 @@ namespace Parser.TSQL.FabricWarehouse.Binding
 
         private void BindDmlStatement(MergeStatement8 statement)
         {
-            // The InsertedRow and DeletedRow pseudo-tables (nameof yields exactly those strings)
+            // The inserted and deleted pseudo-tables (the names the sibling binders declare)
             // are declared in the current scope before any clause is bound, so clause expressions
             // can refer to them. They point to whatever FindObjectByName returned for Source.
             var sessionInfo = FindObjectByName(statement.Source);
-            DeclarePseudoTableReference(nameof(DbaEngine.InsertedRow), sessionInfo, statement);
-            DeclarePseudoTableReference(nameof(DbaEngine.DeletedRow), sessionInfo, statement);
+            DeclarePseudoTableReference(StringResolver.GetString(-322667777), sessionInfo, statement);
+            DeclarePseudoTableReference(StringResolver.GetString(-322667794), sessionInfo, statement);
 
             // The source and its alias from Subquery are put in scope before the remaining
             // clauses, which may refer to either name.
@@ -493,9 +493,9 @@ namespace Parser.TSQL.FabricWarehouse.Binding
             BindIdentifier(node.Lead);
             BindColumnReference(node.Tail);
 
-            // Concat is declared in the current scope as an aggregate function before the items
-            // are bound, so items that call it can resolve; nameof supplies the string Concat.
-            Scope.Declare(nameof(CoreEngine.Concat), ContextType.AggregateFunction, null);
+            // The name the sibling binders declare here is declared in the current scope as an
+            // aggregate function before the items are bound, so items that call it can resolve.
+            Scope.Declare(StringResolver.GetString(-322667808), ContextType.AggregateFunction, null);
 
             // Each item is bound with ColumnAlias as its context type.
             foreach (var id in node.FirstItems)
@@ -533,25 +533,26 @@ namespace Parser.TSQL.FabricWarehouse.Binding
 
         private void BindBatchStatements(DropIndexStatement statement)
         {
+            // Each item binds as in the Synapse binder: with an End name, the index named by
+            // Start's object part is looked up under End, Start is defined as an Index reference
+            // to the result, and End itself is resolved. Without End, Start must carry a schema
+            // part, and the owner name is Start's full name shifted right. A Start with neither
+            // gets no reference.
             statement.Items.ForEach(
                 item =>
                     {
-                        SimpleName name = null;
-                        // A ClassName is used as it is. Otherwise a new SimpleName is built from
-                        // the last part of MethodName's full name and declared in scope as
-                        // External, so MethodName must be set whenever ClassName is null.
-                        if (item.ClassName != null)
+                        if (item.End != null)
                         {
-                            name = item.ClassName;
+                            ContextInfo index = FindSubObject(item.End.FullName2, item.Start.GetObjectName4());
+                            DefineReference(item.Start, ContextType.Index, statement, index);
+                            ResolveObjectName(item.End, statement);
+                            return;
                         }
-                        else
+                        if (item.Start.HasSchema())
                         {
-                            name = new SimpleName(item.MethodName.FullName2.Name, item.MethodName.FullName2);
-                            name.Info = Scope.Declare(name, ContextType.External, null);
+                            ContextInfo index = FindSubObject(item.Start.FullName2.ShiftedRight(), item.Start.GetObjectName4());
+                            DefineReference(item.Start, ContextType.Index, statement, index);
                         }
-                        // Either way, the name is registered through Proxy as a runtime assembly
-                        // method, tagged with the current file's full name.
-                        Proxy.Reference(name, ResolvedKind.RuntimeMethod, ContextType.AssemblyMethod, FileContext.FullName);
                     });
         }
 
@@ -662,7 +663,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
             if (table == null) return;
 
             // The set removes duplicates so each pseudo-table is declared once. For example,
-            // events Insert and Update yield InsertedRow and DeletedRow with one declaration each,
+            // events Insert and Update yield inserted and deleted with one declaration each,
             // not three.
             var scripts = new HashSet<string>();
             foreach (var et in statement.Attributes)
@@ -670,16 +671,16 @@ namespace Parser.TSQL.FabricWarehouse.Binding
                 switch (et.GetEventType())
                 {
                     case TriggerEventType.Delete:
-                        scripts.Add(nameof(DbaEngine.DeletedRow));
+                        scripts.Add(StringResolver.GetString(-322667794));
                         break;
 
                     case TriggerEventType.Insert:
-                        scripts.Add(nameof(DbaEngine.InsertedRow));
+                        scripts.Add(StringResolver.GetString(-322667777));
                         break;
 
                     case TriggerEventType.Update:
-                        scripts.Add(nameof(DbaEngine.DeletedRow));
-                        scripts.Add(nameof(DbaEngine.InsertedRow));
+                        scripts.Add(StringResolver.GetString(-322667794));
+                        scripts.Add(StringResolver.GetString(-322667777));
                         break;
 
                     default:

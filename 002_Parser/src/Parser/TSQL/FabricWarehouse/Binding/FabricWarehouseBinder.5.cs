@@ -142,7 +142,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
                 = DeclareObjectAndEnterScope(a.TableName, a, ContextType.Table);
             try
             {
-            foreach (TableItem v in a.Columns.Where(x => x.GetItemType() == TableItemType.Column))
+            foreach (TableItem v in a.Columns.Where(x => x.GetItemType() == TableItemType.ColumnDefinition))
             {
                  BindColumnDefinition(info, v.DefaultValue);
             }
@@ -166,22 +166,22 @@ namespace Parser.TSQL.FabricWarehouse.Binding
                 {
                     case TableOptionType.Clustering:                     
                     {
-                        a.Storage.OrderByColumns.ForEach(BindSourceReference);
-                        a.Storage.ColumnNames.ForEach(BindIdentifier);
+                        a.Storage.Options.ForEach(BindSourceReference);
+                        a.Storage.Columns.ForEach(BindIdentifier);
                         break;
                     }
                     case TableOptionType.Distribution:
                     {
-                        BindIdentifier(a.Partition.HashColumnName);
+                        BindIdentifier(a.Partition.DistributionTarget);
     
                         break;
                     }
                     
                    case TableOptionType.Partition: 
                    {
-                      BindIdentifier(a.Distribution.PartitionedColumnName);
+                      BindIdentifier(a.Distribution.Boundary);
       
-                      BindChildNodes(a.Distribution.PartitionRangeValues);
+                      BindChildNodes(a.Distribution.Values);
                       
                       break;
                     } 
@@ -289,7 +289,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
             {
                 tableInfo = Scope.Parent?.Declare(a.TableName, a.IsTemporaryTable() ? ContextType.TemporaryTable : ContextType.Table, a);
 
-                foreach (TableItem column in a.Columns.Where(kw=>kw.GetItemType()==TableItemType.Column)) 
+                foreach (TableItem column in a.Columns.Where(kw=>kw.GetItemType()==TableItemType.ColumnDefinition)) 
                 {
                     BindColumnDefinition(tableInfo,column.DefaultValue);
                 }
@@ -309,7 +309,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
                 BindSelectStatement(a.Options);
 
                 OwnedList<AssignmentNode2> selectListItems   
-                = a.Options?.SelectClause?.Body?.Query?.SelectClause.SelectListItems;
+                = a.Options?.SelectClause?.Body?.Query?.SelectClause.Nodes;
 
                 if (selectListItems is {Count: > 0})
                 {   
@@ -344,7 +344,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
             // loop below.
             ColumnDefinitionNode2[] columns
                 = a.Columns
-                    .Where(kw=>kw.GetItemType()==TableItemType.Column)
+                    .Where(kw=>kw.GetItemType()==TableItemType.ColumnDefinition)
                     .Select(kw=>kw.DefaultValue)
                     .ToArray();
 
@@ -405,7 +405,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
                 { foreach (ConstraintEntry cr in constraint.Columns)
                   { 
                     var tableColumn
-                         = tableColumns.Where(kw=>kw.Name.FullName2.Name == cr.Constraint.FullName2.Name).FirstOrDefault();
+                         = tableColumns.Where(kw=>kw.Name.Name == cr.Constraint.FullName2.Name).FirstOrDefault();
              
                     if (tableColumn!=null)
                     {
@@ -454,11 +454,11 @@ namespace Parser.TSQL.FabricWarehouse.Binding
 
             if (body.Query != null)
             {
-                selectListItems = body.Query.SelectClause.SelectListItems.ToArray();
+                selectListItems = body.Query.SelectClause.Nodes.ToArray();
             }
             else if (body.Inner4.Query != null)
             {
-                selectListItems = body.Inner4.Query.SelectClause.SelectListItems.ToArray();
+                selectListItems = body.Inner4.Query.SelectClause.Nodes.ToArray();
             }
             else
             {
@@ -505,11 +505,11 @@ namespace Parser.TSQL.FabricWarehouse.Binding
 
             if (body.Query != null)
             {
-                selectListItems = body.Query.SelectClause.SelectListItems.ToArray();
+                selectListItems = body.Query.SelectClause.Nodes.ToArray();
             }
             else if (body.Inner4.Query != null)
             {
-                selectListItems = body.Inner4.Query.SelectClause.SelectListItems.ToArray();
+                selectListItems = body.Inner4.Query.SelectClause.Nodes.ToArray();
             }
             else
             {
@@ -611,7 +611,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
                     if (a.Options.GetDistributionType() == DistributionType.Hash)
                     {
                         SimpleName hashColumn
-                            = a.Options.HashColumns.FirstOrDefault(name => name.FullName2.Name == context.Name.FullName2.Name);
+                            = a.Options.Columns.FirstOrDefault(name => name.FullName2.Name == context.Name.Name);
 
                         if (hashColumn != null)
                         {
@@ -833,7 +833,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
                     foreach (ConstraintEntry keyColumn in a.KeyColumns)
                     {
                         ContextInfo? column
-                            = tableColumns.Where(columnName => columnName.Name.FullName2.Name == keyColumn.Constraint.FullName2.Name).FirstOrDefault();
+                            = tableColumns.Where(columnName => columnName.Name.Name == keyColumn.Constraint.FullName2.Name).FirstOrDefault();
 
                         if (column==null)
                         { continue;
@@ -849,7 +849,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
                     foreach (SimpleName includeColumn in a.IncludeColumns)
                     {
                         ContextInfo? column
-                            = tableColumns.Where(columnName => columnName.Name.FullName2.Name == includeColumn.FullName2.Name).FirstOrDefault();
+                            = tableColumns.Where(columnName => columnName.Name.Name == includeColumn.FullName2.Name).FirstOrDefault();
 
                         if (column==null)
                         { continue;
@@ -924,7 +924,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
             {
                 case ColumnConstraintType.Default:
                 { 
-                    BindNode(a.Reference.DefaultValue);
+                    BindNode(a.Reference.Option);
                     break;
                 }
                 
@@ -1099,7 +1099,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
 
             BindNode(a.ComputeClause);
 
-            foreach (AssignmentNode2 item in a.SelectClause.SelectListItems)
+            foreach (AssignmentNode2 item in a.SelectClause.Nodes)
             {
                 BindSelectItem(item, ContextType.ColumnAlias);
             }
