@@ -2,6 +2,7 @@ using System.Linq;
 using Parser.Base;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces.Ast;
+using Parser.TSQL.FabricWarehouse.Binding;
 using Xunit;
 
 namespace Parser.Tests;
@@ -54,6 +55,29 @@ public class TSqlBindingTests
              ("dbo.missing_table.x", InvalidReferenceType.Column, "x"),
              ("dbo.missing_table", InvalidReferenceType.Reference, "dbo.missing_table")],
             unresolved.Select(u => (u.Reference.ToString(), u.Type, sql.Substring(u.Range.Offset, u.Range.Length))));
+    }
+
+    [Fact]
+    public void FabricWarehouseBinder_detects_the_warehouse_restrictions_of_a_script()
+    {
+        const string sql = "CREATE TABLE dbo.t (id INT NOT NULL, name NVARCHAR(20)) WITH (DISTRIBUTION = HASH(id));\n"
+                         + "SELECT CAST(id AS MONEY) FROM other.dbo.t;\n"
+                         + "SELECT id INTO #tmp FROM dbo.t;";
+        var unit = (Parser.TSQL.FabricWarehouse.Ast.CompilationUnit)Parser.TSQL.FabricWarehouse.Api.ParseScript(sql);
+
+        var restrictions = Parser.TSQL.FabricWarehouse.Binding.FabricWarehouseBinder.DetectRestrictions(unit);
+
+        // Each finding names its kind and the text it covers; a column or cast type outside the warehouse's
+        // types carries the suggestion kept for that type (the texts are hidden strings).
+        Assert.Equal(
+            [(RestrictionKind.UnsupportedColumnType, "name NVARCHAR(20)"),
+             (RestrictionKind.SynapseLeftover, "DISTRIBUTION = HASH(id)"),
+             (RestrictionKind.UnsupportedCastTarget, "MONEY"),
+             (RestrictionKind.CrossDatabaseReference, "other.dbo.t"),
+             (RestrictionKind.TempTable, "#tmp")],
+            restrictions.Select(r => (r.Kind, sql.Substring(r.Range.Offset, r.Range.Length))));
+        Assert.NotNull(restrictions[0].Suggestion);
+        Assert.NotEqual(restrictions[0].Suggestion, restrictions[2].Suggestion);
     }
 
     [Fact]
