@@ -2,6 +2,7 @@ using System.Linq;
 using Parser.Base;
 using Parser.Base.Binding;
 using Parser.Base.Interfaces.Ast;
+using Parser.TSQL.FabricWarehouse.Binding;
 using Xunit;
 
 namespace Parser.Tests;
@@ -30,6 +31,53 @@ public class TSqlBindingTests
              ("missing_table.x", InvalidReferenceType.Column, "x"),
              ("dbo.missing_table", InvalidReferenceType.Object, "dbo.missing_table")],
             unresolved.Select(u => (u.Reference.ToString(), u.Type, sql.Substring(u.Range.Offset, u.Range.Length))));
+    }
+
+    [Fact]
+    public void FabricWarehouseBinder_lists_the_unresolved_columns_and_tables_of_a_script()
+    {
+        const string sql = "CREATE TABLE dbo.orders (id INT NOT NULL, amount DECIMAL(10, 2));\n"
+                         + "SELECT o.id, o.amount, discount FROM dbo.orders o WHERE o.id > 1;\n"
+                         + "UPDATE dbo.orders SET amount = 0 WHERE id = 2;\n"
+                         + "SELECT x FROM dbo.missing_table;\n"
+                         + "DELETE FROM dbo.missing_table;";
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(sql);
+        var binder = new Parser.TSQL.FabricWarehouse.Binding.FabricWarehouseBinder();
+
+        Assert.True(binder.Bind(unit));
+        Assert.Equal(0, binder.SuppressedBindFailures);
+        var unresolved = binder.GetUnresolvedReferences(unit.Statements.Cast<IStatement>().ToArray());
+
+        // The declared table's columns resolve; the unknown column does not, and the unknown table is named
+        // under the column read from it (a FROM source is declared whether found or not) and as the DELETE target.
+        Assert.Equal(
+            [("discount", InvalidReferenceType.Column, "discount"),
+             ("dbo.missing_table.x", InvalidReferenceType.Column, "x"),
+             ("dbo.missing_table", InvalidReferenceType.Reference, "dbo.missing_table")],
+            unresolved.Select(u => (u.Reference.ToString(), u.Type, sql.Substring(u.Range.Offset, u.Range.Length))));
+    }
+
+    [Fact]
+    public void FabricWarehouseBinder_detects_the_warehouse_restrictions_of_a_script()
+    {
+        const string sql = "CREATE TABLE dbo.t (id INT NOT NULL, name NVARCHAR(20)) WITH (DISTRIBUTION = HASH(id));\n"
+                         + "SELECT CAST(id AS MONEY) FROM other.dbo.t;\n"
+                         + "SELECT id INTO #tmp FROM dbo.t;";
+        var unit = (Parser.TSQL.FabricWarehouse.Ast.CompilationUnit)Parser.TSQL.FabricWarehouse.Api.ParseScript(sql);
+
+        var restrictions = Parser.TSQL.FabricWarehouse.Binding.FabricWarehouseBinder.DetectRestrictions(unit);
+
+        // Each finding names its kind and the text it covers; a column or cast type outside the warehouse's
+        // types carries the suggestion kept for that type (the texts are hidden strings).
+        Assert.Equal(
+            [(RestrictionKind.UnsupportedColumnType, "name NVARCHAR(20)"),
+             (RestrictionKind.SynapseLeftover, "DISTRIBUTION = HASH(id)"),
+             (RestrictionKind.UnsupportedCastTarget, "MONEY"),
+             (RestrictionKind.CrossDatabaseReference, "other.dbo.t"),
+             (RestrictionKind.TempTable, "#tmp")],
+            restrictions.Select(r => (r.Kind, sql.Substring(r.Range.Offset, r.Range.Length))));
+        Assert.NotNull(restrictions[0].Suggestion);
+        Assert.NotEqual(restrictions[0].Suggestion, restrictions[2].Suggestion);
     }
 
     [Fact]
