@@ -1,18 +1,15 @@
 /*
- * One item of a Sybase CREATE TABLE (the Columns of the statement node in SybaseAstStatement.cs).
- * Its item type says which child is set: DefaultValue for a column definition, Options for a table
- * constraint, Name for an inline index, ColumnName for a column set, ColumnType for a PERIOD FOR
- * SYSTEM_TIME.
+ * One item of a Sybase CREATE TABLE (the Columns of the statement node in SybaseAstStatement.cs):
+ * a TableItem, whose generic helpers (BaseTSqlTransformations.GetIdentitySpec, CollectColumnDefaults)
+ * the Sybase refactoring calls on these lists. Its item type says which child is set: DefaultValue for
+ * a column definition, Options for a table constraint, Name for an inline index (all three TableItem's),
+ * ColumnName for a column set, ColumnType for a PERIOD FOR SYSTEM_TIME.
  */
 using Parser.Base;
 using Parser.TSQL.Base;
 
-internal sealed class TableColumnDefinition : AstNode
+internal sealed class TableColumnDefinition : TableItem
 {
-    private TableItemType _itemType;
-    private ColumnDefinitionNode2 _defaultValue;
-    private TableConstraintNode _options;
-    private TableIndexDefinition _name;
     private UnaryWrapperNode _columnName;
     private PairNode10 _columnType;
 
@@ -20,29 +17,15 @@ internal sealed class TableColumnDefinition : AstNode
     {
     }
 
-    internal TableItemType GetItemType() => _itemType;
-
-    internal void SetItemType(TableItemType value) => _itemType = value;
-
-    [Child]
-    internal ColumnDefinitionNode2 DefaultValue
+    /// <summary>
+    /// A column-definition item around <paramref name="column"/>, with no source range (the
+    /// transformations build their tables from these).
+    /// </summary>
+    internal static TableColumnDefinition Create(ColumnDefinitionNode2 column)
     {
-        get => _defaultValue;
-        set { _defaultValue = value; value?.SetParentNode(this); }
-    }
-
-    [Child]
-    internal TableConstraintNode Options
-    {
-        get => _options;
-        set { _options = value; value?.SetParentNode(this); }
-    }
-
-    [Child]
-    internal TableIndexDefinition Name
-    {
-        get => _name;
-        set { _name = value; value?.SetParentNode(this); }
+        var item = new TableColumnDefinition(TextRange.Empty) { DefaultValue = column };
+        item.SetItemType(TableItemType.ColumnDefinition);
+        return item;
     }
 
     [Child]
@@ -63,12 +46,6 @@ internal sealed class TableColumnDefinition : AstNode
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
     {
-        if (DefaultValue != null)
-            visitor.Visit(DefaultValue);
-        if (Options != null)
-            visitor.Visit(Options);
-        if (Name != null)
-            visitor.Visit(Name);
         if (ColumnName != null)
             visitor.Visit(ColumnName);
         if (ColumnType != null)

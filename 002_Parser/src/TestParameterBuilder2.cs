@@ -148,7 +148,7 @@ internal static class TestParameterBuilder2
 		string parameterName = declaration.Target.Name;
 		var referencedValues = new HashSet<string>();
 		var comparisonPredicates = from node in definition.GetAllChildrenRecursivelyOfType<CaseExpression2>()
-								   where node.ElseExpression is FullyQualifiedNameNode identifier && identifier.GetObjectName4().EqualsSimple(parameterName)
+								   where node.ElseExpression != null && IsParameter(node.ElseExpression, parameterName)
 								   select node;
 		foreach (var comparisonPredicate in comparisonPredicates)
 		{
@@ -277,8 +277,17 @@ internal static class TestParameterBuilder2
 		return isTableColumn;
 	}
 
+	/// <summary>
+	/// The SQL Server parser reads a variable in an expression as a SimpleName; a name node counts by
+	/// its object part.
+	/// </summary>
 	private static bool IsParameter(SqlExpression condition, string paramName)
-		=> SqlExpression.UnwrapJoinOperands(condition) is FullyQualifiedNameNode identifier && identifier.GetObjectName4().EqualsSimple(paramName);
+		=> SqlExpression.UnwrapJoinOperands(condition) switch
+		{
+			FullyQualifiedNameNode identifier => identifier.GetObjectName4().EqualsSimple(paramName),
+			SimpleName variable => variable.Name.EqualsSimple(paramName),
+			_ => false,
+		};
 
 	private static bool RangeUsesParameter(TernaryExpression comparison, string paramName)
 		=> IsParameter(comparison.ThenBranch, paramName) || IsParameter(comparison.Condition, paramName) || IsParameter(comparison.ElseBranch, paramName);

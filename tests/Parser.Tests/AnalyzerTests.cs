@@ -86,4 +86,102 @@ public class AnalyzerTests
         Assert.Equal(("dbo", "s", 5L, 2L, 1L, 100L, 10L, true),
             (sequence.Schema, sequence.Name, sequence.StartWith, sequence.IncrementBy, sequence.MinValue, sequence.MaxValue, sequence.CacheSize, sequence.Cycle));
     }
+
+    // The Sybase analyzers and the Sybase-to-warehouse refactoring (issue 8).
+    [Fact]
+    public void FabricWarehouse_limitations_of_a_sybase_script_name_temp_tables_after_the_shared_findings()
+    {
+        var limitations = Parser.TSQL.Sybase.Analyzer.FabricWarehouseAnalyzer.DetectLimitations(
+            "CREATE TABLE #orders (id INT)\nGO\nCREATE TABLE dbo.orders (id INT)\nGO\nCREATE TABLE #lines (id INT)\nGO\n"
+            + "SELECT * FROM dbo.orders FOR XML AUTO");
+
+        // The shared analyzer's FOR XML finding first, then the temp table once.
+        Assert.Equal([StringResolver.GetString(-322551127), StringResolver.GetString(-322485582)], limitations);
+    }
+
+    [Fact]
+    public void Postgres_limitations_of_a_sybase_script_name_for_xml_trigger_switches_and_output_into_once_each()
+    {
+        Assert.Equal(
+            [StringResolver.GetString(-322570751), StringResolver.GetString(-322573384), StringResolver.GetString(-322574054)],
+            Parser.TSQL.Sybase.Analyzer.PostgresLimitationsAnalyzer.DetectLimitations(
+                "SELECT * FROM dbo.t FOR XML AUTO\nGO\nDISABLE TRIGGER trg ON dbo.t\nGO\n"
+                + "DELETE FROM dbo.t OUTPUT deleted.id INTO @x WHERE id = 1\nGO\nSELECT id FROM dbo.u FOR XML PATH"));
+        Assert.Equal([StringResolver.GetString(-322573418)],
+            Parser.TSQL.Sybase.Analyzer.PostgresLimitationsAnalyzer.DetectLimitations("SELECT FROM WHERE ("));
+    }
+
+    [Fact]
+    public void RefactorToFabricWarehouse_of_a_sybase_procedure_caps_its_row_counts()
+    {
+        var ddl = Parser.TSQL.Sybase.Transformation.RefactorToFabricWarehouse.Transform(
+            "CREATE PROCEDURE dbo.p AS BEGIN SET ROWCOUNT 5 SELECT TOP 10 id FROM dbo.t SELECT id FROM dbo.t END");
+
+        // SET ROWCOUNT 5 is commented out; TOP 10 becomes TOP 5 (10 kept in a comment); the SELECT with no
+        // TOP gets TOP (5) after SELECT. The comment marks and the inserted TOP are hidden words.
+        string open = StringResolver.GetString(-322465259), close = StringResolver.GetString(-322465220);
+        Assert.Equal("CREATE PROCEDURE dbo.p AS BEGIN " + open + "SET ROWCOUNT 5" + close
+            + " SELECT TOP 5" + StringResolver.GetString(-322465230) + "10" + close + " id FROM dbo.t"
+            + " SELECT" + StringResolver.GetString(-322571593) + "(5) id FROM dbo.t END", ddl);
+    }
+
+    [Fact]
+    public void RefactorToFabricWarehouse_of_a_sybase_insert_adds_the_identity_column_of_a_table_in_the_script()
+    {
+        var ddl = Parser.TSQL.Sybase.Transformation.RefactorToFabricWarehouse.Transform(
+            "CREATE PROCEDURE dbo.p AS BEGIN CREATE TABLE dbo.w (id INT IDENTITY(10, 5), name VARCHAR(10)) "
+            + "INSERT INTO dbo.w (name) VALUES ('a') END");
+
+        // The identity column goes into the column list before name, and its value (the seed variable
+        // plus the increment 5) before 'a'; the seed query comes before the insert.
+        var seed = StringResolver.GetString(-322571459);
+        var insert = ddl.IndexOf("INSERT INTO dbo.w (");
+        Assert.InRange(ddl.IndexOf(seed), 0, insert);
+        var values = ddl[insert..];
+        Assert.StartsWith("INSERT INTO dbo.w (" + StringResolver.GetString(-322562363) + "id" + StringResolver.GetString(-322562307)
+            + StringResolver.GetString(-322571478) + "name) VALUES (" + seed, values);
+        Assert.EndsWith("5" + StringResolver.GetString(-322571478) + "'a') END", values);
+    }
+
+    [Fact]
+    public void RefactorToFabricWarehouse_of_a_sybase_cursor_under_while_wraps_its_table_in_a_block()
+    {
+        var ddl = Parser.TSQL.Sybase.Transformation.RefactorToFabricWarehouse.Transform(
+            "CREATE PROCEDURE dbo.p @id INT AS BEGIN WHILE @id > 0 DECLARE c1 CURSOR FOR SELECT id FROM dbo.t "
+            + "OPEN c1 FETCH c1 INTO @id CLOSE c1 DEALLOCATE c1 END");
+
+        // The cursor's declaration becomes declarations, a table and its fill; under WHILE they stay one
+        // statement in a BEGIN ... END block (hidden keywords), at block level they don't.
+        var declare = StringResolver.GetString(-322479769);
+        Assert.StartsWith("CREATE PROCEDURE dbo.p @id INT AS BEGIN WHILE @id > 0 " + StringResolver.GetString(-322466479)
+            + System.Environment.NewLine + "\t" + declare, ddl);
+        Assert.Contains(StringResolver.GetString(-322466437), ddl);
+        Assert.StartsWith("CREATE PROCEDURE dbo.p @id INT AS BEGIN " + declare, Parser.TSQL.Sybase.Transformation.RefactorToFabricWarehouse.Transform(
+            "CREATE PROCEDURE dbo.p @id INT AS BEGIN DECLARE c1 CURSOR FOR SELECT id FROM dbo.t OPEN c1 FETCH c1 INTO @id CLOSE c1 DEALLOCATE c1 END"));
+    }
+
+    [Fact]
+    public void GetTestRunContext_of_a_bound_sql_server_procedure_gives_its_parameters_references_and_values()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "CREATE TABLE dbo.orders (id INT NOT NULL, amount DECIMAL(10, 2), status VARCHAR(10), lo INT, hi INT);\n"
+            + "CREATE PROCEDURE dbo.p @id INT, @amount DECIMAL(10, 2), @status VARCHAR(10), @n INT AS BEGIN\n"
+            + "SELECT o.amount FROM dbo.orders o WHERE o.id = @id AND @n BETWEEN o.lo AND o.hi;\n"
+            + "SELECT CASE @amount WHEN 1 THEN 'x' WHEN 2 THEN 'z' END, CASE WHEN @status = 'A' THEN 1 WHEN @status = 'B' THEN 2 END;\n"
+            + "END;");
+        Assert.True(new Parser.TSQL.SqlServer.Binding.SqlServerBinder().Bind(unit));
+
+        var context = Parser.TSQL.SqlServer.Api.GetTestRunContext((Parser.TSQL.Base.Ast.Statement)unit.Statements[1]);
+
+        var parameters = context.Parameters;
+        Assert.Equal(["@id", "@amount", "@status", "@n"], parameters.Select(p => p.Name));
+        Assert.Equal([Meta.ColumnType.I4, Meta.ColumnType.DECIMAL, Meta.ColumnType.NVARCHAR, Meta.ColumnType.I4], parameters.Select(p => p.Type));
+        Assert.Equal((10, 2), (parameters[1].Precision, parameters[1].Scale));
+        // @id meets a column of dbo.orders; @n lies between two; @amount and @status take the CASE values.
+        Assert.Equal(("id", "dbo.orders"), (parameters[0].RefColumnName?.ToString(), parameters[0].RefTableName?.ToString()));
+        Assert.Equal((ParameterOperatorType.Between, "o.lo", "o.hi"),
+            (parameters[3].OperatorType, parameters[3].StartColumn?.ToString(), parameters[3].EndColumn?.ToString()));
+        Assert.Equal(["1", "2"], parameters[1].AllowedValues);
+        Assert.Equal(["'A'", "'B'"], parameters[2].AllowedValues);
+    }
 }

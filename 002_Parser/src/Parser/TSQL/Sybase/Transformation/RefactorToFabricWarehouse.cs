@@ -57,6 +57,12 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         }.ToFrozenSet(StringComparer.OrdinalIgnoreCase);
 
     /// <summary>
+    /// Kinds of bound object whose database-qualified names IsRedirectedOrQualified rewrites (as
+    /// in the Synapse and warehouse refactorings' TableContextTypes).
+    /// </summary>
+    private static readonly HashSet<ContextType> QualifiedReferenceTypes = [ContextType.Table, ContextType.TemporaryTable, ContextType.View];
+
+    /// <summary>
     /// Each instance is bound to the lexer whose text its edit ranges index into. The static
     /// Transform creates one per statement, and GenerateIdentityColumnsToSetCreatedTable creates
     /// one for the lexer of its reparsed view.
@@ -153,7 +159,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         // Nothing is transformed from a script that has errors.
         if (compilationUnit.HasSyntaxErrors)
         {
-            var exceptionMessage = compilationUnit.SyntaxErrors.DescribeFirstError(definition);
+            var exceptionMessage = Parser.Base.Helper.DescribeFirstError(compilationUnit.SyntaxErrors, definition);
             throw new TranspilationException(exceptionMessage);
         }
         // Binding attaches Info to name nodes. IsRedirectedOrQualified, RenameTableVariables,
@@ -737,8 +743,8 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             var position = new TextRange(anchor.EndOffset, anchor.EndOffset);
             // TryAdd keeps a second grouped reference in the same statement from recording the
             // position twice. The variable name is also registered for declaration.
-            context.SequenceSelectCountRanges.TryAdd(position);
-            context.AdditionalVars.TryAdd(StringResolver.GetString(-322596099));
+            context.SequenceSelectCountRanges.Add(position);
+            context.AdditionalVars.Add(StringResolver.GetString(-322596099));
             edits.Add((Environment.NewLine + new StringOutput().Script(assignment), position));
             return edits;
         }
@@ -753,7 +759,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         {
             // TryAdd both claims the pair and skips pairs that an earlier call has already
             // claimed.
-            if (context.SequenceRanges.TryAdd(pair.TextRange))
+            if (context.SequenceRanges.Add(pair.TextRange))
             {
                 // count the number of values taken from each sequence
                 if (!counts.TryAdd(pair.First.FullName2, 1))
@@ -832,7 +838,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         // Add key constraints of the alter table statements
         var constraintsToMove = alterTableStatements.Where(s => s.ConstraintItems.Any(c =>
             c.GetTableItemType() == TableItemType.Constraint
-            && c.Definition.GetConstraintType() is AlterTableConstraintType.PrimaryKey or AlterTableConstraintType.UniqueKey or AlterTableConstraintType.ForeignKey));
+            && c.Definition.GetConstraintType() is AlterTableConstraintType.PrimaryKey or AlterTableConstraintType.Unique or AlterTableConstraintType.ForeignKey));
         // Every alter-table statement of the script that holds a primary, unique or foreign key
         // constraint item is appended here as a whole.
         constraints.AddRange(constraintsToMove);
@@ -1460,7 +1466,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         // MapColumnType passes a null parent and a null set; name is then null, so the set is
         // never read.
         if (name != null
-            && dataType.GetDataType() is DataType.NChar or DataType.NVarChar or DataType.NText
+            && dataType.GetDataType() is DataType.NChar or DataType.NVarchar or DataType.NText
             && executedNames.Contains(name.FullName2))
         {
             return null;
@@ -1497,7 +1503,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         {
             return Array.Empty<(string, TextRange)>();
         }
-        var top = select.SelectClause?.Clause?.Top?.Count;
+        var top = select.SelectClause?.Body?.Query?.FromClause?.Condition;
         if (top != null)
         {
             edits.AddRange(RewriteTopExpression(select, top, rowCount, context.AdditionalVars));
@@ -1644,7 +1650,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         // The variable name is registered so BuildAdditionalDeclarations declares it as int.
         if (isDynamic)
         {
-            additionalVariables.TryAdd(StringResolver.GetString(-322571606));
+            additionalVariables.Add(StringResolver.GetString(-322571606));
             return (CreateAssignment<SetStatement>(BuildLimitExpression(limit, current), StringResolver.GetString(-322571606)), SimpleName.Create(StringResolver.GetString(-322571606)));
         }
         return (null, limit);
@@ -1711,7 +1717,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
                 var namedDefaults = compilationUnit.Statements.OfType<AlterTableStatement3>()
                     .SelectMany(s => s.ConstraintItems)
                     .Where(c => c.GetTableItemType() == TableItemType.Constraint && c.Definition.GetConstraintType() == AlterTableConstraintType.Default)
-                    .Select(c => (c.Definition.ColumnName, c.Definition.DefaultExpression))
+                    .Select(c => (c.Definition.ColumnRef, c.Definition.DefaultExpression))
                     .ToArray();
                 // The fetched source must contain a create table; otherwise nothing is rewritten.
                 var table = compilationUnit.Statements.OfType<CreateTableStatement4>().FirstOrDefault();
@@ -1731,9 +1737,9 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         // GetLowerBound supplies the seed and GetUpperBound the increment, as their use below
         // shows. Seed 1 with increment 1 is not rewritten, and neither is an insert that already
         // names the identity column, compared case-insensitively.
-        if (identity?.GetTarget() != null && !(identity.GetLowerBound() == 1L && identity.GetUpperBound() == 1L))
+        if (identity?.Target != null && !(identity.LowerBound == 1L && identity.UpperBound == 1L))
         {
-            rewriteIdentity = !insert.Columns.Any(c => c.GetObjectName4().Equals(identity?.GetTarget().Name, StringComparison.OrdinalIgnoreCase));
+            rewriteIdentity = !insert.Columns.Any(c => c.GetObjectName4().Equals(identity?.Target.Name, StringComparison.OrdinalIgnoreCase));
         }
         else
         {
@@ -1752,9 +1758,9 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         // declaration, inserts the seed query before the insert, then adds the values.
         if (rewriteIdentity)
         {
-            AddIdentityColumn(insert, identity.GetTarget(), identity.GetPosition(), edits);
-            context.AdditionalVars.TryAdd(StringResolver.GetString(-322571459));
-            var seedQuery = BuildIdentitySeedQuery(insert.TableName, FullyQualifiedNameNode.CreateFromObject(identity.GetTarget().Name), identity.GetLowerBound(), identity.GetUpperBound());
+            AddIdentityColumn(insert, identity.Target, identity.Position, edits);
+            context.AdditionalVars.Add(StringResolver.GetString(-322571459));
+            var seedQuery = BuildIdentitySeedQuery(insert.TableName, FullyQualifiedNameNode.CreateFromObject(identity.Target.Name), identity.LowerBound, identity.UpperBound);
             string seedText = new StringOutput().Script(seedQuery).TrimEnd();
             // The seed query text is followed by a fixed text and a newline, inserted at the
             // insert's start.
@@ -1769,7 +1775,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         // registered for declaration.
         if (statements.Any(s => s is SetStatement))
         {
-            context.AdditionalVars.TryAdd(StringResolver.GetString(-322596099));
+            context.AdditionalVars.Add(StringResolver.GetString(-322596099));
         }
         // Descending on the key puts non-set statements before set statements. Each is inserted at
         // the insert's end position.
@@ -1809,7 +1815,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
     /// </summary>
     private void AddIdentityValues(InsertStatement insert, BoundedRange identity, List<(string Text, TextRange TextRange)> edits)
     {
-        long? upperBound = identity.GetUpperBound();
+        long? upperBound = identity.UpperBound;
         if (!upperBound.HasValue)
         {
             return;
@@ -1829,16 +1835,16 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             printer.PrintNode(expression);
             // The item at the identity's position, clamped to the last item. Nothing is added when
             // that item already targets the identity column.
-            var item = query.SelectClause.Nodes.ElementAt(Math.Min(identity.GetPosition(), query.SelectClause.Nodes.Count - 1));
+            var item = query.SelectClause.Nodes.ElementAt(Math.Min(identity.Position, query.SelectClause.Nodes.Count - 1));
             var target = item.Target;
-            if (target == null || !target.FullName2.Equals(identity.GetTarget().FullName2))
+            if (target == null || !target.FullName2.Equals(identity.Target.FullName2))
             {
-                if (identity.GetPosition() <= query.SelectClause.Nodes.Count - 1)
+                if (identity.Position <= query.SelectClause.Nodes.Count - 1)
                 {
-                    edits.Add(($"{printer}{StringResolver.GetString(-322571399)}{identity.GetTarget().Name}{StringResolver.GetString(-322571411)}{StringResolver.GetString(-322571439)}{StringResolver.GetString(-322502845)}", new TextRange(item.StartOffset, item.StartOffset)));
+                    edits.Add(($"{printer}{StringResolver.GetString(-322571399)}{identity.Target.Name}{StringResolver.GetString(-322571411)}{StringResolver.GetString(-322571439)}{StringResolver.GetString(-322502845)}", new TextRange(item.StartOffset, item.StartOffset)));
                     return;
                 }
-                edits.Add(($"{StringResolver.GetString(-322508515)}{printer}{StringResolver.GetString(-322571399)}{identity.GetTarget().Name}{StringResolver.GetString(-322571411)}{StringResolver.GetString(-322571439)}{StringResolver.GetString(-322508315)}", new TextRange(item.EndOffset, item.EndOffset)));
+                edits.Add(($"{StringResolver.GetString(-322508515)}{printer}{StringResolver.GetString(-322571399)}{identity.Target.Name}{StringResolver.GetString(-322571411)}{StringResolver.GetString(-322571439)}{StringResolver.GetString(-322508315)}", new TextRange(item.EndOffset, item.EndOffset)));
                 return;
             }
         }
@@ -1856,8 +1862,8 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
                 printer.PrintNode(expression);
                 // The entry at the identity position is the insertion anchor, clamped to the last
                 // entry. A position past the end appends after it.
-                var value = values.Entries.ElementAt(Math.Min(identity.GetPosition(), values.Entries.Count - 1));
-                if (identity.GetPosition() <= values.Entries.Count - 1)
+                var value = values.Entries.ElementAt(Math.Min(identity.Position, values.Entries.Count - 1));
+                if (identity.Position <= values.Entries.Count - 1)
                 {
                     edits.Add((printer.ToString() + StringResolver.GetString(-322571478), new TextRange(value.StartOffset, value.StartOffset)));
                 }
@@ -2294,7 +2300,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             // Types are mapped only when the cursor's select has no built-in table source. Each
             // column takes the type of its fetch variable's declaration or parameter, and an
             // unknown type throws TranspilationException.
-            bool mapTypes = !HasBuiltInTableSource(cursorDeclaration.Value.Select);
+            bool mapTypes = !HasBuiltInTableSource(cursorDeclaration.Value.Name);
             for (int i = 0; i < columns.Count; i++)
             {
                 var variableType = FindVariableDataType(fetch.Variables[i].Name, nodes, scopedOptions);
@@ -2330,9 +2336,9 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
                 .Concat<Statement?>(new Statement?[] { reset, table, insert, countSelect })
                 .Where(s => s != null)
                 .ToArray();
-            // Outside an if or a StatementBlock5, the pieces are joined as separate statements.
-            // Inside one, they are wrapped in a block so the branch still holds one statement.
-            if (cursorDeclaration.ParentNode is not (IfElseStatement or StatementBlock5))
+            // Outside an if or a while (ConditionalStatement7), the pieces are joined as separate
+            // statements. Inside one, they are wrapped in a block so the branch still holds one statement.
+            if (cursorDeclaration.ParentNode is not (IfElseStatement or ConditionalStatement7))
             {
                 return [(JoinStatements(statements!, mapTypes), cursorDeclaration.TextRange)];
             }
@@ -2479,13 +2485,13 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             Target = SimpleName.Create(StringResolver.GetString(-322595381))
         };
         rowNumber.SetColumnKind(ColumnExpressionType.Standard);
-        var cursorQuery = cursor.Value.Select;
+        var cursorQuery = cursor.Value.Name;
         // A select at offset 0 is printed instead of read from the lexer.
         string queryText = cursorQuery.TextRange.Offset > 0 ? Lex.GetText(cursorQuery.TextRange) : new StringOutput().Script(cursorQuery).TrimEnd();
         // ParseAndBind throws on syntax errors, and the guard requires exactly one select
         // statement.
         ParseAndBind(queryText, out _, out var compilationUnit, options);
-        var select = Guard.EnsureSingleElementOfType<SelectStatement>(compilationUnit.Statements, null);
+        var select = Guard.EnsureSingleElementOfType<SelectStatement>(compilationUnit.Statements.ToArray<object>(), null);
         insert.Top = select;
         insert.Top.SelectClause.Body.Query.SelectClause.Nodes.Insert(0, rowNumber);
         return insert;
@@ -2573,17 +2579,17 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             assignment.SetOperatorKind(AssignmentOperatorType.Assignment);
             assignment.Name = fetch.Variables[i];
             var value = new SimpleName(TextRange.Empty);
-            value.SetName(column);
+            value.Name = column;
             assignment.Value = value;
             selectList.Nodes.Add(assignment);
         }
         var filter = new BinaryExpression2(TextRange.Empty);
         filter.SetOperatorType(OperatorType.Equality);
         var left = new SimpleName(TextRange.Empty);
-        left.SetName(StringResolver.GetString(-322595381));
+        left.Name = StringResolver.GetString(-322595381);
         filter.Left = left;
         var right = new SimpleName(TextRange.Empty);
-        right.SetName(fetchVariable);
+        right.Name = fetchVariable;
         filter.Right = right;
         var where = new WhereClause2(TextRange.Empty) { Expression = filter };
         var query = new QuerySpecification(TextRange.Empty) { GroupByClause = tableSources, SelectClause = selectList, HavingClause = where };
@@ -2680,7 +2686,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
     /// </summary>
     private static OwnedList<AssignmentNode2> GetCursorSelectItems(DeclareVariableStatement cursor)
     {
-        return cursor.Value.Select.SelectClause.Body.Query.SelectClause.Nodes;
+        return cursor.Value.Name.SelectClause.Body.Query.SelectClause.Nodes;
     }
 
     /// <summary>
