@@ -319,9 +319,14 @@ internal static class TestParameterBuilder3
 
 	private static bool ColumnReferenceMatchesParameter( SqlExpression columnReference, string parameterName )
 	{
-		// Join operands are unwrapped first, so a wrapped parameter name still matches. Anything
-		// that is not a name after unwrapping never matches.
-		return SqlExpression.UnwrapJoinOperands( columnReference ) is FullyQualifiedNameNode node && node.GetObjectName4().EqualsSimple( parameterName );
+		// Join operands are unwrapped first, so a wrapped parameter name still matches. The parser
+		// reads a variable as a SimpleName. Anything that is not a name after unwrapping never matches.
+		return SqlExpression.UnwrapJoinOperands( columnReference ) switch
+		{
+			FullyQualifiedNameNode node => node.GetObjectName4().EqualsSimple( parameterName ),
+			SimpleName variable => variable.Name.EqualsSimple( parameterName ),
+			_ => false,
+		};
 	}
 
 	private static bool TernaryMatchesParameter( TernaryExpression ternary, string parameterName )

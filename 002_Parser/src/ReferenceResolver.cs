@@ -281,11 +281,16 @@ internal static class ReferenceResolver
 
     /// <summary>
     /// Matches on the object name only, after UnwrapJoinOperands, so a qualifier is not compared.
-    /// Operands that are not name nodes, such as literals, never match.
+    /// The parser reads a variable as a SimpleName, matched by its name. Operands that are not name
+    /// nodes, such as literals, never match.
     /// </summary>
     private static bool IsEqual(this SqlExpression a, string b)
-        => SqlExpression.UnwrapJoinOperands(a) is FullyQualifiedNameNode c &&
-           c.GetObjectName4().EqualsSimple(b);
+        => SqlExpression.UnwrapJoinOperands(a) switch
+        {
+            FullyQualifiedNameNode c => c.GetObjectName4().EqualsSimple(b),
+            SimpleName variable => variable.Name.EqualsSimple(b),
+            _ => false,
+        };
 
     /// <summary>
     /// True when any one of the three operands names the parameter; it picks candidate expressions

@@ -218,10 +218,15 @@ internal static class TestParameterBuilder
 
     private static bool NodeEqualsStr(SqlExpression expression, string str)
     {
-        // Join operand wrappers are removed first. Only the name returned by GetObjectName4 is
-        // then compared with the parameter name, through EqualsSimple.
-        return SqlExpression.UnwrapJoinOperands(expression) is FullyQualifiedNameNode name
-               && name.GetObjectName4().EqualsSimple(str);
+        // Join operand wrappers are removed first. Only the name returned by GetObjectName4 (or a
+        // variable's name: the parser reads a variable as a SimpleName) is then compared with the
+        // parameter name, through EqualsSimple.
+        return SqlExpression.UnwrapJoinOperands(expression) switch
+        {
+            FullyQualifiedNameNode name => name.GetObjectName4().EqualsSimple(str),
+            SimpleName variable => variable.Name.EqualsSimple(str),
+            _ => false,
+        };
     }
 
     private static bool WhereClauseContainsName(TernaryExpression whereClause, string str)

@@ -184,4 +184,23 @@ public class AnalyzerTests
         Assert.Equal(["1", "2"], parameters[1].AllowedValues);
         Assert.Equal(["'A'", "'B'"], parameters[2].AllowedValues);
     }
+
+    [Fact]
+    public void GetTestRunContext_of_bound_sybase_and_synapse_procedures_finds_the_columns_their_parameters_meet()
+    {
+        const string table = "CREATE TABLE dbo.orders (id INT NOT NULL, lo INT, hi INT)";
+        const string proc = "CREATE PROCEDURE dbo.p @id INT, @n INT AS BEGIN SELECT o.id FROM dbo.orders o WHERE o.id = @id AND @n BETWEEN o.lo AND o.hi";
+        var sybase = Parser.TSQL.Sybase.Api.ParseScript(table + "\nGO\n" + proc + " END");
+        new Parser.TSQL.Sybase.Binding.SybaseBinder().Bind(sybase);
+        var synapse = Parser.TSQL.Synapse.Api.ParseScript(table + ";\n" + proc + "; END;");
+        new Parser.TSQL.Synapse.Binding.SynapseBinder().Bind(synapse);
+
+        foreach (var context in new[] {
+                     Parser.TSQL.Sybase.Api.GetTestRunContext((Parser.TSQL.Base.Ast.Statement)sybase.Statements.Last()),
+                     Parser.TSQL.Synapse.Api.GetTestRunContext((Parser.TSQL.Base.Ast.Statement)synapse.Statements.Last()) })
+        {
+            Assert.Equal([("@id", "id", "dbo.orders", null, null), ("@n", "lo", "dbo.orders", "o.lo", "o.hi")],
+                context.Parameters.Select(p => (p.Name, p.RefColumnName?.ToString(), p.RefTableName?.ToString(), p.StartColumn?.ToString(), p.EndColumn?.ToString())));
+        }
+    }
 }
