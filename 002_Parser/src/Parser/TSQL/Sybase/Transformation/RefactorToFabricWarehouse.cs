@@ -741,7 +741,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             // follows the whole statement.
             AstNode anchor = select.ParentNode is InsertStatement ? select.ParentNode : select;
             var position = new TextRange(anchor.EndOffset, anchor.EndOffset);
-            // TryAdd keeps a second grouped reference in the same statement from recording the
+            // Add keeps a second grouped reference in the same statement from recording the
             // position twice. The variable name is also registered for declaration.
             context.SequenceSelectCountRanges.Add(position);
             context.AdditionalVars.Add(StringResolver.GetString(-322596099));
@@ -757,7 +757,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         var counts = new Dictionary<FullyQualifiedName, int>();
         foreach (var pair in pairs)
         {
-            // TryAdd both claims the pair and skips pairs that an earlier call has already
+            // Add both claims the pair and skips pairs that an earlier call has already
             // claimed.
             if (context.SequenceRanges.Add(pair.TextRange))
             {
@@ -1734,7 +1734,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         }
 
         bool rewriteIdentity;
-        // GetLowerBound supplies the seed and GetUpperBound the increment, as their use below
+        // LowerBound supplies the seed and UpperBound the increment, as their use below
         // shows. Seed 1 with increment 1 is not rewritten, and neither is an insert that already
         // names the identity column, compared case-insensitively.
         if (identity?.Target != null && !(identity.LowerBound == 1L && identity.UpperBound == 1L))
@@ -1820,7 +1820,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         {
             return;
         }
-        // Increment from GetUpperBound; its sign picks the operator and its absolute value the
+        // Increment from UpperBound; its sign picks the operator and its absolute value the
         // step.
         long increment = upperBound.GetValueOrDefault();
         var query = insert.Top?.SelectClause?.Body?.Query;
