@@ -83,7 +83,7 @@ internal partial class AlterStatementParser2
         item = new TableItem(LookAheadToken.TextRange);
         if (GetLookAheadTokenKind() is TokenId.Constraint or TokenId.Primary or TokenId.Unique)
         {
-            if (!ParseCreateTableConstraint(out TableConstraintNode constraint)) return false;
+            if (!ParseCreateTableConstraint(out FlagStatement constraint)) return false;
             item.Options = constraint;
             item.SetItemType(TableItemType.Constraint);
         }
@@ -198,13 +198,17 @@ internal partial class AlterStatementParser2
         return true;
     }
 
-    private bool ParseCreateTableConstraint(out TableConstraintNode constraint)
+    /// <summary>
+    /// A table constraint is a FlagStatement, as the binder and the Omni transformer take it: the
+    /// kind, the name in Expression, the key columns, and the flag set unless NOT ENFORCED is written.
+    /// </summary>
+    private bool ParseCreateTableConstraint(out FlagStatement constraint)
     {
-        constraint = new TableConstraintNode(LookAheadToken.TextRange);
+        constraint = new FlagStatement(LookAheadToken.TextRange);
         if (TryConsumeToken(TokenId.Constraint))
         {
             if (!ParseIdentifier(out SimpleName constraintName)) return false;
-            constraint.Expression = FullyQualifiedNameNode.CreateFromObject(constraintName.Name);
+            constraint.Expression = new FullyQualifiedNameNode(constraintName);
         }
 
         if (TryConsumeToken(TokenId.Primary))
@@ -242,6 +246,8 @@ internal partial class AlterStatementParser2
 
         if (!TryConsumeToken(TokenId.CloseParen)) return false;
         SkipKeyClusteringAndEnforcement();
+        // The helper reads ENFORCED only after NOT, so a last token ENFORCED means NOT ENFORCED.
+        constraint.SetIsEnabled((TokenId)Token.Id != TokenId.Enforced);
         constraint.EndOffset = Token.EndOffset;
         return true;
     }

@@ -58,6 +58,19 @@ public class TSqlBindingTests
     }
 
     [Fact]
+    public void FabricWarehouseBinder_resolves_the_key_columns_of_a_table_constraint()
+    {
+        const string sql = "CREATE TABLE dbo.t (id INT NOT NULL, CONSTRAINT pk PRIMARY KEY NONCLUSTERED (id) NOT ENFORCED);";
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(sql);
+        var binder = new Parser.TSQL.FabricWarehouse.Binding.FabricWarehouseBinder();
+
+        Assert.True(binder.Bind(unit));
+        // The constraint's name and its key column are bound: nothing is left unresolved.
+        Assert.Empty(binder.GetUnresolvedReferences(unit.Statements.Cast<IStatement>().ToArray())
+            .Select(u => (u.Reference.ToString(), sql.Substring(u.Range.Offset, u.Range.Length))));
+    }
+
+    [Fact]
     public void FabricWarehouseBinder_detects_the_warehouse_restrictions_of_a_script()
     {
         const string sql = "CREATE TABLE dbo.t (id INT NOT NULL, name NVARCHAR(20)) WITH (DISTRIBUTION = HASH(id));\n"

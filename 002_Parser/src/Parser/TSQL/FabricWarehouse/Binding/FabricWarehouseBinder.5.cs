@@ -358,10 +358,10 @@ namespace Parser.TSQL.FabricWarehouse.Binding
 
             foreach (FlagStatement tableConstraint in a.Columns.Where(kw=>kw.GetItemType()==TableItemType.Constraint).Select(nr=>nr.Options))
             {
-                // Each constraint receives a fresh array of new TableColumn contexts built from
-                // the column definitions. These are separate objects from the items already added
-                // to tableInfo, and the constraint code matches against them by name only.
-                BindTableConstraint(columns.Select(column=>new ContextInfo(column.Name,ResolvedKind.Resolved,ContextType.TableColumn,null)).ToArray(), tableConstraint);
+                // Each constraint receives the TableColumn contexts of the column definitions: the
+                // ones BindColumnDefinition attached above (a name takes its info once), or, for a
+                // table already known, new ones; the constraint code matches them by name only.
+                BindTableConstraint(columns.Select(column=>column.Name.Info ?? new ContextInfo(column.Name,ResolvedKind.Resolved,ContextType.TableColumn,null)).ToArray(), tableConstraint);
             }
         }
         /// <summary>
