@@ -469,4 +469,111 @@ internal partial class AlterStatementParser2
         result.EndOffset = Token.EndOffset;
         return true;
     }
+
+    // ported from AlterStatementParser (AlterStatementParser.5.cs, where CREATE RULE's reader stands under
+    // the name ParseAlterSymmetricKey(out AssignmentNode7)); replaces the base's text reader
+    /// <summary>
+    /// Follows the same steps as ParseCreateSymmetricKey but builds an AssignmentNode7. It skips a
+    /// keyword, reads a multi-part Name, requires AS and stores an expression in Argument.
+    /// </summary>
+    private bool ParseCreateRule(out AssignmentNode7 symmetricKey)
+    {
+        symmetricKey = new AssignmentNode7(LookAheadToken.TextRange);
+
+        Advance();
+
+        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name))
+        {
+            return false;
+        }
+
+        symmetricKey.Name = name;
+
+        if (!TryConsumeToken(TokenId.As))
+        {
+            return false;
+        }
+
+        if (!ParseOrExpression(out SqlExpression argument))
+        {
+            return false;
+        }
+
+        symmetricKey.Argument = argument;
+        symmetricKey.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // ported from TSqlClauseParser (Parser.TSQL.Internal.cs); replaces the text reader
+    /// <summary>
+    /// Parses "STOPLIST name [FROM {SYSTEM STOPLIST | source}] [AUTHORIZATION owner]". The name
+    /// goes to First, a named source to Second and the owner to Third.
+    /// </summary>
+    private bool ParseCreateFulltextStoplist( out ConditionalStatement5 statement )
+    {
+        statement = new ConditionalStatement5( LookAheadToken.TextRange );
+
+        // Stoplist
+        Advance( );
+
+        SimpleName name;
+
+        if ( ! ParseIdentifier( out name ) )
+            return false;
+
+        statement.First = name;
+
+        // [ From { System Stoplist | source_stoplist } ]
+        if ( GetLookAheadTokenKind( ) == TokenId.From )
+        {
+            Advance( );
+
+            // "FROM SYSTEM STOPLIST" stores nothing, so Second stays unset for the system
+            // stoplist, just as it does when FROM is absent.
+            if ( GetLookAheadTokenKind( ) == TokenId.System )
+            {
+                Advance( );
+
+                if ( ! TryConsumeToken( TokenId.Stoplist ) )
+                    return false;
+            }
+            else if ( StoplistSourceTokens[ (int)LookAheadToken.Id ] != 0 || AheadIsIdentifier( ) )
+            {
+                // A source is accepted when its token's entry in StoplistSourceTokens is nonzero
+                // or it is an identifier, and it may be qualified.
+                FullyQualifiedNameNode source;
+
+                if ( ! ParseMultiPartIdentifier( out source ) )
+                    return false;
+
+                statement.Second = source;
+            }
+            else
+            {
+                // A FROM followed by neither SYSTEM nor an acceptable source fails after FROM was
+                // consumed.
+                return false;
+            }
+        }
+
+        // [ Authorization owner ]
+        if ( GetLookAheadTokenKind( ) == TokenId.Authorization )
+        {
+            Advance( );
+
+            SimpleName owner;
+
+            if ( ! ParseIdentifier( out owner ) )
+                return false;
+
+            // The AUTHORIZATION clause is checked after FROM, so "AUTHORIZATION x FROM y" leaves
+            // FROM unconsumed for the caller.
+            statement.Third = owner;
+        }
+
+        statement.EndOffset = Token.EndOffset;
+
+        return true;
+    }
+
 }

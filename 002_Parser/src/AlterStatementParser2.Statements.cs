@@ -23,8 +23,6 @@ internal partial class AlterStatementParser2
 
     private bool ParseAlterXmlSchemaCollectionStatement(out AssignmentStatement3 node) => ParseStatementText(new AssignmentStatement3(LookAheadToken.TextRange), false, out node);
 
-    private bool ParseCreateFulltextStoplist(out ConditionalStatement5 node) => ParseStatementText(new ConditionalStatement5(LookAheadToken.TextRange), false, out node);
-
     private bool ParseCreateGeneric(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
 
     /// <summary>

@@ -1328,7 +1328,6 @@ private bool ParseAlterSequence(out ConstraintListStatement node)
         TokenId.Restart, TokenId.Increment, TokenId.Minvalue, TokenId.Maxvalue, TokenId.No, TokenId.Cycle, TokenId.Cache);
 
     private bool ParseRebuildIndexOption(out RebuildIndexStatement node) => ReadItemText(new RebuildIndexStatement(LookAheadToken.TextRange), out node);
-    private bool ParseIndexOption(out SetIndexOptionsNode node) => ReadItemText(new SetIndexOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseQueueSettingText(out QueueSettingsNode node) => ReadItemText(new QueueSettingsNode(LookAheadToken.TextRange), out node);
     private bool ParseResourcePoolOption(out ResourcePoolDefinition node) => ReadItemText(new ResourcePoolDefinition(LookAheadToken.TextRange), out node);
 }

@@ -334,7 +334,7 @@ sealed partial class TSqlClauseParser(BaseLexer lexer) : TSqlSemanticLookahead(l
 						}
 						case TokenId.Database:
 						{
-							if (!ParseAlterDatabase(out var db))
+							if (!ParseAlterDatabaseOperation(out var db))
 								return false;
 							ret = db;
 							break;

@@ -224,14 +224,9 @@ internal sealed partial class TSqlClauseParser
     private bool ParseCastExpression(out BinaryOperatorNode node) => ReadCallText(new BinaryOperatorNode(LookAheadToken.TextRange), out node);
     private bool ParseCountAggregate(out PercentileFunction node) => ReadCallText(new PercentileFunction(LookAheadToken.TextRange), out node);
     private bool ParseTableValuedFunctionCall(out ComparisonNode2 node) => ReadCallText(new ComparisonNode2(LookAheadToken.TextRange), out node);
-    private bool ParseFreeTextFunction(out FreeTextFunctionNode node) => ReadCallText(new FreeTextFunctionNode(LookAheadToken.TextRange), out node);
-    private bool ParseSemanticTableFunction(out TableOptionsNode3 node) => ReadCallText(new TableOptionsNode3(LookAheadToken.TextRange), out node);
-    private bool ParseFullTextTableFunction(out FullTextSearchNode node) => ReadCallText(new FullTextSearchNode(LookAheadToken.TextRange), out node);
-    private bool ParseRowsetTableSource(out CompoundNode node) => ReadCallText(new CompoundNode(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSetsClause(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSetsSpecification(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
     private bool ParseDistributionClause(out DistributionClause node) => ReadCallText(new DistributionClause(LookAheadToken.TextRange), out node);
-    private bool ParseExternalTableOptions(out ItemListNode10 node) => ReadCallText(new ItemListNode10(LookAheadToken.TextRange), out node);
     private bool ParseDbccSqlPerfClause(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
     private bool ParseDbccDllNameFreeClause(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
 
@@ -261,7 +256,6 @@ internal sealed partial class TSqlClauseParser
     private bool ParseComputedColumnDefinition(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
     private bool ParseOnlineIndexOption(out AbortAfterWaitStatement node) => ReadItemText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
     private bool ParseStatisticsItem(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
-    private bool ParseTableHintClause(out TableHintClause node) => ReadItemText(new TableHintClause(LookAheadToken.TextRange), out node);
     private bool ParseSetTermination(out CreateTableStatement node) => ReadItemText(new CreateTableStatement(LookAheadToken.TextRange), out node);
     private bool ParseTableConstraint(out TableConstraintNode node) => ReadItemText(new TableConstraintNode(LookAheadToken.TextRange), out node);
     private bool ParseTableIndexDefinition(out TableIndexDefinition node) => ReadItemText(new TableIndexDefinition(LookAheadToken.TextRange), out node);
@@ -269,7 +263,6 @@ internal sealed partial class TSqlClauseParser
     private bool ParseDbccMoveOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
 
     // column definitions of other statements (OPENJSON WITH, table types, ALTER TABLE), read as text
-    private bool ParseColumnDefinition(out ColumnDefinitionNode7 node) => ReadItemText(new ColumnDefinitionNode7(LookAheadToken.TextRange), out node);
 
     /// <summary>A file specification: ( NAME = ..., FILENAME = ..., SIZE = ... ) or a single option, read as text.</summary>
     private bool ParseFileSpec(out SizeSpecNode2 node)

@@ -98,7 +98,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterCredential(out IfStatement3 node) => ParseStatementText(new IfStatement3(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterDatabase(out AlterDatabaseStatement node) => ParseStatementText(new AlterDatabaseStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterDatabaseAuditSpec(out Parser.TSQL.Base.MultiPartStatement2 node) => ParseStatementText(new Parser.TSQL.Base.MultiPartStatement2(LookAheadToken.TextRange), false, out node);
 
@@ -112,13 +111,10 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterFulltextIndex(out BlockStatement2 node) => ParseStatementText(new BlockStatement2(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterFulltextStoplist(out AlterFulltextStoplistStatement node) => ParseStatementText(new AlterFulltextStoplistStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterFunction(out CreateFunctionStatement2 node) => ParseStatementText(new CreateFunctionStatement2(LookAheadToken.TextRange), true, out node);
 
-    protected bool ParseAlterIndex(out AlterIndexStatement node) => ParseStatementText(new AlterIndexStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterLogin(out AlterLoginStatement node) => ParseStatementText(new AlterLoginStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterMasterKey(out AlterMasterKeyStatement node) => ParseStatementText(new AlterMasterKeyStatement(LookAheadToken.TextRange), false, out node);
 
@@ -127,24 +123,18 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterPartitionScheme(out SetStatement3 node) => ParseStatementText(new SetStatement3(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterProcedure(out CompoundStatement8 node) => ParseStatementText(new CompoundStatement8(LookAheadToken.TextRange), true, out node);
 
-    protected bool ParseAlterQueue(out AlterQueueStatement node) => ParseStatementText(new AlterQueueStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterRemoteServiceBinding(out TransactionStatement node) => ParseStatementText(new TransactionStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterResourceGovernor(out AlterResourceGovernorStatement node) => ParseStatementText(new AlterResourceGovernorStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterRole(out AlterRoleStatement node) => ParseStatementText(new AlterRoleStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterRoute(out AlterIndexStatement3 node) => ParseStatementText(new AlterIndexStatement3(LookAheadToken.TextRange), false, out node);
 
 
     protected bool ParseAlterSearchProperty(out AlterSearchPropertyListStatement node) => ParseStatementText(new AlterSearchPropertyListStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterSecurityPolicy(out UpdateStatement node) => ParseStatementText(new UpdateStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterSequence(out ConstraintListStatement node) => ParseStatementText(new ConstraintListStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterServerAuditSpecification(out ListedStatementNode node) => ParseStatementText(new ListedStatementNode(LookAheadToken.TextRange), false, out node);
 

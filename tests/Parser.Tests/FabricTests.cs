@@ -208,4 +208,16 @@ public class FabricTests
         Assert.Throws<TranspilationNotImplementedException>(() => Parser.TSQL.FabricWarehouse.Api.AsOmni(
             Parser.TSQL.FabricWarehouse.Api.ParseScript("RENAME OBJECT dbo.t1 COLUMN a TO b").Statements.OfType<Parser.TSQL.Base.Ast.Statement>().Where(s => s is not EmptyStatement)));
     }
+    [Fact]
+    public void Readers_taken_from_the_sibling_parsers_fill_their_nodes()
+    {
+        var statements = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "CREATE FULLTEXT STOPLIST sl FROM db.src AUTHORIZATION o;\nCREATE RULE r AS @v > 0").Statements;
+
+        var stoplist = Assert.IsType<ConditionalStatement5>(statements[0]);
+        Assert.Equal(("sl", "src", "o"), (stoplist.First.Name, stoplist.Second.ObjectIdentifier.Name, stoplist.Third.Name));
+        var rule = Assert.IsType<AssignmentNode7>(statements[1]);
+        Assert.Equal("r", rule.Name.ObjectIdentifier.Name);
+        Assert.IsType<BinaryExpression2>(rule.Argument);
+    }
 }

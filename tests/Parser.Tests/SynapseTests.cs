@@ -215,4 +215,47 @@ public class SynapseTests
         Assert.NotEqual(create, table);
         Assert.Equal(selects, string.Join("\n", lines.Skip(1).SkipWhile(l => l.Trim().Length == 0)));
     }
+    [Fact]
+    public void Readers_taken_from_the_sibling_parsers_fill_their_nodes()
+    {
+        static T Find<T>(string sql) where T : AstNode =>
+            Parser.TSQL.Synapse.Api.ParseScript(sql).Statements.Cast<AstNode>()
+                .SelectMany(s => s.GetAllChildrenRecursivelyOfType<T>().Prepend(s as T)).First(n => n != null);
+
+        // window frame
+        var frame = Find<RowRangeClause>("SELECT SUM(x) OVER (ORDER BY id ROWS BETWEEN UNBOUNDED PRECEDING AND CURRENT ROW) FROM t");
+        Assert.Equal(RowRangeClauseType.Rows, frame.GetRangeType());
+        Assert.NotNull(frame.BoundValue);
+
+        // full-text table function and rowset function as table sources
+        var fullText = Find<FullTextSearchNode>("SELECT * FROM FREETEXTTABLE(t, c, 'word') AS f");
+        Assert.Equal(FullTextSearchFunctionType.FreeTextTable, fullText.GetFunctionType());
+        Assert.Equal("c", Assert.Single(fullText.Columns).ObjectIdentifier.Name);
+        var rowset = Find<RowsetFunctionNode>("SELECT * FROM OPENQUERY(srv, 'select 1') AS q");
+        Assert.Equal(RowsetFunctionLimitedType.OpenQuery, rowset.GetRowsetFunctionType());
+
+        // external table columns and options, with the reject options in one item
+        var external = Find<CreateExternalTableStatement>(
+            "CREATE EXTERNAL TABLE dbo.e (id INT NOT NULL) WITH (LOCATION = '/x', DATA_SOURCE = ds, FILE_FORMAT = ff, REJECT_TYPE = VALUE, REJECT_VALUE = 5)");
+        Assert.Equal("id", Assert.IsType<ColumnDefinitionNode7>(Assert.Single(external.Columns)).Column.Name);
+        var options = external.Options.Items.Cast<ExternalTableStatement>().ToList();
+        Assert.Equal([ExternalTableOptionType.Location, ExternalTableOptionType.DataSource, ExternalTableOptionType.FileFormat, ExternalTableOptionType.RejectOption],
+            options.Select(o => o.GetOption()));
+        Assert.Equal(2, options[3].Options.Count);
+
+        // index options of ALTER INDEX ... SET
+        var alterIndex = Find<AlterIndexStatement>("ALTER INDEX ix ON dbo.t SET (ALLOW_ROW_LOCKS = ON, COMPRESSION_DELAY = 10 MINUTES)");
+        Assert.Equal([SetIndexOptionType.AllowRowLocks, SetIndexOptionType.CompressionDelay],
+            alterIndex.GetAllChildrenRecursivelyOfType<SetIndexOptionsNode>().Select(o => o.GetOptionType()));
+
+        // table hints
+        var hints = Find<WithOptions>("SELECT * FROM t WITH (NOLOCK, INDEX(ix1, ix2), FORCESEEK)").Elements;
+        Assert.Equal([TableHintType.NoLock, TableHintType.Index, TableHintType.ForceSeek], hints.Select(h => h.GetTableHintType()));
+        Assert.Equal(2, hints[1].FirstItems.Count);
+
+        // CREATE RULE
+        var rule = Find<AssignmentNode7>("CREATE RULE r AS @v > 0");
+        Assert.Equal("r", rule.Name.ObjectIdentifier.Name);
+        Assert.IsType<BinaryExpression2>(rule.Argument);
+    }
 }
