@@ -785,7 +785,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.Charindex:
                 ChildFiveNode charIndexCall;
-                if (!ParseCharIndexCall(out charIndexCall))
+                if (!ParseCollatedComparison(out charIndexCall))
                     return false;
                 n = charIndexCall;
                 break;

@@ -1395,7 +1395,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                     case TokenId.Role:
                       {
-                        if (!ParseCreateServerRole(out PairedExpressionNode serverRole))
+                        if (!ParseNameWithAuthorization(out PairedExpressionNode serverRole))
                           return false;
 
                         statement = serverRole;

@@ -704,7 +704,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 break;
             case TokenId.Charindex:
                 ChildFiveNode chargindexCall;
-                if (!ParseCharIndexCall(out chargindexCall))
+                if (!ParseCollatedArguments(out chargindexCall))
                     return false;
                 result = chargindexCall;
                 break;

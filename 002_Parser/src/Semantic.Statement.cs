@@ -937,7 +937,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.Resource:
-					if (!ParseCreateExternalResourcePool(out ListStatementNode2 externalResourcePoolNode))
+					if (!ParseCreateResourcePool(out ListStatementNode2 externalResourcePoolNode))
 					{
 						return (false);
 					}
@@ -1182,7 +1182,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 						break;
 
 					case TokenId.Role:
-						if (!ParseCreateServerRole(out PairedExpressionNode serverRoleNode))
+						if (!ParseCreateWithOwner(out PairedExpressionNode serverRoleNode))
 						{
 							return (false);
 						}

@@ -974,7 +974,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                             break;
 
                         case TokenId.Resource: //RESOURCE
-                            if (!ParseCreateExternalResourcePool(out ListStatementNode2 externalResourcePoolStatement))
+                            if (!ParseAlterResourcePool(out ListStatementNode2 externalResourcePoolStatement))
                             {
                                 return false;
                             }
@@ -1224,7 +1224,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                         break;
 
                                     case TokenId.Role://ROLE
-                                        if (!ParseCreateServerRole(out PairedExpressionNode serverRoleStatement))
+                                        if (!ParseOwnedExpressionNode(out PairedExpressionNode serverRoleStatement))
                                         {
                                             return false;
                                         }

@@ -1156,4 +1156,57 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
+
+    // from AlterStatementParser2 (AlterStatementParser2.bea.cs, ParseSimpleKeywordStatement): REVERT
+    /// <summary>
+    /// Accepts any single token as a complete statement. The node spans exactly that token, and the
+    /// caller has to have checked its kind, because this method does not.
+    /// </summary>
+    private bool ParseNullLiteral(out EmptyStatementNode output)
+    {
+        output = new EmptyStatementNode(LookAheadToken.TextRange);
+        Advance();
+        output.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>TRAN and TRANSACTION (the SQL Server parser's CursorOptionTokens).</summary>
+    private static readonly byte[] TransactionWordTokens = TokenSet(TokenId.Tran, TokenId.Transaction);
+
+    // from AlterStatementParser (AlterStatementParser.15.cs, ParseCursorOption): SAVE TRAN[SACTION] [name | @variable]
+  /// <summary>
+  /// Skips the leading keyword unchecked, then requires a second token listed in
+  /// TransactionWordTokens; that token is consumed but not stored. An optional name may follow: an
+  /// identifier goes through ParseIdentifier2, a local variable goes through ParseTextKeyword, and
+  /// either one ends up in Child.
+  /// </summary>
+  private bool ParseIdentityOption(out SingleChildStatement5 ast) {
+    ast = new SingleChildStatement5(LookAheadToken.TextRange);
+    Advance();
+    // The table is indexed by token id, and a non-zero entry marks the token as allowed here. A
+    // zero entry makes the option fail after the first token has already been consumed.
+    if (TransactionWordTokens[(int)LookAheadToken.Id] != 0) {
+      Advance();
+    } else {
+      return false;
+    }
+    // When both tests hold, the identifier path wins. Only a LocalVar token that is not an
+    // identifier takes the ParseTextKeyword path.
+    if (GetLookAheadTokenKind() == TokenId.LocalVar || AheadIsIdentifier()) {
+      if (AheadIsIdentifier()) {
+        if (!ParseObjectNameToken(out SimpleName ident)) {
+          return false;
+        }
+        ast.Child = ident;
+      } else {
+        if (!ParseIdentifier(out SimpleName localVar)) {
+          return false;
+        }
+        ast.Child = localVar;
+      }
+    }
+    ast.EndOffset = Token.EndOffset;
+    return true;
+  }
+
 }

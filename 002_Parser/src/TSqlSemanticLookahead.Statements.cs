@@ -192,7 +192,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateExternalLibrary(out MergeStatementNode node) => ParseStatementText(new MergeStatementNode(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseCreateExternalResourcePool(out ListStatementNode2 node) => ParseStatementText(new ListStatementNode2(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateFulltextCatalog(out RowSourceStatement node) => ParseStatementText(new RowSourceStatement(LookAheadToken.TextRange), false, out node);
 
@@ -227,7 +226,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateServerAuditSpecification(out MergeStatement6 node) => ParseStatementText(new MergeStatement6(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseCreateServerRole(out PairedExpressionNode node) => ParseStatementText(new PairedExpressionNode(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateService(out TsqlListStatement node) => ParseStatementText(new TsqlListStatement(LookAheadToken.TextRange), false, out node);
 
@@ -267,7 +265,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseKillQueryNotification(out RestoreOptionStatement node) => ParseStatementText(new RestoreOptionStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseNullLiteral(out EmptyStatementNode node) => ParseStatementText(new EmptyStatementNode(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseOpenSymmetricKey(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
 

@@ -212,12 +212,18 @@ public class FabricTests
     public void Readers_taken_from_the_sibling_parsers_fill_their_nodes()
     {
         var statements = Parser.TSQL.FabricWarehouse.Api.ParseScript(
-            "CREATE FULLTEXT STOPLIST sl FROM db.src AUTHORIZATION o;\nCREATE RULE r AS @v > 0").Statements;
+            "CREATE FULLTEXT STOPLIST sl FROM db.src AUTHORIZATION o;\nCREATE RULE r AS @v > 0;\n"
+            + "CREATE SERVER ROLE r AUTHORIZATION o;\nCREATE EXTERNAL RESOURCE POOL p WITH (MAX_CPU_PERCENT = 10)").Statements;
 
         var stoplist = Assert.IsType<ConditionalStatement5>(statements[0]);
         Assert.Equal(("sl", "src", "o"), (stoplist.First.Name, stoplist.Second.ObjectIdentifier.Name, stoplist.Third.Name));
         var rule = Assert.IsType<AssignmentNode7>(statements[1]);
         Assert.Equal("r", rule.Name.ObjectIdentifier.Name);
         Assert.IsType<BinaryExpression2>(rule.Argument);
+        var role = Assert.IsType<PairedExpressionNode>(statements[2]);
+        Assert.Equal(("r", "o"), (((SimpleName) role.LeftExpression).Name, ((SimpleName) role.RightExpression).Name));
+        var pool = Assert.IsType<ListStatementNode2>(statements[3]);
+        Assert.Equal("p", ((SimpleName) pool.Target).Name);
+        Assert.IsType<ResourcePoolItemNode2>(Assert.Single(pool.Items));
     }
 }

@@ -206,4 +206,17 @@ public class SqlServerTests
         var omni = Parser.TSQL.SqlServer.Api.AsOmni([noCheck, disable]);
         Assert.Equal("t", Assert.IsType<Parser.Omni.Ast.DisableTrigger>(omni[1]).OnObject.Obj.Name);
     }
+
+    [Fact]
+    public void Readers_under_other_names_fill_their_nodes()
+    {
+        var statements = Parser.TSQL.SqlServer.Api.ParseScript(
+            "SELECT CHARINDEX('a', c, 2) FROM t;\nCREATE SERVER ROLE r AUTHORIZATION o").Statements;
+
+        var charIndex = Assert.Single(statements[0].GetAllChildrenRecursivelyOfType<ChildFiveNode>());
+        Assert.IsType<QuotedStringLiteral>(charIndex.First);
+        Assert.IsType<NumericLiteral>(charIndex.Fifth);
+        var role = Assert.IsType<PairedExpressionNode>(statements[1]);
+        Assert.Equal(("r", "o"), (((SimpleName) role.LeftExpression).Name, ((SimpleName) role.RightExpression).Name));
+    }
 }

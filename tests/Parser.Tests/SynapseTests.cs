@@ -253,9 +253,17 @@ public class SynapseTests
         Assert.Equal([TableHintType.NoLock, TableHintType.Index, TableHintType.ForceSeek], hints.Select(h => h.GetTableHintType()));
         Assert.Equal(2, hints[1].FirstItems.Count);
 
-        // CREATE RULE
+        // CREATE RULE, CREATE SERVER ROLE, CREATE EXTERNAL RESOURCE POOL, REVERT, SAVE TRANSACTION
         var rule = Find<AssignmentNode7>("CREATE RULE r AS @v > 0");
         Assert.Equal("r", rule.Name.ObjectIdentifier.Name);
         Assert.IsType<BinaryExpression2>(rule.Argument);
+        var role = Find<PairedExpressionNode>("CREATE SERVER ROLE r AUTHORIZATION o");
+        Assert.Equal(("r", "o"), (((SimpleName) role.LeftExpression).Name, ((SimpleName) role.RightExpression).Name));
+        var pool = Find<ListStatementNode2>("CREATE EXTERNAL RESOURCE POOL p WITH (MAX_CPU_PERCENT = 10)");
+        Assert.Equal("p", ((SimpleName) pool.Target).Name);
+        Assert.IsType<ResourcePoolItemNode2>(Assert.Single(pool.Items));
+        var statements = Parser.TSQL.Synapse.Api.ParseScript("REVERT;\nSAVE TRAN t1").Statements;
+        Assert.IsType<EmptyStatementNode>(statements[0]);
+        Assert.Equal("t1", ((SimpleName) Assert.IsType<SingleChildStatement5>(statements[1]).Child).Name);
     }
 }
