@@ -18,12 +18,12 @@ internal partial class AlterStatementParser2
         if (!TryConsumeToken(TokenId.OpenParen)) return false;
         // The list needs at least one entry, and commas are only allowed between entries. So both
         // "()" and a trailing comma fail.
-        if (!ParseColumnNameEntry(out var column)) return false;
+        if (!ParseExpressionList(out ColumnReference column)) return false;
         ast.Names.Add(column);
         while (GetLookAheadTokenKind() == TokenId.Comma)
         {
             Advance();
-            if (!ParseColumnNameEntry(out var nextColumn)) return false;
+            if (!ParseExpressionList(out ColumnReference nextColumn)) return false;
             ast.Names.Add(nextColumn);
         }
         if (!TryConsumeToken(TokenId.CloseParen)) return false;
@@ -467,40 +467,6 @@ internal partial class AlterStatementParser2
             default: return false;
         }
         result.EndOffset = Token.EndOffset;
-        return true;
-    }
-
-    // ported from AlterStatementParser (AlterStatementParser.5.cs, where CREATE RULE's reader stands under
-    // the name ParseAlterSymmetricKey(out AssignmentNode7)); replaces the base's text reader
-    /// <summary>
-    /// Follows the same steps as ParseCreateSymmetricKey but builds an AssignmentNode7. It skips a
-    /// keyword, reads a multi-part Name, requires AS and stores an expression in Argument.
-    /// </summary>
-    private bool ParseCreateRule(out AssignmentNode7 symmetricKey)
-    {
-        symmetricKey = new AssignmentNode7(LookAheadToken.TextRange);
-
-        Advance();
-
-        if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name))
-        {
-            return false;
-        }
-
-        symmetricKey.Name = name;
-
-        if (!TryConsumeToken(TokenId.As))
-        {
-            return false;
-        }
-
-        if (!ParseOrExpression(out SqlExpression argument))
-        {
-            return false;
-        }
-
-        symmetricKey.Argument = argument;
-        symmetricKey.EndOffset = Token.EndOffset;
         return true;
     }
 

@@ -1101,7 +1101,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.Rule:
-					if (!ParseCreateRule(out AssignmentNode7 ruleNode))
+					if (!ParseCreateNameAsExpression(out AssignmentNode7 ruleNode))
 					{
 						return (false);
 					}

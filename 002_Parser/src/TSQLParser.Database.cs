@@ -457,12 +457,12 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         if (!TryConsumeToken(TokenId.OpenParen)) return false;
         // The list needs at least one entry, and commas are only allowed between entries. So both
         // "()" and a trailing comma fail.
-        if (!ParseColumnNameEntry(out var column)) return false;
+        if (!ParseColumnReference(out ColumnReference column)) return false;
         ast.Names.Add(column);
         while (GetLookAheadTokenKind() == TokenId.Comma)
         {
             Advance();
-            if (!ParseColumnNameEntry(out var nextColumn)) return false;
+            if (!ParseColumnReference(out ColumnReference nextColumn)) return false;
             ast.Names.Add(nextColumn);
         }
         if (!TryConsumeToken(TokenId.CloseParen)) return false;

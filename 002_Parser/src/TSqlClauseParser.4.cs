@@ -1138,7 +1138,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                 break;
 
                             case TokenId.Rule: //RULE
-                                if (!ParseCreateRule(out AssignmentNode7 ruleStatement))
+                                if (!ParseCreateDefinitionAs(out AssignmentNode7 ruleStatement))
                                 {
                                     return false;
                                 }

@@ -224,8 +224,6 @@ internal sealed partial class TSqlClauseParser
     private bool ParseCastExpression(out BinaryOperatorNode node) => ReadCallText(new BinaryOperatorNode(LookAheadToken.TextRange), out node);
     private bool ParseCountAggregate(out PercentileFunction node) => ReadCallText(new PercentileFunction(LookAheadToken.TextRange), out node);
     private bool ParseTableValuedFunctionCall(out ComparisonNode2 node) => ReadCallText(new ComparisonNode2(LookAheadToken.TextRange), out node);
-    private bool ParseGroupingSetsClause(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);
-    private bool ParseGroupingSetsSpecification(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
     private bool ParseDistributionClause(out DistributionClause node) => ReadCallText(new DistributionClause(LookAheadToken.TextRange), out node);
     private bool ParseDbccSqlPerfClause(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
     private bool ParseDbccDllNameFreeClause(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
@@ -309,8 +307,6 @@ internal sealed partial class TSqlClauseParser
     /// <summary>The function call of an ODBC {fn ...} escape, read as text.</summary>
     private bool ParseFunctionCall(out QueryOptionsNode node) => ReadCallText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
 
-    /// <summary>ROLLUP ( ... ) / CUBE ( ... ) of GROUP BY, read as text.</summary>
-    private bool ParsePartitionByClause(out ItemListNode11 node) => ReadCallText(new ItemListNode11(LookAheadToken.TextRange), out node);
 
     /// <summary>
     /// FROM table_source [ , ... ]: the keyword (consumed unchecked) and the comma-separated table

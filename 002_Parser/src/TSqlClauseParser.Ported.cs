@@ -1061,41 +1061,6 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-
-    // from AlterStatementParser (AlterStatementParser.5.cs, where CREATE RULE's reader stands under the
-    // name ParseAlterSymmetricKey(out AssignmentNode7))
-    /// <summary>
-    /// Follows the same steps as ParseCreateSymmetricKey but builds an AssignmentNode7. It skips a
-    /// keyword, reads a multi-part Name, requires AS and stores an expression in Argument.
-    /// </summary>
-    private bool ParseCreateRule(out AssignmentNode7 symmetricKey)
-    {
-        symmetricKey = new AssignmentNode7(LookAheadToken.TextRange);
-
-        Advance();
-
-        if (!ParseColumnReference(out FullyQualifiedNameNode name))
-        {
-            return false;
-        }
-
-        symmetricKey.Name = name;
-
-        if (!TryConsumeToken(TokenId.As))
-        {
-            return false;
-        }
-
-        if (!ParseOrExpression(out SqlExpression argument))
-        {
-            return false;
-        }
-
-        symmetricKey.Argument = argument;
-        symmetricKey.EndOffset = Token.EndOffset;
-        return true;
-    }
-
     // from AlterStatementParser2 (AlterStatementParser2.TableHints.cs, ParseTableHintOption)
     private bool ParseTableHintClause(out TableHintClause hint)
     {
@@ -1208,5 +1173,71 @@ internal sealed partial class TSqlClauseParser
     ast.EndOffset = Token.EndOffset;
     return true;
   }
+
+
+    // from AlterStatementParser (AlterStatementParser.15.cs, ParsePivotClause): ROLLUP ( element, ... )
+  /// <summary>
+  /// Skips the lookahead token without checking it, so the caller must already have matched the
+  /// keyword. It then reads a parenthesised list of one or more column references into Items, with
+  /// no trailing comma allowed.
+  /// </summary>
+  private bool ParsePartitionByClause(out ItemListNode11 ast) {
+    ast = new ItemListNode11(LookAheadToken.TextRange);
+    Advance();
+    if (!TryConsumeToken(TokenId.OpenParen)) {
+      return false;
+    }
+    if (!ParseColumnReference(out ColumnReference column)) {
+      return false;
+    }
+    ast.Items.Add(column);
+    while (GetLookAheadTokenKind() == TokenId.Comma) {
+      Advance();
+      if (!ParseColumnReference(out ColumnReference column2)) {
+        return false;
+      }
+      ast.Items.Add(column2);
+    }
+    if (!TryConsumeToken(TokenId.CloseParen)) {
+      return false;
+    }
+    ast.EndOffset = Token.EndOffset;
+    return true;
+  }
+
+
+    // from AlterStatementParser (AlterStatementParser.Fallbacks.cs, ParseGroupingSetsClause), over this class's
+    // ParseGroupingSetsList
+    /// <summary>GROUP BY GROUPING SETS ( set [, ...] ): the list in Items.</summary>
+    private bool ParseGroupingSetsSpecification(out OptionListNode node)
+    {
+        node = new OptionListNode(LookAheadToken.TextRange);
+        if (!TryConsumeTokenSequence(TokenId.Grouping, TokenId.Sets) || !TryConsumeToken(TokenId.OpenParen))
+            return false;
+        if (!ParseGroupingSetsList(out GroupingSetsList list))
+            return false;
+        node.Items.Add(list);
+        if (!TryConsumeToken(TokenId.CloseParen))
+            return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // from AlterStatementParser (AlterStatementParser.Fallbacks.cs, ParseGroupingSetsSpecification), over this
+    // class's ParseParenthesizedExpressionsList
+    /// <summary>A GROUPING SETS item of a GROUP BY list: GROUPING SETS ( group [, ...] ), the groups in Items.</summary>
+    private bool ParseGroupingSetsClause(out CompositeNode node)
+    {
+        node = new CompositeNode(LookAheadToken.TextRange);
+        if (!TryConsumeTokenSequence(TokenId.Grouping, TokenId.Sets) || !TryConsumeToken(TokenId.OpenParen))
+            return false;
+        if (!ParseParenthesizedExpressionsList(out ItemListNode6 groups))
+            return false;
+        node.Items.Add(groups);
+        if (!TryConsumeToken(TokenId.CloseParen))
+            return false;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
 
 }

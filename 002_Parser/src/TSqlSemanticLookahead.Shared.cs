@@ -98,7 +98,6 @@ internal abstract partial class TSqlSemanticLookahead
     private protected bool ParseApproxPercentileFunction(out ApproxPercentileNode node) => ReadCallText(new ApproxPercentileNode(LookAheadToken.TextRange), out node);
     private protected bool ParseColumnDefinition(out ColumnDefinitionNode node) => ReadItemText(new ColumnDefinitionNode(LookAheadToken.TextRange), out node);
     private protected bool ParseColumnDefinition(out ExpressionQuadNode node) => ReadItemText(new ExpressionQuadNode(LookAheadToken.TextRange), out node);
-    private protected bool ParseColumnNameEntry(out ColumnReference node) => ReadItemText(new ColumnReference(LookAheadToken.TextRange), out node);
     private protected bool ParseContractMessage(out UnaryNode node) => ReadItemText(new UnaryNode(LookAheadToken.TextRange), out node);
     private protected bool ParseDataCompressionOption(out DataCompressionNode node) => ReadItemText(new DataCompressionNode(LookAheadToken.TextRange), out node);
     private protected bool ParseDataDeletionOption(out TemporalRetentionClause node) => ReadItemText(new TemporalRetentionClause(LookAheadToken.TextRange), out node);

@@ -216,7 +216,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateRoute(out MergeStatement3 node) => ParseStatementText(new MergeStatement3(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseCreateRule(out AssignmentNode7 node) => ParseStatementText(new AssignmentNode7(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateSearchPropertyList(out AssignmentStatement2 node) => ParseStatementText(new AssignmentStatement2(LookAheadToken.TextRange), false, out node);
 

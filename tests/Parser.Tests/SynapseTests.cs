@@ -248,6 +248,12 @@ public class SynapseTests
         Assert.Equal([SetIndexOptionType.AllowRowLocks, SetIndexOptionType.CompressionDelay],
             alterIndex.GetAllChildrenRecursivelyOfType<SetIndexOptionsNode>().Select(o => o.GetOptionType()));
 
+        // GROUPING SETS as the whole GROUP BY and as one of its items
+        var sets = Find<OptionListNode>("SELECT a, SUM(x) FROM t GROUP BY GROUPING SETS ((a), (a, b), ())");
+        Assert.Equal([1, 2, 0], Assert.Single(sets.Items).Items.Select(i => i.Members.Count));
+        var item = Find<CompositeNode>("SELECT a, SUM(x) FROM t GROUP BY a, GROUPING SETS ((a, b), (b))");
+        Assert.Equal(2, Assert.Single(item.Items).Items.Count);
+
         // table hints
         var hints = Find<WithOptions>("SELECT * FROM t WITH (NOLOCK, INDEX(ix1, ix2), FORCESEEK)").Elements;
         Assert.Equal([TableHintType.NoLock, TableHintType.Index, TableHintType.ForceSeek], hints.Select(h => h.GetTableHintType()));
