@@ -393,7 +393,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Checkpoint)
                 {
-                    if (!ParseCheckpointStatement(out var checkpoint))
+                    if (!MatchCheckpointStatement(out var checkpoint))
                     {
                         return false;
                     }

@@ -320,7 +320,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                 break;
 
                             case TokenId.Checkpoint:
-                                if (!ParseCheckpointStatement(out CheckpointStatement checkpoint))
+                                if (!ParseCheckpoint(out CheckpointStatement checkpoint))
                                     return false;
                                 statement = checkpoint;
                                 break;

@@ -980,7 +980,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.Stoplist:
-					if (!ParseCreateFulltextStoplist(out ConditionalStatement5 fulltextStoplistNode))
+					if (!ParseCreateFromSource(out ConditionalStatement5 fulltextStoplistNode))
 					{
 						return (false);
 					}
@@ -1085,7 +1085,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.Role:
-					if (!ParseCreateRole(out TwoBranchStatement roleNode))
+					if (!ParseCreateWithAuthorization(out TwoBranchStatement roleNode))
 					{
 						return (false);
 					}

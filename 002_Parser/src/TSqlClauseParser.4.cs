@@ -1122,7 +1122,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                 break;
 
                             case TokenId.Role: // ROLE
-                                if (!ParseCreateRole(out TwoBranchStatement roleStatement))
+                                if (!ParseOwnedStatement(out TwoBranchStatement roleStatement))
                                 {
                                     return false;
                                 }

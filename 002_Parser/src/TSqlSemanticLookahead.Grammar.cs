@@ -851,36 +851,7 @@ internal abstract partial class TSqlSemanticLookahead
         return true;
     }
 
-    // ---------------------------------------------------------------- CHECKPOINT, CREATE ROLE, ALTER SCHEMA
-
-    /// <summary>CHECKPOINT [duration]: the duration in Content.</summary>
-    protected bool ParseCheckpointStatement(out CheckpointStatement node)
-    {
-        node = new CheckpointStatement(LookAheadToken.TextRange);
-        if (!TryConsumeToken(TokenId.Checkpoint)) return false;
-        if (GetLookAheadTokenKind() is TokenId.IntegerLiteral or TokenId.LocalVar)
-        {
-            if (!ReadExpression(out var duration)) return false;
-            node.Content = duration;
-        }
-        node.EndOffset = Token.EndOffset;
-        return true;
-    }
-
-    /// <summary>ROLE name [AUTHORIZATION owner] (CREATE already read): name and owner.</summary>
-    protected bool ParseCreateRole(out TwoBranchStatement node)
-    {
-        node = new TwoBranchStatement(LookAheadToken.TextRange);
-        if (!TryConsumeToken(TokenId.Role) || !ReadSimpleName(out var name)) return false;
-        node.ThenStatement = name;
-        if (TryConsumeToken(TokenId.Authorization))
-        {
-            if (!ReadSimpleName(out var owner)) return false;
-            node.ElseStatement = owner;
-        }
-        node.EndOffset = Token.EndOffset;
-        return true;
-    }
+    // ---------------------------------------------------------------- ALTER SCHEMA
 
     /// <summary>SCHEMA name TRANSFER [class ::] object (ALTER already read): the schema in SourceNode, the object in TargetName.</summary>
     protected bool ParseAlterSchema(out SchemaTransferStatement node)

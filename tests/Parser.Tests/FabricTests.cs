@@ -213,7 +213,8 @@ public class FabricTests
     {
         var statements = Parser.TSQL.FabricWarehouse.Api.ParseScript(
             "CREATE FULLTEXT STOPLIST sl FROM db.src AUTHORIZATION o;\nCREATE RULE r AS @v > 0;\n"
-            + "CREATE SERVER ROLE r AUTHORIZATION o;\nCREATE EXTERNAL RESOURCE POOL p WITH (MAX_CPU_PERCENT = 10)").Statements;
+            + "CREATE SERVER ROLE r AUTHORIZATION o;\nCREATE EXTERNAL RESOURCE POOL p WITH (MAX_CPU_PERCENT = 10);\n"
+            + "CREATE ROLE r AUTHORIZATION o").Statements;
 
         var stoplist = Assert.IsType<ConditionalStatement5>(statements[0]);
         Assert.Equal(("sl", "src", "o"), (stoplist.First.Name, stoplist.Second.ObjectIdentifier.Name, stoplist.Third.Name));
@@ -225,5 +226,7 @@ public class FabricTests
         var pool = Assert.IsType<ListStatementNode2>(statements[3]);
         Assert.Equal("p", ((SimpleName) pool.Target).Name);
         Assert.IsType<ResourcePoolItemNode2>(Assert.Single(pool.Items));
+        var dbRole = Assert.IsType<TwoBranchStatement>(statements[4]);
+        Assert.Equal(("r", "o"), (dbRole.ThenStatement.Name, dbRole.ElseStatement.Name));
     }
 }

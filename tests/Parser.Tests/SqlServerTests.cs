@@ -211,12 +211,13 @@ public class SqlServerTests
     public void Readers_under_other_names_fill_their_nodes()
     {
         var statements = Parser.TSQL.SqlServer.Api.ParseScript(
-            "SELECT CHARINDEX('a', c, 2) FROM t;\nCREATE SERVER ROLE r AUTHORIZATION o").Statements;
+            "SELECT CHARINDEX('a', c, 2) FROM t;\nCREATE SERVER ROLE r AUTHORIZATION o;\nCHECKPOINT 10").Statements;
 
         var charIndex = Assert.Single(statements[0].GetAllChildrenRecursivelyOfType<ChildFiveNode>());
         Assert.IsType<QuotedStringLiteral>(charIndex.First);
         Assert.IsType<NumericLiteral>(charIndex.Fifth);
         var role = Assert.IsType<PairedExpressionNode>(statements[1]);
         Assert.Equal(("r", "o"), (((SimpleName) role.LeftExpression).Name, ((SimpleName) role.RightExpression).Name));
+        Assert.IsType<NumericLiteral>(Assert.IsType<CheckpointStatement>(statements[2]).Content);
     }
 }

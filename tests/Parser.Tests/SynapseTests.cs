@@ -268,8 +268,11 @@ public class SynapseTests
         var pool = Find<ListStatementNode2>("CREATE EXTERNAL RESOURCE POOL p WITH (MAX_CPU_PERCENT = 10)");
         Assert.Equal("p", ((SimpleName) pool.Target).Name);
         Assert.IsType<ResourcePoolItemNode2>(Assert.Single(pool.Items));
-        var statements = Parser.TSQL.Synapse.Api.ParseScript("REVERT;\nSAVE TRAN t1").Statements;
+        var statements = Parser.TSQL.Synapse.Api.ParseScript("REVERT;\nSAVE TRAN t1;\nCHECKPOINT 10;\nCREATE ROLE r AUTHORIZATION o").Statements;
         Assert.IsType<EmptyStatementNode>(statements[0]);
         Assert.Equal("t1", ((SimpleName) Assert.IsType<SingleChildStatement5>(statements[1]).Child).Name);
+        Assert.IsType<NumericLiteral>(Assert.IsType<CheckpointStatement>(statements[2]).Content);
+        var dbRole = Assert.IsType<TwoBranchStatement>(statements[3]);
+        Assert.Equal(("r", "o"), (dbRole.ThenStatement.Name, dbRole.ElseStatement.Name));
     }
 }
