@@ -1,10 +1,11 @@
 /*
  * Clause and call parsers of the Synapse parser that its files call and no file held. The CREATE
  * TABLE column definition, the WITH table options, INSERT value rows and the WITH-led statement
- * are parsed into their nodes; the other clauses (options, hints, constraints, built-in calls with
- * their OVER or WITHIN GROUP part) are read as text: the node covers the clause's tokens and keeps
- * no finer parts. A list item ends at a comma or closing parenthesis at its own depth; a call ends
- * with its parenthesized argument list.
+ * are parsed into their nodes; the other clauses (options, constraints, built-in calls with their
+ * OVER or WITHIN GROUP part) are read as text: the node covers the clause's tokens and keeps no finer
+ * parts. A list item ends at a comma or closing parenthesis at its own depth; a call ends with its
+ * parenthesized argument list. The readers a sibling parser class holds (table hints, grouping sets,
+ * full-text and rowset sources, external table options, ...) are in TSqlClauseParser.Ported.cs.
  */
 using Parser.Base;
 using Parser.TSQL.Base;

@@ -1,8 +1,9 @@
 /*
- * Parse methods the Synapse parser calls and read as text before, taken from the SQL Server parser
- * (AlterStatementParser), which holds them, and adapted to this class's names and nodes; each notes
- * where it comes from. They replace the text readers of the same names (TSqlClauseParser.Clauses.cs,
- * the base's TSqlSemanticLookahead.Shared.cs) for this class.
+ * Parse methods the Synapse parser calls and read as text before, taken from the sibling parser
+ * classes that hold them (mostly the SQL Server parser, AlterStatementParser) and adapted to this
+ * class's names and nodes; each notes where it comes from and, where the sibling's name differs,
+ * under which name it stands there. They replace the text readers of the same names
+ * (TSqlClauseParser.Clauses.cs, the base's TSqlSemanticLookahead.Shared.cs and .Statements.cs).
  */
 using Parser.Base;
 using Parser.TSQL.Base;
@@ -14,7 +15,7 @@ internal sealed partial class TSqlClauseParser
     private static readonly byte[] RejectOptionTokens = TokenSet(
         TokenId.Reject_Type, TokenId.Reject_Value, TokenId.Reject_Sample_Value, TokenId.Rejected_Row_Location);
 
-    // from AlterStatementParser (AlterStatementParser.15.cs)
+    // from AlterStatementParser (AlterStatementParser.15.cs, ParseWindowFrame)
   /// <summary>
   /// Reads the ROWS or RANGE keyword and records which one it was, then hands the bounds to
   /// ParseWindowFrameExtent, whose result becomes BoundValue. Any other leading token fails without
@@ -1142,7 +1143,7 @@ internal sealed partial class TSqlClauseParser
   /// <summary>
   /// Skips the leading keyword unchecked, then requires a second token listed in
   /// TransactionWordTokens; that token is consumed but not stored. An optional name may follow: an
-  /// identifier goes through ParseIdentifier2, a local variable goes through ParseTextKeyword, and
+  /// identifier goes through ParseObjectNameToken, a local variable goes through ParseIdentifier, and
   /// either one ends up in Child.
   /// </summary>
   private bool ParseIdentityOption(out SingleChildStatement5 ast) {
@@ -1156,7 +1157,7 @@ internal sealed partial class TSqlClauseParser
       return false;
     }
     // When both tests hold, the identifier path wins. Only a LocalVar token that is not an
-    // identifier takes the ParseTextKeyword path.
+    // identifier takes the ParseIdentifier path.
     if (GetLookAheadTokenKind() == TokenId.LocalVar || AheadIsIdentifier()) {
       if (AheadIsIdentifier()) {
         if (!ParseObjectNameToken(out SimpleName ident)) {
