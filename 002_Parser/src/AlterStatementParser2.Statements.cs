@@ -19,8 +19,6 @@ internal partial class AlterStatementParser2
 
     private bool ParseAlterDatabaseSet(out WrappedStatement8 node) => ParseStatementText(new WrappedStatement8(LookAheadToken.TextRange), false, out node);
 
-    private bool ParseAlterPartitionFunction(out AlterPartitionFunctionNode node) => ParseStatementText(new AlterPartitionFunctionNode(LookAheadToken.TextRange), false, out node);
-
     private bool ParseAlterXmlSchemaCollectionStatement(out AssignmentStatement3 node) => ParseStatementText(new AssignmentStatement3(LookAheadToken.TextRange), false, out node);
 
     private bool ParseCreateGeneric(out CreateGenericStatement node) => ParseStatementText(new CreateGenericStatement(LookAheadToken.TextRange), false, out node);
@@ -96,10 +94,6 @@ internal partial class AlterStatementParser2
         node.EndOffset = Token.EndOffset;
         return true;
     }
-
-    private bool ParseDropAvailabilityGroup(out NamedFlagStatement node) => ParseStatementText(new NamedFlagStatement(LookAheadToken.TextRange), false, out node);
-
-    private bool ParseDropXmlSchemaCollection(out WrappedStatement node) => ParseStatementText(new WrappedStatement(LookAheadToken.TextRange), false, out node);
 
     /// <summary>
     /// COPY INTO table [(column [DEFAULT value] [field_number], ...)] FROM 'source' [, ...]

@@ -214,7 +214,8 @@ public class FabricTests
         var statements = Parser.TSQL.FabricWarehouse.Api.ParseScript(
             "CREATE FULLTEXT STOPLIST sl FROM db.src AUTHORIZATION o;\nCREATE RULE r AS @v > 0;\n"
             + "CREATE SERVER ROLE r AUTHORIZATION o;\nCREATE EXTERNAL RESOURCE POOL p WITH (MAX_CPU_PERCENT = 10);\n"
-            + "CREATE ROLE r AUTHORIZATION o").Statements;
+            + "CREATE ROLE r AUTHORIZATION o;\nALTER PARTITION FUNCTION pf() SPLIT RANGE (10);\nDROP AVAILABILITY GROUP ag;\n"
+            + "DROP XML SCHEMA COLLECTION dbo.c").Statements;
 
         var stoplist = Assert.IsType<ConditionalStatement5>(statements[0]);
         Assert.Equal(("sl", "src", "o"), (stoplist.First.Name, stoplist.Second.ObjectIdentifier.Name, stoplist.Third.Name));
@@ -228,5 +229,11 @@ public class FabricTests
         Assert.IsType<ResourcePoolItemNode2>(Assert.Single(pool.Items));
         var dbRole = Assert.IsType<TwoBranchStatement>(statements[4]);
         Assert.Equal(("r", "o"), (dbRole.ThenStatement.Name, dbRole.ElseStatement.Name));
+
+        // the base's readers, which text readers of this class hid before
+        var split = Assert.IsType<AlterPartitionFunctionNode>(statements[5]);
+        Assert.Equal(("pf", AlterPartitionFunctionType.SplitRange), (split.Name.Name, split.GetAlterType()));
+        Assert.Equal("ag", Assert.IsType<NamedFlagStatement>(statements[6]).NameNode.Name);
+        Assert.Equal("c", Assert.IsType<WrappedStatement>(statements[7]).Name.ObjectIdentifier.Name);
     }
 }
