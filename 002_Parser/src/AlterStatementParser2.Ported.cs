@@ -18,12 +18,12 @@ internal partial class AlterStatementParser2
         if (!TryConsumeToken(TokenId.OpenParen)) return false;
         // The list needs at least one entry, and commas are only allowed between entries. So both
         // "()" and a trailing comma fail.
-        if (!ParseColumnNameEntry(out var column)) return false;
+        if (!ParseExpressionList(out ColumnReference column)) return false;
         ast.Names.Add(column);
         while (GetLookAheadTokenKind() == TokenId.Comma)
         {
             Advance();
-            if (!ParseColumnNameEntry(out var nextColumn)) return false;
+            if (!ParseExpressionList(out ColumnReference nextColumn)) return false;
             ast.Names.Add(nextColumn);
         }
         if (!TryConsumeToken(TokenId.CloseParen)) return false;

@@ -937,7 +937,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.Resource:
-					if (!ParseCreateExternalResourcePool(out ListStatementNode2 externalResourcePoolNode))
+					if (!ParseCreateResourcePool(out ListStatementNode2 externalResourcePoolNode))
 					{
 						return (false);
 					}
@@ -980,7 +980,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.Stoplist:
-					if (!ParseCreateFulltextStoplist(out ConditionalStatement5 fulltextStoplistNode))
+					if (!ParseCreateFromSource(out ConditionalStatement5 fulltextStoplistNode))
 					{
 						return (false);
 					}
@@ -1085,7 +1085,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.Role:
-					if (!ParseCreateRole(out TwoBranchStatement roleNode))
+					if (!ParseCreateWithAuthorization(out TwoBranchStatement roleNode))
 					{
 						return (false);
 					}
@@ -1101,7 +1101,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					break;
 
 				case TokenId.Rule:
-					if (!ParseCreateRule(out AssignmentNode7 ruleNode))
+					if (!ParseCreateNameAsExpression(out AssignmentNode7 ruleNode))
 					{
 						return (false);
 					}
@@ -1182,7 +1182,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 						break;
 
 					case TokenId.Role:
-						if (!ParseCreateServerRole(out PairedExpressionNode serverRoleNode))
+						if (!ParseCreateWithOwner(out PairedExpressionNode serverRoleNode))
 						{
 							return (false);
 						}

@@ -974,7 +974,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                             break;
 
                         case TokenId.Resource: //RESOURCE
-                            if (!ParseCreateExternalResourcePool(out ListStatementNode2 externalResourcePoolStatement))
+                            if (!ParseAlterResourcePool(out ListStatementNode2 externalResourcePoolStatement))
                             {
                                 return false;
                             }
@@ -1122,7 +1122,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                 break;
 
                             case TokenId.Role: // ROLE
-                                if (!ParseCreateRole(out TwoBranchStatement roleStatement))
+                                if (!ParseOwnedStatement(out TwoBranchStatement roleStatement))
                                 {
                                     return false;
                                 }
@@ -1138,7 +1138,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                 break;
 
                             case TokenId.Rule: //RULE
-                                if (!ParseCreateRule(out AssignmentNode7 ruleStatement))
+                                if (!ParseCreateDefinitionAs(out AssignmentNode7 ruleStatement))
                                 {
                                     return false;
                                 }
@@ -1224,7 +1224,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                                         break;
 
                                     case TokenId.Role://ROLE
-                                        if (!ParseCreateServerRole(out PairedExpressionNode serverRoleStatement))
+                                        if (!ParseOwnedExpressionNode(out PairedExpressionNode serverRoleStatement))
                                         {
                                             return false;
                                         }

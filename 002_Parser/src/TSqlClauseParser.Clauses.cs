@@ -1,10 +1,11 @@
 /*
  * Clause and call parsers of the Synapse parser that its files call and no file held. The CREATE
  * TABLE column definition, the WITH table options, INSERT value rows and the WITH-led statement
- * are parsed into their nodes; the other clauses (options, hints, constraints, built-in calls with
- * their OVER or WITHIN GROUP part) are read as text: the node covers the clause's tokens and keeps
- * no finer parts. A list item ends at a comma or closing parenthesis at its own depth; a call ends
- * with its parenthesized argument list.
+ * are parsed into their nodes; the other clauses (options, constraints, built-in calls with their
+ * OVER or WITHIN GROUP part) are read as text: the node covers the clause's tokens and keeps no finer
+ * parts. A list item ends at a comma or closing parenthesis at its own depth; a call ends with its
+ * parenthesized argument list. The readers a sibling parser class holds (table hints, grouping sets,
+ * full-text and rowset sources, external table options, ...) are in TSqlClauseParser.Ported.cs.
  */
 using Parser.Base;
 using Parser.TSQL.Base;
@@ -224,14 +225,7 @@ internal sealed partial class TSqlClauseParser
     private bool ParseCastExpression(out BinaryOperatorNode node) => ReadCallText(new BinaryOperatorNode(LookAheadToken.TextRange), out node);
     private bool ParseCountAggregate(out PercentileFunction node) => ReadCallText(new PercentileFunction(LookAheadToken.TextRange), out node);
     private bool ParseTableValuedFunctionCall(out ComparisonNode2 node) => ReadCallText(new ComparisonNode2(LookAheadToken.TextRange), out node);
-    private bool ParseFreeTextFunction(out FreeTextFunctionNode node) => ReadCallText(new FreeTextFunctionNode(LookAheadToken.TextRange), out node);
-    private bool ParseSemanticTableFunction(out TableOptionsNode3 node) => ReadCallText(new TableOptionsNode3(LookAheadToken.TextRange), out node);
-    private bool ParseFullTextTableFunction(out FullTextSearchNode node) => ReadCallText(new FullTextSearchNode(LookAheadToken.TextRange), out node);
-    private bool ParseRowsetTableSource(out CompoundNode node) => ReadCallText(new CompoundNode(LookAheadToken.TextRange), out node);
-    private bool ParseGroupingSetsClause(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);
-    private bool ParseGroupingSetsSpecification(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
     private bool ParseDistributionClause(out DistributionClause node) => ReadCallText(new DistributionClause(LookAheadToken.TextRange), out node);
-    private bool ParseExternalTableOptions(out ItemListNode10 node) => ReadCallText(new ItemListNode10(LookAheadToken.TextRange), out node);
     private bool ParseDbccSqlPerfClause(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
     private bool ParseDbccDllNameFreeClause(out SimpleName node) => ReadCallText(new SimpleName(LookAheadToken.TextRange), out node);
 
@@ -261,7 +255,6 @@ internal sealed partial class TSqlClauseParser
     private bool ParseComputedColumnDefinition(out MultiClauseNode node) => ReadItemText(new MultiClauseNode(LookAheadToken.TextRange), out node);
     private bool ParseOnlineIndexOption(out AbortAfterWaitStatement node) => ReadItemText(new AbortAfterWaitStatement(LookAheadToken.TextRange), out node);
     private bool ParseStatisticsItem(out StatisticsNode node) => ReadItemText(new StatisticsNode(LookAheadToken.TextRange), out node);
-    private bool ParseTableHintClause(out TableHintClause node) => ReadItemText(new TableHintClause(LookAheadToken.TextRange), out node);
     private bool ParseSetTermination(out CreateTableStatement node) => ReadItemText(new CreateTableStatement(LookAheadToken.TextRange), out node);
     private bool ParseTableConstraint(out TableConstraintNode node) => ReadItemText(new TableConstraintNode(LookAheadToken.TextRange), out node);
     private bool ParseTableIndexDefinition(out TableIndexDefinition node) => ReadItemText(new TableIndexDefinition(LookAheadToken.TextRange), out node);
@@ -269,7 +262,6 @@ internal sealed partial class TSqlClauseParser
     private bool ParseDbccMoveOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
 
     // column definitions of other statements (OPENJSON WITH, table types, ALTER TABLE), read as text
-    private bool ParseColumnDefinition(out ColumnDefinitionNode7 node) => ReadItemText(new ColumnDefinitionNode7(LookAheadToken.TextRange), out node);
 
     /// <summary>A file specification: ( NAME = ..., FILENAME = ..., SIZE = ... ) or a single option, read as text.</summary>
     private bool ParseFileSpec(out SizeSpecNode2 node)
@@ -316,8 +308,6 @@ internal sealed partial class TSqlClauseParser
     /// <summary>The function call of an ODBC {fn ...} escape, read as text.</summary>
     private bool ParseFunctionCall(out QueryOptionsNode node) => ReadCallText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
 
-    /// <summary>ROLLUP ( ... ) / CUBE ( ... ) of GROUP BY, read as text.</summary>
-    private bool ParsePartitionByClause(out ItemListNode11 node) => ReadCallText(new ItemListNode11(LookAheadToken.TextRange), out node);
 
     /// <summary>
     /// FROM table_source [ , ... ]: the keyword (consumed unchecked) and the comma-separated table

@@ -98,7 +98,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterCredential(out IfStatement3 node) => ParseStatementText(new IfStatement3(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterDatabase(out AlterDatabaseStatement node) => ParseStatementText(new AlterDatabaseStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterDatabaseAuditSpec(out Parser.TSQL.Base.MultiPartStatement2 node) => ParseStatementText(new Parser.TSQL.Base.MultiPartStatement2(LookAheadToken.TextRange), false, out node);
 
@@ -112,13 +111,10 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterFulltextIndex(out BlockStatement2 node) => ParseStatementText(new BlockStatement2(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterFulltextStoplist(out AlterFulltextStoplistStatement node) => ParseStatementText(new AlterFulltextStoplistStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterFunction(out CreateFunctionStatement2 node) => ParseStatementText(new CreateFunctionStatement2(LookAheadToken.TextRange), true, out node);
 
-    protected bool ParseAlterIndex(out AlterIndexStatement node) => ParseStatementText(new AlterIndexStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterLogin(out AlterLoginStatement node) => ParseStatementText(new AlterLoginStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterMasterKey(out AlterMasterKeyStatement node) => ParseStatementText(new AlterMasterKeyStatement(LookAheadToken.TextRange), false, out node);
 
@@ -127,24 +123,18 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterPartitionScheme(out SetStatement3 node) => ParseStatementText(new SetStatement3(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterProcedure(out CompoundStatement8 node) => ParseStatementText(new CompoundStatement8(LookAheadToken.TextRange), true, out node);
 
-    protected bool ParseAlterQueue(out AlterQueueStatement node) => ParseStatementText(new AlterQueueStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterRemoteServiceBinding(out TransactionStatement node) => ParseStatementText(new TransactionStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterResourceGovernor(out AlterResourceGovernorStatement node) => ParseStatementText(new AlterResourceGovernorStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterRole(out AlterRoleStatement node) => ParseStatementText(new AlterRoleStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterRoute(out AlterIndexStatement3 node) => ParseStatementText(new AlterIndexStatement3(LookAheadToken.TextRange), false, out node);
 
 
     protected bool ParseAlterSearchProperty(out AlterSearchPropertyListStatement node) => ParseStatementText(new AlterSearchPropertyListStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterSecurityPolicy(out UpdateStatement node) => ParseStatementText(new UpdateStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseAlterSequence(out ConstraintListStatement node) => ParseStatementText(new ConstraintListStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterServerAuditSpecification(out ListedStatementNode node) => ParseStatementText(new ListedStatementNode(LookAheadToken.TextRange), false, out node);
 
@@ -202,7 +192,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateExternalLibrary(out MergeStatementNode node) => ParseStatementText(new MergeStatementNode(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseCreateExternalResourcePool(out ListStatementNode2 node) => ParseStatementText(new ListStatementNode2(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateFulltextCatalog(out RowSourceStatement node) => ParseStatementText(new RowSourceStatement(LookAheadToken.TextRange), false, out node);
 
@@ -227,7 +216,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateRoute(out MergeStatement3 node) => ParseStatementText(new MergeStatement3(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseCreateRule(out AssignmentNode7 node) => ParseStatementText(new AssignmentNode7(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateSearchPropertyList(out AssignmentStatement2 node) => ParseStatementText(new AssignmentStatement2(LookAheadToken.TextRange), false, out node);
 
@@ -237,7 +225,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateServerAuditSpecification(out MergeStatement6 node) => ParseStatementText(new MergeStatement6(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseCreateServerRole(out PairedExpressionNode node) => ParseStatementText(new PairedExpressionNode(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateService(out TsqlListStatement node) => ParseStatementText(new TsqlListStatement(LookAheadToken.TextRange), false, out node);
 
@@ -277,7 +264,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseKillQueryNotification(out RestoreOptionStatement node) => ParseStatementText(new RestoreOptionStatement(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseNullLiteral(out EmptyStatementNode node) => ParseStatementText(new EmptyStatementNode(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseOpenSymmetricKey(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
 

@@ -208,4 +208,32 @@ public class FabricTests
         Assert.Throws<TranspilationNotImplementedException>(() => Parser.TSQL.FabricWarehouse.Api.AsOmni(
             Parser.TSQL.FabricWarehouse.Api.ParseScript("RENAME OBJECT dbo.t1 COLUMN a TO b").Statements.OfType<Parser.TSQL.Base.Ast.Statement>().Where(s => s is not EmptyStatement)));
     }
+    [Fact]
+    public void Readers_taken_from_the_sibling_parsers_fill_their_nodes()
+    {
+        var statements = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "CREATE FULLTEXT STOPLIST sl FROM db.src AUTHORIZATION o;\nCREATE RULE r AS @v > 0;\n"
+            + "CREATE SERVER ROLE r AUTHORIZATION o;\nCREATE EXTERNAL RESOURCE POOL p WITH (MAX_CPU_PERCENT = 10);\n"
+            + "CREATE ROLE r AUTHORIZATION o;\nALTER PARTITION FUNCTION pf() SPLIT RANGE (10);\nDROP AVAILABILITY GROUP ag;\n"
+            + "DROP XML SCHEMA COLLECTION dbo.c").Statements;
+
+        var stoplist = Assert.IsType<ConditionalStatement5>(statements[0]);
+        Assert.Equal(("sl", "src", "o"), (stoplist.First.Name, stoplist.Second.ObjectIdentifier.Name, stoplist.Third.Name));
+        var rule = Assert.IsType<AssignmentNode7>(statements[1]);
+        Assert.Equal("r", rule.Name.ObjectIdentifier.Name);
+        Assert.IsType<BinaryExpression2>(rule.Argument);
+        var role = Assert.IsType<PairedExpressionNode>(statements[2]);
+        Assert.Equal(("r", "o"), (((SimpleName) role.LeftExpression).Name, ((SimpleName) role.RightExpression).Name));
+        var pool = Assert.IsType<ListStatementNode2>(statements[3]);
+        Assert.Equal("p", ((SimpleName) pool.Target).Name);
+        Assert.IsType<ResourcePoolItemNode2>(Assert.Single(pool.Items));
+        var dbRole = Assert.IsType<TwoBranchStatement>(statements[4]);
+        Assert.Equal(("r", "o"), (dbRole.ThenStatement.Name, dbRole.ElseStatement.Name));
+
+        // the base's readers, which text readers of this class hid before
+        var split = Assert.IsType<AlterPartitionFunctionNode>(statements[5]);
+        Assert.Equal(("pf", AlterPartitionFunctionType.SplitRange), (split.Name.Name, split.GetAlterType()));
+        Assert.Equal("ag", Assert.IsType<NamedFlagStatement>(statements[6]).NameNode.Name);
+        Assert.Equal("c", Assert.IsType<WrappedStatement>(statements[7]).Name.ObjectIdentifier.Name);
+    }
 }

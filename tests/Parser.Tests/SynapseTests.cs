@@ -215,4 +215,64 @@ public class SynapseTests
         Assert.NotEqual(create, table);
         Assert.Equal(selects, string.Join("\n", lines.Skip(1).SkipWhile(l => l.Trim().Length == 0)));
     }
+    [Fact]
+    public void Readers_taken_from_the_sibling_parsers_fill_their_nodes()
+    {
+        static T Find<T>(string sql) where T : AstNode =>
+            Parser.TSQL.Synapse.Api.ParseScript(sql).Statements.Cast<AstNode>()
+                .SelectMany(s => s.GetAllChildrenRecursivelyOfType<T>().Prepend(s as T)).First(n => n != null);
+
+        // window frame
+        var frame = Find<RowRangeClause>("SELECT SUM(x) OVER (ORDER BY id ROWS BETWEEN UNBOUNDED PRECEDING AND CURRENT ROW) FROM t");
+        Assert.Equal(RowRangeClauseType.Rows, frame.GetRangeType());
+        Assert.NotNull(frame.BoundValue);
+
+        // full-text table function and rowset function as table sources
+        var fullText = Find<FullTextSearchNode>("SELECT * FROM FREETEXTTABLE(t, c, 'word') AS f");
+        Assert.Equal(FullTextSearchFunctionType.FreeTextTable, fullText.GetFunctionType());
+        Assert.Equal("c", Assert.Single(fullText.Columns).ObjectIdentifier.Name);
+        var rowset = Find<RowsetFunctionNode>("SELECT * FROM OPENQUERY(srv, 'select 1') AS q");
+        Assert.Equal(RowsetFunctionLimitedType.OpenQuery, rowset.GetRowsetFunctionType());
+
+        // external table columns and options, with the reject options in one item
+        var external = Find<CreateExternalTableStatement>(
+            "CREATE EXTERNAL TABLE dbo.e (id INT NOT NULL) WITH (LOCATION = '/x', DATA_SOURCE = ds, FILE_FORMAT = ff, REJECT_TYPE = VALUE, REJECT_VALUE = 5)");
+        Assert.Equal("id", Assert.IsType<ColumnDefinitionNode7>(Assert.Single(external.Columns)).Column.Name);
+        var options = external.Options.Items.Cast<ExternalTableStatement>().ToList();
+        Assert.Equal([ExternalTableOptionType.Location, ExternalTableOptionType.DataSource, ExternalTableOptionType.FileFormat, ExternalTableOptionType.RejectOption],
+            options.Select(o => o.GetOption()));
+        Assert.Equal(2, options[3].Options.Count);
+
+        // index options of ALTER INDEX ... SET
+        var alterIndex = Find<AlterIndexStatement>("ALTER INDEX ix ON dbo.t SET (ALLOW_ROW_LOCKS = ON, COMPRESSION_DELAY = 10 MINUTES)");
+        Assert.Equal([SetIndexOptionType.AllowRowLocks, SetIndexOptionType.CompressionDelay],
+            alterIndex.GetAllChildrenRecursivelyOfType<SetIndexOptionsNode>().Select(o => o.GetOptionType()));
+
+        // GROUPING SETS as the whole GROUP BY and as one of its items
+        var sets = Find<OptionListNode>("SELECT a, SUM(x) FROM t GROUP BY GROUPING SETS ((a), (a, b), ())");
+        Assert.Equal([1, 2, 0], Assert.Single(sets.Items).Items.Select(i => i.Members.Count));
+        var item = Find<CompositeNode>("SELECT a, SUM(x) FROM t GROUP BY a, GROUPING SETS ((a, b), (b))");
+        Assert.Equal(2, Assert.Single(item.Items).Items.Count);
+
+        // table hints
+        var hints = Find<WithOptions>("SELECT * FROM t WITH (NOLOCK, INDEX(ix1, ix2), FORCESEEK)").Elements;
+        Assert.Equal([TableHintType.NoLock, TableHintType.Index, TableHintType.ForceSeek], hints.Select(h => h.GetTableHintType()));
+        Assert.Equal(2, hints[1].FirstItems.Count);
+
+        // CREATE RULE, CREATE SERVER ROLE, CREATE EXTERNAL RESOURCE POOL, REVERT, SAVE TRANSACTION
+        var rule = Find<AssignmentNode7>("CREATE RULE r AS @v > 0");
+        Assert.Equal("r", rule.Name.ObjectIdentifier.Name);
+        Assert.IsType<BinaryExpression2>(rule.Argument);
+        var role = Find<PairedExpressionNode>("CREATE SERVER ROLE r AUTHORIZATION o");
+        Assert.Equal(("r", "o"), (((SimpleName) role.LeftExpression).Name, ((SimpleName) role.RightExpression).Name));
+        var pool = Find<ListStatementNode2>("CREATE EXTERNAL RESOURCE POOL p WITH (MAX_CPU_PERCENT = 10)");
+        Assert.Equal("p", ((SimpleName) pool.Target).Name);
+        Assert.IsType<ResourcePoolItemNode2>(Assert.Single(pool.Items));
+        var statements = Parser.TSQL.Synapse.Api.ParseScript("REVERT;\nSAVE TRAN t1;\nCHECKPOINT 10;\nCREATE ROLE r AUTHORIZATION o").Statements;
+        Assert.IsType<EmptyStatementNode>(statements[0]);
+        Assert.Equal("t1", ((SimpleName) Assert.IsType<SingleChildStatement5>(statements[1]).Child).Name);
+        Assert.IsType<NumericLiteral>(Assert.IsType<CheckpointStatement>(statements[2]).Content);
+        var dbRole = Assert.IsType<TwoBranchStatement>(statements[3]);
+        Assert.Equal(("r", "o"), (dbRole.ThenStatement.Name, dbRole.ElseStatement.Name));
+    }
 }
