@@ -47,12 +47,39 @@ public class PrinterTests
     }
 
     [Fact]
-    public void A_window_and_an_order_by_print_their_order_keyword_and_the_descending_flag()
+    public void A_window_and_an_order_by_print_their_partition_and_order_keywords_frame_bounds_and_the_descending_flag()
     {
-        var text = Print("SELECT ROW_NUMBER() OVER (PARTITION BY a ORDER BY b DESC) FROM t ORDER BY a DESC;");
+        var text = Print("SELECT ROW_NUMBER() OVER (PARTITION BY a ORDER BY b DESC), "
+            + "SUM(x) OVER (ORDER BY b ROWS BETWEEN UNBOUNDED PRECEDING AND CURRENT ROW) FROM t ORDER BY a DESC;");
 
         const string orderKeyword = "#-322482161", descending = "#-322466815";
-        InOrder(text, "#-322481387", "(", "a", orderKeyword, "b", descending, ")", "t", orderKeyword, "a", descending);
+        InOrder(text, "OVER", "(", "#-322481475", "a", orderKeyword, "b", descending, ")",
+            "OVER", "(", orderKeyword, "b", "#-322481373", "#-322481521", ")",   // UNBOUNDED PRECEDING, CURRENT ROW
+            "t", orderKeyword, "a", descending);
+    }
+
+    [Fact]
+    public void Common_table_expressions_print_the_with_keyword_and_a_list_separator_between_them()
+    {
+        var text = Print("WITH a AS (SELECT 1 AS x), b AS (SELECT 2 AS y) SELECT x FROM a;");
+
+        InOrder(text, "#-322467341", "a", "1", "x", ")#-322508515", "b", "2", "y", ")", "x", "a");
+        Assert.DoesNotContain(";", text);
+    }
+
+    [Fact]
+    public void Function_forms_predicates_and_hints_print_their_own_keywords()
+    {
+        var text = Print("SELECT CAST(a AS INT), PARSE(a AS INT USING 'en-US'), LEAD(a, 1, 0) OVER (ORDER BY b) FROM t "
+            + "WHERE a IS NOT NULL AND EXISTS (SELECT 1 FROM u) OPTION (OPTIMIZE FOR (@p = 1));");
+
+        const string asKeyword = "#-322467819";
+        InOrder(text, "#-322561486(a", asKeyword, ")",
+            "#-322443282(a", asKeyword, "#-322467830", "'en-US')",   // PARSE ... USING 'culture' inside its parentheses
+            "#-322440624(a", "1", "0)",
+            "a", "#-322481650", "NOT", "#-322465068",                 // IS NOT NULL
+            "#-322481416", "(", "1", "u)",                            // EXISTS (subquery)
+            "#-322480771", "@p");                                     // OPTIMIZE FOR (@p = 1)
     }
 
     [Fact]

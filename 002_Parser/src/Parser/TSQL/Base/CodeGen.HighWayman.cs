@@ -25,7 +25,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteLeadLagFunction(MultiPartNode node)
         {
-            KeywordSpace("CASE");
+            KeywordSpace(StringResolver.GetString(-322443307));
             
             PrintOpenParen();
             
@@ -53,7 +53,7 @@ namespace Parser.TSQL.Base
             
             NewLine();
             
-            KeywordSpace("OPTIONS");
+            KeywordSpace(StringResolver.GetString(-322467341));
             
             if (node.Tail != null)
             {
@@ -65,7 +65,7 @@ namespace Parser.TSQL.Base
                 
                 BeginIndentedBlock();
                 
-                // Each clause is followed by a statement break, the last one included;
+                // Each clause is followed by a list separator and line break, the last one included;
                 // TrimPosition then runs once on what that final break left, before the indented
                 // block is closed.
                 foreach (ExpressionQuadNode clause in node.Clauses)
@@ -87,7 +87,7 @@ namespace Parser.TSQL.Base
             {
                 Space();
                 
-                KeywordSpace("ELSE");
+                KeywordSpace(StringResolver.GetString(-322467819));
                 
                 PrintIdentifier(node.Options);
             }
@@ -95,7 +95,7 @@ namespace Parser.TSQL.Base
         
         /// <summary>
         /// Writes an identifier, a space and a data type, then an optional Trailer node and an
-        /// optional second identifier after THEN. A null SecondOperand ends the item right after
+        /// optional second identifier after AS. A null SecondOperand ends the item right after
         /// the type or trailer, with no trailing space added.
         /// </summary>
         private void WriteOrderedItem(ExpressionQuadNode item)
@@ -120,7 +120,7 @@ namespace Parser.TSQL.Base
             
             Space();
             
-            KeywordSpace("THEN");
+            KeywordSpace(StringResolver.GetString(-322479418));
             
             PrintIdentifier(item.SecondOperand);
         }
@@ -131,7 +131,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteIdentityClause(ParenthesizedNode2 node)
         {
-            Keyword("BIT_XOR");
+            Keyword(nameof(TokenId.Percent_Rank));
             
             PrintOpenParen();
             
@@ -145,10 +145,10 @@ namespace Parser.TSQL.Base
         
         /// <summary>
         /// Writes PERCENTILE_CONT or PERCENTILE_DISC with the single Value argument, then an
-        /// indented section holding two parenthesized groups on separate lines. The first group
-        /// comes from Order through WriteAliasedExpression, and the second from the optional
-        /// Partition through WritePartitionClause. EndBlockTrimTab closes the indented block opened
-        /// before PARTITION, so the two calls must stay paired.
+        /// indented section holding two parenthesized groups on separate lines. The first group,
+        /// after WITHIN GROUP, comes from Order through WriteAliasedExpression, and the second,
+        /// after OVER, from the optional Partition through WritePartitionClause. EndBlockTrimTab
+        /// closes the indented block opened before WITHIN GROUP, so the two calls must stay paired.
         /// </summary>
         private void WritePercentileFunction(PercentileFunction function)
         {
@@ -170,11 +170,11 @@ namespace Parser.TSQL.Base
             
             BeginIndentedBlock();
             
-            KeywordSpace("PARTITION");
+            KeywordSpace(StringResolver.GetString(-322481178));
             
             PrintOpenParen();
             
-            KeywordSpace("BY");
+            KeywordSpace(StringResolver.GetString(-322482161));
             
             WriteAliasedExpression(function.Order);
             
@@ -182,7 +182,7 @@ namespace Parser.TSQL.Base
             
             NewLine();
             
-            KeywordSpace("ORDER");
+            KeywordSpace(StringResolver.GetString(-322481387));
             
             PrintOpenParen();
             
@@ -200,7 +200,7 @@ namespace Parser.TSQL.Base
         /// <summary>
         /// Writes OVER followed either by a window name or by a parenthesized specification. A
         /// non-null Target short-circuits: only the name is written, and Source, Condition and
-        /// Alias are ignored. Otherwise up to three parts appear in this order: Source as an ORDER
+        /// Alias are ignored. Otherwise up to three parts appear in this order: Source as a PARTITION
         /// BY list via WritePartitionClause, Condition via PrintTableVariableDeclaration, and Alias
         /// as the frame via WriteWindowFrameUnits. With all three null, only an empty pair of
         /// parentheses follows OVER.
@@ -247,13 +247,13 @@ namespace Parser.TSQL.Base
         }
         
         /// <summary>
-        /// Writes COLLATE and then each entry through WriteSortSpecification. The first flag puts a
+        /// Writes WINDOW and then each entry through WriteSortSpecification. The first flag puts a
         /// bare comma, with no following space, before every entry except the first. An empty
         /// Entries list leaves only the keyword.
         /// </summary>
         private void WriteSortSpecifications(EntryListNode2 list)
         {
-            KeywordSpace("COLLATE");
+            KeywordSpace(nameof(TokenId.Window));
             
             var first = true;
             
@@ -272,7 +272,7 @@ namespace Parser.TSQL.Base
         
         /// <summary>
         /// Follows the same layout as WriteFunctionOptions for a column entry: an optional
-        /// ColumnName, WITH padded on both sides, then a parenthesized group built from DataType,
+        /// ColumnName, AS padded on both sides, then a parenthesized group built from DataType,
         /// Collation and DefaultValue in that order. The same EndsWithChar test keeps Collation
         /// flush against the open parenthesis when DataType is absent.
         /// </summary>
@@ -283,7 +283,7 @@ namespace Parser.TSQL.Base
                 PrintIdentifier(specification.ColumnName);
             }
             
-            KeywordSpaceBoth("WITH");
+            KeywordSpaceBoth(nameof(TokenId.As));
             
             PrintOpenParen();
             
@@ -370,17 +370,17 @@ namespace Parser.TSQL.Base
         /// <summary>
         /// Value-based bounds write the Offset number followed by PRECEDING or FOLLOWING with a
         /// space before it, so an offset literal 3 becomes 3 PRECEDING. The other cases write only
-        /// UNBOUNDED or CURRENT and never read Offset. Unknown bound types throw.
+        /// UNBOUNDED PRECEDING, UNBOUNDED FOLLOWING or CURRENT ROW and never read Offset. Unknown bound types throw.
         /// </summary>
         private void WriteWindowFrameBound(WindowFrameBound bound)
         {
             switch (bound.GetBoundType())
             {
                 case WindowFrameBoundType.UnboundedPreceding:
-                    Keyword("UNBOUNDED");
+                    Keyword(StringResolver.GetString(-322481373));
                     break;
                 case WindowFrameBoundType.UnboundedFollowing:
-                    Keyword("UNBOUNDED");
+                    Keyword(StringResolver.GetString(-322481335));
                     break;
                 case WindowFrameBoundType.ValuePreceding:
                     WriteNumericValue(bound.Offset);
@@ -393,7 +393,7 @@ namespace Parser.TSQL.Base
                     KeywordSpaceBefore("FOLLOWING");
                     break;
                 case WindowFrameBoundType.CurrentRow:
-                    Keyword("CURRENT");
+                    Keyword(StringResolver.GetString(-322481521));
                     break;
                 default:
                     throw new ArgumentOutOfRangeException();
@@ -409,7 +409,7 @@ namespace Parser.TSQL.Base
             switch (preceding.GetWindowFrameType())
             {
                 case WindowFramePrecedingType.Unbounded:
-                    Keyword("UNBOUNDED");
+                    Keyword(StringResolver.GetString(-322481373));
                     break;
                 case WindowFramePrecedingType.Value:
                     WriteNumericValue(preceding.Bound);
@@ -417,7 +417,7 @@ namespace Parser.TSQL.Base
                     KeywordSpaceBefore("PRECEDING");
                     break;
                 case WindowFramePrecedingType.CurrentRow:
-                    Keyword("CURRENT");
+                    Keyword(StringResolver.GetString(-322481521));
                     break;
                 default:
                     throw new ArgumentOutOfRangeException();
@@ -425,14 +425,14 @@ namespace Parser.TSQL.Base
         }
         
         /// <summary>
-        /// Writes ORDER BY and then every expression in Items. Each item, the last included, is
+        /// Writes PARTITION BY and then every expression in Items. Each item, the last included, is
         /// followed by ListCommaSpace, and TrimPosition runs once after the loop on what that last
         /// separator left. This writer is shared by the OVER specification, the percentile function
         /// and the column sort entries.
         /// </summary>
         private void WritePartitionClause(ExpressionList2 list)
         {
-            KeywordSpace("ORDER");
+            KeywordSpace(StringResolver.GetString(-322481475));
             
             KeywordSpace("BY");
             
@@ -579,7 +579,7 @@ namespace Parser.TSQL.Base
         /// optional and each followed by PrintLiteralToken output, while ObjectIdentifier is always
         /// written. With server and schema set but database null, the output is server, token,
         /// schema, token, object, and no token is written for the missing part. An optional Inner
-        /// identifier follows after COLLATE.
+        /// alias follows after AS.
         /// </summary>
         internal void WriteMultiPartName(FullyQualifiedNameNode name)
         {
@@ -610,7 +610,7 @@ namespace Parser.TSQL.Base
             {
                 Space();
                 
-                KeywordSpace("COLLATE");
+                KeywordSpace(StringResolver.GetString(-322479418));
                 
                 PrintIdentifier(name.Inner);
             }
@@ -637,8 +637,8 @@ namespace Parser.TSQL.Base
         }
         
         /// <summary>
-        /// Writes nothing when Inner is null; otherwise it writes a space, COLLATE and the Inner
-        /// identifier, the same suffix WriteMultiPartName writes for its own Inner.
+        /// Writes nothing when Inner is null; otherwise it writes a space, AS and the Inner
+        /// alias, the same suffix WriteMultiPartName writes for its own Inner.
         /// </summary>
         private void WriteAliasClause(SqlExpression expression)
         {
@@ -649,7 +649,7 @@ namespace Parser.TSQL.Base
             
             Space();
             
-            KeywordSpace("COLLATE");
+            KeywordSpace(StringResolver.GetString(-322479418));
             
             PrintIdentifier(expression.Inner);
         }
@@ -661,7 +661,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteCreateSequenceClause(IdentityFunction2 function)
         {
-            KeywordSpace("TABLESAMPLE");
+            KeywordSpace(StringResolver.GetString(-322443997));
             
             PrintOpenParen();
             
@@ -686,7 +686,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteSetClause(ParenthesizedNode5 node)
         {
-            Keyword("SELECT");
+            Keyword(nameof(TokenId.Isjson));
             
             PrintOpenParen();
             
@@ -705,7 +705,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteCreateTableClause(ChildQuadNode node)
         {
-            Keyword("MERGE");
+            Keyword(StringResolver.GetString(-322440633));
             
             PrintOpenParen();
             
@@ -739,7 +739,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteCreateViewClause(ColumnDefinitionNode5 node)
         {
-            Keyword("OPENJSON");
+            Keyword(StringResolver.GetString(-322440669));
             
             PrintOpenParen();
             
@@ -764,7 +764,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteCreateFunctionClause(ScopedBlock block)
         {
-            Keyword("INSERT");
+            Keyword(StringResolver.GetString(-322440624));
             
             PrintOpenParen();
             
@@ -808,7 +808,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteCreateSchemaClause(WrappedNode5 node)
         {
-            Keyword("APPLY");
+            Keyword(StringResolver.GetString(-322447140));
             
             PrintOpenParen();
             
@@ -822,7 +822,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteCreateRoleClause(BinaryOperatorNode node)
         {
-            Keyword("UPDATE");
+            Keyword(StringResolver.GetString(-322439126));
             
             PrintOpenParen();
             
@@ -840,7 +840,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteCreateUserClause(BinaryTypedNode node)
         {
-            Keyword("MERGE");
+            Keyword(StringResolver.GetString(-322439062));
             
             PrintOpenParen();
             
@@ -971,7 +971,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteExistsClause(WrappedNode2 node)
         {
-            KeywordSpace("CONTAINSTABLE");
+            KeywordSpace(StringResolver.GetString(-322481416));
             
             PrintOpenParen();
             
@@ -986,7 +986,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteCreateProcedureClause(ComparisonNode2 node)
         {
-            Keyword("OVER");
+            Keyword(StringResolver.GetString(-322440579));
             
             PrintOpenParen();
             
@@ -1023,11 +1023,11 @@ namespace Parser.TSQL.Base
         
         /// <summary>
         /// Selector, written as a data type, and WhenValue are required arguments and ElseValue is
-        /// an optional third. When Inner is set, it follows the closing parenthesis after WHERE.
+        /// an optional third. When Inner is set, it follows the closing parenthesis after AS.
         /// </summary>
         private void WriteCreateIndexClause(PredicateExpression node)
         {
-            Keyword("UPDATETEXT");
+            Keyword(StringResolver.GetString(-322561600));
             
             PrintOpenParen();
             
@@ -1050,19 +1050,19 @@ namespace Parser.TSQL.Base
             {
                 Space();
                 
-                KeywordSpace("WHERE");
+                KeywordSpace(StringResolver.GetString(-322479418));
                 
                 PrintIdentifier(node.Inner);
             }
         }
         
         /// <summary>
-        /// Writes Key, FROM and the Value data type inside one pair of parentheses, then an
-        /// optional Inner identifier after WHERE.
+        /// Writes Key, AS and the Value data type inside one pair of parentheses, then an
+        /// optional Inner alias after AS.
         /// </summary>
         private void WriteAlterTableClause(TypedPairNode node)
         {
-            Keyword("DATEPART");
+            Keyword(StringResolver.GetString(-322561486));
             
             PrintOpenParen();
             
@@ -1070,7 +1070,7 @@ namespace Parser.TSQL.Base
             
             Space();
             
-            KeywordSpace("FROM");
+            KeywordSpace(StringResolver.GetString(-322467819));
             
             PrintDataType(node.Value);
             
@@ -1080,7 +1080,7 @@ namespace Parser.TSQL.Base
             {
                 Space();
                 
-                KeywordSpace("WHERE");
+                KeywordSpace(StringResolver.GetString(-322479418));
                 
                 PrintIdentifier(node.Inner);
             }
@@ -1092,7 +1092,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteCreateTriggerClause(SingleChildNode4 node)
         {
-            Keyword("CAST");
+            Keyword(nameof(TokenId.Cume_Dist));
             
             PrintOpenParen();
             
@@ -1105,12 +1105,12 @@ namespace Parser.TSQL.Base
         }
         
         /// <summary>
-        /// Writes Head, NULL and the Body data type inside the parentheses, then an optional Inner
-        /// identifier after WHERE.
+        /// Writes Head, AS and the Body data type inside the parentheses, then an optional Inner
+        /// alias after AS.
         /// </summary>
         private void WriteCreateStatisticsClause(HeadBodyNode node)
         {
-            Keyword("JSON_ARRAY");
+            Keyword(StringResolver.GetString(-322561569));
             
             PrintOpenParen();
             
@@ -1118,7 +1118,7 @@ namespace Parser.TSQL.Base
             
             Space();
             
-            KeywordSpace("NULL");
+            KeywordSpace(StringResolver.GetString(-322467819));
             
             PrintDataType(node.Body);
             
@@ -1128,19 +1128,20 @@ namespace Parser.TSQL.Base
             {
                 Space();
                 
-                KeywordSpace("WHERE");
+                KeywordSpace(StringResolver.GetString(-322479418));
                 
                 PrintIdentifier(node.Inner);
             }
         }
         
         /// <summary>
-        /// Writes Head, NULL and the Middle data type inside the parentheses. When Tail is
-        /// non-null, it then writes WHERE padded on both sides followed by the Inner identifier.
+        /// Writes Head, AS and the Middle data type inside the parentheses. When Tail is
+        /// non-null, USING padded on both sides and the Tail string follow before the closing
+        /// parenthesis.
         /// </summary>
         private void WriteCreateTypeClause(HeadMiddleTailNode node)
         {
-            Keyword("COLUMNS");
+            Keyword(StringResolver.GetString(-322443282));
             
             PrintOpenParen();
             
@@ -1148,18 +1149,18 @@ namespace Parser.TSQL.Base
             
             Space();
             
-            KeywordSpace("NULL");
+            KeywordSpace(StringResolver.GetString(-322467819));
             
             PrintDataType(node.Middle);
             
-            PrintCloseParen();
-            
             if (node.Tail != null)
             {
-                KeywordSpaceBoth("WHERE");
+                KeywordSpaceBoth(StringResolver.GetString(-322467830));
                 
-                PrintIdentifier(node.Inner);
+                WriteIdentifierValue(node.Tail);
             }
+            
+            PrintCloseParen();
         }
         
         /// <summary>
@@ -1189,12 +1190,12 @@ namespace Parser.TSQL.Base
         }
         
         /// <summary>
-        /// Writes Left and Right as two arguments; a non-null Operator adds WITH and a
-        /// parenthesized column set from PrintSetOfColumns.
+        /// Writes Left and Right as two arguments; a non-null Operator adds WITHIN GROUP and a
+        /// parenthesized ordering list from PrintSetOfColumns.
         /// </summary>
         private void WriteCreateSynonymClause(BinaryConditionNode node)
         {
-            Keyword("PROPERTY");
+            Keyword(StringResolver.GetString(-322561672));
             
             PrintOpenParen();
             
@@ -1210,7 +1211,7 @@ namespace Parser.TSQL.Base
             {
                 Space();
                 
-                Keyword("WITH");
+                Keyword(StringResolver.GetString(-322481178));
                 
                 PrintOpenParen();
                 
@@ -1227,7 +1228,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteTrimFunction(TrimExpressionNode node)
         {
-            Keyword("CAST");
+            Keyword(StringResolver.GetString(-322560624));
             
             PrintOpenParen();
             
@@ -1266,12 +1267,13 @@ namespace Parser.TSQL.Base
         }
         
         /// <summary>
-        /// Writes Source, FROM and the JoinedTable data type. When JoinCondition is set, WITH
-        /// padded on both sides is followed by the Inner identifier.
+        /// Writes Source, AS and the JoinedTable data type inside the parentheses. When
+        /// JoinCondition is set, USING padded on both sides and that string follow before the
+        /// closing parenthesis.
         /// </summary>
         private void WriteAlterSchemaClause(JoinClause node)
         {
-            Keyword("DROP_CRYPT_LINK");
+            Keyword(StringResolver.GetString(-322446995));
             
             PrintOpenParen();
             
@@ -1279,28 +1281,28 @@ namespace Parser.TSQL.Base
             
             Space();
             
-            KeywordSpace("FROM");
+            KeywordSpace(StringResolver.GetString(-322467819));
             
             PrintDataType(node.JoinedTable);
             
-            PrintCloseParen();
-            
             if (node.JoinCondition != null)
             {
-                KeywordSpaceBoth("WITH");
+                KeywordSpaceBoth(StringResolver.GetString(-322467830));
                 
-                PrintIdentifier(node.Inner);
+                WriteIdentifierValue(node.JoinCondition);
             }
+            
+            PrintCloseParen();
         }
         
         /// <summary>
         /// Takes up to three separated arguments: First, Second and an optional Fifth. Third and
-        /// Fourth are optional WITH identifiers attached to First and Second respectively, so each
+        /// Fourth are optional AS aliases attached to First and Second respectively, so each
         /// one appears right after its argument and before the next separator.
         /// </summary>
         private void WriteConvertClause(ChildFiveNode node)
         {
-            Keyword("TEXTPTR");
+            Keyword(StringResolver.GetString(-322439110));
             
             PrintOpenParen();
             
@@ -1310,7 +1312,7 @@ namespace Parser.TSQL.Base
             {
                 Space();
                 
-                KeywordSpace("WITH");
+                KeywordSpace(StringResolver.GetString(-322479418));
                 
                 PrintIdentifier(node.Third);
             }
@@ -1323,7 +1325,7 @@ namespace Parser.TSQL.Base
             {
                 Space();
                 
-                KeywordSpace("WITH");
+                KeywordSpace(StringResolver.GetString(-322479418));
                 
                 PrintIdentifier(node.Fourth);
             }
@@ -1340,8 +1342,8 @@ namespace Parser.TSQL.Base
         
         /// <summary>
         /// Writes the operand at minimum precedence 41, so a comparison or predicate operand (40)
-        /// is parenthesized while an arithmetic one is not. It then writes AND, NOT when IsNegated
-        /// is true, and BETWEEN.
+        /// is parenthesized while an arithmetic one is not. It then writes IS, NOT when IsNegated
+        /// is true, and NULL.
         /// </summary>
         private void WriteSpecialCastClause(NotExpression2 expression)
         {
@@ -1349,14 +1351,14 @@ namespace Parser.TSQL.Base
             
             Space();
             
-            KeywordSpace("AND");
+            KeywordSpace(StringResolver.GetString(-322481650));
             
             if (expression.IsNegated())
             {
                 KeywordSpace("NOT");
             }
             
-            Keyword("BETWEEN");
+            Keyword(StringResolver.GetString(-322465068));
         }
         
         /// <summary>
@@ -1467,7 +1469,7 @@ namespace Parser.TSQL.Base
         /// </summary>
         private void WriteDefaultValue(EmptyTypedNode node)
         {
-            Out("BETWEEN");
+            Out(StringResolver.GetString(-322465068));
         }
         
         /// <summary>
@@ -1932,18 +1934,18 @@ namespace Parser.TSQL.Base
                     Keyword("KEEP PLAN");
                     
                     break;
-                // Optimize writes its own sub-choice: either FOR UNKNOWN as fixed text, or the
-                // Hints list of variable assignments formatted by WriteOptimizeForVariable. Any
-                // other optimize type throws after OPTIMIZE has already been written.
+                // Optimize writes its own sub-choice: either the UNKNOWN keyword, or the Hints list
+                // of variable assignments formatted by WriteOptimizeForVariable. Any other
+                // optimize type throws after OPTIMIZE FOR has already been written.
                 case QueryHintType.Optimize:
-                    KeywordSpace("OPTIMIZE");
+                    KeywordSpace(StringResolver.GetString(-322480771));
                     
                     var optimizeType = hint.GetOptimizeType();
                     
                     switch (optimizeType)
                     {
                         case OptimizeForType.Unknown:
-                            Keyword("FOR UNKNOWN");
+                            Keyword(StringResolver.GetString(-322480792));
                             
                             break;
                         case OptimizeForType.Variables:
@@ -1964,11 +1966,11 @@ namespace Parser.TSQL.Base
                     
                     break;
                 case QueryHintType.DisableOptimizedPlanForcing:
-                    Keyword("DISABLE OPTIMIZED PLAN FORCING");
+                    Keyword(StringResolver.GetString(-322480984));
                     
                     break;
                 case QueryHintType.DisableScaleoutExecution:
-                    Keyword("DISABLE SCALABLE EXECUTION");
+                    Keyword(StringResolver.GetString(-322480955));
                     
                     break;
                 case QueryHintType.ExpandViews:
@@ -1980,11 +1982,11 @@ namespace Parser.TSQL.Base
                     
                     break;
                 case QueryHintType.ForceScaleoutExecution:
-                    Keyword("FORCE SCALEOUT EXECUTION");
+                    Keyword(StringResolver.GetString(-322481099));
                     
                     break;
                 case QueryHintType.IgnoreNonclusteredColumnStoreIndex:
-                    Keyword("IGNORE NONCLUSTERED COLUMNSTORE INDEX");
+                    Keyword(StringResolver.GetString(-322481065));
                     
                     break;
                 case QueryHintType.KeepFixedPlan:

@@ -603,11 +603,11 @@ public partial class StringOutput : BaseStringOutput
     }
     
     /// <summary>
-    /// Writes a bare asterisk through Out; this method adds no keyword handling and no spacing
-    /// around it.
+    /// Writes the separator between the parts of a qualified name through Out; this method adds
+    /// no keyword handling and no spacing around it.
     /// </summary>
     void PrintLiteralToken() {
-        Out("*");
+        Out(StringResolver.GetString(-322504098));
     }
     
     /// <summary>

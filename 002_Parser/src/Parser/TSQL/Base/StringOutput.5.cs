@@ -296,21 +296,21 @@ namespace Parser.TSQL.Base
         }
 
         /// <summary>
-        /// Ends a statement: whitespace before the end is dropped, the position is remembered just
-        /// before the semicolon, and then ";" is written.
+        /// Ends a list item: whitespace before the end is dropped, the position is remembered just
+        /// before the separator, and then the list separator is written.
         /// </summary>
         internal void EndStatementLine()
         {
             TrimWhiteSpace();
-            // Remembering the spot before ";" rather than after it means a later trim back to this
-            // mark starts before the semicolon.
+            // Remembering the spot before the separator rather than after it means a later trim
+            // back to this mark starts before the separator.
             RememberPosition();
-            Out(";");
+            Out(StringResolver.GetString(-322508515));
         }
 
         /// <summary>
         /// Same trim-and-remember sequence as EndStatementLine, but it ends with a single space
-        /// instead of a semicolon.
+        /// instead of the list separator.
         /// </summary>
         private void TrimAndSpace()
         {
@@ -846,21 +846,21 @@ namespace Parser.TSQL.Base
         }
 
         /// <summary>
-        /// Writes the "NOT" keyword, raises Level, then writes an optional Head part and the Items
+        /// Writes the WITH keyword, raises Level, then writes an optional Head part and the Items
         /// list, and finally restores Level and ends the line. When both Head and Items are
         /// present, a comma and a new line separate them.
         /// </summary>
         private void PrintWithCommonTables(ListNode node)
         {
-            KeywordSpace("NOT");
+            KeywordSpace(StringResolver.GetString(-322467341));
             IncreaseLevel();
             NewLine();
             if (node.Head != null)
             {
-                KeywordSpace("name as");
+                KeywordSpace(StringResolver.GetString(-322481949));
                 PrintOpenParen();
                 BeginIndentedBlock();
-                // Each Head column is followed by PrintStatementBreak, which writes a semicolon
+                // Each Head column is followed by PrintStatementBreak, which writes a list separator
                 // and a line end after every column, and TrimPosition is called once after the
                 // last one.
                 if (node.Head.Columns.Any)
@@ -912,7 +912,7 @@ namespace Parser.TSQL.Base
                     NewLine();
                 }
                 // Called once after all items, after the last EndStatementLine has remembered the
-                // position just before its semicolon.
+                // position just before its separator.
                 TrimPosition();
             }
             DecreaseLevel();
@@ -920,14 +920,14 @@ namespace Parser.TSQL.Base
         }
 
         /// <summary>
-        /// A negated node writes "as" and Left only, and Right is ignored. Otherwise the output is
+        /// A negated node writes the default keyword and Left only, and Right is ignored. Otherwise the output is
         /// "Left AS Right".
         /// </summary>
         private void PrintCommonTableColumns(FlaggedPairNode3 node)
         {
             if (node.IsNegated())
             {
-                KeywordSpace("as");
+                KeywordSpace(StringResolver.GetString(-322476199));
                 WriteIdentifierValue(node.Left);
                 return;
             }
@@ -984,17 +984,17 @@ namespace Parser.TSQL.Base
         }
 
         /// <summary>
-        /// Writes VALUES followed by the items as a comma-separated list, with ROW appended when
-        /// the node's flag is set.
+        /// Writes the ordering keyword followed by the items as a comma-separated list, with the
+        /// descending keyword appended when the node's flag is set.
         /// </summary>
         private void PrintSetOfColumns(FlaggedListNode node)
         {
-            KeywordSpace("VALUES");
+            KeywordSpace(StringResolver.GetString(-322482161));
             PrintCommaSeparatedList(node.Items, PrintNode, false);
             if (node.GetFlag())
             {
                 Space();
-                Keyword("ROW");
+                Keyword(StringResolver.GetString(-322466815));
             }
         }
 
