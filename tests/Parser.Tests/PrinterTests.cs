@@ -83,6 +83,18 @@ public class PrinterTests
     }
 
     [Fact]
+    public void Control_of_flow_statements_print_their_own_keywords()
+    {
+        var text = Print("WHILE @i < 10 BEGIN IF @i = 5 BREAK; CONTINUE; END;\n"
+            + "CREATE FUNCTION dbo.f (@a INT) RETURNS INT AS BEGIN RETURN @a; END;");
+
+        InOrder(text, "#-322476402", "@i", "10",   // WHILE
+            "@i", "5", "#-322476390",               // BREAK
+            "#-322476181",                          // CONTINUE
+            "#-322476170", "@a");                   // RETURN @a
+    }
+
+    [Fact]
     public void A_SQL_Server_script_translated_to_Omni_and_back_prints_as_the_parsed_one()
     {
         var unit = Parser.TSQL.SqlServer.Api.ParseScript(

@@ -796,11 +796,11 @@ public partial class StringOutput : BaseStringOutput
     }
     
     /// <summary>
-    /// Writes WITH, then a space and the expression only when one is present. With no expression
-    /// the clause is just the keyword, and the caller decides what follows it.
+    /// Writes RETURN, then a space and the expression only when one is present. With no expression
+    /// the statement is just the keyword, and the caller decides what follows it.
     /// </summary>
     void PrintOptionalValueClause(SingleExpressionStatement input) {
-        Keyword("WITH");
+        Keyword(StringResolver.GetString(-322476170));
         if(input.Expression != null) {
             Space();
             PrintNode(input.Expression);
@@ -808,27 +808,27 @@ public partial class StringOutput : BaseStringOutput
     }
     
     /// <summary>
-    /// Writes the single keyword NOCHECK through Keyword; this method adds no space before or after
+    /// Writes the single keyword CONTINUE through Keyword; this method adds no space before or after
     /// it.
     /// </summary>
     void PrintKeywordClause(PlainStatement input) {
-        Keyword("NOCHECK");
+        Keyword(StringResolver.GetString(-322476181));
     }
     
     /// <summary>
-    /// Writes the single keyword CHECK through Keyword; this method adds no space before or after
+    /// Writes the single keyword BREAK through Keyword; this method adds no space before or after
     /// it.
     /// </summary>
     void PrintSimpleKeyword(PlainStatement2 input) {
-        Keyword("CHECK");
+        Keyword(StringResolver.GetString(-322476390));
     }
     
     /// <summary>
-    /// Writes CHECK, then the condition node, then ThenStatement through PrintBodyStatement, always
+    /// Writes WHILE, then the condition node, then ThenStatement through PrintBodyStatement, always
     /// in that order.
     /// </summary>
     void PrintKeywordExpressionPair(ConditionalStatement7 input) {
-        KeywordSpace("CHECK");
+        KeywordSpace(StringResolver.GetString(-322476402));
         // No parentheses are added around the condition here, so any grouping in the output comes
         // from how the condition node itself prints.
         PrintNode(input.Condition);
