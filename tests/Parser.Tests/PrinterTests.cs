@@ -83,6 +83,19 @@ public class PrinterTests
     }
 
     [Fact]
+    public void Update_top_use_and_output_parameters_print_their_own_keywords()
+    {
+        var text = Print("UPDATE TOP (10) PERCENT t SET a = 1 WHERE c = 3;\nSELECT TOP (5) WITH TIES a FROM t ORDER BY a;\n"
+            + "USE mydb;\nEXEC dbo.p @a = 1, @b OUTPUT;");
+
+        const string top = "#-322481704";
+        InOrder(text, "#-322447140", top, "(10)", "#-322467462", "t", "#-322478693", "a", "1",   // UPDATE TOP (10) PERCENT t SET
+            "SELECT", top, "(5)", "#-322467341", "#-322481714", "a",                           // TOP (5) WITH TIES
+            "#-322478511", "mydb",                                                           // USE mydb
+            "@b", "#-322479758");                                                            // @b OUTPUT
+    }
+
+    [Fact]
     public void Control_of_flow_statements_print_their_own_keywords()
     {
         var text = Print("WHILE @i < 10 BEGIN IF @i = 5 BREAK; CONTINUE; END;\n"

@@ -153,12 +153,12 @@ namespace Parser.TSQL.Base
         }
 
         /// <summary>
-        /// Writes the "INSERT" keyword followed by the node's Action identifier; no other part of
+        /// Writes the USE keyword followed by the node's Action identifier (the database); no other part of
         /// the node is read.
         /// </summary>
         private void PrintSetCommand(TableActionStatement node)
         {
-            KeywordSpace("INSERT");
+            KeywordSpace(StringResolver.GetString(-322478511));
             PrintIdentifier(node.Action);
         }
 
@@ -225,7 +225,7 @@ namespace Parser.TSQL.Base
             if (node.Destination != null)
             {
                 BeginIndentedBlock();
-                KeywordSpace("string");
+                KeywordSpace(StringResolver.GetString(-322481783));
                 PrintIdentifier(node.Destination);
                 EndBlockTrimTab();
             }
@@ -233,7 +233,7 @@ namespace Parser.TSQL.Base
 
         /// <summary>
         /// Writes a single list item for the execute-as clause. When Right is present the item
-        /// reads "Right = Left", with Right first, and the flag adds a trailing "NO REVERT".
+        /// reads "Right = Left", with Right first, and the flag adds a trailing OUTPUT.
         /// </summary>
         private void PrintExecuteAsPrincipal(FlaggedPairNode4 node)
         {
@@ -247,7 +247,7 @@ namespace Parser.TSQL.Base
             if (node.Left != null)
                 PrintNode(node.Left);
             if (node.GetFirstFlag())
-                KeywordSpaceBefore("NO REVERT");
+                KeywordSpaceBefore(StringResolver.GetString(-322479758));
 
         }
 
@@ -267,7 +267,7 @@ namespace Parser.TSQL.Base
                 PrintNode(node.Value);
             }
             // Each flag is checked on its own, so any mix of the three can appear. For example,
-            // original and clustered set with ignored clear gives two keywords and no "NO REVERT".
+            // original and clustered set with ignored clear gives two keywords and no OUTPUT.
             if (node.GetIsOriginal())
             {
                 Space();
@@ -276,7 +276,7 @@ namespace Parser.TSQL.Base
             if (node.GetIsIgnored())
             {
                 Space();
-                Keyword("NO REVERT");
+                Keyword(StringResolver.GetString(-322479758));
             }
             if (node.GetIsClustered())
             {
@@ -391,17 +391,17 @@ namespace Parser.TSQL.Base
         }
 
         /// <summary>
-        /// Writes the "BEGIN CATCH" keyword, followed by the spacing KeywordSpace adds.
+        /// Writes the pass-through statement's keyword, followed by the spacing KeywordSpace adds.
         /// </summary>
         private void PrintNullKeyword()
         {
-            KeywordSpace("BEGIN CATCH");
+            KeywordSpace(StringResolver.GetString(-322481757));
         }
 
         /// <summary>
-        /// Writes the clauses in a fixed order: optional common tables, the OPENROWSET keyword, an
-        /// optional With part, then either a rowset function from Top or the name in Filter. These
-        /// are followed by optional Output options, WITH with an indented list of Hints, and then
+        /// Writes the clauses in a fixed order: optional common tables, the UPDATE keyword, an
+        /// optional TOP part, then either a rowset function from Top or the name in Filter. These
+        /// are followed by optional Output options, SET with an indented list of Hints, and then
         /// OrderBy, Return, Values, QueryOption and Assignments, each on its own line when present.
         /// </summary>
         private void PrintCreateFunction(UpdateStatement2 node)
@@ -410,7 +410,7 @@ namespace Parser.TSQL.Base
             {
                 PrintWithCommonTables(node.Sources);
             }
-            KeywordSpace("OPENROWSET");
+            KeywordSpace(StringResolver.GetString(-322447140));
             if (node.With != null)
             {
                 PrintOpenXmlWith(node.With);
@@ -432,7 +432,7 @@ namespace Parser.TSQL.Base
                 PrintWithOptions(node.Output);
                 Space();
             }
-            KeywordSpace("WITH");
+            KeywordSpace(StringResolver.GetString(-322478693));
             // Level is raised for the Hints list only, so each hint line is one tab deeper. It is
             // lowered before the trailing clauses, which start at the outer level.
             IncreaseLevel();
@@ -564,27 +564,26 @@ namespace Parser.TSQL.Base
         }
 
         /// <summary>
-        /// Writes "FOR (" Condition ")" followed by the optional UNKNOWN and NOT FOR REPLICATION
-        /// keywords. A trailing space is always added, so callers can write the next token
+        /// Writes "TOP (" Condition ")" followed by the optional PERCENT and WITH TIES keywords. A trailing space is always added, so callers can write the next token
         /// directly.
         /// </summary>
         private void PrintOpenXmlWith(ToggleOptionNode node)
         {
-            KeywordSpace("FOR");
+            KeywordSpace(StringResolver.GetString(-322481704));
             PrintOpenParen();
             PrintNode(node.Condition);
             PrintCloseParen();
             if (node.GetEnabled())
             {
                 Space();
-                Keyword("UNKNOWN");
+                Keyword(StringResolver.GetString(-322467462));
             }
-            // When both flags are set, both keywords appear, with UNKNOWN first.
+            // When both flags are set, both keywords appear, with PERCENT first.
             if (node.GetForced())
             {
                 Space();
-                KeywordSpace("NOT");
-                Keyword("FOR REPLICATION");
+                KeywordSpace(StringResolver.GetString(-322467341));
+                Keyword(StringResolver.GetString(-322481714));
             }
             Space();
         }
@@ -601,7 +600,7 @@ namespace Parser.TSQL.Base
             // entry.
             Level++;
             NewLine();
-            // A non-null Extra takes precedence: it is written as a keyword, an optional DISTINCT
+            // A non-null Extra takes precedence: it is written as a keyword, an optional GLOBAL
             // when GetIsExpression is true, and the Extra identifier, and Expression is then
             // ignored.
             if (node.Extra != null)
@@ -609,7 +608,7 @@ namespace Parser.TSQL.Base
                 KeywordSpace(StringResolver.GetString(-322481671));
                 if (node.GetIsExpression())
                 {
-                    KeywordSpace("DISTINCT");
+                    KeywordSpace(StringResolver.GetString(-322476362));
                 }
                 PrintIdentifier(node.Extra);
             }
@@ -622,8 +621,8 @@ namespace Parser.TSQL.Base
 
         /// <summary>
         /// Writes an optional WITH part and the query specification. Each set operation then goes
-        /// on its own line as THEN, its statements as a comma list and, when trailers exist, an
-        /// UPDATE keyword with a trailer list. Query options come last.
+        /// on its own line as COMPUTE, its statements as a comma list and, when trailers exist, a
+        /// BY keyword with a trailer list. Query options come last.
         /// </summary>
         private void PrintMergeOutput(SelectStatement node)
         {
@@ -637,7 +636,7 @@ namespace Parser.TSQL.Base
                 NewLine();
                 foreach (var operation in node.SetOperations)
                 {
-                    KeywordSpace("THEN");
+                    KeywordSpace(StringResolver.GetString(-322481690));
                     if (operation.Statements.Any)
                     {
                         // A comma separator follows every statement, including the last.
@@ -650,12 +649,12 @@ namespace Parser.TSQL.Base
                         }
                         TrimPosition();
                     }
-                    // The UPDATE part appears only when the operation has trailers, so an
+                    // The BY part appears only when the operation has trailers, so an
                     // operation with only statements ends right after its list.
                     if (operation.Trailers.Any)
                     {
                         Space();
-                        KeywordSpace("UPDATE");
+                        KeywordSpace(StringResolver.GetString(-322481896));
                         foreach (var trailer in operation.Trailers)
                         {
                             PrintNode(trailer);
