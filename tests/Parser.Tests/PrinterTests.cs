@@ -96,6 +96,17 @@ public class PrinterTests
     }
 
     [Fact]
+    public void Grant_revoke_and_deny_print_their_recipients_after_their_own_keywords()
+    {
+        var text = Print("GRANT SELECT ON dbo.t TO u1;\nREVOKE SELECT ON dbo.t FROM u2;\nDENY SELECT ON dbo.t TO u3;");
+
+        const string to = "#-322467279";
+        InOrder(text, "#-322510142", "t", to, "u1",
+            "#-322510100", "t", "#-322466470", "u2",   // REVOKE ... FROM
+            "#-322465890", "t", to, "u3");               // DENY, which the printer did not dispatch
+    }
+
+    [Fact]
     public void Control_of_flow_statements_print_their_own_keywords()
     {
         var text = Print("WHILE @i < 10 BEGIN IF @i = 5 BREAK; CONTINUE; END;\n"

@@ -179,6 +179,9 @@ namespace Parser.TSQL.Base
                 case GrantStatement3 grantStatement:
                     WriteGrantStatement(grantStatement);
                     break;
+                case PrivilegeStatement2 privilegeStatement2:
+                    WriteRevokeStatement(privilegeStatement2);
+                    break;
                 case FlaggedStatement4 flaggedStatement4:
                     WriteCheckOption(flaggedStatement4);
                     break;
