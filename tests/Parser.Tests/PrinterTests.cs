@@ -47,12 +47,75 @@ public class PrinterTests
     }
 
     [Fact]
-    public void A_window_and_an_order_by_print_their_order_keyword_and_the_descending_flag()
+    public void A_window_and_an_order_by_print_their_partition_and_order_keywords_frame_bounds_and_the_descending_flag()
     {
-        var text = Print("SELECT ROW_NUMBER() OVER (PARTITION BY a ORDER BY b DESC) FROM t ORDER BY a DESC;");
+        var text = Print("SELECT ROW_NUMBER() OVER (PARTITION BY a ORDER BY b DESC), "
+            + "SUM(x) OVER (ORDER BY b ROWS BETWEEN UNBOUNDED PRECEDING AND CURRENT ROW) FROM t ORDER BY a DESC;");
 
         const string orderKeyword = "#-322482161", descending = "#-322466815";
-        InOrder(text, "#-322481387", "(", "a", orderKeyword, "b", descending, ")", "t", orderKeyword, "a", descending);
+        InOrder(text, "OVER", "(", "#-322481475", "a", orderKeyword, "b", descending, ")",
+            "OVER", "(", orderKeyword, "b", "#-322481373", "#-322481521", ")",   // UNBOUNDED PRECEDING, CURRENT ROW
+            "t", orderKeyword, "a", descending);
+    }
+
+    [Fact]
+    public void Common_table_expressions_print_the_with_keyword_and_a_list_separator_between_them()
+    {
+        var text = Print("WITH a AS (SELECT 1 AS x), b AS (SELECT 2 AS y) SELECT x FROM a;");
+
+        InOrder(text, "#-322467341", "a", "1", "x", ")#-322508515", "b", "2", "y", ")", "x", "a");
+        Assert.DoesNotContain(";", text);
+    }
+
+    [Fact]
+    public void Function_forms_predicates_and_hints_print_their_own_keywords()
+    {
+        var text = Print("SELECT CAST(a AS INT), PARSE(a AS INT USING 'en-US'), LEAD(a, 1, 0) OVER (ORDER BY b) FROM t "
+            + "WHERE a IS NOT NULL AND EXISTS (SELECT 1 FROM u) OPTION (OPTIMIZE FOR (@p = 1));");
+
+        const string asKeyword = "#-322467819";
+        InOrder(text, "#-322561486(a", asKeyword, ")",
+            "#-322443282(a", asKeyword, "#-322467830", "'en-US')",   // PARSE ... USING 'culture' inside its parentheses
+            "#-322440624(a", "1", "0)",
+            "a", "#-322481650", "NOT", "#-322465068",                 // IS NOT NULL
+            "#-322481416", "(", "1", "u)",                            // EXISTS (subquery)
+            "#-322480771", "@p");                                     // OPTIMIZE FOR (@p = 1)
+    }
+
+    [Fact]
+    public void Update_top_use_and_output_parameters_print_their_own_keywords()
+    {
+        var text = Print("UPDATE TOP (10) PERCENT t SET a = 1 WHERE c = 3;\nSELECT TOP (5) WITH TIES a FROM t ORDER BY a;\n"
+            + "USE mydb;\nEXEC dbo.p @a = 1, @b OUTPUT;");
+
+        const string top = "#-322481704";
+        InOrder(text, "#-322447140", top, "(10)", "#-322467462", "t", "#-322478693", "a", "1",   // UPDATE TOP (10) PERCENT t SET
+            "SELECT", top, "(5)", "#-322467341", "#-322481714", "a",                           // TOP (5) WITH TIES
+            "#-322478511", "mydb",                                                           // USE mydb
+            "@b", "#-322479758");                                                            // @b OUTPUT
+    }
+
+    [Fact]
+    public void Grant_revoke_and_deny_print_their_recipients_after_their_own_keywords()
+    {
+        var text = Print("GRANT SELECT ON dbo.t TO u1;\nREVOKE SELECT ON dbo.t FROM u2;\nDENY SELECT ON dbo.t TO u3;");
+
+        const string to = "#-322467279";
+        InOrder(text, "#-322510142", "t", to, "u1",
+            "#-322510100", "t", "#-322466470", "u2",   // REVOKE ... FROM
+            "#-322465890", "t", to, "u3");               // DENY, which the printer did not dispatch
+    }
+
+    [Fact]
+    public void Control_of_flow_statements_print_their_own_keywords()
+    {
+        var text = Print("WHILE @i < 10 BEGIN IF @i = 5 BREAK; CONTINUE; END;\n"
+            + "CREATE FUNCTION dbo.f (@a INT) RETURNS INT AS BEGIN RETURN @a; END;");
+
+        InOrder(text, "#-322476402", "@i", "10",   // WHILE
+            "@i", "5", "#-322476390",               // BREAK
+            "#-322476181",                          // CONTINUE
+            "#-322476170", "@a");                   // RETURN @a
     }
 
     [Fact]
