@@ -203,4 +203,14 @@ public class AnalyzerTests
                 context.Parameters.Select(p => (p.Name, p.RefColumnName?.ToString(), p.RefTableName?.ToString(), p.StartColumn?.ToString(), p.EndColumn?.ToString())));
         }
     }
+
+    [Fact]
+    public void RefactorToFabricWarehouse_with_the_sybase_binder_keeps_table_aliases_as_written()
+    {
+        const string queries = "SELECT o.id FROM dbo.t o WHERE o.z = 1\nGO\nSELECT t.id FROM dbo.t";
+
+        // The alias o, and t that dbo.t declares for itself, are table aliases: no column they qualify is requalified.
+        Assert.EndsWith("GO\n" + queries, Parser.TSQL.Sybase.Transformation.RefactorToFabricWarehouse.Transform(
+            "CREATE TABLE dbo.t (id INT, z INT)\nGO\n" + queries, new Parser.Base.Models.TransformationOptions(new Parser.TSQL.Sybase.Binding.SybaseBinder())));
+    }
 }

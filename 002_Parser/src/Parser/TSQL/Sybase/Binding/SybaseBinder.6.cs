@@ -469,7 +469,7 @@ namespace Parser.TSQL.Sybase.Binding
                 }
                 else
                 {
-                    namecContext = Scope.Declare(objName, ContextType.TableVariable, ts);
+                    namecContext = Scope.Declare(objName, ContextType.Alias, ts);
                     namecContext.MakeReferenceTo(parentContext);
                 }
             }
@@ -486,9 +486,9 @@ namespace Parser.TSQL.Sybase.Binding
             // Otherwise a schema-qualified name also declares the part returned by GetObjectName4,
             // so the table can be qualified by that shorter name.
             if (withName != null)
-                Scope.Declare(withName, ContextType.TableSource).MakeReferenceTo(namecContext);
+                Scope.Declare(withName, ContextType.TableAlias).MakeReferenceTo(namecContext);
             else if (objName.HasSchema())
-                Scope.Declare(objName.GetObjectName4(), ContextType.TableSource).MakeReferenceTo(namecContext);
+                Scope.Declare(objName.GetObjectName4(), ContextType.TableAlias).MakeReferenceTo(namecContext);
         }
 
         /// <summary>
