@@ -324,7 +324,8 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 								// statement keyword, then a general expression start. Each branch
 								// breaks out after its sub-parser, so the parenthesized fallback
 								// is reached only when none of them matched.
-								if (AheadIsRankingFunctionCall())
+								if (AheadIsRankingFunctionCall()
+									|| FunctionCallKeywordTokens[(int)LookAheadToken.Id] != 0 && AheadTwoIs(Parser.TSQL.Base.TokenId.OpenParen))
 								{
 									if (!ParseFunctionCallExpression(out TypedNodeBase typedStringLiteral))
 										return false;

@@ -163,6 +163,15 @@ public class SybaseTests
         Assert.Equal(["id", "q"], insert.Columns.Select(c => c.ObjectIdentifier.Name));
         Assert.Equal(2, insert.Actions.Count);
         Assert.Equal(MergeMatchedType.Delete, Assert.Single(merge.Actions[2].NotMatchedActions).GetMatchedType());
+
+        // Over declared tables the binder resolves the merge's names through its target and source.
+        const string bound = "CREATE TABLE t1 (id INT, q INT)\nGO\nCREATE TABLE t2 (id INT, q INT)\nGO\n"
+                           + "MERGE t1 USING t2 s ON t1.id = s.id WHEN MATCHED THEN UPDATE SET t1.q = s.zz";
+        var boundUnit = Parser.TSQL.Sybase.Api.ParseScript(bound);
+        var binder = new Parser.TSQL.Sybase.Binding.SybaseBinder();
+        Assert.True(binder.Bind(boundUnit));
+        Assert.Equal(["s.zz"], binder.GetUnresolvedReferences(boundUnit.Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>().ToArray())
+            .Select(u => u.Reference.ToString()));
     }
 
     [Fact]
@@ -205,6 +214,16 @@ public class SybaseTests
         var table = Assert.IsType<AlterColumnStatement>(unit.Statements[2]);
         Assert.Equal(TypeType.Table, table.GetTypeKind());
         Assert.Equal(2, table.Attributes.Count);
+    }
+
+    [Fact]
+    public void ParseScript_reads_keyword_named_function_calls_in_expressions()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("SELECT CAST(1 AS INT), LEFT('a', 1)\nGO\nIF UPDATE(qty) SELECT 1");
+
+        Assert.Empty(unit.SyntaxErrors);
+        var condition = Assert.IsType<WrappedNode5>(Assert.IsType<IfElseStatement>(unit.Statements[2]).Condition);
+        Assert.Equal("qty", condition.Inner7.ObjectIdentifier.Name);
     }
 
     [Fact]
