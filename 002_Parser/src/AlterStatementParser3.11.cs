@@ -299,6 +299,18 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
                 case 3:
                 {
+                    // IS [NOT] NULL: the tested value in Operand and NOT as the negated flag of a
+                    // NotExpression2, as the sibling parsers build it and AstConverter reads it.
+                    if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Is)
+                    {
+                        Advance();
+                        var isNull = new NotExpression2(RangeFrom(start)) { Operand = left };
+                        isNull.SetNegated(TryConsumeToken(Parser.TSQL.Base.TokenId.Not));
+                        if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Null)) return false;
+                        left = isNull;
+                        break;
+                    }
+
                     // A NOT here follows an operand, because GetBinaryPrecedence gives NOT level
                     // 3. It must be followed by BETWEEN, LIKE or IN, or the default branch fails.
                     bool negated = false;
@@ -532,6 +544,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     return 5;
                 case Parser.TSQL.Base.TokenId.Between:
                 case Parser.TSQL.Base.TokenId.In:
+                case Parser.TSQL.Base.TokenId.Is:
                 case Parser.TSQL.Base.TokenId.Like:
                 case Parser.TSQL.Base.TokenId.Not:
                     return 3;

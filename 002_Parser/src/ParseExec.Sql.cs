@@ -127,7 +127,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
                 result.Options = tmp8;
 
                 // Check for a list of arguments without parentheses
-                if (ArgumentStartSet[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall()
+                if (ArgumentStartSet[(int)LookAheadToken.Id] != 0 || ExpressionStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall()
                     || AheadIsExpressionStart() || AheadIsLocalVariableAssign() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
                 {   // 1..n Arguments
 
@@ -167,7 +167,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
                 // accepted as long as the close parenthesis follows.
                 Advance(); // OBP
                 result.SetExecuteAsWhat(ExecuteAsWhat.Expression);
-                if (ArgumentStartSet[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall()
+                if (ArgumentStartSet[(int)LookAheadToken.Id] != 0 || ExpressionStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall()
                     || AheadIsExpressionStart() || AheadIsLocalVariableAssign() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
                 {   // Parentheses and arguments
 

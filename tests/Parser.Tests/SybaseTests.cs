@@ -227,6 +227,29 @@ public class SybaseTests
     }
 
     [Fact]
+    public void ParseScript_reads_is_null_and_is_not_null()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("SELECT id FROM t WHERE name IS NOT NULL AND id IS NULL");
+
+        var where = Assert.IsType<BinaryExpression2>(Assert.IsType<SelectStatement>(Assert.Single(unit.Statements)).SelectClause.Body.Query.HavingClause.Expression);
+        var notNull = Assert.IsType<NotExpression2>(where.Left);
+        var isNull = Assert.IsType<NotExpression2>(where.Right);
+        Assert.Equal((true, false), (notNull.IsNegated(), isNull.IsNegated()));
+        Assert.Equal("name", Assert.IsType<FullyQualifiedNameNode>(notNull.Operand).ObjectIdentifier.Name);
+    }
+
+    [Fact]
+    public void ParseScript_reads_an_exec_with_literal_arguments()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("EXEC p 1, 'a', @x OUTPUT\nSELECT 1");
+
+        Assert.Equal(2, unit.Statements.Count);
+        var exec = Assert.IsType<ExecuteAsStatement>(unit.Statements[0]);
+        Assert.Equal("p", exec.Options.ObjectIdentifier.Name);
+        Assert.Equal(3, exec.Arguments.Count);
+    }
+
+    [Fact]
     public void A_declare_ends_at_its_last_variable_before_go_or_the_next_statement()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript(
