@@ -378,14 +378,22 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 								}
 
 								// The parenthesized fallback builds the same DelegatingExpression
-								// wrapper as ParseValueExpression, spanning both parentheses.
+								// wrapper as ParseValueExpression, spanning both parentheses; inside
+								// them a subquery or a whole condition (as the sibling parsers read it).
 								if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.OpenParen)
 								{
 									Advance();
 
-									if (!ParseArithmeticExpression(out SqlExpression expression)) return false;
-
-									constant = expression;
+									if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Select)
+									{
+										if (!ParseQueryExpressionClauses(out QueryExpressionNode subquery)) return false;
+										constant = subquery;
+									}
+									else
+									{
+										if (!ParseBooleanExpression(out SqlExpression expression)) return false;
+										constant = expression;
+									}
 
 									if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 

@@ -239,6 +239,18 @@ public class SybaseTests
     }
 
     [Fact]
+    public void ParseScript_reads_a_parenthesized_condition_and_a_scalar_subquery()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("IF (@a = 1 OR @b = 2) SELECT id FROM t WHERE id = (SELECT MAX(id) FROM t)");
+
+        var ifElse = Assert.IsType<IfElseStatement>(Assert.Single(unit.Statements));
+        var condition = Assert.IsType<BinaryExpression2>(Assert.IsType<DelegatingExpression>(ifElse.Condition).Inner6);
+        Assert.Equal(OperatorType.Or, condition.GetOperatorType());
+        var where = Assert.IsType<BinaryExpression2>(Assert.IsType<SelectStatement>(ifElse.ThenStatement).SelectClause.Body.Query.HavingClause.Expression);
+        Assert.IsType<QueryExpressionNode>(Assert.IsType<DelegatingExpression>(where.Right).Inner6);
+    }
+
+    [Fact]
     public void ParseScript_reads_an_exec_with_literal_arguments()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript("EXEC p 1, 'a', @x OUTPUT\nSELECT 1");
