@@ -217,6 +217,32 @@ public class SybaseTests
     }
 
     [Fact]
+    public void ParseScript_reads_alter_table_add_and_drop_constraint()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE TABLE t1 (id INT NOT NULL)\nGO\nCREATE TABLE t2 (id INT NOT NULL, t1id INT NULL)\nGO\n"
+            + "ALTER TABLE t1 ADD CONSTRAINT pk1 PRIMARY KEY CLUSTERED (id)\nGO\n"
+            + "ALTER TABLE t2 ADD CONSTRAINT fk1 FOREIGN KEY (t1id) REFERENCES t1 (id), CONSTRAINT ck1 CHECK (zz > 0)\nGO\n"
+            + "ALTER TABLE t1 DROP CONSTRAINT pk1");
+
+        var primary = Assert.IsType<AlterTableStatement3>(unit.Statements[4]);
+        Assert.Equal(AlterTableType.Add, primary.GetAlterType());
+        var key = Assert.Single(primary.ConstraintItems).Definition;
+        Assert.Equal((AlterTableConstraintType.PrimaryKey, "pk1", true), (key.GetConstraintType(), key.ColumnRef.Name, key.GetIsClustered()));
+        var added = Assert.IsType<AlterTableStatement3>(unit.Statements[6]).ConstraintItems.Select(i => i.Definition).ToList();
+        Assert.Equal([AlterTableConstraintType.ForeignKey, AlterTableConstraintType.Check], added.Select(c => c.GetConstraintType()));
+        Assert.Equal(("t1", "t1id"), (added[0].ReferencedTable.ObjectIdentifier.Name, Assert.Single(added[0].ColumnList).Name));
+        var drop = Assert.IsType<AlterTableStatement3>(unit.Statements[8]);
+        Assert.Equal(("pk1", AlterTableDropItemType.DropConstraint), (Assert.Single(drop.PartitionItems).Action.Name, drop.PartitionItems[0].GetDropItemType()));
+
+        // The binder reads the constraints' columns against their tables.
+        var binder = new Parser.TSQL.Sybase.Binding.SybaseBinder();
+        Assert.True(binder.Bind(unit));
+        Assert.Equal(["zz"], binder.GetUnresolvedReferences(unit.Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>().ToArray())
+            .Select(u => u.Reference.ToString()));
+    }
+
+    [Fact]
     public void ParseScript_reads_keyword_named_function_calls_in_expressions()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript("SELECT CAST(1 AS INT), LEFT('a', 1)\nGO\nIF UPDATE(qty) SELECT 1");
