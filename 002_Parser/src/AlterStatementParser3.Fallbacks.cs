@@ -56,7 +56,6 @@ internal sealed partial class AlterStatementParser3
     private bool ParseJsonObjectFunction(out QueryOptionsNode node) => ReadCallText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseNextValueFor(out ExpressionPairNode node) => ReadCallText(new ExpressionPairNode(LookAheadToken.TextRange), out node);
     private bool ParseGetConversationGroup(out TwoPartStatement2 node) => ReadCallText(new TwoPartStatement2(LookAheadToken.TextRange), out node);
-    private bool ParseSystemFunctionValue(out WrappedExpressionNode node) => ReadWordText(new WrappedExpressionNode(LookAheadToken.TextRange), out node);
     private bool ParseFileSpec(out SizeOptionsNode node) => ReadParenthesizedText(new SizeOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseFileSpec(out SizeSpecNode2 node) => ReadParenthesizedText(new SizeSpecNode2(LookAheadToken.TextRange), out node);
     private bool ParseQueryOption(out QueryOptionsNode node) => ReadItemText(new QueryOptionsNode(LookAheadToken.TextRange), out node);

@@ -1096,4 +1096,29 @@ internal sealed partial class AlterStatementParser3
         return true;
     }
 
+    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    /// <summary>
+    /// A niladic system value written as a keyword (CURRENT_TIMESTAMP, CURRENT_USER, USER,
+    /// SYSTEM_USER, SESSION_USER) or a variable, its token kept as the name in Inner9.
+    /// </summary>
+    private bool ParseSystemFunctionValue(out WrappedExpressionNode node)
+    {
+        node = new WrappedExpressionNode(LookAheadToken.TextRange);
+        switch (GetLookAheadTokenKind())
+        {
+            case TokenId.Current_Timestamp:
+            case TokenId.Current_User:
+            case TokenId.User:
+            case TokenId.System_User:
+            case TokenId.Session_User:
+            case TokenId.LocalVar:
+                Advance();
+                node.Inner9 = SimpleName.ReadIdentifier(this);
+                break;
+            default:
+                return false;
+        }
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

@@ -243,11 +243,13 @@ public class SybaseTests
     }
 
     [Fact]
-    public void ParseScript_reads_keyword_named_function_calls_in_expressions()
+    public void ParseScript_reads_keyword_named_calls_and_values_in_expressions()
     {
-        var unit = Parser.TSQL.Sybase.Api.ParseScript("SELECT CAST(1 AS INT), LEFT('a', 1)\nGO\nIF UPDATE(qty) SELECT 1");
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("SELECT CAST(1 AS INT), LEFT('a', 1), CURRENT_TIMESTAMP\nGO\nIF UPDATE(qty) SELECT 1");
 
         Assert.Empty(unit.SyntaxErrors);
+        var items = Assert.IsType<SelectStatement>(unit.Statements[0]).SelectClause.Body.Query.SelectClause.Nodes.Cast<AssignmentNode2>().ToList();
+        Assert.Equal("CURRENT_TIMESTAMP", Assert.IsType<WrappedExpressionNode>(items[2].Value).Inner9.Name);
         var condition = Assert.IsType<WrappedNode5>(Assert.IsType<IfElseStatement>(unit.Statements[2]).Condition);
         Assert.Equal("qty", condition.Inner7.ObjectIdentifier.Name);
     }
