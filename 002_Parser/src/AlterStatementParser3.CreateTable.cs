@@ -210,4 +210,18 @@ internal sealed partial class AlterStatementParser3
         index.EndOffset = Token.EndOffset;
         return true;
     }
+
+    /// <summary>
+    /// ON segment after a key constraint (ON ahead): the segment's name in Second, where the
+    /// printer reads it. Read as text, the item ran past the statement's end when no comma or
+    /// closing parenthesis followed (as in ALTER TABLE ... ADD CONSTRAINT ... ON segment).
+    /// </summary>
+    private bool ParseIndexReference(out PairNode node)
+    {
+        node = new PairNode(LookAheadToken.TextRange);
+        if (!TryConsumeToken(TokenId.On) || !ParseIdentifier2(out SimpleName segment)) return false;
+        node.Second = segment;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
 }

@@ -39,7 +39,6 @@ internal sealed partial class AlterStatementParser3
     private bool ParseTableIndex(out TableIndexDefinition node) => ReadItemText(new TableIndexDefinition(LookAheadToken.TextRange), out node);
     private bool ParseColumnOption(out AlterColumnNode node) => ReadItemText(new AlterColumnNode(LookAheadToken.TextRange), out node);
     private bool ParseColumnConstraint(out AlterColumnNode2 node) => ReadItemText(new AlterColumnNode2(LookAheadToken.TextRange), out node);
-    private bool ParseIndexReference(out PairNode node) => ReadItemText(new PairNode(LookAheadToken.TextRange), out node);
     private bool ParseTableHint(out TableHintClause node) => ReadItemText(new TableHintClause(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSetsClause(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSets(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);

@@ -221,7 +221,7 @@ public class SybaseTests
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript(
             "CREATE TABLE t1 (id INT NOT NULL)\nGO\nCREATE TABLE t2 (id INT NOT NULL, t1id INT NULL)\nGO\n"
-            + "ALTER TABLE t1 ADD CONSTRAINT pk1 PRIMARY KEY CLUSTERED (id)\nGO\n"
+            + "ALTER TABLE t1 ADD CONSTRAINT pk1 PRIMARY KEY CLUSTERED (id) ON seg1\nGO\n"
             + "ALTER TABLE t2 ADD CONSTRAINT fk1 FOREIGN KEY (t1id) REFERENCES t1 (id), CONSTRAINT ck1 CHECK (zz > 0)\nGO\n"
             + "ALTER TABLE t1 DROP CONSTRAINT pk1");
 
@@ -229,6 +229,7 @@ public class SybaseTests
         Assert.Equal(AlterTableType.Add, primary.GetAlterType());
         var key = Assert.Single(primary.ConstraintItems).Definition;
         Assert.Equal((AlterTableConstraintType.PrimaryKey, "pk1", true), (key.GetConstraintType(), key.ColumnRef.Name, key.GetIsClustered()));
+        Assert.Equal(9, unit.Statements.Count);
         var added = Assert.IsType<AlterTableStatement3>(unit.Statements[6]).ConstraintItems.Select(i => i.Definition).ToList();
         Assert.Equal([AlterTableConstraintType.ForeignKey, AlterTableConstraintType.Check], added.Select(c => c.GetConstraintType()));
         Assert.Equal(("t1", "t1id"), (added[0].ReferencedTable.ObjectIdentifier.Name, Assert.Single(added[0].ColumnList).Name));
