@@ -324,7 +324,8 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 								// statement keyword, then a general expression start. Each branch
 								// breaks out after its sub-parser, so the parenthesized fallback
 								// is reached only when none of them matched.
-								if (AheadIsRankingFunctionCall())
+								if (AheadIsRankingFunctionCall()
+									|| FunctionCallKeywordTokens[(int)LookAheadToken.Id] != 0 && AheadTwoIs(Parser.TSQL.Base.TokenId.OpenParen))
 								{
 									if (!ParseFunctionCallExpression(out TypedNodeBase typedStringLiteral))
 										return false;
@@ -377,14 +378,22 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 								}
 
 								// The parenthesized fallback builds the same DelegatingExpression
-								// wrapper as ParseValueExpression, spanning both parentheses.
+								// wrapper as ParseValueExpression, spanning both parentheses; inside
+								// them a subquery or a whole condition (as the sibling parsers read it).
 								if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.OpenParen)
 								{
 									Advance();
 
-									if (!ParseArithmeticExpression(out SqlExpression expression)) return false;
-
-									constant = expression;
+									if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Select)
+									{
+										if (!ParseQueryExpressionClauses(out QueryExpressionNode subquery)) return false;
+										constant = subquery;
+									}
+									else
+									{
+										if (!ParseBooleanExpression(out SqlExpression expression)) return false;
+										constant = expression;
+									}
 
 									if (!TryConsumeToken(Parser.TSQL.Base.TokenId.CloseParen)) return false;
 

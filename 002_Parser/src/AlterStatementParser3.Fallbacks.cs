@@ -39,7 +39,6 @@ internal sealed partial class AlterStatementParser3
     private bool ParseTableIndex(out TableIndexDefinition node) => ReadItemText(new TableIndexDefinition(LookAheadToken.TextRange), out node);
     private bool ParseColumnOption(out AlterColumnNode node) => ReadItemText(new AlterColumnNode(LookAheadToken.TextRange), out node);
     private bool ParseColumnConstraint(out AlterColumnNode2 node) => ReadItemText(new AlterColumnNode2(LookAheadToken.TextRange), out node);
-    private bool ParseIndexReference(out PairNode node) => ReadItemText(new PairNode(LookAheadToken.TextRange), out node);
     private bool ParseTableHint(out TableHintClause node) => ReadItemText(new TableHintClause(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSetsClause(out OptionListNode node) => ReadCallText(new OptionListNode(LookAheadToken.TextRange), out node);
     private bool ParseGroupingSets(out CompositeNode node) => ReadCallText(new CompositeNode(LookAheadToken.TextRange), out node);
@@ -56,7 +55,6 @@ internal sealed partial class AlterStatementParser3
     private bool ParseJsonObjectFunction(out QueryOptionsNode node) => ReadCallText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseNextValueFor(out ExpressionPairNode node) => ReadCallText(new ExpressionPairNode(LookAheadToken.TextRange), out node);
     private bool ParseGetConversationGroup(out TwoPartStatement2 node) => ReadCallText(new TwoPartStatement2(LookAheadToken.TextRange), out node);
-    private bool ParseSystemFunctionValue(out WrappedExpressionNode node) => ReadWordText(new WrappedExpressionNode(LookAheadToken.TextRange), out node);
     private bool ParseFileSpec(out SizeOptionsNode node) => ReadParenthesizedText(new SizeOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseFileSpec(out SizeSpecNode2 node) => ReadParenthesizedText(new SizeSpecNode2(LookAheadToken.TextRange), out node);
     private bool ParseQueryOption(out QueryOptionsNode node) => ReadItemText(new QueryOptionsNode(LookAheadToken.TextRange), out node);

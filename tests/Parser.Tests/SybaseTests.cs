@@ -163,6 +163,15 @@ public class SybaseTests
         Assert.Equal(["id", "q"], insert.Columns.Select(c => c.ObjectIdentifier.Name));
         Assert.Equal(2, insert.Actions.Count);
         Assert.Equal(MergeMatchedType.Delete, Assert.Single(merge.Actions[2].NotMatchedActions).GetMatchedType());
+
+        // Over declared tables the binder resolves the merge's names through its target and source.
+        const string bound = "CREATE TABLE t1 (id INT, q INT)\nGO\nCREATE TABLE t2 (id INT, q INT)\nGO\n"
+                           + "MERGE t1 USING t2 s ON t1.id = s.id WHEN MATCHED THEN UPDATE SET t1.q = s.zz";
+        var boundUnit = Parser.TSQL.Sybase.Api.ParseScript(bound);
+        var binder = new Parser.TSQL.Sybase.Binding.SybaseBinder();
+        Assert.True(binder.Bind(boundUnit));
+        Assert.Equal(["s.zz"], binder.GetUnresolvedReferences(boundUnit.Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>().ToArray())
+            .Select(u => u.Reference.ToString()));
     }
 
     [Fact]
@@ -205,6 +214,80 @@ public class SybaseTests
         var table = Assert.IsType<AlterColumnStatement>(unit.Statements[2]);
         Assert.Equal(TypeType.Table, table.GetTypeKind());
         Assert.Equal(2, table.Attributes.Count);
+    }
+
+    [Fact]
+    public void ParseScript_reads_alter_table_add_and_drop_constraint()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE TABLE t1 (id INT NOT NULL)\nGO\nCREATE TABLE t2 (id INT NOT NULL, t1id INT NULL)\nGO\n"
+            + "ALTER TABLE t1 ADD CONSTRAINT pk1 PRIMARY KEY CLUSTERED (id) ON seg1\nGO\n"
+            + "ALTER TABLE t2 ADD CONSTRAINT fk1 FOREIGN KEY (t1id) REFERENCES t1 (id), CONSTRAINT ck1 CHECK (zz > 0)\nGO\n"
+            + "ALTER TABLE t1 DROP CONSTRAINT pk1");
+
+        var primary = Assert.IsType<AlterTableStatement3>(unit.Statements[4]);
+        Assert.Equal(AlterTableType.Add, primary.GetAlterType());
+        var key = Assert.Single(primary.ConstraintItems).Definition;
+        Assert.Equal((AlterTableConstraintType.PrimaryKey, "pk1", true), (key.GetConstraintType(), key.ColumnRef.Name, key.GetIsClustered()));
+        Assert.Equal(9, unit.Statements.Count);
+        var added = Assert.IsType<AlterTableStatement3>(unit.Statements[6]).ConstraintItems.Select(i => i.Definition).ToList();
+        Assert.Equal([AlterTableConstraintType.ForeignKey, AlterTableConstraintType.Check], added.Select(c => c.GetConstraintType()));
+        Assert.Equal(("t1", "t1id"), (added[0].ReferencedTable.ObjectIdentifier.Name, Assert.Single(added[0].ColumnList).Name));
+        var drop = Assert.IsType<AlterTableStatement3>(unit.Statements[8]);
+        Assert.Equal(("pk1", AlterTableDropItemType.DropConstraint), (Assert.Single(drop.PartitionItems).Action.Name, drop.PartitionItems[0].GetDropItemType()));
+
+        // The binder reads the constraints' columns against their tables.
+        var binder = new Parser.TSQL.Sybase.Binding.SybaseBinder();
+        Assert.True(binder.Bind(unit));
+        Assert.Equal(["zz"], binder.GetUnresolvedReferences(unit.Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>().ToArray())
+            .Select(u => u.Reference.ToString()));
+    }
+
+    [Fact]
+    public void ParseScript_reads_keyword_named_calls_and_values_in_expressions()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("SELECT CAST(1 AS INT), LEFT('a', 1), CURRENT_TIMESTAMP\nGO\nIF UPDATE(qty) SELECT 1");
+
+        Assert.Empty(unit.SyntaxErrors);
+        var items = Assert.IsType<SelectStatement>(unit.Statements[0]).SelectClause.Body.Query.SelectClause.Nodes.Cast<AssignmentNode2>().ToList();
+        Assert.Equal("CURRENT_TIMESTAMP", Assert.IsType<WrappedExpressionNode>(items[2].Value).Inner9.Name);
+        var condition = Assert.IsType<WrappedNode5>(Assert.IsType<IfElseStatement>(unit.Statements[2]).Condition);
+        Assert.Equal("qty", condition.Inner7.ObjectIdentifier.Name);
+    }
+
+    [Fact]
+    public void ParseScript_reads_is_null_and_is_not_null()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("SELECT id FROM t WHERE name IS NOT NULL AND id IS NULL");
+
+        var where = Assert.IsType<BinaryExpression2>(Assert.IsType<SelectStatement>(Assert.Single(unit.Statements)).SelectClause.Body.Query.HavingClause.Expression);
+        var notNull = Assert.IsType<NotExpression2>(where.Left);
+        var isNull = Assert.IsType<NotExpression2>(where.Right);
+        Assert.Equal((true, false), (notNull.IsNegated(), isNull.IsNegated()));
+        Assert.Equal("name", Assert.IsType<FullyQualifiedNameNode>(notNull.Operand).ObjectIdentifier.Name);
+    }
+
+    [Fact]
+    public void ParseScript_reads_a_parenthesized_condition_and_a_scalar_subquery()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("IF (@a = 1 OR @b = 2) SELECT id FROM t WHERE id = (SELECT MAX(id) FROM t)");
+
+        var ifElse = Assert.IsType<IfElseStatement>(Assert.Single(unit.Statements));
+        var condition = Assert.IsType<BinaryExpression2>(Assert.IsType<DelegatingExpression>(ifElse.Condition).Inner6);
+        Assert.Equal(OperatorType.Or, condition.GetOperatorType());
+        var where = Assert.IsType<BinaryExpression2>(Assert.IsType<SelectStatement>(ifElse.ThenStatement).SelectClause.Body.Query.HavingClause.Expression);
+        Assert.IsType<QueryExpressionNode>(Assert.IsType<DelegatingExpression>(where.Right).Inner6);
+    }
+
+    [Fact]
+    public void ParseScript_reads_an_exec_with_literal_arguments()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("EXEC p 1, 'a', @x OUTPUT\nSELECT 1");
+
+        Assert.Equal(2, unit.Statements.Count);
+        var exec = Assert.IsType<ExecuteAsStatement>(unit.Statements[0]);
+        Assert.Equal("p", exec.Options.ObjectIdentifier.Name);
+        Assert.Equal(3, exec.Arguments.Count);
     }
 
     [Fact]
