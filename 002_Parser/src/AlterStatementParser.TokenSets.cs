@@ -195,10 +195,11 @@ internal sealed partial class AlterStatementParser
     /// <summary>The join hints (LOOP, HASH, MERGE, REMOTE).</summary>
     private static readonly byte[] JoinHintTokens = JoinHintFirstTokens;
 
-    /// <summary>The rowset functions that may stand as a table source or an insert target.</summary>
-    private static readonly byte[] RowsetFunctionTokens = TokenSet(
-        TokenId.Openrowset, TokenId.Opendatasource, TokenId.Openquery, TokenId.Openxml, TokenId.Openjson,
-        TokenId.String_Split, TokenId.Generate_Series, TokenId.Predict);
+    /// <summary>
+    /// The rowset functions that may stand as a table source or an insert target, the three ParseRowsetFunction
+    /// reads (OPENJSON, STRING_SPLIT, GENERATE_SERIES and PREDICT have their own branches in ParseTableSource).
+    /// </summary>
+    private static readonly byte[] RowsetFunctionTokens = TokenSet(TokenId.Openrowset, TokenId.Opendatasource, TokenId.Openquery);
     private new static readonly byte[] RowsetFunctionStartTokens = RowsetFunctionTokens;
     private new static readonly byte[] RowsetFunctionFirstTokens = RowsetFunctionTokens;
 

@@ -168,7 +168,7 @@ internal partial class AlterStatementParser2
         if (TryConsumeToken(TokenId.Constraint))
         {
             if (!ParseIdentifier(out SimpleName constraintName)) return false;
-            constraint.Expression = FullyQualifiedNameNode.CreateFromObject(constraintName.Name);
+            constraint.Expression = new FullyQualifiedNameNode(constraintName);
         }
 
         switch (GetLookAheadTokenKind())

@@ -161,7 +161,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                             }
                             operand = sessionValue;
                         }
-                        else if (_specialFormFunctionTokens[(int) LookAheadToken.Id] != 0 && AheadTwoIs(TokenId.OpenParen))
+                        else if (FunctionExpressionTokens[(int) LookAheadToken.Id] != 0 && AheadTwoIs(TokenId.OpenParen))
                         {
                             // Built-in calls whose argument list is not a plain expression list
                             // (CAST ... AS, CONVERT, TRIM ... FROM, EXISTS (query), ...) go to

@@ -1176,6 +1176,84 @@ internal sealed partial class TSqlClauseParser
   }
 
 
+    /// <summary>
+    /// The keywords TryParseOperand hands to ParseFunctionExpression before "(": the base's special forms and
+    /// CONTAINS, FREETEXT, RIGHT and FIRST_VALUE (as the SQL Server parser's BuiltInCallTokens holds them).
+    /// </summary>
+    private static readonly byte[] FunctionExpressionTokens = Union(_specialFormFunctionTokens, TokenSet(
+        TokenId.Contains, TokenId.Freetext, TokenId.Right, TokenId.First_Value));
+
+    // from AlterStatementParser2 (AlterStatementParser2.bea.cs, ParseTwoArgumentFunction): RIGHT ( expression, expression )
+    /// <summary>
+    /// Reads name ( expression, expression ) with the name consumed unchecked: the first argument
+    /// in LeftOperand, the second in RightOperand; exactly two arguments are accepted.
+    /// </summary>
+    private bool ParseCastExpression(out BinaryOperatorNode output)
+    {
+        output = new BinaryOperatorNode(LookAheadToken.TextRange);
+        Advance();
+        if (!TryConsumeToken(TokenId.OpenParen) || !ParseOrExpression(out var first))
+            return false;
+        output.LeftOperand = first;
+        if (!TryConsumeToken(TokenId.Comma) || !ParseOrExpression(out var second))
+            return false;
+        output.RightOperand = second;
+        if (!TryConsumeToken(TokenId.CloseParen))
+            return false;
+        output.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // from AlterStatementParser (AlterStatementParser.11.cs, ParseParenthesizedArgument), over this class's
+    // ParseWindowSpecification: FIRST_VALUE ( [expression] ) OVER ( ... )
+    /// <summary>
+    /// Skips the function name, then reads "( [expression] )" and the OVER clause, which is
+    /// required: the argument in Right, the OVER clause in Left.
+    /// </summary>
+    private bool ParseTableValuedFunctionCall(out ComparisonNode2 node)
+    {
+        node = new ComparisonNode2(LookAheadToken.TextRange);
+        Advance();
+        if (!TryConsumeToken(TokenId.OpenParen))
+            return false;
+        if (ExpressionStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart()
+            || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
+        {
+            if (!ParseOrExpression(out SqlExpression argument))
+                return false;
+            node.Right = argument;
+        }
+        if (!TryConsumeToken(TokenId.CloseParen) || !ParseWindowSpecification(out FourPartNode overClause))
+            return false;
+        node.Left = overClause;
+        node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    // from AlterStatementParser (AlterStatementParser.14.cs, TransactionStatement): ROLLBACK [TRAN[SACTION] [name | @variable]]
+    /// <summary>
+    /// Skips the leading keyword unchecked, then an optional TRAN or TRANSACTION; a name or variable
+    /// (the SQL Server parser's NameStartBitmap) is read only after that word, and not when it is a
+    /// label (a name followed by a colon). The name goes to Expression.
+    /// </summary>
+    private bool ParseFunctionCall(out PrintStatement result)
+    {
+        result = new PrintStatement(LookAheadToken.TextRange);
+        Advance();
+        if (TransactionWordTokens[(int)LookAheadToken.Id] != 0)
+        {
+            Advance();
+            if (GetLookAheadTokenKind() is TokenId.Identifier or TokenId.BracketedIdentifier or TokenId.LocalVar && !AheadIsNameAndColon())
+            {
+                if (!ParseVariableOrIdentifier(out SimpleName transactionName))
+                    return false;
+                result.Expression = transactionName;
+            }
+        }
+        result.EndOffset = Token.EndOffset;
+        return true;
+    }
+
     // from AlterStatementParser (AlterStatementParser.15.cs, ParsePivotClause): ROLLUP ( element, ... )
   /// <summary>
   /// Skips the lookahead token without checking it, so the caller must already have matched the

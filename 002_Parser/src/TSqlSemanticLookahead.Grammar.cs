@@ -787,16 +787,6 @@ internal abstract partial class TSqlSemanticLookahead
         return true;
     }
 
-    /// <summary>ROLLBACK [TRAN | TRANSACTION | WORK] [name | @variable]: the name in Expression.</summary>
-    protected bool ParseFunctionCall(out PrintStatement node)
-    {
-        node = new PrintStatement(LookAheadToken.TextRange);
-        if (!TryConsumeToken(TokenId.Rollback) || !ReadTransactionName(out _, out var name)) return false;
-        node.Expression = name;
-        node.EndOffset = Token.EndOffset;
-        return true;
-    }
-
     // ---------------------------------------------------------------- CREATE INDEX
 
     /// <summary>

@@ -134,8 +134,8 @@ internal abstract partial class TSqlSemanticLookahead
         TokenId.Current_Timestamp, TokenId.Current_User, TokenId.Session_User, TokenId.System_User,
         TokenId.User, TokenId.Next);
 
-    /// <summary>What starts an expression: a value (TermStartTokens), NOT or EXISTS.</summary>
-    protected static readonly byte[] ExpressionStartTokens = Union(TermStartTokens, TokenSet(TokenId.Not, TokenId.Exists));
+    /// <summary>What starts an expression: a value (TermStartTokens), NOT, EXISTS or the full-text predicates CONTAINS and FREETEXT.</summary>
+    protected static readonly byte[] ExpressionStartTokens = Union(TermStartTokens, TokenSet(TokenId.Not, TokenId.Exists, TokenId.Contains, TokenId.Freetext));
 
     /// <summary>Same tokens as ExpressionStartTokens, under the name some callers use.</summary>
     protected static readonly byte[] ExpressionStartSet = ExpressionStartTokens;
@@ -286,10 +286,12 @@ internal abstract partial class TSqlSemanticLookahead
     protected static readonly byte[] StatisticsOptionStartTokens = TokenSet(
         TokenId.Comma, TokenId.Fullscan, TokenId.Sample, TokenId.Norecompute, TokenId.Incremental);
 
-    /// <summary>The rowset functions that may stand as a table source or INSERT target.</summary>
+    /// <summary>
+    /// The rowset functions that may stand as a table source or INSERT target, the three ParseRowsetFunction
+    /// reads (OPENXML, OPENJSON and PREDICT have their own branches in the table source readers).
+    /// </summary>
     protected static readonly byte[] RowsetFunctionFirstTokens = TokenSet(
-        TokenId.Openrowset, TokenId.Openquery, TokenId.Opendatasource, TokenId.Openxml, TokenId.Openjson,
-        TokenId.Predict);
+        TokenId.Openrowset, TokenId.Openquery, TokenId.Opendatasource);
 
     /// <summary>Same as RowsetFunctionFirstTokens, for the INSERT target.</summary>
     protected static readonly byte[] RowsetFunctionStartTokens = RowsetFunctionFirstTokens;

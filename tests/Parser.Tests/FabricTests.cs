@@ -215,7 +215,7 @@ public class FabricTests
             "CREATE FULLTEXT STOPLIST sl FROM db.src AUTHORIZATION o;\nCREATE RULE r AS @v > 0;\n"
             + "CREATE SERVER ROLE r AUTHORIZATION o;\nCREATE EXTERNAL RESOURCE POOL p WITH (MAX_CPU_PERCENT = 10);\n"
             + "CREATE ROLE r AUTHORIZATION o;\nALTER PARTITION FUNCTION pf() SPLIT RANGE (10);\nDROP AVAILABILITY GROUP ag;\n"
-            + "DROP XML SCHEMA COLLECTION dbo.c").Statements;
+            + "DROP XML SCHEMA COLLECTION dbo.c;\nSELECT * FROM OPENJSON(@j) WITH (id INT) AS j").Statements;
 
         var stoplist = Assert.IsType<ConditionalStatement5>(statements[0]);
         Assert.Equal(("sl", "src", "o"), (stoplist.First.Name, stoplist.Second.ObjectIdentifier.Name, stoplist.Third.Name));
@@ -235,5 +235,8 @@ public class FabricTests
         Assert.Equal(("pf", AlterPartitionFunctionType.SplitRange), (split.Name.Name, split.GetAlterType()));
         Assert.Equal("ag", Assert.IsType<NamedFlagStatement>(statements[6]).NameNode.Name);
         Assert.Equal("c", Assert.IsType<WrappedStatement>(statements[7]).Name.ObjectIdentifier.Name);
+        // OPENJSON reaches its own branch of the table source reader, not the rowset reader
+        var source = Assert.Single(Assert.IsType<SelectStatement>(statements[8]).SelectClause.Body.Query.GroupByClause.TableSources);
+        Assert.Equal(TableSourceType.OpenJson, source.GetSourceType());
     }
 }

@@ -211,7 +211,8 @@ public class SqlServerTests
     public void Readers_under_other_names_fill_their_nodes()
     {
         var statements = Parser.TSQL.SqlServer.Api.ParseScript(
-            "SELECT CHARINDEX('a', c, 2) FROM t;\nCREATE SERVER ROLE r AUTHORIZATION o;\nCHECKPOINT 10").Statements;
+            "SELECT CHARINDEX('a', c, 2) FROM t;\nCREATE SERVER ROLE r AUTHORIZATION o;\nCHECKPOINT 10;\n"
+            + "SELECT * FROM OPENJSON(@j) WITH (id INT) AS j").Statements;
 
         var charIndex = Assert.Single(statements[0].GetAllChildrenRecursivelyOfType<ChildFiveNode>());
         Assert.IsType<QuotedStringLiteral>(charIndex.First);
@@ -219,5 +220,8 @@ public class SqlServerTests
         var role = Assert.IsType<PairedExpressionNode>(statements[1]);
         Assert.Equal(("r", "o"), (((SimpleName) role.LeftExpression).Name, ((SimpleName) role.RightExpression).Name));
         Assert.IsType<NumericLiteral>(Assert.IsType<CheckpointStatement>(statements[2]).Content);
+        // OPENJSON reaches its own branch of the table source reader, not the rowset reader
+        var source = Assert.Single(Assert.IsType<SelectStatement>(statements[3]).SelectClause.Body.Query.GroupByClause.TableSources);
+        Assert.Equal(TableSourceType.OpenJson, source.GetSourceType());
     }
 }

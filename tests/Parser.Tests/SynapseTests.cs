@@ -254,6 +254,15 @@ public class SynapseTests
         var item = Find<CompositeNode>("SELECT a, SUM(x) FROM t GROUP BY a, GROUPING SETS ((a, b), (b))");
         Assert.Equal(2, Assert.Single(item.Items).Items.Count);
 
+        // RIGHT, FIRST_VALUE ... OVER and ROLLBACK TRAN name, read by the readers the function dispatch names
+        var right = Find<BinaryOperatorNode>("SELECT RIGHT(a, 2) FROM t");
+        Assert.Equal("a", Assert.IsType<FullyQualifiedNameNode>(right.LeftOperand).ObjectIdentifier.Name);
+        Assert.IsType<NumericLiteral>(right.RightOperand);
+        var firstValue = Find<ComparisonNode2>("SELECT FIRST_VALUE(a) OVER (ORDER BY b) FROM t");
+        Assert.Equal("a", Assert.IsType<FullyQualifiedNameNode>(firstValue.Right).ObjectIdentifier.Name);
+        Assert.IsType<FourPartNode>(firstValue.Left);
+        Assert.Equal("t1", Assert.IsType<SimpleName>(Find<PrintStatement>("ROLLBACK TRAN t1").Expression).Name);
+
         // table hints
         var hints = Find<WithOptions>("SELECT * FROM t WITH (NOLOCK, INDEX(ix1, ix2), FORCESEEK)").Elements;
         Assert.Equal([TableHintType.NoLock, TableHintType.Index, TableHintType.ForceSeek], hints.Select(h => h.GetTableHintType()));
@@ -274,5 +283,20 @@ public class SynapseTests
         Assert.IsType<NumericLiteral>(Assert.IsType<CheckpointStatement>(statements[2]).Content);
         var dbRole = Assert.IsType<TwoBranchStatement>(statements[3]);
         Assert.Equal(("r", "o"), (dbRole.ThenStatement.Name, dbRole.ElseStatement.Name));
+    }
+
+    [Fact]
+    public void Full_text_predicates_and_openjson_reach_their_readers()
+    {
+        var statements = Parser.TSQL.Synapse.Api.ParseScript(
+            "SELECT a FROM t WHERE FREETEXT(a, 'x') AND CONTAINS(b, 'y');\n"
+            + "SELECT * FROM OPENJSON(@j) WITH (id INT '$.id') AS j").Statements;
+
+        var where = Assert.IsType<SelectStatement>(statements[0]).SelectClause.Body.Query.HavingClause;
+        var both = Assert.IsType<BinaryExpression2>(where.Expression);
+        Assert.IsType<FreeTextFunctionNode>(both.Left);
+        Assert.IsType<ContainsPredicate>(both.Right);
+        var source = Assert.Single(Assert.IsType<SelectStatement>(statements[1]).SelectClause.Body.Query.GroupByClause.TableSources);
+        Assert.Equal(TableSourceType.OpenJson, source.GetSourceType());
     }
 }
