@@ -746,9 +746,9 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseDenseRankCall(out PlaceholderNode7 node) => ReadRankingCall(new PlaceholderNode7(LookAheadToken.TextRange), out node);
 
-    // ---------------------------------------------------------------- COMMIT / ROLLBACK
+    // ---------------------------------------------------------------- COMMIT
 
-    /// <summary>The transaction word and name after COMMIT or ROLLBACK: [TRAN | TRANSACTION | WORK] [name | @variable].</summary>
+    /// <summary>The transaction word and name after COMMIT: [TRAN | TRANSACTION | WORK] [name | @variable].</summary>
     private bool ReadTransactionName(out CommitTranType type, out SimpleName name)
     {
         type = CommitTranType.Invalid;
