@@ -746,9 +746,9 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseDenseRankCall(out PlaceholderNode7 node) => ReadRankingCall(new PlaceholderNode7(LookAheadToken.TextRange), out node);
 
-    // ---------------------------------------------------------------- COMMIT / ROLLBACK
+    // ---------------------------------------------------------------- COMMIT
 
-    /// <summary>The transaction word and name after COMMIT or ROLLBACK: [TRAN | TRANSACTION | WORK] [name | @variable].</summary>
+    /// <summary>The transaction word and name after COMMIT: [TRAN | TRANSACTION | WORK] [name | @variable].</summary>
     private bool ReadTransactionName(out CommitTranType type, out SimpleName name)
     {
         type = CommitTranType.Invalid;
@@ -783,16 +783,6 @@ internal abstract partial class TSqlSemanticLookahead
                 || !TryConsumeToken(TokenId.CloseParen)) return false;
             node.Option = option;
         }
-        node.EndOffset = Token.EndOffset;
-        return true;
-    }
-
-    /// <summary>ROLLBACK [TRAN | TRANSACTION | WORK] [name | @variable]: the name in Expression.</summary>
-    protected bool ParseFunctionCall(out PrintStatement node)
-    {
-        node = new PrintStatement(LookAheadToken.TextRange);
-        if (!TryConsumeToken(TokenId.Rollback) || !ReadTransactionName(out _, out var name)) return false;
-        node.Expression = name;
         node.EndOffset = Token.EndOffset;
         return true;
     }
