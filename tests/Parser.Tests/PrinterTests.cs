@@ -119,6 +119,42 @@ public class PrinterTests
     }
 
     [Fact]
+    public void Query_hints_print_the_values_each_parser_stores_in_the_shared_synapse_and_warehouse_printers()
+    {
+        var shared = Print("SELECT a FROM t OPTION (MAXDOP 2, FAST 10, MAXRECURSION 5, MAX_GRANT_PERCENT = 3);");
+        var synapse = new Parser.TSQL.Synapse.StringOutput().Script(
+            Parser.TSQL.Synapse.Api.ParseScript("SELECT a FROM t OPTION (MAXDOP 2, FAST 10);").Statements.Cast<AstNode>());
+        var warehouse = new Parser.TSQL.FabricWarehouse.StringOutput().Script(
+            Parser.TSQL.FabricWarehouse.Api.ParseScript("SELECT a FROM t OPTION (MAX_GRANT_PERCENT = 3, MAXDOP 2);")
+                .Statements.Cast<AstNode>());
+
+        InOrder(shared, "MAXDOP", "2", "FAST", "10", "MAXRECURSION", "5", "MAX_GRANT_PERCENT", "3");
+        InOrder(synapse, "#-322467577", "2", "#-322480657", "10");                        // MAXDOP, FAST
+        InOrder(warehouse, "#-322480236", "3", "#-322467577", "2");                        // MAX_GRANT_PERCENT, MAXDOP
+        Assert.All(new[] { shared, synapse, warehouse }, text => Assert.DoesNotContain("?", text));
+    }
+
+    [Fact]
+    public void Offset_fetch_and_a_table_variable_print_their_rows_keywords_and_column_list()
+    {
+        var text = Print("SELECT a FROM t ORDER BY a OFFSET 0 ROWS FETCH NEXT 5 ROWS ONLY;\n"
+            + "DECLARE @t TABLE (a INT, b VARCHAR(10));");
+
+        InOrder(text, "OFFSET", "0#-322482125", "FETCH NEXT", "5#-322482092",   // ROWS, ROWS ONLY
+            "@t", "(", "a", "b", "(10)", ")");
+    }
+
+    [Fact]
+    public void A_Synapse_revoke_prints_its_principals_after_the_from_keyword()
+    {
+        var text = new Parser.TSQL.Synapse.StringOutput().Script(
+            Parser.TSQL.Synapse.Api.ParseScript("REVOKE SELECT ON dbo.t FROM u2;").Statements.Cast<AstNode>());
+
+        InOrder(text, "#-322510100", "t", "#-322466470", "u2");
+        Assert.DoesNotContain("#-322467279", text);   // TO
+    }
+
+    [Fact]
     public void A_SQL_Server_script_translated_to_Omni_and_back_prints_as_the_parsed_one()
     {
         var unit = Parser.TSQL.SqlServer.Api.ParseScript(

@@ -1866,8 +1866,8 @@ namespace Parser.TSQL.Base
         /// <summary>
         /// Writes one hint. Hints with no argument use Keyword, while those followed by a value use
         /// KeywordSpace or the Eq call before it. The value comes from a different property
-        /// depending on the hint: Top for MAXRECURSION, MAXDOP and FAST, Limit for the grant
-        /// percentages, Fetch for QUERYTRACEON, Target for USE PLAN, SelectItems for USE HINT, and
+        /// depending on the hint: Top (set from Omni) or else the parsed Budget, Rows and Cost for
+        /// MAXRECURSION, MAXDOP and FAST, Offset and Limit for the grant percentages, Fetch for QUERYTRACEON, Target for USE PLAN, SelectItems for USE HINT, and
         /// Qualifier with Arguments for TABLE HINT. Unknown hint types throw.
         /// </summary>
         private void WriteQueryHint(QueryOptionsNode2 hint)
@@ -1879,7 +1879,7 @@ namespace Parser.TSQL.Base
                 case QueryHintType.MaxRecursion:
                     KeywordSpace("MAXRECURSION");
                     
-                    PrintNode(hint.Top);
+                    PrintNode(hint.Top ?? hint.Budget);
                     
                     break;
                 case QueryHintType.Recompile:
@@ -1889,7 +1889,7 @@ namespace Parser.TSQL.Base
                 case QueryHintType.MaxDop:
                     KeywordSpace("MAXDOP");
                     
-                    PrintNode(hint.Top);
+                    PrintNode(hint.Top ?? hint.Rows);
                     
                     break;
                 case QueryHintType.HashGroup:
@@ -1907,7 +1907,7 @@ namespace Parser.TSQL.Base
                 case QueryHintType.Fast:
                     KeywordSpace("FAST");
                     
-                    PrintNode(hint.Top);
+                    PrintNode(hint.Top ?? hint.Cost);
                     
                     break;
                 case QueryHintType.MergeJoin:
@@ -1998,7 +1998,7 @@ namespace Parser.TSQL.Base
                     
                     Eq();
                     
-                    PrintNode(hint.Limit);
+                    PrintNode(hint.Offset);
                     
                     break;
                 case QueryHintType.MinGrantPercent:

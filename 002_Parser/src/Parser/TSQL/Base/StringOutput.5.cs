@@ -1034,13 +1034,13 @@ namespace Parser.TSQL.Base
                 NewLine();
                 KeywordSpace("OFFSET");
                 PrintNode(node.From.Left);
-                Out("ROWS");
+                Out(StringResolver.GetString(-322482125));
                 if (node.From.Right != null)
                 {
                     NewLine();
                     KeywordSpace("FETCH NEXT");
                     PrintNode(node.From.Right);
-                    Out("ROWS");
+                    Out(StringResolver.GetString(-322482092));
                 }
             }
 

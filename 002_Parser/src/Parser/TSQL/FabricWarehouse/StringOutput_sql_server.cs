@@ -695,8 +695,8 @@ public partial class StringOutput : BaseStringOutput
 
     /// <summary>
     /// Picks the keyword by hint type, and each hint reads its argument from its own member.
-    /// MaxRecursion, MaxDop and Fast use Top; the two grant-percent hints use Limit after an equals
-    /// sign; QueryTraceOn uses Fetch; UsePlan uses Target; UseHint uses SelectItems. An unlisted
+    /// MaxRecursion, MaxDop and Fast use Top (set from Omni) or else the parsed Budget, Rows and Cost;
+    /// the grant-percent hints use Offset and Limit after an equals sign; QueryTraceOn uses Fetch; UsePlan uses Target; UseHint uses SelectItems. An unlisted
     /// type throws.
     /// </summary>
     private void WriteQueryHint(QueryOptionsNode2 a)
@@ -705,14 +705,14 @@ public partial class StringOutput : BaseStringOutput
         {
             case QueryHintType.MaxRecursion:
                 KeywordSpace(StringResolver.GetString(-322480718));
-                FormatExpression(a.Top);
+                FormatExpression(a.Top ?? a.Budget);
                 break;
             case QueryHintType.Recompile:
                 Keyword(StringResolver.GetString(-322479725));
                 break;
             case QueryHintType.MaxDop:
                 KeywordSpace(StringResolver.GetString(-322467577));
-                FormatExpression(a.Top);
+                FormatExpression(a.Top ?? a.Rows);
                 break;
             case QueryHintType.HashGroup:
                 Keyword(StringResolver.GetString(-322480735));
@@ -725,7 +725,7 @@ public partial class StringOutput : BaseStringOutput
                 break;
             case QueryHintType.Fast:
                 KeywordSpace(StringResolver.GetString(-322480657));
-                FormatExpression(a.Top);
+                FormatExpression(a.Top ?? a.Cost);
                 break;
             case QueryHintType.MergeJoin:
                 Keyword(StringResolver.GetString(-322480670));
@@ -792,7 +792,7 @@ public partial class StringOutput : BaseStringOutput
             case QueryHintType.MaxGrantPercent:
                 Keyword(StringResolver.GetString(-322480236));
                 Eq();
-                FormatExpression(a.Limit);
+                FormatExpression(a.Offset);
                 break;
             case QueryHintType.MinGrantPercent:
                 Keyword(StringResolver.GetString(-322480195));

@@ -142,6 +142,18 @@ public class StringOutput : Base.StringOutput
     }
 
     /// <summary>
+    /// The shared printer's type calls (a DECLARE's variable, a column, a CAST) reach the SQL Server
+    /// writer below for a parsed type, so a table type keeps its column list.
+    /// </summary>
+    internal override void PrintDataType(DataTypeReference type)
+    {
+        if (type is DataTypeSpecifier specifier)
+            PrintDataType(specifier);
+        else
+            base.PrintDataType(type);
+    }
+
+    /// <summary>
     /// Writes the type name, then any table body or XML argument, then an optional numeric suffix.
     /// The suffix is written after the switch for every type: FirstChild 10 and SecondChild 2 give
     /// "(10, 2)", and FirstChild alone gives "(10)".

@@ -148,7 +148,7 @@ public partial class StringOutput : Parser.Base.BaseStringOutput
 			}
 			WriteColumnReferenceWithSpace(statement.Grantee);
 		}
-		KeywordSpace(StringResolver.GetString(-322467279));
+		KeywordSpace(StringResolver.GetString(-322466470));
 		PrintCommaSeparatedList(statement.Grantees, WriteColumnReference, false);
 		if (statement.GetWithGrantOption())
 		{

@@ -22,8 +22,8 @@ namespace Parser.TSQL.Synapse
   {
     /// <summary>
     /// Emits one query option by switching on its hint type. Hints that take a value read it from
-    /// different properties: Top for the first three value hints, Limit for the two grant-percent
-    /// hints (written with an equals sign), Fetch for the trace hint, Target for the plan hint.
+    /// different properties: Top (set from Omni) or else the parsed Budget, Rows and Cost for the
+    /// first three value hints, Offset and Limit for the two grant-percent hints (written with an equals sign), Fetch for the trace hint, Target for the plan hint.
     /// Flag hints write a single keyword. Any hint type without a case here throws
     /// ArgumentOutOfRangeException, so a new enum member needs a case.
     /// </summary>
@@ -34,14 +34,14 @@ namespace Parser.TSQL.Synapse
       {
         case QueryHintType.MaxRecursion:
           KeywordSpace(StringResolver.GetString(-322480718));
-          WriteExpression(a.Top);
+          WriteExpression(a.Top ?? a.Budget);
           break;
         case QueryHintType.Recompile:
           Keyword(StringResolver.GetString(-322479725));
           break;
         case QueryHintType.MaxDop:
           KeywordSpace(StringResolver.GetString(-322467577));
-          WriteExpression(a.Top);
+          WriteExpression(a.Top ?? a.Rows);
           break;
         case QueryHintType.HashGroup:
           Keyword(StringResolver.GetString(-322480735));
@@ -54,7 +54,7 @@ namespace Parser.TSQL.Synapse
           break;
         case QueryHintType.Fast:
           KeywordSpace(StringResolver.GetString(-322480657));
-          WriteExpression(a.Top);
+          WriteExpression(a.Top ?? a.Cost);
           break;
         case QueryHintType.MergeJoin:
           Keyword(StringResolver.GetString(-322480670));
@@ -124,7 +124,7 @@ namespace Parser.TSQL.Synapse
         case QueryHintType.MaxGrantPercent:
           Keyword(StringResolver.GetString(-322480236));
           Eq();
-          WriteExpression(a.Limit);
+          WriteExpression(a.Offset);
           break;
         case QueryHintType.MinGrantPercent:
           Keyword(StringResolver.GetString(-322480195));
