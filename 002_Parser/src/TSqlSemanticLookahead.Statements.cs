@@ -346,15 +346,16 @@ internal abstract partial class TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Reads a list item as text: at least one token, then all up to a comma, closing parenthesis
-    /// or semicolon at the item's own depth, or the end.
+    /// Reads a list item as text: at least one token, then all up to a comma, closing parenthesis,
+    /// semicolon, GO or statement keyword (as in ParseStatementText) at the item's own depth, or the end.
     /// </summary>
     private protected bool ReadItemText<T>(T node, out T result) where T : AstNode
     {
         result = node;
-        if (!HasLookAheadToken || GetLookAheadTokenKind() is TokenId.Comma or TokenId.CloseParen or TokenId.Semicolon)
+        if (!HasLookAheadToken || GetLookAheadTokenKind() is TokenId.Comma or TokenId.CloseParen or TokenId.Semicolon or TokenId.Go)
             return false;
-        while (HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.Comma or TokenId.CloseParen or TokenId.Semicolon))
+        for (var first = true; HasLookAheadToken && GetLookAheadTokenKind() is not (TokenId.Comma or TokenId.CloseParen or TokenId.Semicolon or TokenId.Go)
+             && (first || StatementTextEndTokens[(int) GetLookAheadTokenKind()] == 0 || StatementTextBindingTokens[Token.Id] != 0); first = false)
         {
             if (GetLookAheadTokenKind() == TokenId.OpenParen)
             {

@@ -199,6 +199,28 @@ public class SybaseTests
     }
 
     [Fact]
+    public void ParseScript_reads_a_create_and_an_alter_function_with_name_parameters_and_body()
+    {
+        var script = "CREATE FUNCTION dbo.f1 (@a INT, @b VARCHAR(10) = 'x') RETURNS INT AS BEGIN RETURN @a + 1 END\n"
+            + "GO\n"
+            + "ALTER FUNCTION f2 (@a INT) RETURNS TABLE AS RETURN (SELECT id FROM dbo.t1 WHERE id = @a)";
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(script);
+
+        var function = Assert.IsType<CreateFunctionStatement>(unit.Statements[0]);
+        Assert.Equal(("dbo", "f1"), (function.FunctionName.SchemaIdentifier.Name, function.FunctionName.ObjectIdentifier.Name));
+        Assert.Equal(["@a", "@b"], function.Parameters.Select(p => p.Target.Name));
+        Assert.Equal((FunctionType.Block, DataType.Int), (function.GetFunctionType(), function.ReturnType.GetDataType()));
+        Assert.IsType<SingleExpressionStatement>(Assert.Single(function.FunctionOptions.Statements));
+        var altered = Assert.IsType<CreateFunctionStatement2>(unit.Statements[2]);
+        Assert.Equal(("f2", FunctionType.Select), (altered.ReturnType.ObjectIdentifier.Name, altered.GetFunctionType()));
+        Assert.NotNull(altered.Scope2);
+
+        // The refactoring reads the function's declared name and prints it back.
+        Assert.StartsWith("CREATE FUNCTION dbo.f1 (@a INT, @b VARCHAR(10) = 'x') RETURNS INT AS BEGIN RETURN @a + 1 END\nGO\n",
+            Parser.TSQL.Sybase.Transformation.RefactorToFabricWarehouse.Transform(script));
+    }
+
+    [Fact]
     public void ParseScript_reads_a_create_type_from_a_base_type_and_as_a_table()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript(
@@ -308,6 +330,16 @@ public class SybaseTests
         var block = Assert.IsType<StatementBlock3>(unit.Statements[2]);
         Assert.Equal(2, block.Statements.Count);
         Assert.IsType<SelectStatement>(block.Statements[1]);
+    }
+
+    [Fact]
+    public void An_option_read_as_text_ends_before_go_or_the_next_statement()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "UPDATE STATISTICS t1 WITH FULLSCAN\nGO\nUPDATE STATISTICS t2 WITH NORECOMPUTE\nSELECT 1");
+
+        Assert.Equal(4, unit.Statements.Count);
+        Assert.IsType<SelectStatement>(unit.Statements[3]);
     }
 
     [Fact]
