@@ -665,10 +665,10 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             ar.Schema = period;
         }
 
-        // A hint list directly after the name is recognised by either WITH or an opening
+        // A hint list directly after the name is recognised by either WITH ( or an opening
         // parenthesis, because ParseWithOptionList accepts both forms.
         TokenId kind = GetLookAheadTokenKind();
-        if ((kind == TokenId.OpenParen) || (kind == TokenId.With))
+        if ((kind == TokenId.OpenParen) || AheadIsTokenSequence(TokenId.With, TokenId.OpenParen))
         {
             if (ParseWithOptionList(out WithOptions o1) == false)
             {
@@ -734,7 +734,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // A hint list is accepted again after the alias and sample, in either the WITH (...) form
         // or the bare (...) form.
         kind = GetLookAheadTokenKind();
-        if ((kind == TokenId.OpenParen) || (kind == TokenId.With))
+        if ((kind == TokenId.OpenParen) || AheadIsTokenSequence(TokenId.With, TokenId.OpenParen))
         {
             if (ParseWithOptionList(out WithOptions o3) == false)
             {

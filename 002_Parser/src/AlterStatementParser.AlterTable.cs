@@ -273,7 +273,7 @@ internal sealed partial class AlterStatementParser
     /// <summary>
     /// A table constraint as ALTER TABLE carries it: the name in ColumnRef, PRIMARY KEY / UNIQUE keys
     /// in IndexOptions and CLUSTERED as a flag, a foreign key's columns in ColumnList with its
-    /// referenced table, columns and actions, CHECK's condition in CheckExpression, the index options
+    /// referenced table, columns and actions, CHECK's condition in DefaultExpression, the index options
     /// in ConstraintOptions, WITH NOCHECK as a flag.
     /// </summary>
     private static AlterTableConstraint ToAlterTableConstraint(OptionedNode source, bool noCheck)
@@ -304,7 +304,7 @@ internal sealed partial class AlterStatementParser
                 break;
             case TableConstraintType.Check:
                 constraint.SetConstraintType(AlterTableConstraintType.Check);
-                constraint.CheckExpression = source.FirstOption.Operand;
+                constraint.DefaultExpression = source.FirstOption.Operand;
                 break;
         }
         constraint.IndexOptions.AddRange(source.Columns.ToArray());

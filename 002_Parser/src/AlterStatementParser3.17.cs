@@ -218,7 +218,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
     /// <summary>
     /// Variant used after a table name: the WITH keyword is optional, so a bare parenthesized hint
-    /// list is also accepted. ParseTableNameAlias calls it when the lookahead is WITH or an opening
+    /// list is also accepted. ParseTableNameAlias calls it when the lookahead is WITH ( or an opening
     /// parenthesis.
     /// </summary>
     private bool ParseWithNameList(out WithOptions result)
@@ -474,7 +474,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             result.Schema = period;
         }
         var nextToken = GetLookAheadTokenKind();
-        if (nextToken == TokenId.OpenParen || nextToken == TokenId.With)
+        if (nextToken == TokenId.OpenParen || AheadIsTokenSequence(TokenId.With, TokenId.OpenParen))
         {
             WithOptions hints;
             if (!ParseWithNameList(out hints))
@@ -536,7 +536,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         nextToken = GetLookAheadTokenKind();
         // A second hint position comes after the alias and sample, so a hint list may appear
         // either before or after them; either way it is stored in Database.
-        if (nextToken == TokenId.OpenParen || nextToken == TokenId.With)
+        if (nextToken == TokenId.OpenParen || AheadIsTokenSequence(TokenId.With, TokenId.OpenParen))
         {
             WithOptions hints;
             if (!ParseWithNameList(out hints))

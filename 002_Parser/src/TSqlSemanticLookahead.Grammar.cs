@@ -29,7 +29,7 @@ internal abstract partial class TSqlSemanticLookahead
         {
             if (GetLookAheadTokenKind() == TokenId.Dot)
                 parts.Add(null);
-            else if (IsNamePart(LookAheadToken) && GetLookAheadTokenKind() != TokenId.Multiplication)
+            else if ((IsNamePart(LookAheadToken) || GetLookAheadTokenKind() == TokenId.Public) && GetLookAheadTokenKind() != TokenId.Multiplication)
             {
                 Advance();
                 parts.Add(new SimpleName(TokenText, Token.TextRange));

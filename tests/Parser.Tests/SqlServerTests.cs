@@ -220,4 +220,22 @@ public class SqlServerTests
         Assert.Equal(("r", "o"), (((SimpleName) role.LeftExpression).Name, ((SimpleName) role.RightExpression).Name));
         Assert.IsType<NumericLiteral>(Assert.IsType<CheckpointStatement>(statements[2]).Content);
     }
+
+    [Fact]
+    public void Alter_table_add_check_keeps_the_condition_the_printer_prints()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("ALTER TABLE dbo.o ADD CONSTRAINT ck CHECK (qty > 0)");
+
+        var constraint = Assert.Single(Assert.IsType<AlterTableStatement3>(Assert.Single(unit.Statements)).ConstraintItems).Definition;
+        Assert.Equal(OperatorType.GreaterThan, Assert.IsType<BinaryExpression2>(constraint.DefaultExpression).GetOperatorType());
+        Assert.Contains("(qty", new Parser.TSQL.SqlServer.StringOutput().Script(unit.Statements.Cast<AstNode>()));
+    }
+
+    [Fact]
+    public void A_view_whose_query_ends_at_a_table_keeps_with_check_option()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("CREATE VIEW v1 AS SELECT id FROM t1 WITH CHECK OPTION");
+
+        Assert.True(Assert.IsType<CreateViewStatement3>(Assert.Single(unit.Statements)).GetIsWithCheck());
+    }
 }

@@ -333,6 +333,19 @@ public class SybaseTests
     }
 
     [Fact]
+    public void ParseScript_reads_a_grant_to_public_and_a_view_with_check_option()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "GRANT SELECT ON dbo.t1 TO public, u1\nGO\nCREATE VIEW v1 AS SELECT id FROM t1 a WITH CHECK OPTION");
+
+        var grant = Assert.IsType<PrivilegeStatement3>(unit.Statements[0]);
+        Assert.Equal(["public", "u1"], grant.Grantees.Select(g => g.ObjectIdentifier.Name));
+        var view = Assert.IsType<CreateViewStatement3>(unit.Statements[2]);
+        Assert.Equal("v1", view.Name.ObjectIdentifier.Name);
+        Assert.True(view.GetIsWithCheck());
+    }
+
+    [Fact]
     public void An_option_read_as_text_ends_before_go_or_the_next_statement()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript(
