@@ -29,25 +29,28 @@ internal sealed partial class AlterStatementParser3
     }
 
     /// <summary>
-    /// FUNCTION name ( [ @parameter type [= default], ... ] ) RETURNS { type | TABLE | @variable
+    /// FUNCTION name [ ( [ @parameter type [= default], ... ] ) ] RETURNS { type | TABLE | @variable
     /// TABLE ( columns ) } [ WITH option, ... ] [ AS ] { BEGIN ... END | BEGIN ATOMIC ... END |
-    /// RETURN [ ( ] select [ ) ] | EXTERNAL NAME a.b.c }.
+    /// RETURN [ ( ] select [ ) ] (RETURNS TABLE) | EXTERNAL NAME a.b.c | statements }.
     /// </summary>
     private bool ReadFunction(out FunctionParts parts)
     {
         parts = new FunctionParts();
         if (!TryConsumeToken(TokenId.Function) || !ParseMultipartName(out parts.Name)) return false;
-        if (!TryConsumeToken(TokenId.OpenParen)) return false;
-        if (GetLookAheadTokenKind() != TokenId.CloseParen)
+        if (TryConsumeToken(TokenId.OpenParen))
         {
-            do
+            if (GetLookAheadTokenKind() != TokenId.CloseParen)
             {
-                if (!ParseProcedureParameter(out OptionFlagsNode parameter)) return false;
-                parts.Parameters.Add(parameter);
+                do
+                {
+                    if (!ParseProcedureParameter(out OptionFlagsNode parameter)) return false;
+                    parts.Parameters.Add(parameter);
+                }
+                while (TryConsumeToken(TokenId.Comma));
             }
-            while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
         }
-        if (!TryConsumeToken(TokenId.CloseParen) || !TryConsumeToken(TokenId.Returns)) return false;
+        if (!TryConsumeToken(TokenId.Returns)) return false;
 
         if (GetLookAheadTokenKind() == TokenId.LocalVar)
         {
@@ -85,9 +88,19 @@ internal sealed partial class AlterStatementParser3
             parts.BodyType = FunctionType.Block;
             return ParseBeginEndBlock(out parts.Block);
         }
-        if (!TryConsumeToken(TokenId.Return)) return false;
-        parts.BodyType = FunctionType.Select;
-        return ParseQueryExpressionWithOption(out parts.Query);
+        if (returnType.GetDataType() == DataType.Table && parts.TableVariable == null)
+        {
+            if (!TryConsumeToken(TokenId.Return)) return false;
+            parts.BodyType = FunctionType.Select;
+            return ParseQueryExpressionWithOption(out parts.Query);
+        }
+        // A body without BEGIN: its statements up to the end of the batch, kept as a block.
+        parts.BodyType = FunctionType.Block;
+        parts.Block = new StatementBlock3(LookAheadToken.TextRange);
+        if (!ParseStmtBlock(out var statements)) return false;
+        parts.Block.Statements.AddRange(statements);
+        parts.Block.EndOffset = Token.EndOffset;
+        return statements.Count > 0;
     }
 
     /// <summary>

@@ -203,7 +203,9 @@ public class SybaseTests
     {
         var script = "CREATE FUNCTION dbo.f1 (@a INT, @b VARCHAR(10) = 'x') RETURNS INT AS BEGIN RETURN @a + 1 END\n"
             + "GO\n"
-            + "ALTER FUNCTION f2 (@a INT) RETURNS TABLE AS RETURN (SELECT id FROM dbo.t1 WHERE id = @a)";
+            + "ALTER FUNCTION f2 (@a INT) RETURNS TABLE AS RETURN (SELECT id FROM dbo.t1 WHERE id = @a)\n"
+            + "GO\n"
+            + "CREATE FUNCTION f3 RETURNS INT AS DECLARE @x INT SELECT @x = 1 RETURN @x";
         var unit = Parser.TSQL.Sybase.Api.ParseScript(script);
 
         var function = Assert.IsType<CreateFunctionStatement>(unit.Statements[0]);
@@ -214,6 +216,9 @@ public class SybaseTests
         var altered = Assert.IsType<CreateFunctionStatement2>(unit.Statements[2]);
         Assert.Equal(("f2", FunctionType.Select), (altered.ReturnType.ObjectIdentifier.Name, altered.GetFunctionType()));
         Assert.NotNull(altered.Scope2);
+        // With no parameter list and no BEGIN, the body's statements up to the batch end form the block.
+        var bare = Assert.IsType<CreateFunctionStatement>(unit.Statements[4]);
+        Assert.Equal((FunctionType.Block, 3), (bare.GetFunctionType(), bare.FunctionOptions.Statements.Count));
 
         // The refactoring reads the function's declared name and prints it back.
         Assert.StartsWith("CREATE FUNCTION dbo.f1 (@a INT, @b VARCHAR(10) = 'x') RETURNS INT AS BEGIN RETURN @a + 1 END\nGO\n",
