@@ -199,6 +199,33 @@ public class SybaseTests
     }
 
     [Fact]
+    public void ParseScript_reads_a_create_and_an_alter_function_with_name_parameters_and_body()
+    {
+        var script = "CREATE FUNCTION dbo.f1 (@a INT, @b VARCHAR(10) = 'x') RETURNS INT AS BEGIN RETURN @a + 1 END\n"
+            + "GO\n"
+            + "ALTER FUNCTION f2 (@a INT) RETURNS TABLE AS RETURN (SELECT id FROM dbo.t1 WHERE id = @a)\n"
+            + "GO\n"
+            + "CREATE FUNCTION f3 RETURNS INT AS DECLARE @x INT SELECT @x = 1 RETURN @x";
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(script);
+
+        var function = Assert.IsType<CreateFunctionStatement>(unit.Statements[0]);
+        Assert.Equal(("dbo", "f1"), (function.FunctionName.SchemaIdentifier.Name, function.FunctionName.ObjectIdentifier.Name));
+        Assert.Equal(["@a", "@b"], function.Parameters.Select(p => p.Target.Name));
+        Assert.Equal((FunctionType.Block, DataType.Int), (function.GetFunctionType(), function.ReturnType.GetDataType()));
+        Assert.IsType<SingleExpressionStatement>(Assert.Single(function.FunctionOptions.Statements));
+        var altered = Assert.IsType<CreateFunctionStatement2>(unit.Statements[2]);
+        Assert.Equal(("f2", FunctionType.Select), (altered.ReturnType.ObjectIdentifier.Name, altered.GetFunctionType()));
+        Assert.NotNull(altered.Scope2);
+        // With no parameter list and no BEGIN, the body's statements up to the batch end form the block.
+        var bare = Assert.IsType<CreateFunctionStatement>(unit.Statements[4]);
+        Assert.Equal((FunctionType.Block, 3), (bare.GetFunctionType(), bare.FunctionOptions.Statements.Count));
+
+        // The refactoring reads the function's declared name and prints it back.
+        Assert.StartsWith("CREATE FUNCTION dbo.f1 (@a INT, @b VARCHAR(10) = 'x') RETURNS INT AS BEGIN RETURN @a + 1 END\nGO\n",
+            Parser.TSQL.Sybase.Transformation.RefactorToFabricWarehouse.Transform(script));
+    }
+
+    [Fact]
     public void ParseScript_reads_a_create_type_from_a_base_type_and_as_a_table()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript(
@@ -308,6 +335,29 @@ public class SybaseTests
         var block = Assert.IsType<StatementBlock3>(unit.Statements[2]);
         Assert.Equal(2, block.Statements.Count);
         Assert.IsType<SelectStatement>(block.Statements[1]);
+    }
+
+    [Fact]
+    public void ParseScript_reads_a_grant_to_public_and_a_view_with_check_option()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "GRANT SELECT ON dbo.t1 TO public, u1\nGO\nCREATE VIEW v1 AS SELECT id FROM t1 a WITH CHECK OPTION");
+
+        var grant = Assert.IsType<PrivilegeStatement3>(unit.Statements[0]);
+        Assert.Equal(["public", "u1"], grant.Grantees.Select(g => g.ObjectIdentifier.Name));
+        var view = Assert.IsType<CreateViewStatement3>(unit.Statements[2]);
+        Assert.Equal("v1", view.Name.ObjectIdentifier.Name);
+        Assert.True(view.GetIsWithCheck());
+    }
+
+    [Fact]
+    public void An_option_read_as_text_ends_before_go_or_the_next_statement()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "UPDATE STATISTICS t1 WITH FULLSCAN\nGO\nUPDATE STATISTICS t2 WITH NORECOMPUTE\nSELECT 1");
+
+        Assert.Equal(4, unit.Statements.Count);
+        Assert.IsType<SelectStatement>(unit.Statements[3]);
     }
 
     [Fact]
