@@ -342,7 +342,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
     /// <summary>
     /// Unlike ParseWithTableHints the WITH keyword is optional, so both WITH (...) and a bare
     /// parenthesized hint list are accepted; ParseNamedTableReference calls this when it sees
-    /// either WITH or an open paren.
+    /// either WITH ( or an open paren.
     /// </summary>
     private bool ParseOptionalWithTableHints(out WithOptions a)
     {
@@ -564,7 +564,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         }
         id = GetLookAheadTokenKind();
         // Hints may come before the alias; an open paren counts as their start even without WITH.
-        if (id == Base.TokenId.OpenParen || id == Base.TokenId.With) { condition = true; } else { condition = false; }
+        if (id == Base.TokenId.OpenParen || AheadIsTokenSequence(Base.TokenId.With, Base.TokenId.OpenParen)) { condition = true; } else { condition = false; }
         if (condition)
         {
             WithOptions temp2;
@@ -612,7 +612,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         id = GetLookAheadTokenKind();
         // Hints after the alias and sample are parsed again and written to the same Database
         // property as the earlier position.
-        if (id == Base.TokenId.OpenParen || id == Base.TokenId.With) { condition = true; } else { condition = false; }
+        if (id == Base.TokenId.OpenParen || AheadIsTokenSequence(Base.TokenId.With, Base.TokenId.OpenParen)) { condition = true; } else { condition = false; }
         if (condition)
         {
             WithOptions temp2;

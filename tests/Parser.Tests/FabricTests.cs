@@ -165,6 +165,17 @@ public class FabricTests
     }
 
     [Fact]
+    public void A_view_ending_at_a_table_alias_keeps_with_check_option_and_an_added_check_prints()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "CREATE VIEW v1 AS SELECT id FROM t1 a WITH CHECK OPTION;\nALTER TABLE dbo.o ADD CONSTRAINT ck CHECK (qty > 0);");
+
+        Assert.True(Assert.IsType<CreateViewStatement3>(unit.Statements[0]).GetIsWithCheck());
+        var text = new Parser.TSQL.FabricWarehouse.StringOutput().Script(unit.Statements.Cast<AstNode>());
+        Assert.Contains("qty", text);
+    }
+
+    [Fact]
     public void Create_function_keeps_parameters_return_type_and_body()
     {
         var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(

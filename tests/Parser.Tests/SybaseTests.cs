@@ -351,6 +351,14 @@ public class SybaseTests
     }
 
     [Fact]
+    public void A_parsed_declare_cursor_prints()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("DECLARE c CURSOR FOR SELECT id FROM t");
+
+        Assert.Contains("id", new Parser.TSQL.Sybase.StringOutput().Script(unit.Statements.Cast<AstNode>()));
+    }
+
+    [Fact]
     public void An_option_read_as_text_ends_before_go_or_the_next_statement()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript(
