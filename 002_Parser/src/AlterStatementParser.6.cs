@@ -619,6 +619,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // keyword appears; options may repeat, and a later one overwrites an earlier one through
         // the same setter.
         item.SetCursorType(CursorType.Default);
+        item.SetUpdateMode(CursorUpdateMode.Unknown);
         // The loop runs while bakn has a nonzero entry for the lookahead token's id; a token bakn
         // accepts that the switch does not list fails the whole statement.
         while (bakn[(int)LookAheadToken.Id] != 0)

@@ -173,6 +173,7 @@ internal partial class AlterStatementParser2
 		// The cursor type starts as Default, and each later type option overwrites it, so with
 		// "STATIC DYNAMIC" the stored type is Dynamic.
 		node.SetCursorType(CursorType.Default);
+		node.SetUpdateMode(CursorUpdateMode.Unknown);
 
 		// The loop stops at the first token not in CursorOptionSet. A token in the table that
 		// matches no case below fails the whole statement.

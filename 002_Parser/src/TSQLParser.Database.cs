@@ -494,6 +494,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
         // The cursor type defaults to Default. It is changed only if one of the type options
         // appears in the loop below.
         ast.SetCursorType(CursorType.Default);
+        ast.SetUpdateMode(CursorUpdateMode.Unknown);
 
         // Options may appear in any order and may repeat. Options that call the same setter
         // overwrite each other, so "STATIC KEYSET" ends with cursor type Keyset. GLOBAL is

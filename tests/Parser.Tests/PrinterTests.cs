@@ -171,4 +171,29 @@ public class PrinterTests
         Assert.Equal(new Parser.TSQL.SqlServer.StringOutput().Script(statements.Cast<AstNode>()),
             new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()));
     }
+
+    [Fact]
+    public void A_Synapse_first_value_over_and_the_full_text_predicates_print_their_names_and_literals_in_order()
+    {
+        var text = new Parser.TSQL.Synapse.StringOutput().Script(Parser.TSQL.Synapse.Api.ParseScript(
+            "SELECT FIRST_VALUE(a) OVER (ORDER BY b) FROM t WHERE CONTAINS((c1, c2), 'x', LANGUAGE 1033) "
+            + "AND FREETEXT(*, 'y') AND CONTAINS(PROPERTY(c3, 'Title'), 'z');").Statements.Cast<AstNode>());
+
+        InOrder(text, "#-322440579", "a", "#-322481387", "b", "t",        // FIRST_VALUE (a) OVER (ORDER BY b)
+            "#-322524978", "c1", "c2", "'x'", "#-322527057", "1033",    // CONTAINS ((c1, c2), 'x', LANGUAGE 1033)
+            "#-322483358", "#-322476199", "'y'",                        // FREETEXT (*, 'y')
+            "#-322696920", "c3", "'Title'", "'z'");                     // PROPERTY (c3, 'Title')
+    }
+
+    [Fact]
+    public void A_cursor_declared_without_an_update_mode_prints_in_the_SQL_Server_Synapse_and_warehouse_printers()
+    {
+        const string sql = "DECLARE c CURSOR FAST_FORWARD FOR SELECT a FROM t;";
+        var synapse = new Parser.TSQL.Synapse.StringOutput().Script(
+            Parser.TSQL.Synapse.Api.ParseScript(sql).Statements.Cast<AstNode>());
+        var warehouse = new Parser.TSQL.FabricWarehouse.StringOutput().Script(
+            Parser.TSQL.FabricWarehouse.Api.ParseScript(sql).Statements.Cast<AstNode>());
+
+        Assert.All(new[] { Print(sql), synapse, warehouse }, text => InOrder(text, "c", "#-322479932", "a", "t"));   // FAST_FORWARD
+    }
 }

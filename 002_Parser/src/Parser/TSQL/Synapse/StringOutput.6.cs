@@ -165,6 +165,15 @@ namespace Parser.TSQL.Synapse
             case QueryExpressionNode node:
                 WriteSubquery(node);
                 break;
+            case ComparisonNode2 node:
+                PrintKeywordWithTypedArgument(StringResolver.GetString(-322440579), node.Right, node.Left);
+                break;
+            case ContainsPredicate node:
+                WriteContainsPredicate(node);
+                break;
+            case FreeTextFunctionNode node:
+                WriteFreeTextPredicate(node);
+                break;
             // Some callers pass children that may be null, such as WriteOrderByItem and
             // WriteWithPrecedence, and this case makes those calls print a keyword instead of
             // failing.
