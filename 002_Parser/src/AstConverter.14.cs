@@ -723,9 +723,9 @@ internal partial class AstConverter
             Parser.TSQL.Base.QueryHintType.UsePlan => Parser.Omni.QueryHintType.UsePlan,
             _ => throw new ArgumentOutOfRangeException(StringResolver.GetString(-322507368), tsql.GetHintType(), null)
         };
-        // The value comes from Top, or from Budget when Top is null; ToTsqlQueryHint writes only
-        // Top.
-        omni.Value = ToOmniExpression(tsql.Top ?? tsql.Budget);
+        // The value comes from Top, or else from the slot the parsers fill (Budget for MAXRECURSION,
+        // Rows for MAXDOP, Cost for FAST); ToTsqlQueryHint writes only Top.
+        omni.Value = ToOmniExpression(tsql.Top ?? tsql.Budget ?? tsql.Rows ?? tsql.Cost);
         return omni;
     }
     #endregion

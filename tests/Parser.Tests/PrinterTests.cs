@@ -196,4 +196,17 @@ public class PrinterTests
 
         Assert.All(new[] { Print(sql), synapse, warehouse }, text => InOrder(text, "c", "#-322479932", "a", "t"));   // FAST_FORWARD
     }
+
+    [Fact]
+    public void Query_hint_values_survive_the_translation_to_Omni_and_back()
+    {
+        var statements = Parser.TSQL.SqlServer.Api.ParseScript("SELECT a FROM t OPTION (MAXDOP 2, FAST 10, MAXRECURSION 5);")
+            .Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(Parser.TSQL.SqlServer.Api.AsOmni(statements));
+        var text = new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>());
+
+        InOrder(text, "MAXDOP", "2", "FAST", "10", "MAXRECURSION", "5");
+        Assert.DoesNotContain("?", text);
+    }
 }
