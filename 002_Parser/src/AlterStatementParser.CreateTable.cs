@@ -202,7 +202,7 @@ internal sealed partial class AlterStatementParser
     /// index name in KeyLength, the table in FillFactor, the keys in KeyColumns, INCLUDE in
     /// IncludeColumns, the filter in Options, the WITH options in Parameters (each read as its
     /// text), ON filegroup in WithClause, ON scheme(column) in Filter and OnClause. A COLUMNSTORE
-    /// index is read as statement text.
+    /// index has the kind Columnstore and may leave out the key list (ORDER is not read).
     /// </summary>
     private bool ParseCreateIndex(out CreateIndexStatement4 index)
     {
@@ -214,8 +214,8 @@ internal sealed partial class AlterStatementParser
             index.SetClustered(true);
         else
             TryConsumeToken(TokenId.Nonclustered);
-        if (GetLookAheadTokenKind() == TokenId.Columnstore)
-            return ParseStatementText(index, false, out index);
+        if (TryConsumeToken(TokenId.Columnstore))
+            index.SetIndexKind(IndexType.Columnstore);
 
         if (!TryConsumeToken(TokenId.Index)) return false;
         if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode name)) return false;
@@ -224,13 +224,16 @@ internal sealed partial class AlterStatementParser
         if (!ParseMultiPartIdentifier(out FullyQualifiedNameNode table)) return false;
         index.FillFactor = table;
 
-        if (!TryConsumeToken(TokenId.OpenParen)) return false;
-        do
+        if (index.GetIndexKind() != IndexType.Columnstore || GetLookAheadTokenKind() == TokenId.OpenParen)
         {
-            if (!ParseSortKey(out ConstraintEntry key)) return false;
-            index.KeyColumns.Add(key);
-        } while (TryConsumeToken(TokenId.Comma));
-        if (!TryConsumeToken(TokenId.CloseParen)) return false;
+            if (!TryConsumeToken(TokenId.OpenParen)) return false;
+            do
+            {
+                if (!ParseSortKey(out ConstraintEntry key)) return false;
+                index.KeyColumns.Add(key);
+            } while (TryConsumeToken(TokenId.Comma));
+            if (!TryConsumeToken(TokenId.CloseParen)) return false;
+        }
 
         if (TryConsumeToken(TokenId.Include) && !ParseNameList(index.IncludeColumns)) return false;
 

@@ -209,4 +209,12 @@ public class PrinterTests
         InOrder(text, "MAXDOP", "2", "FAST", "10", "MAXRECURSION", "5");
         Assert.DoesNotContain("?", text);
     }
+
+    [Fact]
+    public void Columnstore_indexes_print_their_name_and_table()
+    {
+        var text = Print("CREATE NONCLUSTERED COLUMNSTORE INDEX ix ON dbo.t (a, b);\nCREATE CLUSTERED COLUMNSTORE INDEX cci ON dbo.u;");
+
+        InOrder(text, "COLUMNSTORE", "ix", "ON", "t", "COLUMNSTORE", "cci", "ON", "u");
+    }
 }
