@@ -62,6 +62,12 @@ internal sealed class DataTypeSpec : DataTypeReference
     /// </summary>
     internal static DataTypeSpec Create3(Parser.TSQL.Base.DataType dataType) => Create2(dataType, null, null);
 
+    /// <summary>
+    /// A user type answers the name the Sybase parser keeps in FirstName, as DataTypeSpecifier answers its
+    /// TypeName; every other type answers the base's name.
+    /// </summary>
+    internal override string GetTypeName() => GetDataType() == Parser.TSQL.Base.DataType.UserDefined ? FirstName.AsString : base.GetTypeName();
+
     public override string NodeName => nameof(DataTypeSpec);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)

@@ -171,4 +171,16 @@ public class PrinterTests
         Assert.Equal(new Parser.TSQL.SqlServer.StringOutput().Script(statements.Cast<AstNode>()),
             new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()));
     }
+
+    [Fact]
+    public void A_Sybase_script_prints_its_batch_separators_and_user_type_names_and_an_alter_table_read_as_text_prints_nothing()
+    {
+        var text = new Parser.TSQL.Sybase.StringOutput().Script(Parser.TSQL.Sybase.Api.ParseScript(
+            "SELECT 1\nGO\nALTER TABLE t MODIFY c INT\nGO\nCREATE TABLE t2 (a dbo.mytype)\n").Statements.Cast<AstNode>());
+
+        const string go = "#-322481757";
+        InOrder(text, "1", go, go, "t2", "a", "DBO.MYTYPE");   // the user type's name as DataTypeSpecifier writes it
+        var first = text.IndexOf(go, System.StringComparison.Ordinal) + go.Length;
+        Assert.True(string.IsNullOrWhiteSpace(text[first..text.IndexOf(go, first, System.StringComparison.Ordinal)].Replace("Space", "")));
+    }
 }

@@ -36,6 +36,9 @@ namespace Parser.TSQL.Sybase
         case AlterColumnStatement alterColumn:
           PrintAlterColumn(alterColumn);
           break;
+        // An ALTER TABLE read as text (no alter type, no table name) prints nothing.
+        case AlterTableStatement3 alterTable when alterTable.GetAlterType() == Base.AlterTableType.Invalid:
+          break;
         default:
           base.PrintStatement(stmt);
           break;
