@@ -14,14 +14,6 @@ using Parser.TSQL.Base.Ast;
 
 internal sealed partial class AlterStatementParser
 {
-    /// <summary>The keywords ParseFunctionCall(out TypedNodeBase) dispatches on.</summary>
-    private static readonly byte[] BuiltInCallTokens = Union(_specialFormFunctionTokens, TokenSet(
-        TokenId.Contains, TokenId.Freetext, TokenId.Left, TokenId.Right, TokenId.Charindex,
-        TokenId.Percentile_Cont, TokenId.Percentile_Disc, TokenId.Approx_Percentile_Cont,
-        TokenId.Approx_Percentile_Disc, TokenId.Row_Number, TokenId.Rank, TokenId.Dense_Rank, TokenId.Ntile,
-        TokenId.Cume_Dist, TokenId.First_Value, TokenId.Lag, TokenId.Last_Value, TokenId.Lead,
-        TokenId.Percent_Rank, TokenId.Isjson, TokenId.Json_Object));
-
     /// <summary>
     /// One operand: a built-in call, CASE, a name or call, a parenthesized subquery or expression,
     /// and otherwise what ParsePrimaryExpression reads (literals, variables, NULL, DEFAULT, ...).

@@ -325,7 +325,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 								// breaks out after its sub-parser, so the parenthesized fallback
 								// is reached only when none of them matched.
 								if (AheadIsRankingFunctionCall()
-									|| FunctionCallKeywordTokens[(int)LookAheadToken.Id] != 0 && AheadTwoIs(Parser.TSQL.Base.TokenId.OpenParen))
+									|| BuiltInCallTokens[(int)LookAheadToken.Id] != 0 && AheadTwoIs(Parser.TSQL.Base.TokenId.OpenParen))
 								{
 									if (!ParseFunctionCallExpression(out TypedNodeBase typedStringLiteral))
 										return false;

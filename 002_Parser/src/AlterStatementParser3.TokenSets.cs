@@ -96,17 +96,6 @@ internal sealed partial class AlterStatementParser3
     /// <summary>As NiladicFunctionFirstSet.</summary>
     private static readonly byte[] SystemFunctionFirstSet = NiladicFunctionFirstSet;
 
-    /// <summary>
-    /// The keywords ParseFunctionCallExpression dispatches on (the function names the hidden name
-    /// set of AheadIsRankingFunctionCall would tell), told here by token kind.
-    /// </summary>
-    private static readonly byte[] FunctionCallKeywordTokens = Union(_specialFormFunctionTokens, TokenSet(
-        TokenId.Contains, TokenId.Freetext, TokenId.Left, TokenId.Right, TokenId.Charindex,
-        TokenId.Percentile_Cont, TokenId.Percentile_Disc, TokenId.Approx_Percentile_Cont,
-        TokenId.Approx_Percentile_Disc, TokenId.Row_Number, TokenId.Rank, TokenId.Dense_Rank, TokenId.Ntile,
-        TokenId.Cume_Dist, TokenId.First_Value, TokenId.Lag, TokenId.Last_Value, TokenId.Lead,
-        TokenId.Percent_Rank, TokenId.Isjson, TokenId.Json_Object));
-
     /// <summary>The rowset functions that stand as a table source.</summary>
     private static readonly byte[] FunctionTableTokens = TokenSet(
         TokenId.Openrowset, TokenId.Opendatasource, TokenId.Openquery, TokenId.Openxml, TokenId.Openjson,

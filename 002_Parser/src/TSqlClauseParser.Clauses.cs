@@ -259,8 +259,6 @@ internal sealed partial class TSqlClauseParser
     private bool ParseDbccSeedOption(out EmptyNode6 node) => ReadItemText(new EmptyNode6(LookAheadToken.TextRange), out node);
     private bool ParseDbccMoveOption(out ConstraintNode3 node) => ReadItemText(new ConstraintNode3(LookAheadToken.TextRange), out node);
 
-    // column definitions of other statements (OPENJSON WITH, table types, ALTER TABLE), read as text
-
     /// <summary>A file specification: ( NAME = ..., FILENAME = ..., SIZE = ... ) or a single option, read as text.</summary>
     private bool ParseFileSpec(out SizeSpecNode2 node)
     {

@@ -1178,7 +1178,7 @@ internal sealed partial class TSqlClauseParser
 
     /// <summary>
     /// The keywords TryParseOperand hands to ParseFunctionExpression before "(": the base's special forms and
-    /// CONTAINS, FREETEXT, RIGHT and FIRST_VALUE (as the SQL Server parser's BuiltInCallTokens holds them).
+    /// CONTAINS, FREETEXT, RIGHT and FIRST_VALUE (as the base's BuiltInCallTokens holds them).
     /// </summary>
     private static readonly byte[] FunctionExpressionTokens = Union(_specialFormFunctionTokens, TokenSet(
         TokenId.Contains, TokenId.Freetext, TokenId.Right, TokenId.First_Value));

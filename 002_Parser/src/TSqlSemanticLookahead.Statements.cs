@@ -98,7 +98,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterCredential(out IfStatement3 node) => ParseStatementText(new IfStatement3(LookAheadToken.TextRange), false, out node);
 
-
     protected bool ParseAlterDatabaseAuditSpec(out Parser.TSQL.Base.MultiPartStatement2 node) => ParseStatementText(new Parser.TSQL.Base.MultiPartStatement2(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterDatabaseEncryptionKey(out PairStatement2 node) => ParseStatementText(new PairStatement2(LookAheadToken.TextRange), false, out node);
@@ -111,30 +110,19 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterFulltextIndex(out BlockStatement2 node) => ParseStatementText(new BlockStatement2(LookAheadToken.TextRange), false, out node);
 
-
     protected bool ParseAlterFunction(out CreateFunctionStatement2 node) => ParseStatementText(new CreateFunctionStatement2(LookAheadToken.TextRange), true, out node);
-
-
 
     protected bool ParseAlterMasterKey(out AlterMasterKeyStatement node) => ParseStatementText(new AlterMasterKeyStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterMessageType(out AlterMessageTypeValidationStatement node) => ParseStatementText(new AlterMessageTypeValidationStatement(LookAheadToken.TextRange), false, out node);
 
-
     protected bool ParseAlterPartitionScheme(out SetStatement3 node) => ParseStatementText(new SetStatement3(LookAheadToken.TextRange), false, out node);
 
-
-
     protected bool ParseAlterRemoteServiceBinding(out TransactionStatement node) => ParseStatementText(new TransactionStatement(LookAheadToken.TextRange), false, out node);
-
-
-
-
 
     protected bool ParseAlterSearchProperty(out AlterSearchPropertyListStatement node) => ParseStatementText(new AlterSearchPropertyListStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseAlterSecurityPolicy(out UpdateStatement node) => ParseStatementText(new UpdateStatement(LookAheadToken.TextRange), false, out node);
-
 
     protected bool ParseAlterServerAuditSpecification(out ListedStatementNode node) => ParseStatementText(new ListedStatementNode(LookAheadToken.TextRange), false, out node);
 
@@ -146,7 +134,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseAlterTrigger(out TriggerStatement2 node) => ParseStatementText(new TriggerStatement2(LookAheadToken.TextRange), true, out node);
 
-
     protected bool ParseAlterXmlSchemaCollection(out AssignmentStatement3 node) => ParseStatementText(new AssignmentStatement3(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseBackupStatement(out CompoundStatement5 node) => ParseStatementText(new CompoundStatement5(LookAheadToken.TextRange), false, out node);
@@ -154,8 +141,6 @@ internal abstract partial class TSqlSemanticLookahead
     protected bool ParseBeginConversation(out ConditionalStatement8 node) => ParseStatementText(new ConditionalStatement8(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseBeginDialog(out ConditionalRoutineStatement node) => ParseStatementText(new ConditionalRoutineStatement(LookAheadToken.TextRange), false, out node);
-
-
 
     protected bool ParseCreateAggregate(out CaseStatement2 node) => ParseStatementText(new CaseStatement2(LookAheadToken.TextRange), false, out node);
 
@@ -175,7 +160,6 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateColumnMasterKey(out NameListStatement node) => ParseStatementText(new NameListStatement(LookAheadToken.TextRange), false, out node);
 
-
     protected bool ParseCreateCredential(out BinaryStatement node) => ParseStatementText(new BinaryStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateCryptographicProvider(out PairStatement3 node) => ParseStatementText(new PairStatement3(LookAheadToken.TextRange), false, out node);
@@ -191,7 +175,6 @@ internal abstract partial class TSqlSemanticLookahead
     protected bool ParseCreateExternalFileFormat(out GroupedItemsStatement node) => ParseStatementText(new GroupedItemsStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateExternalLibrary(out MergeStatementNode node) => ParseStatementText(new MergeStatementNode(LookAheadToken.TextRange), false, out node);
-
 
     protected bool ParseCreateFulltextCatalog(out RowSourceStatement node) => ParseStatementText(new RowSourceStatement(LookAheadToken.TextRange), false, out node);
 
@@ -213,9 +196,7 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateRemoteServiceBinding(out DeclarationStatement node) => ParseStatementText(new DeclarationStatement(LookAheadToken.TextRange), false, out node);
 
-
     protected bool ParseCreateRoute(out MergeStatement3 node) => ParseStatementText(new MergeStatement3(LookAheadToken.TextRange), false, out node);
-
 
     protected bool ParseCreateSearchPropertyList(out AssignmentStatement2 node) => ParseStatementText(new AssignmentStatement2(LookAheadToken.TextRange), false, out node);
 
@@ -225,11 +206,9 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateServerAuditSpecification(out MergeStatement6 node) => ParseStatementText(new MergeStatement6(LookAheadToken.TextRange), false, out node);
 
-
     protected bool ParseCreateService(out TsqlListStatement node) => ParseStatementText(new TsqlListStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseCreateTrigger(out CreateTriggerStatement node) => ParseStatementText(new CreateTriggerStatement(LookAheadToken.TextRange), true, out node);
-
 
     protected bool ParseCreateWorkloadGroup(out MultiPartStatement3 node) => ParseStatementText(new MultiPartStatement3(LookAheadToken.TextRange), false, out node);
 
@@ -237,46 +216,27 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseCreateXmlSchemaCollection(out ControlStatement node) => ParseStatementText(new ControlStatement(LookAheadToken.TextRange), false, out node);
 
-
-
-
-
-
-
-
-
-
     protected bool ParseDropSignature(out ClauseNode3 node) => ParseStatementText(new ClauseNode3(LookAheadToken.TextRange), false, out node);
-
-
 
     protected bool ParseEndConversation(out DeleteStatementNode node) => ParseStatementText(new DeleteStatementNode(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseFileSpec(out SizeSpecification node) => ParseStatementText(new SizeSpecification(LookAheadToken.TextRange), false, out node);
 
-
     protected bool ParseGetConversationGroupStatement(out TwoPartStatement2 node) => ParseStatementText(new TwoPartStatement2(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseGetStatement(out TwoPartStatement2 node) => ParseStatementText(new TwoPartStatement2(LookAheadToken.TextRange), false, out node);
-
 
     protected bool ParseIdentityOption(out SingleChildStatement5 node) => ParseStatementText(new SingleChildStatement5(LookAheadToken.TextRange), false, out node);
 
     protected bool ParseKillQueryNotification(out RestoreOptionStatement node) => ParseStatementText(new RestoreOptionStatement(LookAheadToken.TextRange), false, out node);
 
-
     protected bool ParseOpenSymmetricKey(out DecryptionClauseStatement node) => ParseStatementText(new DecryptionClauseStatement(LookAheadToken.TextRange), false, out node);
 
     protected bool ParsePredictFunction(out QuadPartNode node) => ParseStatementText(new QuadPartNode(LookAheadToken.TextRange), false, out node);
 
-
     protected bool ParseRestoreStatement(out RestoreStatement node) => ParseStatementText(new RestoreStatement(LookAheadToken.TextRange), false, out node);
 
-
-
     protected bool ParseSendStatement(out ConditionalListStatement node) => ParseStatementText(new ConditionalListStatement(LookAheadToken.TextRange), false, out node);
-
-
 
     /// <summary>
     /// Consumes the words of text (separated by spaces) as the next tokens, comparing each token's

@@ -399,4 +399,16 @@ internal abstract partial class TSqlSemanticLookahead
         TokenId.Cast, TokenId.Try_Cast, TokenId.Convert, TokenId.Try_Convert, TokenId.Parse, TokenId.Try_Parse,
         TokenId.Trim, TokenId.Exists, TokenId.Containstable, TokenId.Freetexttable, TokenId.Identity,
         TokenId.Update, TokenId.String_Agg, TokenId.DollarPartition);
+
+    /// <summary>
+    /// The keywords the SQL Server and Sybase function-call dispatches (ParseFunctionCall(out
+    /// TypedNodeBase), ParseFunctionCallExpression) read, told by token kind: the function name sets
+    /// of this class are hidden words.
+    /// </summary>
+    protected static readonly byte[] BuiltInCallTokens = Union(_specialFormFunctionTokens, TokenSet(
+        TokenId.Contains, TokenId.Freetext, TokenId.Left, TokenId.Right, TokenId.Charindex,
+        TokenId.Percentile_Cont, TokenId.Percentile_Disc, TokenId.Approx_Percentile_Cont,
+        TokenId.Approx_Percentile_Disc, TokenId.Row_Number, TokenId.Rank, TokenId.Dense_Rank, TokenId.Ntile,
+        TokenId.Cume_Dist, TokenId.First_Value, TokenId.Lag, TokenId.Last_Value, TokenId.Lead,
+        TokenId.Percent_Rank, TokenId.Isjson, TokenId.Json_Object));
 }

@@ -148,7 +148,7 @@ internal static class TestParameterBuilder2
 		string parameterName = declaration.Target.Name;
 		var referencedValues = new HashSet<string>();
 		var comparisonPredicates = from node in definition.GetAllChildrenRecursivelyOfType<CaseExpression2>()
-								   where node.ElseExpression != null && IsParameter(node.ElseExpression, parameterName)
+								   where IsParameter(node.ElseExpression, parameterName)
 								   select node;
 		foreach (var comparisonPredicate in comparisonPredicates)
 		{

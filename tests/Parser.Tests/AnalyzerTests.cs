@@ -186,7 +186,7 @@ public class AnalyzerTests
     }
 
     [Fact]
-    public void GetTestRunContext_of_bound_sybase_and_synapse_procedures_finds_the_columns_their_parameters_meet()
+    public void GetTestRunContext_of_bound_sybase_synapse_and_warehouse_procedures_finds_the_columns_their_parameters_meet()
     {
         const string table = "CREATE TABLE dbo.orders (id INT NOT NULL, lo INT, hi INT)";
         const string proc = "CREATE PROCEDURE dbo.p @id INT, @n INT AS BEGIN SELECT o.id FROM dbo.orders o WHERE o.id = @id AND @n BETWEEN o.lo AND o.hi";
@@ -194,10 +194,13 @@ public class AnalyzerTests
         new Parser.TSQL.Sybase.Binding.SybaseBinder().Bind(sybase);
         var synapse = Parser.TSQL.Synapse.Api.ParseScript(table + ";\n" + proc + "; END;");
         new Parser.TSQL.Synapse.Binding.SynapseBinder().Bind(synapse);
+        var warehouse = Parser.TSQL.FabricWarehouse.Api.ParseScript(table + ";\n" + proc + "; END;");
+        new Parser.TSQL.FabricWarehouse.Binding.FabricWarehouseBinder().Bind(warehouse);
 
         foreach (var context in new[] {
                      Parser.TSQL.Sybase.Api.GetTestRunContext((Parser.TSQL.Base.Ast.Statement)sybase.Statements.Last()),
-                     Parser.TSQL.Synapse.Api.GetTestRunContext((Parser.TSQL.Base.Ast.Statement)synapse.Statements.Last()) })
+                     Parser.TSQL.Synapse.Api.GetTestRunContext((Parser.TSQL.Base.Ast.Statement)synapse.Statements.Last()),
+                     Parser.TSQL.FabricWarehouse.Api.GetTestRunContext((Parser.TSQL.Base.Ast.Statement)warehouse.Statements.Last()) })
         {
             Assert.Equal([("@id", "id", "dbo.orders", null, null), ("@n", "lo", "dbo.orders", "o.lo", "o.hi")],
                 context.Parameters.Select(p => (p.Name, p.RefColumnName?.ToString(), p.RefTableName?.ToString(), p.StartColumn?.ToString(), p.EndColumn?.ToString())));

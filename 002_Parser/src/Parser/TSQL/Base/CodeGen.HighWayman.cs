@@ -283,7 +283,7 @@ namespace Parser.TSQL.Base
                 PrintIdentifier(specification.ColumnName);
             }
             
-            KeywordSpaceBoth(nameof(TokenId.As));
+            KeywordSpaceBoth(StringResolver.GetString(-322479418));
             
             PrintOpenParen();
             

@@ -1,7 +1,9 @@
 /*
  * Printer members the Synapse StringOutput calls and no printer held. The statements and options
  * listed here have no Synapse printing: their nodes keep too little of the source (or nothing) to
- * be written back, so asking for them raises NotSupportedException naming the node.
+ * be written back, so asking for them raises NotSupportedException naming the node. The writers
+ * of the nodes that the readers taken from the sibling parsers build (FIRST_VALUE, CONTAINS,
+ * FREETEXT) stand here too.
  */
 using System;
 using Parser.TSQL.Base.Ast;

@@ -35,7 +35,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
 
         private void BindValueExpression(ChildAndListNode node)
         {
-            BindNode(node?.Single);
+            BindNode(node.Single);
         }
 
         private void BindDefaultExpression(SingleChildNode node)

@@ -200,7 +200,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
             AddItemsToContext(new FullyQualifiedName(StringResolver.GetString(-322507886), StringResolver.GetString(-322669179)), s_keywordList101);
             AddItemsToContext(new FullyQualifiedName(StringResolver.GetString(-322507886), StringResolver.GetString(-322669133)), s_keywordList103);
             AddItemsToContext(new FullyQualifiedName(StringResolver.GetString(-322507886), StringResolver.GetString(-322669094)), s_keywordList102);
-            // s_keywordList129 sits between s_keywordList102 and s_keywordList104, far from the other aos members that follow later.
+            // s_keywordList129 sits between s_keywordList102 and s_keywordList104, far from the other s_keywordList1xx members that follow later.
             // Its index, 95, comes from where this call stands in the sequence, not from the
             // member's name.
             AddItemsToContext(new FullyQualifiedName(StringResolver.GetString(-322507886), StringResolver.GetString(-322669060)), s_keywordList129);
