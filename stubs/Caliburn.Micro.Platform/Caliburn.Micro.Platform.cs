@@ -4,10 +4,13 @@
 // (src/App/Controls/App.xaml.cs) calls, written from those calls: the bootstrapper hooks the
 // application's Startup, Initialize runs Configure and points IoC at the overrides, and
 // DisplayRootViewForAsync resolves the root view model and shows its view in a window. A view is found by
-// name: "XxxViewModel" in namespace "N.ViewModels" becomes "N.Views.XxxView" in the same assembly.
+// name: "XxxViewModel" in namespace "N.ViewModels" becomes "N.Views.XxxView" in the same assembly, and
+// the view's InitializeComponent is called, as its parameterless constructor may not call it.
 // ViewModelBinder applies the name conventions the views rely on: a ContentControl named after a
-// property shows that property's model through its located view, a button named after a method calls
-// it, and a TextBlock, TextBox or ToggleButton named after a property binds to it.
+// property shows that property's model through its located view (unless its View.Model is bound), a
+// button named after a method calls it, and a TextBlock, TextBox or ToggleButton named after a property
+// binds to it. View.Model shows a model through its located, bound view in a ContentControl, also where
+// no binder runs (a view built in code).
 // Message.Attach (short form) calls a named method of the element's DataContext on click, for elements the binder
 // does not reach (nested controls, data templates, windows opened directly).
 using System.Reflection;
@@ -48,6 +51,7 @@ public class WindowManager : IWindowManager
             return new System.Windows.Controls.TextBlock { Text = "Cannot find view for " + modelType.FullName };
         }
         var view = (UIElement)Activator.CreateInstance(viewType)!;
+        viewType.GetMethod("InitializeComponent", BindingFlags.Public | BindingFlags.Instance, Type.EmptyTypes)?.Invoke(view, null);
         if (view is FrameworkElement element)
         {
             ViewModelBinder.Bind(model, element);
@@ -76,7 +80,7 @@ public static class ViewModelBinder
             if (modelType.GetProperty(name, BindingFlags.Instance | BindingFlags.Public) == null) continue;
             switch (element)
             {
-                case ContentControl content when element is not ButtonBase:
+                case ContentControl content when element is not ButtonBase && !BindingOperations.IsDataBound(content, View.ModelProperty):
                     BindingOperations.SetBinding(content, ContentControl.ContentProperty, new Binding(name) { Converter = ViewForModelConverter.Instance });
                     break;
                 case ToggleButton toggle:
@@ -156,6 +160,22 @@ public abstract class BootstrapperBase
     {
         var windowManager = (IWindowManager)IoC.GetInstance(typeof(IWindowManager), null);
         return windowManager.ShowWindowAsync(IoC.GetInstance(viewModelType, null), null, settings);
+    }
+}
+
+/// <summary>Caliburn's View.Model: the ContentControl it is set on shows the model's located, bound view.</summary>
+public static class View
+{
+    public static readonly DependencyProperty ModelProperty = DependencyProperty.RegisterAttached(
+        "Model", typeof(object), typeof(View), new PropertyMetadata(null, OnModelChanged));
+
+    public static object GetModel(DependencyObject d) => d.GetValue(ModelProperty);
+
+    public static void SetModel(DependencyObject d, object value) => d.SetValue(ModelProperty, value);
+
+    private static void OnModelChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+    {
+        ((ContentControl)d).Content = e.NewValue == null ? null : WindowManager.LocateViewForModel(e.NewValue);
     }
 }
 

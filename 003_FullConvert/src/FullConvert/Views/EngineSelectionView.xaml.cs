@@ -12,8 +12,8 @@ namespace FullConvert.Views;
 public partial class EngineSelectionView : UserControl
 {
     /// <summary>
-    /// This constructor skips InitializeComponent and sets no DataContext, so this instance has no
-    /// loaded markup and Model fails if used.
+    /// This constructor skips InitializeComponent and sets no DataContext: the view locator calls
+    /// InitializeComponent and the binder sets the DataContext.
     /// </summary>
     public EngineSelectionView() { }
 
