@@ -50,7 +50,7 @@ public class ParadoxReader : ParadoxBase, IDataReader, IDataRecord
             // follow it in the stream and depend on its values.
             GetHeader().Read(GetRecordReader());
             if (HasHeader4)
-                GetExtendedHeader().ReadHeader(GetRecordReader());
+                GetExtendedHeader().Read(GetRecordReader());
 
             // The encoding is set before ReadFieldHeaders because field names are decoded with
             // GetStringInCodePage.
@@ -173,9 +173,9 @@ public class ParadoxReader : ParadoxBase, IDataReader, IDataRecord
     public static bool IsTableEncrypted(string fname)
     {
         using var pdxreader = new ParadoxReader(fname, string.Empty, null);
-        // When the header's fileSize holds 0xFF00FF00, the extended header's EncryPresent flag
+        // When the header's fileSize holds 0xFF00FF00, the extended header's stamp
         // decides; otherwise any nonzero fileSize counts as encrypted.
-        return pdxreader.GetHeader().fileSize == 0xFF00FF00 ? pdxreader.GetExtendedHeader().EncryPresent != 0 : pdxreader.GetHeader().fileSize != 0;
+        return pdxreader.GetHeader().fileSize == 0xFF00FF00 ? pdxreader.GetExtendedHeader().stamp != 0 : pdxreader.GetHeader().fileSize != 0;
     }
 
     /// <summary>

@@ -3,7 +3,8 @@
  * blocks, which follow the header in the file. Each block is blockSize bytes: a 6-byte header (next
  * block, previous block, offset of the last record in the block) and then the records; a negative
  * last-record offset marks an empty block. Blocks are taken in file order. The record size is the
- * header's first word (ParadoxFileHeader.fieldCount).
+ * header's first word (ParadoxFileHeader.fieldCount). An encrypted table's blocks are decoded through
+ * BlockScrambler, whose stand-in refuses them (issue 21).
  */
 using System.IO;
 
@@ -25,6 +26,8 @@ internal sealed class RecordBlockReader(int blockSize, ParadoxBase paradoxBase)
         block = br.ReadBytes(blockSize);
         if (block.Length < blockSize)
             throw new EndOfStreamException();
+        if (paradoxBase.IsEncrypted())
+            block = BlockScrambler.TransformBuffer(block, paradoxBase.GetEncryptionKey(), blockSize);
         var lastRecordOffset = BitConverter.ToInt16(block, 4);
         recordsInBlock = lastRecordOffset < 0 ? 0 : Math.Min(lastRecordOffset / RecordSize + 1, (blockSize - 6) / RecordSize);
         nextRecord = 0;
