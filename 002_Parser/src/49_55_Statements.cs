@@ -377,11 +377,13 @@ internal sealed class FlaggedQuery : AstNode
 
 /// <summary>
 /// Behaves like DoubleLiteral but is built on a named node base and parses GetText rather than
-/// GetName. It has no conversion to or from the Omni tree.
+/// GetName. It converts to the Omni real literal of its text.
 /// </summary>
 internal sealed class FloatLiteral : NamedNodeBase, IRealLiteral, ILiteral, IEvaluatable
 {
     internal FloatLiteral(string value, TextRange textRange) : base(value, textRange) { }
+
+    public override Parser.Omni.Ast.Expression AsOmniExpression() => new Parser.Omni.Ast.RealLiteral(GetText(), TextRange);
 
     public override object Evaluate() => AsDouble();
 

@@ -81,8 +81,8 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
 
     /// <summary>
     /// Converts an Omni column constraint into a ColumnDefinition2, storing each part in the slot
-    /// that ToOmniColumnConstraint reads it back from. The constraint name always goes into
-    /// Expression. Any Omni kind other than these five throws ArgumentOutOfRangeException.
+    /// that ToOmniColumnConstraint reads it back from. The constraint name goes into Expression
+    /// (null when unnamed). Any Omni kind other than these five throws ArgumentOutOfRangeException.
     /// </summary>
     internal ColumnDefinition2 ToTsqlColumnConstraint(Parser.Omni.Ast.ColumnConstraint a)
     {
@@ -95,7 +95,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 // NotNull is carried as the nullable flag on the Sybase node. The columns, file
                 // group and clustering are copied along with it when the Omni node has them.
                 result.SetNullable(a.NotNull);
-                result.Expression = ToInternalFullName(a.Name.AsFullName());
+                result.Expression = ToInternalFullName(a.Name?.AsFullName());
                 result.Constraints.AddRange(a.Columns.Select(ToBaseSortItem));
                 result.ComputedExpression = ToTsqlIdentifier(a.FileGroup);
                 result.SetKeyClusteredType(ToBaseKeyClusteredType(a.KeyClustered));
@@ -103,7 +103,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
 
             // A unique constraint carries only its name and kind here; no key columns are copied.
             case Parser.Omni.ColumnConstraintType.Unique:
-                result.Expression = ToInternalFullName(a.Name.AsFullName());
+                result.Expression = ToInternalFullName(a.Name?.AsFullName());
                 result.SetConstraintType(Parser.TSQL.Base.ColumnConstraintType.UniqueKey);
                 break;
 
@@ -117,7 +117,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 }
 
                 result.SetKeyClusteredType(ToBaseKeyClusteredType(a.KeyClustered));
-                result.Expression = ToInternalFullName(a.Name.AsFullName());
+                result.Expression = ToInternalFullName(a.Name?.AsFullName());
 
                 // Key columns follow the same rule as the index options: they are copied only when
                 // there are more than one.
@@ -130,7 +130,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 break;
 
             case Parser.Omni.ColumnConstraintType.Referential:
-                result.Expression = ToInternalFullName(a.Name.AsFullName());
+                result.Expression = ToInternalFullName(a.Name?.AsFullName());
                 result.SetConstraintType(Parser.TSQL.Base.ColumnConstraintType.ForeignKey);
                 // The reference becomes a ForeignKeyConstraint stored in Identity. It holds the
                 // referenced table and a single referenced column.
@@ -155,7 +155,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 break;
 
             case Parser.Omni.ColumnConstraintType.Check:
-                result.Expression = ToInternalFullName(a.Name.AsFullName());
+                result.Expression = ToInternalFullName(a.Name?.AsFullName());
                 result.SetConstraintType(Parser.TSQL.Base.ColumnConstraintType.Check);
                 // The check expression is wrapped in an unflagged FlaggedChildNode and stored in
                 // DataType. ToOmniColumnConstraint reads it back from DataType.Operand.
@@ -635,13 +635,14 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
 
     /// <summary>
     /// Wraps an Omni column definition as a table item of the ColumnDefinition kind. The column
-    /// itself is stored in DefaultValue, which is where ToOmniCreateTableItem reads it from.
+    /// itself, with its nullability, constraints, identity and default, is stored in DefaultValue,
+    /// which is where ToOmniCreateTableItem reads it from.
     /// </summary>
     internal TableColumnDefinition ToTsqlColumnDefinition(Parser.Omni.Ast.ColumnDefinition a)
     {
         var result = new TableColumnDefinition(a.TextRange);
         result.SetItemType(Parser.TSQL.Base.TableItemType.ColumnDefinition);
-        result.DefaultValue = ToBaseColumnDefinition(a);
+        result.DefaultValue = WithColumnConstraints(ToBaseColumnDefinition(a), a, ToTsqlColumnConstraint, static range => new ColumnDefinition2(range));
         return result;
     }
 

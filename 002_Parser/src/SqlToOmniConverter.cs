@@ -140,6 +140,13 @@ internal sealed class SqlToOmniConverter : AstConverter
                 check.SetFlagged(false);
                 ret.ConstraintName = check;
                 break;
+            // A default given as a constraint (as Teradata gives it) becomes a Default option, as
+            // a Default attribute does in WithColumnConstraints.
+            case Omni.ColumnConstraintType.Default:
+                ret.Expression = a.Name != null ? ToInternalFullName(a.Name.AsFullName()) : null;
+                ret.SetConstraintType(TSQL.Base.ColumnConstraintType.Default);
+                ret.Reference = new (a.TextRange){Option = TranslateExpression(a.Default)};
+                break;
             default:
                 throw new ArgumentOutOfRangeException();
         }
@@ -233,45 +240,9 @@ internal sealed class SqlToOmniConverter : AstConverter
     /// Reverses ToOmniColumnDefinition2: Nullability constraints set the column's nullability flag
     /// rather than adding an option, and Default attributes become Default options again.
     /// </summary>
-    internal ColumnDefinitionNode2         ToTsqlColumnDefinition(ColumnDefinition a)
-    {
-        ColumnDefinitionNode2 ret = new(a.TextRange) {Name=ToTsqlIdentifier(a.Name), DataType=ToBaseDataType(a.DataType), Collation=TranslateExpression(a.ComputedExpression)};
-        foreach (var constraint in a.Constraints)
-        {
-            if (constraint.Type == Omni.ColumnConstraintType.Nullability)
-            {
-                ret.SetNullability(constraint.NotNull ? TSQL.Base.NullabilityType.NotNull : TSQL.Base.NullabilityType.Null);
-                // A named nullability constraint keeps its name in DefaultConstraint.
-                if (constraint.Name != null) ret.DefaultConstraint = ToInternalFullName(constraint.Name.AsFullName());
-            }
-            else
-                ret.Options.Add(ToTsqlColumnConstraint(constraint));
-        }
-        foreach (var attr in a.Attributes)
-        {
-            // Only Identity attributes with a non-null Identity set Extra; if several are present,
-            // the last one wins.
-            if (attr.Type == Omni.ColumnAttributeType.Identity && attr.Identity != null)
-                ret.Extra = ToTsqlIdentityFunction(attr.Identity);
-            else if (attr.Type == Omni.ColumnAttributeType.Default)
-            {
-                ColumnConstraint3 defaultConstraint = new (attr.TextRange);
-                defaultConstraint.SetConstraintType(TSQL.Base.ColumnConstraintType.Default);
-                defaultConstraint.Reference = new (attr.TextRange){Option = TranslateExpression(attr.DefaultExpression)};
-                ret.Options.Add(defaultConstraint);
-            }
-        }
-        return ret;
-    }
-    /// <summary>
-    /// Seed goes to LowerBound and increment to UpperBound, which is the pairing
-    /// ToOmniIdentityFunction is expected to read back.
-    /// </summary>
-    private FramePair                       ToTsqlIdentityFunction(IdentityFunction a) => new (a.TextRange)
-    {
-        LowerBound          = TranslateExpression(a.Seed),
-        UpperBound          = TranslateExpression(a.Increment)
-    };
+    internal ColumnDefinitionNode2         ToTsqlColumnDefinition(ColumnDefinition a) => WithColumnConstraints(
+        new(a.TextRange) {Name=ToTsqlIdentifier(a.Name), DataType=ToBaseDataType(a.DataType), Collation=TranslateExpression(a.ComputedExpression)},
+        a, ToTsqlColumnConstraint, static range => new ColumnConstraint3(range));
     /// <summary>
     /// A database creation becomes a single ExecuteStatement whose Source is the database name;
     /// ToOmniCreateDatabase reads the name back from Source.

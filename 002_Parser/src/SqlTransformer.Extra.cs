@@ -806,6 +806,50 @@ internal partial class AstConverter
 		};
 	}
 
+	/// <summary>
+	/// Writes back onto column what a dialect's ToOmniColumnDefinition split out: Nullability
+	/// constraints set the nullability flag (a name goes to DefaultConstraint), other constraints
+	/// become options through the dialect's toConstraint, an Identity attribute sets Extra (the last
+	/// one wins) and a Default attribute becomes a Default option on a node from newOption.
+	/// </summary>
+	protected ColumnDefinitionNode2 WithColumnConstraints (ColumnDefinitionNode2 column, Omni.Ast.ColumnDefinition value,
+		Func<Omni.Ast.ColumnConstraint, ColumnConstraintNode> toConstraint, Func<TextRange, ColumnConstraintNode> newOption)
+	{
+		foreach (var constraint in value.Constraints)
+		{
+			if (constraint.Type == Omni.ColumnConstraintType.Nullability)
+			{
+				column.SetNullability(constraint.NotNull ? Level2.NullabilityType.NotNull : Level2.NullabilityType.Null);
+				if (constraint.Name != null) column.DefaultConstraint = ToInternalFullName(constraint.Name.AsFullName());
+			}
+			else
+				column.Options.Add(toConstraint(constraint));
+		}
+		foreach (var attr in value.Attributes)
+		{
+			if (attr.Type == Omni.ColumnAttributeType.Identity && attr.Identity != null)
+				column.Extra = ToTsqlIdentityFunction(attr.Identity);
+			else if (attr.Type == Omni.ColumnAttributeType.Default)
+			{
+				var option = newOption(attr.TextRange);
+				option.SetConstraintType(Level2.ColumnConstraintType.Default);
+				option.Reference = new NotForReplicationClause(attr.TextRange) { Option = TranslateExpression(attr.DefaultExpression) };
+				column.Options.Add(option);
+			}
+		}
+		return column;
+	}
+
+	/// <summary>
+	/// Seed goes to LowerBound and increment to UpperBound, which is the pairing
+	/// ToOmniIdentityFunction reads back.
+	/// </summary>
+	private FramePair ToTsqlIdentityFunction (Omni.Ast.IdentityFunction value) => new FramePair(value.TextRange)
+	{
+		LowerBound = TranslateExpression(value.Seed),
+		UpperBound = TranslateExpression(value.Increment)
+	};
+
 	protected virtual Omni.Ast.ColumnDefinition ToOmniColumnDefinition (ColumnDefinitionNode2 value)
 	{
 		var constraints = new List<Omni.Ast.ColumnConstraint>();

@@ -93,6 +93,24 @@ public class SybaseTests
     }
 
     [Fact]
+    public void A_create_table_translated_to_Omni_and_back_keeps_its_nullability_constraints_and_default()
+    {
+        var statements = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE TABLE dbo.orders (id INT NOT NULL PRIMARY KEY, qty INT DEFAULT 0 NULL, code VARCHAR(10) CHECK (code <> ''))\n"
+            + "GO\nSELECT id FROM dbo.orders WHERE qty > 1").Statements
+            .OfType<Parser.TSQL.Base.Ast.Statement>().Where(s => s is CreateTableStatement4 or SelectStatement).ToList();
+
+        var back = Parser.TSQL.Sybase.Api.FromOmni(Parser.TSQL.Sybase.Api.AsOmni(statements));
+
+        var columns = Assert.IsType<CreateTableStatement4>(back.Statements[0]).GetColumnDefinitions();
+        Assert.Equal([NullabilityType.NotNull, NullabilityType.Null], columns.Take(2).Select(c => c.GetNullability()));
+        Assert.Equal([ColumnConstraintType.PrimaryKey, ColumnConstraintType.Default, ColumnConstraintType.Check],
+            columns.Select(c => Assert.Single(c.Options).GetConstraintType()));
+        Assert.Equal(new Parser.TSQL.Sybase.StringOutput().Script(statements.Cast<AstNode>()),
+            new Parser.TSQL.Sybase.StringOutput().Script(back.Statements.Cast<AstNode>()));
+    }
+
+    [Fact]
     public void Transaction_cursor_and_block_statements_parse_as_their_nodes()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript(

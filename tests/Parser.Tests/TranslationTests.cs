@@ -78,4 +78,32 @@ public class TranslationTests
         Assert.DoesNotContain(-1, positions);
         Assert.Equal(positions.OrderBy(p => p), positions);
     }
+
+    [Fact]
+    public void A_Teradata_update_of_a_decimal_value_goes_through_Omni_to_SQL_Server()
+    {
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript(
+            "UPDATE db1.items SET price = 12.5 WHERE id = 1;\nDELETE FROM db1.items WHERE price > 99.95;");
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
+
+        Assert.Equal(2, back.Statements.Count);
+        var text = new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>());
+        Assert.Contains("12.5", text);
+        Assert.Contains("99.95", text);
+    }
+
+    [Fact]
+    public void A_Teradata_column_default_goes_through_Omni_to_a_SQL_Server_default()
+    {
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript(
+            "CREATE TABLE db1.items (id INTEGER NOT NULL, qty INTEGER DEFAULT 0);\nINSERT INTO db1.items (id) VALUES (1);");
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
+
+        var qty = Assert.IsType<CreateTableStatement7>(back.Statements[0]).GetColumns()[1];
+        var option = Assert.Single(qty.Options);
+        Assert.Equal(Parser.TSQL.Base.ColumnConstraintType.Default, option.GetConstraintType());
+        Assert.Equal("0", Assert.IsType<NumericLiteral>(option.Reference.Option).GetName());
+    }
 }
