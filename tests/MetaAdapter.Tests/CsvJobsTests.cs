@@ -61,9 +61,11 @@ public sealed class CsvJobsTests : IDisposable
             var writer = ((Database)db).GetDirectTableWriter(db.Info, stream, System.Text.Encoding.UTF8, columns);
             await writer.WriteRow([1, "say \"hi\""], 0);
             await writer.WriteRow([2, null], 0);
+            await writer.WriteRow([3, "Smith, John"], 0);
+            await writer.WriteRow([4, "two\nlines"], 0);
             await writer.Finish();
         }
 
-        Assert.Equal(["\"id\",\"note\"", "1,\"say \"\"hi\"\"\"", "2,"], File.ReadAllLines(path));
+        Assert.Equal("\"id\",\"note\"\n1,\"say \"\"hi\"\"\"\n2,\n3,\"Smith, John\"\n4,\"two\nlines\"\n", File.ReadAllText(path));
     }
 }

@@ -154,16 +154,16 @@ public class CsvWriter : IDirectDataWriter, IAsyncDisposable
 		// A null rendering writes nothing, which leaves an empty field between the delimiters.
 		if (value == null)
 			return;
-		// Default quotes only NTEXT values that contain a double quote, Text quotes every NTEXT
-		// value, and All quotes everything; embedded quotes are doubled, so a"b is written as
-		// "a""b".
+		// Default quotes only NTEXT values that contain a double quote, the delimiter or the row
+		// delimiter, Text quotes every NTEXT value, and All quotes everything; embedded quotes are
+		// doubled, so a"b is written as "a""b".
 		switch (_options.Quoting)
 		{
 			case CsvQuoting.None:
 				_writer.Write(value);
 				break;
 			case CsvQuoting.Default:
-				var s1 = columnType == ColumnType.NTEXT && value.ContainsSimple("\"")
+				var s1 = columnType == ColumnType.NTEXT && (value.ContainsSimple("\"") || value.ContainsSimple(_delimiter) || value.ContainsSimple(_options.RowDelimiter))
 					? $"\"{value?.Replace("\"", "\"\"")}\""
 					: value;
 				_writer.Write(s1);
