@@ -19,7 +19,7 @@ public sealed class SqliteJobsTests : IDisposable
         conn.Open();
         using var cmd = new SqliteCommand("""
             create table parent (id integer primary key autoincrement, name varchar(40) not null default 'x');
-            create table child (id integer primary key, parent_id int references parent(id), amount numeric(10,2));
+            create table child (id integer primary key, parent_id int references parent(id) on delete cascade on update set null, amount numeric(10,2));
             create unique index ix_child_amount on child (amount desc);
             insert into parent (name) values ('one'), ('two');
             """, conn);
@@ -59,6 +59,7 @@ public sealed class SqliteJobsTests : IDisposable
         Assert.Equal(Meta.Model.Index.IndexDirection.Descending, Assert.Single(index.Columns).SortDirection);
         var fk = Assert.Single(child.ForeignKeys);
         Assert.Equal(("parent", "id"), (fk.ForeignTableName.Name, fk.ReferencedColumn("parent_id")));
+        Assert.Equal((ForeignKeyAction.Cascade, ForeignKeyAction.SetNull), (fk.DeleteAction, fk.UpdateAction));
     }
 
     [Fact]

@@ -108,14 +108,16 @@ public class SqliteDatabase : Database
     {
         var parameters = new[] { new CommandParameter("$name", table.Name.Name, ColumnType.NVARCHAR) };
         var constraints = new Dictionary<long, Constraint>();
-        Each("SELECT id, \"table\", \"from\", \"to\" FROM pragma_foreign_key_list($name) ORDER BY id, seq", parameters, record =>
+        Each("SELECT id, \"table\", \"from\", \"to\", on_update, on_delete FROM pragma_foreign_key_list($name) ORDER BY id, seq", parameters, record =>
         {
             var id = record.GetInt64(0);
             if (!constraints.TryGetValue(id, out var fk))
             {
                 fk = new Constraint($"fk_{table.Name.Name}_{id}", table.Name, ConstraintType.ForeignKey)
                 {
-                    ForeignTableName = new QualifiedName(record.GetString(1))
+                    ForeignTableName = new QualifiedName(record.GetString(1)),
+                    UpdateAction = Constraint.ParseForeignKeyAction(record.GetString(4)),
+                    DeleteAction = Constraint.ParseForeignKeyAction(record.GetString(5))
                 };
                 constraints[id] = fk;
                 table.AddConstraint(fk);
