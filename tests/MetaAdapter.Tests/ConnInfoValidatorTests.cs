@@ -1,4 +1,5 @@
 using Meta;
+using Meta.Interfaces;
 using Meta.Validators.DbConnInfo;
 using Xunit;
 
@@ -23,5 +24,17 @@ public class ConnInfoValidatorTests
         var info = new ConnInfo(EngineType.MariaDB) { Server = "127.0.0.1", Port = 3306, Username = "fc", Password = "fc", Database = "fc_test" };
 
         Assert.True(new ConnInfoValidator(ConnectionSide.Source).Validate(info).IsValid);
+    }
+
+    [Fact]
+    public async Task A_refused_connection_reports_the_servers_refusal()
+    {
+        // the logger's report of the exception threw on NpgsqlException ("same key: BatchCommand")
+        var info = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "wrong", Database = "fc_test" };
+        info.FillDbConnInfos();
+
+        var result = await ((IConnValidation)Creator.NewDatabase(info)).ValidateConnection(ConnectionSide.Source);
+
+        Assert.Contains("28P01", result.Message);
     }
 }

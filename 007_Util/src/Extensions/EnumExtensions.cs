@@ -65,7 +65,7 @@ public static class EnumExtensions
         => Helper.DebugLog(exception, title, additionalInfo, null, callerName);
 
     /// <summary>An exception as text: its messages, with the stack traces when asked.</summary>
-    public static string ToReport(this Exception exception, bool withStackTrace)
+    public static string ToReport(this Exception exception, bool withStackTrace = false)
         => exception is null ? null : withStackTrace ? Helper.StackedExceptionDetails(exception) : Helper.StackedExceptionMessages(exception);
 
     /// <summary>A number as text with at most the given decimals (invariant culture).</summary>
