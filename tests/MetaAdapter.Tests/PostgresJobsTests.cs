@@ -20,7 +20,7 @@ public sealed class PostgresJobsTests : IDisposable
     {
         Exec($"""
             create schema {_schema};
-            create table {_schema}.parent (id int primary key, name varchar(40) not null default 'x');
+            create table {_schema}.parent (id int primary key, name varchar(40) not null default 'x', data bytea);
             create table {_schema}.child (id bigint primary key, parent_id int references {_schema}.parent(id), amount numeric(10,2));
             create index ix_child_amount on {_schema}.child (amount);
             create sequence {_schema}.counter start 5;
@@ -108,7 +108,8 @@ public sealed class PostgresJobsTests : IDisposable
         var source = new System.Data.DataTable();
         source.Columns.Add("id", typeof(int));
         source.Columns.Add("name", typeof(string));
-        source.Rows.Add(3, "three");
+        source.Columns.Add("data", typeof(byte[]));
+        source.Rows.Add(3, "three", new byte[] { 1, 2 });
         source.Rows.Add(4, "four");
 
         using var loader = db.NewBulkLoader(new BulkLoaderSettings { TableName = parent.Name, SourceColumns = columns, TargetColumns = columns });
@@ -116,6 +117,35 @@ public sealed class PostgresJobsTests : IDisposable
         loader.Close();
 
         Assert.Equal(4L, await db.GetTableRecordCountAsync(parent.Name));
+        Assert.Equal(new byte[] { 1, 2 }, db.ExecuteScalar($"select data from {_schema}.parent where id = 3"));
+    }
+
+    [Fact]
+    public async Task A_text_column_arrives_whole_on_MariaDB()
+    {
+        // text and a varchar without a length were read as varchar(0): MariaDB received empty strings
+        var text = new string('n', 300);
+        Exec($"create table {_schema}.notes (note text, memo varchar); insert into {_schema}.notes values ('{text}', '{text}')");
+        var db = Connect();
+        db.FetchTables(false);
+        var notes = db.FindTable(new QualifiedName(_schema, "notes"));
+        db.FetchSingleTableColumns(notes, false);
+        var target = Creator.NewDatabase(new ConnInfo(EngineType.MariaDB) { Server = "127.0.0.1", Port = 3306, Username = "fc", Password = "fc", Database = "fc_test" });
+        target.Connect();
+        var types = notes.Columns.Select(c => target.Engine.SanitizedDataType(c.DataType)).ToArray();
+        var columns = notes.Columns.Select((c, i) => new LoaderColumnInfo { Name = c.Name, DataType = new SimpleDataType(types[i]) }).ToArray();
+        target.ExecuteSql($"create table {_schema} ({string.Join(", ", columns.Select((c, i) => $"{c.Name} {types[i]}"))})");
+        try
+        {
+            var names = columns.Select(c => c.Name).ToArray();
+            using var loader = target.NewBulkLoader(new BulkLoaderSettings { TableName = new QualifiedName(_schema), SourceColumns = columns, TargetColumns = columns });
+            await loader.WriteToServer(db.GetTableReader(notes.Name, names, names.Select(db.Expanded), null), CancellationToken.None);
+            Assert.Equal(text + text, target.ExecuteScalar($"select concat(note, memo) from {_schema}"));
+        }
+        finally
+        {
+            target.ExecuteSql($"drop table {_schema}");
+        }
     }
 
     [Fact]

@@ -41,7 +41,7 @@ public static class DatabaseTypes
         D("char", CHAR, Precision), D("character", CHAR, Precision), D("bpchar", CHAR, Precision),
         D("varchar", VARCHAR, Precision), D("character varying", VARCHAR, Precision), D("text", TEXT), D("citext", CITEXT), D("name", VARCHAR),
         D("boolean", BOOLEAN), D("bool", BOOLEAN), D("bit", BIT, Precision), D("bit varying", VARBIT, Precision), D("varbit", VARBIT, Precision),
-        D("bytea", VARBINARY), D("bytea", BLOB),
+        D("bytea", BLOB),
         D("uuid", GUID), D("xml", XML), D("json", JSON), D("jsonb", JSONB),
         D("cidr", CIDR_pg), D("inet", INET_pg), D("macaddr", MACADDR_pg), D("oid", OID_pg), D("hstore", HSTORE_pg),
         D("geography", GEOGRAPHY), D("geometry", GEOMETRY), D("ARRAY", ARRAY), D("USER-DEFINED", UserDefinedType), D("refcursor", REFCURSOR),

@@ -1099,10 +1099,8 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 			}
 			else if (baseDataType.EqualsSimple("text"))
 			{
-				// The precision set here is replaced further down from max_length, which is null
-				// for text, so the column ends with precision 0.
+				// text has no length: max_length is null, so the rule below turns it into TEXT.
 				col.DataType.ColumnType = ColumnType.VARCHAR;
-				col.DataType.Precision = 64;
 			}
 			else if (record["type_is_udt"].ToBoolean())
 			{
@@ -1162,8 +1160,9 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 				typ.Precision /= 2;
 			}
 
-			// A fixed-length character column that ends with no length is turned into TEXT.
-			if (typ.Precision == 0 && typ.ColumnType is ColumnType.CHAR or ColumnType.NCHAR)
+			// A character column that ends with no length (text, or varchar or bpchar declared
+			// without one) is turned into TEXT.
+			if (typ.Precision == 0 && typ.ColumnType is ColumnType.CHAR or ColumnType.NCHAR or ColumnType.VARCHAR)
 				typ.ColumnType = ColumnType.TEXT;
 
 			if (typ.Precision == 0 && typ.ColumnType == ColumnType.DECIMAL)
