@@ -154,8 +154,8 @@ public class CsvWriter : IDirectDataWriter, IAsyncDisposable
 		// A null rendering writes nothing, which leaves an empty field between the delimiters.
 		if (value == null)
 			return;
-		// Default quotes only NTEXT values that contain a double quote, the delimiter or the row
-		// delimiter, Text quotes every NTEXT value, and All quotes everything; embedded quotes are
+		// Default quotes only NTEXT values that contain a double quote, the delimiter or a character
+		// of the row delimiter, Text quotes every NTEXT value, and All quotes everything; embedded quotes are
 		// doubled, so a"b is written as "a""b".
 		switch (_options.Quoting)
 		{
@@ -163,7 +163,7 @@ public class CsvWriter : IDirectDataWriter, IAsyncDisposable
 				_writer.Write(value);
 				break;
 			case CsvQuoting.Default:
-				var s1 = columnType == ColumnType.NTEXT && (value.ContainsSimple("\"") || value.ContainsSimple(_delimiter) || value.ContainsSimple(_options.RowDelimiter))
+				var s1 = columnType == ColumnType.NTEXT && (value.ContainsSimple("\"") || value.ContainsSimple((_delimiter + _options.RowDelimiter).ToCharArray()))
 					? $"\"{value?.Replace("\"", "\"\"")}\""
 					: value;
 				_writer.Write(s1);
