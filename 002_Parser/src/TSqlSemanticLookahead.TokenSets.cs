@@ -199,7 +199,7 @@ internal abstract partial class TSqlSemanticLookahead
 
     /// <summary>CREATE / ALTER SEQUENCE: the words that open a sequence option (as ParseSequenceOption dispatches them).</summary>
     protected static readonly byte[] SequenceOptionStartTokens = TokenSet(
-        TokenId.Start, TokenId.Restart, TokenId.Increment, TokenId.Minvalue, TokenId.Maxvalue, TokenId.Cycle, TokenId.Cache);
+        TokenId.Start, TokenId.Restart, TokenId.Increment, TokenId.Minvalue, TokenId.Maxvalue, TokenId.Cycle, TokenId.Cache, TokenId.No);
 
     // The sets below are the ones the Synapse parser (TSqlClauseParser) reads; each is written from
     // the branch it guards (the cases or the parser called under it).

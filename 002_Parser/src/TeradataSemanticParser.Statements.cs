@@ -140,9 +140,38 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             _ => OtherStatementKind.Other,
         });
         Advance();
+        if (statement.GetOtherKind() is OtherStatementKind.Grant or OtherStatementKind.Revoke)
+            ReadGrantParts(statement);
         SkipToStatementEnd();
         statement.EndOffset = Token.EndOffset;
         return true;
+    }
+
+    /// <summary>
+    /// privilege [(columns)] [, ...] [ON object] TO|FROM grantee [, ...]: the privileges go to
+    /// ColumnNames, the object to Target and the grantees to Names, where the binder and the
+    /// assessment read them. Where the words stop fitting (REVOKE GRANT OPTION FOR, WITH GRANT
+    /// OPTION) the rest is left to SkipToStatementEnd.
+    /// </summary>
+    private void ReadGrantParts(AlterObjectStatement statement)
+    {
+        do
+        {
+            if (!ParsePrivilegeSpec(out PrivilegeStatement privilege)) return;
+            statement.ColumnNames.Add(privilege);
+            if (IsCurrentToken(TokenId.OpenParen) && !SkipParenthesizedGroup()) return;
+        } while (ExpectToken(TokenId.Comma));
+        if (ExpectToken(TokenId.On))
+        {
+            if (!ParseObjectName(out QualifiedNameExpression target)) return;
+            statement.Target = target;
+        }
+        if (!ExpectToken(TokenId.To) && !ExpectToken(TokenId.From)) return;
+        do
+        {
+            if (!ParseObjectName(out QualifiedNameExpression grantee)) return;
+            statement.Names.Add(grantee);
+        } while (ExpectToken(TokenId.Comma));
     }
 
     /// <summary>

@@ -250,4 +250,20 @@ public class FabricTests
         var source = Assert.Single(Assert.IsType<SelectStatement>(statements[8]).SelectClause.Body.Query.GroupByClause.TableSources);
         Assert.Equal(TableSourceType.OpenJson, source.GetSourceType());
     }
+
+    // issue 22: a table alias is written after AS, as the column alias is
+    [Fact]
+    public void Printer_writes_a_table_alias_after_as()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "CREATE TABLE dbo.orders (id INT, cid INT);\nSELECT o.id AS n FROM dbo.orders o JOIN dbo.customers c ON o.cid = c.id;");
+
+        var text = new Parser.TSQL.FabricWarehouse.StringOutput().Script(unit.Statements.Cast<AstNode>());
+
+        // the base writer writes its separators by name, and AS is hidden: "#" + its id
+        const string asKeyword = "Space#-322467819Space";
+        Assert.Contains("id" + asKeyword + "n", text);
+        Assert.Contains("orders" + asKeyword + "o", text);
+        Assert.Contains("customers" + asKeyword + "c", text);
+    }
 }

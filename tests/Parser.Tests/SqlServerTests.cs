@@ -242,4 +242,18 @@ public class SqlServerTests
 
         Assert.True(Assert.IsType<CreateViewStatement3>(Assert.Single(unit.Statements)).GetIsWithCheck());
     }
+
+    // issue 22: NO MINVALUE, NO MAXVALUE, NO CACHE and NO CYCLE are sequence options too
+    [Fact]
+    public void Create_sequence_reads_the_no_options()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "CREATE SEQUENCE dbo.s START WITH 1 INCREMENT BY 1 NO MINVALUE NO MAXVALUE NO CACHE NO CYCLE;\nSELECT NEXT VALUE FOR dbo.s;");
+
+        Assert.Empty(unit.SyntaxErrors);
+        var sequence = Assert.IsType<CreateSequenceStatement2>(unit.Statements[0]);
+        Assert.Equal(
+            [SequenceItemType.StartWith, SequenceItemType.Increment, SequenceItemType.NoMinValue, SequenceItemType.NoMaxValue, SequenceItemType.NoCache, SequenceItemType.NoCycle],
+            sequence.OptionList.Select(o => o.GetItemKind()));
+    }
 }

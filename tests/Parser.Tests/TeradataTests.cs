@@ -87,4 +87,21 @@ public class TeradataTests
         Assert.Empty(unit.SyntaxErrors);
         Assert.IsType<SubquerySelectStatement>(Assert.Single(unit.Statements));
     }
+
+    // issue 22: GRANT and REVOKE keep their privileges, object and grantees for the assessment
+    [Fact]
+    public void Assessment_records_a_grant_per_privilege_and_grantee()
+    {
+        var unit = Parser.Teradata.Api.ParseScript(
+            "CREATE TABLE shop.items (id INTEGER);\nGRANT SELECT, INSERT ON shop.items TO clerk, boss WITH GRANT OPTION;\n"
+            + "REVOKE UPDATE (id) ON shop.items FROM clerk;");
+
+        var result = new Parser.Base.CombinedAssessmentHarvester(Parser.Teradata.TeradataAssessmentExtractor.Instance).Collect(unit, false);
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal(
+            [("GRANT", "SELECT", "clerk"), ("GRANT", "SELECT", "boss"), ("GRANT", "INSERT", "clerk"), ("GRANT", "INSERT", "boss"), ("REVOKE", "UPDATE", "clerk")],
+            result.Grants.Select(g => (g.Action, g.Privilege, g.GranteeName)));
+        Assert.All(result.Grants, g => Assert.Equal("shop.items", g.ObjectName));
+    }
 }

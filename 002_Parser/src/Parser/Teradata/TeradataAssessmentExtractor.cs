@@ -1,8 +1,9 @@
 /*
  * Turns parsed statement nodes into migration assessment data, returning null whenever a node is
- * not of interest. Grant and revoke statements expand into one reference per grantee, identity or
- * generated columns become one sequence reference, and certain statement types are classified as
- * high-cost. The shared Instance holds no state, since every method reads only its argument.
+ * not of interest. Grant and revoke statements expand into one reference per privilege and
+ * grantee, identity or generated columns become one sequence reference, and certain statement
+ * types are classified as high-cost. The shared Instance holds no state, since every method
+ * reads only its argument.
  */
 using System.Collections.Generic;
 using System.Linq;
@@ -45,27 +46,22 @@ namespace Parser.Teradata
 
             return null;
 
-         var privilege = grant.GetOtherKind( ) == OtherStatementKind.Grant ? "GRANT" : "REVOKE";
-         var object_type = grant.Target?.AsString ?? string.Empty;
-         // Null or empty name parts are dropped before joining, so the parts db, null and tbl give
-         // db.tbl.
-         var object_id = string.Join(".", grant.Names.Select(a => a?.AsString ).Where(a => !string.IsNullOrEmpty(a)));
-         var grantees = new List<string>( );
+         var action = grant.GetOtherKind( ) == OtherStatementKind.Grant ? "GRANT" : "REVOKE";
+         var object_name = grant.Target?.AsString ?? string.Empty;
+         var privileges = grant.ColumnNames.Select(UpperCaseOrNull).Where(a => !string.IsNullOrEmpty(a)).ToList( );
+         var grantees = grant.Names.Select(a => a?.AsString).Where(a => !string.IsNullOrEmpty(a)).ToList( );
 
-         foreach( var g in grant.ColumnNames )
-         {
-            var name = UpperCaseOrNull(g);
-            if( !string.IsNullOrEmpty(name) )
-               grantees.Add(name);
-         }
-
-         // A statement that names no usable grantee is recorded against PUBLIC.
+         // As in the SQL Server extractor, a list with nothing usable in it gets PUBLIC, so the
+         // statement still yields records.
+         if( privileges.Count == 0 )
+            privileges.Add("PUBLIC");
          if( grantees.Count == 0 )
             grantees.Add("PUBLIC");
 
-         // Every reference built from one statement shares that statement's text span.
-         return grantees.Select(g => new GrantReference( privilege, g, object_type, object_id,
-            grant.TextRange.Offset, grant.TextRange.EndOffset)).ToArray( );
+         // Privileges outer and grantees inner, as WalkToBind; every reference built from one
+         // statement shares that statement's text span.
+         return privileges.SelectMany(p => grantees.Select(g => new GrantReference( action, p, object_name, g,
+            grant.TextRange.Offset, grant.TextRange.EndOffset))).ToArray( );
       }
       
       public SequenceReference? ExtractSequence( AstNode node )

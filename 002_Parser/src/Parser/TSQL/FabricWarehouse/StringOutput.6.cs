@@ -56,7 +56,7 @@ public partial class StringOutput : BaseStringOutput
     }
 
     /// <summary>
-    /// Writes the table reference, then the Alias after FETCH, then a WITH list built from the
+    /// Writes the table reference, then the Alias after AS, then a WITH list built from the
     /// TableHintClause items held in Database.
     /// </summary>
     private void PrintTableHintClause(NamedObjectReference clause)
@@ -68,7 +68,7 @@ public partial class StringOutput : BaseStringOutput
         if (clause.Alias != null)
         {
             Space();
-            KeywordSpace("FETCH");
+            KeywordSpace(StringResolver.GetString(-322467819));
             PrintIdentifier(clause.Alias);
         }
         // With no Database or an empty item list the WITH clause is skipped entirely, so no empty
