@@ -273,11 +273,11 @@ public sealed partial class ReplicationPlanner
 				EnqueueMetadataRead(mc, MetadataSection.Source, null);
 			}
 
-			// Full target metadata is read unless tables are expected to exist already, in which
-			// case only basic metadata is read.
+			// Full target metadata is read when tables are expected to exist already; otherwise
+			// only basic metadata is read, since the tables will be created.
 			tc = Planner.Options.TableCreation == TableCreation.ExpectExisting
-				? MetadataSection.TargetBasic
-				: MetadataSection.Target;
+				? MetadataSection.Target
+				: MetadataSection.TargetBasic;
 			EnqueueMetadataRead(TargetRequest, tc, null);
 			return Planner.WaitForIdleAsync();
 		}

@@ -39,7 +39,7 @@ public sealed class TableReplicator {
         // The handler must be set before the runner and gateway are built, since both receive
         // GetSettings(); a null argument falls back to a new handler.
         SetSettings(beginProcessStat ?? new ReplicationHandler());
-        var handle = new WorkItemHandlers(EnqueueAsync, AssignAttempts, DistributeChunks, param.GetProjectSettings().GetParallelCount());
+        var handle = new WorkItemHandlers(EnqueueAsync, AssignAttempts, DistributeChunks, param.GetProjectSettings().GetRowLimit());
         job = new ReplicationRunner(0, param, operation, frmConsoleSet, handle, GetSettings(), token);
         // The handler is linked to the runner only once the runner exists, and the gateway is
         // created after that with both.
@@ -47,7 +47,7 @@ public sealed class TableReplicator {
         gateway = new StoreGateway(GetSettings(), GetJob());
         // One worker per configured count; with a count of 0 no read loop starts, and
         // DistributeChunks sends nothing.
-        for (int index = 0; index < param.GetProjectSettings().GetParallelCount(); index++) {
+        for (int index = 0; index < param.GetProjectSettings().GetRowLimit(); index++) {
             var threadItem = new DataContext(Guid.NewGuid(), 0, gateway, mainToken);
             threadItem.hje(true);
             workers.Add(threadItem);

@@ -5,6 +5,7 @@ using engine004::ReplicationEngine.Diff;
 using Meta;
 using MetaAdapter;
 using Microsoft.Data.Sqlite;
+using Npgsql;
 using Util;
 using Xunit;
 using Xunit.Abstractions;
@@ -24,15 +25,37 @@ public class ComparisonTests(ITestOutputHelper output)
         string dir = Directory.CreateTempSubdirectory("fc-cmp-").FullName;
         string sourceFile = Sqlite(dir, "source.db", items, "(1, 'a'), (2, 'b'), (3, 'c')");
         string targetFile = Sqlite(dir, "target.db", items, "(1, 'a'), (2, 'x'), (4, 'd')");
+        await CompareAndReadTheDiffsAsync(sourceFile, new ConnInfo { Type = EngineType.SQLite, Database = targetFile });
+    }
 
+    [Fact]
+    public async Task ComparisonWithAPostgreSqlTargetFindsItsTable()
+    {
+        string items = $"fc3_pgcmp_{Guid.NewGuid():N}"[..20];
+        string sourceFile = Sqlite(Directory.CreateTempSubdirectory("fc-cmp-").FullName, "source.db", items, "(1, 'a'), (2, 'b'), (3, 'c')");
+        PgExecute($"CREATE TABLE public.{items} (id integer PRIMARY KEY, name text NOT NULL); INSERT INTO public.{items} VALUES (1, 'a'), (2, 'x'), (4, 'd')");
+        try
+        {
+            var target = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" };
+            target.FillDbConnInfos();
+            await CompareAndReadTheDiffsAsync(sourceFile, target);
+        }
+        finally
+        {
+            PgExecute($"DROP TABLE IF EXISTS public.{items}");
+        }
+    }
+
+    private async Task CompareAndReadTheDiffsAsync(string sourceFile, ConnInfo target)
+    {
         var project = new ReplicationProject3();
         project.SetProjectUuid(Guid.NewGuid());
         // as the project wizard does: the id names the project's diff folder
         project.SetProjectId(Random.Shared.Next(int.MaxValue));
-        project.Type = ReplicationProjectType.Replication;
-        project.GetProjectSettings().SetParallelCount(2);
+        // the options as the project wizard makes them for a replication project (existing target tables)
+        project.SetProjectSettings(new ReplicationOptionsViewModel(ReplicationProjectType.Replication));
         await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(new ConnInfo { Type = EngineType.SQLite, Database = sourceFile }));
-        project.AssignPrimaryDatabase(new ConnInfo { Type = EngineType.SQLite, Database = targetFile });
+        project.AssignPrimaryDatabase(target);
 
         var fetch = new ConversionRequest();
         fetch.SetExecutionOptions(new ExecutionOptions { NeverCountRecords = true });
@@ -61,6 +84,14 @@ public class ComparisonTests(ITestOutputHelper output)
         using var deleted = new engine004::DiffDataReader(project.GetProjectTempFile(), compared.Name, 0, DiffMode.Deleted);
         Assert.True(deleted.Read());
         Assert.Equal((4L, "d"), (Convert.ToInt64(deleted.GetBuffer().OtherValues[0]), deleted.GetBuffer().OtherValues[1]));
+    }
+
+    private static void PgExecute(string sql)
+    {
+        using var conn = new NpgsqlConnection("Host=127.0.0.1;Port=5432;Username=postgres;Password=postgres;Database=fc_test");
+        conn.Open();
+        using var cmd = new NpgsqlCommand(sql, conn);
+        cmd.ExecuteNonQuery();
     }
 
     private static string Sqlite(string dir, string name, string table, string rows)

@@ -38,7 +38,8 @@ public class ConversionTests(ITestOutputHelper output)
 
         var project = new ReplicationProject3();
         project.SetProjectUuid(Guid.NewGuid());
-        project.GetProjectSettings().SetParallelCount(2);
+        // the wizard's worker count with parallel workers on
+        project.GetProjectSettings().SetRowLimit(2);
         await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(new ConnInfo { Type = EngineType.SQLite, Database = sourceFile }));
         var target = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" };
         // as the connection panel leaves it: the engine's own connection settings filled in

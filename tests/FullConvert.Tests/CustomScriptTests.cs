@@ -36,7 +36,6 @@ public class CustomScriptTests(ITestOutputHelper output)
 
         var project = new ReplicationProject3();
         project.SetProjectUuid(Guid.NewGuid());
-        project.GetProjectSettings().SetParallelCount(2);
         // the target's after-conversion script (ScriptRunner reads it through this accessor)
         project.GetProjectSettings().SetPassword(script);
         await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(new ConnInfo { Type = EngineType.SQLite, Database = sourceFile }));

@@ -26,7 +26,6 @@ public class DdlFetchTests(ITestOutputHelper output)
         {
             var project = new ReplicationProject3();
             project.SetProjectUuid(Guid.NewGuid());
-            project.GetProjectSettings().SetParallelCount(2);
             var source = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" };
             source.FillDbConnInfos();
             // a source under its own alias (the empty alias names the target: DdlFetcher)

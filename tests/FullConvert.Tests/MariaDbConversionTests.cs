@@ -37,7 +37,8 @@ public class MariaDbConversionTests(ITestOutputHelper output)
 
         var project = new ReplicationProject3();
         project.SetProjectUuid(Guid.NewGuid());
-        project.GetProjectSettings().SetParallelCount(2);
+        // the wizard's worker count with parallel workers on
+        project.GetProjectSettings().SetRowLimit(2);
         await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(new ConnInfo { Type = EngineType.SQLite, Database = sourceFile }));
         var target = new ConnInfo(EngineType.MariaDB) { Server = "127.0.0.1", Port = 3306, Username = "fc", Password = "fc", Database = "fc_test" };
         target.FillDbConnInfos();

@@ -30,8 +30,6 @@ public class MetadataFetchTests
 
         var project = new ReplicationProject3();
         project.SetProjectUuid(Guid.NewGuid());
-        // the project wizard sets the workers; a new options set has none
-        project.GetProjectSettings().SetParallelCount(2);
         await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(new ConnInfo { Type = EngineType.SQLite, Database = sourceFile }));
         project.AssignPrimaryDatabase(new ConnInfo { Type = EngineType.SQLite, Database = Path.Combine(dir, "target.db") });
 

@@ -27,8 +27,7 @@ public class SynchronizationTests(ITestOutputHelper output)
         var project = new ReplicationProject3();
         project.SetProjectUuid(Guid.NewGuid());
         project.SetProjectId(Random.Shared.Next(int.MaxValue));
-        project.Type = ReplicationProjectType.Replication;
-        project.GetProjectSettings().SetParallelCount(2);
+        project.SetProjectSettings(new ReplicationOptionsViewModel(ReplicationProjectType.Replication));
         await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(new ConnInfo { Type = EngineType.SQLite, Database = sourceFile }));
         project.AssignPrimaryDatabase(new ConnInfo { Type = EngineType.SQLite, Database = targetFile });
 
