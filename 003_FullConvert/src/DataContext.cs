@@ -162,6 +162,7 @@ public sealed class DataContext
                 WorkItemType.CreateSchema => TargetObjectCreator.CreateSchemaAsync(this, item.GetSchema(), item.Context),
                 WorkItemType.CreateTable => TargetObjectCreator.CreateTableAsync(this, item.GetTable(), item.Context, gateway),
                 WorkItemType.CreateIndex => TargetObjectCreator.CreateIndexAsync(this, item.GetIndex(), item.Context),
+                WorkItemType.DropMySqlTempIndex => TargetObjectCreator.DropIndexAsync(this, item.GetIndex(), item.Context),
                 WorkItemType.CreateForeignKey => TargetObjectCreator.CreateForeignKeyAsync(this, item.GetForeignKey(), item.Context),
                 WorkItemType.DropTable => TargetObjectCreator.DropTableAsync(this, item.GetTruncation(), item.Context, gateway),
                 WorkItemType.CreateSequence => TargetObjectCreator.CreateSequenceAsync(this, item.GetSequence(), item.Context),

@@ -74,6 +74,7 @@ public sealed partial class ReplicationPlanner
         ProgressStage.ExportData => TableExporter.ExportTablesAsync(GetDatabases(), GetTables(), GetStartedAt(), GetTemperature(), GetContext()),
         ProgressStage.Copying or ProgressStage.TransferData => CopyTableData(),
         ProgressStage.CreatingIndexes => CreateIndexesAsync(),
+        ProgressStage.DropMySqlTempIndexes => DropMySqlTempIndexesAsync(),
         ProgressStage.CreatingSequences => CreateSequencesAsync(),
         ProgressStage.Disconnecting => DisconnectWorkersAsync(),
         // The foreign keys of the created tables (the restored method's name hides it: ReplicationPlanner.restored.cs).
@@ -181,6 +182,39 @@ public sealed partial class ReplicationPlanner
                 Options = DefaultComparisonOptions,
                 DiffPath = Catalog.GetProjectTempFile()
             });
+            EnqueueSourceTarget(item);
+        }
+
+        await WaitForIdleAsync();
+        return ResultTuple.Success;
+    }
+
+    /// <summary>
+    /// A created table whose auto-increment column took the engine's temporary key
+    /// (TableReplicationConfig.BuildCreateTableSql) drops it where one of its indexes starts with
+    /// that column; otherwise the key stays, since the column needs one.
+    /// </summary>
+    private async Task<ResultTuple> DropMySqlTempIndexesAsync()
+    {
+        if (GetPrimaryDatabase().Engine is not Meta.Engines.MySqlEngine engine)
+        {
+            return ResultTuple.Success;
+        }
+
+        foreach (TableReplicationConfig table in GetTables().Where(static t => t.Status.TableStatus() == TableCreationStatus.Created))
+        {
+            CustomizedColumn column = table.GetSelectedColumns().FirstOrDefault(static c => c.TargetIncrementing);
+            if (column is null || !table.GetIndexes().Any(i => i.CustomizedColumns.FirstOrDefault()?.Name == column.Name))
+            {
+                continue;
+            }
+
+            var index = new IndexDefinition2();
+            index.SetTargetObjectName(table.TargetName);
+            index.SetIndexName(engine.AutoIncrementIndexName(table.TargetName));
+            var item = new WorkItem2 { Type = ReplicationEngine.WorkItems.WorkItemType.DropMySqlTempIndex, Context = GetStorage() };
+            item.SetTargetId(table.GetRetryCount());
+            item.SetIndex(index);
             EnqueueSourceTarget(item);
         }
 

@@ -211,12 +211,21 @@ public sealed partial class TableReplicationConfig
         return name;
     }
 
-    /// <summary>The CREATE TABLE statement of the table's target columns under the given name.</summary>
+    /// <summary>
+    /// The CREATE TABLE statement of the table's target columns under the given name. A MySQL-family
+    /// target takes an auto-increment column only with a key on it, so there the column also gets
+    /// the engine's temporary key (the DropMySqlTempIndexes stage drops it once an index of the
+    /// table starts with the column).
+    /// </summary>
     public string BuildCreateTableSql(IDatabase target, QualifiedName name)
     {
         Table table = target.NewTable(name);
         table.AddColumn(GetTargetTableColumns());
-        return table.GetSql(target, true);
+        string sql = table.GetSql(target, true);
+        TableColumn incrementing = GetTargetTableColumns().FirstOrDefault(static c => c.Incrementing);
+        return target.Engine is Meta.Engines.MySqlEngine engine && incrementing is not null
+            ? sql.Insert(sql.LastIndexOf(" )", StringComparison.Ordinal), $",{Environment.NewLine}KEY {target.Expanded(engine.AutoIncrementIndexName(name))} ({target.Expanded(incrementing.Name)})")
+            : sql;
     }
 
     /// <summary>A table is mapped once its selected columns have target columns.</summary>

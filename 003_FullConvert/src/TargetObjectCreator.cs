@@ -1,6 +1,7 @@
 /*
  * Added (issue 11): the work items of a worker (DataContext) that create or drop objects on the
- * target: CreateSchema, CreateTable, CreateIndex, CreateForeignKey, DropTable and CreateSequence.
+ * target: CreateSchema, CreateTable, CreateIndex, DropMySqlTempIndex, CreateForeignKey, DropTable
+ * and CreateSequence.
  * The statements come from the planner (table and index SQL) or from the target's own SQL builders
  * (schema, foreign key, drop); every statement goes to the run's statement log (hiy) and, unless
  * the run only validates nothing (SkipValidation), is executed. Where the planner or the target
@@ -96,6 +97,15 @@ public static class TargetObjectCreator
         ResultTuple result = await ExecuteFirstAsync(context, index.GetElementSql(), options);
         return result.Failed
             ? ResultTuple.Failure($"Creating index {index.GetIndexName()} on {index.GetTargetObjectName()} failed: {result.ErrorMessage}", nameof(CreateIndexAsync))
+            : result;
+    }
+
+    /// <summary>Drops an index of a MySQL-family target's table (the temporary key of its auto-increment column).</summary>
+    public static async Task<ResultTuple> DropIndexAsync(DataContext context, IndexDefinition2 index, ExecutionOptions options)
+    {
+        ResultTuple result = await ExecuteAsync(context, $"ALTER TABLE {context.pem.Expanded(index.GetTargetObjectName())} DROP INDEX {context.pem.Expanded(index.GetIndexName())}", options);
+        return result.Failed
+            ? ResultTuple.Failure($"Dropping index {index.GetIndexName()} on {index.GetTargetObjectName()} failed: {result.ErrorMessage}", nameof(DropIndexAsync))
             : result;
     }
 

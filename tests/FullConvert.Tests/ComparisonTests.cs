@@ -5,7 +5,6 @@ using engine004::ReplicationEngine.Diff;
 using Meta;
 using MetaAdapter;
 using Microsoft.Data.Sqlite;
-using Npgsql;
 using Util;
 using Xunit;
 using Xunit.Abstractions;
@@ -33,7 +32,7 @@ public class ComparisonTests(ITestOutputHelper output)
     {
         string items = $"fc3_pgcmp_{Guid.NewGuid():N}"[..20];
         string sourceFile = Sqlite(Directory.CreateTempSubdirectory("fc-cmp-").FullName, "source.db", items, "(1, 'a'), (2, 'b'), (3, 'c')");
-        PgExecute($"CREATE TABLE public.{items} (id integer PRIMARY KEY, name text NOT NULL); INSERT INTO public.{items} VALUES (1, 'a'), (2, 'x'), (4, 'd')");
+        ConversionTests.PgScalar($"CREATE TABLE public.{items} (id integer PRIMARY KEY, name text NOT NULL); INSERT INTO public.{items} VALUES (1, 'a'), (2, 'x'), (4, 'd')");
         try
         {
             var target = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" };
@@ -42,7 +41,7 @@ public class ComparisonTests(ITestOutputHelper output)
         }
         finally
         {
-            PgExecute($"DROP TABLE IF EXISTS public.{items}");
+            ConversionTests.PgScalar($"DROP TABLE IF EXISTS public.{items}");
         }
     }
 
@@ -84,14 +83,6 @@ public class ComparisonTests(ITestOutputHelper output)
         using var deleted = new engine004::DiffDataReader(project.GetProjectTempFile(), compared.Name, 0, DiffMode.Deleted);
         Assert.True(deleted.Read());
         Assert.Equal((4L, "d"), (Convert.ToInt64(deleted.GetBuffer().OtherValues[0]), deleted.GetBuffer().OtherValues[1]));
-    }
-
-    private static void PgExecute(string sql)
-    {
-        using var conn = new NpgsqlConnection("Host=127.0.0.1;Port=5432;Username=postgres;Password=postgres;Database=fc_test");
-        conn.Open();
-        using var cmd = new NpgsqlCommand(sql, conn);
-        cmd.ExecuteNonQuery();
     }
 
     private static string Sqlite(string dir, string name, string table, string rows)

@@ -46,32 +46,9 @@ public class ConversionTests(ITestOutputHelper output)
         target.FillDbConnInfos();
         project.AssignPrimaryDatabase(target);
 
-        var fetch = new ConversionRequest();
-        fetch.SetExecutionOptions(new ExecutionOptions { NeverCountRecords = true });
-        fetch.SetTableSelection(TableSelection.All);
-        fetch.SetParallelScanner(true);
-        var fetched = await new TableReplicator(project, ReplicationOperation.MetadataFetch, fetch, CancellationToken.None, null)
-            .RunJobAsync().WaitAsync(TimeSpan.FromSeconds(60));
-        Assert.True(fetched.Ok, fetched.ErrorMessage);
-        // the overview's "select all"
-        foreach (var table in project.GetTables())
-        {
-            table.SetIsSelected(true);
-        }
-
         try
         {
-            var request = new ConversionRequest();
-            request.SetMaxWorkers(2);
-            request.SetExecutionOptions(new ExecutionOptions { NeverCountRecords = false });
-            request.SetTableSelection(TableSelection.Selected);
-            request.SetIdempotentDataCopy(true);
-            var replicator = new TableReplicator(project, ReplicationOperation.Conversion, request, CancellationToken.None, null);
-            var result = await replicator.RunJobAsync().WaitAsync(TimeSpan.FromSeconds(120));
-            foreach (var e in replicator.GetJob().GetSuccessMessages()) output.WriteLine($"ERR {e.Key}: {string.Join(" | ", e.Value)}");
-
-            Assert.True(result.Ok, result.ErrorMessage);
-            Assert.Empty(replicator.GetJob().GetSuccessMessages());
+            await FetchAndConvertAsync(project, table => true, output);
             // the record count before the copy, and the copied rows as the progress screen reads them
             var copied = project.GetTables().Single(table => table.Name.Name == orders);
             Assert.Equal((3L, 3L), (copied.GetTableOptions().RecordsRun, copied.Status.TableStatusResult().RecordsProcessed));
@@ -86,7 +63,38 @@ public class ConversionTests(ITestOutputHelper output)
         }
     }
 
-    private static object? PgScalar(string sql)
+    /// <summary>
+    /// The overview's metadata fetch and table selection, then the conversion as
+    /// ProgressViewModel.RunAsync starts it; the run ends ok and without errors.
+    /// </summary>
+    internal static async Task FetchAndConvertAsync(ReplicationProject3 project, Func<TableReplicationConfig, bool> selected, ITestOutputHelper output)
+    {
+        var fetch = new ConversionRequest();
+        fetch.SetExecutionOptions(new ExecutionOptions { NeverCountRecords = true });
+        fetch.SetTableSelection(TableSelection.All);
+        fetch.SetParallelScanner(true);
+        var fetched = await new TableReplicator(project, ReplicationOperation.MetadataFetch, fetch, CancellationToken.None, null)
+            .RunJobAsync().WaitAsync(TimeSpan.FromSeconds(60));
+        Assert.True(fetched.Ok, fetched.ErrorMessage);
+        foreach (var table in project.GetTables())
+        {
+            table.SetIsSelected(selected(table));
+        }
+
+        var request = new ConversionRequest();
+        request.SetMaxWorkers(project.GetProjectSettings().GetRowLimit());
+        request.SetExecutionOptions(new ExecutionOptions { NeverCountRecords = false });
+        request.SetTableSelection(TableSelection.Selected);
+        request.SetIdempotentDataCopy(true);
+        var replicator = new TableReplicator(project, ReplicationOperation.Conversion, request, CancellationToken.None, null);
+        var result = await replicator.RunJobAsync().WaitAsync(TimeSpan.FromSeconds(120));
+        foreach (var e in replicator.GetJob().GetSuccessMessages()) output.WriteLine($"ERR {e.Key}: {string.Join(" | ", e.Value)}");
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Empty(replicator.GetJob().GetSuccessMessages());
+    }
+
+    internal static object? PgScalar(string sql)
     {
         using var conn = new NpgsqlConnection(PgServer);
         conn.Open();

@@ -11,7 +11,7 @@ using Xunit.Abstractions;
 /// <summary>
 /// A conversion into MariaDB as the program runs it (metadata fetch, then ReplicationOperation.Conversion):
 /// the SQLite tables land in the MariaDB target's database with their rows, and the foreign key
-/// is created there.
+/// is created there; a PostgreSQL serial key table arrives with its key and its auto-increment.
 /// </summary>
 public class MariaDbConversionTests(ITestOutputHelper output)
 {
@@ -40,36 +40,10 @@ public class MariaDbConversionTests(ITestOutputHelper output)
         // the wizard's worker count with parallel workers on
         project.GetProjectSettings().SetRowLimit(2);
         await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(new ConnInfo { Type = EngineType.SQLite, Database = sourceFile }));
-        var target = new ConnInfo(EngineType.MariaDB) { Server = "127.0.0.1", Port = 3306, Username = "fc", Password = "fc", Database = "fc_test" };
-        target.FillDbConnInfos();
-        project.AssignPrimaryDatabase(target);
-
-        var fetch = new ConversionRequest();
-        fetch.SetExecutionOptions(new ExecutionOptions { NeverCountRecords = true });
-        fetch.SetTableSelection(TableSelection.All);
-        fetch.SetParallelScanner(true);
-        var fetched = await new TableReplicator(project, ReplicationOperation.MetadataFetch, fetch, CancellationToken.None, null)
-            .RunJobAsync().WaitAsync(TimeSpan.FromSeconds(60));
-        Assert.True(fetched.Ok, fetched.ErrorMessage);
-        // the overview's "select all"
-        foreach (var table in project.GetTables())
-        {
-            table.SetIsSelected(true);
-        }
-
         try
         {
-            var request = new ConversionRequest();
-            request.SetMaxWorkers(2);
-            request.SetExecutionOptions(new ExecutionOptions { NeverCountRecords = false });
-            request.SetTableSelection(TableSelection.Selected);
-            request.SetIdempotentDataCopy(true);
-            var replicator = new TableReplicator(project, ReplicationOperation.Conversion, request, CancellationToken.None, null);
-            var result = await replicator.RunJobAsync().WaitAsync(TimeSpan.FromSeconds(120));
-            foreach (var e in replicator.GetJob().GetSuccessMessages()) output.WriteLine($"ERR {e.Key}: {string.Join(" | ", e.Value)}");
-
-            Assert.True(result.Ok, result.ErrorMessage);
-            Assert.Empty(replicator.GetJob().GetSuccessMessages());
+            project.AssignPrimaryDatabase(MariaDb());
+            await ConversionTests.FetchAndConvertAsync(project, table => true, output);
             Assert.Equal(2L, Convert.ToInt64(MariaScalar($"select count(*) from {parents}")));
             Assert.Equal(3L, Convert.ToInt64(MariaScalar($"select count(*) from {children}")));
             Assert.Equal(1L, Convert.ToInt64(MariaScalar(
@@ -79,6 +53,42 @@ public class MariaDbConversionTests(ITestOutputHelper output)
         {
             MariaScalar($"drop table if exists {children}, {parents}");
         }
+    }
+
+    [Fact]
+    public async Task ASerialKeyTableFromPostgreSqlArrivesWithItsKeyAndAutoIncrement()
+    {
+        string serial = $"fc3m_ser_{Guid.NewGuid():N}"[..18];
+        ConversionTests.PgScalar($"create table public.{serial} (id serial primary key, n integer); insert into public.{serial} (n) values (5), (7)");
+        try
+        {
+            var project = new ReplicationProject3();
+            project.SetProjectUuid(Guid.NewGuid());
+            var source = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" };
+            source.FillDbConnInfos();
+            await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(source));
+            project.AssignPrimaryDatabase(MariaDb());
+            await ConversionTests.FetchAndConvertAsync(project, table => table.Name.Name == serial, output);
+
+            Assert.Equal(2L, Convert.ToInt64(MariaScalar($"select count(*) from {serial}")));
+            Assert.Equal("auto_increment", MariaScalar(
+                $"select extra from information_schema.columns where table_schema = 'fc_test' and table_name = '{serial}' and column_name = 'id'"));
+            // the primary key alone: the temporary key the column was created with is gone
+            Assert.Equal("PRIMARY", MariaScalar(
+                $"select group_concat(distinct index_name) from information_schema.statistics where table_schema = 'fc_test' and table_name = '{serial}'"));
+        }
+        finally
+        {
+            ConversionTests.PgScalar($"drop table if exists public.{serial}");
+            MariaScalar($"drop table if exists {serial}");
+        }
+    }
+
+    private static ConnInfo MariaDb()
+    {
+        var target = new ConnInfo(EngineType.MariaDB) { Server = "127.0.0.1", Port = 3306, Username = "fc", Password = "fc", Database = "fc_test" };
+        target.FillDbConnInfos();
+        return target;
     }
 
     private static object? MariaScalar(string sql)
