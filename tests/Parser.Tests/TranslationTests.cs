@@ -6,8 +6,7 @@ using Xunit;
 namespace Parser.Tests;
 
 /// <summary>
-/// T-SQL to and from Omni through AstConverter, on Omni trees that the Teradata front end builds
-/// (the T-SQL parsers are not built yet).
+/// T-SQL to and from Omni through AstConverter, on Omni trees that the Teradata front end builds.
 /// </summary>
 public class TranslationTests
 {
