@@ -15,12 +15,18 @@ public sealed partial class ReplicationTable {
   /// <summary>
   /// The CREATE TABLE statement of this table under the given target name: the selected columns'
   /// target definitions, then the generated table options (distribution, indexing, partitioning)
-  /// when there are any.
+  /// when there are any. A MySQL-family target takes an auto-increment column only with a key on
+  /// it, so there the column also gets the engine's temporary key, the one the DropMySqlTempIndexes
+  /// stage names.
   /// </summary>
   public string GetSourceSchema(IDatabase database, QualifiedName name) {
     createTableHeader = $"CREATE TABLE {database.Expanded(name)} (";
     string columns = GetSelectedColumns().Select(static column => column.TargetColumn2).Where(static column => column != null)
       .Select(column => column.Ddl(database, true)).Join("," + Environment.NewLine);
+    var incrementing = GetSelectedColumns().Select(static column => column.TargetColumn2).FirstOrDefault(static column => column?.Incrementing == true);
+    if (database.Engine is Meta.Engines.MySqlEngine engine && incrementing != null) {
+      columns += $",{Environment.NewLine}KEY {database.Expanded(engine.AutoIncrementIndexName(name))} ({database.Expanded(incrementing.Name)})";
+    }
     string options = GeneratedDdl.HasContent() ? Environment.NewLine + GeneratedDdl : null;
     return $"{createTableHeader}{Environment.NewLine}{columns}{Environment.NewLine}{GetSourceAlias()}){options}";
   }

@@ -217,6 +217,45 @@ public sealed class EngineJobTests : IDisposable
     }
 
     [Fact]
+    public async Task Conversion_MariaDbToPostgres_KeepsTheKeysOfAnAutoIncrementTableWithText()
+    {
+        // A text column sends the rows through INSERT statements, whose header asks PostgreSQL to
+        // take the source's keys for the identity column.
+        var table = $"{_id}_k";
+        _cleanup.Add($"drop table if exists {table}");
+        _cleanup.Add($"pg:drop table if exists public.{table}");
+        MariaExec($"create table {table} (id int auto_increment primary key, name varchar(20), note text); insert into {table} values (3, 'a', 'x'), (7, 'b', null)");
+        QualifiedName[] tables = [new(table)];
+
+        var project = NewProject(ReplicationProjectType.Conversion, MariaDb("fc_test"), Postgres(), tables);
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Equal("3a|7b", PgScalar($"select string_agg(id || name, '|' order by id) from {table}"));
+    }
+
+    [Fact]
+    public async Task Conversion_PostgresSerialToMariaDb_CreatesTheTableWithItsKeyAndAutoIncrement()
+    {
+        // MariaDB takes the auto-increment column only with a key on it, which the created table
+        // gets before the primary key is added.
+        var schema = _id;
+        var table = $"{_id}_s";
+        _cleanup.Add($"pg:drop schema if exists {schema} cascade");
+        _cleanup.Add($"drop table if exists {table}");
+        PgExec($"create schema {schema}; create table {schema}.{table} (id serial primary key, n integer); insert into {schema}.{table} (n) values (5), (7);");
+        QualifiedName[] tables = [new(schema, table)];
+
+        var project = NewProject(ReplicationProjectType.Conversion, Postgres(), MariaDb("fc_test"), tables);
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Equal(12m, Convert.ToDecimal(MariaScalar($"select sum(n) from {table}")));
+        Assert.Equal("auto_increment", MariaScalar($"select extra from information_schema.columns where table_schema = 'fc_test' and table_name = '{table}' and column_name = 'id'"));
+        Assert.Equal(1L, Convert.ToInt64(MariaScalar($"select count(*) from information_schema.statistics where table_schema = 'fc_test' and table_name = '{table}' and index_name = 'PRIMARY'")));
+    }
+
+    [Fact]
     public async Task Replication_TableMissingOnTheTarget_IsReportedAndTheOthersAreCopied()
     {
         string present = $"{_id}_present", missing = $"{_id}_missing";

@@ -223,7 +223,7 @@ public class Loader : global::System.IAsyncDisposable
         var targetColumnNames =
             string.Join(",", this.targetColumns.Select((c) => this.targetDb.Expanded(c.Name)));
 
-        insertSqlHeader = $"INSERT INTO {this.targetDb.Expanded(this.tableName)} ({targetColumnNames}) VALUES ";
+        insertSqlHeader = $"INSERT INTO {this.targetDb.Expanded(this.tableName)} ({targetColumnNames}) ";
 
         // Adds the overriding clause only when some target column is incrementing, so that the
         // source values are inserted instead of generated ones.
@@ -235,6 +235,8 @@ public class Loader : global::System.IAsyncDisposable
             }
         }
 
+        insertSqlHeader += Mode is LoadMode.Sequential or LoadMode.Query or LoadMode.DifferentialCopy ? "SELECT " : "VALUES ";
+
         switch (Mode)
         {
             // These modes use the SELECT form of the header, with UNION ALL joining rows and no
@@ -243,7 +245,6 @@ public class Loader : global::System.IAsyncDisposable
             case LoadMode.Query:
             case LoadMode.DifferentialCopy:
                 rowDelimiter = " UNION ALL";
-                insertSqlHeader += "SELECT ";
                 rowPrefix = "";
                 rowSufix = "";
                 break;
