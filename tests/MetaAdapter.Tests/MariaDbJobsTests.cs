@@ -109,4 +109,15 @@ public sealed class MariaDbJobsTests : IDisposable
         using var cmd = new MySqlCommand($"select count(*) from {_prefix}_parent", conn);
         Assert.Equal(1L, Convert.ToInt64(cmd.ExecuteScalar()));
     }
+
+    [Fact]
+    public void A_bit_value_is_written_as_a_closed_literal()
+    {
+        // MySqlConnector reads a bit column as ulong; its literal lacked the closing quote
+        var engine = Connect().Engine;
+        using var conn = new MySqlConnection(Admin);
+        conn.Open();
+        using var cmd = new MySqlCommand($"select {engine.SqlValue(new SimpleDataType(ColumnType.BIT), false, 5UL)} + 0", conn);
+        Assert.Equal(5L, Convert.ToInt64(cmd.ExecuteScalar()));
+    }
 }

@@ -177,4 +177,24 @@ public sealed class PostgresJobsTests : IDisposable
         Assert.Equal(["id", "parent_id", "amount"], db.FindTable(new QualifiedName(_schema, "child")).Columns.Select(c => c.Name));
         Assert.Contains(sizes, size => size.Name.Equals(new QualifiedName(_schema, "parent")) && size.Bytes > 0);
     }
+
+    [Fact]
+    public void Time_and_timestamptz_read_into_SQLite_text_keep_their_seconds_and_zone()
+    {
+        // Npgsql hands a TimeOnly and a UTC DateTime, which were formatted as 13:45 and a date without its zone
+        Exec($"create table {_schema}.times (t time, ts timestamptz); insert into {_schema}.times values ('13:45:10', '2024-01-02 03:04:05+00')");
+        var db = Connect();
+        db.FetchTables(false);
+        var times = db.FindTable(new QualifiedName(_schema, "times"));
+        db.FetchSingleTableColumns(times, false);
+        var target = Creator.NewDatabase(new ConnInfo(EngineType.SQLite) { Database = Path.Combine(Path.GetTempPath(), _schema + ".db") });
+        var mapping = new LoaderColumnMappingSet { Mappings = times.Columns.Select(c => new LoaderColumnMapping(new LoaderColumnInfo(c),
+            new LoaderColumnInfo { Name = c.Name, DataType = new SimpleDataType(target.Engine.SanitizedDataType(c.DataType)) })).ToArray() };
+        var names = mapping.GetSourceColumnNames();
+
+        using var reader = new TransformingReader(db.GetTableReader(times.Name, names, names.Select(db.Expanded)), mapping, db, target);
+
+        Assert.True(reader.Read());
+        Assert.Equal(["13:45:10.0000000", "2024-01-02T03:04:05.0000000Z"], [reader.GetValue(0), reader.GetValue(1)]);
+    }
 }

@@ -344,4 +344,23 @@ public sealed class EngineJobTests : IDisposable
         Assert.Single(b.ForeignKeys);
         Assert.Contains(b.Indexes, index => index.Name == "b_pkey");
     }
+
+    [Fact]
+    public async Task Conversion_PostgresToMariaDb_ReadsIntervalAndInetAsTheirTextFormOnce()
+    {
+        // The source expressions joined a text form to the column itself: the interval's join
+        // failed the table, the inet value arrived twice.
+        var schema = _id;
+        var table = $"{_id}_net";
+        _cleanup.Add($"pg:drop schema if exists {schema} cascade");
+        _cleanup.Add($"drop table if exists {table}");
+        PgExec($"create schema {schema}; create table {schema}.{table} (id integer primary key, span interval, addr inet); insert into {schema}.{table} values (1, '26 hours', '10.0.0.1');");
+        QualifiedName[] tables = [new(schema, table)];
+        var project = NewProject(ReplicationProjectType.Conversion, Postgres(), MariaDb("fc_test"), tables);
+
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Equal("93600|10.0.0.1/32", MariaScalar($"select concat(span, '|', addr) from {table}"));
+    }
 }

@@ -347,7 +347,7 @@ namespace Meta.Engines
 
             return dataType.Type switch
             {
-                ColumnType.BIT                  => value is ulong v ? @"b'" + System.Convert.ToString((long)v, 2) : base.SqlValue(dataType, notNull, value),
+                ColumnType.BIT                  => value is ulong v ? @"b'" + System.Convert.ToString((long)v, 2) + @"'" : base.SqlValue(dataType, notNull, value),
                 ColumnType.BINARY or
                 ColumnType.VARBINARY or
                 ColumnType.BLOB or

@@ -515,12 +515,12 @@ namespace MetaAdapter.Base.Readers
                         val = Encoding.UTF8.GetString(bytesText);
                         break;
                     }
-                    // The "o" round-trip format keeps the offset and the fractional seconds, which
-                    // the general Convert.ToString below would render in the current culture's
-                    // format.
-                    if (val is DateTimeOffset dtoValue)
+                    // The "o" round-trip format keeps the offset (Z for a UTC DateTime) and the
+                    // seconds with their fraction, which the general Convert.ToString below would
+                    // render in the current culture's format (a TimeOnly without its seconds).
+                    if (val is DateTimeOffset or DateTime { Kind: DateTimeKind.Utc } or TimeOnly)
                     {
-                        val = dtoValue.ToString("o", CultureInfo.InvariantCulture);
+                        val = ((IFormattable)val).ToString("o", CultureInfo.InvariantCulture);
                         break;
                     }
 

@@ -1949,9 +1949,8 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 	{
 		// Adjusts the base expression per type. DECIMAL above precision 28 is cast with a reduced
 		// scale of min(28, max(0, scale − (precision − 28))): 38,10 gives numeric(38, 0) and 30,5
-		// gives numeric(30, 3). Spatial, network and interval values join a text form with the
-		// original, where intervals use epoch seconds. With collate set, text columns get collate
-		// "C".
+		// gives numeric(30, 3). Spatial, network and interval values are read as their text form,
+		// where intervals use epoch seconds. With collate set, text columns get collate "C".
 		var content = base.SqlExpressionColumnStringContent(columnName, columnDataType, targetNotNull, collate);
 
 		return columnDataType.ColumnType switch
@@ -1959,12 +1958,12 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 			ColumnType.Unknown => content,
 			ColumnType.DECIMAL => columnDataType.Precision <= 28 ? content :
 				$"{content}::numeric({columnDataType.Precision}, {Math.Min(28, Math.Max(0, columnDataType.Scale - (columnDataType.Precision - 28)))})",
-			ColumnType.GEOGRAPHY => $"ST_AsText({content}) || {content}",
-			ColumnType.GEOMETRY => $"ST_AsText({content}) || {content}",
-			ColumnType.CIDR_pg => $"({content})::text || {content}",
-			ColumnType.INET_pg => $"({content})::text || {content}",
-			ColumnType.MACADDR_pg => $"({content})::text || {content}",
-			ColumnType.INTERVAL => $"extract(epoch from {content}) || {content}",
+			ColumnType.GEOGRAPHY => $"ST_AsText({content})",
+			ColumnType.GEOMETRY => $"ST_AsText({content})",
+			ColumnType.CIDR_pg => $"({content})::text",
+			ColumnType.INET_pg => $"({content})::text",
+			ColumnType.MACADDR_pg => $"({content})::text",
+			ColumnType.INTERVAL => $"extract(epoch from {content})",
 			_ => collate && columnDataType.ColumnType.IsText() ? $"{content} collate \"C\"" : content
 		};
 	}
