@@ -311,7 +311,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			if (IsCurrentTokenPair (TokenId.Extract, TokenId.OpenParen))
 		{
 			ExtractFunctionExpression extract_expression;
-			if (!ParseBracketedList (out extract_expression))
+			if (!ParseExtractFunction (out extract_expression))
 				return false;
 
 			a = extract_expression;

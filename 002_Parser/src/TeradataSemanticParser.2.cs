@@ -227,27 +227,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             }
         }
 
-        // ON must be followed by COMMIT, then DELETE or PRESERVE, then ROWS; any other word there
-        // fails.
-        if (PeekTokenKind() == TokenId.On)
-        {
-            Advance();
-            if (!ExpectToken(TokenId.Commit)) return false;
-            switch (PeekTokenKind())
-            {
-                case TokenId.Delete:
-                    Advance();
-                    node.SetOnCommitRows(OnCommitRowsType.Delete);
-                    break;
-                case TokenId.Preserve:
-                    Advance();
-                    node.SetOnCommitRows(OnCommitRowsType.Preserve);
-                    break;
-                default:
-                    return false;
-            }
-            if (!ExpectToken(TokenId.Rows)) return false;
-        }
+        if (!ParseOnCommitRows(node)) return false;
 
         // AS takes either a parenthesized select, stored in Partition, or an object name, stored
         // in Owner; nothing else is accepted.
@@ -314,7 +294,40 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             }
         }
 
+        // ON COMMIT may also come last, after the AS part and its index options.
+        if (!ParseOnCommitRows(node)) return false;
+
         node.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>
+    /// ON COMMIT DELETE|PRESERVE ROWS into OnCommitRows; true with nothing consumed when ON is not
+    /// next.
+    /// </summary>
+    private bool ParseOnCommitRows(CreateTableStatement5 node)
+    {
+        // ON must be followed by COMMIT, then DELETE or PRESERVE, then ROWS; any other word there
+        // fails.
+        if (PeekTokenKind() == TokenId.On)
+        {
+            Advance();
+            if (!ExpectToken(TokenId.Commit)) return false;
+            switch (PeekTokenKind())
+            {
+                case TokenId.Delete:
+                    Advance();
+                    node.SetOnCommitRows(OnCommitRowsType.Delete);
+                    break;
+                case TokenId.Preserve:
+                    Advance();
+                    node.SetOnCommitRows(OnCommitRowsType.Preserve);
+                    break;
+                default:
+                    return false;
+            }
+            if (!ExpectToken(TokenId.Rows)) return false;
+        }
         return true;
     }
 

@@ -763,7 +763,6 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		a = new SubqueryExpression(LookAheadToken.TextRange);
 		Parser.Teradata.Ast.Expression e1 = null;
 		Parser.Teradata.Ast.Expression e2 = null;
-		ColumnList2 be1 = null;
 		QualifiedNameExpression be2 = null;
 
 		if (PeekTokenKind() == TokenId.With)
@@ -866,9 +865,11 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			}
 			else if (IsCurrentToken(TokenId.Sample))
 			{
-				if (!ParseRankingClause(out ColumnList2 t6))
+				// ParseSampleClause reads what follows SAMPLE; its node is the query's Limit.
+				Advance();
+				if (!ParseSampleClause(out SelectQueryNode t6))
 					return false;
-				be1 = t6;
+				t3.Limit = t6;
 			}
 			else if (IsCurrentToken(TokenId.Sampleid))
 			{

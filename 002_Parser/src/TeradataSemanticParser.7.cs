@@ -1146,8 +1146,9 @@ private bool ParseStatement2(out Statement result)  {
               break;
             default:
               innerKind = PeekTokenKind();
-              // Begin and End share one parser, which decides between them itself.
-              if (innerKind == TokenId.Begin || innerKind == TokenId.End)
+              // Begin and End, and their short forms BT and ET, share one parser, which decides
+              // between them itself.
+              if (innerKind == TokenId.Begin || innerKind == TokenId.End || innerKind == TokenId.Bt || innerKind == TokenId.Et)
               {
                 isMatch = true;
               }

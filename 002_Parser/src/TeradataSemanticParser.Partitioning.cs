@@ -69,7 +69,8 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
     private bool MatchTableFunctionPrefix(out int nameLength, short tokenId)
     {
         nameLength = 0;
-        if (!IsNamePart((TokenId)GetLookAheadTokenId(0)))
+        // EXTRACT ( is no function name: ParsePrimaryExpression reads it with ParseExtractFunction.
+        if (!IsNamePart((TokenId)GetLookAheadTokenId(0)) || IsCurrentToken(TokenId.Extract))
             return false;
         var position = 1;
         while (GetLookAheadTokenId(position) == (short)TokenId.Dot && IsNamePart((TokenId)GetLookAheadTokenId(position + 1)))

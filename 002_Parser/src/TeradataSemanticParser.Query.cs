@@ -128,12 +128,13 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
     }
 
     /// <summary>
-    /// An expression with an optional alias; the caller keeps the expression, so the alias is
-    /// consumed and left out.
+    /// An expression, with the parenthesized phrase ParseExpressionWithAlias reads after it (a
+    /// data type, FORMAT, TITLE, NAMED), and an optional alias; the caller keeps the expression,
+    /// so the alias is consumed and left out.
     /// </summary>
     private bool ParseAliasedExpression(out Expression result)
     {
-        if (!ParseOrExpression(out result)) return false;
+        if (!ParseExpressionWithAlias(out result)) return false;
         TryParseAlias(out _);
         return true;
     }

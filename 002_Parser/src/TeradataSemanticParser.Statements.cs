@@ -201,11 +201,19 @@ internal sealed partial class TeradataSemanticParser
 {
     /// <summary>
     /// BEGIN or END followed by TRANSACTION, QUERY LOGGING, LOGGING, ISOLATED LOADING or
-    /// REQUEST; the kind goes to the node and the options after it stay in the source.
+    /// REQUEST, or BT or ET (BEGIN and END TRANSACTION); the kind goes to the node and the
+    /// options after it stay in the source.
     /// </summary>
     private bool TryParseBeginOrEndStatement(out BlockNode3 statement)
     {
         statement = new BlockNode3(LookAheadToken.TextRange);
+        if (IsCurrentToken(TokenId.Bt) || IsCurrentToken(TokenId.Et))
+        {
+            Advance();
+            statement.SetBeginEndKind(BeginEndKind.Transaction);
+            statement.EndOffset = Token.EndOffset;
+            return true;
+        }
         if (!IsCurrentToken(TokenId.Begin) && !IsCurrentToken(TokenId.End)) return false;
         Advance();
         switch (PeekTokenKind())

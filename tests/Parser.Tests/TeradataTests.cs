@@ -104,4 +104,64 @@ public class TeradataTests
             result.Grants.Select(g => (g.Action, g.Privilege, g.GranteeName)));
         Assert.All(result.Grants, g => Assert.Equal("shop.items", g.ObjectName));
     }
+
+    // issue 27: EXTRACT(field FROM source) reads in the select list and in WHERE
+    [Fact]
+    public void Extract_with_a_field_reads_wherever_it_stands()
+    {
+        var unit = Parser.Teradata.Api.ParseScript(
+            "SELECT EXTRACT(YEAR FROM dt) FROM shop.items;\nSELECT id FROM shop.items WHERE EXTRACT(MONTH FROM dt) = 3;");
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal([Parser.Teradata.ExtractField.Year, Parser.Teradata.ExtractField.Month],
+            unit.Statements.SelectMany(Parser.Base.Helper.FindNodes<ExtractFunctionExpression>).Select(e => e.GetField()));
+    }
+
+    // issue 27: SAMPLE after the FROM list keeps its sizes
+    [Fact]
+    public void Sample_clause_keeps_its_sizes()
+    {
+        var unit = Parser.Teradata.Api.ParseScript(
+            "SELECT id FROM shop.items SAMPLE 10;\nSELECT id FROM shop.items SAMPLE 0.25;\nSELECT id FROM shop.items SAMPLE 10, 20;");
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal([1, 1, 2],
+            unit.Statements.Cast<SubquerySelectStatement>().Select(s => s.Query.QueryBlock.Limit.LeftExpressions.Count));
+    }
+
+    // issue 27: BT and ET are BEGIN TRANSACTION and END TRANSACTION
+    [Fact]
+    public void Bt_and_et_read_as_transaction_statements()
+    {
+        var unit = Parser.Teradata.Api.ParseScript("BT;\nET;");
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal([Parser.Teradata.BeginEndKind.Transaction, Parser.Teradata.BeginEndKind.Transaction],
+            unit.Statements.Cast<BlockNode3>().Select(s => s.GetBeginEndKind()));
+    }
+
+    // issue 27: ON COMMIT after AS (query) WITH [NO] DATA and the index clause after it
+    [Fact]
+    public void On_commit_reads_after_with_data()
+    {
+        var unit = Parser.Teradata.Api.ParseScript(
+            "CREATE VOLATILE TABLE vt AS (SELECT id FROM shop.items) WITH DATA ON COMMIT PRESERVE ROWS;\n"
+            + "CREATE VOLATILE TABLE vt AS (SELECT id FROM shop.items) WITH NO DATA ON COMMIT PRESERVE ROWS;\n"
+            + "CREATE VOLATILE TABLE vt AS (SELECT id FROM shop.items) WITH DATA PRIMARY INDEX (id) ON COMMIT PRESERVE ROWS;");
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal(3, unit.Statements.Count);
+        Assert.All(unit.Statements.Cast<CreateTableStatement5>(),
+            s => Assert.Equal(Parser.Teradata.OnCommitRowsType.Preserve, s.GetOnCommitRows()));
+    }
+
+    // issue 27: the FORMAT phrase in parentheses after a select item
+    [Fact]
+    public void Format_phrase_after_a_select_item_reads()
+    {
+        var unit = Parser.Teradata.Api.ParseScript("SELECT id (FORMAT '999') FROM shop.items;");
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.IsType<SubquerySelectStatement>(Assert.Single(unit.Statements));
+    }
 }
