@@ -187,7 +187,7 @@ internal sealed partial class AlterStatementParser
     {
         defaultValue = new NotForReplicationClause(LookAheadToken.TextRange);
         if (!TryConsumeToken(TokenId.Default)) return false;
-        if (!ParseOrExpression(out SqlExpression value)) return false;
+        if (!ParseComparisonExpression(out SqlExpression value)) return false;
         defaultValue.Option = value;
         if (AheadIsTokenSequence(TokenId.With, TokenId.Values))
             Advance(2);

@@ -179,14 +179,15 @@ internal sealed partial class AlterStatementParser
         return true;
     }
 
-	// from AlterStatementParser2 (AlterStatementParser2.Private.cs); the column-level form starts at REFERENCES
+	// from AlterStatementParser2 (AlterStatementParser2.Private.cs); the column-level form starts at
+	// [FOREIGN KEY] REFERENCES
     /// <summary>
     /// Parses FOREIGN KEY (cols) REFERENCES table [(cols)], then any number of ON DELETE or ON
     /// UPDATE actions and an optional NOT FOR REPLICATION. For FOREIGN KEY (a, b) REFERENCES dbo.T
     /// (x, y) ON DELETE CASCADE NOT FOR REPLICATION the node gets Columns [a, b], ReferencedTable
     /// dbo.T, ReferencedColumns [x, y], delete action Cascade and the replication flag set. The two
-    /// column lists are not compared in length here. A column constraint may start at REFERENCES,
-    /// with no FOREIGN KEY (cols) before it; Columns then stays empty.
+    /// column lists are not compared in length here. A column constraint may start at REFERENCES or
+    /// FOREIGN KEY REFERENCES, with no (cols) before it; Columns then stays empty.
     /// </summary>
     private bool ParseForeignKeyConstraint(out ForeignKeyConstraint a)
     {
@@ -201,6 +202,8 @@ internal sealed partial class AlterStatementParser
         a.SetDeleteAction(Parser.TSQL.Base.ForeignKeyAction.Undefined);
         a.SetUpdateAction(Parser.TSQL.Base.ForeignKeyAction.Undefined);
 
+        if (AheadIsTokenSequence(Parser.TSQL.Base.TokenId.Foreign, Parser.TSQL.Base.TokenId.Key, Parser.TSQL.Base.TokenId.References))
+            Advance(2);
         if (GetLookAheadTokenKind() != Parser.TSQL.Base.TokenId.References)
         {
             if (!TryConsumeToken(Parser.TSQL.Base.TokenId.Foreign)) { return false; }

@@ -175,7 +175,7 @@ internal partial class AlterStatementParser2
         {
             case TokenId.Default:
                 Advance();
-                if (!ParseOrExpression(out SqlExpression value)) return false;
+                if (!ParseExpressionPrecedence4(out SqlExpression value)) return false;
                 constraint.SetConstraintType(ColumnConstraintType.Default);
                 constraint.Reference = new NotForReplicationClause(value.TextRange) { Option = value };
                 break;

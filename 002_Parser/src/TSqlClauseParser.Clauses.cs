@@ -897,7 +897,7 @@ internal sealed partial class TSqlClauseParser
             }
             else if (TryConsumeToken(TokenId.Default))
             {
-                if (!ParseOrExpression(out SqlExpression value)) return false;
+                if (!ParseValueExpression(out SqlExpression value)) return false;
                 column.OptionsNode = value;
                 continue;
             }

@@ -266,4 +266,15 @@ public class FabricTests
         Assert.Contains("orders" + asKeyword + "o", text);
         Assert.Contains("customers" + asKeyword + "c", text);
     }
+
+    // issue 27: a column's DEFAULT may stand before NOT NULL
+    [Fact]
+    public void Create_table_reads_a_default_before_not_null()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript("CREATE TABLE dbo.c (flag BIT DEFAULT 0 NOT NULL)");
+
+        var column = Assert.Single(Assert.IsType<CreateTableStatement3>(Assert.Single(unit.Statements)).Columns).DefaultValue;
+        Assert.Equal(NullabilityType.NotNull, column.GetNullability());
+        Assert.Equal(ColumnConstraintType.Default, Assert.Single(column.Options).GetConstraintType());
+    }
 }

@@ -256,4 +256,27 @@ public class SqlServerTests
             [SequenceItemType.StartWith, SequenceItemType.Increment, SequenceItemType.NoMinValue, SequenceItemType.NoMaxValue, SequenceItemType.NoCache, SequenceItemType.NoCycle],
             sequence.OptionList.Select(o => o.GetItemKind()));
     }
+
+    // issue 27: a column's DEFAULT may stand before NOT NULL, bare or in parentheses
+    [Fact]
+    public void Create_table_reads_a_default_before_not_null()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("CREATE TABLE dbo.c (flag BIT DEFAULT 0 NOT NULL, code INT DEFAULT (0) NOT NULL)");
+
+        var columns = Assert.IsType<CreateTableStatement7>(Assert.Single(unit.Statements)).GetColumns();
+        Assert.Equal([NullabilityType.NotNull, NullabilityType.NotNull], columns.Select(c => c.GetNullability()));
+        Assert.IsType<NumericLiteral>(Assert.Single(columns[0].Options).Reference.Option);
+    }
+
+    // issue 27: the column form of FOREIGN KEY has no column list
+    [Fact]
+    public void Create_table_reads_a_column_foreign_key()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("CREATE TABLE dbo.b (a_id INT CONSTRAINT fk FOREIGN KEY REFERENCES dbo.a(id))");
+
+        var column = Assert.Single(Assert.IsType<CreateTableStatement7>(Assert.Single(unit.Statements)).GetColumns());
+        var constraint = Assert.IsType<ColumnConstraint3>(Assert.Single(column.Options));
+        Assert.Equal(("fk", ColumnConstraintType.ForeignKey), (constraint.Expression.ObjectIdentifier.Name, constraint.GetConstraintType()));
+        Assert.Equal(("a", "id"), (constraint.CheckExpression.ReferencedTable.ObjectIdentifier.Name, Assert.Single(constraint.CheckExpression.ReferencedColumns).Name));
+    }
 }

@@ -299,4 +299,15 @@ public class SynapseTests
         var source = Assert.Single(Assert.IsType<SelectStatement>(statements[1]).SelectClause.Body.Query.GroupByClause.TableSources);
         Assert.Equal(TableSourceType.OpenJson, source.GetSourceType());
     }
+
+    // issue 27: an added column's DEFAULT may stand before NOT NULL
+    [Fact]
+    public void Alter_table_add_reads_a_default_before_not_null()
+    {
+        var unit = Parser.TSQL.Synapse.Api.ParseScript("ALTER TABLE dbo.c ADD flag BIT DEFAULT 0 NOT NULL");
+
+        var column = Assert.Single(Assert.IsType<AlterTableStatement3>(Assert.Single(unit.Statements)).ConstraintItems).Options;
+        Assert.IsType<NumericLiteral>(column.OptionsNode);
+        Assert.Equal(AlterTableColumnDefinitionItemType.NotNull, Assert.Single(column.HeaderItems).GetAlterItemType());
+    }
 }
