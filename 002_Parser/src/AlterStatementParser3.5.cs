@@ -361,7 +361,8 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 									break;
 								}
 
-								if (AheadIsIdentifier() || GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Multiplication)
+								if (AheadIsIdentifier() || GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Multiplication
+									|| GetLookAheadTokenKind() is Parser.TSQL.Base.TokenId.Coalesce or Parser.TSQL.Base.TokenId.Nullif && AheadTwoIs(Parser.TSQL.Base.TokenId.OpenParen))
 								{
 									if (!ParseNameOperand(out SqlExpression nameOperand)) return false;
 									constant = nameOperand;

@@ -715,7 +715,7 @@ internal sealed partial class AlterStatementParser3
 
 
     // ported from TSqlClauseParser (TSqlClauseParser.13.cs)
-    /// <summary>Parses FOREIGN KEY ( column [ ,...n ] ) REFERENCES table [ ( column [ ,...n ] ) ] [ ON { DELETE | UPDATE } action ]... [ NOT FOR REPLICATION ]</summary>
+    /// <summary>Parses [ FOREIGN KEY ( column [ ,...n ] ) ] REFERENCES table [ ( column [ ,...n ] ) ] [ ON { DELETE | UPDATE } action ]... [ NOT FOR REPLICATION ]</summary>
     private bool ParseForeignKeyConstraint(out ForeignKeyConstraint constraint)
     {
         // The node starts at the lookahead's range. If any step below fails, the method returns
@@ -723,29 +723,34 @@ internal sealed partial class AlterStatementParser3
         // stay consumed.
         constraint = new ForeignKeyConstraint(LookAheadToken.TextRange);
 
-        if (!TryConsumeToken(TokenId.Foreign))
-            return false;
-        if (!TryConsumeToken(TokenId.Key))
-            return false;
-        if (!TryConsumeToken(TokenId.OpenParen))
-            return false;
-
-        if (!ParseIdentifier2(out var column))
-            return false;
-        constraint.Columns.Add(column);
-        // The local column list needs at least one entry. Each comma must be followed by another
-        // name, so a list ending in a comma fails at the next ParseVariableOrIdentifier.
-        while (GetLookAheadTokenKind() == TokenId.Comma)
+        // A column constraint may start at REFERENCES, with no FOREIGN KEY (cols) before it;
+        // Columns then stays empty.
+        if (GetLookAheadTokenKind() != TokenId.References)
         {
-            if (!TryConsumeToken(TokenId.Comma))
+            if (!TryConsumeToken(TokenId.Foreign))
                 return false;
-            if (!ParseIdentifier2(out var nextColumn))
+            if (!TryConsumeToken(TokenId.Key))
                 return false;
-            constraint.Columns.Add(nextColumn);
-        }
+            if (!TryConsumeToken(TokenId.OpenParen))
+                return false;
 
-        if (!TryConsumeToken(TokenId.CloseParen))
-            return false;
+            if (!ParseIdentifier2(out var column))
+                return false;
+            constraint.Columns.Add(column);
+            // The local column list needs at least one entry. Each comma must be followed by another
+            // name, so a list ending in a comma fails at the next ParseVariableOrIdentifier.
+            while (GetLookAheadTokenKind() == TokenId.Comma)
+            {
+                if (!TryConsumeToken(TokenId.Comma))
+                    return false;
+                if (!ParseIdentifier2(out var nextColumn))
+                    return false;
+                constraint.Columns.Add(nextColumn);
+            }
+
+            if (!TryConsumeToken(TokenId.CloseParen))
+                return false;
+        }
         if (!TryConsumeToken(TokenId.References))
             return false;
 

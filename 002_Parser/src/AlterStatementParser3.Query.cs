@@ -113,7 +113,7 @@ internal sealed partial class AlterStatementParser3
     /// <summary>
     /// A name in an expression: a column reference (the multi-part name itself), the "*" of a
     /// select list (a name whose one part is "*"), or, when "(" follows, a call (QueryOptionsNode)
-    /// whose arguments ParseCallArguments reads.
+    /// whose arguments ParseCallArguments reads; COALESCE or NULLIF is the name of such a call.
     /// </summary>
     private bool ParseNameOperand(out SqlExpression operand)
     {
@@ -125,7 +125,14 @@ internal sealed partial class AlterStatementParser3
             operand = new FullyQualifiedNameNode(Token.TextRange) { ObjectIdentifier = new SimpleName(TokenText, Token.TextRange) };
             return true;
         }
-        if (!ParseMultipartName(out FullyQualifiedNameNode name)) return false;
+        FullyQualifiedNameNode name;
+        // COALESCE and NULLIF are reserved words called as plain functions by name.
+        if (GetLookAheadTokenKind() is TokenId.Coalesce or TokenId.Nullif)
+        {
+            Advance();
+            name = new FullyQualifiedNameNode(Token.TextRange) { ObjectIdentifier = new SimpleName(TokenText, Token.TextRange) };
+        }
+        else if (!ParseMultipartName(out name)) return false;
         if (GetLookAheadTokenKind() != TokenId.OpenParen)
         {
             operand = name;

@@ -82,7 +82,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
     /// <summary>
     /// Converts an Omni column constraint into a ColumnDefinition2, storing each part in the slot
     /// that ToOmniColumnConstraint reads it back from. The constraint name goes into Expression
-    /// (null when unnamed). Any Omni kind other than these five throws ArgumentOutOfRangeException.
+    /// (null when unnamed). Any Omni kind other than these six throws ArgumentOutOfRangeException.
     /// </summary>
     internal ColumnDefinition2 ToTsqlColumnConstraint(Parser.Omni.Ast.ColumnConstraint a)
     {
@@ -163,6 +163,14 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 checkExpression.Operand = TranslateExpression(a.CheckExpression);
                 checkExpression.SetFlagged(false);
                 result.DataType = checkExpression;
+                break;
+
+            // A default given as a constraint (as Teradata gives it) becomes a Default option, as
+            // a Default attribute does in WithColumnConstraints.
+            case Parser.Omni.ColumnConstraintType.Default:
+                result.Expression = ToInternalFullName(a.Name?.AsFullName());
+                result.SetConstraintType(Parser.TSQL.Base.ColumnConstraintType.Default);
+                result.Reference = new NotForReplicationClause(a.TextRange) { Option = TranslateExpression(a.Default) };
                 break;
 
             default:

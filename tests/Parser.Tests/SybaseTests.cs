@@ -111,6 +111,20 @@ public class SybaseTests
     }
 
     [Fact]
+    public void A_Teradata_create_table_with_a_column_default_goes_through_Omni_to_a_Sybase_default()
+    {
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript(
+            "CREATE MULTISET TABLE shop.items (item_id INTEGER NOT NULL, price DECIMAL(9,2) DEFAULT 0);");
+
+        var back = Parser.TSQL.Sybase.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
+
+        var price = Assert.IsType<CreateTableStatement4>(back.Statements[0]).GetColumnDefinitions()[1];
+        var option = Assert.Single(price.Options);
+        Assert.Equal(ColumnConstraintType.Default, option.GetConstraintType());
+        Assert.Equal("0", Assert.IsType<NumericLiteral>(option.Reference.Option).GetName());
+    }
+
+    [Fact]
     public void Transaction_cursor_and_block_statements_parse_as_their_nodes()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript(
@@ -298,6 +312,26 @@ public class SybaseTests
         Assert.Equal("CURRENT_TIMESTAMP", Assert.IsType<WrappedExpressionNode>(items[2].Value).Inner9.Name);
         var condition = Assert.IsType<WrappedNode5>(Assert.IsType<IfElseStatement>(unit.Statements[2]).Condition);
         Assert.Equal("qty", condition.Inner7.ObjectIdentifier.Name);
+    }
+
+    [Fact]
+    public void ParseScript_reads_coalesce_and_nullif_as_calls()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("SELECT COALESCE(qty, 2), NULLIF(qty, 0) FROM dbo.b");
+
+        var items = Assert.IsType<SelectStatement>(Assert.Single(unit.Statements)).SelectClause.Body.Query.SelectClause.Nodes.Cast<AssignmentNode2>();
+        Assert.Equal([("COALESCE", 2), ("NULLIF", 2)], items.Select(i => Assert.IsType<QueryOptionsNode>(i.Value)).Select(c => (c.Name.ObjectIdentifier.Name, c.Options.Count)));
+    }
+
+    [Fact]
+    public void ParseScript_reads_a_column_level_reference_with_and_without_a_column_list()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE TABLE dbo.b (id INT NOT NULL, a_id INT REFERENCES dbo.a(id))\nGO\nCREATE TABLE dbo.c (a_id INT REFERENCES dbo.a)");
+
+        var columns = unit.Statements.OfType<CreateTableStatement4>().Select(t => t.GetColumnDefinitions().Last()).ToList();
+        Assert.Equal(2, columns.Count);
+        Assert.All(columns, c => Assert.Equal(ColumnConstraintType.ForeignKey, Assert.Single(c.Options).GetConstraintType()));
     }
 
     [Fact]
