@@ -487,9 +487,11 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 case Parser.TSQL.Base.TokenId.Multiplication:
                 case Parser.TSQL.Base.TokenId.RealLiteral:
                 case Parser.TSQL.Base.TokenId.Case:
+                case Parser.TSQL.Base.TokenId.Coalesce:
                 case Parser.TSQL.Base.TokenId.Current_Timestamp:
                 case Parser.TSQL.Base.TokenId.Current_User:
                 case Parser.TSQL.Base.TokenId.Null:
+                case Parser.TSQL.Base.TokenId.Nullif:
                 case Parser.TSQL.Base.TokenId.Session_User:
                 case Parser.TSQL.Base.TokenId.System_User:
                 case Parser.TSQL.Base.TokenId.User:

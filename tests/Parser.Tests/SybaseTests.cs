@@ -317,10 +317,12 @@ public class SybaseTests
     [Fact]
     public void ParseScript_reads_coalesce_and_nullif_as_calls()
     {
-        var unit = Parser.TSQL.Sybase.Api.ParseScript("SELECT COALESCE(qty, 2), NULLIF(qty, 0) FROM dbo.b");
+        var unit = Parser.TSQL.Sybase.Api.ParseScript("SELECT COALESCE(qty, 2), NULLIF(qty, 0) FROM dbo.b WHERE qty > NULLIF(qty, 1)");
 
-        var items = Assert.IsType<SelectStatement>(Assert.Single(unit.Statements)).SelectClause.Body.Query.SelectClause.Nodes.Cast<AssignmentNode2>();
-        Assert.Equal([("COALESCE", 2), ("NULLIF", 2)], items.Select(i => Assert.IsType<QueryOptionsNode>(i.Value)).Select(c => (c.Name.ObjectIdentifier.Name, c.Options.Count)));
+        var query = Assert.IsType<SelectStatement>(Assert.Single(unit.Statements)).SelectClause.Body.Query;
+        var calls = query.SelectClause.Nodes.Cast<AssignmentNode2>().Select(i => i.Value)
+            .Append(Assert.IsType<BinaryExpression2>(query.HavingClause.Expression).Right).Select(Assert.IsType<QueryOptionsNode>);
+        Assert.Equal([("COALESCE", 2), ("NULLIF", 2), ("NULLIF", 2)], calls.Select(c => (c.Name.ObjectIdentifier.Name, c.Options.Count)));
     }
 
     [Fact]
