@@ -188,7 +188,7 @@ internal sealed partial class AlterStatementParser
                     item.Default = constraintName;
                 }
                 Advance();
-                if (!ParseOrExpression(out SqlExpression value)) return false;
+                if (!ParseComparisonExpression(out SqlExpression value)) return false;
                 item.Column = value;
                 item.SetAlterItemType(AlterTableColumnDefinitionItemType.Default);
             }

@@ -257,15 +257,18 @@ public class SqlServerTests
             sequence.OptionList.Select(o => o.GetItemKind()));
     }
 
-    // issue 27: a column's DEFAULT may stand before NOT NULL, bare or in parentheses
+    // issue 27: a column's DEFAULT may stand before NOT NULL, bare or in parentheses, also in ALTER TABLE ADD
     [Fact]
     public void Create_table_reads_a_default_before_not_null()
     {
-        var unit = Parser.TSQL.SqlServer.Api.ParseScript("CREATE TABLE dbo.c (flag BIT DEFAULT 0 NOT NULL, code INT DEFAULT (0) NOT NULL)");
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("CREATE TABLE dbo.c (flag BIT DEFAULT 0 NOT NULL, code INT DEFAULT (0) NOT NULL);\n"
+            + "ALTER TABLE dbo.c ADD f2 BIT DEFAULT 0 NOT NULL;");
 
-        var columns = Assert.IsType<CreateTableStatement7>(Assert.Single(unit.Statements)).GetColumns();
+        var columns = Assert.IsType<CreateTableStatement7>(unit.Statements[0]).GetColumns();
         Assert.Equal([NullabilityType.NotNull, NullabilityType.NotNull], columns.Select(c => c.GetNullability()));
         Assert.IsType<NumericLiteral>(Assert.Single(columns[0].Options).Reference.Option);
+        var added = Assert.Single(Assert.IsType<AlterTableStatement3>(unit.Statements[1]).ConstraintItems).Options;
+        Assert.Equal([AlterTableColumnDefinitionItemType.Default, AlterTableColumnDefinitionItemType.NotNull], added.HeaderItems.Select(i => i.GetAlterItemType()));
     }
 
     // issue 27: the column form of FOREIGN KEY has no column list
