@@ -374,7 +374,8 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
     /// Converts an Omni CREATE TABLE into one Sybase table node: each column becomes a
     /// ColumnDefinition item (ToTsqlColumnDefinition) and each PRIMARY KEY or UNIQUE constraint a
     /// Constraint item holding a ProcedureStatement, the shapes ToOmniCreateTable reads back.
-    /// Indexes and other table constraints have no Sybase translation here and throw.
+    /// Index items are left out, as the warehouse transformer leaves them; other table constraints
+    /// have no Sybase translation here and throw.
     /// </summary>
     internal CreateTableStatement4[] ToTsqlCreateTable(Parser.Omni.Ast.CreateTable a)
     {
@@ -387,6 +388,8 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 table.Columns.Add(ToTsqlColumnDefinition(item.Column));
                 continue;
             }
+            if (item.Type == Parser.Omni.CreateTableItemType.Index)
+                continue;
             var constraint = item.TableConstraint;
             if (item.Type != Parser.Omni.CreateTableItemType.TableConstraint
                 || constraint.Type is not (Parser.Omni.TableConstraintType.PrimaryKey or Parser.Omni.TableConstraintType.Unique))

@@ -114,7 +114,7 @@ public class SybaseTests
     public void A_Teradata_create_table_with_a_column_default_goes_through_Omni_to_a_Sybase_default()
     {
         var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript(
-            "CREATE MULTISET TABLE shop.items (item_id INTEGER NOT NULL, price DECIMAL(9,2) DEFAULT 0);");
+            "CREATE MULTISET TABLE shop.items (item_id INTEGER NOT NULL, price DECIMAL(9,2) DEFAULT 0) UNIQUE PRIMARY INDEX (item_id);");
 
         var back = Parser.TSQL.Sybase.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
 
