@@ -251,11 +251,12 @@ internal sealed class CaseNode : Parser.TSQL.Base.Ast.Statement
 internal sealed class BlockNode3 : Parser.Teradata.Ast.Statement
 {
     /// <summary>
-    /// These four settings are plain values reached through Get/Set methods rather than [Child]
+    /// These five settings are plain values reached through Get/Set methods rather than [Child]
     /// properties. AcceptChildren never visits them, and they keep their default (false or the
-    /// enum's zero value) until set.
+    /// enum's zero value) until set. IsEnd tells END (or ET) from BEGIN (or BT).
     /// </summary>
     private bool atomic;
+    private bool isEnd;
     private Parser.Teradata.BeginEndKind beginEndKind;
     private bool noRecompute;
     private bool rowStore;
@@ -283,6 +284,10 @@ internal sealed class BlockNode3 : Parser.Teradata.Ast.Statement
     {
         atomic = value;
     }
+
+    internal bool GetIsEnd() => isEnd;
+
+    internal void SetIsEnd(bool value) => isEnd = value;
 
     internal Parser.Teradata.BeginEndKind GetBeginEndKind()
     {

@@ -68,6 +68,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                         break;
                     case TokenId.Volatile:
                         Advance();
+                        node.SetIsVolatile(true);
                         break;
                     default:
                         return false;
@@ -77,8 +78,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
             if (PeekTokenKind() == TokenId.Foreign)
             {
                 Advance();
-                // The flag passed to SetIsVolatile is set by the Foreign keyword; VOLATILE itself
-                // sets nothing here.
+                // The Foreign keyword also sets the flag passed to SetIsVolatile.
                 node.SetIsVolatile(true);
             }
             // TRACE is consumed and not recorded.

@@ -207,6 +207,7 @@ internal sealed partial class TeradataSemanticParser
     private bool TryParseBeginOrEndStatement(out BlockNode3 statement)
     {
         statement = new BlockNode3(LookAheadToken.TextRange);
+        statement.SetIsEnd(IsCurrentToken(TokenId.End) || IsCurrentToken(TokenId.Et));
         if (IsCurrentToken(TokenId.Bt) || IsCurrentToken(TokenId.Et))
         {
             Advance();

@@ -41,6 +41,28 @@ public class TeradataTests
     }
 
     [Fact]
+    public void ReEmit_prints_order_by_case_in_and_transactions()
+    {
+        const string sql = "SELECT TOP 5 a FROM t ORDER BY a, b DESC;\n"
+                         + "SELECT CASE WHEN a > 1 THEN 'x' ELSE 'y' END, CASE a WHEN 1 THEN 'z' END FROM t WHERE a IN (SELECT id FROM u);\n"
+                         + "SELECT a FROM t WHERE a NOT IN (1, 2);\n";
+
+        var script = Parser.Teradata.Api.ReEmit(sql + "BT;ET;");
+
+        Assert.Equal(sql + "BEGIN TRANSACTION;\nEND TRANSACTION;", script);
+    }
+
+    [Fact]
+    public void ReEmit_keeps_extract_sample_over_and_create_table_as()
+    {
+        const string sql = "SELECT EXTRACT(YEAR FROM dt) FROM shop.items SAMPLE 10, 20;\n"
+                         + "SELECT a FROM t QUALIFY ROW_NUMBER() OVER (PARTITION BY b ORDER BY c DESC) = 1;\n"
+                         + "CREATE VOLATILE TABLE vt AS (SELECT id FROM shop.items) WITH DATA ON COMMIT PRESERVE ROWS;";
+
+        Assert.Equal(sql, Parser.Teradata.Api.ReEmit(sql));
+    }
+
+    [Fact]
     public void AnalyzePartitions_reads_range_partitioning_by_date_and_by_number()
     {
         var byDate = Parser.Teradata.Analyzer.Partitions.AnalyzePartitions(

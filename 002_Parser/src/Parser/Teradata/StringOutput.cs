@@ -2,8 +2,9 @@
  * Prints a Teradata syntax tree back as SQL text, for Api.ReEmit and for the native-statement
  * fallback of Statement.AsOmniStatement. Keywords are spelled from the names of the TokenId members
  * (upper-cased), as the keyword table is built from them. The statements and expressions that the
- * parser's query, DML, DROP and CREATE TABLE rules build are printed; any other node type raises
- * NotImplementedException naming that type, which BaseStringOutput.Script hands on to the caller.
+ * parser's query, DML, DROP, CREATE TABLE and BEGIN/END TRANSACTION rules build are printed; any
+ * other node type raises NotImplementedException naming that type, which BaseStringOutput.Script
+ * hands on to the caller.
  */
 using System.Linq;
 using Parser.Base;
@@ -128,6 +129,10 @@ internal sealed class StringOutput : BaseStringOutput
             case CreateTableStatement5 table when table.TableName is not null:
                 PrintCreateTable(table);
                 break;
+            case BlockNode3 block when block.GetBeginEndKind() == BeginEndKind.Transaction:
+                KwSpace(block.GetIsEnd() ? TokenId.End : TokenId.Begin);
+                Kw(TokenId.Transaction);
+                break;
             default:
                 throw new NotImplementedException(statement.GetType().Name);
         }
@@ -135,8 +140,9 @@ internal sealed class StringOutput : BaseStringOutput
 
     /// <summary>
     /// CREATE [SET | MULTISET] [VOLATILE] TABLE name (column type [NOT NULL | NULL | DEFAULT value],
-    /// ...) [UNIQUE] PRIMARY INDEX (columns) | NO PRIMARY INDEX. The column items and the primary,
-    /// unique and no-primary index options are printed; any other item or option raises
+    /// ...) | AS (query) | AS name [WITH [NO] DATA [AND STATISTICS]], then [UNIQUE] PRIMARY INDEX
+    /// (columns) | NO PRIMARY INDEX and ON COMMIT DELETE | PRESERVE ROWS. The column items and the
+    /// primary, unique and no-primary index options are printed; any other item or option raises
     /// NotImplementedException naming it.
     /// </summary>
     private void PrintCreateTable(CreateTableStatement5 table)
@@ -150,7 +156,9 @@ internal sealed class StringOutput : BaseStringOutput
             KwSpace(TokenId.Volatile);
         KwSpace(TokenId.Table);
         PrintExpression(table.TableName);
-        Out(" (");
+        var columns = table.Items.Count > 0 || table.Partition is null && table.Owner is null;
+        if (columns)
+            Out(" (");
         var first = true;
         foreach (var item in table.Items)
         {
@@ -177,7 +185,25 @@ internal sealed class StringOutput : BaseStringOutput
                 }
             }
         }
-        Out(")");
+        if (columns)
+            Out(")");
+        if (table.Partition is not null || table.Owner is not null)
+        {
+            SpaceKw(TokenId.As);
+            Out(" ");
+            PrintExpression((IExpression?)table.Partition ?? table.Owner);
+            if (table.GetLogEnabled() is bool data)
+            {
+                SpaceKw(TokenId.With);
+                if (!data)
+                    SpaceKw(TokenId.No);
+                SpaceKw(TokenId.Data);
+                if (table.GetFallbackEnabled())
+                {
+                    SpaceKw(TokenId.And); SpaceKw(TokenId.Statistics);
+                }
+            }
+        }
         foreach (var index in table.IndexOptions)
         {
             switch (index.GetOptionType())
@@ -197,6 +223,12 @@ internal sealed class StringOutput : BaseStringOutput
             Out(" (");
             PrintList(index.Columns);
             Out(")");
+        }
+        if (table.GetOnCommitRows() != OnCommitRowsType.None)
+        {
+            SpaceKw(TokenId.On); SpaceKw(TokenId.Commit);
+            SpaceKw(table.GetOnCommitRows() == OnCommitRowsType.Delete ? TokenId.Delete : TokenId.Preserve);
+            SpaceKw(TokenId.Rows);
         }
     }
 
@@ -297,7 +329,17 @@ internal sealed class StringOutput : BaseStringOutput
             PrintQuerySpecification(operation.Query);
         }
         if (query.OrderBy is not null)
-            throw new NotImplementedException(query.OrderBy.GetType().Name);
+        {
+            SpaceKw(TokenId.Order);
+            SpaceKw(TokenId.By);
+            Out(" ");
+            PrintList(query.OrderBy.OrderItems, item =>
+            {
+                PrintExpression(item.Expression);
+                if (item.GetIsNegated())
+                    SpaceKw(TokenId.Desc);
+            });
+        }
     }
 
     private void PrintQuerySpecification(QuerySpecification2 query)
@@ -401,6 +443,46 @@ internal sealed class StringOutput : BaseStringOutput
             Out(" ");
             PrintExpression(query.Qualify);
         }
+        if (query.Limit is { } sample)
+        {
+            SpaceKw(TokenId.Sample);
+            if (sample.GetFirstOption())
+            {
+                SpaceKw(TokenId.With); SpaceKw(TokenId.Replacement);
+            }
+            if (sample.GetSecondOption())
+            {
+                SpaceKw(TokenId.Randomized); SpaceKw(TokenId.Allocation);
+            }
+            Action<NamedNodeBase> size = value =>
+            {
+                PrintExpression(value);
+                if (sample.GetThirdOption())
+                    SpaceKw(TokenId.Percent);
+            };
+            foreach (var branch in sample.OrderItems)
+            {
+                SpaceKw(TokenId.When);
+                Out(" ");
+                PrintExpression(branch.Operand);
+                SpaceKw(TokenId.Then);
+                Out(" ");
+                PrintList(branch.Arguments);
+            }
+            if (sample.GetFourthOption())
+            {
+                SpaceKw(TokenId.Else);
+                Out(" ");
+                PrintList(sample.RightExpressions, size);
+            }
+            if (sample.OrderItems.Count > 0)
+                SpaceKw(TokenId.End);
+            else
+            {
+                Out(" ");
+                PrintList(sample.LeftExpressions, size);
+            }
+        }
     }
 
     private void PrintTableReference(TableReferenceNode2 table)
@@ -429,7 +511,9 @@ internal sealed class StringOutput : BaseStringOutput
         }
     }
 
-    private void PrintList<T>(IEnumerable<T> items) where T : IExpression
+    private void PrintList<T>(IEnumerable<T> items) where T : IExpression => PrintList(items, item => PrintExpression(item));
+
+    private void PrintList<T>(IEnumerable<T> items, Action<T> print)
     {
         var first = true;
         foreach (var item in items)
@@ -437,8 +521,38 @@ internal sealed class StringOutput : BaseStringOutput
             if (!first)
                 Out(", ");
             first = false;
-            PrintExpression(item);
+            print(item);
         }
+    }
+
+    /// <summary>
+    /// CASE [operand] WHEN condition THEN value ... [ELSE value] END; the conditions and values
+    /// pair by index.
+    /// </summary>
+    private void PrintCase(IExpression? operand, OwnedList<Expression> conditions, OwnedList<Expression> values, IExpression? otherwise)
+    {
+        Kw(TokenId.Case);
+        if (operand is not null)
+        {
+            Out(" ");
+            PrintExpression(operand);
+        }
+        for (var i = 0; i < conditions.Count; i++)
+        {
+            SpaceKw(TokenId.When);
+            Out(" ");
+            PrintExpression(conditions[i]);
+            SpaceKw(TokenId.Then);
+            Out(" ");
+            PrintExpression(values[i]);
+        }
+        if (otherwise is not null)
+        {
+            SpaceKw(TokenId.Else);
+            Out(" ");
+            PrintExpression(otherwise);
+        }
+        SpaceKw(TokenId.End);
     }
 
     public override void PrintExpression(IExpression expression)
@@ -504,11 +618,74 @@ internal sealed class StringOutput : BaseStringOutput
                 });
                 PrintExpression(unary.Operand);
                 break;
+            case ExtractFunctionExpression extract when extract.GetField() != ExtractField.Invalid:
+                Kw(TokenId.Extract);
+                Out("(" + extract.GetField().ToString().ToUpperInvariant());
+                SpaceKw(TokenId.From);
+                Out(" ");
+                PrintList(extract.Arguments);
+                Out(")");
+                break;
             case ExtractFunctionExpression function when function.Name is not null:
                 PrintExpression(function.Name);
                 Out("(");
                 PrintList(function.Arguments);
                 Out(")");
+                if (function.Source is { } window)
+                {
+                    if (window.GetFrameKind() != FrameKind.Invalid)
+                        throw new NotImplementedException(nameof(FrameKind) + " " + window.GetFrameKind());
+                    SpaceKw(TokenId.Over);
+                    Out(" (");
+                    if (window.Partitions.Count > 0)
+                    {
+                        KwSpace(TokenId.Partition);
+                        KwSpace(TokenId.By);
+                        PrintList(window.Partitions);
+                        if (window.Orderings.Count > 0)
+                            Out(" ");
+                    }
+                    if (window.Orderings.Count > 0)
+                    {
+                        KwSpace(TokenId.Order);
+                        KwSpace(TokenId.By);
+                        PrintList(window.Orderings, ordering =>
+                        {
+                            PrintExpression(ordering.SortKey);
+                            if (ordering.GetSortDirection() != SortDirection.Invalid)
+                                SpaceKw(ordering.GetSortDirection() == SortDirection.Asc ? TokenId.Asc : TokenId.Desc);
+                            if (ordering.GetNullsOrder() != NullsOrder.Invalid)
+                            {
+                                SpaceKw(TokenId.Nulls);
+                                SpaceKw(ordering.GetNullsOrder() == NullsOrder.First ? TokenId.First : TokenId.Last);
+                            }
+                        });
+                    }
+                    Out(")");
+                }
+                break;
+            case InPredicateNode inPredicate:
+                PrintExpression(inPredicate.Operand);
+                if (inPredicate.GetIsNegated())
+                    SpaceKw(TokenId.Not);
+                SpaceKw(TokenId.In);
+                Out(" ");
+                if (inPredicate.Subquery is not null)
+                {
+                    PrintExpression(inPredicate.Subquery);
+                }
+                else
+                {
+                    Out("(");
+                    PrintList(inPredicate.Values);
+                    Out(")");
+                }
+                break;
+            case ArgumentsNode searched:
+                PrintCase(null, searched.LeftArguments, searched.RightArguments, searched.Head);
+                break;
+            case ExpressionListPairNode2 simple:
+                PrintCase(simple.Left, simple.FirstList, simple.SecondList, simple.Right);
                 break;
             case SubqueryExpression subquery:
                 Out("(");
