@@ -46,7 +46,7 @@ internal partial class AlterStatementParser2
                     node.Default = constraintName;
                 }
                 if (!TryConsumeToken(TokenId.Default)) return false;
-                if (!ParseOrExpression(out var value)) return false;
+                if (!ParseExpressionPrecedence4(out var value)) return false;
                 node.Column = value;
                 node.SetAlterItemType(AlterTableColumnDefinitionItemType.Default);
                 break;

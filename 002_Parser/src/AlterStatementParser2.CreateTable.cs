@@ -367,8 +367,8 @@ internal partial class AlterStatementParser2
 
     /// <summary>
     /// A column added by ALTER TABLE ... ADD (ParseTableItem): name and type in NameNode and
-    /// SchemaNode, the slots the printer and the Omni converter read; [NOT] NULL is read and not
-    /// kept (the node has no slot for it).
+    /// SchemaNode, the slots the printer and the Omni converter read; its options ([NOT] NULL,
+    /// [CONSTRAINT name] DEFAULT value, ...) one each in HeaderItems (ParseAlterColumnOption).
     /// </summary>
     private bool ParseColumnDefinition(out ClauseListNode2 column)
     {
@@ -377,14 +377,11 @@ internal partial class AlterStatementParser2
         column.NameNode = name;
         if (!ParseDataType(out DataTypeReference type)) return false;
         column.SchemaNode = type;
-        if (GetLookAheadTokenKind() == TokenId.Null)
+        while (AlterColumnOptionStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsTokenSequence(TokenId.Not, TokenId.Null)
+               || AheadIsTokenSequence(TokenId.Default) || AheadIsTokenSequence(TokenId.Constraint, TokenId.Identifier, TokenId.Default))
         {
-            Advance();
-        }
-        else if (AheadIsTokenSequence(TokenId.Not, TokenId.Null))
-        {
-            Advance();
-            Advance();
+            if (!ParseAlterColumnOption(out AlterColumnNode option)) return false;
+            column.HeaderItems.Add(option);
         }
         column.EndOffset = Token.EndOffset;
         return true;

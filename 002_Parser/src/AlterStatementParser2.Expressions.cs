@@ -191,6 +191,10 @@ internal partial class AlterStatementParser2
                 if (!ParseOdbcLiteral(out OdbcExpressionNode odbc)) return false;
                 expr = odbc;
                 break;
+            case TokenId.Case when !AheadIsTokenSequence(TokenId.Case, TokenId.When):
+                if (!TryParseCaseExpression(out CaseExpression2 simpleCase)) return false;
+                expr = simpleCase;
+                break;
             case TokenId.Case:
                 if (!ParseCaseExpression(out ClauseListNode4 caseExpression)) return false;
                 expr = caseExpression;

@@ -214,7 +214,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 result.References = new Parser.Omni.Ast.ColumnReferencesClause(foreignKey.TextRange)
                 {
                     ReferencedTable = ToOmniFullName(foreignKey.ReferencedTable),
-                    ReferencedColumn = ToOmniIdentifier(foreignKey.ReferencedColumns.First()),
+                    ReferencedColumn = ToOmniIdentifier(foreignKey.ReferencedColumns.FirstOrDefault()),
                     DeleteAction = (foreignKey.GetDeleteAction() == default)
                         ? null
                         : new Parser.Omni.Ast.ForeignKeyAction(foreignKey.TextRange)

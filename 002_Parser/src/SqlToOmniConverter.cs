@@ -171,15 +171,15 @@ internal sealed class SqlToOmniConverter : AstConverter
                 ret.Columns = a.ColumnEntries.Select(ToOmniSortItem).ToArray();
                 break;
             case TSQL.Base.ColumnConstraintType.ForeignKey:
-                // Only the first referenced column is kept, and First throws when the list is
-                // empty. An action equal to the enum's default value becomes a null action rather
-                // than an explicit one.
+                // Only the first referenced column is kept (none when REFERENCES names no column).
+                // An action equal to the enum's default value becomes a null action rather than an
+                // explicit one.
                 ForeignKeyConstraint fk = a.CheckExpression;
                 ret.Columns = a.ColumnEntries.Select(ToOmniSortItem).ToArray();
                 ret.References = new ColumnReferencesClause(fk.TextRange)
                 {
                     ReferencedTable     = ToOmniFullName(fk.ReferencedTable),
-                    ReferencedColumn    = ToOmniIdentifier(fk.ReferencedColumns.First()),
+                    ReferencedColumn    = ToOmniIdentifier(fk.ReferencedColumns.FirstOrDefault()),
                     DeleteAction        = fk.GetDeleteAction() == default ? null : new ForeignKeyAction(fk.TextRange){Type = ToOmniReferentialActionType(fk.GetDeleteAction())},
                     UpdateAction        = fk.GetUpdateAction() == default ? null : new ForeignKeyAction(fk.TextRange){Type = ToOmniReferentialActionType(fk.GetUpdateAction())}
                 };

@@ -214,12 +214,12 @@ internal abstract partial class TSqlSemanticLookahead
     /// <summary>A unary operator: +, - or ~.</summary>
     protected static readonly byte[] _unaryExpressionStartFirst = TokenSet(TokenId.Addition, TokenId.Subtraction, TokenId.BitwiseNot);
 
-    /// <summary>Same as _unaryExpressionStartFirst: what starts a signed value.</summary>
-    protected static readonly byte[] CanStartSignedScalar = _unaryExpressionStartFirst;
-
     /// <summary>What starts a signed primary (ParseSignedPrimary): a sign or a numeric literal.</summary>
     protected static readonly byte[] SignedPrimaryStartTokens = Union(_unaryExpressionStartFirst, TokenSet(
         TokenId.IntegerLiteral, TokenId.RealLiteral, TokenId.MoneyLiteral, TokenId.HexIntegerLiteral));
+
+    /// <summary>Same as SignedPrimaryStartTokens: what starts a signed value (ParseSignedScalar), a sign or a number.</summary>
+    protected static readonly byte[] CanStartSignedScalar = SignedPrimaryStartTokens;
 
     /// <summary>Same as SignedPrimaryStartTokens, where an operand is tested for the signed primary route.</summary>
     protected static readonly byte[] _expressionStartSymbols = SignedPrimaryStartTokens;

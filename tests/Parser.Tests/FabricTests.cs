@@ -277,4 +277,26 @@ public class FabricTests
         Assert.Equal(NullabilityType.NotNull, column.GetNullability());
         Assert.Equal(ColumnConstraintType.Default, Assert.Single(column.Options).GetConstraintType());
     }
+
+    // issue 28: an added column's DEFAULT, alone, before or after NOT NULL
+    [Fact]
+    public void Alter_table_add_reads_a_column_default()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript("ALTER TABLE dbo.c ADD f1 BIT DEFAULT 0, f2 BIT DEFAULT 0 NOT NULL, f3 BIT NOT NULL DEFAULT 0;");
+
+        var items = Assert.IsType<AlterTableStatement3>(Assert.Single(unit.Statements)).ConstraintItems;
+        Assert.Equal(["Default", "Default NotNull", "NotNull Default"],
+            items.Select(i => string.Join(" ", i.Options.HeaderItems.Select(o => o.GetAlterItemType()))));
+    }
+
+    // issue 28: a simple CASE (the operand before WHEN) reads
+    [Fact]
+    public void ParseScript_reads_a_simple_case()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript("SELECT CASE qty WHEN 1 THEN 'one' ELSE 'other' END FROM dbo.items");
+
+        var query = Assert.IsType<SelectStatement>(Assert.Single(unit.Statements)).SelectClause.Body.Query;
+        var simple = Assert.IsType<CaseExpression2>(Assert.IsType<AssignmentNode2>(Assert.Single(query.SelectClause.Nodes)).Value);
+        Assert.Equal(("qty", 1), (Assert.IsType<FullyQualifiedNameNode>(simple.ElseExpression).ObjectIdentifier.Name, simple.WhenExpressions.Count));
+    }
 }

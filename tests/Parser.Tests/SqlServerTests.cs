@@ -282,4 +282,15 @@ public class SqlServerTests
         Assert.Equal(("fk", ColumnConstraintType.ForeignKey), (constraint.Expression.ObjectIdentifier.Name, constraint.GetConstraintType()));
         Assert.Equal(("a", "id"), (constraint.CheckExpression.ReferencedTable.ObjectIdentifier.Name, Assert.Single(constraint.CheckExpression.ReferencedColumns).Name));
     }
+
+    // issue 28: a column REFERENCES with no column list goes to Omni with no referenced column
+    [Fact]
+    public void AsOmni_gives_a_column_reference_without_a_column_list()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("CREATE TABLE dbo.b (a_id INT REFERENCES dbo.a)");
+
+        var omni = Parser.TSQL.SqlServer.Api.AsOmni(unit.Statements.Cast<Parser.TSQL.Base.Ast.Statement>());
+        var references = Assert.Single(Assert.IsType<Parser.Omni.Ast.CreateTable>(Assert.Single(omni)).Columns[0].Constraints).References;
+        Assert.Equal(("a", null), (references.ReferencedTable.Obj.Name, references.ReferencedColumn));
+    }
 }

@@ -334,6 +334,10 @@ public class SybaseTests
         var columns = unit.Statements.OfType<CreateTableStatement4>().Select(t => t.GetColumnDefinitions().Last()).ToList();
         Assert.Equal(2, columns.Count);
         Assert.All(columns, c => Assert.Equal(ColumnConstraintType.ForeignKey, Assert.Single(c.Options).GetConstraintType()));
+        // issue 28: the reference with no column list goes to Omni with no referenced column
+        var omni = Parser.TSQL.Sybase.Api.AsOmni(unit.Statements.OfType<CreateTableStatement4>().Skip(1));
+        var references = Assert.Single(Assert.IsType<Parser.Omni.Ast.CreateTable>(Assert.Single(omni)).Columns[0].Constraints).References;
+        Assert.Equal(("a", null), (references.ReferencedTable.Obj.Name, references.ReferencedColumn));
     }
 
     [Fact]

@@ -310,4 +310,14 @@ public class SynapseTests
         Assert.IsType<NumericLiteral>(column.OptionsNode);
         Assert.Equal(AlterTableColumnDefinitionItemType.NotNull, Assert.Single(column.HeaderItems).GetAlterItemType());
     }
+
+    // issue 28: RAISERROR's severity and state may be numbers
+    [Fact]
+    public void ParseScript_reads_raiserror_with_a_numeric_severity_and_state()
+    {
+        var unit = Parser.TSQL.Synapse.Api.ParseScript("RAISERROR ('x', 16, 1) WITH NOWAIT");
+
+        var raise = Assert.IsType<RaiseErrorStatement>(Assert.Single(unit.Statements));
+        Assert.Equal(("16", "1"), (Assert.IsType<NumericLiteral>(raise.State).GetName(), Assert.IsType<NumericLiteral>(raise.Argument).GetName()));
+    }
 }
