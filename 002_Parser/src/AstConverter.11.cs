@@ -492,9 +492,9 @@ internal partial class AstConverter
         res.Operator = this.ToTsqlQueryExpression(node.InQuery);
 
         // Unlike the grouping converters, this list keeps null translations, so the operand count
-        // always equals the Omni list length.
+        // always equals the Omni list length; the subquery form may carry no list.
         res.Operands.AddRange(
-            node.InExpressions
+            (node.InExpressions ?? [])
                 .Select(TranslateExpression)
         );
 

@@ -339,6 +339,20 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		}
 
 		else
+			if (IsCurrentTokenPair (TokenId.Exists, TokenId.OpenParen))
+		{
+			var exists_expression = new ExistsExpression (LookAheadToken.TextRange);
+			Advance ();
+
+			WrappedExpression3 exists_query;
+			if (!ParseParenthesizedObject (out exists_query))
+				return false;
+
+			exists_expression.Query = exists_query.Operand;
+			a = exists_expression;
+		}
+
+		else
 			if (IsCurrentToken (TokenId.Values))
 		{
 			ExtractFunctionExpression values_expression;

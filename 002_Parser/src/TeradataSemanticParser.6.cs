@@ -408,8 +408,8 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 	/// <summary>
 	/// Skips a keyword and then requires a non-empty, comma-separated argument list in parentheses.
 	/// The result is an ExtractFunctionExpression whose Name is a fixed identifier taken from
-	/// StringResolver. ParseParenthesizedList and ParseRowList follow the same steps and differ
-	/// only in the resolved name.
+	/// StringResolver. ParseParenthesizedList and ParseRowList follow the same steps with their own
+	/// resolved name, and also take IN, or FROM and FOR, between the arguments.
 	/// </summary>
 	private bool ParseBracketedList(out ExtractFunctionExpression a)
 	{
@@ -443,7 +443,8 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 	}
 
 	/// <summary>
-	/// Same shape as ParseBracketedList; only the resolved function name differs.
+	/// Same shape as ParseBracketedList with its own resolved name; IN may separate the arguments,
+	/// as in POSITION(x IN y).
 	/// </summary>
 	private bool ParseParenthesizedList(out ExtractFunctionExpression a)
 	{
@@ -455,11 +456,12 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		if (!ExpectToken(TokenId.OpenParen))
 			return false;
 
-		if (!ParseOrExpression(out Parser.Teradata.Ast.Expression t1))
+		// The first argument stops before IN, which then separates it from the second.
+		if (!ParseAdditiveExpression(out Parser.Teradata.Ast.Expression t1))
 			return false;
 		a.Arguments.Add(t1);
 
-		while (PeekTokenKind() == TokenId.Comma)
+		while (PeekTokenKind() is TokenId.Comma or TokenId.In)
 		{
 			Advance();
 
@@ -512,8 +514,9 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 	}
 
 	/// <summary>
-	/// Same shape as ParseBracketedList, with its own resolved name. The argument list must hold at
-	/// least one expression.
+	/// Same shape as ParseBracketedList, with its own resolved name; FROM and FOR may separate the
+	/// arguments, as in SUBSTRING(x FROM 1 FOR 2). The argument list must hold at least one
+	/// expression.
 	/// </summary>
 	private bool ParseRowList(out ExtractFunctionExpression a)
 	{
@@ -529,7 +532,8 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			return false;
 		a.Arguments.Add(t1);
 
-		while (PeekTokenKind() == TokenId.Comma)
+		// FROM and FOR separate the arguments as a comma does.
+		while (PeekTokenKind() is TokenId.Comma or TokenId.From or TokenId.For)
 		{
 			Advance();
 

@@ -584,6 +584,9 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                 case TokenId.Period:
                 case TokenId.Some:
                 case TokenId.Extract:
+                case TokenId.Substring:
+                case TokenId.Position:
+                case TokenId.Exists:
                 case TokenId.New:
                     isFunctionCall = false;
                     break;

@@ -69,8 +69,9 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
     private bool MatchTableFunctionPrefix(out int nameLength, short tokenId)
     {
         nameLength = 0;
-        // EXTRACT ( is no function name: ParsePrimaryExpression reads it with ParseExtractFunction.
-        if (!IsNamePart((TokenId)GetLookAheadTokenId(0)) || IsCurrentToken(TokenId.Extract))
+        // EXTRACT (, SUBSTRING (, POSITION ( and EXISTS ( are no function names: ParsePrimaryExpression
+        // reads each with its own arm.
+        if (!IsNamePart((TokenId)GetLookAheadTokenId(0)) || PeekTokenKind() is TokenId.Extract or TokenId.Substring or TokenId.Position or TokenId.Exists)
             return false;
         var position = 1;
         while (GetLookAheadTokenId(position) == (short)TokenId.Dot && IsNamePart((TokenId)GetLookAheadTokenId(position + 1)))

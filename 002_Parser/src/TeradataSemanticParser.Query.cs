@@ -129,14 +129,11 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 
     /// <summary>
     /// An expression, with the parenthesized phrase ParseExpressionWithAlias reads after it (a
-    /// data type, FORMAT, TITLE, NAMED), and an optional alias; the caller keeps the expression,
-    /// so the alias is consumed and left out.
+    /// data type, FORMAT, TITLE, NAMED); an alias after it is left for the caller.
     /// </summary>
     private bool ParseAliasedExpression(out Expression result)
     {
-        if (!ParseExpressionWithAlias(out result)) return false;
-        TryParseAlias(out _);
-        return true;
+        return ParseExpressionWithAlias(out result);
     }
 
     /// <summary>

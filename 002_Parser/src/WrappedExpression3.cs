@@ -38,3 +38,36 @@ internal sealed class WrappedExpression3 : Parser.Teradata.Ast.Expression
 		base.AcceptChildren<TVisitor>(ref visitor);
 	}
 }
+
+/// <summary>
+/// EXISTS (query): the subquery is its one child, and it converts to the Omni EXISTS predicate.
+/// </summary>
+internal sealed class ExistsExpression(TextRange textRange) : Parser.Teradata.Ast.Expression(textRange)
+{
+	private SubqueryExpression query;
+
+	[Child]
+	internal SubqueryExpression Query
+	{
+		get => query;
+		set
+		{
+			query = value;
+			value?.SetParentNode(this);
+		}
+	}
+
+	public override Parser.Omni.Ast.Expression AsOmniExpression()
+		=> new Parser.Omni.Ast.ExistsPredicate(TextRange) { Query = Query.BuildSubquery() };
+
+	public override string NodeName => nameof(ExistsExpression);
+
+	public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
+	{
+		if (Query != null)
+		{
+			visitor.Visit(Query);
+		}
+		base.AcceptChildren<TVisitor>(ref visitor);
+	}
+}

@@ -164,4 +164,17 @@ public class TeradataTests
         Assert.Empty(unit.SyntaxErrors);
         Assert.IsType<SubquerySelectStatement>(Assert.Single(unit.Statements));
     }
+
+    // issue 28: SUBSTRING with FROM and FOR, POSITION with IN, and EXISTS (subquery) read
+    [Fact]
+    public void Substring_position_and_exists_read_in_their_keyword_forms()
+    {
+        var unit = Parser.Teradata.Api.ParseScript(
+            "SELECT SUBSTRING(a FROM 1 FOR 2) FROM t;\nSELECT POSITION('a' IN b) FROM t;\n"
+            + "SELECT a FROM t WHERE EXISTS (SELECT 1 FROM u WHERE u.id = t.id);");
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal([3, 2], unit.Statements.SelectMany(Parser.Base.Helper.FindNodes<ExtractFunctionExpression>).Select(f => f.Arguments.Count));
+        Assert.NotNull(Assert.Single(Parser.Base.Helper.FindNodes<ExistsExpression>(unit.Statements[2])).Query);
+    }
 }

@@ -105,4 +105,43 @@ public class TranslationTests
         Assert.Equal(Parser.TSQL.Base.ColumnConstraintType.Default, option.GetConstraintType());
         Assert.Equal("0", Assert.IsType<NumericLiteral>(option.Reference.Option).GetName());
     }
+
+    // issue 28: a select item's alias, with or without AS, reaches the SQL Server select list
+    [Fact]
+    public void Select_item_aliases_go_through_Omni_to_SQL_Server()
+    {
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript("SELECT a AS x, b y FROM t;");
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
+
+        Assert.Equal(["x", "y"], Helper.FindNodes<AssignmentNode2>(Assert.Single(back.Statements)).Select(n => n.Target?.Name));
+    }
+
+    // issue 28: IN (subquery) and EXISTS (subquery) go through Omni to SQL Server with their query
+    [Fact]
+    public void Subquery_predicates_go_through_Omni_to_SQL_Server()
+    {
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript(
+            "SELECT a FROM t WHERE a IN (SELECT id FROM u);\nSELECT a FROM t WHERE EXISTS (SELECT 1 FROM u WHERE u.id = t.id);");
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
+
+        Assert.NotNull(Assert.Single(Helper.FindNodes<NegatableConditionNode>(back.Statements[0])).Operator);
+        Assert.Single(Helper.FindNodes<WrappedNode2>(back.Statements[1]));
+        Assert.All(back.Statements, s => Assert.Equal(2, Helper.FindNodes<Parser.TSQL.Base.Ast.QuerySpecification>(s).Length));
+    }
+
+    // issue 28: a searched CASE goes through Omni to SQL Server with its condition and results
+    [Fact]
+    public void A_Teradata_searched_case_goes_through_Omni_to_SQL_Server()
+    {
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript(
+            "SELECT CASE WHEN a > 1 THEN 'x' ELSE 'y' END AS c FROM t;");
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
+
+        var item = Assert.Single(Helper.FindNodes<AssignmentNode2>(Assert.Single(back.Statements)));
+        Assert.Equal("c", item.Target?.Name);
+        Assert.Equal(["'y'", "'x'"], Helper.FindNodes<QuotedStringLiteral>(Assert.IsType<ClauseListNode4>(item.Value)).Select(l => l.GetName()));
+    }
 }
