@@ -41,11 +41,11 @@ public class TeradataTests
     }
 
     [Fact]
-    public void ReEmit_prints_order_by_case_in_and_transactions()
+    public void ReEmit_prints_order_by_case_in_exists_and_transactions()
     {
         const string sql = "SELECT TOP 5 a FROM t ORDER BY a, b DESC;\n"
                          + "SELECT CASE WHEN a > 1 THEN 'x' ELSE 'y' END, CASE a WHEN 1 THEN 'z' END FROM t WHERE a IN (SELECT id FROM u);\n"
-                         + "SELECT a FROM t WHERE a NOT IN (1, 2);\n";
+                         + "SELECT a FROM t WHERE a NOT IN (1, 2) AND EXISTS (SELECT id FROM u);\n";
 
         var script = Parser.Teradata.Api.ReEmit(sql + "BT;ET;");
 

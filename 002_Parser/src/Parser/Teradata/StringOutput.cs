@@ -664,6 +664,10 @@ internal sealed class StringOutput : BaseStringOutput
                     Out(")");
                 }
                 break;
+            case ExistsExpression exists:
+                KwSpace(TokenId.Exists);
+                PrintExpression(exists.Query);
+                break;
             case InPredicateNode inPredicate:
                 PrintExpression(inPredicate.Operand);
                 if (inPredicate.GetIsNegated())
