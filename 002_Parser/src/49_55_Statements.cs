@@ -1087,6 +1087,11 @@ internal sealed class WrapperExpression : Parser.Teradata.Ast.Expression
         }
     }
 
+    public override Parser.Omni.Ast.Expression AsOmniExpression() => new Parser.Omni.Ast.NotExpression(TextRange)
+    {
+        Expression = Operand?.AsOmniExpression(),
+    };
+
     public override string NodeName => StringResolver.GetString(-322516906);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)

@@ -1,8 +1,9 @@
 /*
- * Holds two optional expressions and two lazily created expression lists as a non-convertible
- * expression. Left and Right are attached to this node when set, and each list is created on its
- * first read with this node as its owner. A visitor sees Left, then Right, then every non-null
- * item of FirstList, then every non-null item of SecondList, and then the base children.
+ * Holds two optional expressions and two lazily created expression lists: a simple CASE, which
+ * converts to the Omni simple CASE. Left and Right are attached to this node when set, and each
+ * list is created on its first read with this node as its owner. A visitor sees Left, then Right,
+ * then every non-null item of FirstList, then every non-null item of SecondList, and then the base
+ * children.
  */
 using Parser.Base;
 using Parser.Teradata.Ast;
@@ -10,7 +11,7 @@ using Parser.Teradata.Ast;
 /// <summary>
 /// Represents a node with two expressions and two expression lists.
 /// </summary>
-internal sealed class ExpressionListPairNode2(TextRange span) : NonConvertibleExpression(span)
+internal sealed class ExpressionListPairNode2(TextRange span) : Expression(span)
 {
     private OwnedList<Expression>? _firstList;
     private OwnedList<Expression>? _secondList;
@@ -57,6 +58,15 @@ internal sealed class ExpressionListPairNode2(TextRange span) : NonConvertibleEx
     /// </summary>
     [Child]
     internal OwnedList<Expression> SecondList => _secondList ??= new OwnedList<Expression>(this);
+
+    // A simple CASE: the operand in Left, each WHEN value and its THEN result, the ELSE result in Right.
+    public override Parser.Omni.Ast.Expression AsOmniExpression() => new Parser.Omni.Ast.SimpleCaseExpression(TextRange)
+    {
+        Selector = Left?.AsOmniExpression(),
+        Conditions = FirstList.Select(a => a.AsOmniExpression()).ToArray(),
+        Results = SecondList.Select(a => a.AsOmniExpression()).ToArray(),
+        ElseResult = Right?.AsOmniExpression(),
+    };
 
     /// <summary>
     /// Gets the node name for tree visualization.

@@ -27,6 +27,8 @@ internal sealed class WrappedExpression3 : Parser.Teradata.Ast.Expression
 		}
 	}
 
+	public override Parser.Omni.Ast.Expression AsOmniExpression() => Operand?.AsOmniExpression();
+
 	public override string NodeName => StringResolver.GetString(-322544205);
 
 	public override void AcceptChildren<TVisitor>(ref TVisitor visitor)

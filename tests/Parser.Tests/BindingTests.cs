@@ -56,6 +56,18 @@ public class BindingTests
         Assert.Equal("db1.nothere", sql.Substring(missing.Range.Offset, missing.Range.Length));
     }
 
+    // after issue 27: the names inside an EXISTS subquery are bound in the subquery's own scope
+    [Fact]
+    public void Bind_reaches_the_names_inside_an_exists_subquery()
+    {
+        const string sql = Orders + "SELECT id FROM db1.orders o WHERE EXISTS (SELECT 1 FROM db1.orders p WHERE p.nothere = o.id);";
+        var (unit, binder) = ParseAndBind(sql);
+
+        var missing = Assert.Single(binder.GetUnresolvedReferences(Statements(unit)));
+
+        Assert.Equal(("p.nothere", InvalidReferenceType.Column), (missing.Reference.ToString(), missing.Type));
+    }
+
     [Fact]
     public void MappedRename_renames_a_table_by_the_table_mapping_rule_and_leaves_unknown_tables()
     {

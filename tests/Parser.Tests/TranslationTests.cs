@@ -144,4 +144,43 @@ public class TranslationTests
         Assert.Equal("c", item.Target?.Name);
         Assert.Equal(["'y'", "'x'"], Helper.FindNodes<QuotedStringLiteral>(Assert.IsType<ClauseListNode4>(item.Value)).Select(l => l.GetName()));
     }
+
+    // after issue 27: NOT, before EXISTS (subquery) or a parenthesized comparison, goes through Omni to SQL Server
+    [Fact]
+    public void A_Teradata_not_goes_through_Omni_to_SQL_Server()
+    {
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript(
+            "SELECT a FROM t WHERE NOT EXISTS (SELECT 1 FROM u WHERE u.id = t.id);\nSELECT a FROM t WHERE NOT (a = 1);");
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
+
+        Assert.IsType<WrappedNode2>(Assert.Single(Helper.FindNodes<WrapperNode10>(back.Statements[0])).Inner5);
+        Assert.Equal("a", Assert.Single(Helper.FindNodes<SimpleName>(Assert.Single(Helper.FindNodes<WrapperNode10>(back.Statements[1])))).Name);
+    }
+
+    // after issue 27: a simple CASE goes through Omni to SQL Server with its operand, values and results
+    [Fact]
+    public void A_Teradata_simple_case_goes_through_Omni_to_SQL_Server()
+    {
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript("SELECT CASE a WHEN 1 THEN 'x' ELSE 'y' END FROM t;");
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
+
+        var simple = Assert.Single(Helper.FindNodes<CaseExpression2>(Assert.Single(back.Statements)));
+        Assert.Equal("a", Assert.IsType<FullyQualifiedNameNode>(simple.ElseExpression).ObjectIdentifier.Name);
+        Assert.Equal("1", Assert.IsType<NumericLiteral>(Assert.Single(simple.WhenExpressions)).GetName());
+        Assert.Equal(["'y'", "'x'"], Helper.FindNodes<QuotedStringLiteral>(simple).Select(l => l.GetName()));
+    }
+
+    // after issue 27: a scalar subquery, as a select item or a compared value, goes through Omni to SQL Server
+    [Fact]
+    public void A_Teradata_scalar_subquery_goes_through_Omni_to_SQL_Server()
+    {
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript(
+            "SELECT (SELECT MAX(id) FROM u) FROM t;\nSELECT a FROM t WHERE a = (SELECT MAX(id) FROM u);");
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
+
+        Assert.All(back.Statements, s => Assert.Equal(2, Helper.FindNodes<Parser.TSQL.Base.Ast.QuerySpecification>(s).Length));
+    }
 }

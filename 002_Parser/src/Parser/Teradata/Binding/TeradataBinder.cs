@@ -963,6 +963,10 @@ public sealed class TeradataBinder : BaseBinder
                 HandleSubquery(wrappedQuery.Operand);
                 return;
 
+            case ExistsExpression exists:
+                HandleSubquery(exists.Query);
+                return;
+
             case WrappedExpression wrapped:
                 HandleWrappedExpression(wrapped);
                 return;
