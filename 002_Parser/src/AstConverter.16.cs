@@ -346,7 +346,8 @@ internal partial class AstConverter
             // Arms are tested from top to bottom. The SetStatement arm that requires both a select
             // name and a cursor literal must stay above the plain SetStatement arm, because the
             // plain arm would otherwise take every SetStatement. For AlterTableStatement3,
-            // constraint and lock-escalation changes yield NullStatement, and enable or disable
+            // constraint and lock-escalation changes and an ALTER TABLE read as text (no alter
+            // type) yield NullStatement, and enable or disable
             // trigger yields a node with an empty trigger-name list. Two node kinds throw
             // TranspilationNotImplementedException, and any unlisted type throws
             // NotImplementedException carrying its node name.
@@ -428,7 +429,7 @@ internal partial class AstConverter
                         OnObject = ToOmniFullName(match.TableName),
                         TriggerNames = []
                     },
-                    Parser.TSQL.Base.AlterTableType.SetLockEscalation => new NullStatement(match.TextRange),
+                    Parser.TSQL.Base.AlterTableType.SetLockEscalation or Parser.TSQL.Base.AlterTableType.Invalid => new NullStatement(match.TextRange),
                     _ => ToOmniAlterTable(match)
                 },
                 AlterDatabaseStatement => new NullStatement(t.TextRange),

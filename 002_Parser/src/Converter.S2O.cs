@@ -133,7 +133,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 result.Expression = ToInternalFullName(a.Name?.AsFullName());
                 result.SetConstraintType(Parser.TSQL.Base.ColumnConstraintType.ForeignKey);
                 // The reference becomes a ForeignKeyConstraint stored in Identity. It holds the
-                // referenced table and a single referenced column.
+                // referenced table and a single referenced column, or none.
                 ForeignKeyConstraint foreignKey = new ForeignKeyConstraint(a.References.TextRange);
                 foreignKey.ReferencedTable = ToInternalFullName(a.References.ReferencedTable);
                 // NOT FOR REPLICATION is always cleared, because the Omni column reference has no
@@ -149,9 +149,12 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                     ? ToTsqlForeignKeyAction(a.References.UpdateAction.Type)
                     : default);
                 result.Identity = foreignKey;
-                var referencedColumn = new SimpleName(a.References.ReferencedColumn.TextRange);
-                referencedColumn.Name = a.References.ReferencedColumn.Name;
-                result.Identity.ReferencedColumns.Add(referencedColumn);
+                if (a.References.ReferencedColumn != null)
+                {
+                    var referencedColumn = new SimpleName(a.References.ReferencedColumn.TextRange);
+                    referencedColumn.Name = a.References.ReferencedColumn.Name;
+                    result.Identity.ReferencedColumns.Add(referencedColumn);
+                }
                 break;
 
             case Parser.Omni.ColumnConstraintType.Check:

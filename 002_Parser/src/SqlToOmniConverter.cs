@@ -114,7 +114,7 @@ internal sealed class SqlToOmniConverter : AstConverter
             case Omni.ColumnConstraintType.Referential:
                 ret.Expression = a.Name != null ? ToInternalFullName(a.Name.AsFullName()) : null;
                 ret.SetConstraintType(TSQL.Base.ColumnConstraintType.ForeignKey);
-                // A column-level reference always names one referenced column. A missing delete or
+                // A column-level reference names one referenced column, or none. A missing delete or
                 // update action becomes NoAction, and NotForReplication is always false.
                 ForeignKeyConstraint references = new (a.References.TextRange)
                 {
@@ -124,9 +124,12 @@ internal sealed class SqlToOmniConverter : AstConverter
                 references.SetDeleteAction(a.References.DeleteAction is {} del ? ToTsqlForeignKeyAction(del.Type) : TSQL.Base.ForeignKeyAction.NoAction);
                 references.SetUpdateAction(a.References.UpdateAction is {} upd ? ToTsqlForeignKeyAction(upd.Type) : TSQL.Base.ForeignKeyAction.NoAction);
                 ret.CheckExpression = references;
-                SimpleName referencedColumn = new (a.References.ReferencedColumn.TextRange);
-                referencedColumn.Name = a.References.ReferencedColumn.Name;
-                ret.CheckExpression.ReferencedColumns.Add(referencedColumn);
+                if (a.References.ReferencedColumn != null)
+                {
+                    SimpleName referencedColumn = new (a.References.ReferencedColumn.TextRange);
+                    referencedColumn.Name = a.References.ReferencedColumn.Name;
+                    ret.CheckExpression.ReferencedColumns.Add(referencedColumn);
+                }
                 break;
             // The check expression is wrapped in a FlaggedChildNode with its flag cleared and
             // stored in ConstraintName, which ToOmniColumnConstraint reads back.

@@ -283,7 +283,8 @@ public class SqlServerTests
         Assert.Equal(("a", "id"), (constraint.CheckExpression.ReferencedTable.ObjectIdentifier.Name, Assert.Single(constraint.CheckExpression.ReferencedColumns).Name));
     }
 
-    // issue 28: a column REFERENCES with no column list goes to Omni with no referenced column
+    // issue 28: a column REFERENCES with no column list goes to Omni with no referenced column,
+    // and back (after issue 27) with an empty referenced column list
     [Fact]
     public void AsOmni_gives_a_column_reference_without_a_column_list()
     {
@@ -292,5 +293,8 @@ public class SqlServerTests
         var omni = Parser.TSQL.SqlServer.Api.AsOmni(unit.Statements.Cast<Parser.TSQL.Base.Ast.Statement>());
         var references = Assert.Single(Assert.IsType<Parser.Omni.Ast.CreateTable>(Assert.Single(omni)).Columns[0].Constraints).References;
         Assert.Equal(("a", null), (references.ReferencedTable.Obj.Name, references.ReferencedColumn));
+        var back = Assert.Single(Assert.IsType<CreateTableStatement7>(Assert.Single(Parser.TSQL.SqlServer.Api.FromOmni(omni).Statements)).GetColumns());
+        var foreignKey = Assert.IsType<ColumnConstraint3>(Assert.Single(back.Options)).CheckExpression;
+        Assert.Equal(("a", 0), (foreignKey.ReferencedTable.ObjectIdentifier.Name, foreignKey.ReferencedColumns.Count));
     }
 }
