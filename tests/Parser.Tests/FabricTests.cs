@@ -278,7 +278,7 @@ public class FabricTests
         Assert.Equal(ColumnConstraintType.Default, Assert.Single(column.Options).GetConstraintType());
     }
 
-    // issue 28: an added column's DEFAULT, alone, before or after NOT NULL
+    // after issue 27: an added column's DEFAULT, alone, before or after NOT NULL
     [Fact]
     public void Alter_table_add_reads_a_column_default()
     {
@@ -289,7 +289,7 @@ public class FabricTests
             items.Select(i => string.Join(" ", i.Options.HeaderItems.Select(o => o.GetAlterItemType()))));
     }
 
-    // issue 28: a simple CASE (the operand before WHEN) reads
+    // after issue 27: a simple CASE (the operand before WHEN) reads
     [Fact]
     public void ParseScript_reads_a_simple_case()
     {

@@ -283,7 +283,7 @@ public class SqlServerTests
         Assert.Equal(("a", "id"), (constraint.CheckExpression.ReferencedTable.ObjectIdentifier.Name, Assert.Single(constraint.CheckExpression.ReferencedColumns).Name));
     }
 
-    // issue 28: a column REFERENCES with no column list goes to Omni with no referenced column,
+    // after issue 27: a column REFERENCES with no column list goes to Omni with no referenced column,
     // and back (after issue 27) with an empty referenced column list
     [Fact]
     public void AsOmni_gives_a_column_reference_without_a_column_list()

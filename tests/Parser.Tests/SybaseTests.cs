@@ -334,14 +334,15 @@ public class SybaseTests
         var columns = unit.Statements.OfType<CreateTableStatement4>().Select(t => t.GetColumnDefinitions().Last()).ToList();
         Assert.Equal(2, columns.Count);
         Assert.All(columns, c => Assert.Equal(ColumnConstraintType.ForeignKey, Assert.Single(c.Options).GetConstraintType()));
-        // issue 28: the reference with no column list goes to Omni with no referenced column,
-        // and back (after issue 27) with an empty referenced column list
+        // after issue 27: the reference with no column list goes to Omni with no referenced column,
+        // and back with an empty referenced column list; a reference without ON actions prints
         var omni = Parser.TSQL.Sybase.Api.AsOmni(unit.Statements.OfType<CreateTableStatement4>().Skip(1));
         var references = Assert.Single(Assert.IsType<Parser.Omni.Ast.CreateTable>(Assert.Single(omni)).Columns[0].Constraints).References;
         Assert.Equal(("a", null), (references.ReferencedTable.Obj.Name, references.ReferencedColumn));
         var back = Assert.IsType<CreateTableStatement4>(Assert.Single(Parser.TSQL.Sybase.Api.FromOmni(omni).Statements)).GetColumnDefinitions();
         var foreignKey = Assert.IsType<ColumnDefinition2>(Assert.Single(Assert.Single(back).Options)).Identity;
         Assert.Equal(("a", 0), (foreignKey.ReferencedTable.ObjectIdentifier.Name, foreignKey.ReferencedColumns.Count));
+        Assert.Contains("aSpaceOpenParenidCloseParen", new Parser.TSQL.Sybase.StringOutput().Script(unit.Statements.Cast<AstNode>()));
     }
 
     // after issue 27: an ALTER TABLE that adds or drops a column, read as text, goes to Omni as

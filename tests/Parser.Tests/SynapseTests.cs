@@ -311,7 +311,7 @@ public class SynapseTests
         Assert.Equal(AlterTableColumnDefinitionItemType.NotNull, Assert.Single(column.HeaderItems).GetAlterItemType());
     }
 
-    // issue 28: RAISERROR's severity and state may be numbers
+    // after issue 27: RAISERROR's severity and state may be numbers
     [Fact]
     public void ParseScript_reads_raiserror_with_a_numeric_severity_and_state()
     {

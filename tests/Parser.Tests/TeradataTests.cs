@@ -187,7 +187,7 @@ public class TeradataTests
         Assert.IsType<SubquerySelectStatement>(Assert.Single(unit.Statements));
     }
 
-    // issue 28: SUBSTRING with FROM and FOR, POSITION with IN, and EXISTS (subquery) read
+    // after issue 27: SUBSTRING with FROM and FOR, POSITION with IN, and EXISTS (subquery) read
     [Fact]
     public void Substring_position_and_exists_read_in_their_keyword_forms()
     {

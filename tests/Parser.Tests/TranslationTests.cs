@@ -106,7 +106,7 @@ public class TranslationTests
         Assert.Equal("0", Assert.IsType<NumericLiteral>(option.Reference.Option).GetName());
     }
 
-    // issue 28: a select item's alias, with or without AS, reaches the SQL Server select list
+    // after issue 27: a select item's alias, with or without AS, reaches the SQL Server select list
     [Fact]
     public void Select_item_aliases_go_through_Omni_to_SQL_Server()
     {
@@ -117,7 +117,7 @@ public class TranslationTests
         Assert.Equal(["x", "y"], Helper.FindNodes<AssignmentNode2>(Assert.Single(back.Statements)).Select(n => n.Target?.Name));
     }
 
-    // issue 28: IN (subquery) and EXISTS (subquery) go through Omni to SQL Server with their query
+    // after issue 27: IN (subquery) and EXISTS (subquery) go through Omni to SQL Server with their query
     [Fact]
     public void Subquery_predicates_go_through_Omni_to_SQL_Server()
     {
@@ -131,7 +131,7 @@ public class TranslationTests
         Assert.All(back.Statements, s => Assert.Equal(2, Helper.FindNodes<Parser.TSQL.Base.Ast.QuerySpecification>(s).Length));
     }
 
-    // issue 28: a searched CASE goes through Omni to SQL Server with its condition and results
+    // after issue 27: a searched CASE goes through Omni to SQL Server with its condition and results
     [Fact]
     public void A_Teradata_searched_case_goes_through_Omni_to_SQL_Server()
     {

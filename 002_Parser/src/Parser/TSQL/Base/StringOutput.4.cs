@@ -1267,13 +1267,13 @@ namespace Parser.TSQL.Base
 			{
 				this.PrintCommaSeparatedList<SimpleName>(constraint.ReferencedColumns, this.PrintIdentifier, true);
 			}
-			if (constraint.GetUpdateAction() != ForeignKeyAction.Undefined)
+			if (constraint.GetUpdateAction() is not (ForeignKeyAction.Undefined or ForeignKeyAction.Invalid))
 			{
 				this.Space();
 				this.KeywordSpace(StringResolver.GetString(-322479616));
 				this.PrintForeignKeyAction(constraint.GetUpdateAction());
 			}
-			if (constraint.GetDeleteAction() != ForeignKeyAction.Undefined)
+			if (constraint.GetDeleteAction() is not (ForeignKeyAction.Undefined or ForeignKeyAction.Invalid))
 			{
 				this.Space();
 				this.KeywordSpace(StringResolver.GetString(-322479568));
@@ -1282,8 +1282,8 @@ namespace Parser.TSQL.Base
 		}
 
 		/// <summary>
-		/// Undefined has no case here and would throw, which is why PrintForeignKeyConstraint
-		/// checks for it before calling.
+		/// Undefined and Invalid (no action given) have no case here and would throw, which is why
+		/// PrintForeignKeyConstraint checks for them before calling.
 		/// </summary>
 		private void PrintForeignKeyAction(ForeignKeyAction action)
 		{
