@@ -402,4 +402,23 @@ public sealed class EngineJobTests : IDisposable
         Assert.True(result.Ok, result.ErrorMessage);
         Assert.Equal("93600|10.0.0.1/32", MariaScalar($"select concat(span, '|', addr) from {table}"));
     }
+
+    [Fact]
+    public async Task Conversion_PostgresToMariaDb_LoadsTimestampsBefore1970()
+    {
+        // PostgreSQL timestamps went to MariaDB's TIMESTAMP, which takes 1970 to 2038 only: the
+        // table's load failed.
+        var schema = _id;
+        var table = $"h28d_{_id}_ts";
+        _cleanup.Add($"pg:drop schema if exists {schema} cascade");
+        _cleanup.Add($"drop table if exists {table}");
+        PgExec($"create schema {schema}; create table {schema}.{table} (id integer primary key, ts timestamp, tz timestamptz); insert into {schema}.{table} values (1, '1960-12-31 23:59:59', '1960-12-31 23:59:59+00');");
+        QualifiedName[] tables = [new(schema, table)];
+        var project = NewProject(ReplicationProjectType.Conversion, Postgres(), MariaDb("fc_test"), tables);
+
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Equal("1960-12-31 23:59:59|1960-12-31 23:59:59", MariaScalar($"select concat(cast(ts as datetime), '|', cast(tz as datetime)) from {table}"));
+    }
 }

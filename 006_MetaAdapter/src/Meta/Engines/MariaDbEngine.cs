@@ -161,8 +161,9 @@ namespace Meta.Engines
                     c.ClearSizes();
                     break;
 
+                case ColumnType.TIMESTAMP:
                 case ColumnType.TIMESTAMP_WITH_TZ:
-                    c.ColumnType = ColumnType.TIMESTAMP;
+                    c.ColumnType = ColumnType.DATETIME;
                     break;
 
                 case ColumnType.FLOAT_binprecision:
