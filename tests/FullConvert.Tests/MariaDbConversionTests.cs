@@ -62,13 +62,7 @@ public class MariaDbConversionTests(ITestOutputHelper output)
         ConversionTests.PgScalar($"create table public.{serial} (id serial primary key, n integer); insert into public.{serial} (n) values (5), (7)");
         try
         {
-            var project = new ReplicationProject3();
-            project.SetProjectUuid(Guid.NewGuid());
-            var source = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" };
-            source.FillDbConnInfos();
-            await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(source));
-            project.AssignPrimaryDatabase(MariaDb());
-            await ConversionTests.FetchAndConvertAsync(project, table => table.Name.Name == serial, output);
+            await ConvertFromPostgreSqlAsync(serial);
 
             Assert.Equal(2L, Convert.ToInt64(MariaScalar($"select count(*) from {serial}")));
             Assert.Equal("auto_increment", MariaScalar(
@@ -82,6 +76,38 @@ public class MariaDbConversionTests(ITestOutputHelper output)
             ConversionTests.PgScalar($"drop table if exists public.{serial}");
             MariaScalar($"drop table if exists {serial}");
         }
+    }
+
+    [Fact]
+    public async Task ATimeFromPostgreSqlKeepsItsFractionOfASecond()
+    {
+        // MariaDB's version was read from the 5.5.5- prefix of its handshake, so the target's time
+        // type was made without fractional seconds
+        string times = $"h28d_tm_{Guid.NewGuid():N}"[..20];
+        ConversionTests.PgScalar($"create table public.{times} (id integer primary key, t time(3)); insert into public.{times} values (1, '13:45:10.5')");
+        try
+        {
+            await ConvertFromPostgreSqlAsync(times);
+
+            Assert.Equal("13:45:10.500", MariaScalar($"select cast(t as char) from {times}"));
+        }
+        finally
+        {
+            ConversionTests.PgScalar($"drop table if exists public.{times}");
+            MariaScalar($"drop table if exists {times}");
+        }
+    }
+
+    /// <summary>The PostgreSQL test database's table converted into MariaDB.</summary>
+    private async Task ConvertFromPostgreSqlAsync(string name)
+    {
+        var project = new ReplicationProject3();
+        project.SetProjectUuid(Guid.NewGuid());
+        var source = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test" };
+        source.FillDbConnInfos();
+        await project.AddDatabaseAsync(string.Empty, Creator.NewDatabase(source));
+        project.AssignPrimaryDatabase(MariaDb());
+        await ConversionTests.FetchAndConvertAsync(project, table => table.Name.Name == name, output);
     }
 
     private static ConnInfo MariaDb()

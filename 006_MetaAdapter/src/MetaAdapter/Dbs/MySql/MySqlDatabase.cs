@@ -1491,12 +1491,13 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 
 	/// <summary>
 	/// Keeps the text before the first "-" up to the first character that is not a digit or dot, so
-	/// "11.1.6-MariaDB-log" stores 11.1.6, minor 1 and build 6. Missing parts leave the earlier
-	/// minor or build values in place.
+	/// "11.1.6-MariaDB-log" stores 11.1.6, minor 1 and build 6. MariaDB before 11 puts a 5.5.5-
+	/// prefix before its version, which is dropped. Missing parts leave the earlier minor or build
+	/// values in place.
 	/// </summary>
 	void QueryServerVersion()
 	{
-		var version = this.NativeConnection.ServerVersion.Split('-')[0]; // 11.1.6-MariaDB-log
+		var version = this.NativeConnection.ServerVersion.Replace("5.5.5-", string.Empty).Split('-')[0]; // 11.1.6-MariaDB-log
 		var numParts = 0;
 		for (; numParts < version.Length; numParts++)
 		{
