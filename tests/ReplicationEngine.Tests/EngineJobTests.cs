@@ -421,4 +421,20 @@ public sealed class EngineJobTests : IDisposable
         Assert.True(result.Ok, result.ErrorMessage);
         Assert.Equal("1960-12-31 23:59:59|1960-12-31 23:59:59", MariaScalar($"select concat(cast(ts as datetime), '|', cast(tz as datetime)) from {table}"));
     }
+
+    [Fact]
+    public async Task Conversion_SqliteToPostgres_KeepsTheCompositePrimaryKey()
+    {
+        // SQLite's key columns were read as nullable, so the key became a unique index.
+        var table = $"h28d_{_id}_pk";
+        _cleanup.Add($"pg:drop table if exists public.{table}");
+        var file = SqliteFile($"create table {table} (id integer, k integer, note text, primary key (id, k)); insert into {table} values (1, 2, 'a');");
+        QualifiedName[] tables = [new(table)];
+        var project = NewProject(ReplicationProjectType.Conversion, Sqlite(file), Postgres(), tables);
+
+        var result = await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Equal("PRIMARY KEY (id, k)", PgScalar($"select pg_get_constraintdef(oid) from pg_constraint where conrelid = 'public.{table}'::regclass and contype = 'p'"));
+    }
 }
