@@ -1491,13 +1491,16 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 
 	/// <summary>
 	/// Keeps the text before the first "-" up to the first character that is not a digit or dot, so
-	/// "11.1.6-MariaDB-log" stores 11.1.6, minor 1 and build 6. MariaDB before 11 puts a 5.5.5-
-	/// prefix before its version, which is dropped. Missing parts leave the earlier minor or build
+	/// "11.1.6-MariaDB-log" stores 11.1.6, minor 1 and build 6. A MariaDB version behind the 5.5.5-
+	/// prefix of its handshake is read past that prefix. Missing parts leave the earlier minor or build
 	/// values in place.
 	/// </summary>
 	void QueryServerVersion()
 	{
-		var version = this.NativeConnection.ServerVersion.Replace("5.5.5-", string.Empty).Split('-')[0]; // 11.1.6-MariaDB-log
+		var version = this.NativeConnection.ServerVersion; // 11.1.6-MariaDB-log, 5.5.5-10.11.6-MariaDB
+		if (version.StartsWith("5.5.5-") && version.Contains("MariaDB"))
+			version = version[6..];
+		version = version.Split('-')[0];
 		var numParts = 0;
 		for (; numParts < version.Length; numParts++)
 		{

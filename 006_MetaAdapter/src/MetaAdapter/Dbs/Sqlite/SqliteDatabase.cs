@@ -75,7 +75,7 @@ public class SqliteDatabase : Database
         {
             var column = table.AddColumn(record.GetString(0));
             column.ParseTypeNameExt(record.IsDBNull(1) ? string.Empty : record.GetString(1));
-            // SQLite's pragma leaves key columns nullable unless declared NOT NULL; a target key is not
+            // SQLite's pragma leaves key columns nullable unless declared NOT NULL; a key's columns are not null
             column.NotNull = record.GetInt64(2) != 0 || record.GetInt64(4) > 0;
             if (!record.IsDBNull(3))
                 column.Default = Engine.ParseDefaultValue(record.GetString(3), column.DataType.ColumnType);
