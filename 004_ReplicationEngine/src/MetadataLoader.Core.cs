@@ -363,10 +363,12 @@ public sealed partial class MetadataLoader
     private Task FinishAsync() => DisconnectAsync();
 
     /// <summary>
-    /// Every worker opens the source and target databases: one Connect item goes to each.
+    /// Every worker opens the source and target databases: one Connect item goes to each. The
+    /// project's target is connected too, so that its server version is known when mapping.
     /// </summary>
     private async Task<ResultTuple> ConnectAsync()
     {
+        await GetDatabase().TryConnectAsync();
         var sources = GetSourceDatabases();
         var tableMap = new ConnInfoSet
         {

@@ -437,4 +437,20 @@ public sealed class EngineJobTests : IDisposable
         Assert.True(result.Ok, result.ErrorMessage);
         Assert.Equal("PRIMARY KEY (id, k)", PgScalar($"select pg_get_constraintdef(oid) from pg_constraint where conrelid = 'public.{table}'::regclass and contype = 'p'"));
     }
+
+    [Fact]
+    public async Task Conversion_PostgresToMariaDb_KeepsTheFractionOfATime()
+    {
+        var table = $"h31_{_id}_tm";
+        _cleanup.AddRange([$"pg:drop table if exists public.{table}", $"drop table if exists {table}"]);
+        PgExec($"create table public.{table} (id integer primary key, tm time(3)); insert into public.{table} values (1, '13:45:10.123');");
+        var project = NewProject(ReplicationProjectType.Conversion, Postgres(), MariaDb("fc_test"), new QualifiedName("public", table));
+
+        // The Mapping stage read the project's target, never connected, as server version 0, and
+        // MariaDB's TIME took no precision.
+        var result = await RunAsync(project, ReplicationOperation.Conversion);
+
+        Assert.True(result.Ok, result.ErrorMessage);
+        Assert.Equal("13:45:10.123", MariaScalar($"select cast(tm as char) from {table}"));
+    }
 }
