@@ -1,12 +1,13 @@
 /*
- * A Teradata COLLECT STATISTICS (COLLECT STATS) statement: the table or index it names is the
- * node's one child; the column and option lists stay in the source range.
+ * A Teradata COLLECT STATISTICS (COLLECT STATS) statement: the table or index it names, then the
+ * columns of a COLUMN (name, ...) read right after it; the option lists stay in the source range.
  */
 using Parser.Base;
 
 internal sealed class CollectStatisticsStatement : Parser.Teradata.Ast.Statement
 {
     private QualifiedNameExpression? _target;
+    private OwnedList<IdentifierNode>? _columns;
 
     public CollectStatisticsStatement(TextRange textRange) : base(textRange)
     {
@@ -19,12 +20,17 @@ internal sealed class CollectStatisticsStatement : Parser.Teradata.Ast.Statement
         set { _target = value; value?.SetParentNode(this); }
     }
 
+    [Child]
+    internal OwnedList<IdentifierNode> Columns => _columns ??= new OwnedList<IdentifierNode>(this);
+
     public override string NodeName => nameof(CollectStatisticsStatement);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
     {
         if (Target is not null)
             visitor.Visit(Target);
+        foreach (var column in Columns)
+            visitor.Visit(column);
         base.AcceptChildren(ref visitor);
     }
 }

@@ -38,7 +38,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
         if (PeekTokenKind() == TokenId.Values)
         {
             Advance();
-            if (!ParseInsertValues(statement)) return false;
+            if (!ParseInsertValues(statement.ValueExpressionList)) return false;
         }
         else if (IsCurrentTokenPair(TokenId.Default, TokenId.Values))
         {
@@ -57,7 +57,7 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
         else if (IsCurrentToken(TokenId.OpenParen))
         {
             // Teradata takes the value list without VALUES: INSERT INTO t (1, 'a').
-            if (!ParseInsertValues(statement)) return false;
+            if (!ParseInsertValues(statement.ValueExpressionList)) return false;
         }
         else
         {
@@ -68,18 +68,18 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
         return true;
     }
 
-    /// <summary>( expression, ... ) into ValueExpressionList.</summary>
-    private bool ParseInsertValues(TeradataInsertStatement statement)
+    /// <summary>( expression, ... ) into values (an INSERT's ValueExpressionList or a MERGE's).</summary>
+    private bool ParseInsertValues(OwnedList<Expression> values)
     {
         if (!ExpectToken(TokenId.OpenParen)) return false;
         if (PeekTokenKind() != TokenId.CloseParen)
         {
             do
             {
-                if (statement.ValueExpressionList.Count > 0)
+                if (values.Count > 0)
                     Advance(); // the comma
                 if (!ParseOrExpression(out Expression value)) return false;
-                statement.ValueExpressionList.Add(value);
+                values.Add(value);
             }
             while (PeekTokenKind() == TokenId.Comma);
         }

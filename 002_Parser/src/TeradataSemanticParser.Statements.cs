@@ -251,7 +251,9 @@ internal sealed partial class TeradataSemanticParser
 
     /// <summary>
     /// MERGE [INTO] target [[AS] alias] USING source [[AS] alias] ON condition, then WHEN MATCHED
-    /// and WHEN NOT MATCHED clauses, whose presence is recorded; their actions stay in the source.
+    /// and WHEN NOT MATCHED clauses, whose presence is recorded. THEN UPDATE SET (matched) and THEN
+    /// INSERT [(columns)] [VALUES] (values) (not matched) go to WhenClauses; any other action stays
+    /// in the source.
     /// </summary>
     private bool ParseMergeStatement(out MergeStatement5 statement)
     {
@@ -270,7 +272,8 @@ internal sealed partial class TeradataSemanticParser
         while (PeekTokenKind() == TokenId.When)
         {
             Advance();
-            if (PeekTokenKind() == TokenId.Not)
+            var matched = PeekTokenKind() != TokenId.Not;
+            if (!matched)
             {
                 Advance();
                 statement.SetHasNotMatched(true);
@@ -280,8 +283,13 @@ internal sealed partial class TeradataSemanticParser
                 statement.SetHasMatched(true);
             }
             if (!ExpectToken(TokenId.Matched)) return false;
-            // The action (UPDATE SET ..., DELETE or INSERT ...) runs up to the next WHEN or the end
-            // of the statement.
+            if (IsCurrentTokenPair(TokenId.Then, matched ? TokenId.Update : TokenId.Insert))
+            {
+                if (!ParseMergeAction(out QueryExpression clause)) return false;
+                statement.WhenClauses.Add(clause);
+                continue;
+            }
+            // Any other action (DELETE, ...) runs up to the next WHEN or the end of the statement.
             var depth = 0;
             while (!IsAtEnd && !(depth == 0 && (IsCurrentToken(TokenId.When) || IsCurrentToken(TokenId.Semicolon))))
             {
@@ -293,13 +301,65 @@ internal sealed partial class TeradataSemanticParser
         statement.EndOffset = Token.EndOffset;
         return true;
     }
+
+    /// <summary>
+    /// THEN UPDATE SET column = value, ... into Columns, or THEN INSERT [(column, ...)] [VALUES]
+    /// (value, ...) into Joins and Expressions.
+    /// </summary>
+    private bool ParseMergeAction(out QueryExpression clause)
+    {
+        clause = new QueryExpression(LookAheadToken.TextRange);
+        Advance(); // THEN
+        if (IsCurrentToken(TokenId.Update))
+        {
+            Advance();
+            if (!ExpectToken(TokenId.Set)) return false;
+            do
+            {
+                if (clause.Columns.Count > 0)
+                    Advance(); // the comma
+                var assignment = new AssignmentValueNode(LookAheadToken.TextRange);
+                if (!ParseObjectName(out QualifiedNameExpression column)) return false;
+                assignment.Target = column;
+                if (!ExpectToken(TokenId.Equality)) return false;
+                if (!ParseOrExpression(out Expression value)) return false;
+                assignment.Value = value;
+                assignment.EndOffset = Token.EndOffset;
+                clause.Columns.Add(assignment);
+            }
+            while (PeekTokenKind() == TokenId.Comma);
+        }
+        else
+        {
+            Advance(); // INSERT
+            if (IsInsertSelectStart() && !ParseNameList(clause.Joins)) return false;
+            if (PeekTokenKind() == TokenId.Values)
+                Advance();
+            if (!ParseInsertValues(clause.Expressions)) return false;
+        }
+        clause.EndOffset = Token.EndOffset;
+        return true;
+    }
+
+    /// <summary>( name, ... ) into names.</summary>
+    private bool ParseNameList(OwnedList<IdentifierNode> names)
+    {
+        do
+        {
+            Advance(); // ( or the comma
+            if (!ParseObjectName(out IdentifierNode name)) return false;
+            names.Add(name);
+        }
+        while (PeekTokenKind() == TokenId.Comma);
+        return ExpectToken(TokenId.CloseParen);
+    }
 }
 
 internal sealed partial class TeradataSemanticParser
 {
     /// <summary>
     /// COLLECT STATISTICS | STATS | STAT [USING ...] [COLUMN ...] ON [TEMPORARY] name ...: the name
-    /// after ON goes to Target.
+    /// after ON goes to Target, and the names of a COLUMN (name, ...) right after it to Columns.
     /// </summary>
     private bool TryParseCollectStatistics(out CollectStatisticsStatement statement)
     {
@@ -315,6 +375,11 @@ internal sealed partial class TeradataSemanticParser
                     Advance();
                 if (!ParseObjectName(out QualifiedNameExpression target)) return false;
                 statement.Target = target;
+                if (IsCurrentTokenPair(TokenId.Column, TokenId.OpenParen))
+                {
+                    Advance();
+                    if (!ParseNameList(statement.Columns)) return false;
+                }
                 continue;
             }
             if (IsCurrentToken(TokenId.OpenParen)) depth++;

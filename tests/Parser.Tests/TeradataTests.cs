@@ -199,4 +199,13 @@ public class TeradataTests
         Assert.Equal([3, 2], unit.Statements.SelectMany(Parser.Base.Helper.FindNodes<ExtractFunctionExpression>).Select(f => f.Arguments.Count));
         Assert.NotNull(Assert.Single(Parser.Base.Helper.FindNodes<ExistsExpression>(unit.Statements[2])).Query);
     }
+
+    [Fact]
+    public void ReEmit_prints_merge_and_collect_statistics()
+    {
+        const string sql = "MERGE INTO t USING u ON t.id = u.id WHEN MATCHED THEN UPDATE SET x = u.x WHEN NOT MATCHED THEN INSERT (id, x) VALUES (u.id, u.x);\n"
+                         + "COLLECT STATISTICS ON t COLUMN (id);";
+
+        Assert.Equal(sql, Parser.Teradata.Api.ReEmit(sql));
+    }
 }

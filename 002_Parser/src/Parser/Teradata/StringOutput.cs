@@ -2,9 +2,9 @@
  * Prints a Teradata syntax tree back as SQL text, for Api.ReEmit and for the native-statement
  * fallback of Statement.AsOmniStatement. Keywords are spelled from the names of the TokenId members
  * (upper-cased), as the keyword table is built from them. The statements and expressions that the
- * parser's query, DML, DROP, CREATE TABLE and BEGIN/END TRANSACTION rules build are printed; any
- * other node type raises NotImplementedException naming that type, which BaseStringOutput.Script
- * hands on to the caller.
+ * parser's query, DML, MERGE, COLLECT STATISTICS, DROP, CREATE TABLE and BEGIN/END TRANSACTION
+ * rules build are printed; any other node type raises NotImplementedException naming that type,
+ * which BaseStringOutput.Script hands on to the caller.
  */
 using System.Linq;
 using Parser.Base;
@@ -132,6 +132,62 @@ internal sealed class StringOutput : BaseStringOutput
             case BlockNode3 block when block.GetBeginEndKind() == BeginEndKind.Transaction:
                 KwSpace(block.GetIsEnd() ? TokenId.End : TokenId.Begin);
                 Kw(TokenId.Transaction);
+                break;
+            case MergeStatement5 merge when merge.WhenClauses.Count == (merge.GetHasMatched() ? 1 : 0) + (merge.GetHasNotMatched() ? 1 : 0):
+                // A WHEN clause whose action the parser left in the source has no entry in WhenClauses.
+                KwSpace(TokenId.Merge);
+                KwSpace(TokenId.Into);
+                PrintTableReference(merge.Target);
+                SpaceKw(TokenId.Using);
+                Out(" ");
+                PrintTableReference(merge.Source);
+                SpaceKw(TokenId.On);
+                Out(" ");
+                PrintExpression(merge.Condition);
+                foreach (var clause in merge.WhenClauses)
+                {
+                    SpaceKw(TokenId.When);
+                    if (clause.Columns.Count == 0)
+                        SpaceKw(TokenId.Not);
+                    SpaceKw(TokenId.Matched);
+                    SpaceKw(TokenId.Then);
+                    if (clause.Columns.Count > 0)
+                    {
+                        SpaceKw(TokenId.Update);
+                        SpaceKw(TokenId.Set);
+                        Out(" ");
+                        PrintList(clause.Columns, assignment =>
+                        {
+                            PrintExpression(assignment.Target);
+                            Out(" = ");
+                            PrintExpression(assignment.Value);
+                        });
+                    }
+                    else
+                    {
+                        SpaceKw(TokenId.Insert);
+                        if (clause.Joins.Count > 0)
+                        {
+                            Out(" (");
+                            PrintList(clause.Joins);
+                            Out(")");
+                        }
+                        SpaceKw(TokenId.Values);
+                        Out(" (");
+                        PrintList(clause.Expressions);
+                        Out(")");
+                    }
+                }
+                break;
+            case CollectStatisticsStatement collect when collect.Target is not null && collect.Columns.Count > 0:
+                KwSpace(TokenId.Collect);
+                KwSpace(TokenId.Statistics);
+                KwSpace(TokenId.On);
+                PrintExpression(collect.Target);
+                SpaceKw(TokenId.Column);
+                Out(" (");
+                PrintList(collect.Columns);
+                Out(")");
                 break;
             default:
                 throw new NotImplementedException(statement.GetType().Name);
