@@ -154,6 +154,16 @@ internal sealed class ExpressionWithList : TeradataExpressionBase
 
 	public ExpressionWithList(Parser.Base.TextRange textRange) : base(textRange) { }
 
+	/// <summary>
+	/// CAST(x AS type) as the Omni CastFunction; a cast with attributes (FORMAT, TITLE, ...) or
+	/// without a type stays untranslatable.
+	/// </summary>
+	public override Parser.Omni.Ast.Expression AsOmniExpression()
+	{
+		if (null == Suffix || Items.Count > 0) return base.AsOmniExpression();
+		return new Parser.Omni.Ast.CastFunction(TextRange) { Expression = Operand.AsOmniExpression(), DataType = Suffix.ToDataTypeDefinition() };
+	}
+
 	[Child]
 	internal Parser.Teradata.Ast.Expression Operand
 	{

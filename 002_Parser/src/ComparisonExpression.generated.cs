@@ -20,6 +20,14 @@ internal sealed class ComparisonExpression : Parser.Teradata.Ast.Expression
     {
     }
 
+    /// <summary>
+    /// x [NOT] LIKE pattern [ESCAPE c] as the Omni LikeExpression.
+    /// </summary>
+    public override Parser.Omni.Ast.Expression AsOmniExpression() => new Parser.Omni.Ast.LikeExpression(TextRange)
+    {
+        Expression = Left.AsOmniExpression(), Pattern = Right.AsOmniExpression(), Not = IsNegated(), Escape = Modifier?.AsOmniExpression()
+    };
+
     internal bool IsNegated() => this.negated;
 
     internal void SetNegated(bool value) => this.negated = value;

@@ -2,9 +2,9 @@
  * Teradata data type node. It keeps several enum settings and a nullable flag as plain fields,
  * holds five integer or name children, and converts to the Omni DataTypeDefinition.
  * ToDataTypeDefinition reads the stored type through the instance GetDataType, maps it with the
- * static overload, and copies Precision and Scale through ToOmniIntegerLiteral. The visitor walk
- * covers Precision, Length, Scale, Options and DefaultValue in that order, and never reaches the
- * enum fields or the flag.
+ * static overload, and copies Precision (or Length) and Scale through ToOmniIntegerLiteral. The
+ * visitor walk covers Precision, Length, Scale, Options and DefaultValue in that order, and never
+ * reaches the enum fields or the flag.
  */
 using Parser.Base;
 using Parser.Teradata;
@@ -31,16 +31,16 @@ internal sealed class DataTypeNode2 : AstNode
     }
 
     /// <summary>
-    /// Only the type, precision and scale reach the Omni definition, and a missing Precision or
-    /// Scale stays null there. For example, a node set to DataType.Numeric with Precision 10 and
-    /// Scale 2 yields Type Numeric with both literals converted. An unmapped type throws from the
-    /// static GetDataType.
+    /// Only the type, precision and scale reach the Omni definition; a length, as in VARCHAR(10),
+    /// goes to Precision, where Omni keeps it, and a missing one stays null. For example, a node
+    /// set to DataType.Numeric with Precision 10 and Scale 2 yields Type Numeric with both literals
+    /// converted. An unmapped type throws from the static GetDataType.
     /// </summary>
     internal Parser.Omni.Ast.DataTypeDefinition ToDataTypeDefinition()
     {
         return new Parser.Omni.Ast.DataTypeDefinition(TextRange)
         {
-            Type = GetDataType(GetDataType()), Precision = Precision?.ToOmniIntegerLiteral(), Scale = Scale?.ToOmniIntegerLiteral(),
+            Type = GetDataType(GetDataType()), Precision = (Precision ?? Length)?.ToOmniIntegerLiteral(), Scale = Scale?.ToOmniIntegerLiteral(),
         };
     }
 

@@ -15,6 +15,12 @@ internal sealed class FlaggedExpression : Parser.Teradata.Ast.Expression
 	{
 	}
 
+	/// <summary>
+	/// x IS [NOT] NULL as the Omni IsNullExpression, with Not from the negation flag.
+	/// </summary>
+	public override Parser.Omni.Ast.Expression AsOmniExpression()
+	=> new Parser.Omni.Ast.IsNullExpression(TextRange) { Expression = Inner.AsOmniExpression(), Not = GetNegated() };
+
 	internal bool GetNegated()
 	=> negated;
 

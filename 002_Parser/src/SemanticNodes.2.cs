@@ -612,6 +612,12 @@ internal sealed class DateTimeLiteralExpression(TextRange tr) : Parser.Teradata.
     /// </summary>
     public DateTime ToDateTime() => Util.Helper.ParseDbDateTime(Literal.LiteralValue());
 
+    /// <summary>
+    /// DATE 'yyyy-mm-dd' as the Omni DateLiteral around the same string literal.
+    /// </summary>
+    public override Parser.Omni.Ast.Expression AsOmniExpression()
+        => new Parser.Omni.Ast.DateLiteral(TextRange) { Literal = (Parser.Omni.Ast.StringLiteral)Literal.AsOmniExpression() };
+
     public override string NodeName => StringResolver.GetString(-322533449);
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)

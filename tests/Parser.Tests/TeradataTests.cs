@@ -199,4 +199,31 @@ public class TeradataTests
         Assert.Equal([3, 2], unit.Statements.SelectMany(Parser.Base.Helper.FindNodes<ExtractFunctionExpression>).Select(f => f.Arguments.Count));
         Assert.NotNull(Assert.Single(Parser.Base.Helper.FindNodes<ExistsExpression>(unit.Statements[2])).Query);
     }
+
+    // IS [NOT] NULL, [NOT] LIKE, CAST(x AS type) and DATE 'literal' print back as read
+    [Fact]
+    public void ReEmit_prints_null_tests_like_cast_and_date_literals()
+    {
+        const string sql = "SELECT id FROM t WHERE id IS NOT NULL AND name NOT LIKE 'a%' AND d > DATE '2024-01-01';\n"
+                         + "SELECT CASE WHEN x IS NULL THEN CAST(y AS VARCHAR(10)) END FROM t WHERE name LIKE 'b%';";
+
+        Assert.Equal(sql, Parser.Teradata.Api.ReEmit(sql));
+    }
+
+    // the same statements go through Omni to SQL Server as SQL Server's own parse of them prints
+    [Fact]
+    public void Null_tests_like_cast_and_date_literals_reach_SQL_Server_through_Omni()
+    {
+        var unit = Parser.Teradata.Api.ParseScript(
+            "SELECT id FROM t WHERE id IS NOT NULL AND name NOT LIKE 'a%' AND d > DATE '2024-01-01';\n"
+            + "SELECT CASE WHEN x IS NULL THEN CAST(y AS VARCHAR(10)) END FROM t WHERE name LIKE 'b%';");
+        var expected = Parser.TSQL.SqlServer.Api.ParseScript(
+            "SELECT id FROM t WHERE id IS NOT NULL AND name NOT LIKE 'a%' AND d > CAST('2024-01-01' AS DATE);\n"
+            + "SELECT CASE WHEN x IS NULL THEN CAST(y AS VARCHAR(10)) END FROM t WHERE name LIKE 'b%';");
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.Statements.Cast<Parser.Teradata.Ast.Statement>().Select(s => s.AsOmniStatement()));
+
+        Assert.Equal(new Parser.TSQL.SqlServer.StringOutput().Script(expected.Statements.Cast<Parser.Base.AstNode>()),
+            new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<Parser.Base.AstNode>()));
+    }
 }

@@ -29,6 +29,16 @@ internal sealed class StringOutput : BaseStringOutput
         Kw(keyword);
     }
 
+    /// <summary>
+    /// " NOT keyword" where negated, else " keyword".
+    /// </summary>
+    private void SpaceKw(bool negated, TokenId keyword)
+    {
+        if (negated)
+            SpaceKw(TokenId.Not);
+        SpaceKw(keyword);
+    }
+
     protected override void PrintStatement(AstNode statement)
     {
         if (Builder.Length > 0)
@@ -706,6 +716,32 @@ internal sealed class StringOutput : BaseStringOutput
                 SpaceKw(TokenId.And);
                 Out(" ");
                 PrintExpression(between.UpperBound);
+                break;
+            case FlaggedExpression nullTest:
+                PrintExpression(nullTest.Inner);
+                SpaceKw(TokenId.Is);
+                SpaceKw(nullTest.GetNegated(), TokenId.Null);
+                break;
+            case ComparisonExpression like:
+                PrintExpression(like.Left);
+                SpaceKw(like.IsNegated(), TokenId.Like);
+                Out(" ");
+                PrintExpression(like.Right);
+                if (like.Modifier is not null)
+                {
+                    SpaceKw(TokenId.Escape);
+                    Out(" ");
+                    PrintExpression(like.Modifier);
+                }
+                break;
+            case ExpressionWithList cast when cast.Suffix is not null && cast.Items.Count == 0:
+                Kw(TokenId.Cast);
+                Out("(");
+                PrintExpression(cast.Operand);
+                SpaceKw(TokenId.As);
+                Out(" ");
+                PrintDataType(cast.Suffix);
+                Out(")");
                 break;
             default:
                 throw new NotImplementedException(expression?.GetType().Name);
