@@ -1,8 +1,8 @@
 /*
  * Models a Teradata extract-style function call with a qualified name, an argument list, an
- * optional WindowFrame2 source and three plain settings. When the shared form is requested, it
- * becomes a standard function call built from Name and Arguments alone, and the conversion does
- * not read the Day and Last flags, Field or Source. Visitors see Name, then Source, then each
+ * optional WindowFrame2 source and four plain settings. When the shared form is requested, it
+ * becomes a standard function call built from Name, Arguments and the Distinct flag, and the
+ * conversion does not read the Day and Last flags, Field or Source. Visitors see Name, then Source, then each
  * non-null argument.
  */
 using System.Linq;
@@ -14,6 +14,7 @@ internal sealed class ExtractFunctionExpression : TeradataExpressionBase
 {
     private bool day;
     private bool last;
+    private bool distinct;
     private ExtractField field;
     private OwnedList<Parser.Teradata.Ast.Expression> arguments;
     private QualifiedNameExpression name;
@@ -36,12 +37,13 @@ internal sealed class ExtractFunctionExpression : TeradataExpressionBase
     {
         // Name must be non-null or this throws. Each argument becomes one parameter carrying that
         // argument's range and its own converted expression, so two arguments give a two-element
-        // Parameters array in the same order and no arguments give an empty one.
+        // Parameters array in the same order and no arguments give an empty one. DISTINCT is
+        // marked on the first parameter, as the T-SQL parsers mark it.
         return new Parser.Omni.Ast.StandardFunctionExpression(TextRange)
         {
             Name = Name.ToOmniFullName(),
             Parameters = Arguments
-                .Select(argument => new Parser.Omni.Ast.FunctionCallParameter(argument.TextRange) { Expression = argument.AsOmniExpression() })
+                .Select((argument, i) => new Parser.Omni.Ast.FunctionCallParameter(argument.TextRange) { Distinct = i == 0 && GetDistinct(), Expression = argument.AsOmniExpression() })
                 .ToArray(),
             Type = Parser.Omni.FunctionType.Standard
         };
@@ -54,6 +56,10 @@ internal sealed class ExtractFunctionExpression : TeradataExpressionBase
     internal bool GetLast() => this.last;
 
     internal void SetLast(bool value) => this.last = value;
+
+    internal bool GetDistinct() => this.distinct;
+
+    internal void SetDistinct(bool value) => this.distinct = value;
 
     internal ExtractField GetField() => this.field;
 

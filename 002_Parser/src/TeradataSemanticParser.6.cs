@@ -758,9 +758,9 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 	/// Builds a SubqueryExpression in a fixed order. First comes an optional WITH [RECURSIVE] list
 	/// of common table expressions, then one query specification, then set operations for as long
 	/// as the lookahead is flagged in GetSetOperatorTable. After those come an optional ORDER BY,
-	/// repeated WITH, SAMPLE or SAMPLEID clauses, and an optional FOR UPDATE [OF names]. For SELECT
-	/// ... UNION SELECT ... ORDER BY x, the result is a QueryBlock, one JoinedQueries entry and
-	/// OrderBy.
+	/// repeated WITH, SAMPLE (with an optional ORDER BY after it) or SAMPLEID clauses, and an
+	/// optional FOR UPDATE [OF names]. For SELECT ... UNION SELECT ... ORDER BY x, the result is a
+	/// QueryBlock, one JoinedQueries entry and OrderBy.
 	/// </summary>
 	private bool ParseSelectStatement(out SubqueryExpression a)
 	{
@@ -869,11 +869,19 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			}
 			else if (IsCurrentToken(TokenId.Sample))
 			{
-				// ParseSampleClause reads what follows SAMPLE; its node is the query's Limit.
+				// ParseSampleClause reads what follows SAMPLE; its node is the query's Limit. An
+				// ORDER BY may follow SAMPLE.
 				Advance();
 				if (!ParseSampleClause(out SelectQueryNode t6))
 					return false;
 				t3.Limit = t6;
+
+				if (PeekTokenKind() == TokenId.Order)
+				{
+					if (!ParseOrderByClause(out OrderByListNode t8))
+						return false;
+					a.OrderBy = t8;
+				}
 			}
 			else if (IsCurrentToken(TokenId.Sampleid))
 			{

@@ -816,10 +816,11 @@ private bool ParseFromItem(out TeradataExpressionBase result)   {
       }
       System.ReadOnlySpan<byte> quantifierTable = GetParseTable14();
       token = LookAheadToken;
-      // At most one token from table 14 is skipped before the first argument and is not stored on
-      // the node.
+      // At most one token from table 14 (ALL or DISTINCT) is skipped before the first argument;
+      // DISTINCT is kept on the node.
       if (quantifierTable[(int)token.Id] != 0)
       {
+        function.SetDistinct(IsCurrentToken(TokenId.Distinct));
         Advance();
       }
       System.ReadOnlySpan<byte> argumentTable = GetParseTable05();

@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using System.Text.RegularExpressions;
 using Meta.Partitioning.Descriptors;
 using Xunit;
 
@@ -198,5 +199,37 @@ public class TeradataTests
         Assert.Empty(unit.SyntaxErrors);
         Assert.Equal([3, 2], unit.Statements.SelectMany(Parser.Base.Helper.FindNodes<ExtractFunctionExpression>).Select(f => f.Arguments.Count));
         Assert.NotNull(Assert.Single(Parser.Base.Helper.FindNodes<ExistsExpression>(unit.Statements[2])).Query);
+    }
+
+    // issue 30: ORDER BY after SAMPLE reads, is printed back and reaches SQL Server after the
+    // select list and the table (the SQL Server printer writes keywords as placeholders)
+    [Fact]
+    public void Order_by_after_sample_reads_and_reaches_ReEmit_and_SQL_Server()
+    {
+        const string sql = "SELECT id FROM shop.items SAMPLE 10 ORDER BY id;";
+        var unit = Parser.Teradata.Api.ParseScript(sql);
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal(sql, Parser.Teradata.Api.ReEmit(sql));
+        Assert.Matches(new Regex("id.*items.*#-322482161.*id", RegexOptions.Singleline), SqlServerText(unit));   // ORDER BY
+    }
+
+    // issue 30: DISTINCT in a call's argument list stays on the call through ReEmit, and reaches
+    // SQL Server as the SQL Server parser reads the same statement
+    [Fact]
+    public void Distinct_in_a_call_reaches_ReEmit_and_SQL_Server()
+    {
+        const string sql = "SELECT COUNT(DISTINCT cust_id) FROM shop.orders;";
+
+        Assert.Equal(sql, Parser.Teradata.Api.ReEmit(sql));
+        Assert.Equal(
+            new Parser.TSQL.SqlServer.StringOutput().Script(Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.Base.AstNode>()),
+            SqlServerText(Parser.Teradata.Api.ParseScript(sql)));
+    }
+
+    private static string SqlServerText(Parser.Base.BaseCompilationUnit unit)
+    {
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.Statements.Cast<Parser.Teradata.Ast.Statement>().Select(s => s.AsOmniStatement()));
+        return new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<Parser.Base.AstNode>());
     }
 }

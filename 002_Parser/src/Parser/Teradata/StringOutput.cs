@@ -629,6 +629,8 @@ internal sealed class StringOutput : BaseStringOutput
             case ExtractFunctionExpression function when function.Name is not null:
                 PrintExpression(function.Name);
                 Out("(");
+                if (function.GetDistinct())
+                    KwSpace(TokenId.Distinct);
                 PrintList(function.Arguments);
                 Out(")");
                 if (function.Source is { } window)
