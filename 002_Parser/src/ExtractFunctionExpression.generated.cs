@@ -2,8 +2,8 @@
  * Models a Teradata extract-style function call with a qualified name, an argument list, an
  * optional WindowFrame2 source and four plain settings. When the shared form is requested, it
  * becomes a standard function call built from Name, Arguments and the Distinct flag, and the
- * conversion does not read the Day and Last flags, Field or Source. Visitors see Name, then Source, then each
- * non-null argument.
+ * conversion does not read the Day and Last flags, Field or Source. Visitors see Name, then
+ * Source, then each non-null argument.
  */
 using System.Linq;
 using System.Runtime.CompilerServices;
