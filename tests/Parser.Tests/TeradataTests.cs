@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using System.Text.RegularExpressions;
 using Meta.Partitioning.Descriptors;
 using Xunit;
 
@@ -230,9 +231,38 @@ public class TeradataTests
             "SELECT id FROM t WHERE id IS NOT NULL AND name NOT LIKE 'a%' AND d > CAST('2024-01-01' AS DATE);\n"
             + "SELECT CASE WHEN x IS NULL THEN CAST(y AS VARCHAR(10)) END FROM t WHERE name LIKE 'b%';");
 
-        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.Statements.Cast<Parser.Teradata.Ast.Statement>().Select(s => s.AsOmniStatement()));
+        Assert.Equal(new Parser.TSQL.SqlServer.StringOutput().Script(expected.Statements.Cast<Parser.Base.AstNode>()), SqlServerText(unit));
+    }
 
-        Assert.Equal(new Parser.TSQL.SqlServer.StringOutput().Script(expected.Statements.Cast<Parser.Base.AstNode>()),
-            new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<Parser.Base.AstNode>()));
+    // ORDER BY after SAMPLE reads, is printed back and reaches SQL Server after the
+    // select list and the table (the SQL Server printer writes keywords as placeholders)
+    [Fact]
+    public void Order_by_after_sample_reads_and_reaches_ReEmit_and_SQL_Server()
+    {
+        const string sql = "SELECT id FROM shop.items SAMPLE 10 ORDER BY id;";
+        var unit = Parser.Teradata.Api.ParseScript(sql);
+
+        Assert.Empty(unit.SyntaxErrors);
+        Assert.Equal(sql, Parser.Teradata.Api.ReEmit(sql));
+        Assert.Matches(new Regex("id.*items.*#-322482161.*id", RegexOptions.Singleline), SqlServerText(unit));   // ORDER BY
+    }
+
+    // DISTINCT in a call's argument list stays on the call through ReEmit, and reaches
+    // SQL Server as the SQL Server parser reads the same statement
+    [Fact]
+    public void Distinct_in_a_call_reaches_ReEmit_and_SQL_Server()
+    {
+        const string sql = "SELECT COUNT(DISTINCT cust_id) FROM shop.orders;";
+
+        Assert.Equal(sql, Parser.Teradata.Api.ReEmit(sql));
+        Assert.Equal(
+            new Parser.TSQL.SqlServer.StringOutput().Script(Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.Base.AstNode>()),
+            SqlServerText(Parser.Teradata.Api.ParseScript(sql)));
+    }
+
+    private static string SqlServerText(Parser.Base.BaseCompilationUnit unit)
+    {
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.Statements.Cast<Parser.Teradata.Ast.Statement>().Select(s => s.AsOmniStatement()));
+        return new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<Parser.Base.AstNode>());
     }
 }
