@@ -190,6 +190,15 @@ internal partial class AstConverter
                 // LAST_VALUE is an analytic function.
                 LastValueFunction lastValueFunction => ToInternalLastValue(lastValueFunction),
 
+                // a call with a window, like SUM(x) OVER (...), goes the way of a set function, which
+                // prints its OVER clause.
+                StandardFunctionExpression { Over: not null } windowed => ToTsqlSetFunctionExpression(new SetFunctionExpression(windowed.TextRange)
+                {
+                    Name = windowed.Name.Obj,
+                    Expressions = windowed.Parameters.Select(p => p.Expression).ToArray(),
+                    Over = windowed.Over,
+                }),
+
                 // a normal function like INSTR('', '')
                 StandardFunctionExpression standardFunctionExpression => RewriteFunctionByName(standardFunctionExpression) is { } tifExp
                     ? TranslateExpression(tifExp)

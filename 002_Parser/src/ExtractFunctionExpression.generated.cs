@@ -1,9 +1,9 @@
 /*
  * Models a Teradata extract-style function call with a qualified name, an argument list, an
  * optional WindowFrame2 source and three plain settings. When the shared form is requested, it
- * becomes a standard function call built from Name and Arguments alone, and the conversion does
- * not read the Day and Last flags, Field or Source. Visitors see Name, then Source, then each
- * non-null argument.
+ * becomes a standard function call built from Name and Arguments, with Source as its OVER clause,
+ * and the conversion does not read the Day and Last flags or Field. Visitors see Name, then
+ * Source, then each non-null argument.
  */
 using System.Linq;
 using System.Runtime.CompilerServices;
@@ -43,6 +43,7 @@ internal sealed class ExtractFunctionExpression : TeradataExpressionBase
             Parameters = Arguments
                 .Select(argument => new Parser.Omni.Ast.FunctionCallParameter(argument.TextRange) { Expression = argument.AsOmniExpression() })
                 .ToArray(),
+            Over = Source?.ToOmniOver(),
             Type = Parser.Omni.FunctionType.Standard
         };
     }

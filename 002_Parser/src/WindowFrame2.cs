@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Runtime.CompilerServices;
 using Parser.Base;
 using Parser.Teradata;
@@ -54,6 +55,82 @@ internal sealed class WindowFrame2 : AstNode
     {
         [MethodImpl(MethodImplOptions.AggressiveInlining)]
         get => myOrderings ??= new(this);
+    }
+
+    /// <summary>
+    /// Builds Omni's OVER clause as the T-SQL converters do: with a ROWS or RANGE frame, the
+    /// partitions, orderings and frame go into an analytic clause; without one, the partitions and
+    /// orderings stand on the clause and its type tells which of them are given. A bound Omni holds
+    /// no form for (a single FOLLOWING bound, UNBOUNDED at the wrong end) becomes Invalid.
+    /// </summary>
+    internal Parser.Omni.Ast.OverClause ToOmniOver()
+    {
+        var partition = Partitions.Count == 0 ? null : new Parser.Omni.Ast.QueryPartitionClause(TextRange)
+        {
+            Expressions = Partitions.Select(p => p.AsOmniExpression()).ToArray()
+        };
+        var orderBy = Orderings.Count == 0 ? null : new Parser.Omni.Ast.OrderByClause(TextRange)
+        {
+            Items = Orderings.Select(o => new Parser.Omni.Ast.DescendableExpression(o.TextRange)
+            {
+                Expressions = [o.SortKey.AsOmniExpression()],
+                Descending = o.GetSortDirection() == SortDirection.Desc,
+                NullsSortOrder = o.GetNullsOrder() switch
+                {
+                    NullsOrder.First => Parser.Omni.NullsSortOrderOption.First,
+                    NullsOrder.Last => Parser.Omni.NullsSortOrderOption.Last,
+                    _ => Parser.Omni.NullsSortOrderOption.None,
+                },
+            }).ToArray()
+        };
+        if (GetFrameKind() == FrameKind.Invalid)
+            return new Parser.Omni.Ast.OverClause(TextRange)
+            {
+                Type = orderBy is not null ? partition is not null ? Parser.Omni.OverClauseType.QueryPartitionOrder : Parser.Omni.OverClauseType.Order
+                    : partition is not null ? Parser.Omni.OverClauseType.QueryPartition : Parser.Omni.OverClauseType.Empty,
+                QueryPartition = partition,
+                OrderBy = orderBy,
+            };
+
+        // A BETWEEN frame (ExcludeCurrent) reads Start and End as its two bounds; a single bound
+        // stands in Start.
+        var between = GetExcludeCurrent();
+        return new Parser.Omni.Ast.OverClause(TextRange)
+        {
+            Type = Parser.Omni.OverClauseType.Analytic,
+            AnalyticClause = new Parser.Omni.Ast.AnalyticClause(TextRange)
+            {
+                Partition = partition,
+                OrderBy = orderBy,
+                Windowing = new Parser.Omni.Ast.WindowingClause(TextRange)
+                {
+                    Type = GetFrameKind() == FrameKind.Rows ? Parser.Omni.WindowingClauseType.Rows : Parser.Omni.WindowingClauseType.Range,
+                    WindowType = between ? Parser.Omni.WindowingClauseWindowType.Between : ToOmniBound(Start).Single,
+                    ExpressionPreceeding = between ? null : Start.Offset?.AsOmniExpression(),
+                    BetweenFromType = between ? ToOmniBound(Start).From : Parser.Omni.WindowingClauseFromType.Invalid,
+                    BetweenToType = between ? ToOmniBound(End).To : Parser.Omni.WindowingClauseToType.Invalid,
+                    ExpressionBetweenFrom = between ? Start.Offset?.AsOmniExpression() : null,
+                    ExpressionBetweenTo = between ? End.Offset?.AsOmniExpression() : null,
+                },
+            },
+        };
+    }
+
+    /// <summary>
+    /// What a bound is in Omni's terms when it stands alone, starts a BETWEEN or ends one.
+    /// </summary>
+    private static (Parser.Omni.WindowingClauseWindowType Single, Parser.Omni.WindowingClauseFromType From, Parser.Omni.WindowingClauseToType To) ToOmniBound(WindowFrameNode bound)
+    {
+        if (bound.GetIsExclusive())
+            return (Parser.Omni.WindowingClauseWindowType.CurrentRow, Parser.Omni.WindowingClauseFromType.CurrentRow, Parser.Omni.WindowingClauseToType.CurrentRow);
+        var preceding = bound.GetDirection() == FrameDirection.Preceding;
+        if (bound.GetIsUnbounded())
+            return preceding
+                ? (Parser.Omni.WindowingClauseWindowType.UnboundedPreceding, Parser.Omni.WindowingClauseFromType.UnboundedPreceding, Parser.Omni.WindowingClauseToType.Invalid)
+                : (Parser.Omni.WindowingClauseWindowType.Invalid, Parser.Omni.WindowingClauseFromType.Invalid, Parser.Omni.WindowingClauseToType.UnboundedFollowing);
+        return preceding
+            ? (Parser.Omni.WindowingClauseWindowType.ExpressionPreceding, Parser.Omni.WindowingClauseFromType.ExpressionPreceding, Parser.Omni.WindowingClauseToType.ExpressionPreceding)
+            : (Parser.Omni.WindowingClauseWindowType.Invalid, Parser.Omni.WindowingClauseFromType.ExpressionFollowing, Parser.Omni.WindowingClauseToType.ExpressionFollowing);
     }
 
     public override string NodeName => "WindowingClause";

@@ -199,4 +199,28 @@ public class TeradataTests
         Assert.Equal([3, 2], unit.Statements.SelectMany(Parser.Base.Helper.FindNodes<ExtractFunctionExpression>).Select(f => f.Arguments.Count));
         Assert.NotNull(Assert.Single(Parser.Base.Helper.FindNodes<ExistsExpression>(unit.Statements[2])).Query);
     }
+
+    // issue 30: a window function keeps its OVER (partitions, orderings, frame) through Omni to SQL Server,
+    // and ReEmit prints its ROWS or RANGE frame
+    [Fact]
+    public void Window_function_keeps_its_over_to_sql_server_and_its_frame_through_ReEmit()
+    {
+        const string frames = "SELECT SUM(x) OVER (PARTITION BY g ORDER BY id ROWS UNBOUNDED PRECEDING) FROM t;\n"
+                            + "SELECT MAX(x) OVER (ORDER BY id RANGE BETWEEN CURRENT ROW AND UNBOUNDED FOLLOWING) FROM t;\n"
+                            + "SELECT MIN(x) OVER (ROWS BETWEEN 2 PRECEDING AND 1 FOLLOWING) FROM t;";
+        var unit = (Parser.Teradata.Ast.CompilationUnit)Parser.Teradata.Api.ParseScript(
+            "SELECT id, SUM(x) OVER (PARTITION BY grp ORDER BY pos ROWS BETWEEN 2 PRECEDING AND CURRENT ROW) FROM t;\n"
+            + "SELECT id FROM t QUALIFY ROW_NUMBER() OVER (PARTITION BY grp ORDER BY pos DESC) = 1;");
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.AsOmniCompilationUnit().Statements.Cast<Parser.Omni.Ast.Statement>());
+
+        Assert.Equal(frames, Parser.Teradata.Api.ReEmit(frames));
+        var text = new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<Parser.Base.AstNode>());
+        var at = 0;
+        foreach (var part in new[] { "SUM(x)", "OVER", "grp", "pos", "ROWS", "BETWEEN", "2", "PRECEDING", "ROW_NUMBER()", "OVER", "grp", "pos" })
+        {
+            at = text.IndexOf(part, at, StringComparison.Ordinal);
+            Assert.True(at >= 0, part);
+        }
+    }
 }

@@ -526,6 +526,28 @@ internal sealed class StringOutput : BaseStringOutput
     }
 
     /// <summary>
+    /// One frame bound after a space: CURRENT ROW, or UNBOUNDED or an offset followed by PRECEDING
+    /// or FOLLOWING.
+    /// </summary>
+    private void PrintFrameBound(WindowFrameNode bound)
+    {
+        if (bound.GetIsExclusive())
+        {
+            SpaceKw(TokenId.Current);
+            SpaceKw(TokenId.Row);
+            return;
+        }
+        if (bound.GetIsUnbounded())
+            SpaceKw(TokenId.Unbounded);
+        else
+        {
+            Out(" ");
+            PrintExpression(bound.Offset);
+        }
+        SpaceKw(bound.GetDirection() == FrameDirection.Preceding ? TokenId.Preceding : TokenId.Following);
+    }
+
+    /// <summary>
     /// CASE [operand] WHEN condition THEN value ... [ELSE value] END; the conditions and values
     /// pair by index.
     /// </summary>
@@ -633,8 +655,6 @@ internal sealed class StringOutput : BaseStringOutput
                 Out(")");
                 if (function.Source is { } window)
                 {
-                    if (window.GetFrameKind() != FrameKind.Invalid)
-                        throw new NotImplementedException(nameof(FrameKind) + " " + window.GetFrameKind());
                     SpaceKw(TokenId.Over);
                     Out(" (");
                     if (window.Partitions.Count > 0)
@@ -660,6 +680,21 @@ internal sealed class StringOutput : BaseStringOutput
                                 SpaceKw(ordering.GetNullsOrder() == NullsOrder.First ? TokenId.First : TokenId.Last);
                             }
                         });
+                    }
+                    if (window.GetFrameKind() != FrameKind.Invalid)
+                    {
+                        if (window.Partitions.Count > 0 || window.Orderings.Count > 0)
+                            Out(" ");
+                        Kw(window.GetFrameKind() == FrameKind.Rows ? TokenId.Rows : TokenId.Range);
+                        if (window.GetExcludeCurrent())
+                        {
+                            SpaceKw(TokenId.Between);
+                            PrintFrameBound(window.Start);
+                            SpaceKw(TokenId.And);
+                            PrintFrameBound(window.End);
+                        }
+                        else
+                            PrintFrameBound(window.Start);
                     }
                     Out(")");
                 }
