@@ -260,6 +260,29 @@ public class TeradataTests
             SqlServerText(Parser.Teradata.Api.ParseScript(sql)));
     }
 
+    // a window function keeps its OVER (partitions, orderings, frame) through Omni to SQL Server,
+    // and ReEmit prints its ROWS or RANGE frame
+    [Fact]
+    public void Window_function_keeps_its_over_to_sql_server_and_its_frame_through_ReEmit()
+    {
+        const string frames = "SELECT SUM(x) OVER (PARTITION BY g ORDER BY id ROWS UNBOUNDED PRECEDING) FROM t;\n"
+                            + "SELECT MAX(x) OVER (ORDER BY id RANGE BETWEEN CURRENT ROW AND UNBOUNDED FOLLOWING) FROM t;\n"
+                            + "SELECT MIN(x) OVER (ROWS BETWEEN 2 PRECEDING AND 1 FOLLOWING) FROM t;";
+        var unit = Parser.Teradata.Api.ParseScript(
+            "SELECT id, SUM(x) OVER (PARTITION BY grp ORDER BY pos ROWS BETWEEN 2 PRECEDING AND CURRENT ROW) FROM t;\n"
+            + "SELECT id FROM t QUALIFY ROW_NUMBER() OVER (PARTITION BY grp ORDER BY pos DESC) = 1;");
+
+        var text = SqlServerText(unit);
+
+        Assert.Equal(frames, Parser.Teradata.Api.ReEmit(frames));
+        var at = 0;
+        foreach (var part in new[] { "SUM(x)", "OVER", "grp", "pos", "ROWS", "BETWEEN", "2", "PRECEDING", "ROW_NUMBER()", "OVER", "grp", "pos" })
+        {
+            at = text.IndexOf(part, at, StringComparison.Ordinal);
+            Assert.True(at >= 0, part);
+        }
+    }
+
     private static string SqlServerText(Parser.Base.BaseCompilationUnit unit)
     {
         var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.Statements.Cast<Parser.Teradata.Ast.Statement>().Select(s => s.AsOmniStatement()));
