@@ -20,20 +20,8 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
         if (!ParseObjectName(out QualifiedNameExpression table)) return false;
         statement.TableSource = table;
 
-        if (IsInsertSelectStart())
-        {
-            // (column, ...) followed by SELECT, VALUES or WITH
-            Advance();
-            do
-            {
-                if (statement.InsertColumnList.Count > 0)
-                    Advance(); // the comma
-                if (!ParseObjectName(out IdentifierNode column)) return false;
-                statement.InsertColumnList.Add(column);
-            }
-            while (PeekTokenKind() == TokenId.Comma);
-            if (!ExpectToken(TokenId.CloseParen)) return false;
-        }
+        // (column, ...) followed by SELECT, VALUES or WITH
+        if (IsInsertSelectStart() && !ParseNameList(statement.InsertColumnList)) return false;
 
         if (PeekTokenKind() == TokenId.Values)
         {

@@ -318,13 +318,7 @@ internal sealed partial class TeradataSemanticParser
             {
                 if (clause.Columns.Count > 0)
                     Advance(); // the comma
-                var assignment = new AssignmentValueNode(LookAheadToken.TextRange);
-                if (!ParseObjectName(out QualifiedNameExpression column)) return false;
-                assignment.Target = column;
-                if (!ExpectToken(TokenId.Equality)) return false;
-                if (!ParseOrExpression(out Expression value)) return false;
-                assignment.Value = value;
-                assignment.EndOffset = Token.EndOffset;
+                if (!ParseAssignment(out AssignmentValueNode assignment)) return false;
                 clause.Columns.Add(assignment);
             }
             while (PeekTokenKind() == TokenId.Comma);
