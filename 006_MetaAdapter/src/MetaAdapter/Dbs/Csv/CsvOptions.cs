@@ -57,7 +57,7 @@ public record CsvOptions : FileDataOptions
 	public string RowDelimiter
 	{
 		get => rowDelimiter;
-		set => rowDelimiter = value;
+		set => rowDelimiter = string.IsNullOrEmpty(value) ? "\r\n" : value;
 	}
 
 	public Encoding Encoding
