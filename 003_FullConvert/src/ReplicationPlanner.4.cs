@@ -217,7 +217,7 @@ public sealed partial class ReplicationPlanner
 
     /// <summary>
     /// Holds the per-run state for table creation. CreatedTables records each (table, level) pair
-    /// already queued, and CanCreateTables decides whether unmapped tables may be created.
+    /// already queued, and CanCreateTables decides whether tables may be created.
     /// </summary>
     private sealed class TableCreationContext
     {
@@ -457,8 +457,9 @@ public sealed partial class ReplicationPlanner
                 {
                     // A mapped table is only marked Existing when nothing may or need be created.
                     // That covers script-only runs, a table that already exists, a target without
-                    // table creation, and archival engines. Otherwise it is marked Create.
-                    status.SetTableStatus((Owner.Options.IsScriptOnly() || table is not null || !Owner.GetPrimaryDatabase().SupportsTableCreation || Meta.EngineTypeExtensions.IsArchival(Owner.GetEngine())) ? TableCreationStatus.UsedExisting : TableCreationStatus.Create);
+                    // table creation, archival engines, and an engine that cannot create tables
+                    // (CanCreateTables). Otherwise it is marked Create.
+                    status.SetTableStatus((Owner.Options.IsScriptOnly() || table is not null || !Owner.GetPrimaryDatabase().SupportsTableCreation || Meta.EngineTypeExtensions.IsArchival(Owner.GetEngine()) || !CanCreateTables) ? TableCreationStatus.UsedExisting : TableCreationStatus.Create);
                 }
                 else
                 {
