@@ -1,6 +1,7 @@
 /*
  * Added (issue 4): the names ConnInfo writes and reads its settings under (XML elements, TOML keys,
- * their coded values), the charset names it defaults to and the charset lists a side offers. A
+ * their coded values), the charsets it defaults to and the charset lists a side offers (code page
+ * numbers, as the DBF, Paradox and CSV readers take them). A
  * setting is read back by its lower-case name, so each name is the lower-case rest of the constant's
  * own name, and the XML and TOML forms of a setting agree.
  */
@@ -106,16 +107,16 @@ public partial record ConnInfo
    public const string NETWORK_LIBRARY_SHARED_MEMORY = "shared_memory";
 
    public const string CHARSET_UTF8 = "UTF-8";
-   public const string CHARSET_WINDOWS1251 = "windows-1251";
-   public const string CHARSET_CP866 = "cp866";
-   public const string CHARSET_CP850 = "ibm850";
+   public const string CHARSET_WINDOWS1251 = "1251";
+   public const string CHARSET_CP866 = "866";
+   public const string CHARSET_CP850 = "850";
    public const string CHARSET_OEM850 = "OEM850";
    public const string CHARSET_NONE = "NONE";
    public const string CHARSET_ADS_DEFAULT = "ANSI";
    public const string CHARSET_PERVASIVE_DEFAULT = "OEM";
    public const string CHARSET_SYBASE_ASE_DEFAULT = "iso_1";
 
-   private static readonly ImmutableArray<string> CommonCharsets = [CHARSET_UTF8, CHARSET_WINDOWS1251, CHARSET_CP866, CHARSET_CP850, "utf-16", "iso-8859-1", "windows-1252"];
+   private static readonly ImmutableArray<string> CommonCharsets = ["65001", CHARSET_WINDOWS1251, CHARSET_CP866, CHARSET_CP850, "28591", "1252"];
 
    public static readonly ImmutableArray<string> CsvCharsets_Source = CommonCharsets;
    public static readonly ImmutableArray<string> CsvCharsets_Target = CommonCharsets;
