@@ -11,6 +11,7 @@ using System.Linq;
 using Meta;
 using Meta.Interfaces;
 using Meta.Model;
+using MetaAdapter.Dbs.Siard;
 using ReplicationEngine.WorkItems;
 using Util.Extensions;
 
@@ -160,7 +161,13 @@ public sealed partial class ReplicationPlanner
                 Expressions = loadOptions,
                 LoadMode = loadMode,
                 Status = status,
-                IsTrial = context.Engine.Plan.IsTrial
+                IsTrial = context.Engine.Plan.IsTrial,
+                // A SIARD target's writer takes the folders and column positions of the table that
+                // ConversionStart built on the planner's target, as 004's MetadataLoader.BuildWriterInfo.
+                WriterInfo = context.Engine.GetPrimaryDatabase().FindTable(table.TargetName) is SiardTable siard
+                    ? new DirectTableWriterInfo { SchemaFolder = siard.Schema.Folder, TableFolder = siard.Folder, ColumnsInfo = siard.Columns.Cast<SiardColumn>()
+                        .Select(c => new DirectTableWriterInfo.ColumnInfo { Name = c.Name, Index = c.ColumnIndex, LobFolder = c.LobFolder }).ToArray() }
+                    : null
             };
             var item = new WorkItem2 { Type = WorkItemType.LoadTableData, Context = context.Engine.GetStorage() };
             item.SetSourceId(status.IdJobGroup);

@@ -12,7 +12,10 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 
+using Meta;
 using Meta.Interfaces;
+
+using MetaAdapter.Base.Import;
 
 using ReplicationEngine;
 
@@ -68,7 +71,7 @@ public sealed partial class ReplicationPlanner
         ProgressStage.CreatingSchemas => CreateOrFetchSchemas(),
         ProgressStage.DroppingTables => DropDeferredCreateTables(),
         ProgressStage.TruncatingTables => DropExistingTablesAsync(),
-        ProgressStage.CreatingTables => CreateTablesAsync(),
+        ProgressStage.CreatingTables => StartConversionAsync(),
         ProgressStage.DeltaCopyPreparation => CreateCopyWorkItems(),
         ProgressStage.CutOffHot or ProgressStage.CutOffWarm => ResolveOrInitializeTables(),
         ProgressStage.ExportData => TableExporter.ExportTablesAsync(GetDatabases(), GetTables(), GetStartedAt(), GetTemperature(), GetContext()),
@@ -79,6 +82,7 @@ public sealed partial class ReplicationPlanner
         ProgressStage.Disconnecting => DisconnectWorkersAsync(),
         // The foreign keys of the created tables (the restored method's name hides it: ReplicationPlanner.restored.cs).
         ProgressStage.CreatingForeignKeys => UpdateTargetMetadata(),
+        ProgressStage.ConversionCleanup => FinishConversionAsync(),
         ProgressStage.SynchronizeData => CleanupTableFkAsync(null, null),
         // A data comparison compares the rows; the comparisons by row version compare the version column's range.
         ProgressStage.CompareData => GetOperation() == ReplicationOperation.DataComparison
@@ -124,6 +128,36 @@ public sealed partial class ReplicationPlanner
             }
         }
 
+        return ResultTuple.Success;
+    }
+
+    /// <summary>
+    /// The target starts the conversion before its tables are created, as 004's DatabaseImporter
+    /// does it (whose ReplicationTable[] and ExportOptions the planner does not hold): its importers
+    /// set up, then ConversionStart with the run's target tables.
+    /// </summary>
+    private async Task<ResultTuple> StartConversionAsync()
+    {
+        await IDataImporter.SetupAll(GetPrimaryDatabase(), GetCancellationToken());
+        await GetPrimaryDatabase().ConversionStart(GetTables().Where(t => !t.TargetName.IsNullOrEmpty()).Select(t =>
+        {
+            var table = GetPrimaryDatabase().NewTable(t.TargetName);
+            table.AddColumn(t.GetTargetTableColumns());
+            return table;
+        }).ToArray());
+        return await CreateTablesAsync();
+    }
+
+    /// <summary>
+    /// The target finishes the conversion with the run's label, as 004's ConversionRunner does it: a
+    /// failure is reported as a message, and the importers are cleaned up either way.
+    /// </summary>
+    private async Task<ResultTuple> FinishConversionAsync()
+    {
+        Result finish = await GetPrimaryDatabase().ConversionFinish(GetDatabases(), currentLabel, GetCancellationToken());
+        if (!finish)
+            ReportMessage(null, finish.Message);
+        await IDataImporter.CleanupAll(GetPrimaryDatabase());
         return ResultTuple.Success;
     }
 

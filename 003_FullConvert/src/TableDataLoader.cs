@@ -67,7 +67,7 @@ public static class TableDataLoader
             IsTrial = load.IsTrial
         };
 
-        await using var loader = new ReplicationEngine.Loader(target, load.TableName, mapping, MetadataLoader.ToLoaderMode(load.LoadMode), statistics)
+        await using var loader = new ReplicationEngine.Loader(target, load.TableName, mapping, MetadataLoader.ToLoaderMode(load.LoadMode), statistics, load.WriterInfo)
         {
             ProgressCallback = Report,
             ReportError = e => context.hiv(e.Message, e.StackTrace),

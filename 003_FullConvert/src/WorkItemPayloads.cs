@@ -187,6 +187,8 @@ public sealed class LoadTableDataItem
     public TransferStatus Status { get; set; }
     /// <summary>A trial run: the reader marks the rows it passes on (TransformingReader.IsTrial).</summary>
     public bool IsTrial { get; set; }
+    /// <summary>Where a SIARD target's writer puts the table (the planner's table from ConversionStart).</summary>
+    public DirectTableWriterInfo WriterInfo { get; set; }
 }
 
 /// <summary>The cleanup after a table load: the table, its staging table, and the filter of the rows (MainWindowViewModel reads hhu and pel).</summary>

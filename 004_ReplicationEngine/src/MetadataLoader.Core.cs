@@ -322,7 +322,7 @@ public sealed partial class MetadataLoader
         ProgressStage.ConversionPrepare => ExecuteEngineSpecificWork(),
         ProgressStage.CreatingSchemas => CreateSchemasForWorkItemsAsync(),
         ProgressStage.DroppingTables => CreateDropFkWorkItemsAsync(),
-        ProgressStage.CreatingTables => CreateTargetTablesAsync(),
+        ProgressStage.CreatingTables => StartConversionAsync(),
         ProgressStage.TruncatingTables => TruncateTablesAsync(),
         ProgressStage.DeltaCopyPreparation => PrepareDeltaCopyAsync(),
         ProgressStage.CutOffHot => ApplyCutOffFiltersAsync(),
@@ -333,7 +333,7 @@ public sealed partial class MetadataLoader
         ProgressStage.DropMySqlTempIndexes => CreateMySqlTempIndexDropWorkItemsAsync(),
         ProgressStage.CreatingSequences => CreateSequencesAsync(),
         ProgressStage.CreatingForeignKeys => SyncForeignKeysAsync(),
-        ProgressStage.ConversionCleanup => CreateResetIdentityCountersWorkItemsAsync(),
+        ProgressStage.ConversionCleanup => CleanupConversionAsync(),
         ProgressStage.CompareData => CompareAllTablesAsync(),
         ProgressStage.FetchingDdl => DdlFetcher.FetchAllDdlAsync(GetSourceDatabases(), GetActionContext()),
         ProgressStage.DataValidationFetch => DataValidationRunner.RunComparisonAsync(metaContext, GetTables(), GetActionContext()),
@@ -349,6 +349,27 @@ public sealed partial class MetadataLoader
     {
         var result = await InitializeTableCountsAsync();
         return result.Failed ? result : await RecordCountJobs.RunCountJobsAsync(GetTables(), GetPendingBatch(), GetActionContext());
+    }
+
+    /// <summary>
+    /// The target starts the conversion (DatabaseImporter: its importers set up, ConversionStart
+    /// with the run's tables) before its tables are created; not earlier, as the dropping stage
+    /// would remove the tables that ConversionStart adds to the target.
+    /// </summary>
+    private async Task<ResultTuple> StartConversionAsync()
+    {
+        await DatabaseImporter.ImportAsync(GetDatabase(), GetTables(), GetActionContext());
+        return await CreateTargetTablesAsync();
+    }
+
+    /// <summary>
+    /// After the identity counters are reset, the target finishes the conversion (ConversionRunner:
+    /// ConversionFinish with the run's label, its importers cleaned up).
+    /// </summary>
+    private async Task<ResultTuple> CleanupConversionAsync()
+    {
+        var result = await CreateResetIdentityCountersWorkItemsAsync();
+        return result.Failed ? result : await ConversionRunner.FinishConversionAsync(GetSourceDatabases(), GetDatabase(), databaseOptions, GetActionContext());
     }
 
     /// <summary>

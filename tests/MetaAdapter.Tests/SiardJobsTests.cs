@@ -51,8 +51,8 @@ public sealed class SiardJobsTests : IDisposable
             await writer.WriteRow([1, "Ann"], 0);
             await writer.WriteRow([2, "Bob Lee"], 0);
         }
-        // ConversionFinish's metadata writer names an element by a hidden string, which is no XML
-        // name, so the header that it would write is written here, and the work folder zipped.
+        // ConversionFinish would write the header with rows 0 (nothing here sets the table's
+        // Records), so the header is written here with the table's rows, and the work folder zipped.
         var work = Path.Combine(_folder, "_siard");
         Directory.CreateDirectory(Path.Combine(work, "header"));
         File.WriteAllText(Path.Combine(work, "header", "metadata.xml"), $"""

@@ -15,7 +15,7 @@ namespace ReplicationEngine.Tests;
 /// the stages. PostgreSQL and MariaDB are the servers .ci/run starts; every test uses names of its
 /// own.
 /// </summary>
-public sealed class EngineJobTests : IDisposable
+public sealed partial class EngineJobTests : IDisposable
 {
     private const string PgServer = "Host=127.0.0.1;Port=5432;Username=postgres;Password=postgres;Database=fc_test";
     private const string MariaServer = "Server=127.0.0.1;Port=3306;User ID=fc;Password=fc;Database=fc_test";

@@ -154,7 +154,7 @@ namespace MetaAdapter.Dbs.Siard.NativeSiardWriter
 			string userName = GetDatabaseUser(_sourceDb);
 			string nativeVersion = GetServerVersion(_sourceDb);
 			string connectionString = GetConnectionString(_sourceDb);
-			var userElement = new XElement(ns + StringResolver.GetString(1332269049), new XElement(ns + "name", userName));
+			var userElement = new XElement(ns + XmlConvert.EncodeLocalName(StringResolver.GetString(1332269049)), new XElement(ns + "name", userName));
 
 			// XElement skips null content, so lobFolder appears only for URL-like folders. The two
 			// comments carry the table count and the summed rows; a table with null Records counts
