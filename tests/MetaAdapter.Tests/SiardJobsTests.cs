@@ -51,20 +51,9 @@ public sealed class SiardJobsTests : IDisposable
             await writer.WriteRow([1, "Ann"], 0);
             await writer.WriteRow([2, "Bob Lee"], 0);
         }
-        // ConversionFinish would write the header with rows 0 (nothing here sets the table's
-        // Records), so the header is written here with the table's rows, and the work folder zipped.
-        var work = Path.Combine(_folder, "_siard");
-        Directory.CreateDirectory(Path.Combine(work, "header"));
-        File.WriteAllText(Path.Combine(work, "header", "metadata.xml"), $"""
-            <siardArchive xmlns="urn:org:cream:ns:data:siard:2.1:ext:tocDir" version="2.2"><schemas><schema>
-              <name>main</name><folder>{table.Schema.Folder}</folder><tables><table>
-                <name>people</name><folder>{table.Folder}</folder><columns>
-                  <column><name>id</name><type>INTEGER</type><nullable>false</nullable></column>
-                  <column><name>name</name><type>VARCHAR(40)</type><nullable>false</nullable></column>
-                </columns><rows>2</rows></table></tables></schema></schemas></siardArchive>
-            """);
-        File.Delete(info.Database);
-        System.IO.Compression.ZipFile.CreateFromDirectory(work, info.Database);
+        // the run's record count gives each table its rows before the finish writes the header
+        table.Records = 2;
+        Assert.True((await target.ConversionFinish([source], "test", CancellationToken.None)).IsSuccess);
 
         var archive = Creator.NewDatabase(new ConnInfo(EngineType.Siard) { Database = info.Database });
         archive.Connect();
