@@ -74,8 +74,10 @@ public class SiardDatabase(SiardServer parentServer, string name) : Meta.Databas
     /// </summary>
     public override bool CanCreateBlankDatabase => true;
 
-    // The archive's tables are built by ConversionStart, not by a table-creation step; the archive
-    // itself holds none until ConversionFinish, so none is read back from it either.
+    /// <summary>
+    /// The archive's tables are built by ConversionStart, not by a table-creation step; the archive
+    /// itself holds none until ConversionFinish, so none is read back from it either.
+    /// </summary>
     public override bool SupportsTableCreation => false;
 
     public override IdentifierComparisonMode NameComparisonMode => IdentifierComparisonMode.AlwaysSensitive;
