@@ -57,28 +57,35 @@ Module PreUninstall
         '*************terminazione processi**************************************
         '*********************************************************************************
         'terminazione LC13Agent
-        Dim clientProc As Process = Nothing
+        Dim clientProc As New List(Of Process)
         Dim processo1 As String() = {"lc13agent", "lc13restaurantserver"}
         LCDebug.Print("Verifica processi")
         Try
-            ' Any exception here, such as a denied Kill, ends the whole scan, including the client
-            ' kill below.
+            ' An exception on one process, such as a denied Kill, is logged and the scan goes on.
             Dim proccessi As Process() = Process.GetProcesses
             For Each p As Process In proccessi
-                Dim nome As String = p.ProcessName.ToLower
-                If processo1.Contains(nome) And nome <> "libertycommerce13" Then
-                    LCDebug.Print("Termino processo {0} pid = {1}", p.ProcessName, p.Id)
-                    p.Kill()
-                End If
-                ' Only the last client instance found is remembered and killed.
-                If nome = "libertycommerce13" Then
-                    clientProc = p
-                End If
+                Try
+                    Dim nome As String = p.ProcessName.ToLower
+                    If processo1.Contains(nome) And nome <> "libertycommerce13" Then
+                        LCDebug.Print("Termino processo {0} pid = {1}", p.ProcessName, p.Id)
+                        p.Kill()
+                    End If
+                    ' Every client instance found is remembered and killed.
+                    If nome = "libertycommerce13" Then
+                        clientProc.Add(p)
+                    End If
+                Catch ex As Exception
+                    LCDebug.Print("Errore fase terminazione processi {0}", ex.Message)
+                End Try
             Next
             'Lo uccido dopo perchè normalmente il client lancia 
-            If (Not IsNothing(clientProc)) Then
-                clientProc.Kill()
-            End If
+            For Each c As Process In clientProc
+                Try
+                    c.Kill()
+                Catch ex As Exception
+                    LCDebug.Print("Errore fase terminazione processi {0}", ex.Message)
+                End Try
+            Next
         Catch ex As Exception
             LCDebug.Print("Errore fase terminazione processi {0}", ex.Message)
         End Try
@@ -209,23 +216,23 @@ Module PreUninstall
 
             End If
         Catch ex As Exception
+            LCDebug.Print("Errore stop firebird {0}", ex.Message)
         End Try
 
         LCDebug.Print("Verifica processi")
         Try
             Dim proccessi As Process() = Process.GetProcesses
             For Each p As Process In proccessi
-                Dim nome As String = p.ProcessName.ToLower
-                ' Each Kill has its own Try, so one failure does not stop the rest.
-                If nome = "firebird" Or nome = "fbtracemgr" Then
-                    LCDebug.Print("Termino processo {0} pid = {1}", p.ProcessName, p.Id)
-                    Try
+                ' Each process has its own Try, so one that exits or refuses Kill does not stop the rest.
+                Try
+                    Dim nome As String = p.ProcessName.ToLower
+                    If nome = "firebird" Or nome = "fbtracemgr" Then
+                        LCDebug.Print("Termino processo {0} pid = {1}", p.ProcessName, p.Id)
                         p.Kill()
-                    Catch ex As Exception
-                        LCDebug.Print("Kill fallito: {0}", ex.Message)
-                    End Try
-
-                End If
+                    End If
+                Catch ex As Exception
+                    LCDebug.Print("Kill fallito: {0}", ex.Message)
+                End Try
             Next
         Catch ex As Exception
         End Try
@@ -371,11 +378,16 @@ Module PreUninstall
             i += 1
             ' After a round that does not stop the service, the process recorded at the start is
             ' killed.
-            If pid >= 0 Then
+            If pid > 0 Then
 
-                Dim p As Process = Process.GetProcessById(pid)
-                LCDebug.Print("Kill process id {0}", pid)
-                p.Kill()
+                Try
+                    Dim p As Process = Process.GetProcessById(pid)
+                    LCDebug.Print("Kill process id {0}", pid)
+                    p.Kill()
+                    pid = 0
+                Catch ex As Exception
+                    LCDebug.Print("Kill process id {0} fallito: {1}", pid, ex.Message)
+                End Try
                 s.Refresh()
                 If s.Status = ServiceProcess.ServiceControllerStatus.Stopped Then Return True
                 Threading.Thread.Sleep(300)
