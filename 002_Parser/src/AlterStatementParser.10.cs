@@ -386,12 +386,12 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                                     startsOperand = false;
                                     break;
                             }
-                            // The right side is read at level 4, so it takes in arithmetic, and
-                            // comparison operators that follow are taken by the inner call too.
+                            // The right side is read at level 5, so it takes in arithmetic, and
+                            // comparison operators that follow are left for the chain loop.
                             if (startsOperand || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
                             {
                                 SqlExpression right;
-                                if (!ParseExpression(4, out right))
+                                if (!ParseExpression(5, out right))
                                 {
                                     return false;
                                 }
