@@ -476,6 +476,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         ast.Prefix = collation;
       }
       ast.SetColumnKind(ColumnExpressionType.Standard);
+      ast.EndOffset = Token.EndOffset;
       return true;
     }
     // The column kind is set before the variable is read, so a node returned on failure already
@@ -532,6 +533,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         return false;
       }
       ast.Value = assigned;
+      ast.EndOffset = Token.EndOffset;
       return true;
     }
     if (!ParseOrExpression(out SqlExpression expr)) {
