@@ -1073,9 +1073,9 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
 
                 ar.SetSourceType(TableSourceType.ParenthesizedJoinedTable);
-                // The inner node's JoinedTable is kept on OperandTable, and the closing
+                // The inner node's join is kept on OperandTable, and the closing
                 // parenthesis must follow.
-                ar.OperandTable = inner.JoinedTable;
+                ar.OperandTable = inner.JoinedTable ?? inner.OperandTable;
 
                 if (TryConsumeToken(TokenId.CloseParen) == false)
                 {
@@ -1313,9 +1313,12 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                         || (joinType == TableJoinType.FullOuterJoin)
                         || (joinType == TableJoinType.RightOuterJoin))
                     {
-                        // Advance consumes the token before the search condition, ON in the
-                        // grammar above, and ParseExpression then reads the condition itself.
-                        Advance();
+                        // ON is required before the search condition, and ParseExpression then
+                        // reads the condition itself.
+                        if (TryConsumeToken(TokenId.On) == false)
+                        {
+                            return false;
+                        }
 
                         if (ParseExpression(out condition) == false)
                         {
