@@ -82,8 +82,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
   /// <summary>
   /// Parses an operand followed by any number of *, / or % operators and returns either the operand
-  /// itself or a BinaryExpression2 tree. The right side of each operator is parsed by calling this
-  /// method again.
+  /// itself or a BinaryExpression2 tree. The right side of each operator is a single operand, so
+  /// the tree groups from the left.
   /// </summary>
   private Boolean ParseMultiplicativeExpression(out SqlExpression expression)
   {
@@ -107,8 +107,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
       switch (GetLookAheadTokenKind())
       {
         case TokenId.Multiplication:
-          // The operator is consumed before the recursive call, so the right side starts at its
-          // own first token.
+          // The operator is consumed before the right operand is parsed, so the right side starts
+          // at its own first token.
           Advance();
           operatorType = OperatorType.Multiplication;
           break;
@@ -129,10 +129,9 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
           return false;
       }
 
-      // The recursion absorbs every operator that follows, so a * b / c becomes a node with a on
-      // the left and the node for b / c on the right. When the recursion returns the next token is
-      // no longer an operator, so this loop normally runs once per level.
-      if (!ParseMultiplicativeExpression(out SqlExpression right))
+      // Only one operand is read here, so the loop folds each operator in turn and a * b / c
+      // becomes a node with the node for a * b on the left and c on the right.
+      if (!ParseOperandExpression(out SqlExpression right))
         return false;
 
       // The range runs from the first operand's start to the end of the right side just parsed.
