@@ -775,7 +775,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
             }
             // The fallback consumes the paren and recurses; the inner source must be a joined or
             // parenthesized joined table, so parentheses around a plain table fail here. The inner
-            // node's JoinedTable becomes OperandTable.
+            // node's join becomes OperandTable.
             if (a.GetSourceType() != Base.TableSourceType.DerivedTable)
             {
                 Advance();
@@ -784,7 +784,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 if (sourceType == Base.TableSourceType.JoinedTable || sourceType == Base.TableSourceType.ParenthesizedJoinedTable) { condition = true; } else { condition = false; }
                 if (!condition) { return false; }
                 a.SetSourceType(Base.TableSourceType.ParenthesizedJoinedTable);
-                a.OperandTable = t.JoinedTable;
+                if (sourceType == Base.TableSourceType.ParenthesizedJoinedTable) { a.OperandTable = t.OperandTable; } else { a.OperandTable = t.JoinedTable; }
                 if (!TryConsumeToken(Base.TokenId.CloseParen)) { return false; }
             }
         }
@@ -924,12 +924,12 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 if (!ParseJoinedTableSource(out t2)) { return false; }
                 joinType = t5.GetJoinType();
                 if (joinType == Base.TableJoinType.InnerJoin || joinType == Base.TableJoinType.LeftOuterJoin || joinType == Base.TableJoinType.FullOuterJoin || joinType == Base.TableJoinType.RightOuterJoin) { condition = true; } else { condition = false; }
-                // Inner and outer joins take a condition: one token after the right operand is
-                // skipped unchecked, then a scalar expression is read. CROSS JOIN, CROSS APPLY and
+                // Inner and outer joins take a condition: ON must follow the right operand, then a
+                // scalar expression is read. CROSS JOIN, CROSS APPLY and
                 // OUTER APPLY leave Target null.
                 if (condition)
                 {
-                    Advance();
+                    if (!TryConsumeToken(Base.TokenId.On)) { return false; }
                     if (!ParseScalarExpression(out t8)) { return false; }
                 }
                 // The joined node spans from the start of the left side to the end of the right
