@@ -638,6 +638,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 output.Prefix = column_source_name;
             }
             output.SetColumnKind(ColumnExpressionType.Standard);
+            output.EndOffset = Token.EndOffset;
             return true;
         }
         // Variable form, for example `@total += price`. The variable goes to Name, the operator
@@ -698,6 +699,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 return false;
             }
             output.Value = column_variable_source_expr;
+            output.EndOffset = Token.EndOffset;
             return true;
         }
         if (!ParseOrExpression(out var column_source_value))
