@@ -1408,10 +1408,10 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     return false;
             }
             SqlExpression right;
-            // The right side is parsed by recursion, which itself consumes any further operators.
-            // For "a + b & c" the call returns (b & c), the node gets Left = a and Right = (b &
-            // c), and the loop then finds no operator and ends.
-            if (!ParseArithmeticExpression(out right))
+            // The right side is a single multiplicative operand, and the loop consumes any further
+            // operators. For "a + b & c" the first pass builds (a + b), and the next pass builds
+            // ((a + b) & c), so operators group left to right.
+            if (!ParseMultiplicativeExpression(out right))
             {
                 return false;
             }
