@@ -58,10 +58,9 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	}
 
 	/// <summary>
-	/// Parses a primary expression followed by any run of *, / or % operators. The right operand
-	/// comes from a recursive call that itself swallows every following multiplicative operator, so
-	/// the chain nests to the right. For example, 2 * 3 % 4 yields Multiplication(2, Modulo(3, 4)).
-	/// After the recursive call returns, the loop here ends because the lookahead is no longer in
+	/// Parses a primary expression followed by any run of *, / or % operators. Each right operand
+	/// is a single primary expression, so the chain nests to the left. For example, 2 * 3 % 4
+	/// yields Modulo(Multiplication(2, 3), 4). The loop ends once the lookahead is no longer in
 	/// MultiplicativeOperatorSet.
 	/// </summary>
 	private bool ParseMultiplicativeExpression(out SqlExpression expression)
@@ -73,8 +72,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 		SqlExpression rowValue = null;
 		token = LookAheadToken;
 		// Offset where the first operand starts. Every BinaryExpression2 built in this call spans
-		// from here to the last consumed token; the nested call measures its own node from 3 in
-		// the example above.
+		// from here to the last consumed token, so each nested left operand also starts here.
 		int startOffset = token.StartOffset;
 		SqlExpression unaryExpression1;
 
@@ -113,8 +111,8 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 					return false;
 			}
 
-			// rowValue receives the entire right-hand chain, not just the next primary operand.
-			if (!ParseMultiplicativeExpression(out rowValue)) return false;
+			// rowValue receives just the next primary operand.
+			if (!ParsePrimaryExpression(out rowValue)) return false;
 
 			var nary = new BinaryExpression2(new TextRange(startOffset, Token.EndOffset));
 			nary.SetOperatorType(operatorType);
