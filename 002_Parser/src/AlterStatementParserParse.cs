@@ -666,6 +666,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             // name followed by a non-type token gives false and falls through to the
             // computed-column test.
             var isDataType = AheadIsDataTypeName();
+            var isComputed = GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.As;
             // The rewind is needed because each sub-parser reads the column name itself. Without
             // it, the name would be skipped and the type would be taken as the name.
             GoToOffset(i9);
@@ -675,9 +676,9 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 node.Options = definition4;
                 node.SetTableItemType(Parser.TSQL.Base.TableItemType.ColumnDefinition);
             }
-            else if (AheadIsIdentifier())
+            else if (isComputed)
             {
-                // A name that is not followed by a data type is parsed as a computed column and
+                // A name that is followed by AS is parsed as a computed column and
                 // kept in CheckClause.
                 if (!ParseComputedColumn(out MultiClauseNode column6)) { return false; }
                 node.CheckClause = column6;
