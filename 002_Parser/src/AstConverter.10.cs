@@ -734,7 +734,10 @@ internal partial class AstConverter
         result.SetWithGrantOption(grant.WithGrantOption);
         // Permissions and principals are converted element by element and appended in source
         // order.
-        result.Columns.AddRange(grant.Permissions.Select(ToBasePermission));
+        if (grant.Permissions != null)
+        {
+            result.Columns.AddRange(grant.Permissions.Select(ToBasePermission));
+        }
         result.Grantees.AddRange(grant.ToPrincipals.Select(ToInternalFullName));
 
         return [result];
