@@ -441,10 +441,10 @@ internal partial class AstConverter
     }
 
     /// <summary>
-    /// The then branch is built from all Omni statements through CombineStatements. An else branch
-    /// is set only when there is exactly one else statement, and only the first T-SQL statement it
-    /// translates to is kept; otherwise ElseStatement is null. The result is always a one-element
-    /// array.
+    /// The then branch is built from all Omni statements through CombineStatements. With exactly
+    /// one else statement only the first T-SQL statement it translates to is kept; several else
+    /// statements are combined through CombineStatements; with none ElseStatement is null. The
+    /// result is always a one-element array.
     /// </summary>
     internal IfElseStatement[] ToTsqlIfStatements(Omni.Ast.IfStatement node)
     {
@@ -452,7 +452,9 @@ internal partial class AstConverter
             new IfElseStatement(node.TextRange)
             {
                 Condition = TranslateExpression(node.Condition),
-                ElseStatement = node.ElseStatements.Length == 1 ? TranspileStatements(node.ElseStatements[0])[0] : null,
+                ElseStatement = node.ElseStatements.Length == 0 ? null
+                    : node.ElseStatements.Length == 1 ? TranspileStatements(node.ElseStatements[0])[0]
+                    : CombineStatements(node.ElseStatements),
                 ThenStatement = CombineStatements(node.Statements),
             };
         return new[] { res };
