@@ -206,7 +206,7 @@ internal partial class AstConverter
     {
         var omni = new SetFunctionExpression(ast.TextRange)
         {
-            Name = Parser.Omni.Ast.Identifier.Build("GROUPING_ID"),
+            Name = Parser.Omni.Ast.Identifier.Build("LAG"),
             Over = ToOmniOverClause(ast.SecondChild),
             Expressions =
             new List<Parser.Omni.Ast.Expression?>() { ToOmniExpression(ast.FirstChild), ToOmniExpression(ast.ThirdChild), ToOmniExpression(ast.FourthChild) }
