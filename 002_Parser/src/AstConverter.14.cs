@@ -130,6 +130,7 @@ internal partial class AstConverter
         // Only the Out direction sets the ignored flag; ToOmniParameter reads that flag back, so
         // any other direction comes back as In.
         tsql.SetIsIgnored(omni.Type == Parser.Omni.ParameterDeclarationType.Out);
+        tsql.SetIsClustered(omni.ReadOnly);
 
         return tsql;
     }
@@ -141,8 +142,7 @@ internal partial class AstConverter
     /// <returns>The Omni parameter declaration.</returns>
     internal Parser.Omni.Ast.ParameterDeclaration ToOmniParameter(OptionFlagsNode tsql)
     {
-        // ReadOnly is read from the node's clustered flag; ToTsqlParameter does not write that
-        // flag.
+        // ReadOnly is read from the node's clustered flag, which ToTsqlParameter writes.
         return new Parser.Omni.Ast.ParameterDeclaration(tsql.TextRange)
         {
             Name = ToOmniIdentifier(tsql.Target),
@@ -273,8 +273,8 @@ internal partial class AstConverter
             }
         };
 
-        // The result holds only TOP, the re-exposed select list, the derived table and the flag
-        // filter; this wrapped block is what ToTsqlQuerySpecification converts from here on.
+        // The result holds only TOP, the re-exposed select list, INTO, the derived table and the
+        // flag filter; this wrapped block is what ToTsqlQuerySpecification converts from here on.
         return new Parser.Omni.Ast.QueryBlock(sourceRange)
         {
             Top = omni.Top,
@@ -282,6 +282,7 @@ internal partial class AstConverter
             {
                 Items = innerSelectItems
             },
+            Into = omni.Into,
             From = innerFrom,
             Where = outerWhere
         };
@@ -647,9 +648,7 @@ internal partial class AstConverter
         }
 
         QueryOptionsNode2 tsql = new QueryOptionsNode2(omni.TextRange);
-        // Only these fifteen hint types carry over. Every other Omni type, including ones that
-        // ToOmniQueryHint produces such as UsePlan, becomes Invalid, so those hints do not survive
-        // a round trip.
+        // The hint types listed here carry over; every other Omni type becomes Invalid.
         tsql.SetHintType(omni.HintType switch
         {
             Parser.Omni.QueryHintType.MaxRecursion => Parser.TSQL.Base.QueryHintType.MaxRecursion,
@@ -667,6 +666,24 @@ internal partial class AstConverter
             Parser.Omni.QueryHintType.KeepPlan => Parser.TSQL.Base.QueryHintType.KeepPlan,
             Parser.Omni.QueryHintType.Optimize => Parser.TSQL.Base.QueryHintType.Optimize,
             Parser.Omni.QueryHintType.ConcatUnion => Parser.TSQL.Base.QueryHintType.ConcatUnion,
+            Parser.Omni.QueryHintType.DisableExternalPushdown => Parser.TSQL.Base.QueryHintType.DisableExternalPushdown,
+            Parser.Omni.QueryHintType.DisableOptimizedPlanForcing => Parser.TSQL.Base.QueryHintType.DisableOptimizedPlanForcing,
+            Parser.Omni.QueryHintType.DisableScaleoutExecution => Parser.TSQL.Base.QueryHintType.DisableScaleoutExecution,
+            Parser.Omni.QueryHintType.ExpandViews => Parser.TSQL.Base.QueryHintType.ExpandViews,
+            Parser.Omni.QueryHintType.ForceExternalPushdown => Parser.TSQL.Base.QueryHintType.ForceExternalPushdown,
+            Parser.Omni.QueryHintType.ForceScaleoutExecution => Parser.TSQL.Base.QueryHintType.ForceScaleoutExecution,
+            Parser.Omni.QueryHintType.IgnoreNonclusteredColumnStoreIndex => Parser.TSQL.Base.QueryHintType.IgnoreNonclusteredColumnStoreIndex,
+            Parser.Omni.QueryHintType.KeepFixedPlan => Parser.TSQL.Base.QueryHintType.KeepFixedPlan,
+            Parser.Omni.QueryHintType.MaxGrantPercent => Parser.TSQL.Base.QueryHintType.MaxGrantPercent,
+            Parser.Omni.QueryHintType.MinGrantPercent => Parser.TSQL.Base.QueryHintType.MinGrantPercent,
+            Parser.Omni.QueryHintType.NoPerformanceSpool => Parser.TSQL.Base.QueryHintType.NoPerformanceSpool,
+            Parser.Omni.QueryHintType.ParameterizationForced => Parser.TSQL.Base.QueryHintType.ParameterizationForced,
+            Parser.Omni.QueryHintType.ParameterizationSimple => Parser.TSQL.Base.QueryHintType.ParameterizationSimple,
+            Parser.Omni.QueryHintType.QueryTraceOn => Parser.TSQL.Base.QueryHintType.QueryTraceOn,
+            Parser.Omni.QueryHintType.RobustPlan => Parser.TSQL.Base.QueryHintType.RobustPlan,
+            Parser.Omni.QueryHintType.TableHint => Parser.TSQL.Base.QueryHintType.TableHint,
+            Parser.Omni.QueryHintType.UseHint => Parser.TSQL.Base.QueryHintType.UseHint,
+            Parser.Omni.QueryHintType.UsePlan => Parser.TSQL.Base.QueryHintType.UsePlan,
             _ => Parser.TSQL.Base.QueryHintType.Invalid
         });
         // The hint's value is stored in Top, which ToOmniQueryHint reads first.
@@ -683,7 +700,7 @@ internal partial class AstConverter
     internal Parser.Omni.Ast.QueryHint ToOmniQueryHint(QueryOptionsNode2 tsql)
     {
         Parser.Omni.Ast.QueryHint omni = new Parser.Omni.Ast.QueryHint(tsql.TextRange);
-        // This direction lists more hint types than ToTsqlQueryHint does. It throws
+        // This direction lists the same hint types as ToTsqlQueryHint. It throws
         // ArgumentOutOfRangeException for any type it does not list, where the other direction
         // falls back to Invalid.
         omni.HintType = tsql.GetHintType() switch
