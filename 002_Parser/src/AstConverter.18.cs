@@ -413,7 +413,7 @@ internal partial class AstConverter
             {
                 Parser.TSQL.Base.ViewAttributeType.SchemaBinding => Parser.Omni.ViewAttributeType.SchemaBinding,
                 Parser.TSQL.Base.ViewAttributeType.Encryption => Parser.Omni.ViewAttributeType.Encryption,
-                Parser.TSQL.Base.ViewAttributeType.ViewMetadata => Parser.Omni.ViewAttributeType.SchemaBinding,
+                Parser.TSQL.Base.ViewAttributeType.ViewMetadata => Parser.Omni.ViewAttributeType.ViewMetadata,
                 _ => throw new System.ArgumentOutOfRangeException(StringResolver.GetString(-322507368), a.GetAttributeType(), null)
             }
         };
