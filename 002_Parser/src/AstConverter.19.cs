@@ -92,8 +92,8 @@ internal partial class AstConverter
     /// <summary>
     /// The name is compared upper-cased, so count and Count also match. COUNT and COUNT_BIG keep
     /// their name, but the argument becomes CASE WHEN padjust = 1 THEN arg. The OVER clause keeps
-    /// only its partitions, so ordering and windowing are dropped. AVG becomes COUNT(case) divided
-    /// by coalesce(COUNT_BIG(case), 0).
+    /// only its partitions, so ordering and windowing are dropped. AVG becomes SUM(case) divided
+    /// by nullif(COUNT_BIG(case), 0).
     /// </summary>
     private static Omni.Ast.Expression RewriteStatisticalFunction(Omni.Ast.SetFunctionExpression sfe, Omni.Ast.Identifier padjust, Parser.Base.TextRange textRange)
     {
@@ -108,10 +108,10 @@ internal partial class AstConverter
             case "AVG":
                 // The two aggregates each get their own CASE and OVER nodes, built by separate
                 // calls, so they share no nodes with each other.
-                var countFunc = CreateSetFunction("COUNT", BuildConditionalCase(padjust, sfe, textRange), CloneOverClause(sfe.Over, textRange), textRange);
+                var countFunc = CreateSetFunction("SUM", BuildConditionalCase(padjust, sfe, textRange), CloneOverClause(sfe.Over, textRange), textRange);
                 var countBigFunc = CreateSetFunction("COUNT_BIG", BuildConditionalCase(padjust, sfe, textRange), CloneOverClause(sfe.Over, textRange), textRange);
 
-                var coalesce = Omni.Ast.StandardFunctionExpression.Build("coalesce", new Omni.Ast.Expression[] { countBigFunc, Omni.Ast.IntegerLiteral.Build(0) });
+                var coalesce = Omni.Ast.StandardFunctionExpression.Build("nullif", new Omni.Ast.Expression[] { countBigFunc, Omni.Ast.IntegerLiteral.Build(0) });
 
                 return new Omni.Ast.BinaryExpression(textRange)
                 {
