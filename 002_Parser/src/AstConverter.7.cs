@@ -378,7 +378,12 @@ internal partial class AstConverter
         // Calls ToInternalStandardFunction directly rather than TranslateExpression, so this
         // DATEPART call skips the RewriteFunctionByName lookup that other plain function calls
         // get.
-        return ToInternalStandardFunction(sfe);
+        SqlExpression datePart = ToInternalStandardFunction(sfe);
+
+        // DATEPART(TZOFFSET, ...) gives minutes, so the timezone hour is that value divided by 60.
+        return extractFunction.Type == ExtractFunctionType.TimezoneHour
+            ? BinaryExpression2.Create(datePart, Parser.TSQL.Base.OperatorType.Division, new NumericLiteral("60", extractFunction.TextRange))
+            : datePart;
     }
 
     /// <summary>
