@@ -64,6 +64,7 @@ internal partial class AstConverter
         {
             Parser.TSQL.Base.RowsetFunctionLimitedType.OpenRowset     => new RowsetFunctionLimited(a.TextRange)
             {
+                OpenRowset = ToOmniOpenRowset(a.DataType),
                 Type = RowsetFunctionLimitedType.OpenRowset,
             },
             Parser.TSQL.Base.RowsetFunctionLimitedType.OpenQuery      => new RowsetFunctionLimited(a.TextRange)
