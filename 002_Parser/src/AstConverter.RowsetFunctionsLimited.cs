@@ -32,7 +32,7 @@ internal partial class AstConverter
             // An existing TOP is used as the limit
             scanLimit = explicitTop;
             // With an explicit TOP, the WHERE is not inspected for a bound.
-            canPush = true;
+            canPush = a.Where is null;
         }
         else if (a.Where?.Expression is { } limitExpression
                  && TryExtractRownumBound(limitExpression, out scanLimit, out var remainingWhere)
@@ -87,8 +87,8 @@ internal partial class AstConverter
     /// <para>
     /// Oracle's <c>ROWNUM</c> is assigned only to rows already admitted, so <c>ROWNUM &gt; 0</c>
     /// and <c>ROWNUM &gt;= 1</c> hold for every row and are dropped, while <c>ROWNUM &gt; n</c>
-    /// (<c>n &gt;= 1</c>), <c>ROWNUM &gt;= n</c> (<c>n &gt;= 2</c>) and <c>ROWNUM BETWEEN n AND m</c>
-    /// (<c>n &gt;= 2</c>) never hold, and the whole WHERE becomes <c>1 = 0</c>.
+    /// (<c>n &gt;= 1</c>), <c>ROWNUM &gt;= n</c>, <c>ROWNUM = n</c> and <c>ROWNUM BETWEEN n AND m</c>
+    /// (each with <c>n &gt;= 2</c>) never hold, and the whole WHERE becomes <c>1 = 0</c>.
     /// </para>
     /// </summary>
     private static void RemoveRownumOffsetPredicates(QueryBlock query)
@@ -192,10 +192,11 @@ internal partial class AstConverter
         var value = lit.AsInt64();
 
         // Examples: ROWNUM > 0 is AllRows, ROWNUM > 1 is ZeroRows, ROWNUM >= 1 is AllRows and
-        // ROWNUM >= 2 is ZeroRows; a negative bound is AllRows, and <, <= and = are NotOffset,
-        // which leaves them for TryExtractRownumBound.
+        // ROWNUM >= 2 is ZeroRows, as is ROWNUM = 2; a negative bound is AllRows, and <, <= and
+        // = 1 are NotOffset, which leaves them for TryExtractRownumBound.
         return effOp switch
         {
+            OperatorType.Equality           => value >= 2 ? RownumOffsetKind.ZeroRows : RownumOffsetKind.NotOffset,
             OperatorType.GreaterThan        => value >= 1 ? RownumOffsetKind.ZeroRows : RownumOffsetKind.AllRows,
             OperatorType.GreaterThanOrEqual => value >= 2 ? RownumOffsetKind.ZeroRows : RownumOffsetKind.AllRows,
             _                               => RownumOffsetKind.NotOffset,
