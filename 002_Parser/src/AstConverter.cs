@@ -449,6 +449,8 @@ internal partial class AstConverter
                     return TSQL.Base.TableJoinHintType.Replicate;
                 case Parser.Omni.TableJoinHintType.Redistribute:
                     return TSQL.Base.TableJoinHintType.Redistribute;
+                case Parser.Omni.TableJoinHintType.Reduce:
+                    return TSQL.Base.TableJoinHintType.Reduce;
                 default:
                     // An Omni hint without a case above throws here, with the nullable input kept
                     // as ActualValue.
