@@ -33,7 +33,7 @@ internal sealed class ForClauseNode : AstNode
     internal System.Collections.Generic.List<Parser.TSQL.Base.ForXmlDirective> XmlDirectives         { [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)] get => _ForXmlDirectives ?? (_ForXmlDirectives = new System.Collections.Generic.List<Parser.TSQL.Base.ForXmlDirective>()); [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)] set => _ForXmlDirectives = value; }
     [Child] internal OwnedList<JsonDirectiveNode> Items { [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)] get => _Items ?? (_Items = new OwnedList<JsonDirectiveNode>(this)); }
 
-    public override string NodeName => "QueryParen";
+    public override string NodeName => "ForClause";
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
     {
