@@ -109,7 +109,8 @@ internal sealed class BufferedCharReader : IDisposable
 
         while (!this.IsAtEnd())
         {
-            if (await this.ReadCharAsync() == keyword[matched])
+            var ch = await this.ReadCharAsync();
+            if (ch == keyword[matched])
             {
                 matched++;
                 if (matched == keyword.Length)
@@ -119,7 +120,16 @@ internal sealed class BufferedCharReader : IDisposable
             }
             else
             {
+                var seen = keyword.Substring(0, matched) + ch;
                 matched = 0;
+                for (var k = seen.Length - 1; k > 0; k--)
+                {
+                    if (keyword.StartsWith(seen.Substring(seen.Length - k), StringComparison.Ordinal))
+                    {
+                        matched = k;
+                        break;
+                    }
+                }
             }
         }
     }
@@ -135,14 +145,35 @@ internal sealed class BufferedCharReader : IDisposable
             return this.Data[tpos];
         }
 
-        // Past the loaded characters, a new block is read, which resets the block index to 0, and
-        // its first character is returned; '\0' means the reader gave no more characters.
+        // Past the loaded characters with some still unread, those are kept at the front and more
+        // are read after them; '\0' means the reader gave no more characters.
+        if (this.GetBufferIndex() < this.GetCharactersUsed())
+        {
+            this.KeepUnreadAndFill();
+            tpos = this.GetBufferIndex() + n - 1;
+            return tpos < this.GetCharactersUsed() ? this.Data[tpos] : '\0';
+        }
+
+        // With none unread, a new block is read, which resets the block index to 0, and its first
+        // character is returned; '\0' means the reader gave no more characters.
         if (!this.FillBuffer())
         {
             return '\0';
         }
 
         return this.Data[0];
+    }
+
+    private bool KeepUnreadAndFill()
+    {
+        var start = Math.Max(this.GetBufferIndex() - 1, 0);
+        var kept = this.GetCharactersUsed() - start;
+        Array.Copy(this.Data, start, this.Data, 0, kept);
+        var count = this.Reader.Read(this.Data, kept, this.Data.Length - kept);
+        this.SetCharactersUsed(kept + count);
+        this.SetBufferIndex(this.GetBufferIndex() - start);
+        this.SetBufferFillCount(this.GetBufferFillCount() + 1);
+        return count > 0;
     }
 
     internal char CurrentChar()
@@ -317,7 +348,7 @@ internal sealed class BufferedCharReader : IDisposable
             return;
         }
 
-        if (offset < 0 && -offset < this.GetBufferLength())
+        if (offset < 0 && -offset < this.GetBufferLength() && this.tmpBuffer != null)
         {
             this.Data = this.tmpBuffer;
             this.SetBufferIndex((int)(this.GetBufferLength() + offset));
