@@ -714,7 +714,7 @@ internal sealed class SearchedCaseNode : ExpressionBase
 		{
 			Expressions = Conditions.Select( a => a.AsOmniExpression() ).ToArray(),
 			Results = Results.Select( a => a.AsOmniExpression() ).ToArray(),
-			ElseResult = ElseResult.AsOmniExpression()
+			ElseResult = ElseResult?.AsOmniExpression()
 		};
 	}
 
