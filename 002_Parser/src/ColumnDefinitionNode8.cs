@@ -97,7 +97,6 @@ internal sealed class ColumnDefinitionNode8 : AstNode
     internal static bool IsConstraintOption(ColumnConstraintNode2 option)
     {
         return option.GetOptionType() is Parser.Db2.ColumnOptionType.CheckConstraint
-            or Parser.Db2.ColumnOptionType.Default
             or Parser.Db2.ColumnOptionType.Nullability
             or Parser.Db2.ColumnOptionType.PrimaryKeyConstraint
             or Parser.Db2.ColumnOptionType.ReferencesConstraint
