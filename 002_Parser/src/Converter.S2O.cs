@@ -109,9 +109,8 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
 
             case Parser.Omni.ColumnConstraintType.PrimaryKey:
                 result.SetConstraintType(Parser.TSQL.Base.ColumnConstraintType.PrimaryKey);
-                // Index options are copied only when there are more than one. With zero options,
-                // or exactly one, the Options list stays empty.
-                if (a.IndexOptions is { Length: > 1 })
+                // Index options are copied whenever there is at least one.
+                if (a.IndexOptions is { Length: > 0 })
                 {
                     result.Options.AddRange(a.IndexOptions.Select(ToTsqlIndexOption));
                 }
@@ -119,9 +118,8 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
                 result.SetKeyClusteredType(ToBaseKeyClusteredType(a.KeyClustered));
                 result.Expression = ToInternalFullName(a.Name?.AsFullName());
 
-                // Key columns follow the same rule as the index options: they are copied only when
-                // there are more than one.
-                if (a.Columns is { Length: > 1 })
+                // Key columns are copied whenever there is at least one.
+                if (a.Columns is { Length: > 0 })
                 {
                     result.Constraints.AddRange(a.Columns.Select(ToBaseSortItem));
                 }
