@@ -174,7 +174,7 @@ internal sealed class CreateProcedureStatement : Statement, ICreateProcedure, IO
 
     #endregion
 
-    public override string NodeName => "CreateProcedureSemantic";
+    public override string NodeName => "CreateProcedureStatement";
 
     /// <summary>
     /// Visits the single children first, then the parameters, then the body statements; it skips
