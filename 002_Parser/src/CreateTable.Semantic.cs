@@ -125,7 +125,7 @@ internal sealed class CreateTableStatement5 : Parser.Teradata.Ast.Statement, ICr
     private static bool ColumnsHaveNotNullConstraint(string[] names, Omni.Ast.ColumnDefinition[] columns)
     {
         var notNullColumns = names
-            .Select(n => columns.First(p => p.Name.Name == n))
+            .Select(n => columns.First(p => string.Equals(p.Name.Name, n, StringComparison.OrdinalIgnoreCase)))
             .Count(p => p.Constraints.Any(p => p.Type == Omni.ColumnConstraintType.Nullability && p.NotNull));
         return names.Length == notNullColumns;
     }
