@@ -207,7 +207,7 @@ internal sealed class CreateTableStatement6 : Parser.TSQL.Base.Ast.Statement, IC
                   {
                      switch (constraint.GetConstraintType())
                      {
-                        case ColumnConstraintType.ForeignKey or ColumnConstraintType.PrimaryKey:
+                        case ColumnConstraintType.UniqueKey or ColumnConstraintType.PrimaryKey:
 
                            // Scripts a constraint on this column alone: its name comes from the
                            // constraint's optional name expression, no referenced table is given,
@@ -350,7 +350,7 @@ internal sealed class CreateTableStatement6 : Parser.TSQL.Base.Ast.Statement, IC
                   {
                      switch (constraint.GetConstraintType())
                      {
-                        case ColumnConstraintType.ForeignKey or ColumnConstraintType.PrimaryKey:
+                        case ColumnConstraintType.UniqueKey or ColumnConstraintType.PrimaryKey:
 
                            // A column-level constraint describes just that column: for id INT
                            // PRIMARY KEY the result holds a one-item PrimaryKeyColumns list with
@@ -415,8 +415,8 @@ internal sealed class CreateTableStatement6 : Parser.TSQL.Base.Ast.Statement, IC
                            ForeignKeyColumns  = [],
                            ReferencedColumns  = [],
                            ReferencedTable    = null,
-                           PrimaryKeyColumns  = tableConstraint.Columns.Select(p => p.Constraint.FullName2.AsQualified()).ToArray(),
-                           UniqueColumns      = [],
+                           PrimaryKeyColumns  = [],
+                           UniqueColumns      = tableConstraint.Columns.Select(p => p.Constraint.FullName2.AsQualified()).ToArray(),
                            Type               = ConstraintType.Unique
                         };
 
