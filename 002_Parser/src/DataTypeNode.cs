@@ -103,7 +103,7 @@ internal sealed class DataTypeNode : AstNode
 
             // Additional Long Types
             Db2.DataType.LongVarchar => OmniType.Text,
-            Db2.DataType.LongVargraphic => OmniType.VarBinary,
+            Db2.DataType.LongVargraphic => OmniType.NText,
 
             // National Character Types
             Db2.DataType.Nchar => OmniType.NChar,
