@@ -39,7 +39,7 @@ internal sealed class Db2Lexer : BaseLexer
     /// Characters that BufferNumber treats as one numeric run; its search stops at the first
     /// character outside this set.
     /// </summary>
-    private static readonly SearchValues<char> _digits = SearchValues.Create("0123456789[]".AsSpan());
+    private static readonly SearchValues<char> _digits = SearchValues.Create("0123456789".AsSpan());
     /// <summary>
     /// Stop characters for ReadStringLiteral: the closing quote and the backslash escape, kept as
     /// one set per opening quote so each scan is a single search.
@@ -287,8 +287,8 @@ internal sealed class Db2Lexer : BaseLexer
 
     /// <summary>
     /// Reads integer digits, then an optional '.' with fraction digits, then an optional E or e
-    /// with exponent digits. Only a '.' after the integer part makes it real: 1.5e3 is real and
-    /// 12e5 an integer. A leading-dot call such as .5 returns real through the default branch.
+    /// with an optional sign and exponent digits. Only a '.' makes it real: 1.5e-3 is real and
+    /// 12e5 an integer. A leading-dot call such as .5 or .5e2 returns real.
     /// </summary>
     protected static TokenId ReadNumber(TextBufferReader reader, char c)
     {
@@ -298,9 +298,9 @@ internal sealed class Db2Lexer : BaseLexer
         switch (next)
         {
             case ('.') or ('E') or ('e'):
-                reader.Read();
                 if (isRealLiteral)
                 {
+                    reader.Read();
                     BufferNumber(reader);
                     next = reader.Peek();
                 }
@@ -308,10 +308,12 @@ internal sealed class Db2Lexer : BaseLexer
                 if (next == 'E' || next == 'e')
                 {
                     reader.Read();
+                    if (reader.Peek() is '+' or '-')
+                        reader.Read();
                     BufferNumber(reader);
                 }
 
-                return isRealLiteral ? TokenId.RealLiteral : TokenId.IntegerLiteral;
+                return (isRealLiteral || c == '.') ? TokenId.RealLiteral : TokenId.IntegerLiteral;
             default:
                 if (c == '.')
                     return TokenId.RealLiteral;
