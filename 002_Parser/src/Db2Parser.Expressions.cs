@@ -216,9 +216,8 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
 				case 3: {
 					Expression leftMostOperand = leftOperand;
 					bool usesNot = false;
-					// IS NULL nodes start at the IS token, unlike the other predicates, which
-					// start at the expression start.
-					int predicateStartOffset = LookAheadToken.StartOffset;
+					// IS NULL nodes start at the expression start, like the other predicates.
+					int predicateStartOffset = expressionStartOffset;
 
 					if (CurrentTokenId() == TokenId.Is)
 					{
