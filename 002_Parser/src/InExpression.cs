@@ -43,6 +43,8 @@ internal sealed class InExpression : Expression
     {
         if (Values.Count > 1)
             throw new System.Exception("The IN operator doesn't match simple evaluation to testing all elements");
+        if (Values.Count == 0)
+            throw new System.Exception("The IN operator has no values to evaluate");
         return Values[0].Evaluate();
     }
     public override string NodeName => "IN Pattern";
