@@ -2,6 +2,7 @@
  * Numeric literal that keeps its source text and parses it on demand.
  */
 using System;
+using System.Globalization;
 using Parser.Base;
 using Parser.Base.Interfaces;
 using Parser.Base.Interfaces.Ast;
@@ -16,11 +17,11 @@ internal sealed class NumericLiteral : NamedNode, IIntegerLiteral, ILiteral, IEv
     => AsInt32();
 
   /// <summary>
-  /// Convert.ToDecimal parses with the current culture and throws FormatException on text it cannot
+  /// Convert.ToDecimal parses with the invariant culture and throws FormatException on text it cannot
   /// read.
   /// </summary>
   public decimal AsDecimal()
-    => Convert.ToDecimal(GetName());
+    => Convert.ToDecimal(GetName(), CultureInfo.InvariantCulture);
 
   /// <summary>
   /// The decimal-to-int cast drops the fraction, so "7.9" yields 7, and it throws OverflowException
