@@ -139,7 +139,7 @@ public abstract partial class BaseLexer
         while (!reader.IsAtEnd)
         {
             var remaining = reader.SliceFromOffset();
-            var localIdx = remaining.IndexOfAny(NamedEntityBody);
+            var localIdx = remaining.IndexOfAny('/', '*');
             if (localIdx < 0)
             {
                 reader.Advance(remaining.Length);
