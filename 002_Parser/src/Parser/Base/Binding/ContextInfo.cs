@@ -231,6 +231,7 @@ public class ContextInfo
             ContextType.PseudoColumn => StringResolver.GetString(-322506996),
             ContextType.DuplicateDeclaration => StringResolver.GetString(-322506949),
             ContextType.Role => StringResolver.GetString(-322506915),
+            ContextType.TempReference or ContextType.Unspecified => type.ToString(),
             _ => throw new ArgumentOutOfRangeException(StringResolver.GetString(-322506928), type, null)
         };
     }
