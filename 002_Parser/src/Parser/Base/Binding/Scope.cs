@@ -358,6 +358,8 @@ namespace Parser.Base.Binding
             var info = new ContextInfo((INameNode)name, ResolvedKind.Declaration, contextType);
             _declarations.Add(info);
             MaybeIndexOnAdd(info);
+            if (construct != null)
+                info.AssignConstruct(construct);
             return info;
         }
 
