@@ -224,11 +224,14 @@ public static class Helper
         _ => string.Empty
     };
 
+    static int LineNumberAt(string text, long offset)
+        => text.Take((int)Math.Clamp(offset, 0L, text.Length)).Count(c => c == '\n') + 1;
+
     public static string DescribeSyntaxError(TextRange error, string sqlScript)
     {
         return $"""
                 Error found at:
-                Line {error.Offset} :
+                Line {LineNumberAt(sqlScript, error.Offset)} :
                 {TextRange.AsLines(sqlScript, error)}
                 Source :
                 {SourceExcerpt(sqlScript, error.Offset, 10)}
@@ -267,7 +270,7 @@ public static class Helper
         var part = internalUnit ? "Internal syntax error found: " : string.Empty;
         return $"""
                 {part}given syntax error at:
-                Line {error.Offset} :
+                Line {LineNumberAt(script, error.Offset)} :
                 {TextRange.AsLines(script, error)}
                 Source :
                 {SourceExcerpt(script, error.Offset, 10)}
