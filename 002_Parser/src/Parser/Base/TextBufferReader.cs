@@ -205,7 +205,7 @@ namespace Parser.Base
             // 1-based indexing.
             var countAhead = 1;
             var seenBareNewline = false;
-            while (Offset + countAhead < Length)
+            while (Offset + countAhead <= Length)
             {
                 var ch = Peek(countAhead);
                 // A backslash is skipped together with the character after it, so an escaped
@@ -224,7 +224,7 @@ namespace Parser.Base
                 countAhead += 1;
             }
 
-            if (Offset + countAhead == Length) return false;
+            if (Offset + countAhead > Length) return false;
             if (seenBareNewline && !allowBareNewline) return false;
             return Peek(countAhead) == ahead;
         }
@@ -236,7 +236,7 @@ namespace Parser.Base
         public bool IsAheadWhitespaceThen(char ahead)
         {
             var countAhead = 1;
-            while (Offset + countAhead < Length)
+            while (Offset + countAhead <= Length)
             {
                 var ch = Peek(countAhead);
                 // Here a backslash counts as a single skippable character like whitespace, and
@@ -246,7 +246,7 @@ namespace Parser.Base
                 countAhead += 1;
             }
 
-            if (Offset + countAhead == Length) return false;
+            if (Offset + countAhead > Length) return false;
             return Peek(countAhead) == ahead;
         }
 
@@ -267,7 +267,7 @@ namespace Parser.Base
             // and the one right after it in ahead2.
             if (!ahead.Contains(Peek(countAhead))) return false;
 
-            if (Offset + countAhead + 1 == Length) return false;
+            if (Offset + countAhead + 1 > Length) return false;
             if (!ahead2.Contains(Peek(countAhead + 1))) return false;
 
             // newOffset points just past the pair: from Offset 0 in " :=x" with ahead {':'} and
@@ -360,11 +360,12 @@ namespace Parser.Base
             var endOffset = FindEolOffsetAhead();
             endOffset = endOffset == -1 ? Length : endOffset;
             var span = Slice(Offset, endOffset - Offset);
-            // The span is taken before moving, then AdvancePast('\n') consumes the terminator:
+            // The span is taken before moving, then the terminator is consumed:
             // from 0 in "ab\r\ncd" this returns "ab" and leaves Offset at 4, the start of "cd"; at
             // the end of the text AdvancePast does nothing.
             GotoOffset(endOffset);
-            AdvancePast('\n');
+            if (Peek() == '\r' && Peek(2) != '\n') Advance();
+            else AdvancePast('\n');
             return span;
         }
     }
