@@ -58,7 +58,7 @@ namespace Parser.Db2.Analyzer
 			var partitioningExpressions = partitioning.Elements.Select(p => p.Expression as IdentifierExpression).ToArray();
 
 			// Composite partitioning keys fall back to no partitioning.
-			if (partitioningExpressions.Length != 1)
+			if (partitioningExpressions.Length != 1 || partitioningExpressions[0] == null)
 			{
 				return result;
 			}
