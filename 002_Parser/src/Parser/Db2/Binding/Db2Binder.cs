@@ -107,6 +107,7 @@ public sealed partial class Db2Binder : BaseBinder
 			declaration: statement,
 			type: ContextType.Type
 		);
+		PopScope();
 	}
 
 	private void BindTable(CreateTableStatement2 table)
@@ -1103,7 +1104,7 @@ public sealed partial class Db2Binder : BaseBinder
 
 	private static void BindTableReference(TableReferenceNode3 table)
 	{
-		// Binds nothing for table references. Joined tables and unlisted kinds throw.
+		// Binds nothing for table references. Unlisted kinds throw.
 		switch (table.GetReferenceType())
 		{
 			case TableReferenceType.AnalyzeTable:
@@ -1115,8 +1116,8 @@ public sealed partial class Db2Binder : BaseBinder
 			case TableReferenceType.OuterTable:
 			case TableReferenceType.SingleName:
 			case TableReferenceType.TableFunction:
-				break;
 			case TableReferenceType.JoinedTable:
+				break;
 			default:
 				throw new ArgumentOutOfRangeException();
 		}
@@ -1285,8 +1286,8 @@ public sealed partial class Db2Binder : BaseBinder
 
 		if (global != null)
 		{
-			// This path returns without recording a reference, unlike the other two successful
-			// paths.
+			// This path records a reference, like the other two successful paths.
+			DefineReference(fqn, ContextType.Table, node, global);
 			return global;
 		}
 
