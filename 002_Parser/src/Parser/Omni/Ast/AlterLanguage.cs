@@ -18,7 +18,7 @@ public sealed partial class AlterLanguage(TextRange textRange) : Statement(textR
 	public bool							Procedural			{ get; init; }
 	public AlterLanguageType			Type				{ get; init; }
 	
-	public override string NodeName => "ALTER TABLESPACE";
+	public override string NodeName => "ALTER LANGUAGE";
 	/// <summary>
 	/// Visits the name, then the owner, then the new name, skipping any that are null, before the
 	/// base node's children.
