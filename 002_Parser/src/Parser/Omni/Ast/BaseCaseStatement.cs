@@ -21,10 +21,20 @@ public abstract class BaseCaseStatement : Statement
         value?.SetParentNode(this);
     } }
 
-    public CaseItem[] Items
+    [Child] public CaseItem[] Items
     {
         get => _items;
-        init => _items = value;
+        init
+        {
+            _items = value;
+            if (value != null)
+            {
+                foreach (var i in value)
+                {
+                    i?.SetParentNode(this);
+                }
+            }
+        }
     }
 
     /// <summary>
