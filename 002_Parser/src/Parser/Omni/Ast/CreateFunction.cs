@@ -88,10 +88,11 @@ namespace Parser.Omni.Ast
         public ReturnsTableItem[] ReturnsTableItems { get { return field; } init { field = value; if (value != null) { foreach (var i in value) { i?.SetParentNode(this); } } } } = [];
 
         /// <summary>
-        /// Its init accessor does not call SetParentNode on the clauses, yet AcceptChildren still
-        /// visits them, last among this node's children.
+        /// Its init accessor calls SetParentNode on the clauses, and AcceptChildren visits them,
+        /// last among this node's children.
         /// </summary>
-        public FunctionClause[] PrefixClauses { get; init; } = [];
+        [Child]
+        public FunctionClause[] PrefixClauses { get { return field; } init { field = value; if (value != null) { foreach (var i in value) { i?.SetParentNode(this); } } } } = [];
 
         /// <summary>
         /// Dereferences Name, so it must be set before the object name is asked for.
