@@ -117,7 +117,7 @@ namespace Parser.Omni.Ast
         public Identifier RollbackSegment { get; init { field = value; value?.SetParentNode(this); } }
         public CreateMVRefreshItemUsingItemType Type { get { return field; } init { field = value; } }
 
-        public override string NodeName => $"Create MV Refresh Item";
+        public override string NodeName => $"Create MV Refresh Item Using Item";
 
         public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
         {
