@@ -265,9 +265,9 @@ namespace Parser.Omni.Ast
             if (HashDistributionColumns != null) foreach (var item in HashDistributionColumns) if (item != null) visitor.Visit(item);
             // Columns, TableIndexes and TableConstraints are rebuilt from Items at this point, so
             // each follows the order of Items.
-            if (Columns != null) foreach (var item in Columns) if (item != null) visitor.Visit(item);
-            if (TableIndexes != null) foreach (var item in TableIndexes) if (item != null) visitor.Visit(item);
-            if (TableConstraints != null) foreach (var item in TableConstraints) if (item != null) visitor.Visit(item);
+            if (Items != null && Columns != null) foreach (var item in Columns) if (item != null) visitor.Visit(item);
+            if (Items != null && TableIndexes != null) foreach (var item in TableIndexes) if (item != null) visitor.Visit(item);
+            if (Items != null && TableConstraints != null) foreach (var item in TableConstraints) if (item != null) visitor.Visit(item);
             if (CreateTableParameters != null) foreach (var item in CreateTableParameters) if (item != null) visitor.Visit(item);
             if (CreateTableWithOptionItems != null) foreach (var item in CreateTableWithOptionItems) if (item != null) visitor.Visit(item);
             if (Items != null) foreach (var item in Items) if (item != null) visitor.Visit(item);
