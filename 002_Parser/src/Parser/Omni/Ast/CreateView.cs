@@ -49,7 +49,17 @@ namespace Parser.Omni.Ast
         /// AcceptChildren has nothing to walk unless attributes are given.
         /// </summary>
         private readonly ViewAttribute[] attributes = [];
-        public ViewAttribute[] Attributes { get => attributes; init => attributes = value; }
+        public ViewAttribute[] Attributes
+        {
+            get => attributes;
+            init
+            {
+                attributes = value;
+                if (value != null)
+                    foreach (var item in value)
+                        item?.SetParentNode(this);
+            }
+        }
 
         [Child]
         public Identifier[] Aliases
