@@ -1,8 +1,8 @@
 /*
  * Represents a cursor FOR loop with its record variable, a cursor name or inline Select, cursor
  * parameters, the body statements and an optional end label. Children assigned through init are
- * parented to this node. AcceptChildren walks the record, the cursor name, the end label, the body
- * statements in order, and then the cursor parameters, before the base class.
+ * parented to this node. AcceptChildren walks the record, the cursor name, the inline Select, the end
+ * label, the body statements in order, and then the cursor parameters, before the base class.
  */
 using Parser.Base;
 using System;
@@ -53,12 +53,14 @@ namespace Parser.Omni.Ast {
             }
         }
 
+        [Child]
         public Select Select {
             get {
                 return _select;
             }
             init {
                 _select = value;
+                value?.SetParentNode(this);
             }
         }
 
@@ -103,6 +105,9 @@ namespace Parser.Omni.Ast {
             }
             init {
                 _cursorParameters = value;
+                if (value != null) {
+                    foreach (CursorParameterDeclaration i in value) { i?.SetParentNode(this); }
+                }
             }
         }
 
@@ -111,6 +116,7 @@ namespace Parser.Omni.Ast {
         public override void AcceptChildren<TVisitor>(ref TVisitor visitor) {
             if (Record != null) { visitor.Visit(Record); }
             if (CursorName != null) { visitor.Visit(CursorName); }
+            if (Select != null) { visitor.Visit(Select); }
             if (EndLabel != null) { visitor.Visit(EndLabel); }
 
             // The body is visited in array order, so statements are seen in the order they were
