@@ -11,6 +11,6 @@ namespace Parser.Omni.Ast{
         {
         }
 
-        public override string NodeName => "CommonTableExpression";
+        public override string NodeName => "DefaultExpression";
     }
 }
