@@ -20,9 +20,9 @@ public sealed class DropSequence : Statement
         TextRange textRange) : base(textRange)
     {
         // ToArray copies the caller's sequence, so later changes to that collection do not reach
-        // this node, and a null collection makes ToArray throw. Names stored here are not linked
-        // to this node as their parent; only names set through the Names initializer are.
-        _names = names.ToArray();
+        // this node, and a null collection makes ToArray throw. Names stored here are linked to
+        // this node as their parent, as are names set through the Names initializer.
+        Names = names.ToArray();
         _ifExists = ifExists;
         _cascade = cascade;
         _restrict = restrict;
