@@ -178,7 +178,7 @@ public class FullName : Expression, IFullName, INameNode {
 		};
 	}
 	
-	public override string NodeName => "TEST";
+	public override string NodeName => nameof(FullName);
 	
 	public override void AcceptChildren<TVisitor>(ref TVisitor visitor) {
 		if (this.Parent3 != null) visitor.Visit(this.Parent3);
