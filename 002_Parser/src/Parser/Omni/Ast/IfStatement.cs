@@ -51,7 +51,15 @@ public sealed class IfStatement : Statement
     public ElseIfClause[] ElseIfClauses
     {
         get => _elseIfClauses;
-        init => _elseIfClauses = value;
+        init
+        {
+            _elseIfClauses = value;
+            if (value is not null)
+            {
+                foreach (var item in value)
+                    item?.SetParentNode(this);
+            }
+        }
     }
 
     [Child]
