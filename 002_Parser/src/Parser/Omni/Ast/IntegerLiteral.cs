@@ -17,11 +17,11 @@ namespace Parser.Omni.Ast
         /// truncates to 12.
         /// </summary>
         public Decimal AsDecimal() =>
-            Decimal.Parse(ValueText, NumberStyles.AllowExponent | NumberStyles.AllowDecimalPoint);
+            Decimal.Parse(ValueText, NumberStyles.AllowExponent | NumberStyles.AllowDecimalPoint, CultureInfo.InvariantCulture);
 
         public Int32 AsInt32() => (Int32)AsDecimal();
         public Int64 AsInt64() => (Int64)AsDecimal();
-        public Int64 AsLong() => Int64.Parse(ValueText, NumberStyles.AllowExponent | NumberStyles.AllowDecimalPoint);
+        public Int64 AsLong() => (Int64)AsDecimal();
 
         public override Object Evaluate() => AsLong();
 
