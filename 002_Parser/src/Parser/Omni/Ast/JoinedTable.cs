@@ -84,7 +84,7 @@ public class JoinedTable : AstNode
     /// <summary>
     /// Represents whether the join is parenthesized.
     /// </summary>
-    public bool Parenthesized { get; }
+    public bool Parenthesized { get; init; }
 
     /// <summary>
     /// Represents the columns that are used in the USING condition.
