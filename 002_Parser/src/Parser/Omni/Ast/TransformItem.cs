@@ -14,6 +14,7 @@ public sealed class TransformItem : AstNode
     public TransformItem(DataTypeDefinition transformType, TextRange textRange)
         : base(textRange)
     {
+        this.TransformType = transformType;
     }
 
     [Child]
