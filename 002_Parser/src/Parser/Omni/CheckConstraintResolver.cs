@@ -76,9 +76,9 @@ public static class CheckConstraintResolver
             if (leftConstraint.ColumnName.Equals(rightConstraint.ColumnName))
             {
                 var merged = new TableColumnConstraint { ColumnName = leftConstraint.ColumnName };
-                if (leftConstraint.MinColumnRef != null) merged.MinColumnRef = leftConstraint.MinColumnRef;
+                if (leftConstraint.MinColumnRef != null) { merged.MinColumnRef = leftConstraint.MinColumnRef; merged.MinColumnRefOffsetDays = leftConstraint.MinColumnRefOffsetDays; }
                 if (leftConstraint.MaxColumnRef != null) merged.MaxColumnRef = leftConstraint.MaxColumnRef;
-                if (rightConstraint.MinColumnRef != null) merged.MinColumnRef = rightConstraint.MinColumnRef;
+                if (rightConstraint.MinColumnRef != null) { merged.MinColumnRef = rightConstraint.MinColumnRef; merged.MinColumnRefOffsetDays = rightConstraint.MinColumnRefOffsetDays; }
                 if (rightConstraint.MaxColumnRef != null) merged.MaxColumnRef = rightConstraint.MaxColumnRef;
                 return merged.HasConstraint ? merged : null;
             }
@@ -102,7 +102,7 @@ public static class CheckConstraintResolver
             return null;
         }
 
-        if (bin.OperatorType is OperatorType.Equality
+        if (bin.OperatorType is OperatorType.Equality or OperatorType.Inequality
             or OperatorType.GreaterThan or OperatorType.GreaterThanOrEqual
             or OperatorType.LessThan or OperatorType.LessThanOrEqual
             or OperatorType.NotGreaterThan or OperatorType.NotLessThan)
@@ -133,6 +133,11 @@ public static class CheckConstraintResolver
             else
             {
                 con.MaxColumnRef = rightQn.Name;
+                if (bin.OperatorType == OperatorType.Equality)
+                {
+                    con.MinColumnRef = rightQn.Name;
+                    con.MinColumnRefOffsetDays = 0;
+                }
             }
             return con;
         }
@@ -617,7 +622,7 @@ public static class CheckConstraintResolver
         if (expr is StringLiteral sl && DateTime.TryParse(sl.ValueText.Trim('\''), out value))
             return true;
 
-        if (expr is ConstantExpression ce && DateTime.TryParse(ce.ValueText.Trim('\''), out value))
+        if (expr is ConstantExpression ce && !double.TryParse(ce.ValueText.Trim('\''), out _) && DateTime.TryParse(ce.ValueText.Trim('\''), out value))
             return true;
 
         value = default;
@@ -724,6 +729,13 @@ public static class CheckConstraintResolver
 
         if (source.AllowedDates?.Length > 0)
             target.AllowedDates = source.AllowedDates;
+
+        if (source.MinLength != null && (target.MinLength == null || source.MinLength > target.MinLength))
+            target.MinLength = source.MinLength;
+        if (source.MaxLength != null && (target.MaxLength == null || source.MaxLength < target.MaxLength))
+            target.MaxLength = source.MaxLength;
+        if (source.LikePattern != null)
+            target.LikePattern = source.LikePattern;
     }
 
     /// <summary>
