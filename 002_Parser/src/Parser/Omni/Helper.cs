@@ -43,7 +43,7 @@ namespace Parser.Omni
                 7 => "MMM dd, yy",
                 107 => "MMM dd, yyyy",
                 8 or 24 or 108 => "HH:mm:ss",
-                9 or 109 => "MMM dd yyyy hh:mm:ss:fffffffm",
+                9 or 109 => "MMM dd yyyy hh:mm:ss:ffffffftt",
                 10 => "MM-dd-yy",
                 110 => "MM-dd-yyyy",
                 11 => "yy/MM/dd",
@@ -179,16 +179,16 @@ namespace Parser.Omni
             if (param?.Expression is not StandardFunctionExpression f)
                 return false;
 
-            var par = f.Parameters;
-            // This check runs before the name comparison, so a function call with no arguments at
-            // that position throws even when its name differs from funcName.
-            if (par == null || par.Length <= 0)
-                throw new TranspilationException(funcName + " requires a parameter");
-
             // A null or empty funcName skips the name test, so any function call with at least one
             // argument matches.
             if (!funcName.IsNullOrEmpty() && !f.Name.AsString.EqualsSimple(funcName))
                 return false;
+
+            var par = f.Parameters;
+            // This check runs after the name comparison, so only a matching function call with no
+            // arguments at that position throws.
+            if (par == null || par.Length <= 0)
+                throw new TranspilationException(funcName + " requires a parameter");
 
             func = f;
 
