@@ -4,7 +4,7 @@
  * followed by ALTER TABLE statements and possibly a CREATE INDEX. TransformStatement is the entry
  * for both; TransformSubqueryOldStyleJoin is public and is called on a single subquery. That
  * method first qualifies bare columns through NormalizeOutTableAlias, then turns the collected
- * WHERE comparisons into a left-deep chain of qualified joins that replaces the FROM list, and
+ * WHERE comparisons into a left-deep chain of qualified joins that replaces the joined FROM items, and
  * trims the WHERE.
  */
 using Meta;
@@ -302,6 +302,7 @@ public static class Transform
         // Qualified names of the tables already in the tree, used to decide which side of a
         // comparison brings in a new table.
         var allItems = new List<FullyQualifiedName>() { fqn1 };
+        var joinedTables = new List<TableReference>() { first };
         while (whereSources.Count > 0)
         {
             // All comparisons between the same pair of tables as the head, in either order, are
@@ -447,9 +448,11 @@ public static class Transform
                 ? keys.leftSrc!
                 : keys.rightSrc!;
             if (not != null
-                && !allItems.Contains(not))
+                && !allItems.Contains(not)
+                && !allItems.Any(a => a.NameIs(not.Name)))
             {
                 allItems.Add(not);
+                joinedTables.Add(mainTable(not)!);
                 // The new table always goes on the Right of the join. When it came from the
                 // comparison's left side, the outer direction is swapped to keep the same table
                 // preserved: a LEFT OUTER group whose left table is new becomes RIGHT OUTER.
@@ -500,15 +503,18 @@ public static class Transform
                 .RemoveAt(0);
         }
 
-        // The FROM list is replaced by the single join tree, so it keeps only the tables the loop
-        // joined in.
+        // The tables the loop joined in are replaced by the single join tree; the other FROM
+        // items stay after it.
         fromClause.Items =
         [
             new FromClauseItem(TextRange.Empty)
             {
                 TableReference = first,
                 Type = FromClauseItemType.TableReference
-            }
+            },
+            .. fromClause.Items.Where(a =>
+                a?.TableReference is not { } t
+                || !joinedTables.Contains(t))
         ];
         // If the whole WHERE is one old-style comparison, that comparison has moved into an ON
         // clause and the WHERE is removed.
