@@ -139,7 +139,7 @@ public static class FabricWarehouseAnalyzer
             res.AddRange(DetectUnsupported<QuadPartNode>(statement,nodes,StringResolver.GetString(-322551089)));
             res.AddRange(DetectUnsupported<CreateTriggerStatement>(statement,nodes,StringResolver.GetString(-322551103)));
             res.AddRange(DetectUnsupported<SubqueryStatement>(statement,nodes, StringResolver.GetString(-322551062)));
-            res.AddRange(DetectUnsupported<SubqueryStatement>(statement,nodes, string.Empty));
+            res.AddRange(DetectUnsupported<SubqueryStatement>(statement,nodes, string.Empty).Where(s => s.Length > 0));
             res.AddRange(DetectUnsupported<WrappedNode5>(statement,nodes, StringResolver.GetString(-322551269)));
             res.AddRange(DetectUnsupportedFunctions(nodes.OfType<QueryOptionsNode>()));
             res.AddRange(DetectUnsupportedDmvs(nodes.OfType<FullyQualifiedNameNode>()));
