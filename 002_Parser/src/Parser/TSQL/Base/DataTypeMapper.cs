@@ -337,7 +337,7 @@ namespace Parser.TSQL.Base
             {
                 // A type that does not match is returned unchanged.
                 if (!Matches(dt)) return dt;
-                var result = _targetDt;
+                var result = DataTypeReference.Create(_targetDt.GetDataType(), _targetDt.FirstChild, _targetDt.SecondChild);
                 // Sizes fixed on the target take precedence, and the source fills only the gaps; a
                 // bare varchar target applied to nvarchar(50) gives varchar with length 50.
                 result.FirstChild = _targetDt.FirstChild ?? dt.FirstChild;
