@@ -523,8 +523,8 @@ namespace Parser.TSQL.Base
 
         /// <summary>
         /// Writes a RAISERROR-style statement. When the flag is clear it writes the parenthesized
-        /// argument form; when set, severity and message separated by a space. In both cases a
-        /// closing paren and any WITH-style options follow.
+        /// argument form; when set, severity and message separated by a space. The parenthesized
+        /// form is closed with a paren, and any WITH-style options follow in both cases.
         /// </summary>
         private void WriteExecuteStatement(RaiseErrorStatement a)
         {
@@ -578,8 +578,11 @@ namespace Parser.TSQL.Base
                 Space();
                 PrintNode(a.Message);
             }
-            // The closing paren is written after either layout.
-            PrintCloseParen();
+            // The closing paren is written only after the parenthesized layout.
+            if (!a.GetFlag())
+            {
+                PrintCloseParen();
+            }
             // Options are added only when at least one exists: a space, the shared option-list
             // keyword, then the comma-separated option keywords.
             if (a.RaiseOptions.Count != 0)
