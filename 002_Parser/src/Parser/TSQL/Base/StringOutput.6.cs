@@ -156,6 +156,9 @@ public partial class StringOutput : BaseStringOutput
 		{
 			KeywordSpace("GROUPING SETS");
 			PrintOpenParen();
+			// Every column list of every set is one grouping set, written parenthesized.
+			PrintCommaSeparatedList(context.Filter.Items.SelectMany(set => set.Items),
+				columns => PrintCommaSeparatedList(columns.Items, PrintNode, true), false);
 			PrintCloseParen();
 			return;
 		}
