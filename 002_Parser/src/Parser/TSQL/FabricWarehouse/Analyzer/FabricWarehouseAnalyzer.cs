@@ -61,13 +61,13 @@ public static class FabricWarehouseAnalyzer
 
     /// <summary>
     /// Only a statement that is itself a PairStatement is examined, not nested ones. It matches
-    /// when the Left text contains either phrase.
+    /// when the Left text contains the ROWGUIDCOL keyword.
     /// </summary>
     private static IEnumerable<string> DetectRowGuidCol(AstNode node)
     {
         var statement = node as PairStatement;
         return statement is null
-               || !statement.Left.AsString.ContainsAnyOf(["ENCRYPTED WITH", "SCHEMABINDING"])
+               || !statement.Left.AsString.ContainsAnyOf(["ROWGUIDCOL"])
             ? []
             : ["ROW_GUID_COL"];
     }
