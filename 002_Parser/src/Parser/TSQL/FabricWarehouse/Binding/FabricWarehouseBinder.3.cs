@@ -62,8 +62,9 @@ public partial class FabricWarehouseBinder : BaseBinder
         var previousSchema = CurrentSchema;
 
         // An exception from any routine below, for example the ArgumentOutOfRangeException thrown
-        // for a rename or DBCC kind with no case, is caught after the switch. It ends the binding
-        // of this statement only, and the finally block still restores the saved state.
+        // for a rename or DBCC kind with no case, is counted in SuppressedBindFailures after the
+        // switch. It ends the binding of this statement only, and the finally block still
+        // restores the saved state.
         try
         {
             // An object declaration that already has a scope keeps that scope instead of entering
@@ -464,11 +465,12 @@ public partial class FabricWarehouseBinder : BaseBinder
         }
         catch (Exception)
         {
+            ++SuppressedBindFailures;
         }
         finally
         {
             // The restore runs on every exit path: normal completion, the early return for
-            // sequence and empty statements, and a caught exception.
+            // sequence and empty statements, and a counted exception.
             Scope = previousScope;
             CurrentSchema = previousSchema;
 
@@ -508,7 +510,7 @@ public partial class FabricWarehouseBinder : BaseBinder
                 ResolveNameAs(statement.SchemaClause, ResolvedKind.Reference, ContextType.TableColumn);
                 ResolveNameAs(statement.ObjectTypeClause, ResolvedKind.Reference, ContextType.TableColumn);
                 break;
-            // Any other kind throws before anything is resolved. BindStatementBody catches the
+            // Any other kind throws before anything is resolved. BindStatementBody counts the
             // exception, so the statement is left with none of its names resolved.
             default:
                 throw new ArgumentOutOfRangeException();
@@ -720,7 +722,7 @@ public partial class FabricWarehouseBinder : BaseBinder
                 BindUserOptionsStatement(statement.SecurityOptions);
                 break;
             // A kind outside this list throws ArgumentOutOfRangeException. BindStatementBody
-            // catches it, which ends binding of this statement.
+            // counts it, which ends binding of this statement.
             default:
                 throw new ArgumentOutOfRangeException();
         }
