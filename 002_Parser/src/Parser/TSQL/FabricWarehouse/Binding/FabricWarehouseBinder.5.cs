@@ -476,9 +476,9 @@ namespace Parser.TSQL.FabricWarehouse.Binding
             {
                 AssignmentNode2 item = selectListItems[index];
                         
-                // Only targets that are not yet resolved are linked. The view item at the same
-                // index then refers to the end of the reference chain of that target's context.
-                if (item.Target!=null && !item.Target.IsResolved)
+                // Only resolved targets are linked. The view item at the same index then refers
+                // to the end of the reference chain of that target's context.
+                if (item.Target!=null && item.Target.IsResolved)
                 { 
                     ty.MakeReferenceTo(item.Target.Info.EndReference);
                 }
@@ -496,6 +496,10 @@ namespace Parser.TSQL.FabricWarehouse.Binding
         
             ContextInfo  viewInfo 
                 = FindObjectByName(a.Name);
+
+            if (viewInfo == null)
+            { return;
+            }
             
             BindSelectStatement(a.Body);
 
@@ -524,7 +528,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
             {
                 AssignmentNode2 item = selectListItems[index];
                         
-                if (item.Target!=null && !item.Target.IsResolved)
+                if (item.Target!=null && item.Target.IsResolved)
                 { 
                     ty.MakeReferenceTo(item.Target.Info.EndReference);
                 }
@@ -954,7 +958,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
 
             SimpleName column = a.ReferencedColumns[0];
 
-            DefineReference(column, ContextType.TableColumn, a, tableInfo.FindItem(column.Name));
+            DefineReference(column, ContextType.TableColumn, a, tableInfo?.FindItem(column.Name));
         }
         /// <summary>
         /// A null statement binds nothing. CTEs are bound first, so their names are declared in the
@@ -986,8 +990,8 @@ namespace Parser.TSQL.FabricWarehouse.Binding
         /// <summary>
         /// Declares the CTE name. An explicit column list adds DataSetColumn declarations as items
         /// first. The query is then bound with its declarations discarded, and its result contexts
-        /// are appended. For WITH c(x, y) AS (SELECT a, b ...), the CTE therefore ends up with the
-        /// items x, y, a and b.
+        /// are appended only when there is no column list. For WITH c(x, y) AS (SELECT a, b ...),
+        /// the CTE therefore ends up with the items x and y.
         /// </summary>
         void BindCommonTableExpression(KeyValueNode a)
         {
@@ -1007,7 +1011,7 @@ namespace Parser.TSQL.FabricWarehouse.Binding
 
             BindQueryExpression(a.Value, false);
             contexts = GetContextsForQuery(a.Value);
-            cteInfo.AddItems(contexts);
+            if (a.Extras.Count == 0) cteInfo.AddItems(contexts);
         }
         /// <summary>
         /// Binds one query level in a child of the outer scope and restores the scope in finally,
