@@ -570,7 +570,10 @@ public partial class FabricWarehouseBinder : BaseBinder
 	/// discarded.
 	/// </summary>
 	private void DeclareProcedureHeader(CreateSequenceStatement2 a)
-		=> DeclareObjectAndEnterScope(a.SequenceName, a, ContextType.ScalarFunction);
+	{
+		DeclareObjectAndEnterScope(a.SequenceName, a, ContextType.ScalarFunction);
+		PopScope();
+	}
 
 	/// <summary>
 	/// Declares each top-level SingleChildStatement4, then every one nested below it found by the
