@@ -499,9 +499,9 @@ public partial class FabricWarehouseBinder : BaseBinder
         {
             return false;
         }
-        // The reference is defined with ContextType.DeclaredTable, whereas the data-set rule uses
-        // ContextType.ColumnReference.
-        DefineReference(node.Name, ContextType.DeclaredTable, node, column);
+        // The reference is defined with ContextType.ColumnReference, as the data-set rule also
+        // uses.
+        DefineReference(node.Name, ContextType.ColumnReference, node, column);
         return true;
     }
     /// <summary>
