@@ -1333,8 +1333,8 @@ public partial class StringOutput :
     /// <summary>
     /// Writes up to two sections. When Lead, Tail or SecondItems is present, it writes the
     /// FirstItems list and a second keyword, then Lead, or Tail if there is no Lead, plus
-    /// SecondItems. After that, FirstItems is written under its keyword whenever the list is
-    /// non-empty. A line break separates the two sections only when the first one was written.
+    /// SecondItems. Otherwise, FirstItems is written under its keyword whenever the list is
+    /// non-empty.
     /// </summary>
     private void PrintTableHints(MultiListNode multiList)
     {
@@ -1362,12 +1362,8 @@ public partial class StringOutput :
             }
             TrimLastTab();
         }
-        if (multiList.FirstItems.Any)
+        if (!hasSource && multiList.FirstItems.Any)
         {
-            if (hasSource)
-            {
-                NewLine();
-            }
             Keyword(StringResolver.GetString(-322479758));
             OpenIndentedBlock();
             PrintCommaSeparatedList(multiList.FirstItems, FormatColumnDefinition, false);
