@@ -328,8 +328,8 @@ namespace Parser.TSQL.FabricWarehouse
             switch (rootNode)
             {
                 case { Options : { Count: > 0 } }:
-                    // any records whether at least one constraint was written. The trim and
-                    // IndentOut below run only in that case.
+                    // any records whether at least one constraint was written. The trim below
+                    // runs only in that case.
                     OpenIndentedBlock();
                     bool any = false;
                     foreach (ColumnConstraintNode constraint in rootNode.Options)
@@ -369,8 +369,9 @@ namespace Parser.TSQL.FabricWarehouse
                     if (any)
                     {
                         TrimToRememberedPosition();
-                        IndentOut();
                     }
+
+                    IndentOut();
 
                     break;
             }
@@ -531,10 +532,11 @@ namespace Parser.TSQL.FabricWarehouse
                     PrintOnOffOption(rootNode.VariableDesignator);
                     break;
                 // Writes a keyword, the Body expression and the Target option, then a trailing
-                // space. No space is added between Body and Target here.
+                // space. A space separates Body and Target.
                 case SetType.IdentityInsert:
                     KeywordSpace(StringResolver.GetString(-322478703));
                     FormatExpression(rootNode.Body);
+                    Space();
                     PrintOnOffOption(rootNode.Target);
                     Space();
                     break;
