@@ -1128,7 +1128,7 @@ namespace Parser.TSQL.FabricWarehouse
             KeywordSpace(StringResolver.GetString(-322466681));
             if (a.GetFlagged())
                 KeywordSpace(StringResolver.GetString(-322464176));
-            a.Items.ForEach(PrintDeclareVariable);
+            this.PrintCommaSeparatedList(a.Items, PrintDeclareVariable, false);
         }
 
         /// <summary>
