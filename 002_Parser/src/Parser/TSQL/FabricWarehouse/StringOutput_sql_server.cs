@@ -126,17 +126,17 @@ public partial class StringOutput : BaseStringOutput
     }
 
     /// <summary>
-    /// Throws for any node that has TrimCharacters and a trim type of Leading or Trailing. Every
+    /// Throws for any node that has a trim type of Leading or Trailing. Every
     /// other node is written as a keyword, then inside parentheses the optional TrimCharacters plus
     /// a resolved keyword, then TrimSource. The trim type itself is never written. A node with
     /// characters x and any other type gives keyword(x kw source), and a node without characters
-    /// gives keyword(source) whatever its type.
+    /// and any other type gives keyword(source).
     /// </summary>
     private void WriteTrimExpression(TrimExpressionNode a)
     {
-        // The flag starts as "has characters" and the switch narrows it, so both conditions must
-        // hold before the exception below is thrown.
-        bool isUnsupportedTrim = a.TrimCharacters != null;
+        // The flag starts as true and the switch narrows it, so the exception below is thrown for
+        // Leading or Trailing whether or not characters are present.
+        bool isUnsupportedTrim = true;
 
         if (isUnsupportedTrim)
         {
