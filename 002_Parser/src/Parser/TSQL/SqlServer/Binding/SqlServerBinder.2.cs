@@ -31,10 +31,11 @@ public partial class SqlServerBinder : BaseBinder
         // If this node is a statement, it may affect the scope of subordinate nodes.
         if (statementNode is not IStatement standardStatement)
             return;
-        // Captured before the try so the finally block can put both values back whatever the
+        // Captured before the try so the finally block can put these values back whatever the
         // branch below or the binder method it calls changes them to.
         var priorScope = Scope;
         var priorSchema = CurrentSchema;
+        var priorMaster = Master;
         // The scope setup also sits inside the try, so the finally block runs even when entering
         // or assigning a scope throws, not only when a binder method does.
         try
@@ -43,8 +44,8 @@ public partial class SqlServerBinder : BaseBinder
             if (standardStatement is IObjectDeclaration objDec && standardStatement.Scope is not null)
             {
                 // Master is set to the declaration itself so the binder methods can see which
-                // object owns the body; it is cleared in the finally block only while it still
-                // refers to this statement.
+                // object owns the body; the finally block puts the prior value back only while it
+                // still refers to this statement.
                 Master = objDec;
                 Scope = standardStatement.Scope;
                 // Reads Master, so it must follow the assignment above; the schema then comes from
@@ -442,7 +443,7 @@ public partial class SqlServerBinder : BaseBinder
                     break;
                 case DbccStatement2 dbccStat:
                     // VisitDbccStatement throws ArgumentOutOfRangeException for a DbccType it does
-                    // not list; the catch below absorbs it, so the statement ends unbound with
+                    // not list; the catch below counts it, so the statement ends unbound with
                     // scope and schema still restored.
                     VisitDbccStatement(dbccStat);
                     break;
@@ -458,9 +459,10 @@ public partial class SqlServerBinder : BaseBinder
         }
         catch (Exception ex)
         {
-            // Reading Message discards the exception: nothing is rethrown or logged, so the caller
-            // goes on to the next statement and the finally block still runs.
+            // The exception is counted, not rethrown, so the caller goes on to the next statement
+            // and the finally block still runs.
             _ = ex.Message;
+            ++SuppressedBindFailures;
         }
         finally
         {
@@ -469,11 +471,10 @@ public partial class SqlServerBinder : BaseBinder
             // Restored together with Scope so a schema taken from GetObjectSchema for one
             // declaration does not carry over into the next statement.
             CurrentSchema = priorSchema;
-            // Master is not saved like Scope and CurrentSchema; it is cleared only when this
-            // statement set it, so a statement that did not take Master leaves the enclosing
-            // declaration's value in place for its siblings.
+            // Master is put back to its prior value only when this statement set it, so the
+            // enclosing declaration's value stays in place for its siblings.
             if (Master == standardStatement)
-                Master = null;
+                Master = priorMaster;
         }
     }
 
