@@ -572,7 +572,7 @@ public partial class SqlServerBinder : BaseBinder
             // otherwise the scope is popped and the type holds no items.
             if (typeNode.GetTypeKind() != TypeType.Table)
             {
-                if (typeNode.Parameters.GetDataType() != DataType.Table)
+                if (typeNode.Parameters?.GetDataType() != DataType.Table)
                 {
                     return;
                 }
@@ -1007,7 +1007,7 @@ public partial class SqlServerBinder : BaseBinder
         foreach (ContextInfo column in tableInfo.Items)
         {
             AssignmentNode2 assignment = assignmentColumns[num];
-            if (assignment.Target != null && !assignment.Target.IsResolved)
+            if (assignment.Target != null && assignment.Target.IsResolved)
             {
                 // The view column references the end of the select item's reference chain rather
                 // than the item's own context.
