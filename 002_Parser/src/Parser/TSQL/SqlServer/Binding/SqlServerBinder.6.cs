@@ -855,6 +855,7 @@ public partial class SqlServerBinder : BaseBinder
 	private void BindObjectHeader(CreateSequenceStatement2 stmt)
 	{
 		DeclareObjectAndEnterScope(stmt.SequenceName, stmt, ContextType.Sequence);
+		PopScope();
 	}
 
 	private void BindNestedNameNodes(AstNode[] statementNodes)
