@@ -65,9 +65,9 @@ public partial class SqlServerBinder : BaseBinder
             { OmniType.SmallInt, 2 },
             { OmniType.Int, 3 },
             { OmniType.SmallMoney, 3 },
-            { OmniType.Money, 4 },
+            { OmniType.Money, 6 },
             { OmniType.BigInt, 5 },
-            { OmniType.Float, 6 },
+            { OmniType.Float, 9 },
             { OmniType.Decimal, 7 },
             { OmniType.Numeric, 8 }
         }.ToFrozenDictionary();
