@@ -8,6 +8,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Text;
 using System.Xml;
 
 namespace Parser.TSQL.SqlServer.Intelli
@@ -99,7 +100,7 @@ namespace Parser.TSQL.SqlServer.Intelli
         public void ToXml(string filename)
         {
             // The false argument overwrites any existing file instead of appending to it.
-            var sw = new StreamWriter(filename, false);
+            var sw = new StreamWriter(filename, false, Encoding.GetEncoding("ISO-8859-1"));
             // Starts the text with the XML declaration and the opening Functions root tag.
             var outputText = string.Format("<?xml version=\"1.0\" encoding=\"{0}\"?>\r\n<Functions>\r\n", "ISO-8859-1");
             foreach (var func in _functions)
@@ -107,11 +108,11 @@ namespace Parser.TSQL.SqlServer.Intelli
                 // bool.ToString gives "True" or "False", which Convert.ToBoolean reads back when
                 // the file is loaded again.
                 outputText += @"<Function completed=""" + func.Completed.ToString() + @""">";
-                outputText += ToXmlString("Name", func.Name) + @"</Function>";
-                outputText += ToXmlString("Category", func.Category) + @"</Function>";
-                outputText += ToXmlString("Description", func.Description) + @"</Function>";
-                outputText += ToXmlString("Syntax", func.Syntax) + @"</Function>";
-                outputText += ToXmlString("Deterministic", func.Deterministic) + @"</Function>";
+                outputText += ToXmlString("Name", func.Name);
+                outputText += ToXmlString("Category", func.Category);
+                outputText += ToXmlString("Description", func.Description);
+                outputText += ToXmlString("Syntax", func.Syntax);
+                outputText += ToXmlString("Deterministic", func.Deterministic);
                 outputText += "</Function>\r\n";
             }
             outputText += "</Functions>";
