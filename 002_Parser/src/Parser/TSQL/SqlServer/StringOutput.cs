@@ -189,17 +189,17 @@ public class StringOutput : Base.StringOutput
                 }
 
                 break;
-            // This case is taken only when Scale is set. SINGLE is checked first, so DOCUMENT is
-            // written only when the nullable flag is false and the collated flag is true.
+            // This case is taken only when Scale is set. The parser marks DOCUMENT with the
+            // nullable flag and CONTENT with the collated flag; DOCUMENT is checked first.
             case DataType.Xml when type.Scale != null:
                 PrintOpenParen();
                 if (type.GetIsNullable())
                 {
-                    KeywordSpace("SINGLE");
+                    KeywordSpace("DOCUMENT");
                 }
                 else if (type.GetIsCollated())
                 {
-                    KeywordSpace("DOCUMENT");
+                    KeywordSpace("CONTENT");
                 }
 
                 WriteMultiPartName(type.Scale);
@@ -591,17 +591,19 @@ public class StringOutput : Base.StringOutput
             Eq();
             PrintNode(size.FourthOption);
             // With the nullable flag set, the keyword is appended directly after the value with no
-            // space. Otherwise the step unit is read through .Value, which throws
-            // InvalidOperationException if GetStepUnit has no value, so the step unit must be set
-            // whenever FourthOption is set and the flag is off.
+            // space. Otherwise the step unit, when GetStepUnit has a value, follows after a space.
             if (size.GetIsNullable())
             {
                 Keyword(StringResolver.GetString(-322481550));
             }
             else
             {
-                Space();
-                PrintSizeUnit(size.GetStepUnit().Value);
+                var stepUnit = size.GetStepUnit();
+                if (stepUnit.HasValue)
+                {
+                    Space();
+                    PrintSizeUnit(stepUnit.Value);
+                }
             }
         }
 
