@@ -169,7 +169,6 @@ public class RefactorToSynapse {
 			setStmt.AnsiNullsOption = funcCall;
 
 			var stmtText = StringOutput.FormatStatement(setStmt).TrimEnd();
-			var stmtPosition = stmts[0].StartOffset;
 
 			// When the body opens with a block, the assignment is inserted at a fixed offset past
 			// the block start. Otherwise it is inserted as a zero-length edit ahead of the first
@@ -179,6 +178,7 @@ public class RefactorToSynapse {
 				result.Add((Environment.NewLine + StringResolver.GetString(-322595747) + stmtText, new TextRange(bbiPosition, bbiPosition)));
 
 			} else if (stmts.Any) {
+				var stmtPosition = stmts[0].StartOffset;
 				result.Add((stmtText + Environment.NewLine + StringResolver.GetString(-322595747), new TextRange(stmtPosition, stmtPosition)));
 			}
 		}
@@ -191,7 +191,7 @@ public class RefactorToSynapse {
 
 		// A trailing expression statement without an expression is wrapped, whether it is the last
 		// top-level statement or the last statement in a sole block.
-		if (stmts.Last() is SingleExpressionStatement rs && rs.Expression == null) {
+		if (stmts?.LastOrDefault() is SingleExpressionStatement rs && rs.Expression == null) {
 			result.Add(FragText(rs.TextRange));
 		}
 
