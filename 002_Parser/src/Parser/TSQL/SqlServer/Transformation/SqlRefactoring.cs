@@ -198,8 +198,8 @@ namespace Parser.TSQL.SqlServer.Transformation
             {
                 // The adjective and noun are drawn independently, so any adjective can pair with
                 // any noun.
-                var adj = Adjectives[rand.Next(Adjectives.Length - 1)];
-                noun = Nouns[rand.Next(Nouns.Length - 1)];
+                var adj = Adjectives[rand.Next(Adjectives.Length)];
+                noun = Nouns[rand.Next(Nouns.Length)];
 
                 result = adj + "_" + noun;
             } while (set.Contains(result));
@@ -215,10 +215,9 @@ namespace Parser.TSQL.SqlServer.Transformation
         /// </summary>
         public static string Apply(string original, IEnumerable<(string whatReplace, TextRange where)> replacements)
         {
-            // The set is ordered by offset ascending and then reversed, so the highest offset is
-            // applied first. The comparer looks only at Offset, so two replacements starting at
-            // the same offset count as equal and the set keeps only one of them.
-            var sorted = replacements.ToImmutableSortedSet(new OffsetComparer()).Reverse();
+            // The highest offset is applied first. Replacements starting at the same offset are
+            // all kept, the longer range first, so a later insertion at that offset is not removed.
+            var sorted = replacements.OrderByDescending(r => r, new OffsetComparer()).ThenByDescending(r => r.where.Length).ToList();
 
             // The builder starts as a copy of original, and every Remove and Insert below works on
             // it in place.
@@ -252,8 +251,7 @@ namespace Parser.TSQL.SqlServer.Transformation
         {
             public int Compare((string whatReplace, TextRange where) a, (string whatReplace, TextRange where) b)
             {
-                // Returns negative, zero or positive as a starts before, at, or after b. Zero is
-                // what makes the sorted set treat same-offset entries as duplicates.
+                // Returns negative, zero or positive as a starts before, at, or after b.
                 return a.where.Offset.CompareTo(b.where.Offset);
             }
         }
