@@ -194,6 +194,7 @@ public partial class SybaseBinder : BaseBinder
         catch (Exception exception)
         {
             var message = exception.Message;
+            ++SuppressedBindFailures;
         }
         finally
         {
