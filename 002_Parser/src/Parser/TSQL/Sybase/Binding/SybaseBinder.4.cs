@@ -884,9 +884,9 @@ public partial class SybaseBinder : BaseBinder
         {
             var item = selectItems[index];
             // The view column at position i is pointed at the end of the reference chain of select
-            // item i. Items with no target, or whose target is already resolved, are skipped, but
+            // item i. Items with no target, or whose target is not resolved, are skipped, but
             // the index still advances so positions stay aligned.
-            if (item.Target is not null && !item.Target.IsResolved)
+            if (item.Target is not null && item.Target.IsResolved)
             {
                 col.MakeReferenceTo(item.Target.Info.EndReference);
             }
