@@ -105,7 +105,7 @@ namespace Parser.TSQL.Sybase.Binding
             if (alias != null)
             {
                 var declaredName = Scope.Declare(alias, ContextType.TableSource);
-                var outputCol = new ContextInfo(new FullyQualifiedName("value", false), ResolvedKind.Column, ContextType.TableValuedFunction, null);
+                var outputCol = new ContextInfo(new FullyQualifiedName("value", false), ResolvedKind.Column, ContextType.TableColumn, null);
 
                 declaredName.AddItem(outputCol);
             }
