@@ -200,8 +200,8 @@ namespace Parser.TSQL.Sybase.Binding
         {
             var c = b.Target;
 
-            // Only this exact literal, trailing space included, is accepted.
-            if (!c.Name.FullName2.NameIs("DM_DB_PARTITION_STATS "))
+            // Only this exact literal is accepted.
+            if (!c.Name.FullName2.NameIs("DM_DB_PARTITION_STATS"))
                 return false;
 
             ContextInfo? d;
