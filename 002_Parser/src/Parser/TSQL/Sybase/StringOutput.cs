@@ -516,16 +516,20 @@ namespace Parser.TSQL.Sybase
         Keyword(StringResolver.GetString(-322596096));
         Eq();
         PrintNode(options.FourthPart);
-        // With GetAscending true, a keyword follows with no space. Otherwise GetThirdSizeUnit must
-        // have a value, since reading Value on an empty nullable throws InvalidOperationException.
+        // With GetAscending true, a keyword follows with no space. Otherwise the unit from
+        // GetThirdSizeUnit follows when it has a value, and the plain number stands alone when not.
         if (options.GetAscending())
         {
           Keyword(StringResolver.GetString(-322481550));
         }
         else
         {
-          Space();
-          PrintSizeUnit(options.GetThirdSizeUnit().Value);
+          var thirdUnit = options.GetThirdSizeUnit();
+          if (thirdUnit.HasValue)
+          {
+            Space();
+            PrintSizeUnit(thirdUnit.Value);
+          }
         }
       }
 
