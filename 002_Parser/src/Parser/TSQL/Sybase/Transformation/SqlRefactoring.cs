@@ -17,8 +17,8 @@ namespace Parser.TSQL.Sybase.Transformation
     {
 		public static string Apply(string original, IEnumerable<(string replacement , TextRange range)> replacements)
 		{
-            // Edits with equal offsets compare as equal, so the sorted set keeps only one of them.
-            var ordered = replacements.ToImmutableSortedSet(new OffsetComparer()).Reverse();
+            // Edits with equal offsets are all kept; the longer range is applied first so a later insertion at that offset is not removed.
+            var ordered = replacements.OrderByDescending(r => r, new OffsetComparer()).ThenByDescending(r => r.range.Length).ToList();
 			var sb = new StringBuilder(original);
 			foreach (var (replacement, range) in ordered)
 			{
