@@ -162,13 +162,12 @@ public partial class SynapseBinder : BaseBinder
     private IReadOnlyCollection<ContextInfo> CollectTableNameContexts(NamedObjectReference namedTable, string aliasPrefix)
     {
         // For example, with prefix "o" and a source written as Orders AS c, the alias c does not
-        // match, so the items scoped under c are returned, or an empty collection if none are
-        // scoped.
+        // match, so an empty collection is returned.
         if (aliasPrefix.HasContent() && namedTable.Alias is { } alias &&
             !alias.Name.EqualsSimple(aliasPrefix))
         {
-            // Have alias prefix but this source isn't it — return what is scoped under the alias.
-            return FindScopedInfo(alias.FullName2)?.Items ?? [];
+            // Have alias prefix but this source isn't it — contribute nothing.
+            return [];
         }
 
         // True only for a multi-part name whose schema differs from DefaultSchema; a one-part
