@@ -568,7 +568,7 @@ public partial class SynapseBinder: BaseBinder
         // Columns are matched by position, so linking happens only when the counts agree. For
         // example, four target columns against a three-column select list return here without
         // linking any of them.
-        if (targetInfo.Items.Count != sourceColumns.Length) return;
+        if (targetInfo == null || targetInfo.Items.Count != sourceColumns.Length) return;
 
         index = 0;
 
