@@ -49,7 +49,7 @@ namespace Parser.TSQL.Synapse.Binding
         private bool BindBuiltInProcedureCall(ExecuteAsStatement exec)
         {
             FullyQualifiedNameNode EE = exec.Options;
-            if (!EE.HasSchema() && Parser.TSQL.Base.BaseTSqlSemanticEngine.BuiltInProcedures.Contains(EE.GetObjectName4()))
+            if (!EE.HasSchema() && Parser.TSQL.Base.BaseTSqlSemanticEngine.BuiltInProcedures.Contains(EE.GetObjectName4().ToUpperInvariant()))
             {
                 EE.ResolveObject(ResolvedKind.BuiltInProcedure, ContextType.Procedure);
                 // The special procedure is handled only when it has exactly one argument and that
@@ -65,7 +65,7 @@ namespace Parser.TSQL.Synapse.Binding
                 else
                 {
                     // no useful context info to be had
-                    exec.Arguments.ForEach(p => { BindNode(p.Left); });
+                    exec.Arguments?.ForEach(p => { BindNode(p.Left); });
                 }
                 // True tells the caller the call is fully handled and needs no further resolution.
                 return true;
@@ -825,6 +825,7 @@ namespace Parser.TSQL.Synapse.Binding
         private void DeclareDatabaseObject(CreateSequenceStatement2 stmt)
         {
             DeclareObjectAndEnterScope((IFullName)stmt.SequenceName, stmt, ContextType.Sequence);
+            PopScope();
         }
 
         /// <summary>
