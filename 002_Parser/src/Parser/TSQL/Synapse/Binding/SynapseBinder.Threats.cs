@@ -652,8 +652,8 @@ public partial class SynapseBinder
             var parent = columns[i];
 
             // Item i is linked to the EndReference of target i only when that target exists and
-            // IsResolved is false; every other item stays unlinked.
-            if (parent.Target != null && !parent.Target.IsResolved)
+            // IsResolved is true; every other item stays unlinked.
+            if (parent.Target != null && parent.Target.IsResolved)
             {
                 child.MakeReferenceTo(parent.Target.Info.EndReference);
             }
@@ -671,6 +671,11 @@ public partial class SynapseBinder
         Scope = a.Scope;
 
         var context = FindObjectByName(a.ViewName);
+
+        if (context is null)
+        {
+            return;
+        }
 
         BindSelectStatement(a.ViewColumns);
 
@@ -700,7 +705,7 @@ public partial class SynapseBinder
         {
             var parent = columns[i];
 
-            if (parent.Target != null && !parent.Target.IsResolved)
+            if (parent.Target != null && parent.Target.IsResolved)
             {
                 child.MakeReferenceTo(parent.Target.Info.EndReference);
             }
