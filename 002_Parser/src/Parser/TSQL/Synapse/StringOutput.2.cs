@@ -949,8 +949,8 @@ public partial class StringOutput : Parser.Base.BaseStringOutput
 	/// <summary>
 	/// GetFlag chooses between two layouts. When false, it writes an opening parenthesis and
 	/// Message, then two more slots if State or Code is set, then each extra argument after a list
-	/// separator. When true, it writes Severity, a space and Message. Both layouts end with
-	/// PrintCloseParenthesis and the optional options clause.
+	/// separator, and closes with PrintCloseParenthesis. When true, it writes Severity, a space and
+	/// Message. Both layouts end with the optional options clause.
 	/// </summary>
 	private void PrintRaiseError(RaiseErrorStatement statement)
 	{
@@ -996,7 +996,10 @@ public partial class StringOutput : Parser.Base.BaseStringOutput
 			Space();
 			WriteExpression(statement.Message);
 		}
-		PrintCloseParenthesis();
+		if (!statement.GetFlag())
+		{
+			PrintCloseParenthesis();
+		}
 		// When the option count is zero the clause is omitted. Otherwise it writes a space, a
 		// keyword and the options separated by commas.
 		if (statement.RaiseOptions.Count != 0)
