@@ -1205,15 +1205,9 @@ namespace Parser.TSQL.Synapse
 				WriteTrimmedIndentEnd();
 			}
 
-			// When FirstItems is non-empty, a keyword section with the items follows. It is
-			// preceded by a newline only if the lead section above was written.
-			if (node.FirstItems.Any)
+			// Otherwise, when FirstItems is non-empty, a keyword section with the items follows.
+			if (hasLead == false && node.FirstItems.Any)
 			{
-				if (hasLead == true)
-				{
-					NewLine();
-				}
-
 				Keyword(StringResolver.GetString(-322479758));
 				WriteIndentStart();
 				PrintCommaSeparatedList(node.FirstItems, WriteColumnDefinition);
@@ -1520,13 +1514,13 @@ namespace Parser.TSQL.Synapse
 		}
 
 		/// <summary>
-		/// Second is written only after a non-null First, separated from it by CommaSpace.
+		/// Second is written only when it is non-null, separated from First by CommaSpace.
 		/// </summary>
 		private void WriteCompressionPartition(PairNode11 pair)
 		{
 			WriteExpression(pair.First);
 
-			if (pair.First == null)
+			if (pair.Second == null)
 			{
 				return;
 			}
@@ -1651,12 +1645,12 @@ namespace Parser.TSQL.Synapse
 					needsNewLine = true;
 				}
 				// needsNewLine records whether any constraint was written. Only then is the output
-				// cut back to the remembered position and the indent decreased.
+				// cut back to the remembered position; the indent is decreased in every case.
 				if (needsNewLine)
 				{
 					PrintTrimToRememberedPosition();
-					DecreaseIndent();
 				}
+				DecreaseIndent();
 			}
 		}
 
