@@ -352,8 +352,9 @@ namespace Parser.TSQL.Synapse
 
         /// <summary>
         /// Writes a keyword with two or three comma-separated parts; ThirdPart is optional. When
-        /// there are no clauses and no Tail, it returns right after the closing parenthesis, so the
-        /// new line and the keyword below are written only when something follows them.
+        /// there are no clauses and no Tail, it writes only the optional Options name after the
+        /// closing parenthesis and returns, so the new line and the keyword below are written only
+        /// when something follows them.
         /// </summary>
         private void WriteMergeStatement(MultiPartNode a)
         {
@@ -371,6 +372,13 @@ namespace Parser.TSQL.Synapse
             PrintCloseParenthesis();
             if (a.Clauses.Count == 0 && a.Tail == null)
             {
+                if (a.Options != null)
+                {
+                    Space();
+                    KeywordSpace(StringResolver.GetString(-322467819));
+                    WriteIdentifier(a.Options);
+                }
+
                 return;
             }
 
