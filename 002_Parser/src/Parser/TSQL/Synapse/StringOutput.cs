@@ -1088,7 +1088,7 @@ namespace Parser.TSQL.Synapse
             {
                 KeywordSpace("IF EXISTS");
             }
-            dropIndexStatement.Items.ForEach(PrintRuleEntry);
+            PrintCommaSeparatedList<RangeNode>(dropIndexStatement.Items, PrintRuleEntry, false);
         }
 
         /// <summary>
