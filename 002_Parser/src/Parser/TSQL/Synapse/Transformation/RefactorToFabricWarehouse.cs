@@ -487,7 +487,7 @@ namespace Parser.TSQL.Synapse.Transformation
                 int index = Lex.GetText(column.TextRange).IndexOf(StringResolver.GetString(-322680419), StringComparison.OrdinalIgnoreCase);
                 if (index == -1) return;
                 ColumnConstraintNode? first = column.Options.FirstOrDefault();
-                if (first != null && index >= first.TextRange.Offset) return;
+                if (first != null && index >= first.TextRange.Offset - column.TextRange.Offset) return;
                 int offset = column.TextRange.Offset;
                 output.Add(CreateCommentEdit(new TextRange(offset + index, offset + index + 10)));
             }
@@ -1254,7 +1254,7 @@ namespace Parser.TSQL.Synapse.Transformation
             {
                 dynamic = true;
             }
-            if (!dynamic && top != null && topValue <= rowCountValue)
+            if (!dynamic && (rowCountValue == 0 || top != null && topValue <= rowCountValue))
             {
                 return (null, null);
             }
