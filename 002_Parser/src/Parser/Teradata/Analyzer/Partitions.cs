@@ -13,6 +13,7 @@ using Parser.Base;
 using Parser.Teradata.Ast;
 using System;
 using System.Linq;
+using System.Text.RegularExpressions;
 using Util;
 using Util.Extensions;
 
@@ -32,7 +33,9 @@ public static class Partitions
         // This single instance is the answer for every case that fails to match, so its Definition
         // is set before any parsing.
         var noPartitioning = new NoPartitioning();
-        var idx = createTableDdl.IndexOfSimple("partition");
+        var keywordMatch = Regex.Match(createTableDdl, @"(?<![\w$#""])partition(?![\w$#""])",
+            RegexOptions.IgnoreCase | RegexOptions.CultureInvariant);
+        var idx = keywordMatch.Success ? keywordMatch.Index : -1;
         if (idx == -1) return noPartitioning;
 
         var partitionQuery = createTableDdl[idx..];
