@@ -320,10 +320,10 @@ internal static class QueryTranslator
 	}
 
 	/// <summary>
-	/// Works in place on an array ordered latest first. Each ClauseListNode4 absorbs every entry
-	/// after it. Other clause lists hand over their paired Items and OtherItems, and any other
-	/// expression becomes LeadItem, so the last such entry in the array, the earliest in text,
-	/// wins.
+	/// Works in place on an array ordered latest first. Each ClauseListNode4 absorbs the entries
+	/// after it back to the nearest one that is no clause list. Other clause lists hand over their
+	/// paired Items and OtherItems, and that nearest other expression, the latest before it in
+	/// text, becomes LeadItem.
 	/// </summary>
 	private static void MergeClauseLists(SqlExpression[] expressions)
 	{
@@ -350,6 +350,7 @@ internal static class QueryTranslator
 				else
 				{
 					target.LeadItem = expression;
+					break;
 				}
 			}
 		}
@@ -683,9 +684,9 @@ internal static class QueryTranslator
 			throw new TranspilationException(StringResolver.GetString(-322617423));
 
 		var selects = values.Select(_ => SelectStatement.Create(BuildInsertColumns(_.Entries))).ToArray();
-		// The insert's parent is copied so branch conditions are found from each generated select.
+		// The insert becomes each generated select's parent so branch conditions are found from it.
 		foreach (var select in selects)
-			select.ParentNode = insert.ParentNode;
+			select.ParentNode = insert;
 		return selects;
 
 		// Unnamed items are named by the insert's column at the same position, else by the table
@@ -764,7 +765,8 @@ internal static class QueryTranslator
 				throw new TranspilationException(StringResolver.GetString(-322618363));
 
 			var items = new List<AssignmentNode2>();
-			items.AddRange(entries.Select((value, index) => MapColumn(value, index)));
+			var rowItems = entries.Select((value, index) => MapColumn(value, index)).ToArray();
+			items.AddRange(rowItems);
 
 			if (computedColumns != null && computedColumns.Length > 0)
 			{
@@ -788,7 +790,7 @@ internal static class QueryTranslator
 						}
 						else if (entries.ElementAt(match.GetSecond()) is SimpleNode)
 						{
-							items[position] = AssignmentNode2.CreateAssignment(value, SimpleName.Create(match.GetFirst().GetObjectName4()));
+							items[items.IndexOf(rowItems[position])] = AssignmentNode2.CreateAssignment(value, SimpleName.Create(match.GetFirst().GetObjectName4()));
 						}
 					}
 				}
