@@ -1202,7 +1202,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 					antlrNode = serviceNode;
 					break;
 
-				case TokenId.Create:
+				case TokenId.Type:
 					if (!ParseCreateGeneric(out CreateGenericStatement genericNode))
 					{
 						return (false);
