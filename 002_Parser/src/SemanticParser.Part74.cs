@@ -614,7 +614,7 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
                         if (!ParseOrExpression(
                             out Expression numericConstant4))
                             return false;
-                        restartOption.StartValue = numericConstant4;
+                        restartOption.CacheValue = numericConstant4;
                         restartOption.SetAlterationType(IdentityAlterationType.SetCache);
                         break;
                     case TokenId.Order:
@@ -671,7 +671,7 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
                     if (!ParseOrExpression(
                         out Expression restartNumericConstant))
                         return false;
-                    restartOption.CacheValue = restartNumericConstant;
+                    restartOption.StartValue = restartNumericConstant;
                     restartOption.SetAlterationType(IdentityAlterationType.RestartWith);
                 }
                 break;
@@ -946,8 +946,8 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
 
         var nextTokenId = LookAheadToken.Id;
         // A nonzero entry in JoinTypeTokens means the next token can open a qualified join. After
-        // an optional INNER, one of LEFT, RIGHT or FULL must still follow, and OUTER is optional
-        // after it.
+        // an optional INNER, either JOIN or one of LEFT, RIGHT or FULL follows, and OUTER is
+        // optional after the latter.
         if (JoinTypeTokens[(int)nextTokenId] != 0)
         {
             if (CurrentTokenId() == TokenId.Inner)
@@ -969,6 +969,8 @@ internal sealed partial class Db2SemanticParser : BaseSemantic
                 case TokenId.Full:
                     Advance();
                     fromTableJoin.SetJoinType(TableJoinType.FullOuter);
+                    break;
+                case TokenId.Join:
                     break;
                 default:
                     return false;
