@@ -103,12 +103,12 @@ internal sealed class SqlToOmniConverter : AstConverter
                 break;
             case Omni.ColumnConstraintType.PrimaryKey:
                 ret.SetConstraintType(TSQL.Base.ColumnConstraintType.PrimaryKey);
-                // Index options and key columns are copied only when their arrays have more than
-                // one element; a null or one-element array leaves the TSQL lists empty.
-                if (a.IndexOptions is {Length: > 1}) ret.ConstraintColumns.AddRange(a.IndexOptions.Select(ToTsqlIndexOption));
+                // Index options and key columns are copied only when their arrays have at least
+                // one element; a null or empty array leaves the TSQL lists empty.
+                if (a.IndexOptions is {Length: > 0}) ret.ConstraintColumns.AddRange(a.IndexOptions.Select(ToTsqlIndexOption));
                 ret.SetKeyClusteredType(ToBaseKeyClusteredType(a.KeyClustered));
                 ret.Expression = a.Name != null ? ToInternalFullName(a.Name.AsFullName()) : null;
-                if (a.Columns is {Length: > 1}) ret.ColumnEntries.AddRange(a.Columns.Select(ToBaseSortItem));
+                if (a.Columns is {Length: > 0}) ret.ColumnEntries.AddRange(a.Columns.Select(ToBaseSortItem));
                 ret.FileGroup = ToTsqlIdentifier(a.FileGroup);
                 break;
             case Omni.ColumnConstraintType.Referential:
@@ -343,8 +343,8 @@ internal sealed class SqlToOmniConverter : AstConverter
         // string is Global; otherwise one starting with the local prefix string is Local and marks
         // IsTemporary; anything else is Default.
         string tableName = a.TableName.ObjectIdentifier.Name;
-        bool isGlobalTemporary = tableName.StartsWith("GLOBAL_TEMPORARY_PREFIX");
-        bool isTemporary = tableName.StartsWith("LOCAL_TEMPORARY_PREFIX");
+        bool isGlobalTemporary = tableName.StartsWith("##");
+        bool isTemporary = tableName.StartsWith("#");
         // The Omni table is always Standard with IfNotExists false. Items of kind
         // PeriodForSystemTime are dropped before conversion.
         return new CreateTable(a.TextRange)
