@@ -306,6 +306,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 			if (!TryConsumeToken(TokenId.Or)) { return false; }
 			if (!ParseFullExpression(out var where2)) { return false; }
 			orExpr.Right = where2;
+			orExpr.EndOffset = Token.EndOffset;
 			expression = orExpr;
 		}
 		// When there is no OR, this stretches the single parsed expression to the last consumed
