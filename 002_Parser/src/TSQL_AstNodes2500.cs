@@ -1041,7 +1041,7 @@ sealed class FetchStatement : Parser.TSQL.Base.Ast.Statement
 
    #region Overrides
 
-   public override string NodeName => "If";
+   public override string NodeName => "Fetch";
 
    public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
    {
