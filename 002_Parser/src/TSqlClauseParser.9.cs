@@ -741,8 +741,8 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// <summary>
 	/// Reads a skipped token, an event name into Source and an optional parenthesised block. Inside
 	/// the block the code needs one of two forms. SET takes comma-separated key/value options into
-	/// Columns. ACTION IN takes comma-separated references into Assignments and then consumes its
-	/// own Close, before the optional WHERE and the outer Close.
+	/// Columns. ACTION ( takes comma-separated references into Assignments and then consumes its
+	/// own closing parenthesis, before the optional WHERE and the outer one.
 	/// </summary>
 	private bool ParseEventActionClause(out UpdateStatementNode node)
 	{
@@ -774,7 +774,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 					break;
 				case TokenId.Action:
 					Advance();
-					if (!TryConsumeToken(TokenId.In))
+					if (!TryConsumeToken(TokenId.OpenParen))
 						return false;
 					FullyQualifiedNameNode temp;
 					if (!ParseColumnReference(out temp))
@@ -788,7 +788,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 							return false;
 						node.Assignments.Add(tempW);
 					}
-					if (!TryConsumeToken(TokenId.Close))
+					if (!TryConsumeToken(TokenId.CloseParen))
 						return false;
 					break;
 				default:
@@ -803,7 +803,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 					return false;
 				node.Predicate = filterB;
 			}
-			if (!TryConsumeToken(TokenId.Close))
+			if (!TryConsumeToken(TokenId.CloseParen))
 				return false;
 		}
 		node.EndOffset = Token.EndOffset;
@@ -840,7 +840,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 					node.Items.Add(sqW);
 				}
 			}
-			if (!TryConsumeToken(TokenId.Close))
+			if (!TryConsumeToken(TokenId.CloseParen))
 				return false;
 		}
 		node.EndOffset = Token.EndOffset;
