@@ -54,10 +54,9 @@ internal class TSqlLexer : BaseLexer
 		.Select(static i => ( char )i)
 		.Where(static c => !( char.IsLetterOrDigit(c) || c is '#' or '$' or '@' or '_' )).ToArray());
 	/// <summary>
-	/// Includes '.' as well as the digits, so a run skipped with this set also swallows any dots
-	/// inside it.
+	/// Holds only the digits, so a run skipped with this set stops at a dot.
 	/// </summary>
-	private static readonly SearchValues<char> DecimalDigits = SearchValues.Create("0123456789.".AsSpan());
+	private static readonly SearchValues<char> DecimalDigits = SearchValues.Create("0123456789".AsSpan());
 	/// <summary>
 	/// Used after a 0x prefix; both letter cases are accepted.
 	/// </summary>
@@ -187,7 +186,7 @@ internal class TSqlLexer : BaseLexer
 							char nn = char.ToUpperInvariant(next);
 							if ( nn is >= 'A' and <= 'Z' )
 							{
-								int start = buffer.Offset;
+								int start = buffer.Offset - 1;
 								ParseLetter( buffer, c );
 								var slice = buffer.Slice( start, buffer.Offset - start );
 								nextToken = slice.Equals( "$PARTITION".AsSpan(), StringComparison.OrdinalIgnoreCase )
