@@ -437,8 +437,8 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
     /// text is in ValueFunctionNames.
     /// </summary>
     private bool IsReservedOrValueFunction(Token token)
-        => ReservedTokenIds.Contains((TokenId) Token.Id)
-           || Token.Id == (short) Identifier && ValueFunctionNames.Contains(Lex.GetText(token.TextRange));
+        => ReservedTokenIds.Contains((TokenId) token.Id)
+           || token.Id == (short) Identifier && ValueFunctionNames.Contains(Lex.GetText(token.TextRange));
 
     /// <summary>
     /// Accepts name = value where the name is an Identifier, StringLiteral or BracketedIdentifier;
@@ -712,13 +712,13 @@ internal abstract partial class TSqlSemanticLookahead(BaseLexer lexer) : BaseSem
     }
 
     /// <summary>
-    /// Lowercases with the current culture, then maps names, aliases included: integer to Int, dec
+    /// Lowercases with the invariant culture, then maps names, aliases included: integer to Int, dec
     /// to Decimal, double to Float and timestamp to TimeStampRowId. Unknown names return
     /// DataType.Invalid; a null name throws.
     /// </summary>
     internal static DataType ParseDataType(string name)
     {
-        name = name.ToLower();
+        name = name.ToLowerInvariant();
 
         switch (name)
         {
