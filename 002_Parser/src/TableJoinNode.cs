@@ -87,11 +87,10 @@ internal sealed class TableJoinNode : AstNode
 					_ => throw new ArgumentOutOfRangeException(StringResolver.GetString(-322507368), joinType, null)
 				};
 
-				// The qualified join takes the left table's range, and its wrapper below takes the
-				// right table's range, not this node's. With no condition, Specification stays
-				// null; otherwise it wraps the converted condition and uses the condition's own
-				// range.
-				var qualifiedJoin = new QualifiedJoin(leftTable.TextRange)
+				// The qualified join and its wrapper below both take this node's range. With no
+				// condition, Specification stays null; otherwise it wraps the converted condition
+				// and uses the condition's own range.
+				var qualifiedJoin = new QualifiedJoin(TextRange)
 				{
 					Left = leftTable.ToOmniTableReference(),
 					JoinType = joinSymbol,
@@ -102,7 +101,7 @@ internal sealed class TableJoinNode : AstNode
 						Condition = condition?.AsOmniExpression(),
 					}
 				};
-				return new JoinedTable(rightTable.TextRange)
+				return new JoinedTable(TextRange)
 				{
 					Type = JoinedTableType.QualifiedJoin,
 					Qualified = qualifiedJoin
