@@ -109,7 +109,7 @@ internal static class TempTableRewriter
     // its collation and the default from GetDefaultValue. Null entries and other table items are
     // skipped, so index counts columns only.
     ValueRecord[] columns =
-      spec.Columns.Where( i => i != null &&
+      ( (DataTypeSpec)parsed.ReturnType ).Columns.Where( i => i != null &&
                                i.GetItemType() == TableItemType.ColumnDefinition
                         )
           .Select( ( i, index ) => new ValueRecord(
@@ -454,9 +454,9 @@ internal static class TempTableRewriter
 
   /// <summary>
   /// Expects expressions sorted latest first. Each ClauseListNode4, which WrapConditional builds
-  /// with conditions in Items and values in OtherItems, absorbs the condition/value pairs of every
-  /// earlier conditional assignment. An earlier unconditional assignment becomes its LeadItem; when
-  /// there are several, the earliest in the source wins because it is written last.
+  /// with conditions in Items and values in OtherItems, absorbs the condition/value pairs of the
+  /// earlier conditional assignments back to the nearest earlier unconditional assignment, which
+  /// becomes its LeadItem.
   /// </summary>
   private static void MergeClauseLists( SqlExpression[] expressions )
   {
@@ -489,7 +489,10 @@ internal static class TempTableRewriter
                   }
               }
             else
-              target.LeadItem = expression;
+              {
+                target.LeadItem = expression;
+                break;
+              }
           }
       }
   }
@@ -959,11 +962,11 @@ internal static class TempTableRewriter
     SelectStatement[] selects =
       values.Select( i => SelectStatement.Create( BuildColumnList( i.Entries ) ) )
             .ToArray();
-    // Each row SELECT takes the insert's parent, so BuildCondition finds the same enclosing IF
-    // statements as for the INSERT.
+    // Each row SELECT takes the insert as its parent, so BuildCondition finds the same enclosing
+    // IF statements as for the INSERT, also when the INSERT is itself a branch.
     ReadOnlySpanExtensions.ForEach(
       new ReadOnlySpan<SelectStatement>( selects ),
-      i => i.ParentNode = insert.ParentNode
+      i => i.ParentNode = insert
     );
     return selects;
 
@@ -1065,7 +1068,8 @@ internal static class TempTableRewriter
         throw new TranspilationException( StringResolver.GetString( -322618363 ) );
 
       var items = new List<AssignmentNode2>();
-      items.AddRange( entries.Select( PairWithName ) );
+      AssignmentNode2[] rowItems = entries.Select( PairWithName ).ToArray();
+      items.AddRange( rowItems );
 
       if( explicitColumns != null &&
           explicitColumns.Length > 0
@@ -1107,7 +1111,7 @@ internal static class TempTableRewriter
                       );
                   }
                 else if( entries.ElementAt( match.GetSecond() ) is SimpleNode )
-                  items[ position ] =
+                  items[ items.IndexOf( rowItems[ position ] ) ] =
                     AssignmentNode2.CreateAssignment(
                       value, SimpleName.Create( match.GetFirst().GetObjectName4() )
                     );
