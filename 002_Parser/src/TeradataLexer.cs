@@ -271,7 +271,7 @@ internal sealed class TeradataLexer : BaseLexer
         buffer.Advance();
 
         var remainder = buffer.SliceFromOffset();
-        var newLineOffset = remainder.IndexOf("\n".AsSpan(), StringComparison.Ordinal);
+        var newLineOffset = remainder.IndexOf("*/".AsSpan(), StringComparison.Ordinal);
         // Include terminator (if any)
         buffer.Advance(newLineOffset < 0 ? remainder.Length : newLineOffset + 2);
 
@@ -293,10 +293,9 @@ internal sealed class TeradataLexer : BaseLexer
             case '.':
             case 'e':
             case 'E':
-                buffer.Read();
-
                 if (hasDecimal)
                 {
+                    buffer.Read();
                     SkipDigits(buffer, theDigitChars);
                     cc = buffer.Peek();
                 }
@@ -305,13 +304,14 @@ internal sealed class TeradataLexer : BaseLexer
                 if (cc == 'e' || cc == 'E')
                 {
                     buffer.Read();
+                    if (buffer.Peek() is '+' or '-') buffer.Read();
                     SkipDigits(buffer, theDigitChars);
                 }
 
-                return hasDecimal ? realMatchResult : fixedPointNoMatchResult;
+                return hasDecimal || ch == '.' ? realMatchResult : fixedPointNoMatchResult;
         }
 
-        return fixedPointNoMatchResult;
+        return ch == '.' ? realMatchResult : fixedPointNoMatchResult;
     }
 
     private static TokenId HandleSingleLineComment(TextBufferReader buffer)
