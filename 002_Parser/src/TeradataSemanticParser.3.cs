@@ -262,8 +262,8 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                         StringLiteral2 escape = null;
                         var predicate = current;
                         var negated = false;
-                        // This records where the IS keyword starts, before it is consumed. The IS
-                        // NULL node uses it, while the other predicate nodes use start.
+                        // This records where the IS keyword starts, before it is consumed. All
+                        // predicate nodes, including IS NULL, use start.
                         var predicateStart = (LookAheadToken).StartOffset;
                         bool startsExpression;
                         // IS must be followed by NULL, optionally after NOT. "x IS NOT NULL" sets
@@ -281,7 +281,7 @@ internal sealed partial class TeradataSemanticParser : Parser.Base.BaseSemantic
                             {
                                 return false;
                             }
-                            var nullTest = new FlaggedExpression(RangeFrom(predicateStart))
+                            var nullTest = new FlaggedExpression(RangeFrom(start))
                             {
                                 Inner = predicate
                             };
