@@ -394,10 +394,10 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic {
         name = new IdentifierNode(LookAheadToken.TextRange);
         if (PeekTokenKind() == TokenId.QuotedIdentifier) {
             Advance();
-            // String.Trim strips every leading and trailing double quote, so a token "Sales"
+            // Only the one leading and one trailing delimiting quote are removed, so a token "Sales"
             // becomes Sales and the node is marked delimited so later stages keep its exact case.
             name.SetIsDelimited(true);
-            name.SetName(TokenText.Trim('"'));
+            name.SetName(TokenText.Substring(1, TokenText.Length - 2));
         } else if (IsCurrentToken(TokenId.Variable)) {
             // ReadQualifiedName returns its own node, which replaces the preallocated one, so the
             // starting range comes from that reader.
