@@ -382,6 +382,8 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
                 }
             }
         }
+        else
+            return false;
         // EndOffset comes from the last token consumed by whichever sub-parser produced stmt.
         stmt.EndOffset = Token.EndOffset;
         return true;
