@@ -51,7 +51,7 @@ internal sealed class TryCatchStatement : Statement
       get => _bodyStatements ??= new OwnedList<Statement>(this);
    }
 
-   public override string NodeName => "Create Package";
+   public override string NodeName => "Try Catch";
 
    public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
    {
