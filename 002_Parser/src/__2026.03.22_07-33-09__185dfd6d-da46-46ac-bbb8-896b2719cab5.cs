@@ -335,8 +335,8 @@ internal partial class AstConverter
         // first conversion returns null.
         var c = new Omni.Subquery(a.TextRange)
         {
-            QueryBlock = ToOmniQueryBlock(a.Body.Query) ?? ToOmniQueryBlock(a.Body.Inner4.Query),
-            JoinedQueries = a.Body.Clauses.Select(ToJoinedQueryBlock).ToArray(),
+            QueryBlock = ToOmniQueryBlock(a.Body?.Query) ?? ToOmniQueryBlock(a.Body?.Inner4?.Query),
+            JoinedQueries = a.Body?.Clauses.Select(ToJoinedQueryBlock).ToArray(),
             OrderBy = ToOmniOrderByClause(a.Clause),
             For = ToOmniSqlServerForClause(a.Modifier)
         };
