@@ -22,8 +22,7 @@ namespace App.Controls
 
         public BadgeButton()
         {
-            // Runs before the second constructor assigns Badge, and assigning Badge does not rerun
-            // it.
+            // Runs before the second constructor assigns Badge; assigning Badge reruns it.
             this.UpdateVisibility();
             this.HorizontalAlignment = System.Windows.HorizontalAlignment.Left;
             this.Margin = new Thickness(10, 0, 0, 0);
@@ -38,7 +37,7 @@ namespace App.Controls
         }
 
         public static readonly DependencyProperty BadgeProperty = DependencyProperty.Register("Badge",
-            typeof(BadgeType), typeof(BadgeButton), new PropertyMetadata(OnBadgeChanged));
+            typeof(BadgeType?), typeof(BadgeButton), new PropertyMetadata(OnBadgeChanged));
         public BadgeType? Badge
         {
             get { return (BadgeType?)GetValue(BadgeProperty); }
@@ -47,6 +46,7 @@ namespace App.Controls
 
         private static void OnBadgeChanged(DependencyObject sender, DependencyPropertyChangedEventArgs ev)
         {
+            ((BadgeButton)sender).UpdateVisibility();
             ApplyBadge((BadgeButton)sender, (BadgeType?)ev.NewValue);
         }
 
