@@ -152,8 +152,8 @@ namespace App.Controls
          {
             SetValue(DescriptionProperty,value);
             // SetValue has already run the callback, which sets HasDescription by HasContent; this
-            // line then overwrites it, so through this setter the IsNullOrEmpty result wins.
-            HasDescription = !string.IsNullOrEmpty(value);
+            // line then sets it again by the same HasContent check, so both paths agree.
+            HasDescription = Util.Extensions.StringExtensions.HasContent(value);
          }
       }
 
