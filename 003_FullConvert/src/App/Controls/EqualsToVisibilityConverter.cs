@@ -11,7 +11,7 @@ namespace App.Controls;
 public sealed class EqualsToVisibilityConverter : IValueConverter
 {
   public object Convert(object value, Type targetType, object parameter, CultureInfo culture) =>
-    value.Equals(parameter) ? Visibility.Visible : Visibility.Collapsed;
+    Equals(value, parameter) ? Visibility.Visible : Visibility.Collapsed;
 
   public object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture) =>
     value.Equals(Visibility.Visible) ? parameter : Binding.DoNothing;
