@@ -58,7 +58,7 @@ namespace App.Controls
          {
             SetValue(AwesomeIconProperty,value);
 
-            // The change callback has already converted the value through SetIcon, so this repeats
+            // The change callback has already converted the value into IconText, so this repeats
             // the conversion; unlike DescribedIconButton, a null name is also passed to
             // FontAwesome.Xaml here.
             IconText = Util.FontAwesome.Xaml(value);
@@ -95,7 +95,7 @@ namespace App.Controls
       /// </summary>
       static void OnAwesomeIconChanged(DependencyObject d,DependencyPropertyChangedEventArgs e)
       {
-         SetIcon(d,(string)e.NewValue);
+         d.SetValue(IconTextProperty,Util.FontAwesome.Xaml((string)e.NewValue));
       }
 
       public static void SetIcon(DependencyObject d,string value)
