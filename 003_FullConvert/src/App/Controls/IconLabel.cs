@@ -32,12 +32,12 @@ namespace App.Controls
         }
 
         /// <summary>
-        /// Fires for every change source; SetIcon then writes Icon again with the same value, which
-        /// raises no further change, so the callback does not recurse.
+        /// Fires for every change source; it writes only IconText, so Icon keeps whatever binding
+        /// or style supplied its value.
         /// </summary>
         private static void OnIconChanged(DependencyObject sender, DependencyPropertyChangedEventArgs ev)
         {
-            SetIcon(sender, (string)ev.NewValue);
+            sender.SetValue(IconTextProperty, Util.FontAwesome.Xaml((string)ev.NewValue));
         }
 
         /// <summary>
