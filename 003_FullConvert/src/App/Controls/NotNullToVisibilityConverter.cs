@@ -17,9 +17,9 @@ namespace App.Controls
 
         public object Convert(object value, Type targetType, object parameter, CultureInfo culture)
         {
-            // Returns true for any non-null value and false for null; the parameter, target type
+            // Returns Visible for any non-null value and Collapsed for null; the parameter, target type
             // and culture are ignored.
-            return value is not null;
+            return value is not null ? Visibility.Visible : Visibility.Collapsed;
         }
 
         public object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture)
