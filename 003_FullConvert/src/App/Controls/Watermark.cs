@@ -67,19 +67,28 @@ namespace App.Controls
             Control control = (Control)d;
             // Loaded reuses the lost-focus handler, so a control that starts empty shows its hint
             // once it is in the visual tree and has an adorner layer.
+            control.Loaded -= WatermarkControlLostFocus;
             control.Loaded += WatermarkControlLostFocus;
 
             if (d is ComboBox || d is TextBox)
             {
                 // Watermarks should only be visible when the control has no keyboard focus or text.
+                control.GotKeyboardFocus -= WatermarkControlGotFocus;
                 control.GotKeyboardFocus += WatermarkControlGotFocus;
+                control.LostKeyboardFocus -= WatermarkControlLostFocus;
                 control.LostKeyboardFocus += WatermarkControlLostFocus;
 
                 if (d is TextBox textBox)
+                {
+                    textBox.TextChanged -= WatermarkControlTextChanged;
                     textBox.TextChanged += WatermarkControlTextChanged;
+                }
 
                 if (d is ComboBox comboBox)
+                {
+                    comboBox.SelectionChanged -= WatermarkControlSelectionChanged;
                     comboBox.SelectionChanged += WatermarkControlSelectionChanged;
+                }
             }
 
             // Combo boxes are ItemsControls but are driven by their text above, so they skip item
@@ -88,10 +97,11 @@ namespace App.Controls
                 return;
 
             ItemsControl itemsControl = (ItemsControl)d;
+            itemsControl.ItemContainerGenerator.ItemsChanged -= WatermarkItemsChanged;
             itemsControl.ItemContainerGenerator.ItemsChanged += WatermarkItemsChanged;
-            // Dictionary.Add throws on a key already present, so a second change of the watermark
-            // on the same list raises an exception here.
-            ItemsControlsByGenerator.Add(itemsControl.ItemContainerGenerator, itemsControl);
+            // The indexer replaces an entry already present, so a second change of the watermark
+            // on the same list is accepted here.
+            ItemsControlsByGenerator[itemsControl.ItemContainerGenerator] = itemsControl;
 
             // since watermarks are tied to Data, 
             // rely on data to show / hide the watermarks 
@@ -100,7 +110,38 @@ namespace App.Controls
                     ItemsControl.ItemsSourceProperty,
                     itemsControl.GetType());
 
+            descriptor.RemoveValueChanged(itemsControl, WatermarkItemsSourceChanged);
             descriptor.AddValueChanged(itemsControl, WatermarkItemsSourceChanged);
+
+            itemsControl.Loaded -= WatermarkItemsControlLoaded;
+            itemsControl.Loaded += WatermarkItemsControlLoaded;
+            itemsControl.Unloaded -= WatermarkItemsControlUnloaded;
+            itemsControl.Unloaded += WatermarkItemsControlUnloaded;
+        }
+
+        static void WatermarkItemsControlLoaded(object sender, RoutedEventArgs e)
+        {
+            ItemsControl itemsControl = (ItemsControl)sender;
+            ItemsControlsByGenerator[itemsControl.ItemContainerGenerator] = itemsControl;
+            System.ComponentModel.DependencyPropertyDescriptor descriptor =
+                System.ComponentModel.DependencyPropertyDescriptor.FromProperty(
+                    ItemsControl.ItemsSourceProperty,
+                    itemsControl.GetType());
+            descriptor.RemoveValueChanged(itemsControl, WatermarkItemsSourceChanged);
+            descriptor.AddValueChanged(itemsControl, WatermarkItemsSourceChanged);
+
+            if (!ShouldShowTheWatermark(itemsControl))
+                RemoveWatermark(itemsControl);
+        }
+
+        static void WatermarkItemsControlUnloaded(object sender, RoutedEventArgs e)
+        {
+            ItemsControl itemsControl = (ItemsControl)sender;
+            ItemsControlsByGenerator.Remove(itemsControl.ItemContainerGenerator);
+            System.ComponentModel.DependencyPropertyDescriptor.FromProperty(
+                    ItemsControl.ItemsSourceProperty,
+                    itemsControl.GetType())
+                .RemoveValueChanged(itemsControl, WatermarkItemsSourceChanged);
         }
 
         static void WatermarkControlSelectionChanged(object sender, SelectionChangedEventArgs e)
@@ -231,6 +272,7 @@ namespace App.Controls
         static void ShowWatermark(Control control)
         {
             // Show watermark
+            RemoveWatermark(control);
             AdornerLayer layer = AdornerLayer.GetAdornerLayer(control);
             layer?.Add(new ControlAdorner(control, GetWatermark(control)));
         }
@@ -246,9 +288,9 @@ namespace App.Controls
                 return comboBox.Text == string.Empty;
             }
 
-            if (control is TextBoxBase textBoxBase)
+            if (control is TextBox textBox)
             {
-                return ((TextBox)textBoxBase).Text == string.Empty;
+                return textBox.Text == string.Empty;
             }
 
             return control is ItemsControl itemsControl && itemsControl.Items.Count == 0;
