@@ -326,14 +326,14 @@ namespace App.Widgets
             if (enumType == type)
                 return;
 
-            // Unwraps Nullable<T> so that a nullable enum passes the IsEnum check, while the
-            // stored type keeps the nullable wrapper.
+            // Unwraps Nullable<T> so that a nullable enum passes the IsEnum check, and the
+            // stored type is the underlying enum.
             var underlyingType = Nullable.GetUnderlyingType(type) ?? type;
 
             if (!underlyingType.IsEnum)
                 throw new ArgumentException(jd.eea(1724005896));
 
-            enumType = type;
+            enumType = underlyingType;
         }
 
         /// <summary>
