@@ -233,6 +233,14 @@ public static class AppHelpers
                 
                 await Task.Delay(200);
             }
+
+            try
+            {
+                await download;
+            }
+            catch ( OperationCanceledException ) when ( cancellationToken.IsCancellationRequested )
+            {
+            }
         }
 
         progress.Done();
