@@ -2,7 +2,8 @@
  * Shows a paged list to bound screens while its count and pages are fetched on thread-pool
  * threads. LoadCount and LoadPage mark the list as loading and queue the work. Each worker then
  * blocks on Send until the completion handler has run on the captured context. That handler stores
- * the result, clears IsLoading and raises a Reset so bindings re-read everything. Build the list
+ * the result, clears IsLoading once no other fetch is pending and raises a Reset so bindings
+ * re-read everything. Build the list
  * on the thread whose context should get these updates, because the context is captured in the
  * constructor.
  */
@@ -15,6 +16,7 @@ public sealed class AsyncObservableList<T> : PagedList<T>, INotifyCollectionChan
 {
     private readonly SynchronizationContext syncContext;
     private bool isLoading;
+    private int pendingLoads;
 
     public AsyncObservableList(PageSource<T> source) : base(source)
     {
@@ -76,6 +78,7 @@ public sealed class AsyncObservableList<T> : PagedList<T>, INotifyCollectionChan
     {
         // Count drops to zero first, so the screen shows an empty list until the total arrives.
         Count = 0;
+        Interlocked.Increment(ref pendingLoads);
         IsLoading = true;
         ThreadPool.QueueUserWorkItem(LoadCountWork);
     }
@@ -89,13 +92,14 @@ public sealed class AsyncObservableList<T> : PagedList<T>, INotifyCollectionChan
     private void LoadCountCompleted(object state)
     {
         Count = (int)state;
-        IsLoading = false;
+        IsLoading = Interlocked.Decrement(ref pendingLoads) > 0;
         // A Reset tells bindings that the whole list may differ now that the count has changed.
         RaiseCollectionReset();
     }
 
     protected override void LoadPage(int pageIndex)
     {
+        Interlocked.Increment(ref pendingLoads);
         IsLoading = true;
         ThreadPool.QueueUserWorkItem(state =>
         {
@@ -113,7 +117,7 @@ public sealed class AsyncObservableList<T> : PagedList<T>, INotifyCollectionChan
         int pageIndex = (int)args[0];
         var page = (IList<T>)args[1];
         SetPage(pageIndex, page);
-        IsLoading = false;
+        IsLoading = Interlocked.Decrement(ref pendingLoads) > 0;
         RaiseCollectionReset();
     }
 }
