@@ -5,6 +5,7 @@
  * the read and the execution are bypassed, so the statement always carries the value 1.
  */
 using System;
+using System.Globalization;
 using System.Threading.Tasks;
 using Util;
 using Util.Extensions;
@@ -26,7 +27,7 @@ public static class CounterIncrement
         // yields 42.
         var nextValue = ObjectExtensions.IsDbNull(current) ? decimal.One : Convert.ToDecimal(current) + decimal.One;
 
-        var sql = $"{StringResources.GetString(-1029182231)}{tableName}{StringResources.GetString(-1029181670)}{columnName}{StringResources.GetString(-1029182701)}{nextValue}";
+        var sql = $"{StringResources.GetString(-1029182231)}{tableName}{StringResources.GetString(-1029181670)}{columnName}{StringResources.GetString(-1029182701)}{nextValue.ToString(CultureInfo.InvariantCulture)}";
 
         context.hiy(sql, 0, 0);
 
