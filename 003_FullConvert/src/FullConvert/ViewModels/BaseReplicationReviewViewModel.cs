@@ -47,6 +47,11 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
     /// so hiding columns again reuses the earlier scan.
     /// </summary>
     private List<int> changeColumnsVisible = [];
+    /// <summary>
+    /// Last queued reader work. Refreshes and unloads run one after another on this chain, so only
+    /// one worker opens or disposes the readers at a time.
+    /// </summary>
+    private Task diffGridTask = Task.CompletedTask;
 
     #region Update View Binding Properties
 
@@ -344,7 +349,18 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
     {
         LoadingGridData = true;
         SetupContent(ContentType.Diff);
-        Task.Run(RefreshDiffGrid);
+        diffGridTask = diffGridTask.ContinueWith(_ =>
+        {
+            try
+            {
+                RefreshDiffGrid();
+            }
+            catch (Exception ex)
+            {
+                LoadingGridData = false;
+                Application.Current.Dispatcher.Invoke(() => MessageBox.Show(ex.Message));
+            }
+        }, TaskScheduler.Default);
     }
 
     public void RefreshDiffGrid()
@@ -443,9 +459,15 @@ public abstract class BaseReplicationReviewViewModel : BaseReviewViewModel
         DataChanged = [];
         changeColumnsToCheck = [];
 
-        diffReaderDeleted?.Dispose();
-        diffReaderAdded?.Dispose();
-        diffReaderChanged?.Dispose();
+        diffGridTask = diffGridTask.ContinueWith(_ =>
+        {
+            DataDeleted = [];
+            DataAdded = [];
+            DataChanged = [];
+            diffReaderDeleted?.Dispose();
+            diffReaderAdded?.Dispose();
+            diffReaderChanged?.Dispose();
+        }, TaskScheduler.Default);
     }
 
     public void ColumnVisibilityToggle()
