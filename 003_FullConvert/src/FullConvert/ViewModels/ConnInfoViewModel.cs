@@ -911,8 +911,8 @@ public class ConnInfoViewModel : ViewModelBase
     {
         var values = new Dictionary<string, string?>();
 
-        GetRegistryValues(Registry.CurrentUser.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\ODBC Data Sources", false), values);
-        GetRegistryValues(Registry.LocalMachine.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\ODBC Data Sources", false), values);
+        using (var userKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\ODBC Data Sources", false)) GetRegistryValues(userKey, values);
+        using (var machineKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\ODBC Data Sources", false)) GetRegistryValues(machineKey, values);
 
         // The union adds a single empty entry, and ordering places it first. Example: user sources
         // "A", machine sources "A" and "B" produce "", "A", "B".
@@ -1703,7 +1703,7 @@ public class ConnInfoViewModel : ViewModelBase
     {
         var selected = SystemDatabase;
 
-        const string filter = "Microsoft Access Database *.mdb;*.accdb";
+        const string filter = "Microsoft Access Database |*.mdb;*.accdb";
 
         if (!AppHelpers.OpenFile(ref selected, filter)) return;
 
