@@ -312,15 +312,15 @@ namespace FullConvert.ViewModels
         }
 
         /// <summary>
-        /// While AppState.IsRunning() is true, this moves to pages.Count, one past the last index,
-        /// so the subscription shows neither page and clears IsLastPage; otherwise it finishes the
+        /// While AppState.IsRunning() is true, this moves to pages.Count - 1, the last index,
+        /// so the subscription shows the last page and sets IsLastPage; otherwise it finishes the
         /// wizard at once.
         /// </summary>
         public void SkipToTheLast()
         {
             if (AppState.IsRunning())
             {
-                CurrentPage = pages.Count;
+                CurrentPage = pages.Count - 1;
                 return;
             }
 
