@@ -280,7 +280,7 @@ public class OptionsViewModel : NotifyingModel, IOptionsHost
             if (AppHelpers.OpenFile(ref value, opt.Filter)) opt.Value = value;
         }
 
-        var tb = new TextBox { MinWidth = 300d };
+        var tb = new TextBox { MinWidth = 300d, IsEnabled = option.Enabled };
 
 
         var btnFile = new IconButton
@@ -323,7 +323,8 @@ public class OptionsViewModel : NotifyingModel, IOptionsHost
             Tag = option,
             AwesomeIcon = StringResources.GetString(-1029271057),
             Margin = new Thickness(5, 0, 0, 0),
-            HorizontalAlignment = HorizontalAlignment.Left
+            HorizontalAlignment = HorizontalAlignment.Left,
+            IsEnabled = option.Enabled
         };
 
         btnFolder.Click += OnClick;
