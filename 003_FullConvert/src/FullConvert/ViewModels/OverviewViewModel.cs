@@ -512,7 +512,7 @@ public class OverviewViewModel : NotifyingModel, IViewModel
 
                     var tables = syncing
                         ? SourceDatabase.Tables.Where(x => x != null).Count(x => x.ColumnsFetched)
-                          + TargetDatabase.Tables.Count(x => x.ColumnsFetched)
+                          + TargetDatabase.Tables.Where(x => x != null).Count(x => x.ColumnsFetched)
                         : SourceDatabase.Tables.Where(x => x != null).Count(x => x.ColumnsFetched);
                     Waiting.StepTo(tables, totalCount);
                     // The "of N tables" text is only set once a total is known.
