@@ -1006,6 +1006,7 @@ public class ProgressViewModel : NotifyingModel
         {
             case ReplicationHandler.ProgressStagePhase.Before:
                 currentStage = stage;
+                currentStageDone = false;
                 // Warnings and errors are cleared in the job at each stage start, so the counts
                 // UpdateStats reads cover the current stage only.
                 replicator.GetJob().ClearWarningsAndErrors();
