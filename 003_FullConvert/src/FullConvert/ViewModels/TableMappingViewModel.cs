@@ -97,7 +97,8 @@ public class TableMappingViewModel : NotifyingModel
         // on that empty value.
         this.WhenValueChanged (x => x.NewKeyColumn)
             .Subscribe (AddKeyColumn);
-        this.WhenAnyValue (x => x.SourceWhereClause, x => x.TargetWhereClause, HasCustomWhere)
+        this.WhenAnyValue (x => x.SourceWhereClause, x => x.TargetWhereClause, x => x.UsingSameWhereClause,
+                           (source, target, _) => HasCustomWhere (source, target))
             .Subscribe (SetUsingCustomWhere);
         this.WhenAnyValue (x => x.ManuallyMapped, x => x.TableCreation,
                            static (isManual, tableCreation) => new ValuePair<bool, TableCreation> (isManual, tableCreation))
@@ -495,12 +496,18 @@ public class TableMappingViewModel : NotifyingModel
                 if (db.Connected == false)
                     db.Connect();
                 
-                var metaTable = db.FindTable (Table.Name)!;
+                try
+                {
+                    var metaTable = db.FindTable (Table.Name)!;
 
-                TableColumn[] columns = TableModel.SourceComparisonKeyColumns.Select (name => metaTable.FindColumn (name))
-                                                  .ToArray()!;
-                uniquness = await db.CheckUniquenessAsync (Table.Name, columns);
-                db.Disconnect();
+                    TableColumn[] columns = TableModel.SourceComparisonKeyColumns.Select (name => metaTable.FindColumn (name))
+                                                      .ToArray()!;
+                    uniquness = await db.CheckUniquenessAsync (Table.Name, columns);
+                }
+                finally
+                {
+                    db.Disconnect();
+                }
             }
         
             if (uniquness.Ok)
