@@ -434,7 +434,9 @@ public class WaitingViewModel : ViewModelBase2, INotifyPropertyChanged, BusyIndi
 
     public void StepTo(string objName, int processed)
     {
+        var count = this.ObjectCount;
         this.Clear();
+        this.ObjectCount = count;
         this.ObjectsProcessed = processed;
         this.ObjectName = objName;
         this.ProcessingChartSeries =
