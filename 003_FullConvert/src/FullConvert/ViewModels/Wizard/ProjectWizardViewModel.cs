@@ -198,7 +198,7 @@ namespace FullConvert.ViewModels.Wizard
 
                 // Access connections also get an explicit connection test through AppHelpers
                 // before the real connection is opened.
-                if (connInfo.Type == EngineType.Access)
+                if (result.Ok && connInfo.Type == EngineType.Access)
                 {
                     result = await AppHelpers.TestConnectionAsync(connInfo, App.Waiting);
                 }
@@ -405,14 +405,17 @@ namespace FullConvert.ViewModels.Wizard
         }
 
         /// <summary>
-        /// GenerateProject catches and logs its own exceptions, so saving settings and activating
-        /// the project always follow it.
+        /// GenerateProject catches and logs its own exceptions, so saving settings always follows
+        /// it; the project is activated only when generation succeeded.
         /// </summary>
         public async Task Finish()
         {
-            await GenerateProject();
+            ResultTuple result = await GenerateProject();
             SaveSettings();
-            App.ActivateProject();
+            if (result.Ok)
+            {
+                App.ActivateProject();
+            }
         }
 
         public string FinishOptionText
@@ -555,6 +558,7 @@ namespace FullConvert.ViewModels.Wizard
             {
                 TelemetrySvc.Send(TelemetryEventType.AppError, ex, TelemetryEventType.WizFinish.ToEnumMember());
                 Helper.DebugLog(ex, null, Strings.UnableToGenerateProject);
+                return ResultTuple.Failure(ex.Message, Strings.UnableToGenerateProject);
             }
 
             return ResultTuple.Success;
