@@ -153,8 +153,10 @@ namespace FullConvert.ViewModels
                 {
                     CurrentPageIndex++;
                 }
-
-                CurrentPage.InvokePageHandler();
+                else
+                {
+                    CurrentPage.InvokePageHandler();
+                }
 
                 DetermineHasNextPrior();
             }
@@ -168,7 +170,6 @@ namespace FullConvert.ViewModels
             }
 
             CurrentPageIndex--;
-            CurrentPage.InvokePageHandler();
 
             DetermineHasNextPrior();
         }
