@@ -88,27 +88,35 @@ internal sealed class HtmlEncoding
                     {
                         // "&#x41;" parses "41" as hexadecimal to 65, and "&#65;" parses "65" as
                         // decimal to the same 65; both append char 65.
+                        int code;
                         if (entity[1] == 'x' || entity[1] == 'X')
                         {
                             // AllowHexSpecifier accepts bare hex digits with no prefix, which is
                             // why the x is removed with Substring(2); an empty or non-hex
                             // remainder throws.
-                            ch = (char)int.Parse(entity.Substring(2), NumberStyles.AllowHexSpecifier);
+                            code = int.Parse(entity.Substring(2), NumberStyles.AllowHexSpecifier);
                         }
                         else
                         {
-                            // The int is cast to char without a range check, keeping its low 16
-                            // bits: 65601 (0x10041) appends char 0x41.
-                            ch = (char)int.Parse(entity.Substring(1));
+                            // Values above 0xFFFF are appended as a surrogate pair, so 65601
+                            // (0x10041) appends U+10041; smaller values are cast to char.
+                            code = int.Parse(entity.Substring(1));
                         }
                         // i moves to end only after parsing has succeeded, so a parse failure
                         // leaves the reference unconsumed at this point.
-                        builder.Append(ch);
+                        if (code > 0xFFFF)
+                        {
+                            builder.Append(char.ConvertFromUtf32(code));
+                        }
+                        else
+                        {
+                            builder.Append((char)code);
+                        }
                         i = end;
                     }
                     catch
                     {
-                        i++;
+                        builder.Append('&');
                     }
                 }
                 else
