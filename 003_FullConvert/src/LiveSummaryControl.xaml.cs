@@ -22,6 +22,7 @@ internal sealed class ControlAdorner : Adorner
             Opacity = 0.5,
             Margin = new Thickness(0, 0, 0, 0)
         };
+        AddVisualChild(_child);
 
         // This ensures that the flash is bound to the correct cell/listViewItem
         var bind = new System.Windows.Data.Binding(nameof(DataContext))
