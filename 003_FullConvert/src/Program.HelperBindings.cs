@@ -54,7 +54,7 @@ public partial class ReplicationOptionsViewModel {
 				case ReplicationProjectType.Conversion:
 					TableCreation=TableCreation.Recreate;
 					CreateIndexes=Model.CreateIndexes.Enabled;
-					CreateForeignKeys=Model.CreateIndexes.Enabled;
+					CreateForeignKeys=Model.CreateForeignKeys.Enabled;
 					SetRecreateTables(true);
 					break;
 				case ReplicationProjectType.Replication:
