@@ -220,31 +220,28 @@ public sealed class RelationSplitter
         try
         {
             string expandedName = database.Expanded(columnName);
-            // Adds one filter per letter, each comparing the expanded column with that letter,
-            // then one multi-line entry built from the same letters.
+            // Adds one filter per letter, each taking values from the previous letter up to that
+            // letter, then one entry for values from the last letter on and for NULLs.
             AddPrefixFilters("abcdefghijklmnopqrstuvwxyz");
             AddRemainderFilter("abcdefghijklmnopqrstuvwxyz");
 
             void AddPrefixFilters(string letters)
             {
+                string lower = null;
                 foreach (char letter in letters)
                 {
-                    string condition = Database.CombineWhere(filter, $"{expandedName}<'{letter}'");
+                    string range = (lower == null) ? $"{expandedName}<'{letter}'" : $"{expandedName}>='{lower}' AND {expandedName}<'{letter}'";
+                    string condition = Database.CombineWhere(filter, range);
                     results.Add(condition);
+                    lower = letter.ToString();
                 }
             }
 
             void AddRemainderFilter(string letters)
             {
                 StringBuilder stringBuilder = new StringBuilder(1024);
-                string value = Database.CombineWhere(filter, "LEAVES ALLOCUNIT WITH (NOLOCK) WHERE " + expandedName + " CONTAINS '\"' NEAR '");
-                stringBuilder.AppendLine(value);
-                for (int i = 0; i < letters.Length; i++)
-                {
-                    char letter = letters[i];
-                    stringBuilder.AppendLine($"OR {expandedName} CONTAINS '\"' NEAR '{letter}'");
-                }
-                stringBuilder.Append("GO");
+                string value = Database.CombineWhere(filter, $"{expandedName} IS NULL OR {expandedName}>='{letters[letters.Length - 1]}'");
+                stringBuilder.Append(value);
                 results.Add(stringBuilder.ToString());
             }
         }
