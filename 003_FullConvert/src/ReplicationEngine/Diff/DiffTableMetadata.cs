@@ -47,7 +47,7 @@ public record DiffTableMetadata
     /// <summary>
     /// Gets the type information about the columns on the source.
     /// </summary>
-    public Meta.ColumnType[] SourceColumnTypes { get => columnTypes; init => columnTypes = value; }
+    public Meta.ColumnType[] SourceColumnTypes { get => columnTypes; init { columnTypes = value; nonKeys = null; } }
 
     /// <summary>
     /// Gets the type information about the columns on the target.
@@ -67,7 +67,7 @@ public record DiffTableMetadata
     /// <summary>
     /// Gets an array of the offsets for key columns.
     /// </summary>
-    public int[] KeyOffsets { get => keys; init => keys = value; }
+    public int[] KeyOffsets { get => keys; init { keys = value; nonKeys = null; } }
 
     /// <summary>
     /// Walks offsets 0 to n-1, where n is the number of source column types, and keeps those
