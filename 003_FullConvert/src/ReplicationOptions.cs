@@ -845,7 +845,8 @@ public sealed class ReplicationOptions : Options
         HiddenFlagOption().Visible = false;
         SourceSection.Add(new Option[]
         {
-            CopySchemaOption(), CopyCommentsOption(), CopyDefaultsOption(), LogVerboseOption(), LogTimestampsOption()
+            CopySchemaOption(), CopyCommentsOption(), CopyDefaultsOption(), CopySequencesOption(), LogVerboseOption(),
+            LogTimestampsOption()
         });
         // Uses ColumnPrefixOption(), so a prefix option set through SetColumnPrefix before this
         // point would never reach the section; the constructor is the first code to touch it.
