@@ -52,7 +52,7 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 	private int failedTableCount;
 	/// <summary>
 	/// Starts as an empty list, so the getter returns a list even before ApplyResults replaces it
-	/// with the names of the selected tables.
+	/// with the names of the selected tables that have errors.
 	/// </summary>
 	private List<QualifiedName> erroredTableNames = new();
 	private long bytesTotal;
@@ -637,8 +637,8 @@ public sealed class ReplicationReport : IToReport, IEquatable<ReplicationReport>
 		GetCountByTable().AddRange(recordCounts.OrderBy(o => o.Key));
 		GetRecordCountsByTable().AddRange(perTableRecordsCounts.OrderBy(o => o.Key));
 		// ErroredTableNames is replaced with the names of every table in the tables argument whose
-		// GetIsSelected is true.
-		SetErroredTableNames(tables.Where(o => o.GetIsSelected()).Select(o => o.Name).ToList());
+		// GetIsSelected is true and whose name is a key of errorTables.
+		SetErroredTableNames(tables.Where(o => o.GetIsSelected() && errorTables.ContainsKey(o.Name)).Select(o => o.Name).ToList());
 
 		// Cancellation is checked before failure, so a cancelled result becomes UserCanceled even
 		// when Failed is also set; both cases keep the result's ErrorMessage in FatalError. A
