@@ -58,13 +58,13 @@ internal static class ReplicationValidator
             // path, or by an empty string when the database is not file based.
             source.SetKeyName(table.TargetName.WithFilePath(tablePath));
             // With a cut-off hot range the source is narrowed by the partition filter, while the
-            // target below keeps the plain source filter.
+            // target below uses the target filter.
             source.FilterExpression = table.HasCutOffHotRange() ? table.PartitionSourceWhere : table.SourceWhereClause;
             LoaderOptions target = new LoaderOptions(DataValidation.RecordCount);
             target.SetIsStrict(false);
             target.TableName = table.Name;
             target.SetKeyName(table.TargetName.WithFilePath(tablePath));
-            target.FilterExpression = table.SourceWhereClause;
+            target.FilterExpression = table.TargetWhereClause;
             QueueFetchWorkItems(context, source, target, table, database);
         }
     }
