@@ -28,7 +28,7 @@ public sealed class StageHolder : IEquatable<StageHolder>
     public override string ToString()
     {
         var vb = new StringBuilder(nameof(StageHolder));
-        vb.Append($" {{");
+        vb.Append($" {{ ");
         if (PrintMembers(vb))
         {
             vb.Append(' ');
