@@ -18,18 +18,6 @@ Public Class PreUninstallTests
         Directory.Delete(installFolder, True)
     End Sub
 
-    ' Runs Main until target has exited, at most three times: a process of the machine that exits
-    ' while Main scans the process list ends that scan (PreUninstall.vb says so), so one run may
-    ' miss target when other programs start and stop processes meanwhile.
-    Private Shared Function RunUntilExited(target As Process, installFolder As String) As Integer
-        Dim rc As Integer
-        For i As Integer = 1 To 3
-            rc = Global.Preuninstall.PreUninstall.Main({installFolder})
-            If target.WaitForExit(5000) Then Exit For
-        Next
-        Return rc
-    End Function
-
     ' Starts a copy of sleep whose process name is name.
     Private Function StartDummy(name As String) As Process
         Dim exe As String = Path.Combine(installFolder, name)
@@ -57,12 +45,17 @@ Public Class PreUninstallTests
     End Sub
 
     <Fact>
-    Public Sub EndsARunningAgentProcess()
+    Public Sub EndsARunningAgentProcessAndEveryClientInstance()
         Dim agent As Process = StartDummy("lc13agent")
+        Dim client As Process = StartDummy("libertycommerce13")
+        Dim secondClient As Process = Process.Start(New ProcessStartInfo(client.StartInfo.FileName, "300") With {.UseShellExecute = False})
+        started.Add(secondClient)
 
-        RunUntilExited(agent, installFolder)
+        Global.Preuninstall.PreUninstall.Main({installFolder})
 
-        Assert.True(agent.HasExited, "lc13agent is still running")
+        Assert.True(agent.WaitForExit(5000), "lc13agent is still running")
+        Assert.True(client.WaitForExit(5000), "the first client instance is still running")
+        Assert.True(secondClient.WaitForExit(5000), "the second client instance is still running")
     End Sub
 
     <Fact>
@@ -72,10 +65,10 @@ Public Class PreUninstallTests
         Assert.Equal("", Global.Preuninstall.GetKeyValue(&H80000002, "SYSTEM\CurrentControlSet\services\LC13Service", "ImagePath"))
         Dim tracer As Process = StartDummy("fbtracemgr")
 
-        Dim rc As Integer = RunUntilExited(tracer, installFolder)
+        Dim rc As Integer = Global.Preuninstall.PreUninstall.Main({installFolder})
 
         Assert.Equal(0, rc)
-        Assert.True(tracer.HasExited, "fbtracemgr is still running")
+        Assert.True(tracer.WaitForExit(5000), "fbtracemgr is still running")
     End Sub
 
 End Class
