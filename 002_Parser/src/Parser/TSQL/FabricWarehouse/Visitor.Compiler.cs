@@ -853,8 +853,8 @@ namespace Parser.TSQL.FabricWarehouse
         /// <summary>
         /// GetFlag chooses between two layouts. When it is false, a parenthesised list holds
         /// Message, an optional pair of slots and any extra Arguments. When it is true, Severity
-        /// and Message are written separated by a space. Both layouts end with CloseParenthesis and
-        /// then the optional option list.
+        /// and Message are written separated by a space. The first layout ends with
+        /// CloseParenthesis, and both then take the optional option list.
         /// </summary>
         private void PrintRaiseError(RaiseErrorStatement a)
         {
@@ -903,7 +903,10 @@ namespace Parser.TSQL.FabricWarehouse
                 Space();
                 FormatExpression(a.Message);
             }
-            CloseParenthesis();
+            if (!a.GetFlag())
+            {
+                CloseParenthesis();
+            }
 
             // Unlike the other lists here, RaiseOptions is tested with Count rather than Any. When
             // it has entries, a space and the shared option lead-in keyword (id -322467341) come
