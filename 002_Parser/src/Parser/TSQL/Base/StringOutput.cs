@@ -1168,7 +1168,7 @@ namespace Parser.TSQL.Base
         /// <summary>
         /// Writes a keyword, a second keyword when GetFlagged is true (the same key
         /// PrintTableOptions uses for IsIfExists), then each item through PrintDeclareItem, in list
-        /// order.
+        /// order, separated by commas.
         /// </summary>
         private void PrintDeclareStatement(DropIndexStatement statement)
         {
@@ -1177,7 +1177,7 @@ namespace Parser.TSQL.Base
             {
                 KeywordSpace(StringResolver.GetString(-322464176));
             }
-            Util.Extensions.IEnumerableExtensions.ForEach<RangeNode>(statement.Items, PrintDeclareItem);
+            PrintCommaSeparatedList<RangeNode>(statement.Items, PrintDeclareItem, false);
         }
 
         /// <summary>
