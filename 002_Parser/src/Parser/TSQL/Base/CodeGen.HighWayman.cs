@@ -19,7 +19,7 @@ namespace Parser.TSQL.Base
         /// <summary>
         /// Writes the keyword and a parenthesized list of two or three arguments, then an optional
         /// trailing section. The section is skipped entirely when Clauses is empty and Tail is
-        /// null, and that early return also skips Options even if it is set. When Tail is set it
+        /// null, and then only Options is written when it is set. When Tail is set it
         /// wins and is written as a multi-part name, so any Clauses are ignored; otherwise the
         /// Clauses are written as an indented, parenthesized list.
         /// </summary>
@@ -48,6 +48,12 @@ namespace Parser.TSQL.Base
             
             if (node.Clauses.Count == 0 && node.Tail == null)
             {
+                if (node.Options != null)
+                {
+                    Space();
+                    KeywordSpace(StringResolver.GetString(-322467819));
+                    PrintIdentifier(node.Options);
+                }
                 return;
             }
             
