@@ -562,8 +562,8 @@ throw new System.ArgumentOutOfRangeException();
 }
         }
         /// <summary>
-        /// Writes the keyword with two required arguments and an optional third, then stops if the
-        /// node has neither Clauses nor Tail. Otherwise a line break and a keyword follow. When
+        /// Writes the keyword with two required arguments and an optional third, then stops after
+        /// the optional Options if the node has neither Clauses nor Tail. Otherwise a line break and a keyword follow. When
         /// Tail is set it is written as a table reference in place of the parenthesized Clauses
         /// list. Options, if present, is written as an identifier after a keyword.
         /// </summary>
@@ -578,6 +578,11 @@ if (IsNotNull(a.ThirdPart)){
 CommaSpace();
 FormatExpression(a.ThirdPart);
 }CloseParenthesis();if (a.Clauses.Count == 0 && a.Tail == null){
+if (a.Options != null){
+Space();
+KeywordSpace(StringResolver.GetString(-322467819));
+PrintIdentifier(a.Options);
+}
 return;
 }NewLine();
 KeywordSpace(StringResolver.GetString(-322467341));
