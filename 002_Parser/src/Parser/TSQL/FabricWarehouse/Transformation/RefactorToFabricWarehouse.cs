@@ -572,7 +572,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             }
 
             var firstConstraint = column.Options.FirstOrDefault();
-            if (firstConstraint != null && index >= firstConstraint.TextRange.Offset)
+            if (firstConstraint != null && index >= firstConstraint.TextRange.Offset - column.TextRange.Offset)
             {
                 return;
             }
@@ -1481,7 +1481,8 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
     /// Decides how a row-count value limits a statement. When the limit and the current value are
     /// both integer literals, nothing changes if current is at most the limit (TOP 10 under 50
     /// stays), and otherwise the limit replaces it (TOP 100 under 50 becomes 50). With no current
-    /// value, a literal limit is used directly. Anything non-literal, including a literal too large
+    /// value, a literal limit is used directly; a literal limit of 0 means no limit and changes
+    /// nothing. Anything non-literal, including a literal too large
     /// for int, goes through a variable assigned BuildRowLimitCase's result.
     /// </summary>
     private (Statement?, SqlExpression?) BuildRowLimit(SqlExpression limit, SqlExpression? current, HashSet<string> vars)
@@ -1497,7 +1498,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             useVariable = true;
         }
 
-        if (!useVariable && current != null && currentValue <= limitValue)
+        if (!useVariable && (limitValue == 0 || current != null && currentValue <= limitValue))
         {
             return (null, null);
         }
