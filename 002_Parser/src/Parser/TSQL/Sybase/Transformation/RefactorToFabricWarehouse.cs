@@ -1191,7 +1191,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
                 return;
             }
             var firstOption = column.Options.FirstOrDefault();
-            if (firstOption != null && index >= firstOption.TextRange.Offset)
+            if (firstOption != null && index >= firstOption.TextRange.Offset - column.TextRange.Offset)
             {
                 return;
             }
@@ -1627,7 +1627,8 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
     /// <summary>
     /// Decides the limit to apply. When both values are integer literals and current ≤ limit,
     /// nothing changes (TOP 5 under limit 10). A larger current is replaced by the limit (TOP 20
-    /// under 10 becomes 10), and a missing current takes the limit. Anything non-literal makes a
+    /// under 10 becomes 10), and a missing current takes the limit; a literal limit of 0 means no
+    /// limit and changes nothing. Anything non-literal makes a
     /// variable that is assigned at run time by BuildLimitExpression.
     /// </summary>
     private (Statement? Assignment, SqlExpression? Expression) BuildRowCountLimit(SqlExpression limit, SqlExpression? current, HashSet<string> additionalVariables)
@@ -1643,7 +1644,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         {
             isDynamic = true;
         }
-        if (!isDynamic && current != null && currentValue <= limitValue)
+        if (!isDynamic && (limitValue == 0 || current != null && currentValue <= limitValue))
         {
             return (null, null);
         }
