@@ -215,15 +215,14 @@ public partial class SybaseBinder : BaseBinder
             return [];
         }
 
-        // With an alias filter, a function source whose own alias differs returns the columns
-        // registered in scope under that own alias, not the function's columns.
+        // With an alias filter, a function source whose own alias differs contributes nothing.
         if (alias.HasContent())
         {
             SimpleName tableAlias = function.First;
 
             if (tableAlias != null && !tableAlias.Name.EqualsSimple(alias))
             {
-                return FindScopedInfo(tableAlias.FullName2)?.Items ?? [];
+                return [];
             }
         }
 
@@ -253,15 +252,15 @@ public partial class SybaseBinder : BaseBinder
 
     private IReadOnlyCollection<ContextInfo> ResolveNamedTable(NamedObjectReference table, string alias)
     {
-        // Same alias rule as for function sources: a differing table alias switches to the scoped
-        // columns of that alias.
+        // Same alias rule as for function sources: a source with a differing table alias
+        // contributes nothing.
         if (alias.HasContent())
         {
             SimpleName tableAlias = table.Alias;
 
             if (tableAlias != null && !tableAlias.Name.EqualsSimple(alias))
             {
-                return FindScopedInfo(tableAlias.FullName2)?.Items ?? [];
+                return [];
             }
         }
 
