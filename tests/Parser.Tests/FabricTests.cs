@@ -299,4 +299,13 @@ public class FabricTests
         var simple = Assert.IsType<CaseExpression2>(Assert.IsType<AssignmentNode2>(Assert.Single(query.SelectClause.Nodes)).Value);
         Assert.Equal(("qty", 1), (Assert.IsType<FullyQualifiedNameNode>(simple.ElseExpression).ObjectIdentifier.Name, simple.WhenExpressions.Count));
     }
+
+    // after issue 38: CREATE TYPE reads as a generic statement
+    [Fact]
+    public void ParseScript_reads_a_create_type()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript("CREATE TYPE dbo.t FROM INT");
+
+        Assert.IsType<CreateGenericStatement>(Assert.Single(unit.Statements));
+    }
 }

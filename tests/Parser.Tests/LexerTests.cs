@@ -62,4 +62,24 @@ public class LexerTests
             ids);
         Assert.Equal("[b c]", lexer.GetText(lexer.Tokens[3]));
     }
+
+    // after issue 38: a fraction and the dollar-prefixed partition word keep their own tokens
+    [Fact]
+    public void TSql_lexer_gives_a_real_literal_and_the_dollar_partition_token()
+    {
+        var lexer = new TSqlLexer2("3.14 $PARTITION", false);
+
+        Assert.Equal([Parser.TSQL.Base.TokenId.RealLiteral, Parser.TSQL.Base.TokenId.DollarPartition],
+            lexer.Tokens.Select(t => (Parser.TSQL.Base.TokenId)t.Id));
+    }
+
+    // after issue 38: a block comment ends at its closing mark, not at the line's end
+    [Fact]
+    public void TeradataLexer_reads_a_block_comment_to_its_end()
+    {
+        var lexer = new TeradataLexer("select /* a\n b */ 1 /* c */;", false);
+
+        Assert.Equal([Parser.Teradata.TokenId.Select, Parser.Teradata.TokenId.IntegerLiteral, Parser.Teradata.TokenId.Semicolon],
+            lexer.Tokens.Select(t => (Parser.Teradata.TokenId)t.Id));
+    }
 }

@@ -320,4 +320,18 @@ public class SynapseTests
         var raise = Assert.IsType<RaiseErrorStatement>(Assert.Single(unit.Statements));
         Assert.Equal(("16", "1"), (Assert.IsType<NumericLiteral>(raise.State).GetName(), Assert.IsType<NumericLiteral>(raise.Argument).GetName()));
     }
+
+    // after issue 38: an OPENXML source without WITH keeps its alias when printed
+    [Fact]
+    public void The_printers_keep_the_alias_of_an_openxml_source_without_a_with_clause()
+    {
+        const string sql = "SELECT * FROM OPENXML(@i, '/r') AS zz";
+        var synapse = Parser.TSQL.Synapse.StringOutput.ScriptStatements(
+            Parser.TSQL.Synapse.Api.ParseScript(sql).Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>());
+        var warehouse = new Parser.TSQL.FabricWarehouse.StringOutput().Script(
+            Parser.TSQL.FabricWarehouse.Api.ParseScript(sql).Statements.Cast<Parser.Base.AstNode>());
+
+        Assert.Contains("zz", synapse);
+        Assert.Contains("zz", warehouse);
+    }
 }

@@ -288,4 +288,14 @@ public class TeradataTests
         var back = Parser.TSQL.SqlServer.Api.FromOmni(unit.Statements.Cast<Parser.Teradata.Ast.Statement>().Select(s => s.AsOmniStatement()));
         return new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<Parser.Base.AstNode>());
     }
+
+    // after issue 38: a column whose name holds the word partition does not hide the clause
+    [Fact]
+    public void AnalyzePartitions_skips_a_column_name_holding_the_word_partition()
+    {
+        var result = Parser.Teradata.Analyzer.Partitions.AnalyzePartitions(
+            "CREATE TABLE db1.sales (id INTEGER, partition_no INTEGER) PRIMARY INDEX (id) PARTITION BY RANGE_N(id BETWEEN 1 AND 100 EACH 10);");
+
+        Assert.IsType<SlicedNumericPartitioning>(result);
+    }
 }
