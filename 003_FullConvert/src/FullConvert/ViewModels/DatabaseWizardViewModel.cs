@@ -49,7 +49,10 @@ public class DatabaseWizardViewModel : WizardViewModel
 				engineSelect.HasFixAction = false;
 			}
 		}
-		CurrentPage.InvokePageHandler();
+		else
+		{
+			CurrentPage.InvokePageHandler();
+		}
 		DetermineHasNextPrior();
 	}
 }
