@@ -46,12 +46,12 @@ namespace App.Controls
         }
 
         /// <summary>
-        /// Covers changes that bypass the CLR setter, such as bindings and styles; SetIcon's
-        /// rewrite of the same value raises no further change.
+        /// Covers changes that bypass the CLR setter, such as bindings and styles; it writes only
+        /// IconText, so AwesomeIcon keeps whatever binding or style supplied its value.
         /// </summary>
         private static void OnAwesomeIconChanged(DependencyObject sender, DependencyPropertyChangedEventArgs ev)
         {
-            SetIcon(sender, (string)ev.NewValue);
+            sender.SetValue(IconTextProperty, FontAwesome.Xaml((string)ev.NewValue));
         }
 
         /// <summary>
