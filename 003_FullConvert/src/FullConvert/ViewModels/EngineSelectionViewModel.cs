@@ -419,7 +419,7 @@ public class EngineSelectionViewModel : NotifyingModel
 			string[] files = [];
 
 			// Detection runs only when the dialog call returns true.
-			if (AppHelpers.OpenFiles(ref files, "Select one or more files from the source database to detect database type"))
+			if (AppHelpers.OpenFiles(ref files, "Select one or more files from the source database to detect database type|*.*"))
 			{
 				await DetectDatabaseFromFiles(files);
 			}
