@@ -68,7 +68,7 @@ namespace ReplicationEngine.Diff
 		public ColumnType[] SourceColumnTypes
 		{
 			get => this.sourceColumnTypes;
-			init => this.sourceColumnTypes = value;
+			init { this.sourceColumnTypes = value; this.nonKeyOffsets = null; }
 		}
 
 		public ColumnType[] TargetColumnTypes
@@ -88,7 +88,7 @@ namespace ReplicationEngine.Diff
 		public int[] KeyOffsets
 		{
 			get => this.keyOffsets;
-			init => this.keyOffsets = value;
+			init { this.keyOffsets = value; this.nonKeyOffsets = null; }
 		}
 
 		private int[] GetNonKeyOffsets()
