@@ -240,6 +240,7 @@ internal sealed partial class AlterStatementParser3
         ast.Prefix = collation;
       }
       ast.SetColumnKind(ColumnExpressionType.Standard);
+      ast.EndOffset = Token.EndOffset;
       return true;
     }
     // The column kind is set before the variable is read, so a node returned on failure already
@@ -296,6 +297,7 @@ internal sealed partial class AlterStatementParser3
         return false;
       }
       ast.Value = assigned;
+      ast.EndOffset = Token.EndOffset;
       return true;
     }
     if (!ParseBooleanExpression(out SqlExpression expr)) {
