@@ -322,6 +322,7 @@ internal sealed partial class TSqlClauseParser
                 output.Prefix = column_source_name;
             }
             output.SetColumnKind(ColumnExpressionType.Standard);
+            output.EndOffset = Token.EndOffset;
             return true;
         }
         // Variable form, for example `@total += price`. The variable goes to Name, the operator
@@ -382,6 +383,7 @@ internal sealed partial class TSqlClauseParser
                 return false;
             }
             output.Value = column_variable_source_expr;
+            output.EndOffset = Token.EndOffset;
             return true;
         }
         if (!ParseOrExpression(out var column_source_value))
