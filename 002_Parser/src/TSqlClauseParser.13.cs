@@ -704,7 +704,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     && innerType != TableSourceType.ParenthesizedJoinedTable)
                     return false;
                 source.SetSourceType(TableSourceType.ParenthesizedJoinedTable);
-                source.OperandTable = inner.JoinedTable;
+                source.OperandTable = inner.JoinedTable ?? inner.OperandTable;
                 if (!TryConsumeToken(TokenId.CloseParen))
                     return false;
             }
@@ -853,7 +853,8 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                         || joinType == TableJoinType.FullOuterJoin
                         || joinType == TableJoinType.RightOuterJoin)
                     {
-                        Advance();
+                        if (!TryConsumeToken(TokenId.On))
+                            return false;
                         if (!ParseScalarExpression(out condition))
                             return false;
                     }
