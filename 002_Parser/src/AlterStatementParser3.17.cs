@@ -815,7 +815,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     result.SetSourceType(TableSourceType.ParenthesizedJoinedTable);
                     // Only the inner join node is kept; the inner wrapper's own range and type are
                     // dropped, and the outer node's range starts at the opening parenthesis.
-                    result.OperandTable = left.JoinedTable;
+                    result.OperandTable = left.JoinedTable ?? left.OperandTable;
                     if (!TryConsumeToken(TokenId.CloseParen))
                     {
                         return false;
@@ -1030,9 +1030,11 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                         bool hasCondition = joinType == TableJoinType.InnerJoin || joinType == TableJoinType.LeftOuterJoin || joinType == TableJoinType.FullOuterJoin || joinType == TableJoinType.RightOuterJoin;
                         if (hasCondition)
                         {
-                            // Advance steps past the token after the right operand, the ON keyword
-                            // in join syntax, before the condition is parsed.
-                            Advance();
+                            // ON must follow the right operand before the condition is parsed.
+                            if (!TryConsumeToken(TokenId.On))
+                            {
+                                return false;
+                            }
                             if (!ParseBooleanExpression(out condition))
                             {
                                 return false;
