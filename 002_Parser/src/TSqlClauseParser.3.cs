@@ -676,8 +676,8 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
 
     /// <summary>
     /// Parses +, - and &amp; over multiplicative operands. The left operand comes from
-    /// ParseMultiplicativeExpression, and the right operand from a recursive call to this method,
-    /// so the right side takes in any further operators of this level. Each BinaryExpression2 spans
+    /// ParseMultiplicativeExpression, and so does each right operand, so the loop folds further
+    /// operators of this level from the left. Each BinaryExpression2 spans
     /// from the first operand's start to the last consumed token.
     /// </summary>
     private bool ParseAdditiveExpression(out SqlExpression f)
@@ -714,7 +714,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
         }
         // For example, "1 + 2 * 3" parses 1, sees +, and this call returns the 2*3 product node,
         // giving Addition(Left=1, Right=2*3) over the whole text.
-        if (!ParseAdditiveExpression(out aRoot)) return false;
+        if (!ParseMultiplicativeExpression(out aRoot)) return false;
         var binary = new BinaryExpression2(new TextRange(
             subStart, Token.EndOffset));
         binary.SetOperatorType(op);
@@ -904,7 +904,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
     /// <summary>
     /// Has the same shape as ParseAdditiveExpression one level lower. The left side is an operand
     /// from TryParseOperand, the loop runs while the lookahead has a nonzero MultiplicativeOperatorTokens entry, and the
-    /// right side is a recursive call to this method. For example, "8 % 3" gives a Modulo
+    /// right side is one operand from TryParseOperand. For example, "8 % 3" gives a Modulo
     /// BinaryExpression2 with Left=8 and Right=3.
     /// </summary>
     bool ParseMultiplicativeExpression(out SqlExpression a) {
@@ -937,7 +937,7 @@ sealed partial class TSqlClauseParser : TSqlSemanticLookahead {
             default:
                 return false;
         }
-        if (!ParseMultiplicativeExpression(out aRoot)) return false;
+        if (!TryParseOperand(out aRoot)) return false;
         var binary = new BinaryExpression2(new TextRange(
             subStart, Token.EndOffset));
         binary.SetOperatorType(op);
