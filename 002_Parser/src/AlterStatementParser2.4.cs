@@ -629,9 +629,8 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
         if (!ParseMultiplicativeExpression(out var left))
             return false;
         expression = left;
-        // The right operand comes from a recursive call, which itself consumes every following
-        // additive operator, so this loop body runs at most once per call. For example, 1 + 2 + 3
-        // yields Left 1 and Right (2 + 3).
+        // The right operand is one multiplicative operand, so the loop folds every following
+        // additive operator from the left. For example, 1 + 2 + 3 yields Left (1 + 2) and Right 3.
         while (AdditiveOperatorTokens[LookAheadToken.Id] != 0)
         {
             OperatorType operatorType;
@@ -652,7 +651,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 default:
                     return false;
             }
-            if (!ParseAdditiveExpression(out var right))
+            if (!ParseMultiplicativeExpression(out var right))
                 return false;
             // The node spans from the start of the left operand, recorded before anything was
             // consumed, to the end of the right operand.
@@ -835,8 +834,8 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 
     /// <summary>
     /// Operands come from ParseValueExpression, and the operators are *, / and %, with % mapped to
-    /// Modulo. As in ParseAdditiveExpression, the right side is parsed recursively and the loop
-    /// runs at most once per call, so 2 * 3 * 4 yields Left 2 and Right (3 * 4).
+    /// Modulo. As in ParseAdditiveExpression, the right side is one operand and the loop folds
+    /// from the left, so 2 * 3 * 4 yields Left (2 * 3) and Right 4.
     /// </summary>
     private bool ParseMultiplicativeExpression(out SqlExpression expression)
     {
@@ -867,7 +866,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 default:
                     return false;
             }
-            if (!ParseMultiplicativeExpression(out var right))
+            if (!ParseValueExpression(out SqlExpression right))
                 return false;
             var binary = new BinaryExpression2(new Parser.Base.TextRange(start, Token.EndOffset));
             binary.SetOperatorType(operatorType);
