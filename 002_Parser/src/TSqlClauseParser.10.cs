@@ -752,16 +752,13 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     current = additive;
                     break;
                 }
-                // Comparisons read the right side at level 4, so that call takes in any further
-                // comparison. a = b = c therefore nests as a = (b = c), and after a plain right
-                // operand the loop test below is false.
+                // Comparisons read the right side at level 5, so a further comparison is left
+                // for the loop below: a = b = c nests as (a = b) = c.
                 case 4:
                 {
                     SqlExpression? left = current;
                     bool moreComparisons;
-                    // The repeat is reached after an ALL, ANY or SOME subquery, where nothing has
-                    // consumed a comparison that follows; that comparison then takes the whole
-                    // earlier comparison as its left side.
+                    // Each repeat takes the whole earlier comparison as its left side.
                     do
                     {
                         OperatorType comparisonType;
@@ -856,7 +853,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                             || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
                         {
                             SqlExpression? right;
-                            if (!ParseExpression(4, out right))
+                            if (!ParseExpression(5, out right))
                             {
                                 return false;
                             }
