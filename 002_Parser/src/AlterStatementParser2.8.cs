@@ -513,7 +513,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 								|| AheadIsStatementKeyword()
 								|| AheadIsRankingFunctionCall())
 							{
-								if (!ParseExpression(4, out comparisonRightExpression))
+								if (!ParseExpression(5, out comparisonRightExpression))
 									return false;
 
 								comparisonExpression.Right = comparisonRightExpression;
@@ -581,8 +581,8 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
 								return false;
 							}
 
-							// Repeats while a comparison operator follows the right side, as can
-							// happen after a parenthesised quantified subquery. Each new
+							// Repeats while a comparison operator follows the right side, which
+							// is read at level 5 and so leaves it here. Each new
 							// comparison takes the previous one as its Left.
 							switch (GetLookAheadTokenKind())
 							{
