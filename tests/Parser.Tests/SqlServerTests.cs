@@ -297,4 +297,26 @@ public class SqlServerTests
         var foreignKey = Assert.IsType<ColumnConstraint3>(Assert.Single(back.Options)).CheckExpression;
         Assert.Equal(("a", 0), (foreignKey.ReferencedTable.ObjectIdentifier.Name, foreignKey.ReferencedColumns.Count));
     }
+
+    // issue 38: a join in two pairs of parentheses keeps its join
+    [Theory]
+    [InlineData("SqlServer")]
+    [InlineData("Sybase")]
+    [InlineData("Fabric")]
+    [InlineData("Synapse")]
+    public void A_doubly_parenthesized_join_keeps_its_join(string dialect)
+    {
+        const string sql = "SELECT t1.id FROM ((t1 JOIN t2 ON t1.id = t2.id))";
+        BaseCompilationUnit unit = dialect switch
+        {
+            "SqlServer" => Parser.TSQL.SqlServer.Api.ParseScript(sql),
+            "Sybase" => Parser.TSQL.Sybase.Api.ParseScript(sql),
+            "Fabric" => Parser.TSQL.FabricWarehouse.Api.ParseScript(sql),
+            _ => Parser.TSQL.Synapse.Api.ParseScript(sql),
+        };
+
+        var wrapped = Assert.Single(unit.GetAllChildrenRecursivelyOfType<TableSourceNode>(),
+            t => t.GetSourceType() == TableSourceType.ParenthesizedJoinedTable);
+        Assert.Equal("t2", Assert.IsType<NamedObjectReference>(wrapped.OperandTable?.Right?.TableReference).Name.ObjectIdentifier.Name);
+    }
 }
