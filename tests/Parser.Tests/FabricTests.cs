@@ -308,4 +308,18 @@ public class FabricTests
 
         Assert.IsType<CreateGenericStatement>(Assert.Single(unit.Statements));
     }
+
+    // issue 38: OUTPUT ... INTO is written once, IDENTITY_INSERT's table and ON are apart, old-style RAISERROR
+    // gets no closing parenthesis (the base writer's "#-322502800")
+    [Theory]
+    [InlineData("DELETE FROM dbo.t OUTPUT deleted.id INTO @x WHERE id = 1", "deleted#-322504098id", 1)]
+    [InlineData("SET IDENTITY_INSERT dbo.t ON", "tSpaceON", 1)]
+    [InlineData("RAISERROR 50001 'msg'", "#-322502800", 0)]
+    public void Printer_writes_output_into_identity_insert_and_raiserror_as_read(string sql, string part, int count)
+    {
+        var text = new Parser.TSQL.FabricWarehouse.StringOutput().Script(
+            Parser.TSQL.FabricWarehouse.Api.ParseScript(sql).Statements.Cast<AstNode>());
+
+        Assert.Equal(count, text.Split(part).Length - 1);
+    }
 }

@@ -229,4 +229,19 @@ public class PrinterTests
         var first = text.IndexOf(go, System.StringComparison.Ordinal) + go.Length;
         Assert.True(string.IsNullOrWhiteSpace(text[first..text.IndexOf(go, first, System.StringComparison.Ordinal)].Replace("Space", "")));
     }
+
+    // issue 38: XML(CONTENT|DOCUMENT schema) keeps its keyword, old-style RAISERROR gets no closing parenthesis,
+    // DROP INDEX separates its indexes and a GROUPING SETS item keeps its sets
+    [Theory]
+    [InlineData("CREATE TABLE t (x XML(CONTENT dbo.sc))", "CONTENT", 1)]
+    [InlineData("CREATE TABLE t (x XML(DOCUMENT dbo.sc))", "DOCUMENT", 1)]
+    [InlineData("RAISERROR 50001 'msg'", ")", 0)]
+    [InlineData("DROP INDEX ix1 ON dbo.t1, ix2 ON dbo.t2", "t1CommaSpaceix2", 1)]
+    [InlineData("SELECT a FROM t GROUP BY a, GROUPING SETS ((a), (b))", "(OpenParenaCloseParenCommaSpaceOpenParenbCloseParen)", 1)]
+    public void The_printer_writes_what_it_read(string sql, string part, int count)
+    {
+        var text = Print(sql);
+
+        Assert.Equal(count, text.Split(part).Length - 1);
+    }
 }

@@ -138,4 +138,17 @@ public class TSqlBindingTests
         var second = body.LastIndexOf("SELECT") + "SELECT".Length;
         Assert.True(body.Length - tail.Length > second);
     }
+
+    // issue 38: a CTE with a column list exposes those columns only, not its query's too
+    [Fact]
+    public void FabricWarehouseBinder_gives_a_cte_with_a_column_list_only_the_listed_columns()
+    {
+        const string sql = "CREATE TABLE dbo.t (a INT, b INT);\nWITH c (x, y) AS (SELECT a, b FROM dbo.t) SELECT x, y, a FROM c;";
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(sql);
+        var binder = new Parser.TSQL.FabricWarehouse.Binding.FabricWarehouseBinder();
+
+        Assert.True(binder.Bind(unit));
+        Assert.Equal(["a"], binder.GetUnresolvedReferences(unit.Statements.Cast<IStatement>().ToArray())
+            .Select(u => sql.Substring(u.Range.Offset, u.Range.Length)));
+    }
 }
