@@ -21,7 +21,7 @@ internal sealed class IntegerLiteralNode : NamedNodeBase, IIntegerLiteral, ILite
     /// For example, "42" gives 42 and "1E3" gives 1000. A leading sign or whitespace is not allowed
     /// by these styles, so decimal.Parse throws FormatException on such text.
     /// </summary>
-    public decimal AsDecimal() => decimal.Parse(GetText(), NumberStyles.AllowDecimalPoint | NumberStyles.AllowExponent);
+    public decimal AsDecimal() => decimal.Parse(GetText(), NumberStyles.AllowDecimalPoint | NumberStyles.AllowExponent, CultureInfo.InvariantCulture);
 
     public override string NodeName => StringResolver.GetString(-322513298);
 }
