@@ -63,23 +63,30 @@ public class LexerTests
         Assert.Equal("[b c]", lexer.GetText(lexer.Tokens[3]));
     }
 
-    // after issue 38: a fraction and the dollar-prefixed partition word keep their own tokens
-    [Fact]
-    public void TSql_lexer_gives_a_real_literal_and_the_dollar_partition_token()
+    // A block comment ends at its closing mark, an exponent keeps its sign, a bracket ends a
+    // number, a number written with a dot is real and $PARTITION is one token.
+    [Theory]
+    [InlineData("tsql", "SELECT /* c */ 1;", "Select IntegerLiteral Semicolon")]
+    [InlineData("tsql", "3.14 $PARTITION", "RealLiteral DollarPartition")]
+    [InlineData("db2", "a[1] 1.5E-3 .5e2", "Identifier OpenBrace IntegerLiteral CloseBrace RealLiteral RealLiteral")]
+    [InlineData("teradata", "1.5E-3 .5", "RealLiteral RealLiteral")]
+    [InlineData("teradata", "select /* a\n b */ 1 /* c */;", "Select IntegerLiteral Semicolon")]
+    public void Lexers_end_block_comments_and_read_whole_numbers(string dialect, string sql, string expected)
     {
-        var lexer = new TSqlLexer2("3.14 $PARTITION", false);
+        Parser.Base.BaseLexer lexer = dialect switch
+        {
+            "tsql" => new TSqlLexer2(sql, false),
+            "db2" => new Db2Lexer(sql, false),
+            _ => new TeradataLexer(sql, false),
+        };
 
-        Assert.Equal([Parser.TSQL.Base.TokenId.RealLiteral, Parser.TSQL.Base.TokenId.DollarPartition],
-            lexer.Tokens.Select(t => (Parser.TSQL.Base.TokenId)t.Id));
-    }
+        var names = lexer.Tokens.Select(t => dialect switch
+        {
+            "tsql" => ((Parser.TSQL.Base.TokenId)t.Id).ToString(),
+            "db2" => ((Parser.Db2.TokenId)t.Id).ToString(),
+            _ => ((Parser.Teradata.TokenId)t.Id).ToString(),
+        });
 
-    // after issue 38: a block comment ends at its closing mark, not at the line's end
-    [Fact]
-    public void TeradataLexer_reads_a_block_comment_to_its_end()
-    {
-        var lexer = new TeradataLexer("select /* a\n b */ 1 /* c */;", false);
-
-        Assert.Equal([Parser.Teradata.TokenId.Select, Parser.Teradata.TokenId.IntegerLiteral, Parser.Teradata.TokenId.Semicolon],
-            lexer.Tokens.Select(t => (Parser.Teradata.TokenId)t.Id));
+        Assert.Equal(expected, string.Join(" ", names));
     }
 }
