@@ -244,4 +244,19 @@ public class PrinterTests
 
         Assert.Equal(count, text.Split(part).Length - 1);
     }
+
+    // Old-style outer joins become joins on the way back from Omni: a table that no old-style
+    // comparison joins stays in FROM, and two join comparisons with a literal filter on the joined
+    // table make one ON condition.
+    [Theory]
+    [InlineData("SELECT a.id FROM t1 a, t2 b, t3 c WHERE a.id *= b.id AND c.k = 1", "t1 t2 b t3 c k 1")]
+    [InlineData("SELECT a.id FROM t1 a, t2 b WHERE a.id *= b.id AND a.k *= b.k AND b.z *= 5", "t1 t2 id id k k z 5")]
+    public void Old_style_joins_translated_to_Omni_and_back_keep_every_table_and_condition(string sql, string parts)
+    {
+        var statements = Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(Parser.TSQL.SqlServer.Api.AsOmni(statements));
+
+        InOrder(new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()), parts.Split(' '));
+    }
 }
