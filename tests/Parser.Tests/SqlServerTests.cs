@@ -319,4 +319,26 @@ public class SqlServerTests
             t => t.GetSourceType() == TableSourceType.ParenthesizedJoinedTable);
         Assert.Equal("t2", Assert.IsType<NamedObjectReference>(wrapped.OperandTable?.Right?.TableReference).Name.ObjectIdentifier.Name);
     }
+
+    [Fact]
+    public void The_parser_error_gives_the_line_of_the_fault()
+    {
+        var error = Assert.Throws<TranspilationException>(() => Parser.TSQL.SqlServer.Api.ParseScript("SELECT 1;\nSELECT FROM WHERE;"));
+
+        Assert.Contains("Line 2 :", error.Message);
+    }
+
+    // The data generator reads these bounds: a strict bound on another column, and length bounds
+    // joined by AND.
+    [Fact]
+    public void GetMetadata_keeps_a_strict_column_bound_and_the_length_bounds_of_check_constraints()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("CREATE TABLE dbo.o (a INT, b INT, c INT, "
+            + "code VARCHAR(9) CHECK (LEN(code) >= 2 AND LEN(code) <= 5), CONSTRAINT ck CHECK (b > a AND b <= c));");
+
+        var checks = Assert.IsType<CreateTableStatement7>(Assert.Single(unit.Statements)).GetMetadata().Select(d => d.CheckConstraint).ToArray();
+
+        Assert.Equal((2, 5), (checks[0].MinLength, checks[0].MaxLength));
+        Assert.Equal(("b", "a", 1, "c"), (checks[1].ColumnName.ToString(), checks[1].MinColumnRef, checks[1].MinColumnRefOffsetDays, checks[1].MaxColumnRef));
+    }
 }
