@@ -300,7 +300,7 @@ public class FabricTests
         Assert.Equal(("qty", 1), (Assert.IsType<FullyQualifiedNameNode>(simple.ElseExpression).ObjectIdentifier.Name, simple.WhenExpressions.Count));
     }
 
-    // after issue 38: CREATE TYPE reads as a generic statement
+    // CREATE TYPE reads as a generic statement
     [Fact]
     public void ParseScript_reads_a_create_type()
     {
@@ -309,7 +309,7 @@ public class FabricTests
         Assert.IsType<CreateGenericStatement>(Assert.Single(unit.Statements));
     }
 
-    // issue 38: OUTPUT ... INTO is written once, IDENTITY_INSERT's table and ON are apart, old-style RAISERROR
+    // OUTPUT ... INTO is written once, IDENTITY_INSERT's table and ON are apart, old-style RAISERROR
     // gets no closing parenthesis (the base writer's "#-322502800")
     [Theory]
     [InlineData("DELETE FROM dbo.t OUTPUT deleted.id INTO @x WHERE id = 1", "deleted#-322504098id", 1)]

@@ -230,7 +230,7 @@ public class PrinterTests
         Assert.True(string.IsNullOrWhiteSpace(text[first..text.IndexOf(go, first, System.StringComparison.Ordinal)].Replace("Space", "")));
     }
 
-    // issue 38: XML(CONTENT|DOCUMENT schema) keeps its keyword, old-style RAISERROR gets no closing parenthesis,
+    // XML(CONTENT|DOCUMENT schema) keeps its keyword, old-style RAISERROR gets no closing parenthesis,
     // DROP INDEX separates its indexes and a GROUPING SETS item keeps its sets
     [Theory]
     [InlineData("CREATE TABLE t (x XML(CONTENT dbo.sc))", "CONTENT", 1)]

@@ -298,7 +298,7 @@ public class SqlServerTests
         Assert.Equal(("a", 0), (foreignKey.ReferencedTable.ObjectIdentifier.Name, foreignKey.ReferencedColumns.Count));
     }
 
-    // issue 38: a join in two pairs of parentheses keeps its join
+    // A join in two pairs of parentheses keeps its join
     [Theory]
     [InlineData("SqlServer")]
     [InlineData("Sybase")]

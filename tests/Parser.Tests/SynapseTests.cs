@@ -321,7 +321,7 @@ public class SynapseTests
         Assert.Equal(("16", "1"), (Assert.IsType<NumericLiteral>(raise.State).GetName(), Assert.IsType<NumericLiteral>(raise.Argument).GetName()));
     }
 
-    // after issue 38: an OPENXML source without WITH keeps its alias when printed
+    // An OPENXML source without WITH keeps its alias when printed
     [Fact]
     public void The_printers_keep_the_alias_of_an_openxml_source_without_a_with_clause()
     {

@@ -139,7 +139,7 @@ public class TSqlBindingTests
         Assert.True(body.Length - tail.Length > second);
     }
 
-    // issue 38: a CTE with a column list exposes those columns only, not its query's too
+    // A CTE with a column list exposes those columns only, not its query's too
     [Fact]
     public void FabricWarehouseBinder_gives_a_cte_with_a_column_list_only_the_listed_columns()
     {

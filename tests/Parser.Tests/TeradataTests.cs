@@ -289,7 +289,7 @@ public class TeradataTests
         return new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<Parser.Base.AstNode>());
     }
 
-    // after issue 38: a column whose name holds the word partition does not hide the clause
+    // A column whose name holds the word partition does not hide the clause
     [Fact]
     public void AnalyzePartitions_skips_a_column_name_holding_the_word_partition()
     {
