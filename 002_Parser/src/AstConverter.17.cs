@@ -802,7 +802,8 @@ partial class AstConverter
         {
             Expression = expression,
             DataType = ToOmniDataType(node.Source),
-            Style = ToOmniExpression(node.Right)
+            Style = ToOmniExpression(node.Right),
+            IsTry = true
         };
     }
 

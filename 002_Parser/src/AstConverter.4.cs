@@ -212,9 +212,20 @@ internal partial class AstConverter
     /// <summary>
     /// Keeps CONVERT(type, expr, style) in a PredicateExpression, with the data type in Selector,
     /// the expression in WhenValue and the style in ElseValue. ToOmniConvertFunction reads these
-    /// same three members back.
+    /// same three members back. The try form becomes a TryConvertFunction, as ConvertSpecificFunction
+    /// reads it.
     /// </summary>
-    internal PredicateExpression ToTsqlConvertFunction(Parser.Omni.Ast.ConvertFunction ast){
+    internal TypedNodeBase ToTsqlConvertFunction(Parser.Omni.Ast.ConvertFunction ast){
+        if (ast.IsTry)
+        {
+            return new TryConvertFunction(ast.TextRange)
+            {
+                Source = ToBaseDataType(ast.DataType),
+                Left = TranslateExpression(ast.Expression),
+                Right = TranslateExpression(ast.Style)
+            };
+        }
+
         return new PredicateExpression(ast.TextRange)
         {
            Selector   = ToBaseDataType(ast.DataType),

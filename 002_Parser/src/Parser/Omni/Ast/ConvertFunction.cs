@@ -50,6 +50,11 @@ public sealed class ConvertFunction : SpecificFunction
         }
     }
 
+    /// <summary>
+    /// Set for TRY_CONVERT, which gives NULL where the conversion fails.
+    /// </summary>
+    public bool IsTry { get; init; }
+
 
     public override string NodeName => "ConvertFunction";
 
