@@ -259,4 +259,16 @@ public class PrinterTests
 
         InOrder(new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()), parts.Split(' '));
     }
+
+    // TRY_CONVERT with a style stays a try form on the way back from Omni, so a failed conversion
+    // still gives NULL.
+    [Fact]
+    public void Try_convert_translated_to_Omni_and_back_stays_a_try_convert()
+    {
+        var statements = Parser.TSQL.SqlServer.Api.ParseScript("SELECT TRY_CONVERT(int, a, 1) FROM t").Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(Parser.TSQL.SqlServer.Api.AsOmni(statements));
+
+        Assert.Single(back.Statements.SelectMany(s => s.GetAllChildrenRecursivelyOfType<TryConvertFunction>()));
+    }
 }
