@@ -334,4 +334,14 @@ public class SynapseTests
         Assert.Contains("zz", synapse);
         Assert.Contains("zz", warehouse);
     }
+
+    // OUTPUT ... INTO is written once
+    [Fact]
+    public void The_printer_writes_an_output_into_list_once()
+    {
+        var text = Parser.TSQL.Synapse.StringOutput.ScriptStatements(
+            Parser.TSQL.Synapse.Api.ParseScript("DELETE FROM dbo.t OUTPUT deleted.id INTO @x WHERE id = 1").Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>());
+
+        Assert.Equal(1, text.Split("deleted#-322504098id").Length - 1);
+    }
 }
