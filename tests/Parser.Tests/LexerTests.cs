@@ -62,4 +62,31 @@ public class LexerTests
             ids);
         Assert.Equal("[b c]", lexer.GetText(lexer.Tokens[3]));
     }
+
+    // A block comment ends at its closing mark, an exponent keeps its sign, a bracket ends a
+    // number, a number written with a dot is real and $PARTITION is one token.
+    [Theory]
+    [InlineData("tsql", "SELECT /* c */ 1;", "Select IntegerLiteral Semicolon")]
+    [InlineData("tsql", "3.14 $PARTITION", "RealLiteral DollarPartition")]
+    [InlineData("db2", "a[1] 1.5E-3 .5e2", "Identifier OpenBrace IntegerLiteral CloseBrace RealLiteral RealLiteral")]
+    [InlineData("teradata", "1.5E-3 .5", "RealLiteral RealLiteral")]
+    [InlineData("teradata", "select /* a\n b */ 1 /* c */;", "Select IntegerLiteral Semicolon")]
+    public void Lexers_end_block_comments_and_read_whole_numbers(string dialect, string sql, string expected)
+    {
+        Parser.Base.BaseLexer lexer = dialect switch
+        {
+            "tsql" => new TSqlLexer2(sql, false),
+            "db2" => new Db2Lexer(sql, false),
+            _ => new TeradataLexer(sql, false),
+        };
+
+        var names = lexer.Tokens.Select(t => dialect switch
+        {
+            "tsql" => ((Parser.TSQL.Base.TokenId)t.Id).ToString(),
+            "db2" => ((Parser.Db2.TokenId)t.Id).ToString(),
+            _ => ((Parser.Teradata.TokenId)t.Id).ToString(),
+        });
+
+        Assert.Equal(expected, string.Join(" ", names));
+    }
 }

@@ -229,4 +229,46 @@ public class PrinterTests
         var first = text.IndexOf(go, System.StringComparison.Ordinal) + go.Length;
         Assert.True(string.IsNullOrWhiteSpace(text[first..text.IndexOf(go, first, System.StringComparison.Ordinal)].Replace("Space", "")));
     }
+
+    // XML(CONTENT|DOCUMENT schema) keeps its keyword, old-style RAISERROR gets no closing parenthesis,
+    // DROP INDEX separates its indexes and a GROUPING SETS item keeps its sets
+    [Theory]
+    [InlineData("CREATE TABLE t (x XML(CONTENT dbo.sc))", "CONTENT", 1)]
+    [InlineData("CREATE TABLE t (x XML(DOCUMENT dbo.sc))", "DOCUMENT", 1)]
+    [InlineData("RAISERROR 50001 'msg'", ")", 0)]
+    [InlineData("DROP INDEX ix1 ON dbo.t1, ix2 ON dbo.t2", "t1CommaSpaceix2", 1)]
+    [InlineData("SELECT a FROM t GROUP BY a, GROUPING SETS ((a), (b))", "(OpenParenaCloseParenCommaSpaceOpenParenbCloseParen)", 1)]
+    public void The_printer_writes_what_it_read(string sql, string part, int count)
+    {
+        var text = Print(sql);
+
+        Assert.Equal(count, text.Split(part).Length - 1);
+    }
+
+    // Old-style outer joins become joins on the way back from Omni: a table that no old-style
+    // comparison joins stays in FROM, and two join comparisons with a literal filter on the joined
+    // table make one ON condition.
+    [Theory]
+    [InlineData("SELECT a.id FROM t1 a, t2 b, t3 c WHERE a.id *= b.id AND c.k = 1", "t1 t2 b t3 c k 1")]
+    [InlineData("SELECT a.id FROM t1 a, t2 b WHERE a.id *= b.id AND a.k *= b.k AND b.z *= 5", "t1 t2 id id k k z 5")]
+    public void Old_style_joins_translated_to_Omni_and_back_keep_every_table_and_condition(string sql, string parts)
+    {
+        var statements = Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(Parser.TSQL.SqlServer.Api.AsOmni(statements));
+
+        InOrder(new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()), parts.Split(' '));
+    }
+
+    // TRY_CONVERT with a style stays a try form on the way back from Omni, so a failed conversion
+    // still gives NULL.
+    [Fact]
+    public void Try_convert_translated_to_Omni_and_back_stays_a_try_convert()
+    {
+        var statements = Parser.TSQL.SqlServer.Api.ParseScript("SELECT TRY_CONVERT(int, a, 1) FROM t").Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(Parser.TSQL.SqlServer.Api.AsOmni(statements));
+
+        Assert.Single(back.Statements.SelectMany(s => s.GetAllChildrenRecursivelyOfType<TryConvertFunction>()));
+    }
 }
