@@ -76,6 +76,7 @@ public static class DataDiffRunner
             // but neither the added nor the deleted count is set.
             if (cancellationToken.IsCancellationRequested)
             {
+                readers.ForEachParallel(reader => reader.CloseSource(true));
                 return;
             }
 
