@@ -162,7 +162,7 @@ internal static class DataValidationRunner
       falseItem.SetEnabled(false);
       falseItem.SourceName = record.GetSourceName();
       falseItem.SetTargetName(record.GetTargetName().WithFilePath(filePath));
-      falseItem.Label = record.SourceWhereClause;
+      falseItem.Label = record.TargetWhereClause;
 
       AddWorkItems(options, trueItem, falseItem, record, targetDatabase);
     }
