@@ -155,12 +155,14 @@ internal static class DatabaseScriptExporter
 	private static async Task<Util.ResultTuple> Generate(IDatabase database, string? schemasDirectory, EngineType engineType, bool useSeparateDirectories)
 	{
 		// write the definitions of each kind of object to its own file, and the mapped definitions to a separate file if specified
-		string targetDirectory = GetReportDirectory(database, schemasDirectory, false);
+		string targetDirectory = !useSeparateDirectories && schemasDirectory.HasContent()
+			? schemasDirectory!
+			: GetReportDirectory(database, schemasDirectory, false);
 		string? substitutionsDirectory = null;
 		if (useSeparateDirectories)
 		{
-			// Under the temp root, mapped output goes to the database folder name plus a fixed
-			// suffix, and that root is not cleared again.
+			// Under the same root, mapped output goes to the database folder name plus a fixed
+			// suffix, and that folder is not cleared again.
 			substitutionsDirectory = GetReportDirectory(database, schemasDirectory, true);
 		}
 
@@ -221,7 +223,7 @@ internal static class DatabaseScriptExporter
 				}
 
 				// SQL Server engines get a batch separator after each object except schemas
-				string? definition = engineType.IsSqlServerEngine() && dbObj is not Schema
+				string? definition = engineType.IsSqlServerEngine() && dbObj is not Schema && dbObj.DefinitionMapped.HasContent()
 					? dbObj.DefinitionMapped + Environment.NewLine + "GO" + Environment.NewLine
 					: dbObj.DefinitionMapped;
 				if (!definition.HasContent())
@@ -240,24 +242,22 @@ internal static class DatabaseScriptExporter
 
 	private static string GetReportDirectory(IDatabase database, string? schemasDirectory, bool allowOverwrites)
 	{
-		// A non-empty directory is returned as is, with no folder created or cleared.
-		if (schemasDirectory.HasContent())
-		{
-			return schemasDirectory!;
-		}
-
-		// create a temporary directory structure to save the results
-		string resultsDirectory = Path.Combine(FileHelper.TempDirApp, ResourceStrings.GetString(-1948782902));
-		// Only the call for original definitions clears the results root before its subfolder is
-		// created.
-		if (!allowOverwrites)
-		{
-			FileHelper.DirectoryTryClear(resultsDirectory);
-		}
+		// A non-empty directory is used as the root, and nothing under it is cleared.
+		// Otherwise create a temporary directory structure to save the results
+		string resultsDirectory = schemasDirectory.HasContent()
+			? schemasDirectory!
+			: Path.Combine(FileHelper.TempDirApp, ResourceStrings.GetString(-1948782902));
 
 		// name the subdirectory based on the name of the source database
 		string rfolder = database.Name.DatabaseAlias.HasContent() ? database.Name.DatabaseAlias : database.Name.Name;
 		rfolder = FileHelper.SanitizeFilename(rfolder);
+		// Only the call for original definitions clears this database's folders under the
+		// temporary root before its subfolder is created.
+		if (!allowOverwrites && !schemasDirectory.HasContent())
+		{
+			FileHelper.DirectoryTryClear(Path.Combine(resultsDirectory, rfolder));
+			FileHelper.DirectoryTryClear(Path.Combine(resultsDirectory, rfolder + ResourceStrings.GetString(-1948841423)));
+		}
 		if (allowOverwrites)
 		{
 			rfolder += ResourceStrings.GetString(-1948841423);
