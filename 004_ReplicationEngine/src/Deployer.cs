@@ -175,8 +175,8 @@ internal sealed class ValueRangeCheck {
     string targetValue = target.Engine.SqlValue(new SimpleDataType(new ColumnDataType(target.Engine.Type, mapping.TargetType), default(ColumnType)), false, maxValue);
     string targetCondition = column + ResourceStrings.GetString(-1948798415) + targetValue;
     IDatabase source = host.GetDatabaseFor((QualifiedName)mapping.SourceTable);
-    // The same target column name is quoted with the source engine's rules.
-    string sourceColumn = source.Expanded(mapping.TargetColumn);
+    // The source column name is quoted with the source engine's rules.
+    string sourceColumn = source.Expanded(mapping.SourceColumn);
     string sourceValue = source.Engine.SqlValue(new SimpleDataType(new ColumnDataType(source.Engine.Type, mapping.SourceType), default(ColumnType)), false, maxValue);
     string sourceCondition = sourceColumn + ResourceStrings.GetString(-1948798415) + sourceValue;
     await options.WriteTableReferenceAsync(new TableReference3(mapping.SourceTable, sourceCondition, targetCondition)).ConfigureAwait(false);
