@@ -16,6 +16,8 @@ internal sealed class DeriveBytesWithFallback : System.Security.Cryptography.Der
 
 	private readonly int _iterations;
 
+	private int _bytesTaken;
+
 	public DeriveBytesWithFallback(byte[] password, byte[] salt, int iterations)
 	{
 		_password = password;
@@ -53,13 +55,21 @@ internal sealed class DeriveBytesWithFallback : System.Security.Cryptography.Der
 			}
 		}
 		// This runs on every call once the flag is set, whether this call failed or an earlier
-		// instance set it. Each such call replaces the held deriver with a new one built from the
-		// stored inputs.
+		// instance set it. The first such call replaces the held deriver with a new one built from
+		// the stored inputs, advanced past the bytes already handed out.
 		if (retVal == null)
 		{
-			_pbkdf2 = new Pbkdf2Fallback(_password, _salt, _iterations);
+			if (!(_pbkdf2 is Pbkdf2Fallback))
+			{
+				_pbkdf2 = new Pbkdf2Fallback(_password, _salt, _iterations);
+				if (_bytesTaken > 0)
+				{
+					_pbkdf2.GetBytes(_bytesTaken);
+				}
+			}
 			retVal = _pbkdf2.GetBytes(bytesNeeded);
 		}
+		_bytesTaken += bytesNeeded;
 		return retVal;
 	}
 
