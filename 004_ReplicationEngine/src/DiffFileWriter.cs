@@ -166,8 +166,19 @@ public sealed class DiffFileWriter : IDisposable {
         if (!keepMetadata) {
             FileHelper.TryDelete(_filePath);
         }
-        FileHelper.TryDelete(_filePathKeys);
-        FileHelper.TryDelete(_filePathData);
+        if (_mode != DiffTableMode.Write) {
+            FileHelper.TryDelete(_filePathKeys);
+            FileHelper.TryDelete(_filePathData);
+            return;
+        }
+        int pairCount = _bufferData ? _fileIndex : 1;
+        for (int i = 0; i < pairCount; i++) {
+            string? indexSuffix = _bufferData
+                ? ResourceStrings.GetString(-1948802280) + i.ToString(ResourceStrings.GetString(-1948802149))
+                : null;
+            FileHelper.TryDelete(_filePathKeys + indexSuffix + "_keys");
+            FileHelper.TryDelete(_filePathData + indexSuffix + "_data");
+        }
     }
 
     /// <summary>
