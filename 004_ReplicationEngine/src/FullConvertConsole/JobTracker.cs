@@ -217,6 +217,7 @@ public sealed class JobTracker
         if (type != WorkItemType.Connect && type != WorkItemType.Disconnect)
         {
             // Keeps the maximum: a peak of 4 stays 4 with 3 active and becomes 5 with 5 active.
+            using var scope = counterLock.EnterScope();
             SetConcurrency(Math.Max(GetConcurrency(), CountActive()));
         }
 
