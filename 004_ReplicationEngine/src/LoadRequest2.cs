@@ -252,7 +252,7 @@ public sealed class LoadRequest2 : IEquatable<LoadRequest2?>
     {
         // Two nulls or the same reference are equal. A null left operand with a non-null right one
         // gives false.
-        return (object?)left == right || (left != null && left.Equals(right));
+        return (object?)left == right || ((object?)left != null && left.Equals(right));
     }
 
     public override int GetHashCode()
