@@ -248,9 +248,10 @@ public sealed partial class MetadataLoader
     public void DecrementPendingAndSignal()
     {
         // Never decrements below zero, so extra signals cannot push the count negative.
-        if (pendingWorkCount > 0)
+        var current = Volatile.Read(ref pendingWorkCount);
+        while (current > 0 && Interlocked.CompareExchange(ref pendingWorkCount, current - 1, current) != current)
         {
-            Interlocked.Decrement(ref pendingWorkCount);
+            current = Volatile.Read(ref pendingWorkCount);
         }
 
         if (pendingWorkCount == 0)
