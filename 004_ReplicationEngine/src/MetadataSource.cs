@@ -322,6 +322,7 @@ public sealed class MetadataSource
         }
         finally
         {
+            LogDispose();
             StateLog.RunFinished();
         }
     }
@@ -569,35 +570,40 @@ public sealed class MetadataSource
     {
         // For a cancelled result CompleteJob is not called and no follow-up work starts, but the
         // pending decrement below still runs.
-        if (!result.Cancelled)
+        try
         {
-            // When CompleteJob returns null, neither an import nor a compare is started.
-            var job = Jobs().CompleteJob(jobId);
-            if (job != null)
+            if (!result.Cancelled)
             {
-                var work_item_type = job.WorkItem.GetWorkItemType();
-                if (work_item_type is WorkItemType.ExportData or WorkItemType.StreamDataIntoRemoteStorage)
+                // When CompleteJob returns null, neither an import nor a compare is started.
+                var job = Jobs().CompleteJob(jobId);
+                if (job != null)
                 {
-                    // An export is imported only if the target database imports at all. It is then
-                    // imported right away when the job compresses its output, or otherwise once
-                    // the tracker reports that its group can start.
-                    if (Project().GetTargetDatabase().ShouldImport &&
-                        (job.WorkItem.ShouldCompress() || Jobs().CanStartGroup(job.GetJobGroupId())))
-                        await import_job(job);
-                }
-                else if (work_item_type == WorkItemType.CompareData && Jobs().CanStartGroup(job.GetJobGroupId()))
-                {
-                    // A compare step is scheduled only once the tracker reports that the job's
-                    // group can start.
-                    await compare_job(job);
+                    var work_item_type = job.WorkItem.GetWorkItemType();
+                    if (work_item_type is WorkItemType.ExportData or WorkItemType.StreamDataIntoRemoteStorage)
+                    {
+                        // An export is imported only if the target database imports at all. It is then
+                        // imported right away when the job compresses its output, or otherwise once
+                        // the tracker reports that its group can start.
+                        if (Project().GetTargetDatabase().ShouldImport &&
+                            (job.WorkItem.ShouldCompress() || Jobs().CanStartGroup(job.GetJobGroupId())))
+                            await import_job(job);
+                    }
+                    else if (work_item_type == WorkItemType.CompareData && Jobs().CanStartGroup(job.GetJobGroupId()))
+                    {
+                        // A compare step is scheduled only once the tracker reports that the job's
+                        // group can start.
+                        await compare_job(job);
+                    }
                 }
             }
         }
-
-        // Reached for cancelled, unmatched and completed jobs alike, unless the import or compare
-        // above throws. Each call therefore decrements the loader's pending count once and signals
-        // it.
-        loader.DecrementPendingAndSignal();
+        finally
+        {
+            // Reached for cancelled, unmatched and completed jobs alike, even when the import or
+            // compare above throws. Each call therefore decrements the loader's pending count once
+            // and signals it.
+            loader.DecrementPendingAndSignal();
+        }
     }
 
     /// <summary>
