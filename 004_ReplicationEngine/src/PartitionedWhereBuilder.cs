@@ -165,10 +165,10 @@ public sealed class PartitionedWhereBuilder(IDatabase database, ReplicationTable
             // it.
             string? prefix = columnDefinition.NotNull ? null : expanded + ResourceStrings.GetString(-1948842448);
             List<string> filters = [Database.CombineWhere(whereClause, $"{prefix}{expanded}{ResourceStrings.GetString(-1948842461)}{max}")];
-            // Runs count − 2 times, each filter spanning max + 1 through max + append.
+            // Runs count − 2 times, each filter spanning values above max through max + append.
             for (int iter = 1; iter < count - 1; iter++)
             {
-                filters.Add(Database.CombineWhere(whereClause, $"{expanded}{ResourceStrings.GetString(-1948842026)}{max + 1}{ResourceStrings.GetString(-1948792759)}{max + append}"));
+                filters.Add(Database.CombineWhere(whereClause, $"{expanded}{ResourceStrings.GetString(-1948843326)}{max}{ResourceStrings.GetString(-1948792759)}{expanded}{ResourceStrings.GetString(-1948842461)}{max + append}"));
                 max += append;
             }
             if (count > 1)
