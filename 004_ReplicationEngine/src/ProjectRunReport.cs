@@ -170,9 +170,9 @@ public sealed class ProjectRunReport : IToReport, IEquatable<ProjectRunReport>
         SetEnabled(project.GetOptions().IsEnabled());
         SetProjectVersion(runId);
         SetProjectType(project.GetProjectType());
-        SetTargetEngine(project.GetFirstDatabase().Engine.Type);
+        SetSourceEngine(project.GetFirstDatabase().Engine.Type);
         SourceName = project.GetFirstDatabase().Description;
-        SetSourceEngine(project.GetTargetDatabase().Engine.Type);
+        SetTargetEngine(project.GetTargetDatabase().Engine.Type);
         TargetName = project.GetTargetDatabase().Description;
         // The label text depends on the project type, so SetProjectType must run before this line.
         ProjectLabel = project.GetOptions().GetProjectLabel(GetProjectType());
@@ -672,9 +672,9 @@ public sealed class ProjectRunReport : IToReport, IEquatable<ProjectRunReport>
         // next to the matching name in the argument order.
         RunFinishEvent telemetry = new(
             GetProjectType().ToEnumMember(),
-            BaseEngine.CodeFromType(GetTargetEngine()),
-            SourceName,
             BaseEngine.CodeFromType(GetSourceEngine()),
+            SourceName,
+            BaseEngine.CodeFromType(GetTargetEngine()),
             TargetName);
 
         // The caller's callback is attached to the event so the caller learns the send result; its
