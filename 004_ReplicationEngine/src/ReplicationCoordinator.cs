@@ -99,13 +99,12 @@ public sealed class ReplicationCoordinator
 
     private Task BroadcastJob(WorkItemState a)
     {
-        // Each worker gets its own copy numbered upward from the job's count, e.g. count 5 with
-        // three workers gives 6, 7 and 8.
-        int num = a.GetRetryCount();
+        // Each worker gets its own copy numbered from the shared counter, so no copy reuses a
+        // number already handed out.
         foreach (WorkItemExecutor item in workers)
         {
             WorkItemState a2 = a.Clone();
-            a2.SetRetryCount(++num);
+            a2.SetRetryCount(++lastRetryCount);
             // The next clone is made from this copy, so the count keeps rising across the loop.
             a = a2;
             // Not awaited, so the method returns before any copy has finished running.
