@@ -4,6 +4,7 @@
  * positions. They are built on first read and then cached in a field that stays writable.
  */
 using System;
+using System.Collections.Generic;
 
 using Meta;
 using MetaAdapter.Base.Model;
@@ -84,6 +85,22 @@ namespace ReplicationEngine.Diff
 		}
 
 		public int[] NonKeyOffsets => this.nonKeyOffsets ??= this.GetNonKeyOffsets();
+
+		public virtual bool Equals( DiffTableMetadata? other ) =>
+			ReferenceEquals( this, other ) ||
+			other is not null &&
+			EqualityContract == other.EqualityContract &&
+			EqualityComparer<QualifiedNameModel>.Default.Equals( this.tableName, other.tableName ) &&
+			EqualityComparer<RecordStatistics>.Default.Equals( this.stats, other.stats ) &&
+			EqualityComparer<string[]>.Default.Equals( this.columnNames, other.columnNames ) &&
+			EqualityComparer<ColumnType[]>.Default.Equals( this.sourceColumnTypes, other.sourceColumnTypes ) &&
+			EqualityComparer<ColumnType[]>.Default.Equals( this.targetColumnTypes, other.targetColumnTypes ) &&
+			EqualityComparer<DataComparisonOptions>.Default.Equals( this.comparisonOptions, other.comparisonOptions ) &&
+			EqualityComparer<int[]>.Default.Equals( this.keyOffsets, other.keyOffsets );
+
+		public override int GetHashCode() =>
+			HashCode.Combine( EqualityContract, this.tableName, this.stats, this.columnNames,
+				this.sourceColumnTypes, this.targetColumnTypes, this.comparisonOptions, this.keyOffsets );
 
 		public int[] KeyOffsets
 		{
