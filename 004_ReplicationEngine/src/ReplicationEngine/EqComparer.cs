@@ -163,7 +163,7 @@ public static class EqComparer
             IEnumerable arr
                 => CompareArrayWith(arr, b, opts),
 
-            _ => a == b
+            _ => a.Equals(b)
         };
     }
 
@@ -365,10 +365,14 @@ public static class EqComparer
     private static bool CompareLongWith(Int64 l, object o)
         => o.IsDbNull() ? false
         : o is UInt64 ul ? l >= 0 && l == (long)ul
+        : o is decimal m ? l == m
+        : o is double or float ? Convert.ToDouble(o) % 1 == 0 && l == Convert.ToInt64(o)
         : l == Convert.ToInt64(o);
 
     private static bool CompareULongWith(UInt64 l, object o)
         => o.IsDbNull() ? false
+        : o is decimal m ? l == m
+        : o is double or float ? Convert.ToDouble(o) % 1 == 0 && l == Convert.ToUInt64(o)
         : l == Convert.ToUInt64(o);
 
     private static bool CompareDoubleWith(double a, object o) {
