@@ -45,6 +45,7 @@ public class Loader : global::System.IAsyncDisposable
     /// final Result are all written here.
     /// </summary>
     private readonly TransferStatistics _status;
+    private readonly object progressLock = new ();
     private readonly bool dryRun;
 
     private readonly Timer reportTimer;
@@ -136,9 +137,12 @@ public class Loader : global::System.IAsyncDisposable
     /// </summary>
     private void BulkCopyCallback(long recordsProcessed)
     {
-        if (recordsProcessed > _status.RecordsProcessed)
+        lock (progressLock)
         {
-            _status.RecordsProcessed = recordsProcessed;
+            if (recordsProcessed > _status.RecordsProcessed)
+            {
+                _status.RecordsProcessed = recordsProcessed;
+            }
         }
     }
 
@@ -170,6 +174,8 @@ public class Loader : global::System.IAsyncDisposable
     /// </summary>
     public async ValueTask DisposeAsync()
     {
+        await reportTimer.DisposeAsync();
+
         if (directDataWriter is not null)
         {
             await directDataWriter.DisposeAsync();
@@ -399,9 +405,10 @@ public class Loader : global::System.IAsyncDisposable
         // was cancelled.
         await this.WriteSqlToTarget(this.SqlToRunAfterLoad);
 
+        CleanupBulk(result);
+
         await this.targetDb.ProcessTableLoadFinished(this.tableName, this.targetColumns, this._status.RecordsProcessed);
 
-        CleanupBulk(result);
         await CleanupDirect();
 
         this.targetDb.TransactionCommit();
@@ -644,9 +651,13 @@ public class Loader : global::System.IAsyncDisposable
         {
             this.fileSplitIndex++;
             this.rowsInChunk = 0;
-            var lastName = this.tableName.NameAppend($"_{this.fileSplitIndex}");
+            var baseName = slice > 1
+                ? this.tableName.NameAppend($"_{slice}")
+                : this.tableName;
+            var lastName = baseName.NameAppend($"_{this.fileSplitIndex}");
 
             await directDataWriter.Finish();
+            await directDataWriter.DisposeAsync();
             directDataWriter = this.targetDb.GetDirectTableWriter(this.targetDb.Info, lastName, this.targetColumns,
                 this.writerInfo, null);
         }
