@@ -584,6 +584,7 @@ public sealed class ReplicationOptions : Util.Options.Model.Options
 		FilterSection.Add(GetCopyRows());
 		FilterSection.Add(GetCopyComments());
 		FilterSection.Add(GetCopyDefaults());
+		FilterSection.Add(GetCopyTimestamps());
 		FilterSection.Add(GetSkipEmpty());
 		FilterSection.Add(GetUseSchemaPrefix());
 	
