@@ -294,9 +294,15 @@ public partial class ReplicationProject : ProjectFile, IToReport
         return Task.Run(() =>
         {
             if(!db.Connected) db.Connect();
-            db.FetchSchemas();
-            db.FetchTables(db.Info.IncludeViews);
-            db.Disconnect();
+            try
+            {
+                db.FetchSchemas();
+                db.FetchTables(db.Info.IncludeViews);
+            }
+            finally
+            {
+                db.Disconnect();
+            }
         });
     }
 
@@ -615,7 +621,7 @@ public partial class ReplicationProject : ProjectFile, IToReport
         dto.Tables.ForEachParallel(n =>
         {
             if (n.Name == null) return;
-            var t = new ReplicationTable(dto.Type, n.Name);
+            var t = new ReplicationTable(GetProjectType(), n.Name);
             t.ApplyTableMapping(n);
             var db = GetDatabase(t.GetSourceName().DatabaseAlias);
             AddTable(t, db.NameComparisonMode);
