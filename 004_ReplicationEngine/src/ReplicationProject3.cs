@@ -223,6 +223,7 @@ public sealed class ReplicationProject3 : ReplicationProject
                             // A version outside the three accepted values clears the captured
                             // project.
                             project = null;
+                            return;
                         }
                     }
                     else if (nodeName == ResourceStrings.GetString(-1948804500))
@@ -243,6 +244,7 @@ public sealed class ReplicationProject3 : ReplicationProject
                             // This reader is passed null in place of projectOverride, so no
                             // overrides reach its connections or options.
                             project = ReadDatabaseProjectXml(nodes, filePath, null);
+                            return;
                         }
                         else if (format == ResourceStrings.GetString(-1948804187) && version == ResourceStrings.GetString(-1948804196))
                         {
@@ -264,6 +266,7 @@ public sealed class ReplicationProject3 : ReplicationProject
                         if (project.GetProjectType() == ReplicationProjectType.CsvToDb && !forceLoad)
                         {
                             project = null;
+                            return;
                         }
                     }
                     else if (nodeName == ResourceStrings.GetString(-1948804578))
@@ -338,11 +341,11 @@ public sealed class ReplicationProject3 : ReplicationProject
                     }
                     else if (nodeName == ResourceStrings.GetString(-1948804099))
                     {
-                        // The try wraps the whole loop, so the first table that fails to parse
-                        // silently drops it and every later table in this element.
-                        try
+                        // Each table has its own try, so a table that fails to parse or add is
+                        // skipped and the later tables in this element are still read.
+                        foreach (XmlNode child in node.ChildNodes)
                         {
-                            foreach (XmlNode child in node.ChildNodes)
+                            try
                             {
                                 var table = ReplicationTable.ParseTableFromXml(project.GetProjectType(), child);
                                 // AddTable uses the first source database's name comparison mode,
@@ -350,10 +353,10 @@ public sealed class ReplicationProject3 : ReplicationProject
                                 // element.
                                 project.AddTable(table, project.GetFirstDatabase().NameComparisonMode);
                             }
-                        }
-                        catch
-                        {
-                            // ignore
+                            catch
+                            {
+                                // ignore
+                            }
                         }
                     }
                 }
