@@ -106,7 +106,7 @@ public static class ReplicationQueries
         Stopwatch stopwatch = Stopwatch.StartNew();
         RecordStatistics stats = task.Runner;
         stats.WorkItemId = executor.GetWorkItemNumber();
-        Timer timer = MetadataLoader.CreateProgressTimer(state => UpdateStats());
+        await using Timer timer = MetadataLoader.CreateProgressTimer(state => UpdateStats());
 
         ColumnType[] sourceTypes = task.ColumnMappings.GetSourceTypes();
         ColumnType[] targetTypes = task.ColumnMappings.GetTargetTypes();
