@@ -259,7 +259,7 @@ public static class ReplicationRunner
                     status.RecordsTotal = deleted.GetTotalRows() + added.GetTotalRows() + changed.GetTotalRows();
 
                     // periodically update the stats in the background
-                    var timer = MetadataLoader.CreateProgressTimer(OnHeartbeat);
+                    await using var timer = MetadataLoader.CreateProgressTimer(OnHeartbeat);
 
                     targetDatabase.Expanded(request.TargetName);
                     deletedIndexes = request.GetSelectedColumnIndexes().ToArray();
