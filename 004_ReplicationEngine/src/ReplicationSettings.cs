@@ -48,17 +48,6 @@ public partial class ReplicationSettings
 	private IDatabase _target;
 
 	/// <summary>
-	/// Options compared by HasTableCreationChanged. Being static, it is shared by every instance
-	/// and filled once, from whichever option handler first reaches CaptureOptionSnapshot.
-	/// </summary>
-	private static Option[]? _linkedOptionsFabric;
-
-	/// <summary>
-	/// Options compared by HasTrackedOptionChanges; shared and filled once, like the array above.
-	/// </summary>
-	private static Option[]? _linkedOptionsGeneric;
-
-	/// <summary>
 	/// Per option, the first item is the ValueString seen when tracking began. The second is the
 	/// current ValueString when it differs from that start value, or null when it matches. The map
 	/// is null before Attach, and RaisePropertyChanged then records nothing.
@@ -320,17 +309,21 @@ public partial class ReplicationSettings
 
 	/// <summary>
 	/// Returns a new map from every option in OptionList to its current ValueString, with no
-	/// changed value yet. The two static comparison arrays are filled on the first call only, so
-	/// later calls with another handler keep the first handler's options in them.
+	/// changed value yet.
 	/// </summary>
 	public static Dictionary<Option, (string?, string?)> CaptureOptionSnapshot(ReplicationOptions optionHandler)
 	{
-		_linkedOptionsFabric ??=
-			[
-				optionHandler.GetTableCreation()
-			];
+		Dictionary<Option, (string?, string?)> values = [];
 
-		_linkedOptionsGeneric ??=
+		foreach (var option in optionHandler.OptionList)
+		{
+			values.Add(option, (option.ValueString, null));
+		}
+
+		return values;
+	}
+
+	private static Option[] GetGenericOptions(ReplicationOptions optionHandler) =>
 		[
 			optionHandler.GetTableCreation(),
 			optionHandler.GetDataCopying(),
@@ -351,16 +344,6 @@ public partial class ReplicationSettings
 			optionHandler.GetCleanupNotes(),
 			optionHandler.GetRunNotes()
 		];
-
-		Dictionary<Option, (string?, string?)> values = [];
-
-		foreach (var option in optionHandler.OptionList)
-		{
-			values.Add(option, (option.ValueString, null));
-		}
-
-		return values;
-	}
 
 	/// <summary>
 	/// Handles every property change after Attach, with the changed Option as sender. Only the
@@ -489,21 +472,20 @@ public partial class ReplicationSettings
 	}
 
 	/// <summary>
-	/// Checks the options in _linkedOptionsGeneric through HasOptionChanged; that array stays null
-	/// until CaptureOptionSnapshot has run.
+	/// Checks this instance's tracked options through HasOptionChanged.
 	/// </summary>
 	public bool HasTrackedOptionChanges()
 	{
-		return Options.HasOptionChanged(_linkedOptionsGeneric);
+		return Options.HasOptionChanged(GetGenericOptions(Options));
 	}
 
 	/// <summary>
-	/// True only when the option in _linkedOptionsFabric changed and table creation is now
+	/// True only when this instance's table creation option changed and table creation is now
 	/// ExpectExisting; a change to Recreate gives false.
 	/// </summary>
 	public bool HasTableCreationChanged()
 	{
-		return Options.HasOptionChanged(_linkedOptionsFabric) && GetTableCreation() == TableCreation.ExpectExisting;
+		return Options.HasOptionChanged(Options.GetTableCreation()) && GetTableCreation() == TableCreation.ExpectExisting;
 	}
 
 	/// <summary>
