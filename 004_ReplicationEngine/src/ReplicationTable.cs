@@ -965,9 +965,9 @@ public sealed partial class ReplicationTable {
             ColumnType type = dataType.FindDefinition(column.GetTypeName())?.ColumnType ?? default;
             if (type != default)
               dataType.ColumnType = type;
-            dataType.UserTypeName = dataType.UserTypeName;
-            dataType.Precision = dataType.Precision;
-            dataType.Scale = dataType.Scale;
+            dataType.UserTypeName = column.GetUserTypeName();
+            dataType.Precision = column.GetPrecision();
+            dataType.Scale = column.GetScale();
             dataType.ArrayElementType = dataType.ArrayElementType?.Clone();
             dataType.Values = dataType.Values;
           }
