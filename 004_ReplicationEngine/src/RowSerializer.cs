@@ -424,8 +424,8 @@ public sealed partial class RowSerializer : IDisposable
     /// <returns>Deserialized value object.</returns>
     private static object DeserializeValue(System.IO.BinaryReader r, ColumnType valueType)
     {
-        // Any read or conversion failure is logged and returned as a message string in place of
-        // the value. A numeric column can therefore come back as a string.
+        // Any read or conversion failure is logged and then rethrown, because the stream position
+        // can no longer be trusted for the columns that follow.
         try
         {
             switch (valueType)
@@ -524,7 +524,7 @@ public sealed partial class RowSerializer : IDisposable
         catch (Exception ex)
         {
             Helper.DebugLog(ex, null, "Deserialize failed");
-            return $"Deserialize error: {ex.Message}";
+            throw;
         }
     }
 
