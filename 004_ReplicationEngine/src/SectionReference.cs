@@ -91,9 +91,9 @@ public sealed class SectionReference : IEquatable<SectionReference>
         // InsufficientExecutionStackException before the stack overflows.
         RuntimeHelpers.EnsureSufficientExecutionStack();
         builder.Append(ResourceStrings.GetString(-1948839029));
-        // The section and both flags are printed through ToString. The tag and reference go
+        // Both flags are printed through ToString. The section, tag and reference go
         // through Append, which adds nothing for null.
-        builder.Append(GetSection().ToString());
+        builder.Append((object?)GetSection());
         builder.Append(ResourceStrings.GetString(-1948797191));
         builder.Append(GetIsFlagged().ToString());
         builder.Append(ResourceStrings.GetString(-1948797211));
