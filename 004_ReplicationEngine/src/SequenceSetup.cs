@@ -111,7 +111,7 @@ public static class SequenceSetup
         // Unlike the PostgreSQL path, the maximum is queried even when GetAllowEmpty() is true; a
         // maximum of 41 gives a start of 42.
         object maxValue = await destDb.ExecuteScalarAsync(maxQuery, options.GetMaxLength());
-        long nextValue = Convert.ToInt64(maxValue) + 1L;
+        long nextValue = ObjectExtensions.IsDbNull(maxValue) ? 1L : (Convert.ToInt64(maxValue) + 1L);
 
         // This cast relies on EnsureSequence routing here only when IsOracleEngine() is true; the
         // engine then supplies both the sequence and trigger names from the table's primary name.
