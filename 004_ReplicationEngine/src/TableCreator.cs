@@ -150,7 +150,7 @@ public static class TableCreator
 
         // comments
 
-        if (create.Ok && db.Engine.SupportsCommentsCreation)
+        if (create.Ok && db is not null && db.Engine.SupportsCommentsCreation)
         {
             // Follow-up scripts run only after a successful create and on engines that support
             // comments creation.
