@@ -67,11 +67,11 @@ public sealed class TableDescriptor : IEquatable<TableDescriptor> {
         RuntimeHelpers.EnsureSufficientExecutionStack();
 
         builder.Append($"FullName = {GetTableName()}");
-        builder.Append($"Slice = {GetStartIndex().ToString()}");
-        builder.Append($"Instance = {GetEndIndex().ToString()}");
-        builder.Append($"Task = {Alias}");
-        builder.Append($"Type2 = {IsIncluded().ToString()}");
-        builder.Append($"ContextLabel = {GetFilter()}");
+        builder.Append($", Slice = {GetStartIndex().ToString()}");
+        builder.Append($", Instance = {GetEndIndex().ToString()}");
+        builder.Append($", Task = {Alias}");
+        builder.Append($", Type2 = {IsIncluded().ToString()}");
+        builder.Append($", ContextLabel = {GetFilter()}");
 
         return true;
     }
