@@ -97,7 +97,7 @@ public static class TableExporter {
 					await fileStore.DisposeAsync();
 				}
 
-				if (complete && !fillComplete && count == 0 && sharePointFolderPath.HasContent()) {
+				if (complete && fillComplete && count == 0 && sharePointFolderPath.HasContent()) {
 					try {
 						await storage.FileDelete(sharePointFolderPath);
 					} catch (Exception e) {
