@@ -37,11 +37,11 @@ public sealed class TableStatistics
     set => bytes = value;
   }
 
-  public double? BytesKB => Bytes / 1024;
+  public double? BytesKB => (double?)Bytes / 1024;
 
-  public double? BytesMB => Bytes / 1024 / 1024;
+  public double? BytesMB => (double?)Bytes / 1024 / 1024;
 
-  public double? BytesGB => Bytes / 1024 / 1024 / 1024;
+  public double? BytesGB => (double?)Bytes / 1024 / 1024 / 1024;
 
   public long BytesPerRecord => (long)Util.Helpers.MathSimple.Div((double?)Bytes, (double?)Records);
 
