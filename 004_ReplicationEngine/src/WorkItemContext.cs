@@ -66,7 +66,7 @@ public sealed class WorkItemContext
 		SetSlicingDisabled(slicingDisabled);
 		singleSliceMode = true;
 		multipleSlices = false;
-		GetSlice().Slice = 0;
+		if (GetSlice() != null) GetSlice().Slice = 0;
 	}
 
 	/// <summary>
