@@ -276,7 +276,7 @@ internal sealed class TableDiffer : DiffOperation {
             // The loop stops when a side runs out, but the other side's current row is already
             // loaded. That row is written first, then its reader is drained into the same kind of
             // file.
-            if (hasA) {
+            if (hasA && !cancellationToken.IsCancellationRequested) {
                 deletedWriters[stats.DeletedRecords % slices].WriteRow(readerA.GetBuffer());
                 stats.DeletedRecords++;
                 stats.RecordsProcessed++;
@@ -286,7 +286,7 @@ internal sealed class TableDiffer : DiffOperation {
                     stats.RecordsProcessed++;
                 }
             }
-            if (hasB) {
+            if (hasB && !cancellationToken.IsCancellationRequested) {
                 addedWriters[stats.AddedRecords % slices].WriteRow(readerB.GetBuffer());
                 stats.AddedRecords++;
                 stats.RecordsProcessed++;
@@ -307,9 +307,9 @@ internal sealed class TableDiffer : DiffOperation {
             GetMessages().Add(ex.ToReport(false));
         } finally {
             // All writers are disposed whether or not the comparison finished.
-            deletedWriters.ForEach(d => d.Dispose());
-            addedWriters.ForEach(d => d.Dispose());
-            changedWriters.ForEach(d => d.Dispose());
+            deletedWriters.ForEach(d => d?.Dispose());
+            addedWriters.ForEach(d => d?.Dispose());
+            changedWriters.ForEach(d => d?.Dispose());
         }
     }
 }
