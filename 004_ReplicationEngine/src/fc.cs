@@ -930,7 +930,7 @@ public sealed class BatchSqlWriter
 				// exists.
 				if (database.TransactionExists && GetRowCount() % 10000 == 0L)
 				{
-					database.TransactionBegin();
+					database.TransactionCommit();
 				}
 			}
 			catch (System.Exception ex)
