@@ -16,10 +16,10 @@ internal static class ColumnExtensions
         {
             if (column.DataType.Scale > 0)
             {
-                return $"{column.DataType.Precision}{column.DataType.Scale}";
+                return $"DECIMAL({column.DataType.Precision},{column.DataType.Scale})";
             }
 
-            return $"{column.DataType.Precision}";
+            return $"DECIMAL({column.DataType.Precision})";
         }
 
         return column.DataType.ToString().ToUpperInvariant();
