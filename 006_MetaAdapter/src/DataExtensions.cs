@@ -83,7 +83,7 @@ internal static class DataExtensions
                     _ => 1
                 };
 
-                tests *= num;
+                tests = (int)Math.Clamp((long)tests * num, int.MinValue, int.MaxValue);
 
                 // Double precision is capped, so "DOUBLE(60)" ends with precision 53.
                 if( unit.EqualsSimple("double") && tests > 53 )
