@@ -237,6 +237,10 @@ internal sealed class DbfHeader
 		writer.Write(Flags);
 		writer.Write(language);
 		writer.Write(new byte[2]);
+		if (IsDbase7File())
+		{
+			writer.Write(new byte[36]);
+		}
 		WriteFields(writer);
 		if (HasExtendedHeader())
 		{
@@ -245,14 +249,19 @@ internal sealed class DbfHeader
 	}
 
 	/// <summary>
-	/// Adds 32 fixed bytes, FieldCount descriptors, 1 terminator byte and 263 bytes for extended
-	/// versions, so 3 fields of descriptor size D give 33 + 3·D. Totals above 65535 wrap in the
+	/// Adds 32 fixed bytes, 36 bytes for 7-style versions, FieldCount descriptors, 1 terminator byte
+	/// and 263 bytes for extended versions, so 3 fields of descriptor size D in a non-7-style,
+	/// non-extended header give 33 + 3·D. Totals above 65535 wrap in the
 	/// ushort cast.
 	/// </summary>
 	private ushort HeaderByteLength()
 	{
 		int num = 32;
 		num += FieldCount * (IsDbase7File() ? DbfInternalField7.ByteLength : DbfInternalField5.ByteLength) + 1;
+		if (IsDbase7File())
+		{
+			num += 36;
+		}
 		if (HasExtendedHeader())
 		{
 			num += 263;
