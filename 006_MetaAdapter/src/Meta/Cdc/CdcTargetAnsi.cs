@@ -104,11 +104,11 @@ public class CdcTargetAnsi : ICdcTarget
         //specify columns to insert
         script.Append($"INSERT INTO {table.TargetNameExp} (")
             .AppendJoin(',', newRowData.Select(a => a.ColInfo!.NameExp))
-            .Append($") VALUES(");
+            .Append($") ");
 
-        // For a start or resume on a keyed table, the values open a MERGE whose condition is built
-        // below from the key columns. Otherwise they follow a plain SELECT.
-        var identityColumnInsertClause = isStartResume && table.HasKey ? $"MERGE INTO {table.TargetNameExp} AS target USING (VALUES(" : $"SELECT ";
+        // For a start or resume on a keyed table, the values follow a SELECT whose NOT EXISTS
+        // condition is built below from the key columns. Otherwise they form a plain VALUES list.
+        var identityColumnInsertClause = isStartResume && table.HasKey ? $"SELECT " : $"VALUES(";
         script.Append(identityColumnInsertClause);
 
         IEnumerable<string> values = newRowData.Select(a => sqlValue(a.ColInfo!, a.Data.Value));
@@ -124,7 +124,7 @@ public class CdcTargetAnsi : ICdcTarget
             // Each key column is compared with = and its formatted value, or with IS NULL when the
             // captured value is null.
             var whereKeyData = newRowData.Where(a => a.ColInfo!.InKey).Select(sqlForWhereClause);
-            script.Append($") AS source ON ");
+            script.Append($" WHERE NOT EXISTS (SELECT 1 FROM ");
             script.Append(table.TargetNameExp);
             script.Append(" WHERE ");
             script.AppendJoin(" AND ", whereKeyData);
@@ -286,6 +286,8 @@ public class CdcTargetAnsi : ICdcTarget
             // the buffer was cleared, so this step is skipped.
             if (script.Length > 0)
                 result = await RunScript(script);
+            else if (result)
+                result = db.TransactionFinish();
 
             return result;
         }
@@ -293,6 +295,7 @@ public class CdcTargetAnsi : ICdcTarget
         {
             // Any exception from connecting, building or executing becomes a failure result that
             // carries the exception report and is not rethrown.
+            db.TransactionRollback();
             return Result.Failure("Failed while executing copy script:" + Environment.NewLine + ex.ToReport(), nameof(CdcTargetAnsi) + "-" + nameof(ProcessEvents));
         }
     }
