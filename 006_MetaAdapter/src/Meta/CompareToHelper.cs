@@ -583,8 +583,8 @@ namespace Meta
                     short v_3 => CompareLongs(Convert.ToInt64(s), v_3),
                     int v_4 => CompareLongs(Convert.ToInt64(s), v_4),
                     long v_5 => CompareLongs(Convert.ToInt64(s), v_5),
-                    double v_6 => CompareDoubles(Convert.ToDouble(s), v_6),
-                    decimal v_7 => CompareDecimals(Convert.ToDecimal(s), v_7),
+                    double v_6 => CompareDoubles((double)s, v_6),
+                    decimal v_7 => CompareDecimals((decimal)s, v_7),
                     Guid v_8 => String.Compare(s.ToString(), v_8.ToString(), StringComparison.OrdinalIgnoreCase),
                     SqlHierarchyId v_9 => String.Compare(s.ToString(), v_9.ToString(), StringComparison.OrdinalIgnoreCase),
                     _ => throw new SwitchExpressionException($"{ERROR_START} unsupported for string and type {o.GetType()}")
