@@ -279,7 +279,7 @@ public partial record ConnInfo : IToReport
             StorageConnInfo.ImportPathStructure = true;
             FirstRowColumns = true;
             CsvRowDelimiter = "\r";
-            CsvRowDelimiter = "\n";
+            CsvRowDelimiter += "\n";
             Charset = side == ConnectionSide.Target ? CHARSET_UTF8 : CHARSET_WINDOWS1251;
             Charsets = side == ConnectionSide.Source ? CsvCharsets_Source : CsvCharsets_Target;
             break;
