@@ -34,6 +34,7 @@ public record AzureSqlHyperscaleConnInfo : IToReport
     [JsonPropertyName( "ClientId" )]
     public string? ClientId { get; set; }
 
+    [ToReport( false, true )]
     [JsonPropertyName( "ClientSecret" )]
     public string? ClientSecret { get; set; }
     [JsonPropertyName( "AuthenticationType" )]
@@ -123,9 +124,9 @@ public record AzureSqlHyperscaleConnInfo : IToReport
         builder.Append( "Server = " ).Append( $"{Server}" );
         builder.Append( ", Database = " ).Append( $"{Database}" );
         builder.Append( ", Username = " ).Append( $"{Username}" );
-        builder.Append( ", Password = " ).Append( $"{Password}" );
+        builder.Append( ", Password = " ).Append( Password.HasContent() ? "***" : "" );
         builder.Append( ", ClientId = " ).Append( $"{ClientId}" );
-        builder.Append( ", ClientSecret = " ).Append( $"{ClientSecret}" );
+        builder.Append( ", ClientSecret = " ).Append( ClientSecret.HasContent() ? "***" : "" );
         builder.Append( ", AuthenticationType = " ).Append( $"{AuthenticationType}" );
         return true;
     }
