@@ -107,7 +107,7 @@ public abstract record FabricConnInfo : IToReport
         builder.Append( ", Username = " ).Append( $"{Username}" );
         builder.Append( ", ClientId = " ).Append( $"{ClientId}" );
         builder.Append( ", TenantId = " ).Append( $"{TenantId}" );
-        builder.Append( ", ClientSecret = " ).Append( $"{ClientSecret}" );
+        builder.Append( ", ClientSecret = " ).Append( string.IsNullOrEmpty( ClientSecret ) ? string.Empty : "***" );
         builder.Append( ", AuthenticationType = " ).Append( $"{AuthenticationType}" );
         return true;
     }
