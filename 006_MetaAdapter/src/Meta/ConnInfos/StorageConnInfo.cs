@@ -24,7 +24,7 @@ namespace Meta.ConnInfos;
 /// <summary>
 /// External file-storage and lakehouse connection settings.
 /// </summary>
-[DebuggerDisplay("{DebuggerDisplay,nq}")]
+[DebuggerDisplay("{DebuggerDisplay(),nq}")]
 public record StorageConnInfo : ISerializableFragment, IToReport, INotifyPropertyChanged {
     //  Public properties  ----------------------------------------------------
 
@@ -186,7 +186,7 @@ public record StorageConnInfo : ISerializableFragment, IToReport, INotifyPropert
             StorageFormatType.CSV =>
                 "*.csv" + StorageCompression.GetExtension(),
             StorageFormatType.Parquet =>
-                StorageCompression.GetExtension() + ".parquet",
+                "*" + StorageCompression.GetExtension() + ".parquet",
             _ => FileFilter //  Should not occur.
         };
     }
