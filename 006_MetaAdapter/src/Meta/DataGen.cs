@@ -36,9 +36,9 @@ public static class DataGen {
             ColumnType.I3 => rnd.Next((int)(Math.Pow(2, 23) - 1)),
             ColumnType.UI3 => rnd.Next((int)(Math.Pow(2, 24) - 1)),
             ColumnType.I4 => rnd.Next((int)(Math.Pow(2, 31) - 1)),
-            ColumnType.UI4 => rnd.Next((int)(Math.Pow(2, 32) - 1)),
-            ColumnType.I8 => rnd.Next((int)(Math.Pow(2, 63) - 1)),
-            ColumnType.UI8 => rnd.Next((int)(Math.Pow(2, 64) - 1)),
+            ColumnType.UI4 => rnd.NextInt64((long)(Math.Pow(2, 32) - 1)),
+            ColumnType.I8 => rnd.NextInt64(long.MaxValue),
+            ColumnType.UI8 => rnd.NextInt64(long.MaxValue),
 
             // Float
             ColumnType.FLOAT or ColumnType.DOUBLE or ColumnType.MONEY_FRAC4 or ColumnType.MONEY_FRAC2 or ColumnType.SMALLMONEY_mssql
