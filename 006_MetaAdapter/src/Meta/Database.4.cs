@@ -107,7 +107,7 @@ namespace Meta
             // null or duplicate it finds.
             return await Task.Run(() =>
             {
-                var md5 = MD5.Create();
+                using var md5 = MD5.Create();
                 var rows = new HashSet<string>();
                 var vals = new List<object>();
                 var colNames = string.Join(",", primaryKeyColumns.Select(a => a.Name));
