@@ -165,7 +165,10 @@ namespace Meta
                 Entries = new List<(QualifiedName, string, List<string>)>()
             };
 
-            await ProcessRecordsSafeAsync(sql, ordinalCache.ReadRecord, ordinalCache.ResolveOrdinals);
+            if (!await ProcessRecordsSafeAsync(sql, ordinalCache.ReadRecord, ordinalCache.ResolveOrdinals))
+            {
+                throw new InvalidOperationException($"Error reading distribution policies in database {Name}");
+            }
 
             // Each entry's mutable column list is frozen into an array once all rows have been
             // grouped.
