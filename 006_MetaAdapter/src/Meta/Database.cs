@@ -284,17 +284,23 @@ namespace Meta
 				// Cleared during the repair so that a FixConnection call made while reconnecting
 				// does not start a second reconnect.
 				ShouldFixConnection = false;
-				// Pending work is committed, or rolled back if the commit fails, before
-				// disconnecting; the transaction begun afterwards is a new one with the default
-				// isolation level.
-				TransactionFinish();
-				TryDisconnect();
-				Connect();
-				if (transactionExists)
+				try
 				{
-					TransactionBegin();
+					// Pending work is committed, or rolled back if the commit fails, before
+					// disconnecting; the transaction begun afterwards is a new one with the default
+					// isolation level.
+					TransactionFinish();
+					TryDisconnect();
+					Connect();
+					if (transactionExists)
+					{
+						TransactionBegin();
+					}
 				}
-				ShouldFixConnection = true;
+				finally
+				{
+					ShouldFixConnection = true;
+				}
 			}
 		}
 
@@ -375,11 +381,11 @@ namespace Meta
 
 		protected void CloseSshTunnel()
 		{
-			// Acts only on a connected client; one that exists but is disconnected is left as it
-			// is.
-			if (this.sshClient?.IsConnected == true)
+			// Acts on any existing client; only a connected one is disconnected first.
+			if (this.sshClient != null)
 			{
-				this.sshClient.Disconnect();
+				if (this.sshClient.IsConnected)
+					this.sshClient.Disconnect();
 				// Ports are removed one at a time, always taking the first, so the collection is
 				// not changed while being enumerated; the cast holds for the local ports added by
 				// OpenSshTunnel.
