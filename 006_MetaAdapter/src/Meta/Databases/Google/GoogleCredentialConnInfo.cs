@@ -5,7 +5,7 @@
  */
 namespace Meta.Databases.Google;
 
-public class GoogleCredentialConnInfo
+public class GoogleCredentialConnInfo : Util.Json.IToReport
 {
 	#region properties
 
@@ -13,7 +13,7 @@ public class GoogleCredentialConnInfo
 	[System.ComponentModel.DataAnnotations.Display(Name = "Credential type")]
 	public GoogleCredentialType Type { get; set; }
 
-	[Util.Json.Attributes.ToReport]
+	[Util.Json.Attributes.ToReport(false)]
 	[System.Text.Json.Serialization.JsonPropertyName("JsonCredential")]
 	[System.ComponentModel.DataAnnotations.Display(Name = "JSON credential", Description = "JSON with the credentials for connecting.")]
 	public string Json { get; set; }
