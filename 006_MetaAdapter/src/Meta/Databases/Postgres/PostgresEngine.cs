@@ -287,7 +287,7 @@ public class PostgresEngine() : BaseEngine
 			return "NULL";
 		return dataType.Type switch
 		{
-			BIT => $"cast({System.Convert.ToInt32(value)}'",
+			BIT => $"cast({System.Convert.ToInt32(value)} as boolean)",
 			ARRAY => $"{ConvertArray(value)}",
 			GUID => $"'{Util.Helper.ToGuid(value)}'",
 			BLOB => $"E'\\\\x" + System.Convert.ToHexString(Util.Helper.AsBytes(value)) + "'",
