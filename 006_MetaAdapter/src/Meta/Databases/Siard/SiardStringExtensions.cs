@@ -2,7 +2,7 @@
  * Encodes text for archive cells and decodes it back. A static table built once maps every code
  * point up to 0x9F to its replacement, and EncodeSiardValue walks the string through that table
  * while tracking spaces, so that leading, repeated and trailing blanks are written as character
- * references.
+ * escapes.
  */
 using System;
 using System.Linq;
@@ -17,8 +17,8 @@ namespace Meta.Databases.Siard
 	{
 		/// <summary>
 		/// Indexed directly by code point 0 to 0x9F; the constructor first fills it with identity
-		/// entries, then overwrites the control ranges and the quote, ampersand, apostrophe, angle
-		/// bracket and backslash characters.
+		/// entries, then overwrites the control ranges and the backslash; quote, ampersand,
+		/// apostrophe and angle brackets are left to the XML writer, which escapes them.
 		/// </summary>
 		static readonly string[] CharDictionary;
 
@@ -31,31 +31,26 @@ namespace Meta.Databases.Siard
 				CharDictionary[i] = new string((char)i, 1);
 			}
 
-			// Control codes 0x00 to 0x1F and 0x7F to 0x9F become # followed by two hex digits, so
-			// a tab (0x09) is stored as #09.
+			// Control codes 0x00 to 0x1F and 0x7F to 0x9F become \u00 followed by two hex digits, so
+			// a tab (0x09) is stored as \u0009.
 			for (var i = 0; i <= 0x1F; i++)
 			{
-				CharDictionary[i] = $"#{i:X2}";
+				CharDictionary[i] = $"\\u00{i:X2}";
 			}
 
 			for (var i = 0x7F; i <= 0x9F; i++)
 			{
-				CharDictionary[i] = $"#{i:X2}";
+				CharDictionary[i] = $"\\u00{i:X2}";
 			}
 
-			CharDictionary[0x22] = "#x22";
-			CharDictionary[0x26] = "#x26";
-			CharDictionary[0x27] = "#x27";
-			CharDictionary[0x3C] = "#x3C";
-			CharDictionary[0x3E] = "#x3E";
-			CharDictionary[0x5C] = "#x5C";
+			CharDictionary[0x5C] = "\\u005C";
 		}
 
 		public static StringBuilder EncodeSiardValue(this string value)
 		{
-			// Starting as true makes a leading space be written as a reference; lastBlankPos
+			// Starting as true makes a leading space be written as an escape; lastBlankPos
 			// remembers where the latest literal space went, so a trailing one can be swapped at
-			// the end. Example: "a  b " gives "a &#x20;b&#x20;".
+			// the end. Example: "a  b " gives "a \u0020b\u0020".
 			var lastCharIsBlank = true;
 			var lastBlankPos = -1;
 			StringBuilder sb = new(value.Length + 100);
@@ -72,7 +67,7 @@ namespace Meta.Databases.Siard
 
 				if (ch == 0x20 && lastCharIsBlank)
 				{
-					sb.Append("&#x20;");
+					sb.Append("\\u0020");
 					continue;
 				}
 
@@ -89,7 +84,7 @@ namespace Meta.Databases.Siard
 			if (!lastCharIsBlank || lastBlankPos <= 0) return sb;
 
 			sb.Remove(lastBlankPos, 1);
-			sb.Insert(lastBlankPos, "&#x20;");
+			sb.Insert(lastBlankPos, "\\u0020");
 
 			return sb;
 		}
@@ -124,7 +119,7 @@ namespace Meta.Databases.Siard
 		/// <summary>
 		/// Reverses the uppercase-X references shown and &amp;amp;, then applies Regex.Unescape.
 		/// Null stays null, and any exception, such as Regex.Unescape rejecting a dangling
-		/// backslash, yields an empty string.
+		/// backslash, yields the text as it stood before unescaping.
 		/// </summary>
 		public static string DecodeSiard(this string value)
         {
@@ -142,7 +137,7 @@ namespace Meta.Databases.Siard
 			}
 			catch { }
 
-			return string.Empty;
+			return value;
         }
 	}
 }
