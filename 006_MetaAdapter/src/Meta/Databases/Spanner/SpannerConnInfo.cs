@@ -23,7 +23,7 @@ using Util.Interfaces;
 
 namespace Meta.Databases.Spanner;
 
-[DebuggerDisplay("{DebuggerDisplay,nq}")]
+[DebuggerDisplay("{DebuggerDisplay(),nq}")]
 public record SpannerConnInfo : IImportStorage
 {
     private string _projectId;
