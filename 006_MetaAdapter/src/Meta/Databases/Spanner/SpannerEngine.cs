@@ -54,7 +54,7 @@ public class SpannerEngine : BaseEngine
             _ => defaultValue.Type switch
             {
                 DefaultValueType.None => null,
-                DefaultValueType.Guid => "GENERATE_UUID",
+                DefaultValueType.Guid => "GENERATE_UUID()",
                 DefaultValueType.LiteralString => SanitizedLiteralValue(defaultValue.LiteralString),
                 DefaultValueType.CurrentDate or DefaultValueType.CurrentTime
                      or DefaultValueType.CurrentDateTime or DefaultValueType.CurrentDateTimeUtc =>
