@@ -47,8 +47,8 @@ is_member_datareader 'DataReader',
 is_member_datawriter 'DataWriter', 
 is_deny_datareader 'DenyDataReader', 
 is_deny_datawriter 'DenyDataWriter' 
-FROM sys.sysusers AS dp
-INNER JOIN sys.database_role_members AS dm ON dm.member_principal_id = dp.uid
+FROM [{0}].sys.sysusers AS dp
+INNER JOIN [{0}].sys.database_role_members AS dm ON dm.member_principal_id = dp.uid
 GROUP BY
 dp.name,
 is_role_memberowner, 
@@ -58,7 +58,7 @@ is_member_ddladmin,
 is_member_datareader, 
 is_member_datawriter, 
 is_deny_datareader, 
-is_deny_datawriter;", dbName);
+is_deny_datawriter;", dbName.Replace("]", "]]"));
         }
         
         public string UserName => userName;
