@@ -251,11 +251,11 @@ namespace Meta.Engines
 					else if (new[] { ColumnType.DATETIME, ColumnType.DATETIME2_mssql }.Contains(columnType) &&
 					         Regex.IsMatch(value, @"^#\d+[/\-]\d{1,2}[/\-]\d{1,2} "))
 					{
-						// Splits on '/' if present, else '-', and rebuilds the literal as third
-						// part, first part and second part joined by dashes; the third part keeps
+						// Splits on '/' if present, else '-', and rebuilds the literal as first
+						// part, second part and third part joined by dashes; the third part keeps
 						// everything after the second separator.
 						var p = value.Trim('#').Split(value.Contains("/") ? '/' : '-');
-						o.LiteralString = $"{p[2]}-{p[0]}-{p[1]}";
+						o.LiteralString = $"{p[0]}-{p[1]}-{p[2]}";
 					}
 					else
 						o.LiteralString =
