@@ -412,7 +412,7 @@ namespace Meta.Engines
 					result = 
 						value is System.TimeSpan         ts ? ts
 						: value is System.TimeOnly        to ? System.TimeSpan.FromTicks(to.Ticks)
-						: value is System.DateOnly           ? System.TimeSpan.FromTicks(System.Convert.ToDateTime (value).Ticks)
+						: value is System.DateOnly        dd ? System.TimeSpan.FromTicks(dd.ToDateTime(System.TimeOnly.MinValue).Ticks)
 						: value is System.DateTime        d1 ? System.TimeSpan.FromTicks(d1.Ticks)
 						: value is System.DateTimeOffset dto ? System.TimeSpan.FromTicks(dto.UtcDateTime.Ticks)
 						: System.TimeSpan.TryParse(value.ToString(), out var sh) ? sh
