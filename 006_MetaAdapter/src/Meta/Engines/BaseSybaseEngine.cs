@@ -69,11 +69,11 @@ public abstract class BaseSybaseEngine : BaseEngine
 		// unrecognised defaults still carry their text.
 		result.LiteralString = value;
 		if     (value.StrEqAnyI("(getdate())" , "(date(today()))"        )) { result  .Type = DefaultValueType.CurrentDateTime; }
-		else if(value.StrEqI   ("getutcdate()"                           )) { result  .Type = DefaultValueType.CurrentDateTimeUtc; }
-		else if(value.StrEqAnyI("(suser_sname" , "(sessionstr(0,'%USER'))" )) { result  .Type = DefaultValueType.CurrentDateTime; }
+		else if(value.StrEqAnyI("getutcdate()" , "(getutcdate())"        )) { result  .Type = DefaultValueType.CurrentDateTimeUtc; }
+		else if(value.StrEqAnyI("(suser_sname" , "(sessionstr(0,'%USER'))" )) { result  .Type = DefaultValueType.User; }
 		else if(value .Equals    ("(user)"                               , StringComparison.OrdinalIgnoreCase)) { result  .Type = DefaultValueType.User; }
 		else if(value .Equals    ("(null)"                               , StringComparison.OrdinalIgnoreCase)) { result.Clear(); }
-		else if(value .ToLowerInvariant().Contains(    "newid")                                                ) { result.Clear(); }
+		else if(value .ToLowerInvariant().Contains(    "newid")                                                ) { result  .Type = DefaultValueType.Guid; }
 		else if(value .Equals    ("(newid())"                            , StringComparison.OrdinalIgnoreCase)) { result  .Type = DefaultValueType.Guid; }
 		return result;
 	}
@@ -108,7 +108,7 @@ public abstract class BaseSybaseEngine : BaseEngine
 				{
 					case ColumnType.DATE            : return          "'0001-01-01'";
 					case ColumnType.DATETIME        : return          "'1753-01-01'";
-					case ColumnType.SMALLDATETIME_mssql: return       "'1970-01-01'";
+					case ColumnType.SMALLDATETIME_mssql: return       "'1900-01-01'";
 					default                         : return        string.Empty;
 				}
 			case DefaultValueType.Guid              : return                "(newid())";
