@@ -97,9 +97,8 @@ namespace Meta.Engines
 			// Unlike the other engines, this does not call base.Escape; a null value returns null,
 			// as the NotNullIfNotNull attribute states.
 			return value?
-				.ReplaceSimple(@"'", string.Empty)
-				.ReplaceSimple(@"'''", @"''""")
-				.ReplaceSimple(@"\", @"\\");
+				.ReplaceSimple(@"\", @"\\")
+				.ReplaceSimple(@"'", @"\'");
 		}
 		#endregion
 
