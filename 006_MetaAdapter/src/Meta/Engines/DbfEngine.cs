@@ -4,7 +4,7 @@
  * dispatches: it lowercases attributes.Version and hands the column to Xbs, Clipper or CalPoly.
  * Each variant builds a fresh ColumnDataType for the DBF type, sets a type with a fixed or capped
  * precision and scale, and marks a result whose Format is Unknown as ColumnType.Unknown. The
- * variants mostly agree but differ in how they store 64-bit integers, dates, binary and long text,
+ * variants mostly agree but differ in how they store dates, binary and long text,
  * and in which source types they leave unchanged.
  */
 using Meta.Extensions;
@@ -188,8 +188,8 @@ public class DbfEngine : BaseEngine
     }
 
     /// <summary>
-    /// This variant differs from Xbs and CalPoly in several places. I8 and UI8 fold into I4(4) with
-    /// the smaller integers, while I4 itself is not listed and keeps its carried-over form.
+    /// This variant differs from Xbs and CalPoly in several places. I8 and UI8 become DECIMAL(20,0)
+    /// as in the other variants, while I4 itself is not listed and keeps its carried-over form.
     /// Character types other than VARCHAR keep their precision rather than being capped. DATE,
     /// TIMESTAMP, FLOAT and DOUBLE are left as they came.
     /// </summary>
@@ -199,9 +199,15 @@ public class DbfEngine : BaseEngine
 
         switch (a.ColumnType)
         {
-            case ColumnType.UI1 or ColumnType.I1 or ColumnType.I2 or ColumnType.UI2 or ColumnType.I3 or ColumnType.UI3 or ColumnType.UI4 or ColumnType.I8 or ColumnType.UI8 or ColumnType.YEAR:
+            case ColumnType.UI1 or ColumnType.I1 or ColumnType.I2 or ColumnType.UI2 or ColumnType.I3 or ColumnType.UI3 or ColumnType.UI4 or ColumnType.YEAR:
                 dataType.ColumnType = ColumnType.I4;
                 dataType.Precision = 4;
+                dataType.Scale = 0;
+                break;
+
+            case ColumnType.I8 or ColumnType.UI8:
+                dataType.ColumnType = ColumnType.DECIMAL;
+                dataType.Precision = 20;
                 dataType.Scale = 0;
                 break;
 
