@@ -20,14 +20,14 @@ public class ExcelEngine : BaseEngine
     public override int MaxIdentifierLength => 255;
 
     /// <summary>
-    /// Row limits per file format: 1048576 for Xlsx, and 65360 for Xls and for any other
+    /// Row limits per file format: 1048576 for Xlsx, and 65536 for Xls and for any other
     /// ExcelVersion.
     /// </summary>
     public static int MaxRowCount(ExcelVersion version) => version switch
     {
         ExcelVersion.Xlsx => 1048576,
-        ExcelVersion.Xls => 65360,
-        _ => 65360
+        ExcelVersion.Xls => 65536,
+        _ => 65536
     };
 
     /// <summary>
