@@ -237,8 +237,8 @@ public abstract class FabricEngine : SqlServerEngine
 				break;
 			case ColumnType.VARBINARY:
 				// On the Warehouse a VARBINARY longer than 8000 becomes VARBINARYMAX; in every
-				// other case the precision is set to 8000 whatever the source length, so
-				// VARBINARY(16) becomes VARBINARY(8000).
+				// other case the precision is passed to PrecisionLimit with 8000 as the upper
+				// bound, so VARBINARY(16) keeps its length.
 				if(this.Type == EngineType.FabricWarehouse && columnDataType.PrecisionIsLarger(8000))
 				{
 					columnDataType.ColumnType = ColumnType.VARBINARYMAX_mssql;
@@ -246,7 +246,7 @@ public abstract class FabricEngine : SqlServerEngine
 				}
 				else
 				{
-					columnDataType.Precision = 8000;
+					columnDataType.PrecisionLimit(0, 8000, 8000);
 					columnDataType.ClearScale();
 				}
 				break;
