@@ -46,7 +46,7 @@ public class FirebirdEngine : BaseEngine
 		value = Util.Helper.TrimWrappingSingleQuotes(value).ToLowerInvariant();
 		defaultValue.Type = value switch
 		{
-			"current_date" => DefaultValueType.CurrentDateTime,
+			"current_date" => DefaultValueType.CurrentDate,
 			"current_time" => DefaultValueType.CurrentTime,
 			"current_timestamp" => DefaultValueType.CurrentDateTime,
 			"now" => DefaultValueType.CurrentDateTime,
