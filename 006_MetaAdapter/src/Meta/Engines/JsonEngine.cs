@@ -137,7 +137,7 @@ namespace Meta.Engines
             return dataType.Type switch
             {
                 ColumnType.DOUBLE => System.Convert.ToDouble(value).ToString(System.Globalization.CultureInfo.InvariantCulture),
-                ColumnType.NTEXT => value is DateTime x ? @"""" + x.DbDateTime(false) + @"""" : @"""" + value + @"""",
+                ColumnType.NTEXT => value is DateTime x ? @"""" + x.DbDateTime(false) + @"""" : @"""" + System.Text.Json.JsonEncodedText.Encode(value.ToString()!, System.Text.Encodings.Web.JavaScriptEncoder.UnsafeRelaxedJsonEscaping) + @"""",
                 ColumnType.BOOLEAN => value.ToString()?.ToLowerInvariant(),
                 _ => throw new System.Runtime.CompilerServices.SwitchExpressionException(dataType.Type),
             };
