@@ -211,6 +211,7 @@ namespace Meta.Engines
                 case ColumnType.VARBIT:
                     c.ColumnType = ColumnType.BINARY;
                     c.Precision = (dataType.Precision / 8) + 1;
+                    c = SanitizedDataType(c, attributes);
                     break;
             }
 
