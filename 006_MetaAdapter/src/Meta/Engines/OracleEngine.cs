@@ -367,7 +367,7 @@ public class OracleEngine : BaseEngine
 				var precision = dataType.Type == ColumnType.DATETIME ? 0 : 7;
 				if (value is TimeSpan ods)
 				{
-					return "TO_TIMESTAMP('" + ods.ToSqlTime(precision) + "','HH24:MI:SS.FF" + precision + "')";
+					return "TO_TIMESTAMP('" + ods.ToSqlTime(precision) + "','HH24:MI:SS." + (precision > 0 ? "FF" + precision : "FF") + "')";
 				}
 				else
 				{
@@ -389,14 +389,14 @@ public class OracleEngine : BaseEngine
 			case ColumnType.GEOMETRY:
 				return
 					$"Sdo_Geometry('{value}',NULL)";
-			// Both string families go through WrapLongSqlString and differ only in the prefix put
-			// before each chunk.
+			// Both string families go through WrapLongSqlString with the same prefix put before
+			// each chunk.
 			case ColumnType.VARCHAR:
 			case ColumnType.TEXT:
 				return WrapLongSqlString(value, "N", dataType, notNull);
 			case ColumnType.NVARCHAR:
 			case ColumnType.NTEXT:
-				return WrapLongSqlString(value, "N'", dataType, notNull);
+				return WrapLongSqlString(value, "N", dataType, notNull);
 			case ColumnType.BLOB:
 				var blobStr = base.SqlValue(dataType, notNull, value);
 				// The allowance of 2 covers the literal's opening and closing quote; with the
@@ -419,22 +419,22 @@ public class OracleEngine : BaseEngine
 		switch (value)
 		{
 			case float f when float.IsNaN(f):
-				floatStr = tsqlNum + "_NAN'";
+				floatStr = tsqlNum + "_NAN";
 				break;
 			case float f when float.IsPositiveInfinity(f):
-				floatStr = tsqlNum + "_INFINITY'";
+				floatStr = tsqlNum + "_INFINITY";
 				break;
 			case float f when float.IsNegativeInfinity(f):
-				floatStr = tsqlNum + "_INFINITY'";
+				floatStr = "-" + tsqlNum + "_INFINITY";
 				break;
 			case double d when double.IsNaN(d):
-				floatStr = tsqlNum + "_NAN'";
+				floatStr = tsqlNum + "_NAN";
 				break;
 			case double d when double.IsPositiveInfinity(d):
-				floatStr = tsqlNum + "_INFINITY'";
+				floatStr = tsqlNum + "_INFINITY";
 				break;
 			case double d when double.IsNegativeInfinity(d):
-				floatStr = tsqlNum + "_INFINITY'";
+				floatStr = "-" + tsqlNum + "_INFINITY";
 				break;
 			default:
 				floatStr = null;
@@ -479,7 +479,7 @@ public class OracleEngine : BaseEngine
 						// If parsing throws, the error is only logged, and control falls through
 						// to SanitizedLiteralValue, so a bad date default still yields a literal.
 						var date = dateStr.ParseDbDateTime();
-						dateStr = columnType == ColumnType.TIMESTAMP ? $"TO_TIMESTAMP({date.ToSqlDateTime(0, 1, 9999)},'YYYY-MM-DD HH24:MI:SS')" : $"TO_TIMESTAMP({date.ToSqlDateTime(0, 1, 9999)},'YYYY-MM-DD HH24:MI:SS')";
+						dateStr = columnType == ColumnType.TIMESTAMP ? $"TO_TIMESTAMP('{date.ToSqlDateTime(0, 1, 9999)}','YYYY-MM-DD HH24:MI:SS')" : $"TO_TIMESTAMP('{date.ToSqlDateTime(0, 1, 9999)}','YYYY-MM-DD HH24:MI:SS')";
 						return dateStr;
 					}
 					catch (Exception ex)
@@ -550,7 +550,7 @@ public class OracleEngine : BaseEngine
 		{
 			defVal.Type = DefaultValueType.CurrentDateTime;
 		}
-		else if (value.Equals("SYS_GUID", StringComparison.OrdinalIgnoreCase))
+		else if (value.StrEqAnyI(["SYS_GUID", "SYS_GUID()"]))
 		{
 			defVal.Type = DefaultValueType.Guid;
 		}
@@ -598,7 +598,7 @@ public class OracleEngine : BaseEngine
 	/// <summary>
 	/// Literals of up to 802 characters (800 of content plus quotes) are returned whole. Longer
 	/// ones lose their outer quotes and are cut into 800-character pieces, each written as
-	/// prefix('...') and joined with ||. For example, a 1702-character literal has end = 1701,
+	/// prefix'...' and joined with ||. For example, a 1702-character literal has end = 1701,
 	/// giving pieces 1–800, 801–1600 and 1601–1700.
 	/// </summary>
 	private string WrapLongSqlString(object? value, string prefix, SimpleDataType dataType, bool notNull)
@@ -621,7 +621,7 @@ public class OracleEngine : BaseEngine
 			if (start > 1)
 				sb.Append(" || ");
 			next = Math.Min(start + 800, end);
-			sb.Append(prefix).Append("('").Append(sqlStr.AsSpan(start, next - start)).Append("')");
+			sb.Append(prefix).Append('\'').Append(sqlStr.AsSpan(start, next - start)).Append('\'');
 		}
 
 		return sb.ToString();
