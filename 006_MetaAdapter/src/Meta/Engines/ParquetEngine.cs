@@ -384,7 +384,7 @@ namespace Meta.Engines
                 ColumnType.TIMESPAN     => value switch {
                                                 TimeSpan ts       => ts,
                                                 TimeOnly to       => TimeSpan.FromTicks(to.Ticks),
-                                                DateOnly d        => TimeSpan.FromTicks(Convert.ToDateTime(value).Ticks),
+                                                DateOnly d        => TimeSpan.FromTicks(d.ToDateTime(TimeOnly.MinValue).Ticks),
                                                 DateTime dt       => TimeSpan.FromTicks(dt.Ticks),
                                                 DateTimeOffset tz => TimeSpan.FromTicks(tz.UtcDateTime.Ticks),
                                                 _                 => TimeSpan.TryParse(value.ToString(), out var t) ? t : null,
