@@ -203,9 +203,12 @@ namespace Meta.Engines {
                     t.ColumnType = ColumnType.BINARY;
                     // The bit count is turned into whole bytes by rounding up, e.g. VARBIT(20)
                     // gives 20 / 8.0 = 2.5, so 3; the recursive call then runs the BINARY branch
-                    // on this value.
+                    // on this value and the byte length is set again afterwards.
                     t.Precision = (int)Math.Ceiling(t.Precision / 8.0);
+                    int byteLength = t.Precision;
                     t = SanitizedDataType(t, attributes);
+                    if (byteLength > 0)
+                        t.Precision = byteLength;
                     break;
             }
             if (t.Format == Meta.Model.DataTypeSizeFormat.Unknown)
