@@ -87,7 +87,7 @@ namespace Meta.Engines {
                     // -2 is raised to 0.
                     t.SetSizes(dataType.Precision, dataType.Scale);
                     t.PrecisionLimit(1, 38);
-                    t.ScaleLimit(0, dataType.Precision); // Supposedly the scale must be less or equal to precision.
+                    t.ScaleLimit(0, t.Precision); // Supposedly the scale must be less or equal to precision.
                     break;
                     
                 case ColumnType.MONEY_FRAC4:
