@@ -514,7 +514,7 @@ public class SqlServerEngine : BaseEngine
                 DATE => "('00010101')",
                 DATETIME2_mssql => "('00010101')",
                 DATETIME => "('18000101 00:00:00.000')",
-                SMALLDATETIME_mssql => "('18000101')",
+                SMALLDATETIME_mssql => "('19000101')",
                 _ => string.Empty, 
             },
             DefaultValueType.Guid => "newid()",
