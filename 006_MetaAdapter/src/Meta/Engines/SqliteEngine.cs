@@ -173,11 +173,11 @@ public class SqliteEngine : BaseEngine
         {
             if (value.ContainsSimple("'now', 'utc'"))
             {
-                result.Type = value.ContainsSimple("'subsec'") ? DefaultValueType.CurrentDateTime : DefaultValueType.CurrentDateTimeUtc;
+                result.Type = DefaultValueType.CurrentDateTimeUtc;
             }
             else if (value.ContainsSimple("'now', 'localtime'"))
             {
-                result.Type = DefaultValueType.CurrentDate;
+                result.Type = DefaultValueType.CurrentDateTime;
             }
             else if (value.ContainsSimple("'unixepoch'"))
             {
