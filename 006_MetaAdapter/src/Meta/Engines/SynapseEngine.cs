@@ -9,6 +9,7 @@
  */
 using System;
 using System.Collections.Frozen;
+using System.Globalization;
 using System.Linq;
 using Meta.Interfaces;
 using Util.Extensions;
@@ -293,6 +294,7 @@ public class SynapseEngine : SqlServerEngine
     [
         ColumnType.VARCHARMAX_mssql,
         ColumnType.VARBINARYMAX_mssql,
+        ColumnType.NVARCHARMAX_mssql,
         ColumnType.GEOMETRY,
         ColumnType.IMAGE_mssql,
     ]);
@@ -311,7 +313,7 @@ public class SynapseEngine : SqlServerEngine
         var value = defaultValue.LiteralString;
         // A DATE or DATETIME2 literal of 10 or 12 characters that starts with a quote is returned
         // as is. Otherwise the default's Type decides. Quoted text that begins with ' or N' and
-        // ends with ' is kept. Text that decimal.TryParse accepts in the current culture is kept
+        // ends with ' is kept. Text that decimal.TryParse accepts in the invariant culture is kept
         // as a number. Anything else gives null, so N'abc' and 42.5 survive while abc becomes
         // null. MinDate picks the matching minimum-date constant for DATE, DATETIME2, DATETIME or
         // SMALLDATETIME, and null for other columns.
@@ -334,7 +336,7 @@ public class SynapseEngine : SqlServerEngine
                     DefaultValueType.Manual => value.EndsWithSimple("'") && (value.StartsWithSimple("'") || value.StartsWithSimple("N'"))
                         ? // if quoted
                         value
-                        : decimal.TryParse(value, out _)
+                        : decimal.TryParse(value, NumberStyles.Number, CultureInfo.InvariantCulture, out _)
                             ? value // if number
                             : null,
 
