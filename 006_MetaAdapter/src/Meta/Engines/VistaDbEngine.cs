@@ -96,8 +96,8 @@ public class VistaDbEngine : BaseEngine
 
 			case ColumnType.TIMESTAMP_BIN:
 			{
-				// The type changes to I4, but the sizes are kept rather than cleared.
-				result.ColumnType = ColumnType.I4;
+				// The type changes to I8, but the sizes are kept rather than cleared.
+				result.ColumnType = ColumnType.I8;
 				break;
 			}
 
@@ -264,11 +264,16 @@ public class VistaDbEngine : BaseEngine
 		{
 			case ColumnType.FLOAT:
 			{
-				// The value must be boxed as a double; another boxed type makes the cast throw.
-				// Going through decimal gives plain digits with an invariant decimal point, so
-				// 1E-05 prints as 0.00001.
-				decimal f = (decimal)(double)value;
-				return f.ToString(CultureInfo.InvariantCulture);
+				// Any numeric boxed type is converted to double. Within decimal range, going through
+				// decimal gives plain digits with an invariant decimal point, so 1E-05 prints as
+				// 0.00001; other values use the round-trip double format.
+				double d = Convert.ToDouble(value, CultureInfo.InvariantCulture);
+				if (Math.Abs(d) < (double)decimal.MaxValue)
+				{
+					decimal f = (decimal)d;
+					return f.ToString(CultureInfo.InvariantCulture);
+				}
+				return d.ToString("R", CultureInfo.InvariantCulture);
 			}
 			
 			case ColumnType.BINARY:
