@@ -114,6 +114,7 @@ public static class ColumnTypeExtensions
             ColumnType.DATE
             , ColumnType.DATETIME
             , ColumnType.DATETIME2_mssql
+            , ColumnType.SMALLDATETIME_mssql
             , ColumnType.TIMESTAMP
             , ColumnType.TIMESTAMP_WITH_TZ
         }.ToFrozenSet();
@@ -148,6 +149,7 @@ public static class ColumnTypeExtensions
             , ColumnType.TINYBLOB_mysql
             , ColumnType.MEDIUMBLOB_mysql
             , ColumnType.LONGBLOB_mysql
+            , ColumnType.IMAGE_mssql
         }.ToFrozenSet();
 
     /// <summary>
@@ -260,7 +262,7 @@ public static class ColumnTypeExtensions
         ColumnType.LONG_RAW_ora => typeof(byte[]),
         ColumnType.GUID => typeof(Guid),
         ColumnType.HIERARCHYID => typeof(Microsoft.SqlServer.Types.SqlHierarchyId),
-        ColumnType.GEOGRAPHY => typeof(Microsoft.SqlServer.Types.SqlGeometry),
+        ColumnType.GEOGRAPHY => typeof(Microsoft.SqlServer.Types.SqlGeography),
         ColumnType.GEOMETRY => typeof(Microsoft.SqlServer.Types.SqlGeometry),
         ColumnType.ARRAY => typeof(object[]),
         ColumnType.ENUM => typeof(object[]),
