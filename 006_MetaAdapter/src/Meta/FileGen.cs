@@ -100,10 +100,11 @@ public class FileGen : DataGenerator
         }
         else
         {
-            // currentIndex never wraps, so once the last line has been returned the next call
-            // throws ArgumentOutOfRangeException.
+            // currentIndex wraps to 0 after the last line, so the lines repeat in order.
             string atLoc = lines[currentIndex];
             currentIndex++;
+            if (currentIndex >= LineCount())
+                currentIndex = 0;
             return atLoc;
         }
     }
