@@ -274,12 +274,17 @@ public abstract partial class Storage : IStorage, IConnValidation, IDisposable
         await stream.FlushAsync();
       }
 
-      await task;
-
-      if (writeStream is not null)
+      try
       {
-        await writeStream.FlushAsync();
-        await writeStream.DisposeAsync();
+        await task;
+
+        if (writeStream is not null)
+          await writeStream.FlushAsync();
+      }
+      finally
+      {
+        if (writeStream is not null)
+          await writeStream.DisposeAsync();
       }
     }
     catch (Exception ex)
