@@ -113,16 +113,12 @@ public sealed class FullyQualifiedName : IComparable, IEquatable<FullyQualifiedN
     private System.Type GetItemType() => typeof(FullyQualifiedName);
 
     /// <summary>
-    /// Unquoted parts are upper-cased before hashing, so unquoted "orders" and "ORDERS" hash alike.
-    /// Quoted parts hash with their exact case.
+    /// Every part is upper-cased before hashing, quoted or not, since a quoted part can equal an
+    /// unquoted one; so "orders" and "ORDERS" hash alike.
     /// </summary>
     public override int GetHashCode()
     {
-        string key3 = (Parent3Quoted) ? (Parent3) : (Parent3.ToUpperInvariant());
-        string key2 = (Parent2Quoted) ? (Parent2) : (Parent2.ToUpperInvariant());
-        string key = (ParentQuoted) ? (Parent) : (Parent.ToUpperInvariant());
-        string keyName = (NameQuoted) ? (Name) : (Name.ToUpperInvariant());
-        return HashCode.Combine(key3, key2, key, keyName);
+        return HashCode.Combine(Parent3.ToUpperInvariant(), Parent2.ToUpperInvariant(), Parent.ToUpperInvariant(), Name.ToUpperInvariant());
     }
 
     public string Parent3 { get => this.fParent3; init => this.fParent3 = value; }
@@ -153,7 +149,7 @@ public sealed class FullyQualifiedName : IComparable, IEquatable<FullyQualifiedN
     };
 
     /// <summary>
-    /// Orders part by part from Parent3 to Name, and the first part whose text differs ordinally
+    /// Orders part by part from Parent3 to Name, and the first part that compares unequal
     /// decides. That part compares ordinally when either side flags it and ignores case otherwise.
     /// Unquoted "dbo.A" against "dbo.b" reaches Name and compares "A" with "b" ignoring case, which
     /// gives a negative result.
@@ -161,9 +157,9 @@ public sealed class FullyQualifiedName : IComparable, IEquatable<FullyQualifiedN
     public int CompareTo(FullyQualifiedName other)
     {
         if (other == (FullyQualifiedName)null) { return 1; }
-        if (this.Parent3 != other.Parent3) { return string.Compare(Parent3, other.Parent3, (Parent3Quoted || other.Parent3Quoted) ? (StringComparison.Ordinal) : (StringComparison.OrdinalIgnoreCase)); }
-        if (this.Parent2 != other.Parent2) { return string.Compare(Parent2, other.Parent2, (Parent2Quoted || other.Parent2Quoted) ? (StringComparison.Ordinal) : (StringComparison.OrdinalIgnoreCase)); }
-        if (this.Parent != other.Parent) { return string.Compare(Parent, other.Parent, (ParentQuoted || other.ParentQuoted) ? (StringComparison.Ordinal) : (StringComparison.OrdinalIgnoreCase)); }
+        if (this.Parent3 != other.Parent3) { int c = string.Compare(Parent3, other.Parent3, (Parent3Quoted || other.Parent3Quoted) ? (StringComparison.Ordinal) : (StringComparison.OrdinalIgnoreCase)); if (c != 0) { return c; } }
+        if (this.Parent2 != other.Parent2) { int c = string.Compare(Parent2, other.Parent2, (Parent2Quoted || other.Parent2Quoted) ? (StringComparison.Ordinal) : (StringComparison.OrdinalIgnoreCase)); if (c != 0) { return c; } }
+        if (this.Parent != other.Parent) { int c = string.Compare(Parent, other.Parent, (ParentQuoted || other.ParentQuoted) ? (StringComparison.Ordinal) : (StringComparison.OrdinalIgnoreCase)); if (c != 0) { return c; } }
         return string.Compare(Name, other.Name, (NameQuoted || other.NameQuoted) ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase);
     }
 
@@ -181,7 +177,11 @@ public sealed class FullyQualifiedName : IComparable, IEquatable<FullyQualifiedN
             Parent3 = Parent2,
             Parent2 = Parent,
             Parent = Name,
-            Name = child
+            Name = child,
+            Parent3Quoted = Parent2Quoted,
+            Parent2Quoted = ParentQuoted,
+            ParentQuoted = NameQuoted,
+            NameQuoted = false
         };
         return newName;
     }
@@ -418,7 +418,7 @@ public sealed class FullyQualifiedName : IComparable, IEquatable<FullyQualifiedN
                     // Doing quoted searching
                     isQuoted = true;
                     // Steps past the opening delimiter.
-                    pos++;
+                    pos = pEnclosingIdentifier + 1;
                     if (pos < expandedName.Length)
                     {
                         // A closing delimiter followed by another one is escaped, so the search
