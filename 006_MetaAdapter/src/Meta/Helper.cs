@@ -220,6 +220,10 @@ namespace Meta
 		/// <returns>Name mapped to target database</returns>
 		public static QualifiedName? SchemaMappedName( QualifiedName? name , IDatabase source , IDatabase target , string? schemaRules , string? tableRules = null , string? columnRules = null )
 		{
+			// A null name returns null.
+			if ( name == null )
+				return null;
+
 			// interpolate special strings like {db} that can be used in transformation rules
 			schemaRules = Interpolate( schemaRules , source , name );
 			tableRules = Interpolate( tableRules , source , name );
@@ -292,7 +296,7 @@ namespace Meta
 				{
 					// Digits are gathered from a fixed offset in the value. If there are none,
 					// TryParse fails and truncate falls back to 0.
-					var index = 16;
+					var index = 9;
 					var number = string.Empty;
 
 					// shift from pattern
@@ -333,7 +337,7 @@ namespace Meta
 					{
 						// This is a prefix rule; for example, tmp_*=stage_ turns tmp_orders into
 						// stage_orders.
-						name = name.ReplaceSimple( left.RemoveLast() , right );
+						name = right + name.Substring( left.RemoveLast().Length );
 						break;
 					}
 
@@ -343,7 +347,7 @@ namespace Meta
 					{
 						// This is a suffix rule; for example, *_old=_arch turns orders_old into
 						// orders_arch.
-						name = name.ReplaceSimple( left.Substring( 1 ) , right );
+						name = name.Substring( 0 , name.Length - left.Substring( 1 ).Length ) + right;
 						break;
 					}
 
