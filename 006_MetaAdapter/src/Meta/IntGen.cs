@@ -31,9 +31,9 @@ namespace Meta
 		/// <returns>Value</returns>
 		public override object GetValue( )
 		{
-			// Every case returns the boxed result of RandomGenerator.Next, so the value's runtime
-			// type comes from Next rather than from the column type. Types not listed throw an
-			// exception.
+			// Every case returns the boxed result of RandomGenerator.Next, or of NextInt64 for UI4,
+			// I8 and UI8, so the value's runtime type comes from that call rather than from the
+			// column type. Types not listed throw an exception.
 			switch ( Column.DataType.ColumnType )
 			{
 				case ColumnType.UI1:
@@ -60,13 +60,13 @@ namespace Meta
 					return RandomGenerator.Next( (int) ( Math.Pow( 2 , 31 ) - 1 ) );
 
 				case ColumnType.UI4:
-					return RandomGenerator.Next( (int) ( Math.Pow( 2 , 32 ) - 1 ) );
+					return RandomGenerator.NextInt64( (long) ( Math.Pow( 2 , 32 ) - 1 ) );
 
 				case ColumnType.I8:
-					return RandomGenerator.Next( (int) ( Math.Pow( 2 , 32 ) - 1 ) );
+					return RandomGenerator.NextInt64( (long) ( Math.Pow( 2 , 32 ) - 1 ) );
 
 				case ColumnType.UI8:
-					return RandomGenerator.Next( (int) ( Math.Pow( 2 , 32 ) - 1 ) );
+					return RandomGenerator.NextInt64( (long) ( Math.Pow( 2 , 32 ) - 1 ) );
 
 				case ColumnType.BIT:
 					return RandomGenerator.Next( 2 );
