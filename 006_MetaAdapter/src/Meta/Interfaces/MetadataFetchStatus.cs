@@ -41,7 +41,7 @@ public class MetadataFetchStatus {
         db,
         MetadataFetchStage.Table,
         null,
-        isDone ? 0 : 100,
+        isDone ? 100 : 0,
         100
     ) {
         // Must follow the chained constructor, which sets Done to false.
