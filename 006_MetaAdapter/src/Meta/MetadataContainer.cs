@@ -165,18 +165,18 @@ namespace Meta {
 		public void RemoveTable(QualifiedName tableName) {
 			if (tableName == null)
 				return;
-			// Each key is rebuilt exactly as in AddTable; TryRemove ignores absent keys, so
-			// removing an unknown name changes nothing.
+			// Each key is rebuilt exactly as in AddTable; a lookup entry is removed only while it
+			// still maps to this primary key, so removing an unknown name changes nothing.
 			var key = GetObjectHash(tableName);
 			tableDict.TryRemove(key, out _);
 			var key1 = GetObjectFindKey(tableName, IdentifierComparisonMode.AlwaysInsensitive);
-			tableFindByQualifiedNameDict.TryRemove(key1, out _);
+			tableFindByQualifiedNameDict.TryRemove(new KeyValuePair<ulong, ulong>(key1, key));
 			var key2 = GetObjectFindKey(tableName.WithoutParent(), IdentifierComparisonMode.AlwaysInsensitive);
-			tableFindByWithoutParentDict.TryRemove(key2, out _);
+			tableFindByWithoutParentDict.TryRemove(new KeyValuePair<ulong, ulong>(key2, key));
 			var key3 = GetObjectHash(tableName.WithoutUnderscores());
-			tableFindByWithoutUnderscoresDict.TryRemove(key3, out _);
+			tableFindByWithoutUnderscoresDict.TryRemove(new KeyValuePair<ulong, ulong>(key3, key));
 			var key4 = GetObjectFindKey(tableName.WithoutUnderscores(), IdentifierComparisonMode.AlwaysInsensitive);
-			tableFindByWithoutUnderscoresInsensitiveDict.TryRemove(key4, out _);
+			tableFindByWithoutUnderscoresInsensitiveDict.TryRemove(new KeyValuePair<ulong, ulong>(key4, key));
 		}
 
 		public void ClearTables() {
