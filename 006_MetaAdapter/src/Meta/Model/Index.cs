@@ -133,6 +133,7 @@ namespace Meta.Model
 			if (!columns.TryAdd(newColumn, indexColumn))
 			{
 				_ = Util.Helper.DebugLog("NULL column Name !", $"AddOrUpdateColumn: Name is NULL for [{indexColumn.Name}.{Name}].");
+				indexColumn = columns[newColumn];
 			}
 			else
 			{
