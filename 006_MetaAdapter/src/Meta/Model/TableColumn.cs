@@ -1132,9 +1132,11 @@ public abstract class TableColumn
         // only after the names match, and each mismatch returns at once.
         if (Name.EqualsSimple(wrkColumn.Name) == false) { return false; }
 
-        // Data types are compared by reference. Two columns pass this step only when they share
-        // one ColumnDataType instance, so separately built but identical types return false.
-        if (ReferenceEquals(DataType, wrkColumn.DataType) == false) { return false; }
+        // Data types are compared by value. Two columns pass this step when their enumerated type,
+        // precision and scale all match, even if the ColumnDataType instances differ.
+        if (DataType.ColumnType != wrkColumn.DataType.ColumnType
+            || DataType.Precision != wrkColumn.DataType.Precision
+            || DataType.Scale != wrkColumn.DataType.Scale) { return false; }
         // Defaults are also compared by reference, and only when includeDefault is true. Two null
         // Defaults count as the same.
         if (includeDefault && ReferenceEquals(Default, wrkColumn.Default) == false) { return false; }
