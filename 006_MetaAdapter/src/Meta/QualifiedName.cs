@@ -341,10 +341,12 @@ public sealed class QualifiedName : IComparable, IEquatable<QualifiedName>
     }
 
     /// <summary>
-    /// Two names are equal when their cached hash values match, so quoting and FilePath never
+    /// Two names are equal when their alias and four parts match, so quoting and FilePath never
     /// affect the result.
     /// </summary>
-    public bool Equals(QualifiedName? b) => b != null && GetHashCode() == b.GetHashCode();
+    public bool Equals(QualifiedName? b) => b != null && GetHashCode() == b.GetHashCode() &&
+        DatabaseAlias == b.DatabaseAlias && Parent3 == b.Parent3 && Parent2 == b.Parent2 &&
+        Parent == b.Parent && Name == b.Name;
 
     
 
@@ -475,10 +477,10 @@ public sealed class QualifiedName : IComparable, IEquatable<QualifiedName>
             // "ORDER" and becomes "[Order]".
             var isReserved = reservedWords.Contains(item.ToUpperInvariant());
             // Parts for which IsNstDescriptor holds stay bare even when unsuitable or reserved.
-            // Other parts are wrapped without escaping, for example "my table" becomes "[my
+            // Other parts are wrapped through AlwaysDelimited, for example "my table" becomes "[my
             // table]".
             if (!item.IsNstDescriptor() && (!IsSuitable(item) || isReserved))
-                return $"{openingDelimiter}{item}{closingDelimiter}";
+                return AlwaysDelimited(item, openingDelimiter, closingDelimiter);
 
             return item;
         }
@@ -522,9 +524,9 @@ public sealed class QualifiedName : IComparable, IEquatable<QualifiedName>
         if (!HasDelimiters(name, openingDelimiter, closingDelimiter)) 
             return CreatedFromQuotedParts([name], [false]);
         
-        // Removes only the outer delimiters and marks the Name quoted; doubled closers inside are
-        // kept exactly as they are.
-        return new QualifiedName(name[1..^1], true);
+        // Removes the outer delimiters and marks the Name quoted; doubled closers inside are
+        // turned back into single ones.
+        return new QualifiedName(name[1..^1].Replace(new string(closingDelimiter, 2), new string(closingDelimiter, 1)), true);
         
     }
     /// <summary>
@@ -641,7 +643,7 @@ public sealed class QualifiedName : IComparable, IEquatable<QualifiedName>
             if (delimitedStart > -1 && (dotPosition == -1 || delimitedStart < dotPosition))
             {
                 useDelimiters = true;
-                cutterPosition++; // skip past the opening delimiter..
+                cutterPosition = delimitedStart + 1; // skip past the opening delimiter..
                 if (cutterPosition < expandedName.Length)
                 {
                     // Looks for the closing delimiter. A closer that is immediately followed by
