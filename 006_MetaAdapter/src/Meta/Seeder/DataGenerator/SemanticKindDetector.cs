@@ -1,6 +1,6 @@
 /*
- * Guesses a SemanticKind for a database column from its name alone. The name is lower-cased, split
- * into tokens and has one known pair of adjacent tokens merged. The result then goes through a
+ * Guesses a SemanticKind for a database column from its name alone. The name is split into tokens,
+ * lower-cased and has one known pair of adjacent tokens merged. The result then goes through a
  * fixed sequence of checks, and the first kind that matches is returned. A key matches either a
  * token or the whole name with separators removed, and a few rules need two tokens together.
  * Because the first match wins, moving a check changes the result for names that hit several
@@ -26,8 +26,8 @@ namespace Meta.Seeder.DataGenerator;
 public static class SemanticKindDetector
 {
     /// <summary>
-    /// Splits a lower-cased identifier into tokens at runs of non-alphanumeric
-    /// characters and at digit/letter boundaries.
+    /// Splits an identifier into tokens at runs of non-alphanumeric characters,
+    /// at case boundaries and at digit/letter boundaries.
     /// </summary>
     private static readonly Regex Tokenizer =
         new(
@@ -52,8 +52,9 @@ public static class SemanticKindDetector
         }
 
         // Tokenize once; the lookups below probe the token set and the joined name.
-        List<string> tokenList = Tokenizer.Split(columnName.ToLowerInvariant())
+        List<string> tokenList = Tokenizer.Split(columnName)
             .Where(t => t.Length > 0)
+            .Select(t => t.ToLowerInvariant())
             .ToList();
 
         // Re-join the first occurrence of a known pair of adjacent tokens into one token.
