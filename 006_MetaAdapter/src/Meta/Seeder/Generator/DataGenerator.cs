@@ -429,6 +429,11 @@ namespace Meta.Seeder.Generator
             db.FetchTables(false);
 
             await PrepareMetadataAsync(db);
+
+            foreach (var table in db.Tables)
+            {
+                _sourceTables[table.Name] = table;
+            }
         }
 
         /// <summary>
@@ -1802,9 +1807,11 @@ namespace Meta.Seeder.Generator
                             // result is then capped at the high date.
                             var genDate = lowDate.AddTicks(
                                 rng.NextInt64(
-                                    minOffsetDays > 0
-                                        ? minOffsetDays * 864_000_000_000L
-                                        : 0,
+                                    Math.Min(
+                                        minOffsetDays > 0
+                                            ? minOffsetDays * 864_000_000_000L
+                                            : 0,
+                                        totalTicksDate),
                                     totalTicksDate));
 
                             if (genDate > highDate)
@@ -1895,7 +1902,7 @@ namespace Meta.Seeder.Generator
                 // A missing lower date falls back to a fixed start date and a missing upper date
                 // to now; NextInt64's exclusive upper bound keeps every value below the upper
                 // date.
-                var lowDate = c.MinDate ?? new DateTime(1990, 1, 1);
+                var lowDate = GetMinDate(c) ?? new DateTime(1990, 1, 1);
                 var highDate = c.MaxDate ?? DateTime.Now;
                 var totalTicks = Math.Max(1, (highDate - lowDate).Ticks);
                 for (var i = 0; i < n; i++)
