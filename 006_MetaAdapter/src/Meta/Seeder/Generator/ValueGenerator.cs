@@ -398,25 +398,25 @@ public partial class ValueGenerator
 
     /// <summary>
     /// Builds an object with key "test" holding 10 random characters, a second key formed from
-    /// "test" plus 10 random characters, and an array whose single item is 5 random characters
-    /// written without quotes.
+    /// "test" plus 10 random characters, and an array whose single item is a quoted string of 5
+    /// random characters.
     /// </summary>
     private static string GetRandValue_JSON()
     {
         var err = GetRandValue_STRING(10, null);
         var c = GetRandValue_STRING(10, null);
         var e = GetRandValue_STRING(5, null);
-        return "{\"test\": \"" + err + "\", \"test" + c + "\": [" + e + "]}";
+        return "{\"test\": \"" + err + "\", \"test" + c + "\": [\"" + e + "\"]}";
     }
 
     /// <summary>
     /// Invariant culture keeps '.' as the decimal separator whatever the thread culture, because
-    /// commas separate the coordinates; x values fall in 0..180 and y values in 0..90.
+    /// commas separate the points; x values fall in 0..180 and y values in 0..90.
     /// </summary>
     private static string GetRandValue_GEOMETRY()
     {
         var rnd = Random.Shared;
-        return string.Create(CultureInfo.InvariantCulture, $"LINESTRING({rnd.NextDouble() * 180}, {rnd.NextDouble() * 90}, {rnd.NextDouble() * 180}, {rnd.NextDouble() * 90})");
+        return string.Create(CultureInfo.InvariantCulture, $"LINESTRING({rnd.NextDouble() * 180} {rnd.NextDouble() * 90}, {rnd.NextDouble() * 180} {rnd.NextDouble() * 90})");
     }
 
     /// <summary>
@@ -439,7 +439,7 @@ public partial class ValueGenerator
     private static string GetRandValue_BFILE()
     {
         var rnd = Random.Shared;
-        return $"FILEOPEN('{AddressesVanuatu[rnd.Next(AddressesVanuatu.Length)]}', {rnd.Next(1000, 9999)}, '{AddressesOtherSamples[rnd.Next(AddressesOtherSamples.Length)]}";
+        return $"FILEOPEN('{AddressesVanuatu[rnd.Next(AddressesVanuatu.Length)]}', {rnd.Next(1000, 9999)}, '{AddressesOtherSamples[rnd.Next(AddressesOtherSamples.Length)]}')";
     }
 
     /// <summary>
@@ -730,7 +730,8 @@ public partial class ValueGenerator
     /// <summary>
     /// Creates the element in its own qualified namespace and appends it before filling it.
     /// Simple-typed elements get text; complex ones get attributes and then recurse into a sequence
-    /// or choice exactly as BuildXmlFromSchemaElement does.
+    /// or choice as BuildXmlFromSchemaElement does, leaving out an optional sequence element whose
+    /// name is already open among its ancestors.
     /// </summary>
     private static void AppendSchemaElement(XmlDocument doc, XmlElement parent, XmlSchemaElement schemaElement,
         XmlSchemaSet schemaSet)
@@ -761,7 +762,8 @@ public partial class ValueGenerator
             case XmlSchemaSequence seq:
             {
                 foreach (var item in seq.Items)
-                    if (item is XmlSchemaElement seqElement)
+                    if (item is XmlSchemaElement seqElement &&
+                        !(seqElement.MinOccurs == 0 && IsOpenAmongAncestors(element, seqElement)))
                         AppendSchemaElement(doc, element, seqElement, schemaSet);
 
                 break;
@@ -776,6 +778,15 @@ public partial class ValueGenerator
                 break;
             }
         }
+    }
+
+    private static bool IsOpenAmongAncestors(XmlElement element, XmlSchemaElement decl)
+    {
+        for (XmlNode? node = element; node is XmlElement current; node = current.ParentNode)
+            if (current.LocalName == decl.QualifiedName.Name && current.NamespaceURI == decl.QualifiedName.Namespace)
+                return true;
+
+        return false;
     }
 
     /// <summary>
@@ -797,7 +808,7 @@ public partial class ValueGenerator
             return "<GEN-VALUE test_attr_1=\"GET_DATATYPE_VALUE_IS_NULL\" />";
 
         // Decimal calls GetRandValue_FLOAT(4, 4): precision2 4, sc 4, prec 0, so max is 1 and
-        // values run from 0 to 0.9999. Int gives -10000..9999, GYear 1000..4999 and GMonth 1..11.
+        // values run from 0 to 0.9999. Int gives -10000..9999, GYear 1000..4999 and GMonth --01..--12.
         var value = schemaType.Datatype.TypeCode switch
         {
             XmlTypeCode.String => GetRandValue_STRING(10, null),
@@ -805,7 +816,7 @@ public partial class ValueGenerator
             XmlTypeCode.Int => GetRandValue_I(ColumnType.I4, null).ToString(),
             XmlTypeCode.Decimal => GetRandValue_FLOAT(4, 4, null).ToString(CultureInfo.InvariantCulture),
             XmlTypeCode.GYear => Random.Shared.Next(1000, 5000).ToString(),
-            XmlTypeCode.GMonth => Random.Shared.Next(1, 12).ToString(),
+            XmlTypeCode.GMonth => $"--{Random.Shared.Next(1, 13):D2}",
             _ => "GET_DATATYPE_VALUE_FAILURE"
         };
 
