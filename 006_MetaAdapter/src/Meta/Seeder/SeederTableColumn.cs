@@ -121,6 +121,10 @@ namespace Meta.Seeder
         internal byte[][]? blobValues;
         internal object[]? objectValues; // Fallback for unknown types
         /// <summary>
+        /// Placed in objectValues at a row whose value is null while a value-typed buffer holds the column.
+        /// </summary>
+        private static readonly object NullSlot = new object();
+        /// <summary>
         /// Number of slots filled, shared by every buffer: each Add method writes at this index and
         /// then increments it, so it is the column's row count whichever buffer holds the data.
         /// </summary>
@@ -330,11 +334,31 @@ namespace Meta.Seeder
             if (v is uint ui) { AddInt64(ui); return; }
             if (v is ulong ul) { AddInt64((long)ul); return; }
 
+            // Null in a column that already uses a typed buffer: keep that buffer's slot aligned
+            // and mark the row so GetBoxed reads it back as null.
+            if (v is null && HasTypedBuffer())
+            {
+                int row = _Count;
+                if (stringValues != null) { AddString(null!); return; }
+                if (blobValues != null) { AddBlob(null!); return; }
+                if (int32Values != null) AddInt32(default);
+                else if (int64Values != null) AddInt64(default);
+                else if (doubleValues != null) AddDouble(default);
+                else if (decimalValues != null) AddDecimal(default);
+                else if (BoolValues != null) AddBool(default);
+                else if (guidValues != null) AddGuid(default);
+                else AddDateTime(default);
+                if (objectValues is null) objectValues = new object[Math.Max(16, row + 1)];
+                else while (row >= objectValues.Length) Resize(ref objectValues);
+                objectValues[row] = NullSlot;
+                return;
+            }
+
             // Unknown type or null → overflow bucket
             if (objectValues is null) objectValues = new object[16];
             else if (_Count >= objectValues.Length) Resize(ref objectValues);
-            // Null and any unmatched type reach this point; a null matches none of the type
-            // patterns above, so it is stored as a null entry in the object bucket.
+            // Any unmatched type reaches this point, and so does a null when no typed buffer
+            // exists; such a null is stored as a null entry in the object bucket.
             objectValues[_Count++] = v;
         }
 
@@ -344,7 +368,8 @@ namespace Meta.Seeder
         public object GetBoxed(int i, EngineType? engine = null)
         {
             object raw;
-            // Buffers are checked in a fixed order and the first non-null one answers, so index i
+            if (objectValues != null && i < objectValues.Length && ReferenceEquals(objectValues[i], NullSlot)) return null;
+            // Apart from rows marked as null, buffers are checked in a fixed order and the first non-null one answers, so index i
             // is read from that buffer only. An index at or past Count but inside the array yields
             // the element type's default value. When no buffer exists yet, the result is null.
             if (int32Values != null) raw = int32Values[i];
@@ -447,6 +472,10 @@ namespace Meta.Seeder
             }
         }
         #endregion
+
+        private bool HasTypedBuffer() =>
+            int32Values != null || int64Values != null || doubleValues != null || decimalValues != null || BoolValues != null
+            || guidValues != null || dateTimeValues != null || stringValues != null || blobValues != null;
 
         /// <summary>
         /// Doubles the length, copies the existing items to the front of the new array, and
