@@ -196,6 +196,6 @@ namespace Meta.Seeder
             MinNumeric != null || MaxNumeric != null || (AllowedNumeric?.Length > 0) ||
             (AllowedStrings?.Length > 0) || MinDate != null || MaxDate != null ||
             (AllowedDates?.Length > 0) || MinColumnRef != null || MaxColumnRef != null ||
-            LikePattern != null || MinLength != null || MaxLength != null || NotEqualNumeric != null || NotEqualString != null;
+            LikePattern != null || MinLength != null || MaxLength != null || NotEqualColumnRef != null || NotEqualNumeric != null || NotEqualString != null;
     }
 }
