@@ -289,8 +289,8 @@ namespace Meta {
                 case ColumnType.MONEY_FRAC4:
                 case ColumnType.MONEY_FRAC2:
                 case ColumnType.SMALLMONEY_mssql:
-                    // These types are written through EnsureProperNumberFormat, so they keep one
-                    // fractional digit.
+                    // These types are written through EnsureProperNumberFormat, so they keep at
+                    // least one fractional digit.
                     return EnsureProperNumberFormat(data);
 
                 case ColumnType.RAW_ora:
@@ -328,11 +328,10 @@ namespace Meta {
                 ShortTimePattern = "HH:mm:ss"
             };
 
-            // Years before 1753 are shifted up by 1752, so year 1 becomes 1753 and year 100
-            // becomes 1852. Month, day and time stay the same. The custom DateTimeFormatInfo
+            // Years before 1753 are clamped to 1753-01-01 00:00:00. The custom DateTimeFormatInfo
             // supplies dash and colon separators.
             return $"'{Convert.ToString(dateValue.Year < 1753 
-                ? (new DateTime(1753 + (dateValue.Year - 1), dateValue.Month, dateValue.Day, dateValue.Hour, dateValue.Minute, dateValue.Second, dateValue.Millisecond)) 
+                ? (new DateTime(1753, 1, 1, 0, 0, 0, 0)) 
                 : dateValue, provider)}'";
         }
 
@@ -344,9 +343,9 @@ namespace Meta {
 
 
         public static string EnsureProperNumberFormat(object number) {
-            // Rounds to one fractional digit in the current culture and then swaps a decimal comma
-            // for a dot. For example, 2.345 becomes "2.3" and 12 becomes "12.0".
-            return Convert.ToDouble(number).ToString("0.0").Replace(',', '.');
+            // Keeps at least one fractional digit in the current culture and then swaps a decimal
+            // comma for a dot. For example, 2.345 becomes "2.345" and 12 becomes "12.0".
+            return Convert.ToDouble(number).ToString("0.0################").Replace(',', '.');
         }
 
         /// <summary>
