@@ -137,12 +137,12 @@ namespace Meta.Validators.Defaults
                 DefaultLanguage,
                 "CreditCardError",
                 "'{PropertyName}' is not a valid credit card number.");
-            // Four values are printed in order: {PropertyValue}, the allowed precision, the actual
-            // scale and the allowed scale.
+            // Four values are printed in order: the actual digit count, the allowed precision, the
+            // actual scale and the allowed scale.
             this.AddTranslation(
                 DefaultLanguage,
                 "ScalePrecisionError",
-                "The value has '{PropertyValue}' digits in total, only '{ExpectedPrecision}' allowed, and the number of decimals is '{ActualScale}', only '{ExpectedScale}' allowed.");
+                "The value has '{Digits}' digits in total, only '{ExpectedPrecision}' allowed, and the number of decimals is '{ActualScale}', only '{ExpectedScale}' allowed.");
             this.AddTranslation(
                 DefaultLanguage,
                 "EmptyError",
