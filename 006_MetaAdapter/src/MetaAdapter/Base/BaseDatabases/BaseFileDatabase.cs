@@ -114,10 +114,10 @@ public abstract class BaseFileDatabase : Database
         var temp = Storage.FilesGetFilteredByExtensions().Distinct().ToArray();
         foreach (var c in temp)
         {
-            // Only the first entry with a given name is looked up and added. If two files share a
-            // name, the later one never becomes a table, and FindTable keeps the first from being
-            // added twice.
-            var firstMatch = temp.FirstOrDefault(a => a.Name == c.Name);
+            // The first entry with the same name and file path is looked up and added. Files that
+            // share a name in different folders each become a table, and FindTable keeps an entry
+            // from being added twice.
+            var firstMatch = temp.FirstOrDefault(a => a.Name == c.Name && a.FilePath == c.FilePath);
             if (FindTable(firstMatch) is null)
             {
                 AddTable(firstMatch);
