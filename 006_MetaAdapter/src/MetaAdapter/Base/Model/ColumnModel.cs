@@ -109,8 +109,7 @@ public class ColumnModel : IEquatable<ColumnModel>
     public ImmutableArray<string> ArrayValues { get; init; } = ImmutableArray<string>.Empty;
 
 	/// <summary>
-	/// A null column converts to null. CaseSpecific and CharacterSet are not copied here and keep
-	/// their defaults.
+	/// A null column converts to null. CaseSpecific and CharacterSet are copied from the column.
 	/// </summary>
 	[return: NotNullIfNotNull("item")]
 	public static implicit operator ColumnModel(TableColumn? item)
@@ -127,6 +126,8 @@ public class ColumnModel : IEquatable<ColumnModel>
 			NotNull = item.NotNull,
 			DefaultValue = item.Default?.LiteralString,
 			Collation = item.Collation,
+			CaseSpecific = item.CaseSpecific,
+			CharacterSet = item.CharacterSet,
 			Comment = item.Comment,
 			IsComputed = item.IsComputed,
 			ComputeExpression = item.ComputeExpression,
