@@ -248,16 +248,16 @@ public class DatabaseModel : IEquatable<DatabaseModel>
         $"{StringResolver.GetString(1332240656)}{StringResolver.GetString(1332326976)}{EngineType}{StringResolver.GetString(1332343630)}{Name?.DatabaseAlias}{StringResolver.GetString(1332343630)}{Name}";
 
     /// <summary>
-    /// Compares two immutable arrays by length then checks that the set difference is empty,
+    /// Compares two immutable arrays by length then checks that each item occurs equally often in both,
     /// giving order-independent equality.
     /// </summary>
     internal static bool AreSameItems<T>(ImmutableArray<T> a, ImmutableArray<T> b)
     {
-        // Length is checked first, then Except lists the items of a that are absent from b, using
-        // each type's own equality. Example: [x, y] against [y, x] has equal lengths and an empty
-        // difference, so the result is true; [x, y] against [x, z] leaves y, so the result is
+        // Length is checked first, then each distinct item of a must occur as often in b, using
+        // each type's own equality. Example: [x, y] against [y, x] has equal lengths and equal
+        // counts, so the result is true; [x, y] against [x, z] finds no y in b, so the result is
         // false.
-        return a.Length == b.Length && a.Except(b).ToArray().Length == 0;
+        return a.Length == b.Length && a.GroupBy(x => x).All(g => g.Count() == b.Count(y => EqualityComparer<T>.Default.Equals(y, g.Key)));
     }
 
     /// <summary>
