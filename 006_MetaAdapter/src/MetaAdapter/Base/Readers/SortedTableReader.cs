@@ -46,6 +46,7 @@ public sealed class SortedTableReader : IDataReader
             keyIndices[i] = System.Array.IndexOf(_columns, keys[i]);
             if (keyIndices[i] < 0)
             {
+                reader.Dispose();
                 throw new System.Exception(StringResolver.GetString(1332241749));
             }
             keysTypes[i] = columnTypes[keyIndices[i]];
@@ -78,10 +79,9 @@ public sealed class SortedTableReader : IDataReader
     public object this[int i] => (CurrentRowValues)[i];
     public object this[string name] => (CurrentRowValues)[GetOrdinal(name)];
     /// <summary>
-    /// True only for a null reference. A DBNull.Value stored in the row is not reported as null
-    /// here.
+    /// True for a null reference or for a DBNull.Value stored in the row.
     /// </summary>
-    public bool IsDBNull(int i) => (CurrentRowValues)[i] == null;
+    public bool IsDBNull(int i) => (CurrentRowValues)[i] is null or System.DBNull;
     public object GetValue(int i) => (CurrentRowValues)[i];
     public int GetValues(object[] values)
     {
