@@ -223,14 +223,14 @@ public sealed class TransformingReader : IDataReader, IDataStats, IDataReaderHie
     [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.AggressiveInlining)]
     public int GetValues(object[] values)
     {
-        // Fills FieldCount slots, so values must be at least that long. The return is the array
-        // length, which is larger than FieldCount when a larger array is passed.
+        // Fills FieldCount slots, so values must be at least that long. The return is the number
+        // of slots filled, which is FieldCount.
         for (int i = 0, num = FieldCount; i < num; ++i)
         {
             values[i] = GetValue(i);
         }
 
-        return values.Length;
+        return FieldCount;
     }
 
     /// <summary>
