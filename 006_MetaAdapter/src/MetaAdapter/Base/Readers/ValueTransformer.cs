@@ -338,12 +338,12 @@ namespace MetaAdapter.Base.Readers
                         : Convert.ToInt64(val, CultureInfo.InvariantCulture);
                     break;
 
-                // The TimeSpan branch yields the tick count as a boxed long, while the other
-                // branch yields a boxed ulong, because val is typed as object.
+                // Both branches yield a boxed ulong; a negative TimeSpan throws OverflowException,
+                // as other negative values do.
                 case ColumnType.UI8:
                     if (val is ulong) break;
                     val = val is TimeSpan tsu8
-                        ? tsu8.Ticks
+                        ? Convert.ToUInt64(tsu8.Ticks)
                         : Convert.ToUInt64(val, CultureInfo.InvariantCulture);
                     break;
 
