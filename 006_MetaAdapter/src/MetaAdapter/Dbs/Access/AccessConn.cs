@@ -49,7 +49,7 @@ namespace MetaAdapter.Dbs.Access
             if (info.AccessSysDatabase.HasContent())
             {
                 OleDbHelper.TrySetOleDbProperty(builder, "Jet OLEDB:System database", info.AccessSysDatabase);
-                OleDbHelper.TrySetOleDbProperty(builder, "Jet OLEDB:Engine Type", info.AccessSysUsername);
+                OleDbHelper.TrySetOleDbProperty(builder, "User ID", info.AccessSysUsername);
                 OleDbHelper.TrySetOleDbProperty(builder, "Jet OLEDB:System Database Password", info.AccessSysPassword);
             }
             // Set on every connection, whatever other settings are present.
