@@ -146,11 +146,12 @@ public class AccessDatabase : OleDbDatabase, IDatabaseList
 
     public override int ExecuteSql(string sqlCommand, int timeout = 30)
     {
-        return new OleDbCommand(sqlCommand)
+        using OleDbCommand command = new OleDbCommand(sqlCommand)
         {
             Connection = NativeConnection,
             CommandTimeout = timeout
-        }.ExecuteNonQuery();
+        };
+        return command.ExecuteNonQuery();
     }
 
     /// <summary>
