@@ -2,6 +2,7 @@
  * Access server wrapper: shows the database file name and writes date literals between # signs, as
  * month/day/year.
  */
+using System.Globalization;
 using System.IO;
 using Meta;
 using Meta.Engines;
@@ -16,7 +17,7 @@ namespace MetaAdapter.Dbs.Access
         /// A null ConnectionInfo gives a null Caption, and Path.GetFileName then returns null.
         /// </summary>
         public override string Name => Path.GetFileName(Connection.ConnectionInfo?.Caption);
-        protected override string SqlFormatDateTime(object data) => $"#{data:MM/dd/yyyy HH:mm:ss}#";
-        protected override string SqlFormatDate(object data) => $"#{data:MM/dd/yyyy}#";
+        protected override string SqlFormatDateTime(object data) => string.Format(CultureInfo.InvariantCulture, "#{0:MM/dd/yyyy HH:mm:ss}#", data);
+        protected override string SqlFormatDate(object data) => string.Format(CultureInfo.InvariantCulture, "#{0:MM/dd/yyyy}#", data);
     }
 }
