@@ -448,7 +448,7 @@ public class AdvantageDatabase : Database
                  (cleanColumn.StartsWithSimple("\"") || cleanColumn.StartsWithSimple("[")))
             {
                 var source = cleanColumn;
-                cleanColumn = source[6..(source.Length - 1)];
+                cleanColumn = source[1..(source.Length - 6)];
             }
             // Add column to index.
             index.AddColumn(cleanColumn);
@@ -504,7 +504,7 @@ public class AdvantageDatabase : Database
     private string GetStatementToFetchConstraintMetadata(QualifiedName? tableName = null)
     {
         // A null table name adds no filter.
-        var tableNameClause = tableName == null ? null : $" AND sys.foreign_keys.name = '{Escape(tableName.Name)}'";
+        var tableNameClause = tableName == null ? null : $" AND parent = '{Escape(tableName.Name)}'";
         return $"""
                 SELECT
                   pk_replace,
@@ -649,7 +649,7 @@ public class AdvantageDatabase : Database
     public override int ExecuteSql(string sqlCommand, int timeout = 30)
     {
         // Runs on the provider connection, so it needs client mode and an open connection.
-        AdsCommand command = new(sqlCommand)
+        using AdsCommand command = new(sqlCommand)
         {
             Connection = NativeConnection,
             CommandTimeout = timeout
