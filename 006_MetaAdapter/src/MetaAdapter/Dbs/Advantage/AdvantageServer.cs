@@ -15,7 +15,7 @@ namespace MetaAdapter.Dbs.Advantage
         /// Only the file part of Caption is shown, without its folders.
         /// </summary>
         public override string Name => Path.GetFileName(Connection.ConnectionInfo.Caption);
-        protected override string SqlFormatDateTime(object data) => $"#{data:MM/dd/yyyy HH:mm:ss}#";
-        protected override string SqlFormatDate(object data) => $"#{data:MM/dd/yyyy}#";
+        protected override string SqlFormatDateTime(object data) => $"#{data:MM'/'dd'/'yyyy HH':'mm':'ss}#";
+        protected override string SqlFormatDate(object data) => $"#{data:MM'/'dd'/'yyyy}#";
     }
 }
