@@ -32,13 +32,21 @@ namespace MetaAdapter.Dbs.Advantage.NativeAdt
 			_charSet = charset;
 			RecordStream = new FileStream(FileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite);
 			_dataReader = new BinaryReader(RecordStream, Encoding.ASCII);
-			SetEncoding(charset);
-			Header.Read(GetRecordReader(), FileEncoding);
-			MakeFieldList();
-			// Must run after MakeFieldList, because it renames entries in that list, and before
-			// ReadIndexedFields, which maps index columns through FieldNames.
-			ReadLogicalFieldNames();
-			ReadIndexedFields();
+			try
+			{
+				SetEncoding(charset);
+				Header.Read(GetRecordReader(), FileEncoding);
+				MakeFieldList();
+				// Must run after MakeFieldList, because it renames entries in that list, and before
+				// ReadIndexedFields, which maps index columns through FieldNames.
+				ReadLogicalFieldNames();
+				ReadIndexedFields();
+			}
+			catch
+			{
+				_dataReader.Dispose();
+				throw;
+			}
 
 			// Memo stays unset unless a Memo, Binary or NMemo field exists; the record decoder
 			// then reads memo values through a null-conditional call and gets null.
@@ -369,13 +377,13 @@ namespace MetaAdapter.Dbs.Advantage.NativeAdt
 			var fieldIndex = 0;
 			while (reader.Read())
 			{
-				if (dataTableId != 0) { continue; }
+				if (dataTableId == 0 && reader.GetIndexFieldName(2) != "A") { continue; }
 
 				// A row with "A" in its third column, and a fourth column that equals this file's
 				// name ignoring case once ".ADT" is appended, supplies the table id from its first
 				// column; for example, "CUST" matches cust.adt.
 				if (reader.GetIndexFieldName(2) == "A" && (reader.GetIndexFieldName(3) + ".ADT").Equals(Path.GetFileName(FileName), StringComparison.OrdinalIgnoreCase)) { dataTableId = reader.GetUsage(0); }
-				else if ((reader.GetUsage(1) == dataTableId) && reader.GetIndexFieldName(2) == "L")
+				else if (reader.GetIndexFieldName(2) == "L" && (reader.GetUsage(1) == dataTableId))
 				{
 					// An "L" row whose second column equals the id renames the field at the
 					// running position, so names are assigned in row order starting from the first
