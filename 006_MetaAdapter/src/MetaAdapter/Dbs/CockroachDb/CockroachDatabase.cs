@@ -40,12 +40,12 @@ namespace MetaAdapter.Dbs.CockroachDb
 
         public override Task<ResultTuple> CreateDatabaseAsync(ConnInfo info, Action<(string started, string succeeded)> callback = null)
         {
-            // Only the database name goes through Expanded; the owner name is inserted as given.
+            // Both the database name and the owner name go through Expanded.
             // The statement runs on the master connection.
             var sql =
                 "CREATE " +
                 $"DATABASE {Expanded(info.PostgresConnInfo.Database)} " +
-                $"WITH OWNER = {info.PostgresConnInfo.Username};";
+                $"WITH OWNER = {Expanded(info.PostgresConnInfo.Username)};";
             return ExecuteSqlOnMaster(sql);
         }
 
@@ -71,7 +71,7 @@ namespace MetaAdapter.Dbs.CockroachDb
                      + "JOIN pg_namespace n ON n.oid = c.relnamespace "
                      + $"WHERE n.nspname NOT IN ({InternalSchemas}) "
                      + PartitionFilterSql("c") +
-                       $"AND c.relkind = 'r' " +
+                       $" AND c.relkind = 'r' " +
                        $"AND ({GetTableFilterSql(tableNames, "n.nspname", "c.relname")});";
 
             var list = new List<TableSizeInformation>();
