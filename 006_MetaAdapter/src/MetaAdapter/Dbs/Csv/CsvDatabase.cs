@@ -148,8 +148,9 @@ public class CsvDatabase(Meta.Server parentServer, string? name = null) : BaseFi
 		if (input.IsNullOrWhiteSpace()) return Encoding.UTF8;
 
 		// For example, "1252" parses as a code page and is looked up through
-		// CodePagesEncodingProvider. Any other non-numeric name falls back to UTF-8, and so does a
-		// lookup that returns null or throws.
+		// CodePagesEncodingProvider, and a built-in one such as "28591", for which it returns null,
+		// through Encoding. Any other non-numeric name falls back to UTF-8, and so does a lookup
+		// that throws.
 		Encoding result = Encoding.UTF8;
 
 		if (input.EqualsSimple(Encoding.UTF32.WebName))
@@ -160,7 +161,7 @@ public class CsvDatabase(Meta.Server parentServer, string? name = null) : BaseFi
 		{
 			try
 			{
-				result = CodePagesEncodingProvider.Instance.GetEncoding(codePage) ?? Encoding.UTF8;
+				result = CodePagesEncodingProvider.Instance.GetEncoding(codePage) ?? Encoding.GetEncoding(codePage);
 			}
 			catch
 			{ }
