@@ -4,6 +4,7 @@
  */
 using Meta.Engines;
 using Meta;
+using System.Globalization;
 using System.IO;
 using MetaAdapter.Dbs.Access;
 using Util;
@@ -18,8 +19,8 @@ namespace MetaAdapter.Dbs.Csv
         /// </summary>
         public override Conn Connection => _connectionLazy.Value;
         public override string Name => Path.GetFileName(Connection.ConnectionInfo.Caption);
-        protected override string SqlFormatDateTime(object data) => $"#{data:MM/dd/yyyy HH:mm:ss}#";
-        protected override string SqlFormatDate(object data) => $"#{data:MM/dd/yyyy}#";
+        protected override string SqlFormatDateTime(object data) => string.Format(CultureInfo.InvariantCulture, "#{0:MM/dd/yyyy HH:mm:ss}#", data);
+        protected override string SqlFormatDate(object data) => string.Format(CultureInfo.InvariantCulture, "#{0:MM/dd/yyyy}#", data);
 
     }
 }
