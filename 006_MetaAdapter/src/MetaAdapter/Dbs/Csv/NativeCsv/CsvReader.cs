@@ -109,6 +109,7 @@ public class CsvReader : Base.Readers.BaseReader
         _data = dataIn;
         if (csvOptions is not null)
             _csvOption = csvOptions;
+        _columns.Clear();
         // Re-reads the header and re-samples the string, so the types follow the new data.
         PrepareMeta();
     }
@@ -163,7 +164,7 @@ public class CsvReader : Base.Readers.BaseReader
         {
             // A null _data reads as an empty stream, so the first Read returns false.
             _memoryStream = new MemoryStream(_csvOption.Encoding.GetBytes(_data ?? string.Empty));
-            _streamReader = new StreamReader(_memoryStream);
+            _streamReader = new StreamReader(_memoryStream, _csvOption.Encoding);
         }
     }
     /// <summary>
@@ -243,8 +244,10 @@ public class CsvReader : Base.Readers.BaseReader
         // All columns are text.
         if (_fileDataInferring == 0)
         {
-            // No rows are read in this branch, so the columns get no length and no NVARCHAR
-            // conversion.
+            // Only a file without a header row has its first row read here, to name its columns;
+            // the columns get no length and no NVARCHAR conversion.
+            if (!_csvOption.ColumnNamesInFirstRow)
+                ReadColumns();
             _columns.ForEach(a => a.DataType = new ColumnDataType(EngineType.CSV) { ColumnType = ColumnType.NTEXT });
         }
         // Detect all columns AND all types
@@ -715,7 +718,7 @@ public class CsvReader : Base.Readers.BaseReader
             {
                 // Parsing uses the same culture and number styles as detection, so sampled values
                 // convert; for a BLOB the 0x prefix is skipped.
-                var columntype = _columns[i].DataType.ColumnType;
+                var columntype = i < _columns.Count ? _columns[i].DataType.ColumnType : ColumnType.NTEXT;
                 // An empty string becomes null for every non-text type but stays empty in text
                 // columns.
                 if (columntype is not ColumnType.NVARCHAR and not ColumnType.NTEXT && !val.HasContent())
@@ -775,7 +778,7 @@ public class CsvReader : Base.Readers.BaseReader
 
             // Skips records until end of input or, unless processAllRows is set, until
             // _fileDataInferring records have been consumed.
-            do { } while (csvReader.SkipRecord() && (processAllRows || csvReader._recordNo < csvReader._fileDataInferring));
+            do { } while (csvReader.SkipRecord() && (processAllRows || csvReader._fileDataInferring == 0 || csvReader._recordNo < csvReader._fileDataInferring));
             var linesAtBeginning = csvOptions.ColumnNamesInFirstRow is true ? 1 : 0;
             // One more skip tells whether the input has ended: if it has, the count is exact;
             // otherwise it is extrapolated from the bytes consumed.
