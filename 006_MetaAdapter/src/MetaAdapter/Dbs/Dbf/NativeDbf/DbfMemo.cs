@@ -257,7 +257,8 @@ public class DbfMemo : IDisposable
     }
 
     /// <summary>
-    /// Binary memo. DBT writes a zero word and a little-endian byte count. FPT writes a zero
+    /// Binary memo. DBT writes a zero word and a little-endian byte count that includes this 8-byte
+    /// prefix, then zeros up to PaddedSize of the prefix plus the data. FPT writes a zero
     /// signature and a big-endian count, then zeros up to PaddedSize of the 8-byte prefix plus the
     /// data.
     /// </summary>
@@ -272,8 +273,13 @@ public class DbfMemo : IDisposable
                 }
 
                 writer!.Write(0);
-                writer.Write(bytes.Length);
+                writer.Write(bytes.Length + 8);
                 writer.Write(bytes);
+                var dbtPaddedSize = Util.Helper.PaddedSize(8 + bytes.Length, GetBlockSize());
+                if (8 + bytes.Length < dbtPaddedSize)
+                {
+                    writer.Write(new byte[dbtPaddedSize - 8 - bytes.Length]);
+                }
                 break;
             case DbfMemoType.Fpt:
                 var total = 8 + bytes.Length;
@@ -295,8 +301,9 @@ public class DbfMemo : IDisposable
     }
 
     /// <summary>
-    /// Text memo. DBT pads the text with spaces to one less than the padded size and then appends
-    /// 0x1A. FPT writes signature 1 and the character count big-endian, then pads with NULs so the
+    /// Text memo. DBT pads the encoded text with spaces to one less than the padded size and then appends
+    /// 0x1A, except dBase 4/7 tables, which store the encoded text as a binary memo. FPT writes
+    /// signature 1 and the encoded byte count big-endian, then pads with NULs so the
     /// 8-byte prefix plus the text fills the padded size.
     /// </summary>
     public void Write(string s)
@@ -304,21 +311,26 @@ public class DbfMemo : IDisposable
         switch (GetMemoType())
         {
             case DbfMemoType.Dbt:
-                var length = Util.Helper.PaddedSize(s.Length + 1, GetBlockSize());
-                s = s.PadRight(length).Substring(0, length - 1);
+                if (SupportsVariableBlockLength)
+                {
+                    Write(dbfFile.GetBytesInCodePage(s));
+                    break;
+                }
                 var bytes = dbfFile.GetBytesInCodePage(s);
+                var length = Util.Helper.PaddedSize(bytes.Length + 1, GetBlockSize());
 
                 writer!.Write(bytes);
+                writer.Write(System.Linq.Enumerable.Repeat((byte)' ', length - 1 - bytes.Length).ToArray());
                 writer.Write((byte)0x1A);
                 break;
             case DbfMemoType.Fpt:
-                writer!.Write(Util.Helper.ReverseUInt32(1));
-                writer.Write(Util.Helper.ReverseUInt32((uint)s.Length));
-                var size = Util.Helper.PaddedSize(s.Length + 8, GetBlockSize());
-                s = s.PadRight(size, '\0').Substring(0, size - 8);
                 var fptBytes = dbfFile.GetBytesInCodePage(s);
+                var size = Util.Helper.PaddedSize(fptBytes.Length + 8, GetBlockSize());
+                writer!.Write(Util.Helper.ReverseUInt32(1));
+                writer.Write(Util.Helper.ReverseUInt32((uint)fptBytes.Length));
 
                 writer.Write(fptBytes);
+                writer.Write(new byte[size - 8 - fptBytes.Length]);
                 break;
             default:
                 throw new SwitchExpressionException(GetMemoType());
