@@ -152,12 +152,13 @@ namespace MetaAdapter.Dbs.Dbf.NativeDbf
 					case DbfColumnType.Blob:
 					case DbfColumnType.General:
 					case DbfColumnType.VarBinary:
-						// The field holds a 4-byte integer block number, read only when a memo
-						// side file is open and IsDbc is false. Block 0 means no data and leaves
-						// null.
+						// A field of width 4 holds a 4-byte integer block number; any other width
+						// holds right-aligned ASCII digits. It is read only when a memo side file
+						// is open and IsDbc is false. Block 0 or a blank field means no data and
+						// leaves null.
 						if (memo != null && !_dbfBase.IsDbc)
 						{
-							var memoBlock = BitConverter.ToInt32(bytes, offset);
+							var memoBlock = length == 4 ? BitConverter.ToInt32(bytes, offset) : (String.IsNullOrEmpty(s) ? 0 : Convert.ToInt32(s));
 							if (memoBlock != 0)
 							{
 								columnValue = memo.ReadBytes(memoBlock);
@@ -197,7 +198,8 @@ namespace MetaAdapter.Dbs.Dbf.NativeDbf
 					case DbfColumnType.Double:
 					{
 						var doubleValue = BitConverter.ToDouble(bytes, offset);
-						columnValue = doubleValue;
+						// Eight spaces are what GetBytes writes for null.
+						columnValue = bytes.Skip(offset).Take(8).All(x => x == 0x20) ? null : (object)doubleValue;
 						break;
 					}
 					case DbfColumnType.DateTime:
@@ -278,7 +280,7 @@ namespace MetaAdapter.Dbs.Dbf.NativeDbf
 					ms.Write(b, 0, b.Length);
 				}
 
-				writer.Write(ms.GetBuffer());
+				writer.Write(ms.GetBuffer(), 0, recordSize);
 				return true;
 			}
 			catch (Exception ex)
@@ -489,6 +491,8 @@ namespace MetaAdapter.Dbs.Dbf.NativeDbf
 					Buffer.BlockCopy(BitConverter.GetBytes(time), 0, b, 4, 4);
 					return b;
 				}
+				case DbfColumnType.Currency:
+					return BitConverter.GetBytes(IsNullOrDBNull(val) ? 0L : (long)Math.Round(Convert.ToDecimal(val) * 10000m));
 				default:
 					throw new Exception(StringResolver.GetString(1332226235) + field.ColumnType);
 			}
@@ -532,6 +536,8 @@ namespace MetaAdapter.Dbs.Dbf.NativeDbf
 			if (str.Length > length)
 				str = str.Substring(0, length);
 			var bytes = _dbfBase.GetBytesInCodePage(str);
+			if (bytes.Length > length)
+				Array.Resize(ref bytes, length);
 			return bytes;
 		}
 
