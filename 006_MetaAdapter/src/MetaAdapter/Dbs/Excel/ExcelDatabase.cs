@@ -212,10 +212,8 @@ public class ExcelDatabase : Meta.Database
 
 	public override void FetchSingleTableColumns(Table table, bool includeViews)
 	{
-		// Starts from an empty list. Each worksheet then gets a table, reused or added, whose
-		// columns take ExcelReader's inferred names and cloned types. The table parameter is
-		// reassigned per sheet.
-		ClearTables();
+		// Keeps the listed tables. Only the passed table's sheet is read, and its columns take
+		// ExcelReader's inferred names and cloned types.
 		using var reader = new ExcelReader(table.Name.FilePath, _fileDataOptions, null);
 
 		foreach (var sheet in reader.WorksheetNames)
@@ -229,7 +227,7 @@ public class ExcelDatabase : Meta.Database
 			{
 				name = new QualifiedName(table.Name.Parent, sheet);
 			}
-			table = FindTable(name) ?? AddTable(name);
+			if (name.Name != table.Name.Name) continue;
 
 			reader.SetSheet(sheet);
 			reader.InferDataTypes();
