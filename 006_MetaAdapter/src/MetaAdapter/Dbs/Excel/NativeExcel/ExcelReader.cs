@@ -335,11 +335,11 @@ public class ExcelReader : BaseReader
         ExcelFile.Load(a, LoadOptions.XlsxDefault);
 
     /// <summary>
-    /// Advances the index and reports true until the index has reached RecordCount.
+    /// Advances the index and reports true until the index has reached the sheet's last row.
     /// </summary>
     public override bool Read()
     {
-        if (this.rowIndex >= this.RecordCount)
+        if (this.rowIndex + 1 >= this.sheet.Rows.Count)
             return false;
         this.rowIndex++;
         return true;
