@@ -67,7 +67,7 @@ public class FileMakerDatabase : OdbcDatabase
     /// The base reader is cast to OdbcDataReader and wrapped in OdbcPipelineReader.
     /// </summary>
     public override IDataReader GetReader(string sql, int timeout = 30, params ReadOnlySpan<CommandParameter> parameters) =>
-        new OdbcPipelineReader(base.GetReader(sql, timeout) as OdbcDataReader);
+        new OdbcPipelineReader(base.GetReader(sql, timeout, parameters) as OdbcDataReader);
 
     /// <summary>
     /// An exception whose message contains one resolved text is ignored; any other is rethrown with
@@ -153,7 +153,7 @@ public class FileMakerDatabase : OdbcDatabase
     private IEnumerable<ColumnInfo2> GetFields(string a)
     {
         var fields = new List<ColumnInfo2>();
-        var cmd = new OdbcCommand(StringResolver.GetString(1332227801)+a+StringResolver.GetString(1332227815), this.NativeConnection);
+        using var cmd = new OdbcCommand(StringResolver.GetString(1332227801)+a+StringResolver.GetString(1332227815), this.NativeConnection);
         using var reader = cmd.ExecuteReader();
         for (var i = 0; i < reader.FieldCount; i++)
         {
