@@ -249,13 +249,13 @@ AND TYPE = 'P' AND {0} ORDER BY CTABLE.COLSEQ;
         // One row per indexed column; with no ORDER BY, columns are added in the order the server
         // returns them.
         const string ixSql = @"
-SELECT INDNAME, INDSCHEMA, COLNAME, COLORDER, UNIQUERULE
+SELECT IX.INDNAME, IX.INDSCHEMA, IXCOL.COLNAME, IXCOL.COLORDER, IX.UNIQUERULE
 FROM SYSCAT.INDEXES AS IX, SYSCAT.INDEXCOLUSE AS IXCOL
 WHERE IX.INDSCHEMA = IXCOL.INDSCHEMA AND IX.INDNAME = IXCOL.INDNAME AND {0};
 ";
 
         sql = string.Format(ixSql,
-            table.Name.SqlCondition(Engine, "TABSCHEMA", "TABNAME"));
+            table.Name.SqlCondition(Engine, "IX.TABSCHEMA", "IX.TABNAME"));
 
         var iIdxName = -1;
         var iColName = -1;
@@ -339,11 +339,11 @@ WHERE IX.INDSCHEMA = IXCOL.INDSCHEMA AND IX.INDNAME = IXCOL.INDNAME AND {0};
     public override string IndexSql(QualifiedName tableName, string indexName,
         IndexColumn[] indexColumns, IndexType type, IndexSubType subType)
     {
-        // Only the primary key types get UNIQUE; for the others uq is null, which interpolates as
+        // Only the primary key and unique types get UNIQUE; for the others uq is null, which interpolates as
         // nothing. So index IX on table T with columns A and B becomes CREATE INDEX IX ON T (A,
         // B), with the names as Expanded writes them.
         var unique = type is IndexType.PrimaryKeyClustered or
-            IndexType.PrimaryKeyNonClustered;
+            IndexType.PrimaryKeyNonClustered or IndexType.Unique;
 
         string uq = unique ? "UNIQUE " : null;
         return $"CREATE {uq}INDEX {Expanded(indexName)} ON {Expanded(tableName)}" +
@@ -396,7 +396,7 @@ WHERE {0} AND CONST.TYPE = 'F' ORDER BY FKEYCOL.REFKEYNAME, FKEYCOL.COLSEQ;
             }
 
 
-            // Constraints are keyed by REFKEYNAME, so the rows of one key accumulate on a single
+            // Constraints are keyed by CONSTNAME, so the rows of one key accumulate on a single
             // constraint.
             var tableConst = table.GetOrAddConstraint(fkName);
             tableConst.Type = ConstraintType.ForeignKey;
@@ -414,10 +414,10 @@ WHERE {0} AND CONST.TYPE = 'F' ORDER BY FKEYCOL.REFKEYNAME, FKEYCOL.COLSEQ;
             tableConst.AddFkColumn(fromCol, refCol);
         }, r =>
         {
-            iRefKeyName = r.GetOrdinal("REFKEYNAME");
+            iRefKeyName = r.GetOrdinal("CONSTNAME");
             iColNameLoc = r.GetOrdinal("COLNAME");
-            iRefTableSchema = r.GetOrdinal("TABSCHEMA");
-            iRefTableName = r.GetOrdinal("TABNAME");
+            iRefTableSchema = r.GetOrdinal("REFTABSCHEMA");
+            iRefTableName = r.GetOrdinal("REFTABNAME");
             iDeleteRule = r.GetOrdinal("DELETERULE");
             iRefColName = r.GetOrdinal("REFCOLNAME");
         });
@@ -506,7 +506,7 @@ WHERE CONST.TYPE = 'F' ORDER BY FKEYCOL.REFKEYNAME, FKEYCOL.COLSEQ;
     /// </summary>
     public override int ExecuteSql(string sqlCommand, int timeout = 30)
     {
-        var comm = GetCommand(sqlCommand, timeout);
+        using var comm = GetCommand(sqlCommand, timeout);
 
         try
         {
