@@ -80,8 +80,11 @@ namespace MetaAdapter.Dbs.Informix
 		/// Each call builds a new command on the shared native connection; the default timeout is
 		/// 30 seconds.
 		/// </summary>
-		public override int ExecuteSql(string sqlCommand, int timeout = 30) =>
-			new DB2Command(sqlCommand) { Connection = NativeConnection, CommandTimeout = timeout }.ExecuteNonQuery();
+		public override int ExecuteSql(string sqlCommand, int timeout = 30)
+		{
+			using (var command = new DB2Command(sqlCommand) { Connection = NativeConnection, CommandTimeout = timeout })
+				return command.ExecuteNonQuery();
+		}
 		/// <summary>
 		/// includeViews is not passed on, so only rows with tabtype 'T' are listed.
 		/// </summary>
@@ -176,12 +179,12 @@ namespace MetaAdapter.Dbs.Informix
 			var engine = new InformixEngine();
 			// Each 'R' row yields the constraint name, the referenced table with its owner, and
 			// the name that is looked up among this table's indexes.
-			var sqlCommand = @"SELECT c.constrname AS constr_name, sc.constrname AS index_name,
+			var sqlCommand = @"SELECT c.constrname AS constr_name, c.idxname AS index_name,
  r2.tabname AS fk_table_name, r2.owner AS fk_table_schema 
  FROM sysconstraints c 
  INNER JOIN sysreferences r ON (c.constrid = r.constrid)
  INNER JOIN systables r2 ON (r.ptabid = r2.tabid)
- INNER JOIN sysconstraints sc ON (c.tabid = sc.tabid and r.primary = sc.constrid)
+ INNER JOIN sysconstraints sc ON (r.primary = sc.constrid)
  WHERE c.constrtype = 'R' AND c.tabid = " +
 				"(SELECT tabid FROM systables WHERE tabname = " + table.Name.SqlCondition(engine, "'", "'") + ")";
 			// Constraints are cleared only after the SQL text is built, just before the reader
