@@ -134,7 +134,7 @@ public class IngresDatabase : Meta.Database, IDatabaseList
             {
                 column.DataType.ColumnType = ColumnType.CHAR;
             }
-            else if (columnTypeName.StartsWithSimple("char") && columnTypeName.Length > 1 && columnTypeName[1..].IsInteger())
+            else if (columnTypeName.StartsWithSimple("char") && columnTypeName.Length > 4 && columnTypeName[4..].IsInteger())
             {
                 column.DataType.ColumnType = ColumnType.CHAR;
             }
@@ -223,7 +223,7 @@ public class IngresDatabase : Meta.Database, IDatabaseList
             select 
               off.index_name
              ,off.column_name
-             ,off.column_sort_order
+             ,off.column_sort_order sort_direction
              ,off.is_unique
             from iiindexes off
             where off.base_name  = {table.Name.SqlCondition(Engine, "off.base_owner", "off.base_name")}
@@ -255,6 +255,7 @@ public class IngresDatabase : Meta.Database, IDatabaseList
             // 1. Get Primary Key name
             sql = $"""
                 select  column_name
+                 ,off.column_sort_order sort_direction
                 from iicolumns off
                 where off.table_name = {table.Name.SqlCondition(Engine, "off.table_owner", "off.table_name")}
                   and off.column_key_sequence > 0
@@ -386,8 +387,8 @@ public class IngresDatabase : Meta.Database, IDatabaseList
         using var dr = GetReader(SQL.FetchTableFks, 0);
         while (dr.Read())
         {
-            var tableName = new QualifiedName(dr[Field.FK_TABLE_OWNER].ToString().Trim(), dr[Field.FK_TABLE_NAME].ToString().Trim());
-            var foreignTableName = new QualifiedName(dr[Field.PK_TABLE_OWNER].ToString().Trim(), dr[Field.PK_TABLE_NAME].ToString().Trim());
+            var tableName = new QualifiedName(dr[Field.FK_TABLE_NAME].ToString().Trim(), dr[Field.FK_TABLE_OWNER].ToString().Trim());
+            var foreignTableName = new QualifiedName(dr[Field.PK_TABLE_NAME].ToString().Trim(), dr[Field.PK_TABLE_OWNER].ToString().Trim());
             // The constraint name is built with the database's NameComparisonMode, so later
             // lookups compare it the same way as other names.
             var constraintName = new QualifiedName(dr[Field.FK_CONSTRAINT].ToString().Trim(), NameComparisonMode);
@@ -512,7 +513,7 @@ public class IngresDatabase : Meta.Database, IDatabaseList
     public override int ExecuteSql(string sqlCommand, int timeout = 30)
     {
         // The timeout is normalised here and again inside GetCommand, which gives the same result.
-        var cmd = GetCommand(sqlCommand, AssignTimeout(timeout));
+        using var cmd = GetCommand(sqlCommand, AssignTimeout(timeout));
         try
         {
             // The statement is logged before it runs, so the log shows it even if execution fails.
