@@ -95,6 +95,7 @@ public class InterbaseConn : Conn
         // This instance is built only for its connection string. The dialect is always appended,
         // and the charset key only when the charset is non-empty.
         var conn = new InterbaseConn(info);
+        using var helperConnection = conn.DbConnection;
         // Connection String
         var connStr = $"{conn.NativeConnectionString};SQLDIALECT={info.FirebirdDialect}";
         if (!string.IsNullOrEmpty(info.Charset)) {
@@ -102,7 +103,7 @@ public class InterbaseConn : Conn
         }
 
         // Create OLE DB Connection object using Connection String.
-        var dbConn = new OleDbConnection(connStr);
+        using var dbConn = new OleDbConnection(connStr);
         // Create the database
         dbConn.CreateDatabase();
     }
