@@ -11,6 +11,6 @@ public class JsonColumn(string colName, IEngine engine) : TableColumn(colName, e
 {
     public override string ToString()
     {
-        return $"[${Name}]:{DataType.ColumnType}:{DataType.Precision}";
+        return $"[{Name}]:{DataType.ColumnType}:{DataType.Precision}";
     }
 }
