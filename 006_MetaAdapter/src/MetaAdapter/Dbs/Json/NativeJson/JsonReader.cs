@@ -60,6 +60,7 @@ namespace MetaAdapter.Dbs.Json.NativeJson
         /// </summary>
         private IEnumerable<JsonNode> enumerable;
         private long byteCount;
+        private JsonDocument parsedDocument;
         /// <summary>
         /// True when the root is an object, false otherwise, and null once ReadHierarchy has
         /// emitted the root start token.
@@ -204,13 +205,12 @@ namespace MetaAdapter.Dbs.Json.NativeJson
                     }
                 }
 
-                // A finished level is removed; only snapshots above the bottom one are dropped
-                // with it.
+                // A finished level is removed; the snapshot pushed for it is dropped with it.
                 enumerator.Dispose();
 
                 this.enumerators.TryPop(out var _);
 
-                if (this.values.Count > 1)
+                if (this.values.Count > 0)
                     this.values.TryPop(out var _);
 
             }
@@ -376,6 +376,8 @@ namespace MetaAdapter.Dbs.Json.NativeJson
 
         public override void Close()
         {
+            this.parsedDocument?.Dispose();
+            this.parsedDocument = null;
         }
 
         protected override void Dispose(bool disposing)
@@ -413,6 +415,7 @@ namespace MetaAdapter.Dbs.Json.NativeJson
                 // the elements are used.
                 using (Stream stream = this.GetStorage().GetReadStream(this.GetFileName()))
                 { document = JsonDocument.Parse(stream, new JsonDocumentOptions { AllowTrailingCommas = true }); }
+                this.parsedDocument = document;
             }
 
             this.enumerable = document.RootElement.ValueKind != JsonValueKind.Object ? 
@@ -680,10 +683,9 @@ namespace MetaAdapter.Dbs.Json.NativeJson
         }
 
         /// <summary>
-        /// Counts each object child plus, recursively, its container children; a node with no
-        /// container children counts 1. A null node or one without children counts 0. Example:
-        /// {a:1,b:[{c:2},{c:3}]} gives 0 for itself plus 4 for b, which is 2 objects plus 1 for
-        /// each object.
+        /// Sums, recursively, its container children; a node with no container children counts 1.
+        /// A null node or one without children counts 0. Example: {a:1,b:[{c:2},{c:3}]} gives 0
+        /// for itself plus 2 for b, which is 1 for each object.
         /// </summary>
         internal static long countRecords(JsonNode a)
         {
@@ -692,7 +694,6 @@ namespace MetaAdapter.Dbs.Json.NativeJson
             if (a != null && a.GetChildren() != null)
             {
                 JsonNode[] objects = a.GetChildren().Where(static a => a.GetValueKind() == JsonValueKind.Object || a.GetValueKind() == JsonValueKind.Array).ToArray();
-                result += objects.Count(static a => a.GetValueKind() == JsonValueKind.Object);
                 result += objects.Length == 0
                     ? 1
                     : objects.Sum(countRecords);
