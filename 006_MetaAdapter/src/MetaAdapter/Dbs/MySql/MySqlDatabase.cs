@@ -449,9 +449,17 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 			column.ParseTypeName(data);
 
 			// Detect unsigned
-			if (column.DataType.ColumnType == ColumnType.I1 && datatype.ContainsSimple("unsigned"))
+			if (datatype.ContainsSimple("unsigned"))
 			{
-				column.DataType.ColumnType = ColumnType.UI1;
+				column.DataType.ColumnType = column.DataType.ColumnType switch
+				{
+					ColumnType.I1 => ColumnType.UI1,
+					ColumnType.I2 => ColumnType.UI2,
+					ColumnType.I3 => ColumnType.UI3,
+					ColumnType.I4 => ColumnType.UI4,
+					ColumnType.I8 => ColumnType.UI8,
+					_ => column.DataType.ColumnType
+				};
 			}
 
 			// CHAR and VARCHAR are recorded as their N forms, so character columns carry a Unicode
@@ -586,7 +594,7 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 	{
 		var sql =
 			$"""
-			SELECT c.`TABLE_NAME`, c.`COLUMN_NAME`, c.`COLUMN_DEFAULT`, c.`COLUMN_TYPE`, c.`IS_NULLABLE`, c.`EXTRA`, c.`DATA_TYPE`, c.`COLUMN_COMMENT`
+			SELECT c.`TABLE_NAME`, c.`COLUMN_NAME`, c.`COLUMN_DEFAULT`, c.`COLUMN_TYPE`, c.`IS_NULLABLE`, c.`EXTRA`, c.`DATA_TYPE`, c.`COLUMN_COMMENT`, c.`COLLATION_NAME`
 			FROM `INFORMATION_SCHEMA`.`COLUMNS` AS c
 			WHERE c.`TABLE_SCHEMA` = '{Escape(Name.Name)}'
 			ORDER BY c.`TABLE_NAME`, c.`ORDINAL_POSITION`;
@@ -659,6 +667,8 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 				column.DataType.Precision = precision;
 				column.DataType.Scale = scale;
 			}
+
+			column.Collation = reader["COLLATION_NAME"].ToNullableString();
 
 			var comment = reader["COLUMN_COMMENT"].ToString()?.Trim();
 			if (comment?.Length > 0)
@@ -906,7 +916,8 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 			             LEFT JOIN `information_schema`.`REFERENTIAL_CONSTRAINTS` as `rc`
 			                 on `rc`.`constraint_schema` = `ccu`.`constraint_schema`
 			                     and `rc`.`constraint_name` = `ccu`.`constraint_name`
-			             WHERE `ccu`.`TABLE_SCHEMA` = '{Escape(Name.Name)}'{QueryFilter(ownerTableName, "ccu.")};
+			             WHERE `ccu`.`TABLE_SCHEMA` = '{Escape(Name.Name)}'{QueryFilter(ownerTableName, "ccu.")}
+			             ORDER BY `ccu`.`TABLE_NAME`, `ccu`.`CONSTRAINT_NAME`, `ccu`.`ORDINAL_POSITION`;
 			             """;
 
 			using var reader = GetReader(query);
@@ -1004,9 +1015,9 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 	public override string TableCommentSql(QualifiedName tableName, string comment)
 	{
 		// The limit is 60 only when major ≤ 5, minor ≤ 5 and build ≤ 3, so 5.5.3 gets 60 while
-		// 5.5.4 and 5.1.10 get 2048. The comment is escaped before it is cut to that length.
+		// 5.5.4 and 5.1.10 get 2048. The comment is cut to that length before it is escaped.
 		var commentMaxLength = ParentServer.MajorVersion <= 5 && ParentServer.MinorVersion <= 5 && ParentServer.BuildVersion <= 3 ? 60 : 2048;
-		return $"ALTER TABLE {Expanded(tableName)} COMMENT = '{Util.Helper.StrLeft(Escape(comment), commentMaxLength)}'";
+		return $"ALTER TABLE {Expanded(tableName)} COMMENT = '{Escape(Util.Helper.StrLeft(comment, commentMaxLength))}'";
 	}
 
 	/// <inheritdoc />
@@ -1129,7 +1140,7 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 		var funcSql = $"""
 		               SELECT `rt`.`ROUTINE_NAME`, `rt`.`ROUTINE_TYPE`, `rt`.`DTD_IDENTIFIER`,
 		                      `rt`.`ROUTINE_DEFINITION`,
-		                      coalesce((SELECT GROUP_CONCAT(CONCAT(`pm`.`PARAMETER_NAME`, ' ', `pm`.`DATA_TYPE`) ORDER BY `pm`.`ORDINAL_POSITION` SEPARATOR ', ') FROM `information_schema`.`PARAMETERS` `pm` WHERE `pm`.`SPECIFIC_SCHEMA` =  `rt`.`ROUTINE_SCHEMA` AND `pm`.SPECIFIC_NAME = `rt`.ROUTINE_NAME AND `pm`.ORDINAL_POSITION > 0), '') as parameters
+		                      coalesce((SELECT GROUP_CONCAT(CONCAT_WS(' ', `pm`.`PARAMETER_MODE`, `pm`.`PARAMETER_NAME`, `pm`.`DTD_IDENTIFIER`) ORDER BY `pm`.`ORDINAL_POSITION` SEPARATOR ', ') FROM `information_schema`.`PARAMETERS` `pm` WHERE `pm`.`SPECIFIC_SCHEMA` =  `rt`.`ROUTINE_SCHEMA` AND `pm`.SPECIFIC_NAME = `rt`.ROUTINE_NAME AND `pm`.ORDINAL_POSITION > 0), '') as parameters
 		               FROM `information_schema`.`ROUTINES` `rt`
 		               WHERE `rt`.`ROUTINE_SCHEMA` = '{Escape(Name.Name)}'
 		               """;
@@ -1599,16 +1610,16 @@ public partial class MySqlDatabase : ParsingDatabase, IDatabaseList
 	{
 		try
 		{
-			var user = $"'{Escape(Expanded(info.Username))}'@'{Escape(Expanded(info.Server))}'";
+			var user = $"'{Escape(info.Username)}'@'{Escape(info.Server)}'";
 
 			// Create the new login
-			await ExecuteSqlAsync($"CREATE USER {user} IDENTIFIED BY '{Escape(Expanded(info.Password))}'");
+			await new MySqlConnector.MySqlCommand($"CREATE USER {user} IDENTIFIED BY '{Escape(info.Password)}'", conn).ExecuteNonQueryAsync();
 
-			await ExecuteSqlAsync("GRANT USAGE ON " + dbName + ".* TO " + user);
+			await new MySqlConnector.MySqlCommand("GRANT USAGE ON " + dbName + ".* TO " + user, conn).ExecuteNonQueryAsync();
 
-			await ExecuteSqlAsync("GRANT USAGE ON *.* TO " + user);
+			await new MySqlConnector.MySqlCommand("GRANT USAGE ON *.* TO " + user, conn).ExecuteNonQueryAsync();
 
-			await ExecuteSqlAsync("FLUSH PRIVILEGES;");
+			await new MySqlConnector.MySqlCommand("FLUSH PRIVILEGES;", conn).ExecuteNonQueryAsync();
 		}
 		catch (Exception ex)
 		{
