@@ -140,7 +140,7 @@ namespace MetaAdapter.Dbs.NexusDb
             ,fld.PRECISION AS FIELD_TYPE_PRECISION
             ,fld.SCALE AS FIELD_TYPE_SCALE
             ,fld.CAN_BE_NULL AS IS_NULLABLE
-            ,fld.DEFAULT_ BULL AS IS_DEFAULT IS NOT NULL
+            ,fld.DEFAULT_ IS NOT NULL AS IS_DEFAULT
             ,fld.DEFAULT_ AS FIELD_DEFAULT
             ,tbl.NAME As TABLENAME
             ,'' AS comments
@@ -154,7 +154,7 @@ namespace MetaAdapter.Dbs.NexusDb
                 {
                     var column = table.AddColumn((string)reader["FIELD_NAME"]);
                     column.Comment = (string)reader["comments"];
-                    column.NotNull = (bool)reader["IS_NULLABLE"];
+                    column.NotNull = !(bool)reader["IS_NULLABLE"];
                     string type = reader["TYPE_NAME"].ToString().ToLower();
                     // The type name is lower-cased before parsing, so it does not matter how the
                     // catalog spells its case.
@@ -197,6 +197,7 @@ namespace MetaAdapter.Dbs.NexusDb
 	            FROM Sys.INDEX_DESCRIPTORS INDDESC
 	            JOIN Sys.INDEX_FIELDS INDFLD ON INDDESC.INDEX_ID = INDFLD.INDEX_ID
 	            LEFT JOIN Sys.TABLES TBL ON INDDESC.TABLE_ID = TBL.TABLE_ID
+	            WHERE ({0})
     
 	            UNION
 		            SELECT Null AS INDEX_NAME
@@ -207,7 +208,7 @@ namespace MetaAdapter.Dbs.NexusDb
 	            FROM Sys.fields fld
 		     
 	            LEFT JOIN Sys.tables tbl ON fld.TABLE_ID = tbl.TABLE_ID
-	            WHERE fld.INTERNAL_FLAGS = 589824
+	            WHERE fld.INTERNAL_FLAGS = 589824 AND ({0})
     	
 	            ORDER BY INDEX_NAME, INDFLD.FIELDPOSITION
             ";
@@ -216,7 +217,7 @@ namespace MetaAdapter.Dbs.NexusDb
             string lastIndexName = null;
             Index index = null;
 
-            using (var reader = GetReader(sqlCommandIndex + " WHERE " + table.Name.SqlCondition(this.Engine, "tbl.NAME") + " ORDER BY " + "INDFLD.FIELDPOSITION"))
+            using (var reader = GetReader(string.Format(sqlCommandIndex, table.Name.SqlCondition(this.Engine, "tbl.NAME"))))
             {
                 while (reader.Read())
                 {
@@ -295,7 +296,8 @@ namespace MetaAdapter.Dbs.NexusDb
             // IndexInfos is cleared and refilled, and ToArray hands the caller a fresh array, so
             // later fetches do not change a result that was already returned.
             this.IndexInfos.Clear();
-            string sqlFetchIndexes = @"SELECT TABLE_NAME FROM Sys.Indexes
+            string sqlFetchIndexes = @"SELECT INDDESC.NAME AS IndexName, TBL.NAME AS TableName
+            FROM Sys.INDEX_DESCRIPTORS INDDESC LEFT JOIN Sys.TABLES TBL ON INDDESC.TABLE_ID = TBL.TABLE_ID
             ";
             using (var reader = GetReader(sqlFetchIndexes, 0))
             {
