@@ -63,7 +63,7 @@ namespace MetaAdapter.Dbs.NuoDb {
         /// CommandTimeout is in seconds, and the result is the number of rows affected.
         /// </summary>
         public override int ExecuteSql(string sqlCommand, int timeout = 30) { // return number rows affected            	
-            var cmd = new NuoDbCommand(sqlCommand, NativeConnection);
+            using var cmd = new NuoDbCommand(sqlCommand, NativeConnection);
             cmd.CommandTimeout = timeout;
             return cmd.ExecuteNonQuery();
         }
@@ -297,7 +297,7 @@ namespace MetaAdapter.Dbs.NuoDb {
                                 con.DeleteAction = ForeignKeyAction.NoAction;
                                 break;
                         }
-                        con.AddFkColumn(reader["columnname"].ToString(), reader["primarykey"].ToString());
+                        con.AddFkColumn(reader["columnname"].ToString(), reader["foreigntablename"].ToString());
                     }
                 }
             }
