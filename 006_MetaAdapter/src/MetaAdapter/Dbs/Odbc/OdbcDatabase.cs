@@ -202,7 +202,7 @@ public class OdbcDatabase(Server parentServer, string name) : Database(parentSer
                     : precision);
                 dataType.Scale = scale;
                 // In case of Informix the scale is returned as 10, however, the external precision is in double of the scale, so we need to adjust it.
-                if (dataType.Scale == 10) dataType.Scale = Convert.ToInt32(precision);
+                if (this.Driver == Odbc.Driver.Informix && dataType.Scale == 10) dataType.Scale = Convert.ToInt32(precision);
 
                 var typeName = row.ColumnTypeName();
                 var dataTypeInt = row.ColumnDataType();
@@ -341,9 +341,9 @@ public class OdbcDatabase(Server parentServer, string name) : Database(parentSer
                     index.Type = IndexType.Primary;
                 }
 
-                // When that Primary index's row is also unique, its type is switched to Unique and
-                // the first such index is remembered as possiblePrimaryKey.
-                if (index.Type == IndexType.Primary && row.IndexIsUnique()) {
+                // When any other index's row is unique, its type is switched to Unique and the
+                // first such index is remembered as possiblePrimaryKey.
+                if (index.Type != IndexType.Primary && row.IndexIsUnique()) {
                     index.Type = IndexType.Unique;
                     possiblePrimaryKey ??= index;
                 }
@@ -400,8 +400,8 @@ public class OdbcDatabase(Server parentServer, string name) : Database(parentSer
 
     /// <summary>
     /// Builds the where clause for keyset paging. It selects rows whose key tuple sorts before the
-    /// tracked values, plus any rows matching the combined global and local filters. Example with
-    /// keys A and B holding ParamValue pA and pB: " where (A&lt;pA) or(A=pA AND B&lt;pB) ". The
+    /// tracked values and that also match the combined global and local filters. Example with
+    /// keys A and B holding ParamValue pA and pB: " where ((A&lt;pA) or(A=pA AND B&lt;pB)) ". The
     /// text is returned only when CheckForInjection finds nothing; otherwise the result is null and
     /// injErr carries its message.
     /// </summary>
@@ -425,7 +425,7 @@ public class OdbcDatabase(Server parentServer, string name) : Database(parentSer
         }
 
         // Primary key identified
-        res.Append(" where ");
+        res.Append(" where (");
         // Clause i holds an equality test on every earlier key plus a less-than test on key i, so
         // together the clauses express lexicographic less-than over the key columns in list order.
         for (var i = 0; i < trackerList.Count; i++) {
@@ -441,10 +441,11 @@ public class OdbcDatabase(Server parentServer, string name) : Database(parentSer
             if (i < trackerList.Count - 1) res.Append(" or");
         }
 
-        // The filters are joined with or, so they widen the selected rows rather than narrowing
-        // the key range.
+        res.Append(')');
+        // The filters are joined with and, so they narrow the key range rather than widening
+        // the selected rows.
         if (!string.IsNullOrEmpty(globalWhere) || !string.IsNullOrEmpty(localWhere))
-            res.Append($" or ({CombineWhere(globalWhere, localWhere)}) ");
+            res.Append($" and ({CombineWhere(globalWhere, localWhere)}) ");
         res.Append(' ');
         return !CheckForInjection(res.ToString(), out injErr) ? res.ToString() : null;
     }
@@ -465,8 +466,10 @@ public class OdbcDatabase(Server parentServer, string name) : Database(parentSer
         }
     }
 
-    public override int ExecuteSql(string sqlCommand, int timeout = 30) =>
-        this.GetCommand(sqlCommand, timeout).ExecuteNonQuery();
+    public override int ExecuteSql(string sqlCommand, int timeout = 30) {
+        using var command = this.GetCommand(sqlCommand, timeout);
+        return command.ExecuteNonQuery();
+    }
 
     /// <summary>
     /// Shows the DSN only in DSN mode; connection-string mode shows the fixed text Custom rather
