@@ -34,7 +34,7 @@ namespace MetaAdapter.Dbs.Odbc {
 
         public static int ColumnPrecision(this DataRow row) => row[8].IntOrDefault(0);
 
-        public static int ColumnScale(this DataRow row) => row[9].IntOrDefault(0);
+        public static int ColumnScale(this DataRow row) => row[8].IntOrDefault(0);
 
         public static string IndexName(this DataRow row) => row[5].ToStr();
 
