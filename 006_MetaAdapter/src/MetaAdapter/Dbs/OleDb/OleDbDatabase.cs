@@ -97,9 +97,9 @@ public abstract class OleDbDatabase(Server parentServer, string name) : Database
                 var tableType1 = tableType == type1;
                 var tableType2 = tableType == type2;
                 // A row passes when its type is exactly SYSTEM TABLE or TABLE, or when it is
-                // VIEW_TABLE and includeViews is true. Every other type returns early without
+                // VIEW and includeViews is true. Every other type returns early without
                 // adding anything.
-                if (!tableType1 && !tableType2 && (!includeViews || tableType != "VIEW_TABLE"))
+                if (!tableType1 && !tableType2 && (!includeViews || tableType != "VIEW"))
                 {
                     return;
                 }
@@ -309,7 +309,7 @@ public abstract class OleDbDatabase(Server parentServer, string name) : Database
             5 => "FLOAT",
             6 => "CURRENCY",
             7 => "DATETIME",
-            8 => "SMALLINT",
+            8 => "CHAR",
             20 => "BIGINT",
             21 => "BIGINT",
             64 => "DBTIME",
@@ -409,9 +409,9 @@ public abstract class OleDbDatabase(Server parentServer, string name) : Database
                 tableNameIndex = reader.GetOrdinal("TABLE_NAME");
                 tableSchemaIndex = reader.GetOrdinal("TABLE_SCHEMA");
                 ordinalIndex = reader.GetOrdinal("ORDINAL");
-                // indexNameIndex is read from FK_COLUMN_NAME, and its value names the primary
+                // indexNameIndex is read from PK_NAME, and its value names the primary
                 // index.
-                indexNameIndex = reader.GetOrdinal("FK_COLUMN_NAME");
+                indexNameIndex = reader.GetOrdinal("PK_NAME");
                 columnNameIndex = reader.GetOrdinal("COLUMN_NAME");
                 // ReSharper disable once RedundantJumpStatement
                 return;
@@ -464,7 +464,7 @@ public abstract class OleDbDatabase(Server parentServer, string name) : Database
                     var tableName = record[tableNameIndex].ToString();
                     var indexName = record[indexNameIndex].ToString();
                     var unique = record[uniqueIndex].ToNullableBoolean() ?? false;
-                    // The TYPE value is read as a boolean and decides whether the index is
+                    // The PRIMARY_KEY value is read as a boolean and decides whether the index is
                     // primary.
                     var primary = record[typeIndex].ToNullableBoolean() ?? false;
 
@@ -502,7 +502,7 @@ public abstract class OleDbDatabase(Server parentServer, string name) : Database
                 columnNameIndex = reader.GetOrdinal("COLUMN_NAME");
                 indexNameIndex = reader.GetOrdinal("INDEX_NAME");
                 uniqueIndex = reader.GetOrdinal("UNIQUE");
-                typeIndex = reader.GetOrdinal("TYPE");
+                typeIndex = reader.GetOrdinal("PRIMARY_KEY");
                 // This column's name is resolved at run time through StringResolver, not written
                 // as a literal.
                 collationIndex = reader.GetOrdinal(StringResolver.GetString(1332317274));
