@@ -121,6 +121,8 @@ public class OracleParameter : DbParameter
 
     public OracleDbType OracleDbType { get; set; }
 
+    public int ArrayLength { get; set; }
+
     public override DbType DbType { get; set; } = DbType.String;
 
     public override ParameterDirection Direction { get; set; } = ParameterDirection.Input;

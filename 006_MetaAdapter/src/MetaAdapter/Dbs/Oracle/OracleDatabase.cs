@@ -305,7 +305,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             string typeName = (string)row["TYPE_NAME"];
             // UPPER_BOUND becomes the precision of the ARRAY type, so the collection's size limit
             // travels with the type into columns that use it.
-            int varrayMaxSize = Convert.ToInt32(row["UPPER_BOUND"]);
+            int varrayMaxSize = row["UPPER_BOUND"].ToNullableInteger() ?? -1;
             string? elementType = (string?)row["ELEM_TYPE_NAME"];
             var userDataType = new UserDataType(new(owner, typeName), ColumnType.ARRAY, varrayMaxSize, 0, isNullable: false) { IsCollection = true };
 
@@ -448,12 +448,13 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
               ut.owner,
               ut.table_name,
               ut.num_rows,
-              s.bytes
+              SUM(s.bytes) AS bytes
             FROM all_tables ut
             LEFT JOIN all_segments s
-              ON s.owner = ut.owner AND s.segment_name = ut.table_name
-            WHERE s.segment_type IN ('TABLE', 'TABLE PARTITION') {OwnerWhereFor("ut.owner")}
-            {GetTableFilterSql(tableNames, "s.segment_name", "s.owner")}            
+              ON s.owner = ut.owner AND s.segment_name = ut.table_name AND s.segment_type IN ('TABLE', 'TABLE PARTITION')
+            WHERE 1=1 {OwnerWhereFor("ut.owner")}
+            {GetTableFilterSql(tableNames, "ut.table_name", "ut.owner")}
+            GROUP BY ut.owner, ut.table_name, ut.num_rows
             """;
 
         // The first query reads all_segments for every listed owner. If it fails, a second query
@@ -787,7 +788,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
         var allIndexCols = from id in tableIndexes
                            join co in tableIndexColumns on (id.IndexName, id.IndexOwner) equals (co.IndexName, co.IndexOwner) into indexColumns
                            from col in indexColumns.DefaultIfEmpty()
-                           join al in tableAllTabColumns on (col.IndexOwner, col.TableName, col.CollatedPosition) equals (al.Owner, al.TableName, al.ColumnId) into tabColumns
+                           join al in tableAllTabColumns on (col.TableOwner, col.TableName, col.CollatedPosition) equals (al.Owner, al.TableName, al.ColumnId) into tabColumns
                            from tabCol in tabColumns.DefaultIfEmpty()
                            join ie in tableIndexExprs on (col.TableOwner, col.TableName, col.IndexName, col.ColumnPosition) equals (ie.TableOwner, ie.TableName, ie.IndexName, ie.ColumnPosition) into expressions
                            from expr in expressions.DefaultIfEmpty()
@@ -1180,9 +1181,9 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
 
     private Task FetchRoutinesDdl()
     {
-        // Returns without loading when any procedure, function or trigger is already present. This
+        // Returns without loading when any procedure or function is already present. This
         // way procedure and function fetches share one read of all_source.
-        if ((Metadata.ProcedureCount + Metadata.FunctionCount + Metadata.TriggerCount) != 0)
+        if ((Metadata.ProcedureCount + Metadata.FunctionCount) != 0)
             return Task.CompletedTask;
 
         return FetchRoutinesDdlSafe();
@@ -1195,14 +1196,14 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
     /// </summary>
     private async Task FetchRoutinesDdlSafe()
     {
-        // Package dictionaries and the base procedure, function and type lists are cleared first,
-        // so this method can be called again without duplicate-key errors from AddPackage.
+        // Package dictionaries and the base procedure and function lists are cleared first, so
+        // this method can be called again without duplicate-key errors from AddPackage. The type
+        // list is kept, so the collection types already read stay as they are.
         packageHeaders.Clear();
         packageBodies.Clear();
 
         ClearProcedures();
         ClearFunctions();
-        ClearUserDataTypes();
 
         string sql = $"""
                       SELECT * FROM all_source WHERE 1=1 {OwnerWhereFor("owner")} ORDER BY type, owner, name, line
@@ -1296,10 +1297,11 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             }
             case "TYPE":
             {
-                // Only the type's name is recorded; its source text is discarded when the buffer
-                // is cleared.
+                // Only the type's name is recorded, unless a collection type of that name is
+                // already registered; its source text is discarded when the buffer is cleared.
                 var entity = new UserDataType(previousPackageName!);
-                AddUserDataType(entity);
+                if (UserDataTypeFind(entity.Name) is null)
+                    AddUserDataType(entity);
                 break;
             }
         }
@@ -1387,7 +1389,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
                 case ColumnType.INTERVAL_YEAR_MONTH:
                     // The value is a total number of months, split into whole years and the
                     // remaining months: 30 gives 2 years and 6 months.
-                    value = new OracleIntervalYM(Convert.ToInt32(Math.Floor(Convert.ToDouble(value) / 12)), Convert.ToInt32((long?)value % 12));
+                    value = new OracleIntervalYM(Convert.ToInt32(Math.Floor(Convert.ToDouble(value) / 12)), Convert.ToInt32(Convert.ToInt64(value) % 12));
                     break;
 
                 case ColumnType.XML:
@@ -1481,7 +1483,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
 
         // Sets the output array to hold 16 entries, matching the 16 lines requested through
         // numlines.
-        cmd.Parameters["lines"].Size = 16;
+        lines.ArrayLength = 16;
 
         cmd.ExecuteNonQuery();
 
@@ -1509,7 +1511,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
     public override string SqlExpressionColumnStringContent(string columnName, ColumnDataType columnDataType, bool targetNotNull, bool collate = false)
     {
         // Geometry and geography values are converted to text inside the SQL. Timestamps with time
-        // zone are formatted with to_char, where US gives six fractional digits and TZH the zone
+        // zone are formatted with to_char, where FF6 gives six fractional digits and TZH the zone
         // hour offset.
         var txt = base.SqlExpressionColumnStringContent(columnName, columnDataType, targetNotNull, collate);
         txt = columnDataType.ColumnType switch
@@ -1517,7 +1519,7 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             ColumnType.Unknown => txt,
             ColumnType.GEOMETRY => $"TO_UTF_8_TEXT({txt})", // Internal WKB format cannot be sent to consumer
             ColumnType.GEOGRAPHY => $"TO_UTF_8_TEXT({txt})",
-            ColumnType.TIMESTAMP_WITH_TZ => $"to_char({txt},'YYYY-MM-DD HH.MI.SS.US TZH')",
+            ColumnType.TIMESTAMP_WITH_TZ => $"to_char({txt},'YYYY-MM-DD HH24.MI.SS.FF6 TZH')",
             _ => txt
         };
         return txt;
@@ -1852,10 +1854,11 @@ public partial class OracleDatabase : ParsingDatabase, IMessageCollectingDatabas
             // has fields is returned.
             while (reader == null || reader.FieldCount == 0)
             {
-                script.ExecuteNext(out reader);
+                if (!script.ExecuteNext(out reader))
+                    break;
             }
 
-            return Result<IDataReader>.Success(reader).ToTask();
+            return Result<IDataReader>.Success(reader ?? EmptyReader.Instance).ToTask();
         }
         catch (Exception exception)
         {
