@@ -28,7 +28,7 @@ public partial class OracleDatabase
     {
         // Tables are dropped with CASCADE CONSTRAINTS. Each drop has its own exception handler, so
         // one failing object does not stop the loop.
-        var ddl = $"begin for cur_rec in (select object_name , object_type from all_objects where object_type in ('PROCEDURE','FUNCTION', 'TABLE','VIEW','PACKAGE','TYPE','JAVA CLASS','SEQUENCE') and owner = '{Escape(user)}') loop begin if cur_rec.object_type = 'TABLE' then execute immediate 'DROP '|| cur_rec.object_type || ' ' || cur_rec.object_name || ' CASCADE CONSTRAINTS '; else execute immediate 'DROP '|| cur_rec.object_type || ' ' || cur_rec.object_name; end if; exception when others then null; end; end loop; end; ";
+        var ddl = $"begin for cur_rec in (select owner, object_name , object_type from all_objects where object_type in ('PROCEDURE','FUNCTION', 'TABLE','VIEW','PACKAGE','TYPE','JAVA CLASS','SEQUENCE') and owner = '{Escape(user)}') loop begin if cur_rec.object_type = 'TABLE' then execute immediate 'DROP '|| cur_rec.object_type || ' ' || cur_rec.owner || '.' || cur_rec.object_name || ' CASCADE CONSTRAINTS '; else execute immediate 'DROP '|| cur_rec.object_type || ' ' || cur_rec.owner || '.' || cur_rec.object_name; end if; exception when others then null; end; end loop; end; ";
 
         try
         {
