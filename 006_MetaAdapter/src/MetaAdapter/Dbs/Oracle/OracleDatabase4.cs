@@ -40,6 +40,6 @@ public partial class OracleDatabase
     {
         // The fragment starts with AND, so callers put it after an existing condition such as
         // WHERE 1=1. Owners matching APEX_% are excluded even when listed.
-        return $""" and upper({ownerColumn}) in ({ownerWhere}) and {ownerColumn} not like 'APEX_%' """;
+        return $""" and {ownerColumn} in ({ownerWhere}) and {ownerColumn} not like 'APEX_%' """;
     }
 }
