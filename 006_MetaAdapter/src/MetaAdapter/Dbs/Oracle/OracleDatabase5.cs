@@ -33,7 +33,7 @@ public partial class OracleDatabase
                      SELECT t.owner, t.table_name as table_name, MIN(c.comments) as comments
                      FROM all_tables t
                      LEfT JOIN all_tab_comments c ON c.owner = t.owner AND c.table_name = t.table_name
-                     WHERE t.table_name not like '%$%' and t.table_name not like 'SYS_%' {{OwnerWhereFor("t.owner")}}
+                     WHERE t.table_name not like '%$%' and t.table_name not like 'SYS\_%' escape '\' {{OwnerWhereFor("t.owner")}}
                      group by t.owner, t.table_name
                      ORDER BY t.table_name
                      """;
@@ -45,7 +45,7 @@ public partial class OracleDatabase
                  SELECT o.owner, o.table_name as table_name, MIN(c.comments) as comments
                  FROM all_tables o
                  LEfT JOIN all_tab_comments c ON c.owner = o.owner AND c.table_name = o.table_name
-                 WHERE o.secondary = 'N' AND o.table_name not like '%$%' and o.table_name not like 'SYS_%' {{OwnerWhereFor("o.owner")}}
+                 WHERE o.secondary = 'N' AND o.table_name not like '%$%' and o.table_name not like 'SYS\_%' escape '\' {{OwnerWhereFor("o.owner")}}
                  group by o.owner, o.table_name
                  UNION ALL
                  SELECT o.owner, o.view_name as table_name, MIN(c.comments) as comments
@@ -106,7 +106,7 @@ public partial class OracleDatabase
     /// <summary>
     /// Rebuilds a definition from its parts: the timing parsed from trigger_type, the events split
     /// on " or " from triggering_event, FOR EACH ROW for row-level timings, and trigger_body
-    /// appended directly after the header.
+    /// appended after the header on a new line.
     /// </summary>
     private void AddTriggerRecord(IDataRecord row)
     {
@@ -134,6 +134,6 @@ public partial class OracleDatabase
             : null;
 
         string header = $"CREATE OR REPLACE TRIGGER {expandedName} {trigger.StrTime} {activation} ON {expandedTable}{forEachRow}";
-        trigger.Definition = header + body;
+        trigger.Definition = header + "\n" + body;
     }
 }
