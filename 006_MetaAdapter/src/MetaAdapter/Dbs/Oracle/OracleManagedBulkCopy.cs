@@ -205,7 +205,7 @@ public sealed class OracleManagedBulkCopy : IDisposable
                 {
                     ColumnType.INTERVAL_YEAR_MONTH => new OracleIntervalYM(
                         Convert.ToInt32(Math.Floor(Convert.ToDouble(value) / 12)),
-                        Convert.ToInt32((long)value % 12)),
+                        Convert.ToInt32(Convert.ToInt64(value) % 12)),
                     ColumnType.INTERVAL_DAY_SECOND => new OracleIntervalDS((TimeSpan)value),
                     _ => value
                 };
