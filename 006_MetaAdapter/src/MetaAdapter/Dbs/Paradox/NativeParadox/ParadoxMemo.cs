@@ -62,7 +62,7 @@ public class ParadoxMemo : IDisposable
     {
         // Example: Position 4660 (0x1234) and length 100 give aligned offset 4608, a 52-byte
         // lead-in and 152 bytes rounded up to 256. Those 256 bytes are decoded together and bytes
-        // 52 to 151 are returned; the stream is left at the aligned end.
+        // 52 to 151 are returned; the stream is left just past the returned bytes.
         long alignedOffset = Position & 0xFFFFFF00;
         long alignedDiff = Position & 0xFF;
         long alignedLength = length + alignedDiff;
@@ -78,6 +78,7 @@ public class ParadoxMemo : IDisposable
         byte[] cbuf = BlockScrambler.TransformBuffer(buf, _pxFile.GetEncryptionKey(), alignedLength);
         var buffer = new byte[length];
         Array.Copy(cbuf, alignedDiff, buffer, 0, length);
+        Position = alignedOffset + alignedDiff + length;
         return buffer;
     }
 
