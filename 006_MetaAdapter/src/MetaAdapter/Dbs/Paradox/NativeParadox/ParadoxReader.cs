@@ -299,8 +299,8 @@ public class ParadoxReader : ParadoxBase, IDataReader, IDataRecord
             newRow["BaseCatalogName"] = string.Empty;
             newRow["BaseColumnName"] = field.Name;
             newRow["BaseSchemaName"] = string.Empty;
-            newRow["BaseTableName"] = string.Empty;
-            newRow["DataType"] = GetBaseFileName();
+            newRow["BaseTableName"] = GetBaseFileName();
+            newRow["DataType"] = Meta.Model.TableColumn.GetSystemType(field.ToColumnDataType().ColumnType);
             newRow["ColumnName"] = field.Name;
             newRow["ColumnOrdinal"] = ordinal;
             newRow["ColumnSize"] = field.ToColumnDataType().Precision;
