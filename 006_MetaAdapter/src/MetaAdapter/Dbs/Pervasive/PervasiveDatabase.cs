@@ -115,7 +115,7 @@ namespace MetaAdapter.Dbs.Pervasive
 
 		public override int ExecuteSql(string sqlCommand, int timeout = 30)
 		{
-			var comm = GetCommand(sqlCommand, timeout);
+			using var comm = GetCommand(sqlCommand, timeout);
 			return comm.ExecuteNonQuery();
 		}
 
