@@ -35,8 +35,6 @@ public class PostgresColumn : TableColumn
         if (DataType.Charset != null)
             result.Append($" COLLATE {DataType.Charset.ToUpperInvariant()}");
 
-        result.Append(arrayStr);
-
         // constraints/default immediately follow the column type
         if (NotNull) result.Append(" NOT NULL");
         // the source default needs to be changed to the target's default format
