@@ -317,7 +317,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 		// user name. The statement runs through ExecuteSqlOnMaster, because the target database
 		// does not exist yet to connect to.
 		var sql = $"""
-			create database {Expanded(dbInfo.Database)} with owner = {dbInfo.Username};
+			create database {Expanded(dbInfo.Database)} with owner = {Expanded(dbInfo.Username)};
 			""";
 
 		return ExecuteSqlOnMaster(sql);
@@ -338,16 +338,17 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 		};
 
 		using var npgsql = new NpgsqlConnection(connectionString.ConnectionString);
-		// Both statements go in one command: every backend connected to the target, found by the
+		// The statements run as separate commands: every backend connected to the target, found by the
 		// bound @database name, is terminated first, so that the drop is not refused because of
 		// open sessions.
-		var kill = "SELECT pg_terminate_backend(pid) from pg_stat_activity WHERE datname = @database; " +
-		           $"drop database {Expanded(dbInfo.Database)};";
+		var kill = "SELECT pg_terminate_backend(pid) from pg_stat_activity WHERE datname = @database;";
+		var drop = $"drop database {Expanded(dbInfo.Database)};";
 
 		var cmd = new NpgsqlCommand(kill, npgsql);
 		cmd.Parameters.AddWithValue("database", dbInfo.Database);
 		npgsql.Open();
 		cmd.ExecuteNonQuery();
+		new NpgsqlCommand(drop, npgsql).ExecuteNonQuery();
 		npgsql.Close();
 	}
 
@@ -423,22 +424,23 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 			return;
 
 		// typtype <> 'b' drops base types, and the relkind test drops the row types that tables,
-		// views, materialized views and foreign tables create. coalesce prefers the element type's
-		// formatted name and falls back to the type's own formatted name.
+		// partitioned tables, views, materialized views and foreign tables create. coalesce prefers
+		// the element type's formatted name and falls back to the base type's, or the type's own,
+		// formatted name.
 		var sql = $"""
 			select
 			t.typname as type_name,
 			n.nspname as type_schema,
 			coalesce(
-				format_type(t.typelem, null),
-				pg_catalog.format_type(t.oid, null)
+				format_type(nullif(t.typelem, 0), null),
+				pg_catalog.format_type(coalesce(nullif(t.typbasetype, 0), t.oid), t.typtypmod)
 			) as type,
 			not t.typnotnull as is_nullable
 			from pg_type as t
 			left join pg_class c on c.oid = t.typrelid
 			join pg_namespace as n on n.oid = t.typnamespace
 			left join pg_type as bt on t.typbasetype = bt.oid
-			where (c.relkind is null or c.relkind not in ('r', 'v', 'm', 'f'))
+			where (c.relkind is null or c.relkind not in ('r', 'p', 'v', 'm', 'f'))
 				and t.typtype <> 'b'
 				and n.nspname not in {InternalSchemas}
 			order by type_schema, type_name;
@@ -867,7 +869,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 		FlushPartitioning();
 
 		// Converts the gathered boundary strings to the descriptor's element type: long, decimal,
-		// DateTime or string. The Convert calls use the current culture. Conversion errors are
+		// DateTime or string. The Convert calls use the invariant culture. Conversion errors are
 		// logged and swallowed, which leaves that table's boundaries unset.
 		void FlushPartitioning()
 		{
@@ -879,15 +881,15 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 
 					if (desc is ExplicitIntegralPartitioning e)
 					{
-						e.Boundaries = boundaries.Select(a => Convert.ToInt64(a)).ToArray();
+						e.Boundaries = boundaries.Select(a => Convert.ToInt64(a, CultureInfo.InvariantCulture)).ToArray();
 					}
 					else if (desc is ExplicitDecimalPartitioning e1)
 					{
-						e1.Boundaries = boundaries.Select(Convert.ToDecimal).ToArray();
+						e1.Boundaries = boundaries.Select(a => Convert.ToDecimal(a, CultureInfo.InvariantCulture)).ToArray();
 					}
 					else if (desc is DatePartitioning e2)
 					{
-						e2.Boundaries = boundaries.Select(Convert.ToDateTime).ToArray();
+						e2.Boundaries = boundaries.Select(a => Convert.ToDateTime(a, CultureInfo.InvariantCulture)).ToArray();
 					}
 					else if (desc is ExplicitStringPartitioning e3)
 					{
@@ -943,7 +945,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 			columns.generation_expression,
 			""" : "false as is_generated, null as generation_expression, ";
 
-		var guid = ParentServer.MajorVersion >= 12 ? "gen_random_uuid()" : "md5(random()::text)::uuid";
+		var guid = ParentServer.MajorVersion >= 13 ? "gen_random_uuid()" : "md5(random()::text)::uuid";
 
 		// pg_attribute is joined through the regclass of the quoted table name and the column
 		// name, to get the column comment and type oid; to_regclass gives null (no row) for a table
@@ -1661,7 +1663,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 		left join pg_catalog.pg_proc as pp on pp.pronamespace = n.oid
 		where pp.proname is not null
 			and n.nspname not in {InternalSchemas}
-			and pp.prokind = '{itemType}';
+			{(ParentServer.MajorVersion >= 11 ? $"and pp.prokind = '{itemType}'" : itemType == 'f' ? "and not pp.proisagg" : "and false")};
 		""";
 
 	/// <inheritdoc />
@@ -1724,7 +1726,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 	{
 		// information_schema.triggers returns one row per event, so a trigger that fires on insert
 		// and update arrives twice, and EnableAction is called with each row's event. pg_trigger
-		// is joined by trigger name only. A tgenabled value of 'D' marks a disabled trigger.
+		// is joined by trigger name and owning table. A tgenabled value of 'D' marks a disabled trigger.
 		ClearTriggers();
 
 		int
@@ -1745,6 +1747,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 			action_statement as definition
 			from information_schema.triggers
 			left join pg_trigger on pg_trigger.tgname = trigger_name
+				and pg_trigger.tgrelid = format('%I.%I', event_object_schema, event_object_table)::regclass
 			where trigger_schema not in ('pg_catalog', 'information_schema');
 			""";
 
@@ -2048,12 +2051,11 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 	/// <param name="role">The role name.</param>
 	public async Task CreateRoleAsync(string role)
 	{
-		var param = new CommandParameter("@role", role, ColumnType.VARCHAR);
-		const string sql = """
-			create role @role;
+		var sql = $"""
+			create role {Expanded(role)};
 			""";
 
-		await ExecuteSqlAsync(sql, new[] { param });
+		await ExecuteSqlAsync(sql);
 	}
 
 	/// <inheritdoc />
@@ -2098,7 +2100,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 		{
 			// The command text is only the expanded procedure name; with
 			// CommandType.StoredProcedure, Npgsql builds the call statement itself.
-			await using var command = GetCommand(Expanded(procName));
+			await using var command = GetCommand(Expanded(procName), timeout);
 			command.CommandType = CommandType.StoredProcedure;
 			command.Transaction = (DbTransaction?) Transaction;
 
