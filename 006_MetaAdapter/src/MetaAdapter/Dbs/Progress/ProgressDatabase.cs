@@ -244,6 +244,7 @@ namespace MetaAdapter.Dbs.Progress
                         var tn = new QualifiedName(tableParent, tableSchema);
                         if (!SetTableForFetch(tn, ref table, "GetIndexes: Unable to fetch indexes for table '{0}' that was not pre-fetched."))
                         {
+                            index = null;
                             return;
                         }
 
@@ -276,7 +277,7 @@ namespace MetaAdapter.Dbs.Progress
                     }
                     var colName = r[colCol].ToString();
 
-                    index.AddColumn(colName);
+                    index?.AddColumn(colName);
                 }
             }, r => { 
                 parentCol = r.GetOrdinal("TABLE_QUALIFIER"); 
