@@ -221,14 +221,13 @@ namespace MetaAdapter.Dbs.QuickBooks
                     Meta.Model.Index index;
                     if (dataTableIndexes.Columns.Contains("NON_UNIQUE"))
                     {
-                        // A NON_UNIQUE value of 1 (or UNIQUE_INDEX of 1) creates the index. Any
-                        // other value looks up an index of that name already added, and the row is
-                        // skipped when none exists.
-                        index = Convert.ToInt32(dr["NON_UNIQUE"]) == 1 ? table.AddIndex(indexName) : table.FindIndex(indexName);
+                        // The first row of an index creates it, unique or not; its later rows
+                        // find the index of that name already added.
+                        index = table.FindIndex(indexName) ?? table.AddIndex(indexName);
                     }
                     else if (dataTableIndexes.Columns.Contains("UNIQUE_INDEX"))
                     {
-                        index = Convert.ToInt32(dr["UNIQUE_INDEX"]) == 1 ? table.AddIndex(indexName) : table.FindIndex(indexName);
+                        index = table.FindIndex(indexName) ?? table.AddIndex(indexName);
                     }
                     else
                     {
@@ -288,7 +287,7 @@ namespace MetaAdapter.Dbs.QuickBooks
         private List<Tuple<string, int, string>> GetPkInfo(string tableName)
         {
             List<Tuple<string, int, string>> result = new List<Tuple<string, int, string>>();
-            OdbcCommand cmdPkInfo = new OdbcCommand("sp_pkeys " + tableName, NativeConnection);
+            using (OdbcCommand cmdPkInfo = new OdbcCommand("sp_pkeys " + tableName, NativeConnection))
             using (OdbcDataReader readerPkInfo = cmdPkInfo.ExecuteReader())
             {
                 while (readerPkInfo.Read())
