@@ -29,8 +29,16 @@ public sealed class SiardDatabaseReader : IDisposable
         // Holds the folder that contains the package, not the package path itself.
         _siardFilePath = Path.GetDirectoryName(_databaseFile);
         ZipArchive = GetZipArchive();
-        _xDatabaseMetaData = GetMetadata();
-        _dbLobFolder = GetLobFolder();
+        try
+        {
+            _xDatabaseMetaData = GetMetadata();
+            _dbLobFolder = GetLobFolder();
+        }
+        catch
+        {
+            ZipArchive.Dispose();
+            throw;
+        }
     }
 
     public ZipArchive ZipArchive
@@ -94,7 +102,9 @@ public sealed class SiardDatabaseReader : IDisposable
 
     public XElement GetMetadata()
     {
-        return XElement.Load(DataExtensions.OpenXmlReader(GetSiardMetadataEntry().Open()));
+        using var entryStream = GetSiardMetadataEntry().Open();
+        using var xmlReader = DataExtensions.OpenXmlReader(entryStream);
+        return XElement.Load(xmlReader);
     }
 
     public void Dispose()
