@@ -3,6 +3,7 @@ using System.Xml.Linq;
 using System.IO.Compression;
 using System.Security.Cryptography;
 using System.Data;
+using System.Globalization;
 using MetaAdapter.Base.Readers;
 using Meta;
 using Meta.Databases.Siard;
@@ -391,7 +392,7 @@ public sealed class SiardTableReader : BaseReader
             var row = dt.NewRow();
 
             row["ColumnName"] = column.Name;
-            row["ColumnOrdinal"] = i + 1;
+            row["ColumnOrdinal"] = i;
             row["ColumnSize"] = column.DataType.Precision;
             row["NumericPrecision"] = column.DataType.Precision;
             row["NumericScale"] = column.DataType.Scale;
@@ -399,8 +400,8 @@ public sealed class SiardTableReader : BaseReader
             type = type == typeof(char) ? typeof(string) : type; //siard can't handle chars
             row["DataType"] = type;
             row["ProviderDataType"] = DBNull.Value;
-            row["AllowDBNull"] = false;
-            row["IsUnique"] = true;
+            row["AllowDBNull"] = !column.NotNull;
+            row["IsUnique"] = false;
             row["IsKey"] = false;
             row["IsAutoIncrement"] = false;
             row["IsRowVersion"] = false;
@@ -452,6 +453,10 @@ public sealed class SiardTableReader : BaseReader
 
                     columnType = new ColumnDataType(EngineType.Siard, ColumnType.NTEXT);
                     isBinaryDataType = false;
+                    if (columnIndex >= _dataRow.Length)
+                    {
+                        Array.Resize(ref _dataRow, columnIndex + 1);
+                    }
                 }
 
                 if (isBinaryDataType || columnType.ColumnType.IsLargeObject())
@@ -475,6 +480,7 @@ public sealed class SiardTableReader : BaseReader
 
                         if (Uri.TryCreate(lobFolderNamePath, UriKind.RelativeOrAbsolute, out var uri) && uri.IsAbsoluteUri)
                         {
+                            isPathAbsolute = true;
                             p = lobFolderNamePath;
                         }
                         else if (lobFolderNamePath.StartsWithSimple(SiardGeneralHelpers.ArchivePathDelimiter))
@@ -507,6 +513,7 @@ public sealed class SiardTableReader : BaseReader
 
                         if (Uri.TryCreate(columnNameRef, UriKind.RelativeOrAbsolute, out var columnUri) && columnUri.IsAbsoluteUri)
                         {
+                            isFilePathAbsolute = true;
                             fileName = columnNameRef;
                         }
                         else if (columnNameRef.StartsWithSimple(SiardGeneralHelpers.ArchivePathDelimiter))
@@ -625,8 +632,9 @@ public sealed class SiardTableReader : BaseReader
                         ColumnType.BIT or ColumnType.BOOLEAN => Convert.ToBoolean(value),
                         ColumnType.TIME or ColumnType.DATE or ColumnType.DATETIME or ColumnType.TIMESTAMP_WITH_TZ =>
                             value.HasContent()
-                                ? DateTime.SpecifyKind(Convert.ToDateTime(
-                                        value.TrimEnd('Z', 'z')),
+                                ? DateTime.SpecifyKind(DateTime.Parse(
+                                        value.TrimEnd('Z', 'z'), CultureInfo.CurrentCulture,
+                                        DateTimeStyles.AdjustToUniversal),
                                     DateTimeKind.Utc)
                                 : null,
                         _ => value
