@@ -13,6 +13,7 @@ using System.IO;
 using System.IO.Compression;
 using System.Xml;
 using System.Xml.Linq;
+using System.Xml.Schema;
 
 using Meta.Databases.Siard;
 using MetaAdapter.Properties;
@@ -159,7 +160,8 @@ namespace MetaAdapter.Dbs.Siard.NativeSiardWriter
 			// XElement skips null content, so lobFolder appears only for URL-like folders. The two
 			// comments carry the table count and the summed rows; a table with null Records counts
 			// as 0, so tables with 10, null and 5 records give 15.
-			var xroot = new XDocument(new XElement(ns + "siardArchive", new XAttribute(XNamespace.Xmlns + "xsi", SiardNamespace), new XAttribute(SiardNamespace + "schemaLocation", schemaLocation), new XAttribute("version", _versionName), new XComment($"{StringResolver.GetString(1332406471)}{tables.Count(a => a.Columns.HasItems())}"),
+			XNamespace xsi = XmlSchema.InstanceNamespace;
+			var xroot = new XDocument(new XElement(ns + "siardArchive", new XAttribute(XNamespace.Xmlns + "xsi", xsi), new XAttribute(xsi + "schemaLocation", schemaLocation), new XAttribute("version", _versionName), new XComment($"{StringResolver.GetString(1332406471)}{tables.Count(a => a.Columns.HasItems())}"),
 				new XComment($"{StringResolver.GetString(1332406508)}{tables.Sum(a => System.Convert.ToDecimal(a.Records.GetValueOrDefault())).ToString(StringResolver.GetString(1332406527))}"),
 				new XElement(ns + "dbname", $"{_sourceDb.Name}"), new XElement(ns + "description", TargetDb.Info.SiardInfo.Description), new XElement(ns + "archiver", TargetDb.Info.SiardInfo.Archiver), new XElement(ns + "archiverContact", TargetDb.Info.SiardInfo.ArchiverContact), new XElement(ns + "dataOwner", TargetDb.Info.SiardInfo.DataOwner), new XElement(ns + "dataOriginTimespan", TargetDb.Info.SiardInfo.DataOriginTimespan), PathHelper.IsUrlLike(_lobFolder) ? new XElement(ns + "lobFolder", _lobFolder) : null,
 				new XElement(ns + "producerApplication", _producer), new XElement(ns + "archivalDate", DateTime.Today.ToString("yyyy-MM-dd")), new XElement(ns + "clientMachine", Environment.MachineName ?? string.Empty), new XElement(ns + "databaseProduct", nativeVersion ?? string.Empty), new XElement(ns + "connection", connectionString ?? string.Empty), new XElement(ns + "databaseUser", userName ?? string.Empty), new XElement(ns + "schemas", schemas),
