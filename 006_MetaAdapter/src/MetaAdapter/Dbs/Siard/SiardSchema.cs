@@ -61,6 +61,7 @@ public class SiardSchema : Schema
             // the index and the folder.
             res = new(item.Name.ToString())
             {
+                Definition = item.Definition,
                 ExtendedProperties =
                 {
                     { nameof(FolderIndex), item.FolderIndex.ToString() },
