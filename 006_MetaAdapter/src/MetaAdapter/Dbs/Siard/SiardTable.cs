@@ -55,6 +55,6 @@ public class SiardTable : Table
 
     public override string ToString()
     {
-        return $"{Name} SIARD {Schema.Folder}, {Folder}";
+        return $"{Name} SIARD {Schema?.Folder}, {Folder}";
     }
 }
