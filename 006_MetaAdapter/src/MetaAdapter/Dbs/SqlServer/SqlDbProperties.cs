@@ -101,20 +101,18 @@ namespace MetaAdapter.Dbs.SqlServer
                     "SELECT is_ansi_null_default_on, is_ansi_nulls_on, is_ansi_padding_on, is_ansi_warnings_on, " +
                     "is_arithabort_on, is_auto_create_stats_on, is_auto_update_stats_on, is_auto_close_on, " +
                     "is_auto_shrink_on, is_concat_null_yields_null_on, is_cursor_close_on_commit_on, " +
-                    "is_dbo_only, is_local_cursor_default, is_merge_publish, is_numeric_roundabort_on, " +
-                    "CASE event_type_desc WHEN 'DD_SSMS_OFFLINE' THEN 1 ELSE 0 END AS is_offline, is_published, " +
-                    "is_quoted_identifier_on, is_read_only, is_recursive_triggers_on, is_select_into, " +
-                    "IIF(EXISTS (SELECT name FROM sys.database_principals WHERE name = 'DB_OWNER' " +
-                    "AND principal_id IN (SELECT member_principal_id FROM sys.database_role_members " +
-                    "WHERE role_principal_id = USER_ID('DB_OWNER')) AND user_name(USER_ID('DB_OWNER')) = @dbName), 1, 0) AS is_single_user, is_subscribed, " +
+                    "is_local_cursor_default, is_merge_published AS is_merge_publish, is_numeric_roundabort_on, " +
+                    "CASE state_desc WHEN 'OFFLINE' THEN 1 ELSE 0 END AS is_offline, is_published, " +
+                    "is_quoted_identifier_on, is_read_only, is_recursive_triggers_on, " +
+                    "CASE user_access_desc WHEN 'SINGLE_USER' THEN 1 ELSE 0 END AS is_single_user, is_subscribed, " +
                     "CASE snapshot_isolation_state_desc WHEN 'ON' THEN 1 WHEN 'IN_TRANSITION_TO_ON' THEN 1 ELSE 0 END AS is_snapshot_isolation_on, " +
-                    "is_torn_page_detection_on, event_type_desc FROM sys.databases WHERE name = @dbName";
+                    "CASE page_verify_option_desc WHEN 'TORN_PAGE_DETECTION' THEN 1 ELSE 0 END AS is_torn_page_detection_on " +
+                    "FROM sys.databases WHERE name = @dbName";
             // The command and reader are disposed when the block ends, so every value is copied
             // into a field before leaving.
             using (SqlCommand command = new SqlCommand(sqlQueryDbSettings, sqlC))
             {
-                // A null name is bound as an empty string rather than a null value; the same
-                // parameter feeds both the WHERE filter and the DB_OWNER subquery.
+                // A null name is bound as an empty string rather than a null value.
                 command.Parameters.AddWithValue("@dbName", dbName ?? string.Empty);
                 using (SqlDataReader r = command.ExecuteReader())
                 {
@@ -140,22 +138,19 @@ namespace MetaAdapter.Dbs.SqlServer
                     localCursorsDefault = Convert.ToBoolean(r["is_local_cursor_default"]);
                     mergePublish = Convert.ToBoolean(r["is_merge_publish"]);
                     numericRoundAbortEnabled = Convert.ToBoolean(r["is_numeric_roundabort_on"]);
-                    // Offline is true only when event_type_desc equals DD_SSMS_OFFLINE exactly,
-                    // using a case-sensitive comparison after Helper.AsString.
-                    offline = Helper.AsString(r["event_type_desc"]) == "DD_SSMS_OFFLINE";
+                    // Offline is true only when the database state is OFFLINE.
+                    offline = Convert.ToBoolean(r["is_offline"]);
                     published = Convert.ToBoolean(r["is_published"]);
                     quotedIdentifier = Convert.ToBoolean(r["is_quoted_identifier_on"]);
                     readOnly = Convert.ToBoolean(r["is_read_only"]);
                     recursiveTriggers = Convert.ToBoolean(r["is_recursive_triggers_on"]);
-                    // SelectIntoBulkcopy and, below, TornPageDetection are always set to true on
-                    // this path, whatever the server reports.
+                    // SelectIntoBulkcopy is always set to true on this path, whatever the server
+                    // reports.
                     selectIntoBulkcopy = true;
-                    // SingleUser also comes from the event_type_desc text, so at most one of
-                    // Offline and SingleUser can be true; DD_SSMS_SINGLEUSERMODE sets SingleUser
-                    // and leaves Offline false.
-                    singleUser = Helper.AsString(r["event_type_desc"]) == "DD_SSMS_SINGLEUSERMODE";
+                    // SingleUser is true only when the access mode is SINGLE_USER.
+                    singleUser = Convert.ToBoolean(r["is_single_user"]);
                     subscribed = Convert.ToBoolean(r["is_subscribed"]);
-                    tornPageDetection = true;
+                    tornPageDetection = Convert.ToBoolean(r["is_torn_page_detection_on"]);
                 }
             }
         }
@@ -166,10 +161,33 @@ namespace MetaAdapter.Dbs.SqlServer
         /// </summary>
         private void QueryDbSettings2(string dbName, SqlConnection sqlC)
         {
-            // DATABASEPROPERTYEX is called with the literal N'all', and each returned row's first
-            // column is read as a property name.
+            // DATABASEPROPERTYEX is checked per option, one row is returned for each option that is
+            // on, and each returned row's first column is read as a property name.
             const string sqlQueryDbSettings =
-                                "SELECT DATABASEPROPERTYEX(@dbName, N'all');";
+                                "SELECT N'IsAnsiNullDefault' WHERE DATABASEPROPERTYEX(@dbName, N'IsAnsiNullDefault') = 1 UNION ALL " +
+                                "SELECT N'IsAnsiNullsEnabled' WHERE DATABASEPROPERTYEX(@dbName, N'IsAnsiNullsEnabled') = 1 UNION ALL " +
+                                "SELECT N'IsAnsiPaddingEnabled' WHERE DATABASEPROPERTYEX(@dbName, N'IsAnsiPaddingEnabled') = 1 UNION ALL " +
+                                "SELECT N'IsAnsiWarningsEnabled' WHERE DATABASEPROPERTYEX(@dbName, N'IsAnsiWarningsEnabled') = 1 UNION ALL " +
+                                "SELECT N'IsArithmeticAbortEnabled' WHERE DATABASEPROPERTYEX(@dbName, N'IsArithmeticAbortEnabled') = 1 UNION ALL " +
+                                "SELECT N'IsAutoCreateStatistics' WHERE DATABASEPROPERTYEX(@dbName, N'IsAutoCreateStatistics') = 1 UNION ALL " +
+                                "SELECT N'IsAutoUpdateStatistics' WHERE DATABASEPROPERTYEX(@dbName, N'IsAutoUpdateStatistics') = 1 UNION ALL " +
+                                "SELECT N'IsAutoClose' WHERE DATABASEPROPERTYEX(@dbName, N'IsAutoClose') = 1 UNION ALL " +
+                                "SELECT N'IsAutoShrink' WHERE DATABASEPROPERTYEX(@dbName, N'IsAutoShrink') = 1 UNION ALL " +
+                                "SELECT N'IsConcatenationOfNullYieldsNull' WHERE DATABASEPROPERTYEX(@dbName, N'IsNullConcat') = 1 UNION ALL " +
+                                "SELECT N'IsCloseCursorOnCommitEnabled' WHERE DATABASEPROPERTYEX(@dbName, N'IsCloseCursorsOnCommitEnabled') = 1 UNION ALL " +
+                                "SELECT N'IsDboUseOnly' WHERE CONVERT(nvarchar(128), DATABASEPROPERTYEX(@dbName, N'UserAccess')) = N'RESTRICTED_USER' UNION ALL " +
+                                "SELECT N'IsLocalCursorsDefault' WHERE DATABASEPROPERTYEX(@dbName, N'IsLocalCursorsDefault') = 1 UNION ALL " +
+                                "SELECT N'IsMergePublish' WHERE DATABASEPROPERTYEX(@dbName, N'IsMergePublished') = 1 UNION ALL " +
+                                "SELECT N'IsNumericRoundAbortEnabled' WHERE DATABASEPROPERTYEX(@dbName, N'IsNumericRoundAbortEnabled') = 1 UNION ALL " +
+                                "SELECT N'IsOffline' WHERE CONVERT(nvarchar(128), DATABASEPROPERTYEX(@dbName, N'Status')) = N'OFFLINE' UNION ALL " +
+                                "SELECT N'IsPublished' WHERE DATABASEPROPERTYEX(@dbName, N'IsPublished') = 1 UNION ALL " +
+                                "SELECT N'IsQuotedIdentifier' WHERE DATABASEPROPERTYEX(@dbName, N'IsQuotedIdentifiersEnabled') = 1 UNION ALL " +
+                                "SELECT N'IsReadOnly' WHERE CONVERT(nvarchar(128), DATABASEPROPERTYEX(@dbName, N'Updateability')) = N'READ_ONLY' UNION ALL " +
+                                "SELECT N'IsRecursiveTriggers' WHERE DATABASEPROPERTYEX(@dbName, N'IsRecursiveTriggersEnabled') = 1 UNION ALL " +
+                                "SELECT N'IsSelectIntoBulkcopy' WHERE CONVERT(nvarchar(128), DATABASEPROPERTYEX(@dbName, N'Recovery')) IN (N'BULK_LOGGED', N'SIMPLE') UNION ALL " +
+                                "SELECT N'IsSingleUser' WHERE CONVERT(nvarchar(128), DATABASEPROPERTYEX(@dbName, N'UserAccess')) = N'SINGLE_USER' UNION ALL " +
+                                "SELECT N'IsSubscribed' WHERE DATABASEPROPERTYEX(@dbName, N'IsSubscribed') = 1 UNION ALL " +
+                                "SELECT N'IsTornPageDetection' WHERE DATABASEPROPERTYEX(@dbName, N'IsTornPageDetectionEnabled') = 1;";
             using (SqlCommand command = new SqlCommand(sqlQueryDbSettings, sqlC))
             {
                 // Uses the same null-to-empty binding as the newer path.
