@@ -79,12 +79,13 @@ public class SqlServer : Server
 			DateSeparator = "-",
 			TimeSeparator = ":",
 			ShortDatePattern = "yyyy-MM-dd",
-			ShortTimePattern = "HH:mm:ss.fff"
+			ShortTimePattern = "HH:mm:ss.fff",
+			LongTimePattern = "HH:mm:ss.fff"
 		};
-		// Years before 1753 are moved to 1753, keeping the month, day and time, because earlier
-		// dates fall outside SQL Server's DATETIME range; the text is wrapped in single quotes as
-		// a string literal.
-		return "'" + Convert.ToString(d.Year < 1753 ? new DateTime(1753, d.Month, d.Day, d.Hour, d.Minute, d.Second, d.Millisecond) : d, fi) + "'";
+		// Years before 1753 are moved to 1753, keeping the month, day (limited to the days of that
+		// month in 1753) and time, because earlier dates fall outside SQL Server's DATETIME range;
+		// the text is wrapped in single quotes as a string literal.
+		return "'" + Convert.ToString(d.Year < 1753 ? new DateTime(1753, d.Month, Math.Min(d.Day, DateTime.DaysInMonth(1753, d.Month)), d.Hour, d.Minute, d.Second, d.Millisecond) : d, fi) + "'";
 	}
 
 	/// <summary>
@@ -323,7 +324,7 @@ public class SqlServer : Server
     private static IEnumerable<string> _GetLocalPreInstance()
     {
 	    string[]? result = null;
-	    const string path = @"SOFTWARE\Microsoft\Microsoft SQL Server";
+	    const string path = @"SOFTWARE\Microsoft\Microsoft SQL Server\Instance Names\SQL";
 	    using (var key = Serg.Registry.LocalMachine.OpenSubKey(path))
 	    {
 		    if (key != null)
