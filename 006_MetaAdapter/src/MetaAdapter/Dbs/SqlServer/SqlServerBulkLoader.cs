@@ -63,8 +63,10 @@ public sealed class SqlServerBulkLoader : IBulkLoader
 	private static SqlBulkCopyOptions SetOptions(SqlDatabase db, Meta.QualifiedName tableName, bool isDataWarehouse)
 	{
 		// Source identity values and nulls are kept as given, and each batch runs in its own
-		// internal transaction.
-		var result = SqlBulkCopyOptions.KeepIdentity | SqlBulkCopyOptions.KeepNulls | SqlBulkCopyOptions.UseInternalTransaction;
+		// internal transaction when the database has no open transaction.
+		var result = SqlBulkCopyOptions.KeepIdentity | SqlBulkCopyOptions.KeepNulls;
+		if (db.Transaction == null)
+			result |= SqlBulkCopyOptions.UseInternalTransaction;
 		var idCount = 0;
 		if (!isDataWarehouse)
 		{
