@@ -111,7 +111,7 @@ namespace MetaAdapter.Dbs.SqlServer
                 return null;
     
             if (index.SubType == IndexSubType.ClusteredColumnStore)
-                return " COLUMNSTORE INDEX ORDER";
+                return $"CLUSTERED COLUMNSTORE INDEX ORDER ({string.Join(", ", index.Columns.Select(c => ParentDatabase.Expanded(c.Name)))})";
     
             // For example, columns a descending and b ascending give CLUSTERED INDEX, then a
             // parenthesised block with the lines "[a] DESC," and "[b] ASC".
