@@ -116,7 +116,7 @@ JOIN sys.schemas AS s ON s.[schema_id] = obj.[schema_id]
 JOIN sys.index_columns AS c ON c.[object_id] = i.[object_id] AND c.index_id = i.index_id
 JOIN sys.columns AS col ON col.[object_id] = c.[object_id] AND col.column_id = c.column_id
 {(name != null ? "WHERE " + name.SqlCondition(Engine, "s.[name]", "obj.[name]") : null)}
-ORDER BY c.column_store_order_ordinal DESC;";
+ORDER BY s.[name], obj.[name], i.index_id, c.is_included_column, c.key_ordinal, c.index_column_id;";
     
         /// <summary>Query for each table</summary>
         public override void FetchSingleTableIndexes(Table table)
@@ -212,6 +212,7 @@ ORDER BY c.column_store_order_ordinal DESC;";
     
                         if (table == null) continue;
                         previousTableName = tableName;
+                        previousIndex = null;
                     }
     
                     // Same grouping rule as in the single-table reader.
