@@ -165,7 +165,7 @@ public partial class SqlAzureDatabase : SqlDatabase
                 SELECT TBL.[object_id] FROM sys.[tables] TBL INNER JOIN sys.[schemas] SCH
                 ON TBL.[schema_id] = SCH.[schema_id]
                 WHERE {table.Name.SqlCondition(Engine, "SCH.[name]", "TBL.[name]")})
-            ORDER BY [crdate], [indexName], [is_primary_key], [IC].[index_column_id]";
+            ORDER BY [indexName], [is_primary_key], [IC].[index_column_id]";
         using var rdr = GetReader(sql);
         // Stays null until the first sequence-1 row, so column rows that arrive before any index
         // has been opened are dropped by the null-conditional call below.
@@ -255,7 +255,7 @@ public partial class SqlAzureDatabase : SqlDatabase
         string sql = $@"
                 SELECT  FK.[NAME] AS constrainName,
                         FK_COL.[constraint_column_id] AS colSeq,
-                        FK.[parent_column_id] AS colId,
+                        FK_COL.[parent_column_id] AS colId,
                         FK_COL.[referenced_column_id] AS refColId,
                         SP.[NAME] AS schemaName,
                         OP.[NAME] AS tableName,
@@ -265,14 +265,14 @@ public partial class SqlAzureDatabase : SqlDatabase
                         CR.[NAME] AS refColumnName
                 FROM sys.[foreign_key_columns] FK_COL
                 INNER JOIN sys.[objects] AS OP ON OP.[OBJECT_ID] = FK_COL.[parent_object_id]
-                INNER JOIN sys.[columns] AS CP ON FK_COL.[parent_object_id] = CP.[OBJECT_ID] AND FK.[parent_column_id] = CP.[column_id]
+                INNER JOIN sys.[columns] AS CP ON FK_COL.[parent_object_id] = CP.[OBJECT_ID] AND FK_COL.[parent_column_id] = CP.[column_id]
                 INNER JOIN sys.[objects] AS OR1 ON OR1.[OBJECT_ID] = FK_COL.[referenced_object_id]
-                INNER JOIN sys.[columns] AS CR ON FK_COL.[referenced_object_id] = CR.[object_id] AND FK.[referenced_column_id] = CR.[column_id]
+                INNER JOIN sys.[columns] AS CR ON FK_COL.[referenced_object_id] = CR.[object_id] AND FK_COL.[referenced_column_id] = CR.[column_id]
                 INNER JOIN sys.[foreign_keys] AS FK ON FK_COL.[constraint_object_id] = FK.[object_id]
                 INNER JOIN sys.[schemas] AS SP ON SP.[schema_id] = OP.[schema_id]
                 INNER JOIN sys.[schemas] AS SR ON OR1.[schema_id] = SR.[schema_id]
                 WHERE {table.Name.SqlCondition(Engine, "SP.[NAME]", "OP.[NAME]")}
-                ORDER BY FK.[NAME], SP.[NAME], OP.[Name], CP.[NAME], colSeq";
+                ORDER BY FK.[NAME], SP.[NAME], OP.[Name], colSeq";
         // The existing constraints are cleared before the query runs, so a failing query leaves
         // the table with no constraints at all.
         table.ClearConstraints();
@@ -308,7 +308,7 @@ public partial class SqlAzureDatabase : SqlDatabase
         string sql = $@"
                 SELECT  FK.[NAME] AS constrainName,
                         FK_COL.[constraint_column_id] AS colSeq,
-                        FK.[parent_column_id] AS colId,
+                        FK_COL.[parent_column_id] AS colId,
                         FK_COL.[referenced_column_id] AS refColId,
                         SP.[NAME] AS schemaName,
                         OP.[NAME] AS tableName,
@@ -318,9 +318,9 @@ public partial class SqlAzureDatabase : SqlDatabase
                         CR.[NAME] AS refColumnName
                 FROM sys.[foreign_key_columns] FK_COL
                 INNER JOIN sys.[objects] AS OP ON OP.[OBJECT_ID] = FK_COL.[parent_object_id]
-                INNER JOIN sys.[columns] AS CP ON FK_COL.[parent_object_id] = CP.[OBJECT_ID] AND FK.[parent_column_id] = CP.[column_id]
+                INNER JOIN sys.[columns] AS CP ON FK_COL.[parent_object_id] = CP.[OBJECT_ID] AND FK_COL.[parent_column_id] = CP.[column_id]
                 INNER JOIN sys.[objects] AS OR1 ON OR1.[OBJECT_ID] = FK_COL.[referenced_object_id]
-                INNER JOIN sys.[columns] AS CR ON FK_COL.[referenced_object_id] = CR.[object_id] AND FK.[referenced_column_id] = CR.[column_id]
+                INNER JOIN sys.[columns] AS CR ON FK_COL.[referenced_object_id] = CR.[object_id] AND FK_COL.[referenced_column_id] = CR.[column_id]
                 INNER JOIN sys.[foreign_keys] AS FK ON FK_COL.[constraint_object_id] = FK.[object_id]
                 INNER JOIN sys.[schemas] AS SP ON SP.[schema_id] = OP.[schema_id]
                 INNER JOIN sys.[schemas] AS SR ON OR1.[schema_id] = SR.[schema_id]
