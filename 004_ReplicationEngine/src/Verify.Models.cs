@@ -288,7 +288,8 @@ internal
             // detected, those rows stay unread, so leftover source rows are not added to
             // RecordsProcessed.
             if (sourceHasRow &
-                detectInserts)
+                detectInserts &
+                !cancellationToken.IsCancellationRequested)
             {
                 DrainRemaining(source,
                     true,
@@ -298,7 +299,8 @@ internal
             }
 
             if (targetHasRow &
-                detectDeletes)
+                detectDeletes &
+                !cancellationToken.IsCancellationRequested)
             {
                 DrainRemaining(target,
                     false,
