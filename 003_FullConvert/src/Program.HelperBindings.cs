@@ -16,10 +16,10 @@ using Util.Options.Model;
 
 public partial class ReplicationOptionsViewModel {
 	/// <summary>
-	/// Filled only by the first CaptureOriginalValues call and then shared by every instance; these
-	/// are the options that HasTrackedChanges and HasTableCreationChanged check.
+	/// Filled by this instance's CaptureOriginalValues call; these are the options that
+	/// HasTrackedChanges and HasTableCreationChanged check.
 	/// </summary>
-	private static Option[] _binding,_globalBinding;
+	private Option[] _binding,_globalBinding;
 	/// <summary>
 	/// For each option, last holds its value at capture and toCopy holds its current value while
 	/// that differs from last, or null when they are equal. The map stays null until Initialize
@@ -27,9 +27,9 @@ public partial class ReplicationOptionsViewModel {
 	/// </summary>
 	private Dictionary<Option,(string last,string toCopy)> InitialValues;
 
-	public static Dictionary<Option,(string last,string toCopy)> CaptureOriginalValues(ReplicationOptions prj) {
-		_globalBinding??=[prj.TableCreation];
-		_binding??=[
+	public Dictionary<Option,(string last,string toCopy)> CaptureOriginalValues(ReplicationOptions prj) {
+		_globalBinding=[prj.TableCreation];
+		_binding=[
 			prj.TableCreation,prj.DataCopying,prj.ValidationModeOption(),
 			prj.OutputPrefixOption(),prj.ConnectionTagOption(),
 			prj.NamingCaseOption(),prj.IncludeDefaultsOption(),
