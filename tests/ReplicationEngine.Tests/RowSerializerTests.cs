@@ -53,4 +53,11 @@ public class RowSerializerTests
         Assert.Equal(new object[] { 7, "new", DBNull.Value }, reader.CurrentValues);
         Assert.Equal(new object[] { 7, "old", DBNull.Value }, reader.OtherValues);
     }
+
+    [Fact]
+    public void Comparison_AnIntegerAgainstAFraction_IsADifference()
+    {
+        // A source bigint 2 against a target numeric 2.5 is a changed row, not an equal one.
+        Assert.False(EqComparer.CompareValue(2L, 2.5m, ColumnType.I8, ColumnType.DECIMAL, new Options.ValueComparisonOptions()));
+    }
 }
