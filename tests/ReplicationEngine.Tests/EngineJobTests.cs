@@ -297,6 +297,21 @@ public sealed partial class EngineJobTests : IDisposable
     }
 
     [Fact]
+    public async Task Conversion_SqliteToPostgres_ReportsEachEngineOnItsSide()
+    {
+        string table = $"{_id}_sides";
+        _cleanup.Add($"pg:drop table if exists public.{table}");
+        var file = SqliteFile($"create table {table} (id integer primary key); insert into {table} values (1);");
+        QualifiedName[] tables = [new(table)];
+        var project = NewProject(ReplicationProjectType.Conversion, Sqlite(file), Postgres(), tables);
+
+        await RunAsync(project, ReplicationOperation.Conversion, tables);
+
+        Assert.Equal(EngineType.SQLite, project.GetExtraInfo().GetSourceEngine());
+        Assert.Equal(EngineType.Postgres, project.GetExtraInfo().GetTargetEngine());
+    }
+
+    [Fact]
     public async Task RecordCount_CountsTheRowsOfEachSourceTable()
     {
         // Tables never analysed have no size in PostgreSQL's statistics, so the counting stage
