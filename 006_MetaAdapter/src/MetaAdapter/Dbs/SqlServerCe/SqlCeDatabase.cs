@@ -233,9 +233,12 @@ public class SqlCeDatabase(Server parentServer, string name) : Database(parentSe
 	/// <summary>
 	/// Runs on the shared native connection and returns the row count from ExecuteNonQuery.
 	/// </summary>
-	public override int ExecuteSql(string sqlCommand, int timeout = 30) => new SqlCeCommand(sqlCommand) {
-		Connection = NativeConnection
-	}.ExecuteNonQuery();
+	public override int ExecuteSql(string sqlCommand, int timeout = 30) {
+		using var command = new SqlCeCommand(sqlCommand) {
+			Connection = NativeConnection
+		};
+		return command.ExecuteNonQuery();
+	}
 
 	public override DbDataAdapter GetAdapter(string sql) => new SqlCeDataAdapter(sql, NativeConnection);
 
