@@ -463,7 +463,8 @@ WHERE TYPE IN('P', 'S', 'K', 'U') AND DatabaseName = '" + SqlLiteral(Name.Name) 
 
 		public override int ExecuteSql(string sqlCommand, int timeout = 30)
 		{
-			return GetCommand(sqlCommand, timeout).ExecuteNonQuery();
+			using var command = GetCommand(sqlCommand, timeout);
+			return command.ExecuteNonQuery();
 		}
 
 		public override LoadMode OptimalLoadMode(IEnumerable<ColumnDataType> dataTypes)
