@@ -188,7 +188,8 @@ namespace MetaAdapter.Dbs.Db2.iSeries
 		{
 			// Goes through GetCommand, so the connection is opened first if needed, and returns
 			// ExecuteNonQuery's count of affected rows.
-			return GetCommand(sqlCommand, timeout).ExecuteNonQuery();
+			using var command = GetCommand(sqlCommand, timeout);
+			return command.ExecuteNonQuery();
 		}
 
         /// <summary>
