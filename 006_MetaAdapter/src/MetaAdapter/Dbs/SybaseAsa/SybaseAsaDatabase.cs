@@ -717,7 +717,8 @@ public class SybaseAsaDatabase : Database, IDatabaseList
     public override int ExecuteSql(string sqlCommand, int timeout = 30)
     {
         // Returns the affected-row count reported by ExecuteNonQuery.
-        return GetCommand(sqlCommand, timeout).ExecuteNonQuery();
+        using var command = GetCommand(sqlCommand, timeout);
+        return command.ExecuteNonQuery();
     }
 
     public override DbDataAdapter GetAdapter(string sql)
