@@ -374,7 +374,11 @@ public sealed class QualifiedName : IComparable, IEquatable<QualifiedName>
             Parent3 = Parent2,
             Parent2 = Parent,
             Parent = Name,
-            Name = child
+            Name = child,
+            Parent3Quoted = Parent2Quoted,
+            Parent2Quoted = ParentQuoted,
+            ParentQuoted = NameQuoted,
+            NameQuoted = false
         };
         return result;
     }
@@ -795,7 +799,11 @@ public sealed class QualifiedName : IComparable, IEquatable<QualifiedName>
             Parent3 = Parent2,
             Parent2 = Parent,
             Parent = Name,
-            Name = newName
+            Name = newName,
+            Parent3Quoted = Parent2Quoted,
+            Parent2Quoted = ParentQuoted,
+            ParentQuoted = NameQuoted,
+            NameQuoted = false
         };
         return result;
     }
@@ -810,7 +818,11 @@ public sealed class QualifiedName : IComparable, IEquatable<QualifiedName>
             Parent3 = string.Empty,
             Parent2 = Parent3,
             Parent = Parent2,
-            Name = Parent
+            Name = Parent,
+            Parent3Quoted = false,
+            Parent2Quoted = Parent3Quoted,
+            ParentQuoted = Parent2Quoted,
+            NameQuoted = ParentQuoted
         };
         return result;
     }
