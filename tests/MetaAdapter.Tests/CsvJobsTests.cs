@@ -47,6 +47,16 @@ public sealed class CsvJobsTests : IDisposable
     }
 
     [Fact]
+    public void Files_of_one_table_name_in_two_schemas_are_both_read_as_tables()
+    {
+        File.WriteAllText(Path.Combine(_folder, "sales.orders.csv"), "id\n1\n");
+        File.WriteAllText(Path.Combine(_folder, "hr.orders.csv"), "id\n2\n");
+        var db = Connect();
+        db.FetchTables(false);
+        Assert.Equal(["hr.orders", "people", "sales.orders"], db.Tables.Select(t => t.Name.ToString()).Order());
+    }
+
+    [Fact]
     public async Task Writes_rows_to_a_file_with_the_direct_writer()
     {
         var db = Connect();
