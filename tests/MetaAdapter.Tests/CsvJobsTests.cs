@@ -57,6 +57,22 @@ public sealed class CsvJobsTests : IDisposable
     }
 
     [Fact]
+    public void Reads_a_file_in_a_built_in_code_page()
+    {
+        File.Delete(Path.Combine(_folder, "people.csv"));
+        File.WriteAllBytes(Path.Combine(_folder, "people.csv"), System.Text.Encoding.Latin1.GetBytes("id,name\n1,José\n"));
+        var db = Creator.NewDatabase(new ConnInfo(EngineType.CSV) { Database = _folder, FirstRowColumns = true, CsvSeparator = ',', CsvRowDelimiter = "\n", Charset = "28591" });
+        db.Connect();
+        db.FetchTables(false);
+        var table = Assert.Single(db.Tables);
+        db.FetchSingleTableColumns(table, false);
+
+        using var reader = db.GetTableReader(table.Name, ["id", "name"], ["id", "name"], null);
+        Assert.True(reader.Read());
+        Assert.Equal("José", reader.GetValue(1));
+    }
+
+    [Fact]
     public async Task Writes_rows_to_a_file_with_the_direct_writer()
     {
         var db = Connect();
