@@ -73,6 +73,23 @@ public sealed class CsvJobsTests : IDisposable
     }
 
     [Fact]
+    public void Reads_a_file_without_a_header_as_text()
+    {
+        File.WriteAllText(Path.Combine(_folder, "people.csv"), "1,Ann\n2,Bob\n");
+        var db = Creator.NewDatabase(new ConnInfo(EngineType.CSV) { Database = _folder, FirstRowColumns = false, CsvSeparator = ',', CsvRowDelimiter = "\n", FileDataInferring = Meta.FileStorage.FileDataInferring.AllColumnsAreText });
+        db.Connect();
+        db.FetchTables(false);
+        var table = Assert.Single(db.Tables);
+        db.FetchSingleTableColumns(table, false);
+        Assert.Equal(["Column1", "Column2"], table.Columns.Select(c => c.Name));
+
+        using var reader = db.GetTableReader(table.Name, ["Column1", "Column2"], ["Column1", "Column2"], null);
+        var rows = new List<string>();
+        while (reader.Read()) rows.Add($"{reader.GetValue(0)}:{reader.GetValue(1)}");
+        Assert.Equal(["1:Ann", "2:Bob"], rows);
+    }
+
+    [Fact]
     public async Task Writes_rows_to_a_file_with_the_direct_writer()
     {
         var db = Connect();
