@@ -46,6 +46,30 @@ public sealed class DbfJobsTests : IDisposable
         Assert.Equal(["1:Ann:first", "2:Bob:"], rows);
     }
 
+    [Fact]
+    public async Task Writes_a_currency_column_and_reads_it_back()
+    {
+        var info = new ConnInfo(EngineType.DBF) { Database = _folder, DbfTargetVersion = DbfTargetVersionType.VisualFoxPro };
+        var db = Creator.NewDatabase(info);
+        db.Connect();
+        var columns = new[]
+        {
+            new LoaderColumnInfo { Name = "id", DataType = new SimpleDataType(ColumnType.DECIMAL) { Precision = 6 } },
+            new LoaderColumnInfo { Name = "price", DataType = new SimpleDataType(ColumnType.MONEY_FRAC4) { Precision = 8 } }
+        };
+        await using (var writer = db.GetDirectTableWriter(info, new QualifiedName("prices", false), columns, null, null))
+        {
+            await writer.WriteRow([1, 12.5m], 0);
+        }
+
+        db.FetchTables(false);
+        var table = Assert.Single(db.Tables);
+        db.FetchSingleTableColumns(table, false);
+        using var reader = db.GetTableReader(table.Name, ["id", "price"], ["id", "price"], null);
+        Assert.True(reader.Read());
+        Assert.Equal(12.5, Convert.ToDouble(reader.GetValue(1)));
+    }
+
     /// <summary>A connection with the charset its side defaults to writes and reads Cyrillic in that code page.</summary>
     [Theory]
     [InlineData(ConnectionSide.Source, 1251)]
