@@ -42,4 +42,20 @@ public sealed class JsonJobsTests : IDisposable
         while (reader.Read()) rows.Add($"{reader.GetValue(0)}:{reader.GetValue(1)}");
         Assert.Equal(["1:Ann", "2:"], rows);
     }
+
+    [Fact]
+    public void A_field_missing_from_a_later_object_reads_as_null()
+    {
+        File.WriteAllText(Path.Combine(_folder, "people.json"), """[{"id":1,"name":"Ann"},{"id":2}]""");
+        var db = Creator.NewDatabase(new ConnInfo(EngineType.Json) { Database = _folder });
+        db.Connect();
+        db.FetchTables(false);
+        var table = Assert.Single(db.Tables);
+        db.FetchSingleTableColumns(table, false);
+
+        using var reader = db.GetTableReader(table.Name, ["id", "name"], ["id", "name"], null);
+        var rows = new List<string>();
+        while (reader.Read()) rows.Add($"{reader.GetValue(0)}:{reader.GetValue(1)}");
+        Assert.Equal(["1:Ann", "2:"], rows);
+    }
 }
