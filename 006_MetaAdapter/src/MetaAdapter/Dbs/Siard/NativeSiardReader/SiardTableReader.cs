@@ -321,7 +321,11 @@ public sealed class SiardTableReader : BaseReader
         return results;
     }
 
-    protected override void Dispose(bool disposing) => _xmlReader.Dispose();
+    protected override void Dispose(bool disposing)
+    {
+        _xmlReader.Dispose();
+        _archive.Dispose();
+    }
 
     public override object this[int i] => _dataRow[i];
 
