@@ -103,7 +103,7 @@ public sealed class SiardTableWriter : IDirectDataWriter
         xmlWriter.WriteComment($"/{baseFolder}/{writerOptions.TableName}.xml");
 
         xmlWriter.WriteStartElement("table", ns.NamespaceName);
-        xmlWriter.WriteAttributeString("xsi", "schemaLocation", SiardDatabaseWriter.SiardNamespace.NamespaceName, $"{ns} {writerOptions.TableFolder}.xsd");
+        xmlWriter.WriteAttributeString("xsi", "schemaLocation", System.Xml.Schema.XmlSchema.InstanceNamespace, $"{ns} {writerOptions.TableFolder}.xsd");
         xmlWriter.WriteAttributeString("version", EnumExtensions.ToEnumMember(writerOptions.SiardVersion));
     }
 
