@@ -84,6 +84,17 @@ public sealed class PostgresJobsTests : IDisposable
     }
 
     [Fact]
+    public void A_domain_is_loaded_with_its_base_type()
+    {
+        // format_type(0, null) gives '-', not null, so the domain's base type was never reached
+        Exec($"create domain {_schema}.code as varchar(20)");
+        var db = Connect();
+        db.FetchUserDataTypes();
+        var code = db.UserDataTypeFind(new QualifiedName(_schema, "code"));
+        Assert.Equal((ColumnType.VARCHAR, 20), (code.SystemType, code.Precision));
+    }
+
+    [Fact]
     public void Reads_rows_through_TransformingReader()
     {
         var db = Connect();
