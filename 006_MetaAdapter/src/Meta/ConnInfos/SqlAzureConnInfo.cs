@@ -85,7 +85,7 @@ public record SqlAzureConnInfo : IToReport
     /// <summary>
     /// The client secret of the Azure account to use when authenting via Azure-based authentication.
     /// </summary>
-    [JsonPropertyName( "ClientSecret" )]
+    [ToReport( false, true ), JsonPropertyName( "ClientSecret" )]
     public string? ClientSecret { get; set; }
 
     /// <summary>
@@ -174,9 +174,9 @@ public record SqlAzureConnInfo : IToReport
         builder.Append( $"Server = {Server}, " );
         builder.Append( $"Database = {Database}, " );
         builder.Append( $"Username = {Username}, " );
-        builder.Append( $"Password = {Password}, " );
+        builder.Append( $"Password = {( Password.HasContent() ? "***" : "" )}, " );
         builder.Append( $"ClientId = {ClientId}, " );
-        builder.Append( $"ClientSecret = {ClientSecret}, " );
+        builder.Append( $"ClientSecret = {( ClientSecret.HasContent() ? "***" : "" )}, " );
         // Enum ToString writes the member name, such as SqlServer. This last entry has no trailing
         // separator.
         builder.Append( $"AuthenticationType = {AuthenticationType.ToString()}" );
