@@ -151,7 +151,7 @@ public record SnowflakeConnInfo : IToReport
         builder.Append( $"Port = {Port}, " );
         builder.Append( $"Warehouse = {Warehouse}, " );
         builder.Append( $"Username = {Username}, " );
-        builder.Append( $"Password = {Password}, " );
+        builder.Append( $"Password = {( Password.HasContent() ? "***" : "" )}, " );
         builder.Append( $"Role = {Role}, " );
         builder.Append( $"Schema = {Schema}" );
 
