@@ -640,14 +640,14 @@ public abstract class BaseEngine : IEngine, IUnderstandsDefaultValue
     protected static string? SanitizedLiteralValue(string? literal)
     {
         // Accepts two shapes: a quoted string literal, plain or N-prefixed, returned as is, or
-        // text that decimal.TryParse accepts under the current culture. For example, N'abc' and 12
+        // text that decimal.TryParse accepts under the invariant culture. For example, N'abc' and 12
         // pass unchanged, while abc or an unquoted date return null. The text between the quotes
         // is not inspected.
         return literal switch
         {
             null => null,
             _ when literal.EndsWithSimple("'") && (literal.StartsWithSimple("N'") || literal.StartsWithSimple("'")) => literal,
-            _ => decimal.TryParse(literal, out _) ? literal : null,
+            _ => decimal.TryParse(literal, NumberStyles.Number, CultureInfo.InvariantCulture, out _) ? literal : null,
         };
     }
 
