@@ -1,4 +1,6 @@
+using System.Xml.Linq;
 using Meta;
+using Meta.Databases.Siard;
 using Meta.Interfaces;
 using Meta.Loader;
 using MetaAdapter.Dbs.Siard;
@@ -68,5 +70,15 @@ public sealed class SiardJobsTests : IDisposable
         var rows = new List<string>();
         while (reader.Read()) rows.Add($"{reader.GetValue(0)}:{reader.GetValue(1)}");
         Assert.Equal(["1:Ann", "2:Bob Lee"], rows);
+    }
+
+    [Fact]
+    public void Cell_text_reads_back_as_written()
+    {
+        var text = "it's \"a\" <b> & c\td\\e  f";
+
+        var cell = XElement.Parse(new XElement("c1", SiardEngine.SanitizeXmlValue(text, null)).ToString());
+
+        Assert.Equal(text, cell.Value.DecodeSiard());
     }
 }
