@@ -171,6 +171,16 @@ public sealed class PostgresJobsTests : IDisposable
     }
 
     [Fact]
+    public void A_bit_value_is_written_as_a_boolean_cast()
+    {
+        var engine = new Meta.Databases.Postgres.PostgresEngine();
+        using var conn = new NpgsqlConnection(Admin);
+        conn.Open();
+        using var cmd = new NpgsqlCommand($"select {engine.SqlValue(new SimpleDataType(ColumnType.BIT), false, true)}", conn);
+        Assert.Equal(true, cmd.ExecuteScalar());
+    }
+
+    [Fact]
     public async Task Columns_and_sizes_are_read_although_another_table_is_dropped_meanwhile()
     {
         // Another session drops a table after this transaction's snapshot still lists it: a name
