@@ -26,7 +26,7 @@ namespace Meta.Databases.Postgres;
 /// <summary>
 /// PostgreSQL connection settings.
 /// </summary>
-[DebuggerDisplay( "{DebuggerDisplay,nq}" )]
+[DebuggerDisplay( "{DebuggerDisplay(),nq}" )]
 public record PostgresConnInfo : ISerializableFragment, IToReport
 {
     /// <summary>
