@@ -84,6 +84,17 @@ public sealed class PostgresJobsTests : IDisposable
     }
 
     [Fact]
+    public void A_domain_is_loaded_with_its_base_type()
+    {
+        // format_type(0, null) gives '-', not null, so the domain's base type was never reached
+        Exec($"create domain {_schema}.code as varchar(20)");
+        var db = Connect();
+        db.FetchUserDataTypes();
+        var code = db.UserDataTypeFind(new QualifiedName(_schema, "code"));
+        Assert.Equal((ColumnType.VARCHAR, 20), (code.SystemType, code.Precision));
+    }
+
+    [Fact]
     public void Reads_rows_through_TransformingReader()
     {
         var db = Connect();
@@ -157,6 +168,16 @@ public sealed class PostgresJobsTests : IDisposable
         conn.Open();
         using var cmd = new NpgsqlCommand($"set standard_conforming_strings = off; select {engine.SqlValue(new SimpleDataType(ColumnType.VARCHAR), false, @"it's a \ b")}", conn);
         Assert.Equal(@"it's a \ b", cmd.ExecuteScalar());
+    }
+
+    [Fact]
+    public void A_bit_value_is_written_as_a_boolean_cast()
+    {
+        var engine = new Meta.Databases.Postgres.PostgresEngine();
+        using var conn = new NpgsqlConnection(Admin);
+        conn.Open();
+        using var cmd = new NpgsqlCommand($"select {engine.SqlValue(new SimpleDataType(ColumnType.BIT), false, true)}", conn);
+        Assert.Equal(true, cmd.ExecuteScalar());
     }
 
     [Fact]
