@@ -72,8 +72,9 @@ public static class DataDiffRunner
         // Equal rows from different readers come out in no guaranteed order.
         while (queue.TryDequeue(out int index, out object[]? current))
         {
-            // On cancellation it returns at once. RecordsProcessed keeps the rows already written,
-            // but neither the added nor the deleted count is set.
+            // On cancellation it closes the readers, as the finished run does, and returns.
+            // RecordsProcessed keeps the rows already written, but neither the added nor the
+            // deleted count is set.
             if (cancellationToken.IsCancellationRequested)
             {
                 readers.ForEachParallel(reader => reader.CloseSource(true));

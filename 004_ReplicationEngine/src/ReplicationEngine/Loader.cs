@@ -170,7 +170,7 @@ public class Loader : global::System.IAsyncDisposable
     public Action<Exception>? ReportError { private get; set; }
 
     /// <summary>
-    /// Only disposes the writers. Finishing them happens earlier, in CleanupDirect during Execute.
+    /// Only disposes the report timer and the writers. Finishing the writers happens earlier, in CleanupDirect during Execute.
     /// </summary>
     public async ValueTask DisposeAsync()
     {

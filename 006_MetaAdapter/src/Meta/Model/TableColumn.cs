@@ -1137,7 +1137,7 @@ public abstract class TableColumn
         if (DataType.ColumnType != wrkColumn.DataType.ColumnType
             || DataType.Precision != wrkColumn.DataType.Precision
             || DataType.Scale != wrkColumn.DataType.Scale) { return false; }
-        // Defaults are also compared by reference, and only when includeDefault is true. Two null
+        // Defaults are compared by reference, and only when includeDefault is true. Two null
         // Defaults count as the same.
         if (includeDefault && ReferenceEquals(Default, wrkColumn.Default) == false) { return false; }
         // Nullability is the last scalar field compared. Identity settings, computed expression,
