@@ -63,8 +63,8 @@ public class SqlAzureServer : SqlServer.SqlServer
             case SqlServerAuthenticationType.AadServicePrincipal:
                 csb.Authentication = SqlAuthenticationMethod.ActiveDirectoryServicePrincipal;
                 // username=client-id, password=client-secret
-                csb.UserID = info.ClientId;
-                csb.Password = info.ClientSecret;
+                csb.UserID = info.ClientId ?? string.Empty;
+                csb.Password = info.ClientSecret ?? string.Empty;
                 break;
             default:
                 throw new SwitchExpressionException(info.AuthenticationType);
