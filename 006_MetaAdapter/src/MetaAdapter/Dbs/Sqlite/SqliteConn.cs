@@ -24,7 +24,10 @@ namespace MetaAdapter.Dbs.Sqlite {
 			// The record is copied with the new name, and the connection string is rebuilt from
 			// it.
 			ConnectionInfo = ConnectionInfo with { Database = dbName };
-			DbConnection.ConnectionString = BuildConnectionString();
+			if (DbConnection == null)
+				NativeConnection = new SqliteConnection(BuildConnectionString());
+			else
+				DbConnection.ConnectionString = BuildConnectionString();
 		}
 
 		public SqliteConnection NativeConnection {
