@@ -25,10 +25,10 @@ namespace MetaAdapter.Dbs.Sqlite
             var fields = typeof(SqliteTokenId).GetFields();
             foreach (var field in fields)
             {
-                // id is compared with Equals against the boxed field value. The first field
+                // id is compared with the field's short value after unboxing. The first field
                 // reflection lists that passes this comparison gives its name, and null is
                 // returned when no field passes.
-                if (field.IsStatic && field.IsLiteral && id.Equals(field.GetValue(null)))
+                if (field.IsStatic && field.IsLiteral && field.GetValue(null) is short value && id == value)
                 {
                     return field.Name;
                 }
