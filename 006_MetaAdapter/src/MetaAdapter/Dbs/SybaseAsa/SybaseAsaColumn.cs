@@ -46,7 +46,7 @@ namespace MetaAdapter.Dbs.SybaseAsa
             // The default is written only when HasDefault allows one for this type and its text is
             // not empty.
             if (HasDefault(Engine, DataType.ColumnType) &&
-                !(string.IsNullOrEmpty(Default.ToString())))
+                !(string.IsNullOrEmpty(Default?.ToString())))
             {
                 sb.Append(StringResolver.GetString(1332257381) + Default?.ToString());
             }
