@@ -116,9 +116,9 @@ namespace MetaAdapter.Dbs.SybaseAse
                 {
                     Util.Helper.DebugLog(ex, (string)null, "AseEncodingProvider.GetEncoding");
                 }
-                // A name that is not found or that fails falls back to code page 38598, so this
+                // A name that is not found or that fails falls back to code page 28591, so this
                 // method never returns null.
-                return result ?? System.Text.CodePagesEncodingProvider.Instance.GetEncoding(38598);
+                return result ?? System.Text.Encoding.GetEncoding(28591);
             }
         }
     }
