@@ -248,7 +248,9 @@ public class SybaseAseDatabase(Server parentServer, string name) : Database(pare
         {
             while (await rdr.ReadAsync())
             {
-                string schemaName = rdr["TABLE_CATALOG"].ToString(), tableName = rdr["TABLE_NAME"].ToString();
+                var fullName = rdr["TableName"].ToString();
+                var dot = fullName.IndexOf('.');
+                string schemaName = fullName.Substring(0, dot), tableName = fullName.Substring(dot + 1);
                 long bytes = rdr["SpaceUsedInBytes"].ToLong(), rows = rdr["NumRecords"].ToLong();
                 var tableId = QualifiedName.ParsedCaseSensitivity(new QualifiedName(schemaName, tableName), NameComparisonMode);
 
@@ -332,6 +334,9 @@ public class SybaseAseDatabase(Server parentServer, string name) : Database(pare
                         c.TABLE_NAME, 
                         c.COLUMN_NAME, 
                         c.DATA_TYPE AS USER_TYPE_NAME, 
+                        c.DATA_TYPE AS TYPE_NAME,
+                        c.NUMERIC_PRECISION AS NumericPrecision,
+                        c.CHARACTER_MAXIMUM_LENGTH AS CHAR_LENGTH,
                         sc.status,
                         CASE when c.NUMERIC_PRECISION = 0 THEN c.CHARACTER_MAXIMUM_LENGTH ELSE c.NUMERIC_PRECISION END AS PRECISION,
                         c.NUMERIC_SCALE, 
@@ -405,7 +410,7 @@ public class SybaseAseDatabase(Server parentServer, string name) : Database(pare
 
             // This figures out what to do when the type_name tells us nothing
             if (column.DataType.ColumnType == ColumnType.Unknown && fDataType.EndsWithSimple("(255)"))
-                column.ParseTypeName(fDataType.RemoveLast(1));
+                column.ParseTypeName(fDataType.RemoveLast(5));
 
             // A missing scale is stored as -1.
             column.DataType.Scale = scale ?? -1;
