@@ -55,14 +55,14 @@ namespace MetaAdapter.Dbs.SybaseIq
             // When includeViews is true, only views are listed; otherwise base and global
             // temporary tables are listed.
             var isViewUserFilter = includeViews ? "'VIEW'" : "'BASE', 'GBL TEMP'";
-            var filter = GetSchemaFilter("p");
+            var filter = GetSchemaFilter("USER_NAME(t.creator)");
 
-            // WHERE 1 = 1 lets the schema filter and the table-type condition be appended as AND
-            // clauses; rows are ordered by owner, then name.
-            var sqlTables = @"SELECT p.proc_name AS object_name, USER_NAME(p.creator) AS object_owner, 'PROCEDURE' AS object_type,
-p.remarks as [object_description]
-FROM SYS.systab AS t INNER JOIN SYS.sysproc AS p ON (p.searchcondition = t.object_id)
-WHERE 1 = 1" + filter + @" AND t.table_type_str IN(" + isViewUserFilter + @")
+            // The schema filter opens the WHERE clause and the table-type condition is appended as
+            // an AND clause; rows are ordered by owner, then name.
+            var sqlTables = @"SELECT t.table_name AS object_name, USER_NAME(t.creator) AS object_owner, t.table_type_str AS object_type,
+r.remarks as [object_description]
+FROM SYS.systab AS t LEFT OUTER JOIN SYS.sysremark AS r ON (r.object_id = t.object_id)
+" + filter + @" AND t.table_type_str IN(" + isViewUserFilter + @")
 ORDER By 2, 1";
 
             using (var dr = GetReader(sqlTables))
