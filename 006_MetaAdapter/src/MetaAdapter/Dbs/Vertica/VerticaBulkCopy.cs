@@ -29,7 +29,7 @@ internal class VerticaBulkCopy : BaseVerticaBulkCopy
             Delimiter = VALUE_DELIMITER,
             RowDelimiter = RECORD_DELIMITER,
             Quoting = CsvQuoting.None,
-            ColumnNamesInFirstRow = true,
+            ColumnNamesInFirstRow = false,
         };
         // Capacity is 1.3 times CHUNK_SIZE, which is 5452595 after truncation, leaving room for
         // the row that pushes a chunk past the threshold.
@@ -39,25 +39,31 @@ internal class VerticaBulkCopy : BaseVerticaBulkCopy
     protected override ValueTask FlushCsv(CsvWriter writer, LoaderColumnInfo[] columns)
     {
         var colList = string.Join(", ", columns.Select(ColFormat));
-        var flags = $"[DELIMITER='{RECORD_DELIMITER}';DELIMITER='{VALUE_DELIMITER}';ENFORCELENGTH;EXCEPTIONSEVERITY=2;REJECTMAX=2100000000]";
+        var flags = $"[RECORD_TERMINATOR='{RECORD_DELIMITER}';DELIMITER='{VALUE_DELIMITER}';ENFORCELENGTH;EXCEPTIONSEVERITY=2;REJECTMAX=2100000000]";
         var sql = $@"COPY {db.Expanded(tableName)} ({colList})
 FROM STDIN WITH PARSER cstore_parser {flags}";
 
         var vs = new VerticaCopyStream((VerticaConnection)db.NativeConnection, sql);
         vs.Start();
 
-        var ms = new MemoryStream();
-        var wrtr = new StreamWriter(ms);
-        wrtr.Write(writer.GetStringBuilder());
-        wrtr.Flush();
-        // Rewinds the stream so the copy reads the chunk from its start.
-        ms.Position = 0;
-        vs.AddStream(ms, true);
+        using var ms = new MemoryStream();
+        using var wrtr = new StreamWriter(ms);
+        try
+        {
+            wrtr.Write(writer.GetStringBuilder());
+            wrtr.Flush();
+            // Rewinds the stream so the copy reads the chunk from its start.
+            ms.Position = 0;
+            vs.AddStream(ms, true);
 
-        // The copy runs synchronously, so the returned ValueTask is already complete.
-        vs.Execute();
-        TotalRejected += vs.Rejects.Count;
-        vs.Finish();
+            // The copy runs synchronously, so the returned ValueTask is already complete.
+            vs.Execute();
+            TotalRejected += vs.Rejects.Count;
+        }
+        finally
+        {
+            vs.Finish();
+        }
         return ValueTask.CompletedTask;
     }
 }
