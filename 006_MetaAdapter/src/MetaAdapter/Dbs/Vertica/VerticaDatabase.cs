@@ -317,7 +317,7 @@ ORDER BY c.SchemaName, c.TableName, c.position;";
 			if (second == -1)
 				return;
 
-			string fields = defn.Substring(first + 1, (second - first - 1));
+			string fields = defn.Substring(first + "primary key (".Length, (second - first - "primary key (".Length));
 
 			string name = "PrimaryKey";
 			// The key is always named PrimaryKey, and an existing index of that name is reused;
@@ -639,9 +639,10 @@ extended_table_schema AS SchemaName, extended_table_name AS TableName, extended_
 			// Sizes come from joining tables with storage_containers; the filter SQL built from
 			// tableNames on table_schema and table_name is inserted before the ORDER BY.
 			string sql = $@"SELECT 
-			extended_row_size_estimate,
+			extended_row_size_estimate as DataLength,
 			anchor_table_name as TableName,
-			row_count as RowCount
+			row_count as RecordCount,
+			table_schema as TableSchema
 		FROM
 			tables
 			INNER JOIN storage_containers USING(table_id)
