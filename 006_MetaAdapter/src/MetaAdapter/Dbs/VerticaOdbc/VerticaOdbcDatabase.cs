@@ -83,6 +83,7 @@ public class VerticaOdbcDatabase : OdbcDatabase
         // The query is a resolved prefix, a SqlCondition matching this table's schema and name,
         // and a resolved suffix; rows are handled exactly as in FetchAllTableColumnsAtOnce.
         string sql = StringResolver.GetString(1332367645) + table.Name.SqlCondition(Engine, StringResolver.GetString(1332328389), StringResolver.GetString(1332328400)) + StringResolver.GetString(1332368961);
+        table.ClearColumns();
 
         using var reader = GetReader(sql);
         while (reader.Read())
