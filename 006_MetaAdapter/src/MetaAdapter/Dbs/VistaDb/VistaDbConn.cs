@@ -21,7 +21,7 @@ namespace MetaAdapter.Dbs.VistaDb
         /// non-exclusively for reading and writing; a Password part is added only when one is set.
         /// </summary>
         protected sealed override string BuildConnectionString()
-        => @$"xpstar=Data Source=|DataDirectory|{this.ConnectionInfo.Database};Open Mode=NonexclusiveReadWrite;" + 
+        => @$"Data Source=|DataDirectory|{this.ConnectionInfo.Database};Open Mode=NonexclusiveReadWrite;" + 
           (!string.IsNullOrEmpty(this.ConnectionInfo.Password) ? @$"Password={this.ConnectionInfo.Password};" : "");
 
         /// <summary>
