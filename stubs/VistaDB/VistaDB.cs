@@ -48,9 +48,11 @@ namespace VistaDB.DDA
     }
 
     /// <summary>File operations of the engine; with no engine here, each one throws.</summary>
-    public sealed class DirectDataAccess
+    public sealed class DirectDataAccess : IDisposable
     {
         internal DirectDataAccess() { }
+
+        public void Dispose() { }
 
         /// <summary>Compacts a database file, optionally keeping a backup of it.</summary>
         public void PackDatabase(string fileName, string? encryptionKey, bool backup, OperationCallbackDelegate callback) =>

@@ -132,7 +132,7 @@ public class VistaDbDatabase : Database, IDatabaseList
 
 		foreach (DataRow row in rows)
 		{
-			if (AsString (row["TABLE_TYPE"]) != "SYSTEM TABLE")
+			if (AsString (row["TABLE_TYPE"]) == "SYSTEM TABLE")
 			{
 				continue;
 			}
@@ -343,7 +343,9 @@ public class VistaDbDatabase : Database, IDatabaseList
 		try
 		{
 			Logger.LogTrace ("Executing: " + cmd.CommandText);
-			return cmd.ExecuteNonQueryAsync ();
+			var task = cmd.ExecuteNonQueryAsync ();
+			task.ContinueWith (_ => cmd.Dispose (), TaskScheduler.Default);
+			return task;
 		}
 		catch (Exception ex)
 		{
@@ -439,7 +441,8 @@ public class VistaDbDatabase : Database, IDatabaseList
 	/// </summary>
 	public static void PackFile (string dbFile, string encKey, OperationCallbackDelegate callback)
 	{
-		VistaDBEngine.Connections.OpenDDA ().PackDatabase (dbFile, string.IsNullOrEmpty (encKey) ? null : encKey,
+		using var dda = VistaDBEngine.Connections.OpenDDA ();
+		dda.PackDatabase (dbFile, string.IsNullOrEmpty (encKey) ? null : encKey,
 			true, callback);
 	}
 
