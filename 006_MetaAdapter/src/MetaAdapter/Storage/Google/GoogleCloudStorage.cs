@@ -191,7 +191,7 @@ public partial class GoogleCloudStorage
 		{
 			// Example: Parent "sales" and Name "orders" give "sales.orders"; a null Parent gives
 			// ".orders", which is trimmed to "orders". The table filter then requires
-			// "/sales.orders." in the object name.
+			// "sales.orders." at the start of the object name or after a '/'.
 			tablePrefix = (SchemaInFileName
 				? (tableName.Parent + '.' + tableName.Name).TrimStart('.')
 				: tableName.Name) ?? string.Empty;
@@ -220,7 +220,7 @@ public partial class GoogleCloudStorage
 				}
 				return true;
 			})
-			.Where(o => tableName is null || o.Name.ContainsSimple($"{PATH_DELIMITER}{tablePrefix}."));
+			.Where(o => tableName is null || $"{PATH_DELIMITER}{o.Name}".ContainsSimple($"{PATH_DELIMITER}{tablePrefix}."));
 
 		// The QualifiedName comes from the file name minus its extension, FilePath keeps the full
 		// object name, and a missing size counts as 0.
