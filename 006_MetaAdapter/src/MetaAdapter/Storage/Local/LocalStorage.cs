@@ -80,9 +80,13 @@ public class LocalStorage : Meta.FileStorage.Storage
     {
         // An empty subdirectory selects the whole storage folder for recursive deletion; a folder
         // that does not exist is skipped and true is still returned.
+        var dir = GetSubDirectory();
+        if (dir is null)
+            return true.ToTask();
+
         var fullSubdirectory = subdirectory.HasContent()
-            ? Path.Combine(GetSubDirectory().FullName, subdirectory)
-            : GetSubDirectory().FullName;
+            ? Path.Combine(dir.FullName, subdirectory)
+            : dir.FullName;
 
         if (Directory.Exists(fullSubdirectory))
             Directory.Delete(fullSubdirectory, true);
@@ -93,7 +97,7 @@ public class LocalStorage : Meta.FileStorage.Storage
     /// <summary>
     /// fileName acts as a search pattern, so wildcards match, and only the top folder is searched.
     /// </summary>
-    public override Task<bool> FileExists(string fileName) => GetSubDirectory().EnumerateFiles(fileName).Any().ToTask();
+    public override Task<bool> FileExists(string fileName) => (GetSubDirectory()?.EnumerateFiles(fileName).Any() ?? false).ToTask();
 
     public override Task<bool> FileDelete(string fileName)
     {
@@ -116,7 +120,7 @@ public class LocalStorage : Meta.FileStorage.Storage
 
         var dir = GetSubDirectory();
 
-        var files = dir.GetFiles(fileNamePattern, searchOptions);
+        var files = dir?.GetFiles(fileNamePattern, searchOptions) ?? Array.Empty<FileInfo>();
 
         // Zero-byte files are left out.
         return files
