@@ -36,7 +36,7 @@ internal sealed class OdbcVerticaBulkCopy(VerticaOdbcDatabase db, QualifiedName 
 
     protected override async ValueTask FlushCsv(CsvWriter writer, LoaderColumnInfo[] columns)
     {
-        // The writer is closed first so every row is flushed to disk before the server reads the
+        // The writer is closed first so every row is flushed to disk before COPY reads the
         // file.
         await writer.DisposeAsync();
 
@@ -45,7 +45,7 @@ internal sealed class OdbcVerticaBulkCopy(VerticaOdbcDatabase db, QualifiedName 
         // delimiter and record terminator here must stay in step with the options in CreateWriter.
         var raw = $"""
             COPY {db.Expanded(tableName)} ({colList})
-            FROM '{writer.FileName.Replace("'", "''")}' WITH (FORMAT csv, HEADER true, RECORD TERMINATOR '{"\n"}', DELIMITER '{"|"}', ENCODING 'UTF-8')
+            FROM LOCAL '{writer.FileName.Replace("'", "''")}' WITH (FORMAT csv, HEADER true, RECORD TERMINATOR '{"\n"}', DELIMITER '{"|"}', ENCODING 'UTF-8')
             ;
             """;
 
