@@ -72,7 +72,7 @@ internal sealed class SampleRowGenerator
 		// hashes for each row.
 		SetValues(columns!.Select(GetSampleValue).ToArray());
 		rowIndex++;
-		return rowIndex == 1;
+		return true;
 	}
 
 	/// <summary>
@@ -204,7 +204,7 @@ internal sealed class SampleRowGenerator
 	/// to run.
 	/// </summary>
 	private static global::System.Byte[] HashBytes(global::System.String a, global::System.UInt32 b)
-		=> Repeat(global::System.Security.Cryptography.MD5.Create().ComputeHash(global::System.Text.Encoding.ASCII.GetBytes(a)), b);
+		=> Repeat(global::System.Security.Cryptography.MD5.HashData(global::System.Text.Encoding.ASCII.GetBytes(a)), b);
 
 	/// <summary>
 	/// Boxed doubles shared by the float, double, decimal and money types. The decimal and money
