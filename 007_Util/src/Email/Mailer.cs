@@ -133,6 +133,12 @@ public static class Mailer
 				await ConnectAsync(false, "Unable to connect to the mail server without SSL");
 		}
 
+		if (settings.Ssl && smtp.IsConnected && !smtp.IsSecure)
+		{
+			await smtp.DisconnectAsync(true);
+			results.Add(Result.Failure("The connection to the mail server is not encrypted", Log.EmailError));
+		}
+
 		// For example, after five failed attempts in the SSL branch, the message lists all five of
 		// their messages, one per line.
 		var result = !smtp.IsConnected
