@@ -148,9 +148,9 @@ public static class IEnumerableExtensions {
                 return [];
             }
 
-            // The Task from action is discarded, so this returns once every action has been
-            // started. It does not wait for the asynchronous work to complete.
-            Parallel.ForEach(items, ii => action(ii));
+            // Each Task from action is waited on, so this returns only once all the asynchronous
+            // work has completed, and a fault from any action is rethrown.
+            Parallel.ForEach(items, ii => action(ii).GetAwaiter().GetResult());
             return items;
         }
 
