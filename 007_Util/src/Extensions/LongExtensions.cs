@@ -22,15 +22,18 @@ public static class LongExtensions {
    /// The number of digits the provided int64 TEntity has, including a possible minus sign.
    /// </returns>
    public static int NoOfDigits(this long item) {
-      // Zero is handled separately because Log10(0) is negative infinity and cannot give a digit
-      // count.
+      // Zero is handled separately and has a single digit.
       if (item == 0) {
          return 1;
       }
-      // The floor of Log10 plus 1 counts the digits, with one more added for a minus sign. For
-      // example, 1234567890123 gives 12 plus 1, which is 13. Casting to double before Math.Abs
-      // avoids the OverflowException that Math.Abs would raise for long.MinValue.
-      return (int)Math.Log10(Math.Abs((double)item)) + (item > 0 ? 1 : 2);
+      // Each division by 10 counts one more digit, with one more added for a minus sign. For
+      // example, 1234567890123 gives 1 plus 12 divisions, which is 13. Integer division avoids
+      // both floating-point rounding and the OverflowException Math.Abs raises for long.MinValue.
+      int digits = item > 0 ? 1 : 2;
+      for (long rest = item / 10; rest != 0; rest /= 10) {
+         digits++;
+      }
+      return digits;
    }
 
    /// <summary>
