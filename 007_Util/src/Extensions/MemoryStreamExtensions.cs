@@ -1,6 +1,6 @@
 /*
  * Copies the bytes of a MemoryStream up to its current position into an exactly sized array,
- * reading the stream's internal buffer through GetBuffer.
+ * reading the stream's internal buffer through TryGetBuffer when it is publicly visible.
  */
 using System.Runtime.CompilerServices;
 
@@ -19,7 +19,11 @@ public static class MemoryStreamExtensions {
       // Position, not Length, sets the size, so bytes past the current position are left out.
       int length = (int)stream.Position;
       var result = new byte[length];
-      Buffer.BlockCopy(stream.GetBuffer(), 0, result, 0, length);
+      if (stream.TryGetBuffer(out ArraySegment<byte> segment)) {
+         Buffer.BlockCopy(segment.Array!, segment.Offset, result, 0, length);
+      } else {
+         Buffer.BlockCopy(stream.ToArray(), 0, result, 0, length);
+      }
       return result;
    }
 }
