@@ -130,7 +130,7 @@ public static partial class ObjectExtensions {
       // read those as well, since GetValue ignores the instance for statics.
       return source.GetType()
          .GetProperties(bindingAttr)
-         .Where(a => a.CanRead)
+         .Where(a => a.CanRead && a.GetIndexParameters().Length == 0)
          .ToDictionary(a => a.Name, a => a.GetValue(source, null)?.ToString());
    }
    #endregion
@@ -788,7 +788,7 @@ public static partial class ObjectExtensions {
          DateTimeOffset dto => dto.ToSqlDateTime(msPrecision),
          DateOnly d => d.ToSqlDate(),
          TimeSpan ts => ts.ToSqlDateTime(msPrecision),
-         string s => Helper.ParseDbDateTime(s).ToSqlDateTime(msPrecision, 1, 9999),
+         string s => Helper.ParseDbDateTime(s).ToSqlDateTime(msPrecision, yearMin, yearMax),
          _ => item.ToString()
       };
    #endregion
