@@ -444,7 +444,7 @@ public static class StringExtensions
         // With no left bound, IndexOf gives -1, so extraction starts at 0; "f(x)" gives leftPos 2
         // and rightPos 3, hence "x".
         int leftPos = Math.Max(0, item.IndexOf(leftBound) + 1);
-        int rightPos = item.IndexOf(rightBound) is var pos && pos == -1 ? item.Length - 1 : pos;
+        int rightPos = item.IndexOf(rightBound) is var pos && pos == -1 ? item.Length : pos;
 
         return item = item.Substring(leftPos, rightPos - leftPos);
     }
