@@ -55,9 +55,12 @@ public static class TaskExtensions {
     /// <param name="task">任务</param>
     /// <param name="throwError">是否抛出异常</param>
     public static void RunAndForget(this Task task, bool throwError) {
-        // On a fault the continuation rethrows the task's AggregateException inside the
-        // continuation task; the call returns at once either way.
-        task?.ContinueWith(a => throw a?.Exception ?? new Exception("异常"),
+        // On a fault the continuation reads the task's AggregateException and, when throwError is
+        // true, rethrows it inside the continuation task; the call returns at once either way.
+        task?.ContinueWith(a => {
+                    var ex = a?.Exception ?? new Exception("异常");
+                    if (throwError) throw ex;
+                },
                 TaskContinuationOptions.OnlyOnFaulted).ConfigureAwait(false);
     }
 
