@@ -249,8 +249,8 @@ public static class TimeSpanExtensions {
         // Rounds half up on the millisecond component: 1s888ms becomes 2s and 5s444ms becomes 5s.
         // The constructor folds 60 seconds into a minute, so 59.6s becomes 00:01:00.
         if (item.Milliseconds >= 500) {
-            return new TimeSpan( item.Hours,item.Minutes,item.Seconds+1);
+            return new TimeSpan( item.Days,item.Hours,item.Minutes,item.Seconds+1);
         }
-        return new TimeSpan(item.Hours, item.Minutes, item.Seconds);
+        return new TimeSpan(item.Days, item.Hours, item.Minutes, item.Seconds);
     }
 }
