@@ -73,7 +73,8 @@ public static class WebHelper
                 {
                     // CopyToAsync gets no token, so this endless delay bound to the token is what
                     // lets the wait end on cancellation.
-                    var cancellationTask = Task.Delay(Timeout.Infinite, cancellationToken);
+                    using var delayCts = CancellationTokenSource.CreateLinkedTokenSource(cancellationToken);
+                    var cancellationTask = Task.Delay(Timeout.Infinite, delayCts.Token);
 
                     var task = await Task.WhenAny(httpResponseMessage.Content.CopyToAsync(fileStream), cancellationTask);
 
@@ -145,6 +146,10 @@ public static class WebHelper
         }
         catch (TaskCanceledException)
         {
+            if (File.Exists(tempFilePath))
+            {
+                File.Delete(tempFilePath);
+            }
         }
         catch (WebException ex)
         {
