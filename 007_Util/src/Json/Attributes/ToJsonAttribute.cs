@@ -80,15 +80,14 @@ namespace Util.Json.Attributes
         /// 是否没有设置特性
         /// </summary>
         public bool IsEmpty {
-            // True when any flag is set or the method name is null or whitespace; a default
-            // instance is therefore true through the name check, and only all-false flags with a
-            // non-blank name give false.
+            // True only when no flag is set and the method name is null or whitespace; a default
+            // instance is therefore true, and any set flag or non-blank name gives false.
             get {
-                return IgnoreEmptyCollection
-                       || IgnoreConditional
-                       || IgnoreEmptyNotNullString
-                       || Ignore
-                       || IgnoreConditionalMethodName.IsNullOrWhiteSpace();
+                return !IgnoreEmptyCollection
+                       && !IgnoreConditional
+                       && !IgnoreEmptyNotNullString
+                       && !Ignore
+                       && IgnoreConditionalMethodName.IsNullOrWhiteSpace();
             }
         }
     }
