@@ -166,14 +166,16 @@ namespace Util.Json.Converters
             }
 
             /// <summary>
-            /// Uses the property name itself as a string key. Only object values, read as object by
+            /// Uses the property name itself as a string key for object values, read as object by
             /// defConverter, and array values, read recursively as a nested dictionary of the same
-            /// type, are stored; any other value token adds nothing.
+            /// type. String, number and boolean values are read by refConverter under the key read
+            /// from the property name by valueConverter; any other value token adds nothing.
             /// </summary>
             private void ReadKeyObjectValue(
                 ref Utf8JsonReader reader, IDictionary data, Type typeToConvert, JsonSerializerOptions opts)
             {
                 string key = reader.GetString();
+                Utf8JsonReader keyReader = reader;
 
                 reader.Read();
                 switch (reader.TokenType)
@@ -185,6 +187,14 @@ namespace Util.Json.Converters
                     case JsonTokenType.StartArray:
                         IDictionary val2 = Read(ref reader, typeToConvert, opts);
                         data.Add(key, val2);
+                        break;
+                    case JsonTokenType.String:
+                    case JsonTokenType.Number:
+                    case JsonTokenType.True:
+                    case JsonTokenType.False:
+                        T0 key3 = valueConverter.ReadAsPropertyName(ref keyReader, _stringyType, opts);
+                        T1 val3 = refConverter.Read(ref reader, _valueType, opts);
+                        data.Add(key3, val3);
                         break;
                 }
             }
