@@ -24,8 +24,8 @@ namespace Util.Json.Converters
             {
                 T0 result;
                 // GetString throws on a number token, so a numeric value falls to the catch and is
-                // cast through object; for example, 3 becomes the member with value 3 when the
-                // enum's underlying type is int.
+                // converted through Enum.ToObject; for example, 3 becomes the member with value 3
+                // whatever the enum's underlying type.
                 try
                 {
                     // auto gen default value
@@ -36,7 +36,7 @@ namespace Util.Json.Converters
                 }
                 catch
                 {
-                    result = (T0)(object)reader.GetInt32();
+                    result = (T0)Enum.ToObject(typeof(T0), reader.GetInt32());
                 }
 
                 return result;
