@@ -76,8 +76,16 @@ namespace Util.Json.Resolvers
         {
             if (pi.PropertyType.IsArray ||
                 (pi.PropertyType.IsGenericType &&
-                 typeof(ICollection).IsAssignableFrom(pi.PropertyType.GetGenericTypeDefinition())))
-                jpi.ShouldSerialize = (_, val) => val is ICollection { Count: > 0 };
+                 (typeof(ICollection).IsAssignableFrom(pi.PropertyType.GetGenericTypeDefinition()) ||
+                  pi.PropertyType.GetGenericTypeDefinition() == typeof(ICollection<>) ||
+                  pi.PropertyType.GetGenericTypeDefinition().GetInterfaces().Any(i =>
+                      i.IsGenericType && i.GetGenericTypeDefinition() == typeof(ICollection<>)))))
+                jpi.ShouldSerialize = (_, val) => val switch
+                {
+                    ICollection c => c.Count > 0,
+                    IEnumerable e => e.Cast<object>().Any(),
+                    _ => false
+                };
         }
 
         /// <summary>
