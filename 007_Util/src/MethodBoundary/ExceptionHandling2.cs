@@ -31,16 +31,16 @@ public class ExceptionHandling2 : OnMethodBoundaryAspect {
 		var returnType = (args.Method as System.Reflection.MethodInfo)
 		   ?.ReturnType;
 
-		// Checks the current return value first: Task<bool> gives false, Task<ResultTuple> gives a
-		// failure holding the exception, and other tasks give a faulted task. Otherwise a non-void
-		// value type gets its default instance (int gives 0), a declared plain Task gets a
-		// completed task, and anything else gets null.
+		// Checks the current return value first: Task<bool> gives a task of false, Task<ResultTuple>
+		// gives a failure holding the exception, and other tasks give a faulted task of the declared
+		// type. Otherwise a non-void value type gets its default instance (int gives 0), a declared
+		// plain Task gets a completed task, and anything else gets null.
 		args.ReturnValue = args.ReturnValue switch {
-			Task<bool> _ => false,
+			Task<bool> _ => Task.FromResult(false),
 			Task<ResultTuple> _ => ResultTuple.Failure(
 				args.Exception,
 				nameof(ResultTuple)),
-			Task _ => Task.FromException(args.Exception),
+			Task _ => FaultedTask(returnType, args.Exception),
 			_ => returnType is { IsValueType: true } && returnType != VoidType
 				? Activator
 				   .CreateInstance(returnType)
@@ -48,6 +48,20 @@ public class ExceptionHandling2 : OnMethodBoundaryAspect {
 					? Task.CompletedTask
 					: null,
 		};
+	}
+
+	private static Task FaultedTask(Type taskType, Exception exception) {
+		if (taskType is not { IsGenericType: true }
+		    || taskType.GetGenericTypeDefinition() != typeof(Task<>)) {
+			return Task.FromException(exception);
+		}
+
+		var sourceType = typeof(TaskCompletionSource<>)
+		   .MakeGenericType(taskType.GetGenericArguments()[0]);
+		var source = Activator.CreateInstance(sourceType);
+		sourceType.GetMethod("SetException", new[] { typeof(Exception) })!
+		   .Invoke(source, new object[] { exception });
+		return (Task)sourceType.GetProperty("Task")!.GetValue(source)!;
 	}
 
 	public override void OnExit(MethodExecutionArgs args) {
