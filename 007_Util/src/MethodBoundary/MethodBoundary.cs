@@ -520,10 +520,10 @@ public class ExceptionHandling : OnMethodBoundaryAspect
     /// <param name="args">The method execution arguments containing information about the exception and method context.</param>
     public override void OnException(MethodExecutionArgs args)
     {
-        // Set first and unconditionally, so the exception never reaches the caller whatever the
-        // FlowBehavior property holds. The property only decides whether a substitute return value
-        // is chosen.
-        args.FlowBehavior = FlowBehavior.Return;
+        // With the default Continue the exception does not reach the caller and a substitute
+        // return value is chosen. Any other FlowBehavior lets the exception propagate.
+        if (this.FlowBehavior == FlowBehavior.Continue)
+            args.FlowBehavior = FlowBehavior.Return;
         if(LogException)
         {
             // Logging happens before the substitution, so it runs even when no substitute matches
@@ -587,11 +587,15 @@ public class ExceptionHandling : OnMethodBoundaryAspect
                         // the caught exception.
                         args.ReturnValue = ResultTuple.Failure(args.Exception);
                     }
+                    else if (retType == taskType)
+                    {
+                        // The non-generic Task receives a completed task so awaiting callers continue.
+                        args.ReturnValue = Task.CompletedTask;
+                    }
                     else
                     {
                         // Value types get a zeroed instance, so int yields 0 and bool yields
-                        // false. Reference types, including string and the non-generic Task, get
-                        // null.
+                        // false. Reference types, including string, get null.
                         args.ReturnValue = retType.IsValueType ? Activator.CreateInstance(retType) : default;
                     }
                 }
