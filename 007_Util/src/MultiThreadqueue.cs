@@ -23,7 +23,11 @@ public class MultiThreadQueue {
 			return;
 		}
 
-		_jobQueue.Add(job);
+		try {
+			_jobQueue.Add(job);
+		} catch (InvalidOperationException) {
+			// Adding was completed by Stop after the check above; ignore the job.
+		}
 	}
 
 	public void Stop() => _jobQueue.CompleteAdding();
@@ -31,7 +35,11 @@ public class MultiThreadQueue {
 	private void ThreadProcess() {
 		foreach (var job in _jobQueue.GetConsumingEnumerable(
 			CancellationToken.None)) {
-			Task.Run(async () => await job).Wait();
+			try {
+				Task.Run(async () => await job).Wait();
+			} catch (AggregateException) {
+				// A faulted or cancelled job must not stop the remaining queued jobs.
+			}
 			Thread.Sleep(10);
 		}
 	}
