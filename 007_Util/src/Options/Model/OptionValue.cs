@@ -75,9 +75,12 @@ public abstract class OptionValue<T> : Option {
 
 				// Stores the re-serialized form rather than the assigned text, so BoolOption turns
 				// "true" into "True". This path never raises PropertyChanged for Value.
-				_valueString = ToValueString(_value);
-				OnValueChanged();
-				OnPropertyChanged(nameof(ValueString));
+				var str = ToValueString(_value);
+				if (_valueString != str) {
+					_valueString = str;
+					OnValueChanged();
+					OnPropertyChanged(nameof(ValueString));
+				}
 			}
 		}
 	}
