@@ -106,7 +106,7 @@ public abstract class Options {
 	public void ReadXml(System.Xml.XmlNode optionsNode, IProjectOverride projectOverride) {
 		// Keyed by element name with InnerText as the value. Duplicate element names make
 		// ToDictionary throw.
-		var allItems = optionsNode.ChildNodes.Cast<System.Xml.XmlNode>()
+		var allItems = optionsNode.ChildNodes.OfType<System.Xml.XmlElement>()
 		   .ToDictionary(a => a.Name, a => a.InnerText);
 
 		foreach (var item in OptionList) {
