@@ -7,6 +7,7 @@
  */
 using System.Net;
 using System.Net.Http;
+using System.Text.RegularExpressions;
 using Util.Extensions;
 
 
@@ -28,6 +29,8 @@ public static class Proxy
   private static readonly string noProxy = Environment.GetEnvironmentVariable("No_Proxy");
 
   private static readonly IWebProxy defaultProxy = HttpClient.DefaultProxy;
+
+  private static readonly ICredentials defaultCredentials = Proxy.defaultProxy.Credentials;
 
   private static ProxySettings currentSettings = new ProxySettings();
 
@@ -57,6 +60,7 @@ public static class Proxy
         Environment.SetEnvironmentVariable("HTTP_PROXY", Proxy.httpProxy);
         Environment.SetEnvironmentVariable("No_Proxy", Proxy.noProxy);
       }
+      Proxy.defaultProxy.Credentials = Proxy.defaultCredentials;
       if (Proxy.Settings.UseSettings)
       {
         string address = Proxy.Settings.Address;
@@ -74,8 +78,8 @@ public static class Proxy
             str = $"{address}:{port}";
           webProxy = (IWebProxy) new WebProxy(str, bypassOnLocal);
         }
-        else if (Proxy.noProxy.HasContent())
-          webProxy = (IWebProxy) new WebProxy(Proxy.noProxy, bypassOnLocal);
+        else if (Proxy.httpProxy.HasContent() && Proxy.noProxy.HasContent())
+          webProxy = (IWebProxy) new WebProxy(Proxy.httpProxy, bypassOnLocal, Proxy.noProxy.Split(',', StringSplitOptions.RemoveEmptyEntries | StringSplitOptions.TrimEntries).Select(Regex.Escape).ToArray());
         else if (Proxy.httpProxy.HasContent())
           webProxy = (IWebProxy) new WebProxy(Proxy.httpProxy, bypassOnLocal);
         else
@@ -102,7 +106,7 @@ public static class Proxy
     Uri uri = (Uri) null;
     // An empty TestUri leaves uri null and an unparsable one logs a message; both fall through to
     // the fixed default address.
-    if (Proxy.Settings.TestUri.HasContent() && !Uri.TryCreate(Proxy.Settings.TestUri, UriKind.RelativeOrAbsolute, out uri))
+    if (Proxy.Settings.TestUri.HasContent() && !Uri.TryCreate(Proxy.Settings.TestUri, UriKind.Absolute, out uri))
       Helper.LogConsole($"Invalid Uri: '{Proxy.Settings.TestUri}'. Url must be configured like: '{nameof (Proxy)}.{nameof (Proxy.Settings)}.{nameof (ProxySettings.TestUri)} = '{Proxy.Settings.TestUri}'");
     return uri ?? new Uri("https://www.dravatec.example");
   }
