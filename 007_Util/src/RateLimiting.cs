@@ -108,24 +108,36 @@ public static class RateLimiting
 
     public void Debounce(object payload, int msInterval, Action<object> action)
     {
-      this.payload = payload;
-      this.action = action;
-      // Disposing the old timer cancels the pending run, which is what restarts the wait; the
-      // timer's state argument goes unused because OnElapsed reads the payload field.
-      this.timer?.Dispose();
-      // The period equals the interval, so the timer would tick again; OnElapsed disposes it on
-      // the first tick.
-      this.timer = new Timer(new TimerCallback(this.OnElapsed), payload, msInterval, msInterval);
+      lock (this)
+      {
+        this.payload = payload;
+        this.action = action;
+        // Disposing the old timer cancels the pending run, which is what restarts the wait; the
+        // timer's state argument identifies the timer so OnElapsed can ignore ticks of replaced ones.
+        this.timer?.Dispose();
+        // The period equals the interval, so the timer would tick again; OnElapsed disposes it on
+        // the first tick.
+        Timer[] current = new Timer[1];
+        current[0] = this.timer = new Timer(new TimerCallback(this.OnElapsed), current, msInterval, msInterval);
+      }
     }
 
     private void OnElapsed(object state)
     {
-      this.timer?.Dispose();
-      // A tick that arrives after the timer was already cleared finds it null and does nothing, so
-      // one wait produces at most one invocation.
-      if (this.timer != null)
-        this.action?.Invoke(this.payload);
-      this.timer = null;
+      Action<object> run;
+      object runPayload;
+      lock (this)
+      {
+        // A tick from a replaced timer, or one that arrives after the timer was already cleared,
+        // does nothing, so one wait produces at most one invocation.
+        if (this.timer == null || ((Timer[])state)[0] != this.timer)
+          return;
+        this.timer.Dispose();
+        this.timer = null;
+        run = this.action;
+        runPayload = this.payload;
+      }
+      run?.Invoke(runPayload);
     }
   }
 
@@ -148,19 +160,29 @@ public static class RateLimiting
       this.action = action;
       // Calls during an open window only replace the stored payload and action; they never extend
       // the window.
-      if (this.timer == null)
-        this.timer = new Timer(new TimerCallback(this.OnElapsed), payload, msInterval, msInterval);
+      lock (this)
+      {
+        if (this.timer == null)
+          this.timer = new Timer(new TimerCallback(this.OnElapsed), payload, msInterval, msInterval);
+      }
     }
 
     private void OnElapsed(object state)
     {
-      this.timer?.Dispose();
-      // Clearing the timer before invoking lets a call made from inside the action open the next
-      // window.
-      this.timer = null;
+      Action<object> run;
+      object runPayload;
+      lock (this)
+      {
+        this.timer?.Dispose();
+        // Clearing the timer before invoking lets a call made from inside the action open the next
+        // window.
+        this.timer = null;
+        run = this.action;
+        runPayload = this.payload;
+      }
       // A null payload from the latest call skips the run for that window.
-      if (this.payload != null)
-        this.action?.Invoke(this.payload);
+      if (runPayload != null)
+        run?.Invoke(runPayload);
     }
   }
 }
