@@ -38,7 +38,7 @@ public abstract class TelemetrySink : ITelemetrySink, IEquatable<object>, IAsync
             foreach (var item in _collection.GetConsumingEnumerable(_cancelSource.Token))
             {
                 _skipDisposing = true;
-                try { ProcessEvent(item).RunAndForget(); } catch (Exception ex) { Helper.DebugLog(ex, null, nameof(IngestionLoop)); }
+                try { await ProcessEvent(item); } catch (Exception ex) { Helper.DebugLog(ex, null, nameof(IngestionLoop)); }
                 _skipDisposing = false;
             }
         }
