@@ -259,12 +259,12 @@ public class ThrottledStream : Stream
             }
             else
             {
-                var bytesPerSecond = _maxBytesPerSliceCalc * msSinceStart;
+                var bytesPerSecond = _bytesPerSecond * msSinceStart / TIME_RESOLUTION_IN_MS;
                 if (_byteCount > bytesPerSecond)
                 {
                     //  太快 - 部分落后
 
-                    var sleepTime = (int) (_byteCount * msSinceStart / bytesPerSecond - msSinceStart);
+                    var sleepTime = (int) (_byteCount * TIME_RESOLUTION_IN_MS / _bytesPerSecond - msSinceStart);
 
                     // Computed sleeps of 1 ms or less are skipped.
                     if (sleepTime > 1)
