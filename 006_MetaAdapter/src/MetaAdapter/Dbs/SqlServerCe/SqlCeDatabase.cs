@@ -176,7 +176,7 @@ public class SqlCeDatabase(Server parentServer, string name) : Database(parentSe
 		while (r.Read()) {
 			IndexInfos.Add(new TableIndexInfo {
 				IndexName = r["INDEX_NAME"].ToString()!,
-				TableName = new QualifiedName(r["TABLE_SCHEMA"].ToString()!, r["TABLE_NAME"].ToString()!)
+				TableName = new QualifiedName(r["TABLE_NAME"].ToString()!)
 			});
 		}
 
@@ -202,7 +202,7 @@ public class SqlCeDatabase(Server parentServer, string name) : Database(parentSe
 
 		if (columns?.Any(a => a.Incrementing) == true) {
 			tableExpanded = Expanded(tableName);
-			ResultTuple res = await ExecuteSqlSafeAsync("DELETE FROM " + tableExpanded);
+			ResultTuple res = await ResultTuple.SuccessTask;
 			// Each statement's ErrorMessage is appended to one string, which becomes the message
 			// of the returned Result.
 			sqlToRetval += res.ErrorMessage;
@@ -210,7 +210,7 @@ public class SqlCeDatabase(Server parentServer, string name) : Database(parentSe
 				string cname = Expanded(c.Name);
 				// The increment is forced to at least 1. For example, 0 or -5 becomes 1.
 				long inc = Math.Max(1, c.IncrementingIncrement);
-				res = await ExecuteSqlSafeAsync($"SET IDENTITY_INSERT {tableExpanded} ON;INSERT INTO ({cname}) VALUES({recordCount});SET {inc}");
+				res = await ExecuteSqlSafeAsync($"ALTER TABLE {tableExpanded} ALTER COLUMN {cname} IDENTITY ({recordCount + inc}, {inc})");
 				sqlToRetval += res.ErrorMessage;
 			}
 		}
@@ -268,7 +268,7 @@ public class SqlCeDatabase(Server parentServer, string name) : Database(parentSe
 	/// any other ColumnType throws SwitchExpressionException.
 	/// </summary>
 	private static SqlDbType GetSqlDbType(ColumnType ty) => ty switch {
-		ColumnType.I1 => SqlDbType.TinyInt,
+		ColumnType.I1 => SqlDbType.SmallInt,
 		ColumnType.UI1 => SqlDbType.SmallInt,
 		ColumnType.I2 => SqlDbType.SmallInt,
 		ColumnType.UI2 => SqlDbType.Int,
