@@ -326,7 +326,7 @@ public class SybaseAsaDatabase : Database, IDatabaseList
 
         int? precision = rdr["precision"].ToNullableInteger();
         int? scale = rdr["scale"].ToNullableInteger();
-        string ownerColName = rdr["name"].ToNullableString();
+        string ownerColName = rdr["default_value"].ToNullableString();
 
         c = table.AddColumn(columnName);
         c.NotNull = nullability == "NO";
@@ -557,11 +557,14 @@ public class SybaseAsaDatabase : Database, IDatabaseList
     private string ConstraintsSql(QualifiedName tableName) => $"""
 		select owner.user_name, table_part.name table_name, base.constraint_name, base.constraint_type
 			, base.constraint "definition"
+			, reference_owner.user_name reference_user_name, reference_part.name reference_table_name
 			{(ParentServer.MajorVersion <= 9 ? StringResolver.GetString(1332378499) : StringResolver.GetString(1332378510))}
 		from sa.sysconstraint base
 			inner join sa.systable table_part on base.table_object_id = table_part.object_id
 			inner join sa.systable owner on table_part.creator = owner.user_id
-		{GetSchemaFilter("user_name")} and {GetSchemaFilter("base.constraint_type")}
+			left join sa.systable reference_part on base.foreign_table_id = reference_part.table_id
+			left join sa.systable reference_owner on reference_part.creator = reference_owner.user_id
+		{GetSchemaFilter("user_name")} and base.constraint_type not in ('SYS','dbo')
 			{(tableName is null ? null : "and " + tableName.SqlCondition(Engine, "user_name", "table_name"))}
 		order by owner.user_name, table_part.name, base.index_id
 		""";
@@ -586,10 +589,10 @@ public class SybaseAsaDatabase : Database, IDatabaseList
         using IDataReader rdr = GetReader(sql, 30);
         while (rdr.Read())
         {
-            // In the bulk fetch, the target table is looked up by the reference owner and
-            // reference table columns of each row.
-            string schemaName = rdr["reference_user_name"].ToString();
-            string tableName = rdr["reference_table_name"].ToString();
+            // In the bulk fetch, the target table is looked up by the owner and table columns of
+            // each row.
+            string schemaName = rdr["user_name"].ToString();
+            string tableName = rdr["table_name"].ToString();
 
             Table table = FindTable(schemaName, tableName);
             DefineConstraint(rdr, table);
@@ -604,8 +607,8 @@ public class SybaseAsaDatabase : Database, IDatabaseList
 
         // Every row first clears the constraints on all columns of the table.
         table.Columns.ForEach(a => a.ClearConstraints());
-        string schemaName = rdr["user_name"].ToNullableString();
-        string tableName = rdr["table_name"].ToNullableString();
+        string schemaName = rdr["reference_user_name"].ToNullableString();
+        string tableName = rdr["reference_table_name"].ToNullableString();
         string columnNames = rdr["definition"].ToNullableString();
         string updateAction = rdr["updaterule"].ToNullableString();
         string deleteAction = rdr["deleterule"].ToNullableString();
@@ -642,19 +645,29 @@ public class SybaseAsaDatabase : Database, IDatabaseList
             {GetSchemaFilter("user_name")}
             	
             	-- removing schema filter may be accepatable, so vacca mixta is supported
-            {GetSchemaFilter("base.constraint_type")}
+            	and base.constraint_type not in ('SYS','dbo')
             	and base.constraint_type = 'FK'
             	-- and name is null
             order by owner.user_name, table_part.name, base.index_id
             """;
         FkInfos.Clear();
-        // The counter runs over all rows, not per table. If table X has one key and table Y
-        // follows, Y's first key is named with 2.
+        // The counter restarts at 1 for each table, so each table's keys are numbered from 1.
         int i = 1;
+        string lastSchemaName = null;
+        string lastTableName = null;
         using IDataReader rdr = GetReader(sql, 0);
         while (rdr.Read())
         {
-            var tableName = new QualifiedName(rdr["user_name"].ToString(), rdr["table_name"].ToString());
+            string schemaName = rdr["user_name"].ToString();
+            string tblName = rdr["table_name"].ToString();
+            if (schemaName != lastSchemaName || tblName != lastTableName)
+            {
+                lastSchemaName = schemaName;
+                lastTableName = tblName;
+                i = 1;
+            }
+
+            var tableName = new QualifiedName(schemaName, tblName);
             var foreignTableName =
                 new QualifiedName(rdr["reference_user_name"].ToString(), rdr["reference_table_name"].ToString());
 
