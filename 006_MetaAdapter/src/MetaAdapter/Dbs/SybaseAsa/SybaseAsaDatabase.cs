@@ -790,7 +790,7 @@ public class SybaseAsaDatabase : Database, IDatabaseList
     /// </summary>
     internal static SADbType ToSADbType(ColumnType type) => type switch
     {
-        ColumnType.I1 => SADbType.TinyInt,
+        ColumnType.I1 => SADbType.SmallInt,
         ColumnType.UI1 or ColumnType.I2 => SADbType.SmallInt,
         ColumnType.UI2 or ColumnType.I3 or ColumnType.UI3 or ColumnType.I4 or ColumnType.YEAR => SADbType.Integer,
         ColumnType.UI4 or ColumnType.I8 or ColumnType.UI8 => SADbType.BigInt,
