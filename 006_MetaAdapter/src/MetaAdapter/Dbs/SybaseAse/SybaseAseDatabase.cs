@@ -816,7 +816,7 @@ public class SybaseAseDatabase(Server parentServer, string name) : Database(pare
     internal static AseDbType MapToAseDbType(ColumnType a) => a switch
     {
         // Sybase Types
-        ColumnType.I1 => AseDbType.TinyInt,
+        ColumnType.I1 => AseDbType.SmallInt,
         ColumnType.UI1 or ColumnType.I2 => AseDbType.SmallInt,
         ColumnType.UI2 or ColumnType.I3 or ColumnType.UI3 or ColumnType.I4 or ColumnType.YEAR => AseDbType.Integer,
         ColumnType.UI4 or ColumnType.I8 or ColumnType.UI8 => AseDbType.BigInt,
