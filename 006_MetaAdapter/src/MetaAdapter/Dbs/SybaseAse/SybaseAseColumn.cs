@@ -26,7 +26,7 @@ namespace MetaAdapter.Dbs.SybaseAse
             sb.Append(NotNull ? " NOT NULL" : " NULL");
             // DEFAULT is left out when the engine reports no default for this column type or the
             // default text is empty; transformDefault is ignored.
-            if (!HasDefault(Engine, DataType.ColumnType) || string.IsNullOrEmpty(Default.ToString()))
+            if (!HasDefault(Engine, DataType.ColumnType) || string.IsNullOrEmpty(Default?.ToString()))
             {
                 return sb.ToString();
             }
