@@ -1,4 +1,5 @@
 using Meta;
+using Meta.ConnInfos;
 using Xunit;
 
 namespace MetaAdapter.Tests;
@@ -47,5 +48,23 @@ public sealed class CreatorTests
         var db = Creator.NewDatabase(new ConnInfo(engine) { Username = "tester" });
         Assert.NotNull(db);
         Assert.Equal(engine, db.Engine.Type);
+    }
+
+    [Fact]
+    public void NewDatabase_makes_the_cloud_SQL_Server_adapter_for_a_service_principal_not_yet_given_its_client()
+    {
+        // The client id and secret are not taken from the plain profile fields, so they are unset here.
+        var info = new ConnInfo(EngineType.SqlAzure)
+        {
+            SqlAzureConnInfo = new SqlAzureConnInfo
+            {
+                Server = "tester.database.windows.net",
+                Database = "orders",
+                AuthenticationType = SqlServerAuthenticationType.AadServicePrincipal
+            }
+        };
+        var db = Creator.NewDatabase(info);
+        Assert.NotNull(db);
+        Assert.Equal(EngineType.SqlAzure, db.Engine.Type);
     }
 }
