@@ -173,7 +173,7 @@ ORDER BY 1";
 			// total, limited to tables created by this database and to the requested names.
 			string sql = @"SELECT DataBaseName || '.' || TableName AS Name
 , Sum(CurrentPerm) AS Bytes
-FROM TableSizeV
+FROM DBC.TableSizeV
 WHERE CreatorName = '" + SqlLiteral(Name.Name) + "' " + GetTableFilterSql(tableNames, "Name", null) + @"
 GROUP BY 1";
 
@@ -212,7 +212,7 @@ GROUP BY 1";
 
 	// The select list must hold every field FetchSingleTableColumnsData reads. Rows whose Name
 	// matches no loaded table are skipped.
-	string sql = "SELECT TableName || '.' || DataBaseName AS Name, ColumnName, ColumnType, ColumnLength, DecimalTotalDigits, DecimalFractionalDigits, Nullable, DefaultValue, CommentString, CaseSensitive, ColumnId, MaxProcId FROM DBC.ColumnsV WHERE CreatorName = '" + SqlLiteral(Name.Name) + "'";
+	string sql = "SELECT DataBaseName || '.' || TableName AS Name, ColumnName, ColumnType, ColumnLength, DecimalTotalDigits, DecimalFractionalDigits, Nullable, DefaultValue, CommentString, CaseSensitive, ColumnId, MaxProcId FROM DBC.ColumnsV WHERE CreatorName = '" + SqlLiteral(Name.Name) + "'";
 			using var rdr = GetReader(sql);
 			while (rdr.Read())
 			{
@@ -319,7 +319,7 @@ GROUP BY 1";
 			table.ClearIndexes();
 			// Sorting by IndexName and IndexNumber keeps all rows of one index together, which the
 			// loop below relies on.
-			string sql = @"SELECT IndexName, UniqueFlag, ColumnName, IndexNumber
+			string sql = @"SELECT IndexName, UniqueFlag, ColumnName, IndexNumber, IndexType
 FROM DBC.IndicesV
 WHERE TYPE IN('P', 'S', 'K', 'U') AND DatabaseName = '" + SqlLiteral(Name.Name) + "' AND TableName = '" + SqlLiteral(table.Name.Name) + "' ORDER BY 1, IndexNumber";
 			using var rdr = GetReader(sql);
@@ -331,16 +331,17 @@ WHERE TYPE IN('P', 'S', 'K', 'U') AND DatabaseName = '" + SqlLiteral(Name.Name) 
 				// IndexNumber 1 over columns A and B becomes index "T!1" with A then B.
 				var thisIndexName = table.Name.Name + '!' + rdr["IndexNumber"];
 				string columnName = rdr["ColumnName"].ToString();
-				// A new index starts only when the built name changes. UniqueFlag "Y" or "P" makes
-				// it Primary and "U" makes it Unique; any other flag keeps the index's default
-				// type.
+				// A new index starts only when the built name changes. IndexType "K" or a unique
+				// "P" makes it Primary, otherwise UniqueFlag "Y" makes it Unique; any other index
+				// keeps the index's default type.
 				if (thisIndexName != indexName)
 				{
 					index = table.AddIndex(thisIndexName);
 					string uniquenessFlag = rdr["UniqueFlag"].ToString();
-					if (uniquenessFlag == "Y" || uniquenessFlag == "P")
+					string indexKind = rdr["IndexType"].ToString();
+					if (indexKind == "K" || (indexKind == "P" && uniquenessFlag == "Y"))
 						index.Type = IndexType.Primary;
-					if (uniquenessFlag == "U")
+					else if (uniquenessFlag == "Y")
 						index.Type = IndexType.Unique;
 
 					indexName = thisIndexName;
@@ -356,7 +357,7 @@ WHERE TYPE IN('P', 'S', 'K', 'U') AND DatabaseName = '" + SqlLiteral(Name.Name) 
 			{
 				loaded.ClearIndexes();
 			}
-			string sql = @"SELECT TableName, IndexName, UniqueFlag, ColumnName, IndexNumber
+			string sql = @"SELECT TableName, IndexName, UniqueFlag, ColumnName, IndexNumber, IndexType
 FROM DBC.IndicesV
 WHERE TYPE IN('P', 'S', 'K', 'U') AND DatabaseName = '" + SqlLiteral(Name.Name) + "' ORDER BY 1, 2, IndexNumber";
 			using var rdr = GetReader(sql);
@@ -383,9 +384,10 @@ WHERE TYPE IN('P', 'S', 'K', 'U') AND DatabaseName = '" + SqlLiteral(Name.Name) 
 				{
 					index = table.AddIndex(thisIndexName);
 					string uniquenessFlag = rdr["UniqueFlag"].ToString();
-					if (uniquenessFlag == "Y" || uniquenessFlag == "P")
+					string indexKind = rdr["IndexType"].ToString();
+					if (indexKind == "K" || (indexKind == "P" && uniquenessFlag == "Y"))
 						index.Type = IndexType.Primary;
-					if (uniquenessFlag == "U")
+					else if (uniquenessFlag == "Y")
 						index.Type = IndexType.Unique;
 
 					indexName = thisIndexName;
