@@ -186,6 +186,7 @@ namespace MetaAdapter.Dbs.Vertica
 			// Appends this table's schema/table filter and a closing ") c ORDER BY position", so
 			// columns are added in their table order.
 			string sql = $"{GetTableColumnsSql + table.Name.SqlCondition(Engine, "SchemaName", "TableName")}) c ORDER BY position;";
+			table.ClearColumns();
 			IDataReader reader = GetReader(sql, 30);
 			try
 			{
