@@ -4,7 +4,7 @@
  * factories so the generic layer can build this class and its columns for EngineType.VistaDB.
  * Connect must run first: every schema fetch and command goes through NativeConnection, which is
  * the server's shared connection cast to the VistaDB type. Table-level fetches clear the table's
- * indexes or constraints and then refill them. The FetchAll methods refill the inherited
+ * columns, indexes or constraints and then refill them. The FetchAll methods refill the inherited
  * IndexInfos and FkInfos lists and return a copy as an array.
  */
 using System;
@@ -149,6 +149,7 @@ public class VistaDbDatabase : Database, IDatabaseList
 			.GetSchema ("Columns",
 				new[] { null, table.Name.HasParent () ? table.Name.Parent : null, table.Name.Name, null })
 			.Rows;
+		table.ClearColumns ();
 
 		foreach (DataRow row in rows)
 		{
