@@ -67,4 +67,14 @@ public sealed class CreatorTests
         Assert.NotNull(db);
         Assert.Equal(EngineType.SqlAzure, db.Engine.Type);
     }
+
+    [Fact]
+    public void Connect_to_a_VistaDB_file_gives_the_provider_the_file_as_its_data_source()
+    {
+        // The stand-in provider opens nothing, so Connect fails after it set the connection string.
+        var db = (MetaAdapter.Dbs.VistaDb.VistaDbDatabase)Creator.NewDatabase(new ConnInfo(EngineType.VistaDB) { Database = "orders.vdb5" });
+        Assert.Throws<InvalidOperationException>(db.Connect);
+        var parts = new System.Data.Common.DbConnectionStringBuilder { ConnectionString = db.NativeConnection.ConnectionString };
+        Assert.Equal("|DataDirectory|orders.vdb5", parts["Data Source"]);
+    }
 }
