@@ -28,4 +28,16 @@ public sealed class LocalStorageTests : IDisposable
         Assert.True(await storage.FileDelete("t.csv"));
         Assert.False(await storage.FileExists("t.csv"));
     }
+
+    [Fact]
+    public async Task A_staging_folder_that_cannot_be_made_holds_no_files()
+    {
+        // A file stands where the staging folder's parent should be, so the folder cannot be made.
+        var blocker = Path.Combine(_folder, "blocker");
+        File.WriteAllText(blocker, "x");
+        using var storage = new LocalStorage(new StorageConnInfo { StagingFolder = blocker, StorageType = StorageType.LocalStorage }, EngineType.CSV, "out");
+
+        Assert.False(await storage.FileExists("t.csv"));
+        Assert.Empty(storage.FilesGet());
+    }
 }
