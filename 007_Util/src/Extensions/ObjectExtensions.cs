@@ -198,7 +198,7 @@ public static partial class ObjectExtensions {
    public static void CopyTo<TSource, TDestination>(this TSource source, TDestination dest) {
       // Both lists come from the runtime types' public instance properties; TSource and
       // TDestination play no part in the lookup. A null source or dest throws at GetType.
-      var sourceProps = source.GetType().GetProperties().Where(a => a.CanRead).ToList();
+      var sourceProps = source.GetType().GetProperties().Where(a => a.CanRead && a.GetIndexParameters().Length == 0).ToList();
       var destProps = dest.GetType().GetProperties().Where(a => a.CanWrite).ToList();
       foreach (var sourceProp in sourceProps) {
          // Names must match exactly, case included. No type check is made, so a matching name with
