@@ -48,4 +48,25 @@ public class ConversionTests
         Assert.Equal(new Guid("00112233-4455-6677-8899-aabbccddeeff"), bytes.AsGuidNaturalOrder());
         Assert.NotEqual(bytes.AsGuidNaturalOrder(), bytes.ToGuid());
     }
+
+    [Fact]
+    public void ForEachParallel_ReturnsOnlyAfterTheAsyncActionsFinish()
+    {
+        var done = new System.Collections.Concurrent.ConcurrentBag<int>();
+        new[] { 1, 2, 3 }.ForEachParallel(async i => { await Task.Delay(100); done.Add(i); });
+        Assert.Equal(3, done.Count);
+    }
+
+    [Fact]
+    public void ToReport_ListsTheOtherPropertiesOfATypeWithAnIndexer()
+    {
+        Assert.Contains("\"Count\": 2", new List<string> { "a", "b" }.ToReport());
+    }
+
+    [Fact]
+    public void RoundMilliseconds_KeepsWholeDays()
+    {
+        Assert.Equal(new TimeSpan(1, 2, 0, 4), new TimeSpan(1, 2, 0, 3, 700).RoundMilliseconds());
+        Assert.Equal(new TimeSpan(1, 2, 0, 3), new TimeSpan(1, 2, 0, 3, 200).RoundMilliseconds());
+    }
 }
