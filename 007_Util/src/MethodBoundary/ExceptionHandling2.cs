@@ -32,12 +32,12 @@ public class ExceptionHandling2 : OnMethodBoundaryAspect {
 		   ?.ReturnType;
 
 		// Checks the current return value first: Task<bool> gives a task of false, Task<ResultTuple>
-		// gives a failure holding the exception, and other tasks give a faulted task of the declared
+		// a task of a failure holding the exception, and other tasks a faulted task of the declared
 		// type. Otherwise a non-void value type gets its default instance (int gives 0), a declared
 		// plain Task gets a completed task, and anything else gets null.
 		args.ReturnValue = args.ReturnValue switch {
 			Task<bool> _ => Task.FromResult(false),
-			Task<ResultTuple> _ => ResultTuple.Failure(
+			Task<ResultTuple> _ => ResultTuple.FailureTask(
 				args.Exception,
 				nameof(ResultTuple)),
 			Task _ => FaultedTask(returnType, args.Exception),
