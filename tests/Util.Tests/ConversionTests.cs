@@ -1,4 +1,7 @@
+using System.Text.Json;
+using Util.Crypto.Hashing;
 using Util.Extensions;
+using Util.Json.Converters;
 using Xunit;
 
 namespace Util.Tests;
@@ -68,5 +71,12 @@ public class ConversionTests
     {
         Assert.Equal(new TimeSpan(1, 2, 0, 4), new TimeSpan(1, 2, 0, 3, 700).RoundMilliseconds());
         Assert.Equal(new TimeSpan(1, 2, 0, 3), new TimeSpan(1, 2, 0, 3, 200).RoundMilliseconds());
+    }
+
+    [Fact]
+    public void EnumMemberConverter_ReadsANumberIntoAnEnumThatIsNotInt()
+    {
+        var options = new JsonSerializerOptions { Converters = { new EnumMemberConverter() } };
+        Assert.Equal(HashAlgorithmType.Sha256, JsonSerializer.Deserialize<HashAlgorithmType>("32780", options));
     }
 }
