@@ -1,4 +1,7 @@
+using System.Collections;
+using System.Text;
 using System.Text.Json;
+using System.Text.Json.Serialization;
 using Util.Crypto.Hashing;
 using Util.Extensions;
 using Util.Json.Converters;
@@ -78,5 +81,19 @@ public class ConversionTests
     {
         var options = new JsonSerializerOptions { Converters = { new EnumMemberConverter() } };
         Assert.Equal(HashAlgorithmType.Sha256, JsonSerializer.Deserialize<HashAlgorithmType>("32780", options));
+    }
+
+    [Fact]
+    public void DictionaryConverter_ReadsTheObjectShapeWithNumberValues()
+    {
+        var options = new JsonSerializerOptions();
+        var converter = (JsonConverter<IDictionary>)new DictionaryConverterFactory()
+            .CreateConverter(typeof(Dictionary<string, int>), options);
+        var reader = new Utf8JsonReader(Encoding.UTF8.GetBytes("{\"a\":1,\"b\":2}"));
+        reader.Read();
+
+        var data = converter.Read(ref reader, typeof(Dictionary<string, int>), options);
+
+        Assert.Equal(new Dictionary<string, int> { ["a"] = 1, ["b"] = 2 }, data);
     }
 }
