@@ -2,6 +2,8 @@ using System.Diagnostics;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
+using MethodBoundaryAspect.Fody.Attributes;
+using Util.MethodBoundary;
 using Util.Proxy;
 using Xunit;
 
@@ -68,5 +70,25 @@ public class PolicyHelperTests
         await PolicyHelper.RetryAsync.ExecuteAsync(() => ++calls < 3 ? throw new IOException("busy") : Task.CompletedTask);
         Assert.Equal(3, calls);
         Assert.True(watch.ElapsedMilliseconds >= 290, $"{watch.ElapsedMilliseconds} ms");
+    }
+}
+
+public class ExceptionHandlingTests
+{
+    private static Task WriteFile() => Task.CompletedTask;
+
+    [Fact]
+    public async Task OnException_MethodReturningTask_GetsATaskTheCallerCanAwait()
+    {
+        var args = new MethodExecutionArgs
+        {
+            Method = ((Func<Task>)WriteFile).Method,
+            Exception = new IOException("disk full"),
+        };
+
+        new ExceptionHandling { LogException = false }.OnException(args);
+
+        Assert.Equal(FlowBehavior.Return, args.FlowBehavior);
+        await Assert.IsAssignableFrom<Task>(args.ReturnValue);
     }
 }
