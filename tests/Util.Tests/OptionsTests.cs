@@ -66,4 +66,14 @@ public class OptionsTests
         Assert.Equal(LogSavingStrategy.TimestampedFolder, ((EnumOption<LogSavingStrategy>)options.FindOption("LogSaving")!).Value);
         Assert.True(options.GetBool("Preview"));
     }
+
+    [Fact]
+    public void ReadXml_OptionsBesideTwoComments_AreLoaded()
+    {
+        var options = new RunOptions();
+        options.ReadXml(Xml("<!-- saved by 1.0 --><Threads>8</Threads><!-- user note --><Target>db1</Target>"), null);
+
+        Assert.Equal(8, ((IntOption)options.FindOption("Threads")!).Value);
+        Assert.Equal("db1", options.GetString("Target"));
+    }
 }
