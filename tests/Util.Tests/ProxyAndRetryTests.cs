@@ -46,6 +46,18 @@ public class ProxyTests
         }
         Assert.IsNotType<WebProxy>(HttpClient.DefaultProxy);
     }
+
+    [Fact]
+    public void ConfigureProxy_CredentialsForTheSystemProxy_AreGoneOnceSettingsAreOff()
+    {
+        using var probe = new LoopbackHttp();
+        Proxy.Proxy.ConfigureProxy(new ProxySettings { UseSettings = true, Username = "user", Password = "secret", TestUri = probe.Prefix });
+        probe.Next();
+        Proxy.Proxy.ConfigureProxy(new ProxySettings { TestUri = probe.Prefix });
+        probe.Next();
+
+        Assert.Null(HttpClient.DefaultProxy.Credentials);
+    }
 }
 
 public class PolicyHelperTests
