@@ -37,6 +37,32 @@ public class TelemetryTests
         }
     }
 
+    private sealed class RecordingSink : TelemetrySink
+    {
+        public readonly List<string> Steps = [];
+
+        public RecordingSink() => IsInitialized = true;
+
+        protected override async Task<bool> ProcessEvent(TelemetryEvent item)
+        {
+            lock (Steps) Steps.Add("start " + item.EventName);
+            await Task.Delay(item.EventName == "first" ? 300 : 10);
+            lock (Steps) Steps.Add("end " + item.EventName);
+            return true;
+        }
+    }
+
+    [Fact]
+    public async Task Sink_HandsQueuedEventsOnOneAfterAnother_InOrder()
+    {
+        var sink = new RecordingSink();
+        sink.Send(new TelemetryEvent("first"));
+        sink.Send(new TelemetryEvent("second"));
+        await sink.DisposeAsync();
+
+        Assert.Equal(["start first", "end first", "start second", "end second"], sink.Steps);
+    }
+
     [Fact]
     public void HttpSinks_PostTheEvent_SignedGatewayGetsAValidSignature()
     {
