@@ -133,6 +133,7 @@ public class CsvDatabase(Meta.Server parentServer, string? name = null) : BaseFi
 
 	public override void FetchSingleTableColumns(Table table, bool includeViews)
 	{
+		table.ClearColumns();
 		using CsvReader reader = new(Storage, table.Name.FilePath, options);
 
 		foreach (TableColumn column in reader.Columns)
