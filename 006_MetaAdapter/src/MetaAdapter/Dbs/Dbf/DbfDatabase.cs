@@ -194,6 +194,7 @@ namespace MetaAdapter.Dbs.Dbf
 
         public override void FetchSingleTableColumns(Table table, bool includeViews)
         {
+            table.ClearColumns();
             using (var reader = new DbfReader(GetDbfFilePath(table.Name), Info.Charset) )
             {
                 foreach (var field in reader.Fields)
