@@ -214,6 +214,7 @@ public class ExcelDatabase : Meta.Database
 	{
 		// Keeps the listed tables. Only the passed table's sheet is read, and its columns take
 		// ExcelReader's inferred names and cloned types.
+		table.ClearColumns();
 		using var reader = new ExcelReader(table.Name.FilePath, _fileDataOptions, null);
 
 		foreach (var sheet in reader.WorksheetNames)
