@@ -254,6 +254,7 @@ namespace MetaAdapter.Dbs.Informix
 from syscolumns AS col 
 JOIN systables AS tab ON tab.tabid = col.tabid 
 WHERE tab.tabname = " + table.Name.SqlCondition(engine, "'", "'") + @" order by col.colno";
+			table.ClearColumns();
 			using (var r = db.GetReader(sqlCommand))
 			{
 				while (r.Read())
