@@ -121,6 +121,7 @@ public class IngresDatabase : Meta.Database, IDatabaseList
             where off.table_name = {table.Name.SqlCondition(Engine, "off.table_owner", "off.table_name")}
             order by object_schema_name, object_name, column_name
             """;
+        table.ClearColumns();
         using var dr = GetReader(sql, 30);
         while (dr.Read())
         {
