@@ -71,6 +71,7 @@ public class JsonDatabase : BaseFileDatabase
 
     public override void FetchSingleTableColumns(Table table, bool includeViews)
     {
+        table.ClearColumns();
         using NativeJson.JsonReader reader = new(Storage, table.Name.FilePath);
         reader.Initialize(getSize: false);
         reader.Columns.ForEach(column => table.AddColumn(column));
