@@ -146,6 +146,7 @@ namespace MetaAdapter.Dbs.NexusDb
             ,'' AS comments
             FROM Sys.Fields fld Left Join Sys.Tables tbl On fld.TABLE_ID = tbl.TABLE_ID 
             WHERE tbl.TYPE = 'U' and (";
+            table.ClearColumns();
             // The query text ends with an open "and (", and the table-name condition plus the
             // closing parenthesis completes the WHERE clause.
             using (var reader = GetReader(sqlFetchDetails + table.Name.SqlCondition(this.Engine, "TABLE_NAME") + ")"))
