@@ -124,6 +124,7 @@ namespace MetaAdapter.Dbs.NuoDb {
                            @"
                 ";
 
+            table.ClearColumns();
             using IDataReader reader = GetReader(sql); {
                 while (reader.Read()) {
                     TableColumn column = table.AddColumn((string)reader[COLUMN_NAME]);
