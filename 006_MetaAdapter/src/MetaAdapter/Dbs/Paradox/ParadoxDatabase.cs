@@ -126,6 +126,7 @@ public class ParadoxDatabase(Server parentServer, string name) : Database(parent
 
     public override void FetchSingleTableColumns(Table table, bool includeViews)
     {
+        table.ClearColumns();
         using var reader = new ParadoxReader(ConstructFilename(table.Name), string.Empty, Info.Charset);
         // A file whose header fails the checks yields a table with no columns.
         if (!reader.Valid)
