@@ -180,6 +180,7 @@ namespace MetaAdapter.Dbs.Pervasive
 			var sqlTypes =
 				"SELECT TABLE_NAME,FIELD_NAME,FIELD_DATATYPE,FLAGS,FIELD_SIZE,FIELD_DEFAULT,DECIMAL_PLACES"
 				+ " FROM Information_Schema.FIELDS WHERE TABLE_NAME=" + table.Name.SqlCondition(Engine, StringResolver.GetString(1332445252)) + " ORDER BY ORDINAL_POSITION";
+			table.ClearColumns();
 			using var reader = GetReader(sqlTypes);
 			while (reader.Read())
 			{
