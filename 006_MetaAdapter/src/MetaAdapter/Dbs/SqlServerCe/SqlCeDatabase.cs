@@ -81,6 +81,7 @@ public class SqlCeDatabase(Server parentServer, string name) : Database(parentSe
 		// Ordering by ORDINAL_POSITION adds the columns in their declared order.
 		string sql =
 			"SELECT COLUMN_NAME,DATA_TYPE,CHARACTER_MAXIMUM_LENGTH, NUMERIC_PRECISION, NUMERIC_SCALE, IS_NULLABLE, AUTOINC_INCREMENT, AUTOINC_SEED, COLUMN_DEFAULT, CHARACTER_SET_NAME from information_schema.columns where " + table.Name.SqlCondition(Engine,"TABLE_SCHEMA","TABLE_NAME") + " Order by ORDINAL_POSITION";
+		table.ClearColumns();
 		using IDataReader r = GetReader(sql, 30);
 		while (r.Read()) {
 			TableColumn tc = table.AddColumn((string)r["COLUMN_NAME"]);
