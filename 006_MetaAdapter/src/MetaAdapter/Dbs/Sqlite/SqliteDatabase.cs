@@ -71,6 +71,7 @@ public class SqliteDatabase : Database
         var parameters = new[] { new CommandParameter("$name", table.Name.Name, ColumnType.NVARCHAR) };
         var sql = ExecuteScalar("SELECT sql FROM sqlite_master WHERE name = $name", parameters)?.ToString() ?? string.Empty;
         var autoIncrement = sql.Contains("AUTOINCREMENT", StringComparison.OrdinalIgnoreCase);
+        table.ClearColumns();
         Each("SELECT name, type, \"notnull\", dflt_value, pk FROM pragma_table_info($name)", parameters, record =>
         {
             var column = table.AddColumn(record.GetString(0));
