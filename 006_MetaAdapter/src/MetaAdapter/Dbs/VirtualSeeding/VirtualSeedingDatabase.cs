@@ -175,6 +175,7 @@ namespace MetaAdapter.Dbs.VirtualSeeding
         {
 			// Every table gets exactly one column, named "c" at ordinal 0; includeViews plays no
 			// part.
+			table.ClearColumns();
 			VirtualSeedingColumn col = (VirtualSeedingColumn)table.AddColumn("c");
 			col.Ordinal = 0;
             DefineColumn(table,col);
