@@ -77,6 +77,17 @@ public sealed class SqliteJobsTests : IDisposable
     }
 
     [Fact]
+    public void Fetching_a_table_s_columns_twice_leaves_each_column_once()
+    {
+        var db = Connect();
+        db.FetchTables(false);
+        var parent = db.FindTable("parent");
+        db.FetchSingleTableColumns(parent, false);
+        db.FetchSingleTableColumns(parent, false);
+        Assert.Equal(["id", "name"], parent.Columns.Select(c => c.Name));
+    }
+
+    [Fact]
     public void Escaped_text_keeps_its_quotes()
     {
         var engine = Connect().Engine;
