@@ -1,4 +1,5 @@
 using Meta;
+using Meta.ConnInfos;
 using Xunit;
 
 namespace MetaAdapter.Tests;
@@ -47,5 +48,33 @@ public sealed class CreatorTests
         var db = Creator.NewDatabase(new ConnInfo(engine) { Username = "tester" });
         Assert.NotNull(db);
         Assert.Equal(engine, db.Engine.Type);
+    }
+
+    [Fact]
+    public void NewDatabase_makes_the_cloud_SQL_Server_adapter_for_a_service_principal_not_yet_given_its_client()
+    {
+        // The client id and secret are not taken from the plain profile fields, so they are unset here.
+        var info = new ConnInfo(EngineType.SqlAzure)
+        {
+            SqlAzureConnInfo = new SqlAzureConnInfo
+            {
+                Server = "tester.database.windows.net",
+                Database = "orders",
+                AuthenticationType = SqlServerAuthenticationType.AadServicePrincipal
+            }
+        };
+        var db = Creator.NewDatabase(info);
+        Assert.NotNull(db);
+        Assert.Equal(EngineType.SqlAzure, db.Engine.Type);
+    }
+
+    [Fact]
+    public void Connect_to_a_VistaDB_file_gives_the_provider_the_file_as_its_data_source()
+    {
+        // The stand-in provider opens nothing, so Connect fails after it set the connection string.
+        var db = (MetaAdapter.Dbs.VistaDb.VistaDbDatabase)Creator.NewDatabase(new ConnInfo(EngineType.VistaDB) { Database = "orders.vdb5" });
+        Assert.Throws<InvalidOperationException>(db.Connect);
+        var parts = new System.Data.Common.DbConnectionStringBuilder { ConnectionString = db.NativeConnection.ConnectionString };
+        Assert.Equal("|DataDirectory|orders.vdb5", parts["Data Source"]);
     }
 }

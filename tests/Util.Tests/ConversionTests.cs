@@ -1,4 +1,10 @@
+using System.Collections;
+using System.Text;
+using System.Text.Json;
+using System.Text.Json.Serialization;
+using Util.Crypto.Hashing;
 using Util.Extensions;
+using Util.Json.Converters;
 using Xunit;
 
 namespace Util.Tests;
@@ -47,5 +53,47 @@ public class ConversionTests
         var bytes = Convert.FromHexString("00112233445566778899AABBCCDDEEFF");
         Assert.Equal(new Guid("00112233-4455-6677-8899-aabbccddeeff"), bytes.AsGuidNaturalOrder());
         Assert.NotEqual(bytes.AsGuidNaturalOrder(), bytes.ToGuid());
+    }
+
+    [Fact]
+    public void ForEachParallel_ReturnsOnlyAfterTheAsyncActionsFinish()
+    {
+        var done = new System.Collections.Concurrent.ConcurrentBag<int>();
+        new[] { 1, 2, 3 }.ForEachParallel(async i => { await Task.Delay(100); done.Add(i); });
+        Assert.Equal(3, done.Count);
+    }
+
+    [Fact]
+    public void ToReport_ListsTheOtherPropertiesOfATypeWithAnIndexer()
+    {
+        Assert.Contains("\"Count\": 2", new List<string> { "a", "b" }.ToReport());
+    }
+
+    [Fact]
+    public void RoundMilliseconds_KeepsWholeDays()
+    {
+        Assert.Equal(new TimeSpan(1, 2, 0, 4), new TimeSpan(1, 2, 0, 3, 700).RoundMilliseconds());
+        Assert.Equal(new TimeSpan(1, 2, 0, 3), new TimeSpan(1, 2, 0, 3, 200).RoundMilliseconds());
+    }
+
+    [Fact]
+    public void EnumMemberConverter_ReadsANumberIntoAnEnumThatIsNotInt()
+    {
+        var options = new JsonSerializerOptions { Converters = { new EnumMemberConverter() } };
+        Assert.Equal(HashAlgorithmType.Sha256, JsonSerializer.Deserialize<HashAlgorithmType>("32780", options));
+    }
+
+    [Fact]
+    public void DictionaryConverter_ReadsTheObjectShapeWithNumberValues()
+    {
+        var options = new JsonSerializerOptions();
+        var converter = (JsonConverter<IDictionary>)new DictionaryConverterFactory()
+            .CreateConverter(typeof(Dictionary<string, int>), options);
+        var reader = new Utf8JsonReader(Encoding.UTF8.GetBytes("{\"a\":1,\"b\":2}"));
+        reader.Read();
+
+        var data = converter.Read(ref reader, typeof(Dictionary<string, int>), options);
+
+        Assert.Equal(new Dictionary<string, int> { ["a"] = 1, ["b"] = 2 }, data);
     }
 }

@@ -130,7 +130,7 @@ public static partial class ObjectExtensions {
       // read those as well, since GetValue ignores the instance for statics.
       return source.GetType()
          .GetProperties(bindingAttr)
-         .Where(a => a.CanRead)
+         .Where(a => a.CanRead && a.GetIndexParameters().Length == 0)
          .ToDictionary(a => a.Name, a => a.GetValue(source, null)?.ToString());
    }
    #endregion
@@ -198,7 +198,7 @@ public static partial class ObjectExtensions {
    public static void CopyTo<TSource, TDestination>(this TSource source, TDestination dest) {
       // Both lists come from the runtime types' public instance properties; TSource and
       // TDestination play no part in the lookup. A null source or dest throws at GetType.
-      var sourceProps = source.GetType().GetProperties().Where(a => a.CanRead).ToList();
+      var sourceProps = source.GetType().GetProperties().Where(a => a.CanRead && a.GetIndexParameters().Length == 0).ToList();
       var destProps = dest.GetType().GetProperties().Where(a => a.CanWrite).ToList();
       foreach (var sourceProp in sourceProps) {
          // Names must match exactly, case included. No type check is made, so a matching name with
@@ -788,7 +788,7 @@ public static partial class ObjectExtensions {
          DateTimeOffset dto => dto.ToSqlDateTime(msPrecision),
          DateOnly d => d.ToSqlDate(),
          TimeSpan ts => ts.ToSqlDateTime(msPrecision),
-         string s => Helper.ParseDbDateTime(s).ToSqlDateTime(msPrecision, 1, 9999),
+         string s => Helper.ParseDbDateTime(s).ToSqlDateTime(msPrecision, yearMin, yearMax),
          _ => item.ToString()
       };
    #endregion

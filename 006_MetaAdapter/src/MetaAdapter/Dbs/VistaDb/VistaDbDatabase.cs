@@ -4,7 +4,7 @@
  * factories so the generic layer can build this class and its columns for EngineType.VistaDB.
  * Connect must run first: every schema fetch and command goes through NativeConnection, which is
  * the server's shared connection cast to the VistaDB type. Table-level fetches clear the table's
- * indexes or constraints and then refill them. The FetchAll methods refill the inherited
+ * columns, indexes or constraints and then refill them. The FetchAll methods refill the inherited
  * IndexInfos and FkInfos lists and return a copy as an array.
  */
 using System;
@@ -132,7 +132,7 @@ public class VistaDbDatabase : Database, IDatabaseList
 
 		foreach (DataRow row in rows)
 		{
-			if (AsString (row["TABLE_TYPE"]) != "SYSTEM TABLE")
+			if (AsString (row["TABLE_TYPE"]) == "SYSTEM TABLE")
 			{
 				continue;
 			}
@@ -149,6 +149,7 @@ public class VistaDbDatabase : Database, IDatabaseList
 			.GetSchema ("Columns",
 				new[] { null, table.Name.HasParent () ? table.Name.Parent : null, table.Name.Name, null })
 			.Rows;
+		table.ClearColumns ();
 
 		foreach (DataRow row in rows)
 		{
@@ -343,7 +344,9 @@ public class VistaDbDatabase : Database, IDatabaseList
 		try
 		{
 			Logger.LogTrace ("Executing: " + cmd.CommandText);
-			return cmd.ExecuteNonQueryAsync ();
+			var task = cmd.ExecuteNonQueryAsync ();
+			task.ContinueWith (_ => cmd.Dispose (), TaskScheduler.Default);
+			return task;
 		}
 		catch (Exception ex)
 		{
@@ -439,7 +442,8 @@ public class VistaDbDatabase : Database, IDatabaseList
 	/// </summary>
 	public static void PackFile (string dbFile, string encKey, OperationCallbackDelegate callback)
 	{
-		VistaDBEngine.Connections.OpenDDA ().PackDatabase (dbFile, string.IsNullOrEmpty (encKey) ? null : encKey,
+		using var dda = VistaDBEngine.Connections.OpenDDA ();
+		dda.PackDatabase (dbFile, string.IsNullOrEmpty (encKey) ? null : encKey,
 			true, callback);
 	}
 
