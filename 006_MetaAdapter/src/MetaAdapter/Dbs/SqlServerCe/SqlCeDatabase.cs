@@ -203,15 +203,13 @@ public class SqlCeDatabase(Server parentServer, string name) : Database(parentSe
 
 		if (columns?.Any(a => a.Incrementing) == true) {
 			tableExpanded = Expanded(tableName);
-			ResultTuple res = await ResultTuple.SuccessTask;
-			// Each statement's ErrorMessage is appended to one string, which becomes the message
-			// of the returned Result.
-			sqlToRetval += res.ErrorMessage;
 			foreach (LoaderColumnInfo? c in columns.Where(a => a.Incrementing)) {
 				string cname = Expanded(c.Name);
 				// The increment is forced to at least 1. For example, 0 or -5 becomes 1.
 				long inc = Math.Max(1, c.IncrementingIncrement);
-				res = await ExecuteSqlSafeAsync($"ALTER TABLE {tableExpanded} ALTER COLUMN {cname} IDENTITY ({recordCount + inc}, {inc})");
+				// Each statement's ErrorMessage is appended to one string, which becomes the message
+				// of the returned Result.
+				ResultTuple res = await ExecuteSqlSafeAsync($"ALTER TABLE {tableExpanded} ALTER COLUMN {cname} IDENTITY ({recordCount + inc}, {inc})");
 				sqlToRetval += res.ErrorMessage;
 			}
 		}
