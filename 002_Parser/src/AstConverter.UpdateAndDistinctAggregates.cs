@@ -425,7 +425,7 @@ internal partial class AstConverter
     /// </summary>
     internal WaitForStatement[] ToWaitForNodes(Parser.Omni.Ast.WaitFor a)
     {
-        SqlExpression omni_expr = TranslateExpression(a.Delay);
+        SqlExpression delay = TranslateExpression(a.Delay);
 
         Parser.TSQL.Base.WaitForType type = a.Type switch
         {
@@ -439,9 +439,9 @@ internal partial class AstConverter
         statement.SetWaitForType(type);
 
         if (type == Parser.TSQL.Base.WaitForType.Time)
-            statement.Condition = omni_expr;
+            statement.Condition = delay;
         else
-            statement.Target = omni_expr;
+            statement.Target = delay;
 
         return new WaitForStatement[] { statement };
     }
@@ -556,12 +556,12 @@ internal partial class AstConverter
         {
             return null;
         }
-        var omni_win = new EntryListNode2(a.TextRange);
+        var window = new EntryListNode2(a.TextRange);
         foreach (var aItem in a.Items)
         {
-            omni_win.Entries.Add(this.ToWindowClauseItemNode(aItem));
+            window.Entries.Add(this.ToWindowClauseItemNode(aItem));
         }
-        return omni_win;
+        return window;
     }
 
     /// <summary>

@@ -555,11 +555,11 @@ internal partial class AstConverter
     /// Gives one value expression per entry, in order. Unlike grouping columns, null conversions
     /// are kept here.
     /// </summary>
-    private Omni.Ast.ValuesItem ToValuesItem(OwnedEntriesNode exactlyYourType)
+    private Omni.Ast.ValuesItem ToValuesItem(OwnedEntriesNode node)
     {
-        return new Omni.Ast.ValuesItem(exactlyYourType.TextRange)
+        return new Omni.Ast.ValuesItem(node.TextRange)
         {
-            ValueExpressions = exactlyYourType.Entries.Select(ToOmniExpression).ToArray()
+            ValueExpressions = node.Entries.Select(ToOmniExpression).ToArray()
         };
     }
 
