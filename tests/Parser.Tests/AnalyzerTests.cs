@@ -6,7 +6,7 @@ using Xunit;
 
 namespace Parser.Tests;
 
-// Limitation analysis of SQL Server scripts and the T-SQL assessment extractor (issue 8). Most
+// Limitation analysis of SQL Server scripts and the T-SQL assessment extractor. Most
 // messages are hidden words: the analyzers give their placeholders, which StringResolver makes.
 public class AnalyzerTests
 {
@@ -87,7 +87,7 @@ public class AnalyzerTests
             (sequence.Schema, sequence.Name, sequence.StartWith, sequence.IncrementBy, sequence.MinValue, sequence.MaxValue, sequence.CacheSize, sequence.Cycle));
     }
 
-    // The Sybase analyzers and the Sybase-to-warehouse refactoring (issue 8).
+    // The Sybase analyzers and the Sybase-to-warehouse refactoring.
     [Fact]
     public void FabricWarehouse_limitations_of_a_sybase_script_name_temp_tables_after_the_shared_findings()
     {

@@ -11,7 +11,7 @@ using Xunit;
 
 namespace Parser.Tests;
 
-// Binding and renaming (issue 8) on Teradata scripts, the dialect whose parser is built.
+// Binding and renaming on Teradata scripts, the dialect whose parser is built.
 public class BindingTests
 {
     private const string Orders = "CREATE TABLE db1.orders (id INTEGER, amount DECIMAL(10,2)) PRIMARY INDEX (id);\n";
@@ -56,7 +56,7 @@ public class BindingTests
         Assert.Equal("db1.nothere", sql.Substring(missing.Range.Offset, missing.Range.Length));
     }
 
-    // after issue 27: the names inside an EXISTS subquery are bound in the subquery's own scope
+    // the names inside an EXISTS subquery are bound in the subquery's own scope
     [Fact]
     public void Bind_reaches_the_names_inside_an_exists_subquery()
     {

@@ -6,7 +6,7 @@ using Xunit;
 
 namespace Parser.Tests;
 
-// The warehouse dialect: FabricWarehouseLexer + AlterStatementParser2 (issue 7).
+// The warehouse dialect: FabricWarehouseLexer + AlterStatementParser2.
 public class FabricTests
 {
     [Fact]
@@ -251,7 +251,7 @@ public class FabricTests
         Assert.Equal(TableSourceType.OpenJson, source.GetSourceType());
     }
 
-    // issue 22: a table alias is written after AS, as the column alias is
+    // a table alias is written after AS, as the column alias is
     [Fact]
     public void Printer_writes_a_table_alias_after_as()
     {
@@ -267,7 +267,7 @@ public class FabricTests
         Assert.Contains("customers" + asKeyword + "c", text);
     }
 
-    // issue 27: a column's DEFAULT may stand before NOT NULL
+    // a column's DEFAULT may stand before NOT NULL
     [Fact]
     public void Create_table_reads_a_default_before_not_null()
     {
@@ -278,7 +278,7 @@ public class FabricTests
         Assert.Equal(ColumnConstraintType.Default, Assert.Single(column.Options).GetConstraintType());
     }
 
-    // after issue 27: an added column's DEFAULT, alone, before or after NOT NULL
+    // an added column's DEFAULT, alone, before or after NOT NULL
     [Fact]
     public void Alter_table_add_reads_a_column_default()
     {
@@ -289,7 +289,7 @@ public class FabricTests
             items.Select(i => string.Join(" ", i.Options.HeaderItems.Select(o => o.GetAlterItemType()))));
     }
 
-    // after issue 27: a simple CASE (the operand before WHEN) reads
+    // a simple CASE (the operand before WHEN) reads
     [Fact]
     public void ParseScript_reads_a_simple_case()
     {

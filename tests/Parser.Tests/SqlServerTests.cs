@@ -5,7 +5,7 @@ using Xunit;
 
 namespace Parser.Tests;
 
-// The SQL Server dialect: TSqlLexer2 + AlterStatementParser (issue 7).
+// The SQL Server dialect: TSqlLexer2 + AlterStatementParser.
 public class SqlServerTests
 {
     [Fact]
@@ -243,7 +243,7 @@ public class SqlServerTests
         Assert.True(Assert.IsType<CreateViewStatement3>(Assert.Single(unit.Statements)).GetIsWithCheck());
     }
 
-    // issue 22: NO MINVALUE, NO MAXVALUE, NO CACHE and NO CYCLE are sequence options too
+    // NO MINVALUE, NO MAXVALUE, NO CACHE and NO CYCLE are sequence options too
     [Fact]
     public void Create_sequence_reads_the_no_options()
     {
@@ -257,7 +257,7 @@ public class SqlServerTests
             sequence.OptionList.Select(o => o.GetItemKind()));
     }
 
-    // issue 27: a column's DEFAULT may stand before NOT NULL, bare or in parentheses, also in ALTER TABLE ADD
+    // a column's DEFAULT may stand before NOT NULL, bare or in parentheses, also in ALTER TABLE ADD
     [Fact]
     public void Create_table_reads_a_default_before_not_null()
     {
@@ -271,7 +271,7 @@ public class SqlServerTests
         Assert.Equal([AlterTableColumnDefinitionItemType.Default, AlterTableColumnDefinitionItemType.NotNull], added.HeaderItems.Select(i => i.GetAlterItemType()));
     }
 
-    // issue 27: the column form of FOREIGN KEY has no column list
+    // the column form of FOREIGN KEY has no column list
     [Fact]
     public void Create_table_reads_a_column_foreign_key()
     {
@@ -283,8 +283,8 @@ public class SqlServerTests
         Assert.Equal(("a", "id"), (constraint.CheckExpression.ReferencedTable.ObjectIdentifier.Name, Assert.Single(constraint.CheckExpression.ReferencedColumns).Name));
     }
 
-    // after issue 27: a column REFERENCES with no column list goes to Omni with no referenced column,
-    // and back (after issue 27) with an empty referenced column list
+    // a column REFERENCES with no column list goes to Omni with no referenced column,
+    // and back with an empty referenced column list
     [Fact]
     public void AsOmni_gives_a_column_reference_without_a_column_list()
     {

@@ -5,7 +5,7 @@ using Xunit;
 
 namespace Parser.Tests;
 
-// The Sybase dialect: TSqlLexer + AlterStatementParser3 (issue 7).
+// The Sybase dialect: TSqlLexer + AlterStatementParser3.
 public class SybaseTests
 {
     [Fact]
@@ -334,7 +334,7 @@ public class SybaseTests
         var columns = unit.Statements.OfType<CreateTableStatement4>().Select(t => t.GetColumnDefinitions().Last()).ToList();
         Assert.Equal(2, columns.Count);
         Assert.All(columns, c => Assert.Equal(ColumnConstraintType.ForeignKey, Assert.Single(c.Options).GetConstraintType()));
-        // after issue 27: the reference with no column list goes to Omni with no referenced column,
+        // the reference with no column list goes to Omni with no referenced column,
         // and back with an empty referenced column list; a reference without ON actions prints
         var omni = Parser.TSQL.Sybase.Api.AsOmni(unit.Statements.OfType<CreateTableStatement4>().Skip(1));
         var references = Assert.Single(Assert.IsType<Parser.Omni.Ast.CreateTable>(Assert.Single(omni)).Columns[0].Constraints).References;
@@ -345,7 +345,7 @@ public class SybaseTests
         Assert.Contains("aSpaceOpenParenidCloseParen", new Parser.TSQL.Sybase.StringOutput().Script(unit.Statements.Cast<AstNode>()));
     }
 
-    // after issue 27: an ALTER TABLE that adds or drops a column, read as text, goes to Omni as
+    // an ALTER TABLE that adds or drops a column, read as text, goes to Omni as
     // the other statements read as text do (no statement) rather than throwing
     [Fact]
     public void AsOmni_of_an_alter_table_read_as_text_gives_a_null_statement()

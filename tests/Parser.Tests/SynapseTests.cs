@@ -6,7 +6,7 @@ using Xunit;
 
 namespace Parser.Tests;
 
-// The Synapse dialect: SynapseLexer + TSqlClauseParser (issue 7).
+// The Synapse dialect: SynapseLexer + TSqlClauseParser.
 public class SynapseTests
 {
     [Fact]
@@ -300,7 +300,7 @@ public class SynapseTests
         Assert.Equal(TableSourceType.OpenJson, source.GetSourceType());
     }
 
-    // issue 27: an added column's DEFAULT may stand before NOT NULL
+    // an added column's DEFAULT may stand before NOT NULL
     [Fact]
     public void Alter_table_add_reads_a_default_before_not_null()
     {
@@ -311,7 +311,7 @@ public class SynapseTests
         Assert.Equal(AlterTableColumnDefinitionItemType.NotNull, Assert.Single(column.HeaderItems).GetAlterItemType());
     }
 
-    // after issue 27: RAISERROR's severity and state may be numbers
+    // RAISERROR's severity and state may be numbers
     [Fact]
     public void ParseScript_reads_raiserror_with_a_numeric_severity_and_state()
     {

@@ -7,7 +7,7 @@ using Xunit;
 
 namespace Parser.Tests;
 
-// Binding (issue 8) on SQL Server scripts: SqlServerBinder over the SQL Server parser's tree.
+// Binding on SQL Server scripts: SqlServerBinder over the SQL Server parser's tree.
 public class TSqlBindingTests
 {
     [Fact]

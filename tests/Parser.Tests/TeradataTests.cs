@@ -111,7 +111,7 @@ public class TeradataTests
         Assert.IsType<SubquerySelectStatement>(Assert.Single(unit.Statements));
     }
 
-    // issue 22: GRANT and REVOKE keep their privileges, object and grantees for the assessment
+    // GRANT and REVOKE keep their privileges, object and grantees for the assessment
     [Fact]
     public void Assessment_records_a_grant_per_privilege_and_grantee()
     {
@@ -128,7 +128,7 @@ public class TeradataTests
         Assert.All(result.Grants, g => Assert.Equal("shop.items", g.ObjectName));
     }
 
-    // issue 27: EXTRACT(field FROM source) reads in the select list and in WHERE
+    // EXTRACT(field FROM source) reads in the select list and in WHERE
     [Fact]
     public void Extract_with_a_field_reads_wherever_it_stands()
     {
@@ -140,7 +140,7 @@ public class TeradataTests
             unit.Statements.SelectMany(Parser.Base.Helper.FindNodes<ExtractFunctionExpression>).Select(e => e.GetField()));
     }
 
-    // issue 27: SAMPLE after the FROM list keeps its sizes
+    // SAMPLE after the FROM list keeps its sizes
     [Fact]
     public void Sample_clause_keeps_its_sizes()
     {
@@ -152,7 +152,7 @@ public class TeradataTests
             unit.Statements.Cast<SubquerySelectStatement>().Select(s => s.Query.QueryBlock.Limit.LeftExpressions.Count));
     }
 
-    // issue 27: BT and ET are BEGIN TRANSACTION and END TRANSACTION
+    // BT and ET are BEGIN TRANSACTION and END TRANSACTION
     [Fact]
     public void Bt_and_et_read_as_transaction_statements()
     {
@@ -163,7 +163,7 @@ public class TeradataTests
             unit.Statements.Cast<BlockNode3>().Select(s => s.GetBeginEndKind()));
     }
 
-    // issue 27: ON COMMIT after AS (query) WITH [NO] DATA and the index clause after it
+    // ON COMMIT after AS (query) WITH [NO] DATA and the index clause after it
     [Fact]
     public void On_commit_reads_after_with_data()
     {
@@ -178,7 +178,7 @@ public class TeradataTests
             s => Assert.Equal(Parser.Teradata.OnCommitRowsType.Preserve, s.GetOnCommitRows()));
     }
 
-    // issue 27: the FORMAT phrase in parentheses after a select item
+    // the FORMAT phrase in parentheses after a select item
     [Fact]
     public void Format_phrase_after_a_select_item_reads()
     {
@@ -188,7 +188,7 @@ public class TeradataTests
         Assert.IsType<SubquerySelectStatement>(Assert.Single(unit.Statements));
     }
 
-    // after issue 27: SUBSTRING with FROM and FOR, POSITION with IN, and EXISTS (subquery) read
+    // SUBSTRING with FROM and FOR, POSITION with IN, and EXISTS (subquery) read
     [Fact]
     public void Substring_position_and_exists_read_in_their_keyword_forms()
     {

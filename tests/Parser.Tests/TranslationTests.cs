@@ -106,7 +106,7 @@ public class TranslationTests
         Assert.Equal("0", Assert.IsType<NumericLiteral>(option.Reference.Option).GetName());
     }
 
-    // after issue 27: a select item's alias, with or without AS, reaches the SQL Server select list
+    // a select item's alias, with or without AS, reaches the SQL Server select list
     [Fact]
     public void Select_item_aliases_go_through_Omni_to_SQL_Server()
     {
@@ -117,7 +117,7 @@ public class TranslationTests
         Assert.Equal(["x", "y"], Helper.FindNodes<AssignmentNode2>(Assert.Single(back.Statements)).Select(n => n.Target?.Name));
     }
 
-    // after issue 27: IN (subquery) and EXISTS (subquery) go through Omni to SQL Server with their query
+    // IN (subquery) and EXISTS (subquery) go through Omni to SQL Server with their query
     [Fact]
     public void Subquery_predicates_go_through_Omni_to_SQL_Server()
     {
@@ -131,7 +131,7 @@ public class TranslationTests
         Assert.All(back.Statements, s => Assert.Equal(2, Helper.FindNodes<Parser.TSQL.Base.Ast.QuerySpecification>(s).Length));
     }
 
-    // after issue 27: a searched CASE goes through Omni to SQL Server with its condition and results
+    // a searched CASE goes through Omni to SQL Server with its condition and results
     [Fact]
     public void A_Teradata_searched_case_goes_through_Omni_to_SQL_Server()
     {
@@ -145,7 +145,7 @@ public class TranslationTests
         Assert.Equal(["'y'", "'x'"], Helper.FindNodes<QuotedStringLiteral>(Assert.IsType<ClauseListNode4>(item.Value)).Select(l => l.GetName()));
     }
 
-    // after issue 27: NOT, before EXISTS (subquery) or a parenthesized comparison, goes through Omni to SQL Server
+    // NOT, before EXISTS (subquery) or a parenthesized comparison, goes through Omni to SQL Server
     [Fact]
     public void A_Teradata_not_goes_through_Omni_to_SQL_Server()
     {
@@ -158,7 +158,7 @@ public class TranslationTests
         Assert.Equal("a", Assert.Single(Helper.FindNodes<SimpleName>(Assert.Single(Helper.FindNodes<WrapperNode10>(back.Statements[1])))).Name);
     }
 
-    // after issue 27: a simple CASE goes through Omni to SQL Server with its operand, values and results
+    // a simple CASE goes through Omni to SQL Server with its operand, values and results
     [Fact]
     public void A_Teradata_simple_case_goes_through_Omni_to_SQL_Server()
     {
@@ -172,7 +172,7 @@ public class TranslationTests
         Assert.Equal(["'y'", "'x'"], Helper.FindNodes<QuotedStringLiteral>(simple).Select(l => l.GetName()));
     }
 
-    // after issue 27: a scalar subquery, as a select item or a compared value, goes through Omni to SQL Server
+    // a scalar subquery, as a select item or a compared value, goes through Omni to SQL Server
     [Fact]
     public void A_Teradata_scalar_subquery_goes_through_Omni_to_SQL_Server()
     {
