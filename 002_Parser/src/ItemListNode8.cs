@@ -1,5 +1,5 @@
 /*
- * One entry of the item list of the node in ast.cs that holds two names and a list of these;
+ * One entry of the item list of the node in StatementAndClauseNodes.cs that holds two names and a list of these;
  * as a CREATE / ALTER EXTERNAL LIBRARY clause, its file options in Items.
  */
 using Parser.Base;

@@ -1,5 +1,5 @@
 /*
- * One directive of a FOR JSON clause (the Items of the node in Bev.g.cs): its kind and, for
+ * One directive of a FOR JSON clause (the Items of the node in ForClauseNode.g.cs): its kind and, for
  * ROOT ('name'), the value.
  */
 using Parser.Base;

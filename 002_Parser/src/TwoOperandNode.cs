@@ -1,5 +1,5 @@
 /*
- * The end bound of a window frame extent (the End child of the extent node in ast.cs); as a
+ * The end bound of a window frame extent (the End child of the extent node in StatementAndClauseNodes.cs); as a
  * BETWEEN frame extent, its two bounds.
  */
 using Parser.Base;
