@@ -4,7 +4,7 @@
  * type starts with a type keyword; anything else that names an object is a user-defined type.
  * Length, precision and scale are IntegerLiteralNode2 children; a LOB length may carry a K, M or G
  * unit and a string length CODEUNITS16 or CODEUNITS32; TIME and TIMESTAMP take WITH TIME ZONE.
- * The type keywords come from the Db2 keyword table, whose words are hidden (PLAN.md), so until
+ * The type keywords come from the Db2 keyword table, whose words are hidden, so until
  * the lexer can spell them every type name reaches this rule as an identifier and is read as a
  * user-defined type.
  */

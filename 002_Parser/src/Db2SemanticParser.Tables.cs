@@ -3,7 +3,7 @@
  * entry means the lookahead can start the construct the caller is about to parse. Each set is
  * written from its caller and the rule it guards (the keywords that rule's switch takes, or the
  * forms its comments name). Every table has an entry for each TokenId value, so any token the
- * lexer produces can index it. The Db2 keyword words themselves are hidden (PLAN.md), so until the
+ * lexer produces can index it. The Db2 keyword words themselves are hidden, so until the
  * lexer can spell them only the punctuation and identifier entries are met.
  */
 using System;

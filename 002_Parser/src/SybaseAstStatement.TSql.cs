@@ -1,6 +1,6 @@
 /*
  * The T-SQL node CreateTableStatement4, moved out of SybaseAstStatement.cs as it stood there: it
- * needs the Sybase printer (issue 7), while the Teradata and other nodes of that file do not.
+ * needs the Sybase printer, while the Teradata and other nodes of that file do not.
  * DeclareVariableStatement, moved out with it, now stands in DeclareVariableStatement.cs.
  */
 using System;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 8): the pair of a value and its typed companion (a column name and its position in
+ * The pair of a value and its typed companion (a column name and its position in
  * an INSERT column list) that TempTableRewriter and QueryTranslator build with Select((x, i) => ...)
  * and read with GetFirst/GetSecond; no file held it.
  */

@@ -26,7 +26,7 @@ public partial class StringOutput
     private void PrintForeignKeyAction(DropClusteredIndexNode option) => throw Unsupported(nameof(DropClusteredIndexNode));
 }
 
-// issue 7: the nodes the Synapse parser reads through its ported readers (FIRST_VALUE, CONTAINS, FREETEXT).
+// The nodes the Synapse parser reads through its ported readers (FIRST_VALUE, CONTAINS, FREETEXT).
 // The full-text keywords are the lexer's ids for TokenId.Contains, Freetext, Property and Language (KeywordMap).
 public partial class StringOutput
 {

@@ -1,5 +1,5 @@
 /*
- * Added (issue 8): the resx-style message class that FabricWarehouseAnalyzer reads for its findings;
+ * The resx-style message class that FabricWarehouseAnalyzer reads for its findings;
  * the repository holds no .resx file for it. Each property gives its own key, a placeholder like the
  * hidden-string accessors, so no message text is made up.
  */
