@@ -1003,7 +1003,7 @@ public partial class FabricWarehouseBinder: BaseBinder
 	/// Needs an unqualified name found as written in BuiltInProcedures. For one fixed procedure
 	/// that has exactly one non-null argument, the argument's Left is bound and its Right is
 	/// registered as a parameter name. In all other cases every argument goes through
-	/// BindRjSubObject. True is returned once the name is recognised.
+	/// BindArgumentValue. True is returned once the name is recognised.
 	/// </summary>
 	private bool TryBindSystemProcedure(ExecuteAsStatement aStatement)
 	{
@@ -1025,7 +1025,7 @@ public partial class FabricWarehouseBinder: BaseBinder
 			}
 		}
 
-		aStatement.Arguments.ForEach(BindRjSubObject);
+		aStatement.Arguments.ForEach(BindArgumentValue);
 		return true;
 	}
 

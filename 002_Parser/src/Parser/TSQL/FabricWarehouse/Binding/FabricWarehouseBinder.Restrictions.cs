@@ -303,19 +303,19 @@ public partial class FabricWarehouseBinder : BaseBinder
      /// <summary>
      /// Empty handlers: nodes of these types are accepted and nothing inside them is bound.
      /// </summary>
-     internal static void SkipAxqNode(PlaceholderNode4 reference) { }
+     internal static void SkipPlaceholderNode4(PlaceholderNode4 reference) { }
 
-     internal static void SkipAqnNode(Marker reference) { }
+     internal static void SkipMarker(Marker reference) { }
 
-     internal static void SkipAnyNode(EmptyNode3 reference) { }
+     internal static void SkipEmptyNode3(EmptyNode3 reference) { }
 
-     internal static void SkipYuNode(PlaceholderNode10 reference) { }
+     internal static void SkipPlaceholderNode10(PlaceholderNode10 reference) { }
 
-     internal static void SkipAzvNode(EmptyNode6 reference) { }
+     internal static void SkipEmptyNode6(EmptyNode6 reference) { }
 
-     internal static void SkipKcNode(ConstraintNode3 reference) { }
+     internal static void SkipConstraintNode3(ConstraintNode3 reference) { }
 
-     internal static void SkipBarNode(PlainNode reference) { }
+     internal static void SkipPlainNode(PlainNode reference) { }
 
      #endregion
 
@@ -342,7 +342,7 @@ public partial class FabricWarehouseBinder : BaseBinder
      /// <summary>
      /// Only the left part is bound; the right part is not visited here.
      /// </summary>
-     private void BindRjSubObject(FlaggedPairNode4 reference)
+     private void BindArgumentValue(FlaggedPairNode4 reference)
      {
           BindNode(reference.Left);
      }

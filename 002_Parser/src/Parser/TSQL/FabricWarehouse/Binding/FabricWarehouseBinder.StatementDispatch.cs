@@ -219,76 +219,76 @@ public partial class FabricWarehouseBinder : BaseBinder
                     BindReferenceNode(referenceNode);
                     break;
                 case WrappedStatement3 nodeA:
-                    SkipNodeA(nodeA);
+                    SkipWrappedStatement3(nodeA);
                     break;
                 case WrappedValueStatement nodeB:
-                    SkipNodeB(nodeB);
+                    SkipWrappedValueStatement(nodeB);
                     break;
                 case ClauseStatement nodeC:
-                    SkipNodeC(nodeC);
+                    SkipClauseStatement(nodeC);
                     break;
                 case ContentStatement nodeD:
-                    SkipNodeD(nodeD);
+                    SkipContentStatement(nodeD);
                     break;
                 case WrappedStatement6 nodeE:
-                    SkipNodeE(nodeE);
+                    SkipWrappedStatement6(nodeE);
                     break;
                 case WrapperStatement2 nodeF:
-                    SkipNodeF(nodeF);
+                    SkipWrapperStatement2(nodeF);
                     break;
                 case WrapperStatement6 nodeG:
-                    SkipNodeG(nodeG);
+                    SkipWrapperStatement6(nodeG);
                     break;
                 case WrappedStatement4 nodeH:
-                    SkipNodeH(nodeH);
+                    SkipWrappedStatement4(nodeH);
                     break;
                 case ChildStatement nodeI:
-                    SkipNodeI(nodeI);
+                    SkipChildStatement(nodeI);
                     break;
                 case OptionStatement3 nodeJ:
-                    SkipNodeJ(nodeJ);
+                    SkipOptionStatement3(nodeJ);
                     break;
                 case OptionStatement2 nameListNode:
                     BindNameListNode(nameListNode);
                     break;
                 case ItemListStatement2 nodeK:
-                    SkipNodeK(nodeK);
+                    SkipItemListStatement2(nodeK);
                     break;
                 case StatementHolderNode nodeL:
-                    SkipNodeL(nodeL);
+                    SkipStatementHolderNode(nodeL);
                     break;
                 case ReturnStatementNode nodeM:
-                    SkipNodeM(nodeM);
+                    SkipReturnStatementNode(nodeM);
                     break;
                 case SingleChildStatement3 nodeN:
-                    SkipNodeN(nodeN);
+                    SkipSingleChildStatement3(nodeN);
                     break;
                 case ExpressionStatement nodeO:
-                    SkipNodeO(nodeO);
+                    SkipExpressionStatement(nodeO);
                     break;
                 case CompoundStatement7 nodeP:
-                    SkipNodeP(nodeP);
+                    SkipCompoundStatement7(nodeP);
                     break;
                 case WrapperStatement4 nodeQ:
-                    SkipNodeQ(nodeQ);
+                    SkipWrapperStatement4(nodeQ);
                     break;
                 case SingleChildStatement nodeR:
-                    SkipNodeR(nodeR);
+                    SkipSingleChildStatement(nodeR);
                     break;
                 case DropEventNotificationStatement nodeS:
-                    SkipNodeS(nodeS);
+                    SkipDropEventNotificationStatement(nodeS);
                     break;
                 case WrappedStatement10 nodeT:
-                    SkipNodeT(nodeT);
+                    SkipWrappedStatement10(nodeT);
                     break;
                 case ContractStatement nodeU:
-                    SkipNodeU(nodeU);
+                    SkipContractStatement(nodeU);
                     break;
                 case TsqlWrapperStatement nodeV:
-                    SkipNodeV(nodeV);
+                    SkipTsqlWrapperStatement(nodeV);
                     break;
                 case WrapperStatement9 nodeW:
-                    SkipNodeW(nodeW);
+                    SkipWrapperStatement9(nodeW);
                     break;
                 case BlockStatement4 nameSet:
                     BindNameSet(nameSet);
@@ -297,13 +297,13 @@ public partial class FabricWarehouseBinder : BaseBinder
                     BindBatchStatements(dropIndex);
                     break;
                 case SingleNameStatement nodeX:
-                    SkipNodeX(nodeX);
+                    SkipSingleNameStatement(nodeX);
                     break;
                 case EmptyStatement3 nodeY:
-                    SkipNodeY(nodeY);
+                    SkipEmptyStatement3(nodeY);
                     break;
                 case WrappedStatement2 nodeZ:
-                    SkipNodeZ(nodeZ);
+                    SkipWrappedStatement2(nodeZ);
                     break;
                 case OtherSingleChildStatement partitionFunction:
                     BindPartitionFunction(partitionFunction);
@@ -754,7 +754,7 @@ public partial class FabricWarehouseBinder : BaseBinder
     }
 
     /// <summary>
-    /// Start and End are bound as identifiers. Each range is then handed to SkipAxqNode, which
+    /// Start and End are bound as identifiers. Each range is then handed to SkipPlaceholderNode4, which
     /// decides what of it, if anything, is bound.
     /// </summary>
     private void BindCloneDatabaseStatement(RangeClause node)
@@ -763,7 +763,7 @@ public partial class FabricWarehouseBinder : BaseBinder
         BindIdentifier(node.End);
         foreach (PlaceholderNode4 range in node.Ranges)
         {
-            SkipAxqNode(range);
+            SkipPlaceholderNode4(range);
         }
     }
 
@@ -795,14 +795,14 @@ public partial class FabricWarehouseBinder : BaseBinder
     }
 
     /// <summary>
-    /// Head is bound as an identifier. Each item then goes to SkipAqnNode.
+    /// Head is bound as an identifier. Each item then goes to SkipMarker.
     /// </summary>
     private void BindFreeSystemCacheStatement(CommonTableBlock node)
     {
         BindIdentifier(node.Head);
         foreach (Marker item in node.Items)
         {
-            SkipAqnNode(item);
+            SkipMarker(item);
         }
     }
 
@@ -853,7 +853,7 @@ public partial class FabricWarehouseBinder : BaseBinder
     }
 
     /// <summary>
-    /// Head and Tail are bound as general nodes. Each item then goes to SkipAnyNode; with no items,
+    /// Head and Tail are bound as general nodes. Each item then goes to SkipEmptyNode3; with no items,
     /// only Head and Tail are bound.
     /// </summary>
     private void BindShowContigStatement(ArgumentListNode node)
@@ -862,12 +862,12 @@ public partial class FabricWarehouseBinder : BaseBinder
         BindNode(node.Tail);
         foreach (EmptyNode3 item in node.Items)
         {
-            SkipAnyNode(item);
+            SkipEmptyNode3(item);
         }
     }
 
     /// <summary>
-    /// Binds First and Second, then hands each item to SkipYuNode.
+    /// Binds First and Second, then hands each item to SkipPlaceholderNode10.
     /// </summary>
     private void BindShowStatisticsStatement(OperandPairNode2 node)
     {
@@ -875,12 +875,12 @@ public partial class FabricWarehouseBinder : BaseBinder
         BindNode(node.Second);
         foreach (PlaceholderNode10 item in node.Items)
         {
-            SkipYuNode(item);
+            SkipPlaceholderNode10(item);
         }
     }
 
     /// <summary>
-    /// Binds Start and End, then hands each item to SkipAzvNode.
+    /// Binds Start and End, then hands each item to SkipEmptyNode6.
     /// </summary>
     private void BindShrinkDatabaseStatement(PairedListNode node)
     {
@@ -888,12 +888,12 @@ public partial class FabricWarehouseBinder : BaseBinder
         BindNode(node.End);
         foreach (EmptyNode6 item in node.Items)
         {
-            SkipAzvNode(item);
+            SkipEmptyNode6(item);
         }
     }
 
     /// <summary>
-    /// Binds Left and Right, then hands each child to SkipKcNode.
+    /// Binds Left and Right, then hands each child to SkipConstraintNode3.
     /// </summary>
     private void BindShrinkFileStatement(BinaryExpressionNode node)
     {
@@ -901,7 +901,7 @@ public partial class FabricWarehouseBinder : BaseBinder
         BindNode(node.Right);
         foreach (ConstraintNode3 child in node.Children)
         {
-            SkipKcNode(child);
+            SkipConstraintNode3(child);
         }
     }
 
@@ -943,7 +943,7 @@ public partial class FabricWarehouseBinder : BaseBinder
 
     /// <summary>
     /// Operand, Condition and ElseValue are bound as general nodes in that order. Each item then
-    /// goes to SkipBarNode.
+    /// goes to SkipPlainNode.
     /// </summary>
     private void BindUpdateUsageStatement(ConditionalListNode node)
     {
@@ -952,7 +952,7 @@ public partial class FabricWarehouseBinder : BaseBinder
         BindNode(node.ElseValue);
         foreach (PlainNode item in node.Items)
         {
-            SkipBarNode(item);
+            SkipPlainNode(item);
         }
     }
 

@@ -749,25 +749,25 @@ public partial class FabricWarehouseBinder : BaseBinder
 	/// <summary>
 	/// These handlers are deliberately empty: statements of these kinds bind nothing.
 	/// </summary>
-	private static void SkipNodeA(WrappedStatement3 a) { }
+	private static void SkipWrappedStatement3(WrappedStatement3 a) { }
 
-	private static void SkipNodeB(WrappedValueStatement a) { }
+	private static void SkipWrappedValueStatement(WrappedValueStatement a) { }
 
-	private static void SkipNodeC(ClauseStatement a) { }
+	private static void SkipClauseStatement(ClauseStatement a) { }
 
-	private static void SkipNodeD(ContentStatement a) { }
+	private static void SkipContentStatement(ContentStatement a) { }
 
-	private static void SkipNodeE(WrappedStatement6 a) { }
+	private static void SkipWrappedStatement6(WrappedStatement6 a) { }
 
-	private static void SkipNodeF(WrapperStatement2 a) { }
+	private static void SkipWrapperStatement2(WrapperStatement2 a) { }
 
-	private static void SkipNodeG(WrapperStatement6 a) { }
+	private static void SkipWrapperStatement6(WrapperStatement6 a) { }
 
-	private static void SkipNodeH(WrappedStatement4 a) { }
+	private static void SkipWrappedStatement4(WrappedStatement4 a) { }
 
-	private static void SkipNodeI(ChildStatement a) { }
+	private static void SkipChildStatement(ChildStatement a) { }
 
-	private static void SkipNodeJ(OptionStatement3 a) { }
+	private static void SkipOptionStatement3(OptionStatement3 a) { }
 
 	/// <summary>
 	/// Each option is resolved as a database name.
@@ -777,31 +777,31 @@ public partial class FabricWarehouseBinder : BaseBinder
 		a.Options.ForEach(ResolveAsDatabase);
 	}
 
-	private static void SkipNodeK(ItemListStatement2 a) { }
+	private static void SkipItemListStatement2(ItemListStatement2 a) { }
 
-	private static void SkipNodeL(StatementHolderNode a) { }
+	private static void SkipStatementHolderNode(StatementHolderNode a) { }
 
-	private static void SkipNodeM(ReturnStatementNode a) { }
+	private static void SkipReturnStatementNode(ReturnStatementNode a) { }
 
-	private static void SkipNodeN(SingleChildStatement3 a) { }
+	private static void SkipSingleChildStatement3(SingleChildStatement3 a) { }
 
-	private static void SkipNodeO(ExpressionStatement a) { }
+	private static void SkipExpressionStatement(ExpressionStatement a) { }
 
-	private static void SkipNodeP(CompoundStatement7 a) { }
+	private static void SkipCompoundStatement7(CompoundStatement7 a) { }
 
-	private static void SkipNodeQ(WrapperStatement4 a) { }
+	private static void SkipWrapperStatement4(WrapperStatement4 a) { }
 
-	private static void SkipNodeR(SingleChildStatement a) { }
+	private static void SkipSingleChildStatement(SingleChildStatement a) { }
 
-	private static void SkipNodeS(DropEventNotificationStatement a) { }
+	private static void SkipDropEventNotificationStatement(DropEventNotificationStatement a) { }
 
-	private static void SkipNodeT(WrappedStatement10 a) { }
+	private static void SkipWrappedStatement10(WrappedStatement10 a) { }
 
-	private static void SkipNodeU(ContractStatement a) { }
+	private static void SkipContractStatement(ContractStatement a) { }
 
-	private static void SkipNodeV(TsqlWrapperStatement a) { }
+	private static void SkipTsqlWrapperStatement(TsqlWrapperStatement a) { }
 
-	private static void SkipNodeW(WrapperStatement9 a) { }
+	private static void SkipWrapperStatement9(WrapperStatement9 a) { }
 
 	/// <summary>
 	/// Each statement's name is resolved as a runtime object of type Function, with no lookup of a
@@ -815,11 +815,11 @@ public partial class FabricWarehouseBinder : BaseBinder
 		});
 	}
 
-	private static void SkipNodeX(SingleNameStatement a) { }
+	private static void SkipSingleNameStatement(SingleNameStatement a) { }
 
-	private static void SkipNodeY(EmptyStatement3 a) { }
+	private static void SkipEmptyStatement3(EmptyStatement3 a) { }
 
-	private static void SkipNodeZ(WrappedStatement2 a) { }
+	private static void SkipWrappedStatement2(WrappedStatement2 a) { }
 
 	private void BindPartitionFunction(OtherSingleChildStatement a)
 	{

@@ -205,106 +205,106 @@ public partial class SqlServerBinder : BaseBinder
                     BindGoto(gotoStatement);
                     break;
                 case ChildStatement2 childStatement2:
-                    BindRkArguments(childStatement2);
+                    BindChildStatement2(childStatement2);
                     break;
                 case WrappedStatement7 wrappedStatement7:
-                    BindLgExpression(wrappedStatement7);
+                    BindWrappedStatement7(wrappedStatement7);
                     break;
                 case ConditionalBlockStatement2 conditionalBlock:
-                    BindBdlExpression(conditionalBlock);
+                    BindConditionalBlockStatement2(conditionalBlock);
                     break;
                 case OptionalStatement optionalStatement:
-                    BindGuExpression(optionalStatement);
+                    BindOptionalStatement(optionalStatement);
                     break;
                 case NamedFlagStatement namedFlagStatement:
-                    BindBgjExpression(namedFlagStatement);
+                    BindNamedFlagStatement(namedFlagStatement);
                     break;
                 case WrappedStatement3 wrappedStatement3:
-                    SkipAbyNode(wrappedStatement3);
+                    SkipWrappedStatement3(wrappedStatement3);
                     break;
                 case WrappedValueStatement wrappedValueStatement:
-                    SkipLjNode(wrappedValueStatement);
+                    SkipWrappedValueStatement(wrappedValueStatement);
                     break;
                 case ClauseStatement clauseStatement:
-                    SkipAmgNode(clauseStatement);
+                    SkipClauseStatement(clauseStatement);
                     break;
                 case ContentStatement contentStatement:
-                    SkipWgNode(contentStatement);
+                    SkipContentStatement(contentStatement);
                     break;
                 case WrappedStatement6 wrappedStatement6:
-                    SkipAvfNode(wrappedStatement6);
+                    SkipWrappedStatement6(wrappedStatement6);
                     break;
                 case WrapperStatement2 wrapperStatement2:
-                    SkipAlfNode(wrapperStatement2);
+                    SkipWrapperStatement2(wrapperStatement2);
                     break;
                 case WrapperStatement6 wrapperStatement6:
-                    SkipBdsNode(wrapperStatement6);
+                    SkipWrapperStatement6(wrapperStatement6);
                     break;
                 case WrappedStatement4 wrappedStatement4:
-                    SkipAhuNode(wrappedStatement4);
+                    SkipWrappedStatement4(wrappedStatement4);
                     break;
                 case ChildStatement childStatement:
-                    SkipAvlNode(childStatement);
+                    SkipChildStatement(childStatement);
                     break;
                 case OptionStatement3 optionStatement3:
-                    SkipPyNode(optionStatement3);
+                    SkipOptionStatement3(optionStatement3);
                     break;
                 case OptionStatement2 optionStatement2:
-                    BindAonColumns(optionStatement2);
+                    BindOptionStatement2(optionStatement2);
                     break;
                 case ItemListStatement2 itemListStatement2:
-                    SkipBgrNode(itemListStatement2);
+                    SkipItemListStatement2(itemListStatement2);
                     break;
                 case StatementHolderNode statementHolder:
-                    SkipBcbNode(statementHolder);
+                    SkipStatementHolderNode(statementHolder);
                     break;
                 case ReturnStatementNode returnStatement:
-                    SkipAczNode(returnStatement);
+                    SkipReturnStatementNode(returnStatement);
                     break;
                 case SingleChildStatement3 singleChildStatement3:
-                    SkipAzbNode(singleChildStatement3);
+                    SkipSingleChildStatement3(singleChildStatement3);
                     break;
                 case ExpressionStatement expressionStatement:
-                    SkipAsfNode(expressionStatement);
+                    SkipExpressionStatement(expressionStatement);
                     break;
                 case CompoundStatement7 compoundStatement7:
-                    SkipPwNode(compoundStatement7);
+                    SkipCompoundStatement7(compoundStatement7);
                     break;
                 case WrapperStatement4 wrapperStatement4:
-                    SkipAscNode(wrapperStatement4);
+                    SkipWrapperStatement4(wrapperStatement4);
                     break;
                 case SingleChildStatement singleChildStatement:
-                    SkipApuNode(singleChildStatement);
+                    SkipSingleChildStatement(singleChildStatement);
                     break;
                 case DropEventNotificationStatement dropEventNotification:
-                    SkipJyNode(dropEventNotification);
+                    SkipDropEventNotificationStatement(dropEventNotification);
                     break;
                 case WrappedStatement10 wrappedStatement10:
-                    SkipZoNode(wrappedStatement10);
+                    SkipWrappedStatement10(wrappedStatement10);
                     break;
                 case ContractStatement contractStatement:
-                    SkipWzNode(contractStatement);
+                    SkipContractStatement(contractStatement);
                     break;
                 case TsqlWrapperStatement tsqlWrapperStatement:
-                    SkipBhsNode(tsqlWrapperStatement);
+                    SkipTsqlWrapperStatement(tsqlWrapperStatement);
                     break;
                 case WrapperStatement9 wrapperStatement9:
-                    SkipVoNode(wrapperStatement9);
+                    SkipWrapperStatement9(wrapperStatement9);
                     break;
                 case BlockStatement4 blockStatement4:
-                    BindArvSource(blockStatement4);
+                    BindBlockStatement4(blockStatement4);
                     break;
                 case DropIndexStatement dropIndex:
                     BindBatchStatement(dropIndex);
                     break;
                 case SingleNameStatement singleNameStatement:
-                    SkipBgkNode(singleNameStatement);
+                    SkipSingleNameStatement(singleNameStatement);
                     break;
                 case EmptyStatement3 emptyStatement3:
-                    SkipAroNode(emptyStatement3);
+                    SkipEmptyStatement3(emptyStatement3);
                     break;
                 case WrappedStatement2 wrappedStatement2:
-                    SkipAbdNode(wrappedStatement2);
+                    SkipWrappedStatement2(wrappedStatement2);
                     break;
                 case OtherSingleChildStatement partitionFunction:
                     BindPartitionFunction(partitionFunction);

@@ -1000,143 +1000,143 @@ public partial class SqlServerBinder : BaseBinder
 		return nodes;
 	}
 
-	private void BindRkArguments(ChildStatement2 statement)
+	private void BindChildStatement2(ChildStatement2 statement)
 	{
 		ResolveColumn(statement.Child);
 	}
 
-	private void BindLgExpression(WrappedStatement7 statement)
+	private void BindWrappedStatement7(WrappedStatement7 statement)
 	{
 		ResolveSimpleName(statement.Expression);
 	}
 
-	private void BindBdlExpression(ConditionalBlockStatement2 statement)
+	private void BindConditionalBlockStatement2(ConditionalBlockStatement2 statement)
 	{
 		BindAllNames(statement.Blocks);
 	}
 
-	private void BindGuExpression(OptionalStatement statement)
+	private void BindOptionalStatement(OptionalStatement statement)
 	{
 		ResolveSimpleName(statement.Body);
 	}
 
-	private void BindBgjExpression(NamedFlagStatement statement)
+	private void BindNamedFlagStatement(NamedFlagStatement statement)
 	{
 		ResolveSimpleName(statement.NameNode);
 	}
 
-	private static void SkipAbyNode(WrappedStatement3 statement)
+	private static void SkipWrappedStatement3(WrappedStatement3 statement)
 	{
 	}
 
-	private static void SkipLjNode(WrappedValueStatement statement)
+	private static void SkipWrappedValueStatement(WrappedValueStatement statement)
 	{
 	}
 
-	private static void SkipAmgNode(ClauseStatement statement)
+	private static void SkipClauseStatement(ClauseStatement statement)
 	{
 	}
 
-	private static void SkipWgNode(ContentStatement statement)
+	private static void SkipContentStatement(ContentStatement statement)
 	{
 	}
 
-	private static void SkipAvfNode(WrappedStatement6 statement)
+	private static void SkipWrappedStatement6(WrappedStatement6 statement)
 	{
 	}
 
-	private static void SkipAlfNode(WrapperStatement2 statement)
+	private static void SkipWrapperStatement2(WrapperStatement2 statement)
 	{
 	}
 
-	private static void SkipBdsNode(WrapperStatement6 statement)
+	private static void SkipWrapperStatement6(WrapperStatement6 statement)
 	{
 	}
 
-	private static void SkipAhuNode(WrappedStatement4 statement)
+	private static void SkipWrappedStatement4(WrappedStatement4 statement)
 	{
 	}
 
-	private static void SkipAvlNode(ChildStatement statement)
+	private static void SkipChildStatement(ChildStatement statement)
 	{
 	}
 
-	private static void SkipPyNode(OptionStatement3 statement)
+	private static void SkipOptionStatement3(OptionStatement3 statement)
 	{
 	}
 
-	private void BindAonColumns(OptionStatement2 statement)
+	private void BindOptionStatement2(OptionStatement2 statement)
 	{
 		statement.Options.ForEach(BindNode);
 	}
 
-	private static void SkipBgrNode(ItemListStatement2 statement)
+	private static void SkipItemListStatement2(ItemListStatement2 statement)
 	{
 	}
 
-	private static void SkipBcbNode(StatementHolderNode statement)
+	private static void SkipStatementHolderNode(StatementHolderNode statement)
 	{
 	}
 
-	private static void SkipAczNode(ReturnStatementNode statement)
+	private static void SkipReturnStatementNode(ReturnStatementNode statement)
 	{
 	}
 
-	private static void SkipAzbNode(SingleChildStatement3 statement)
+	private static void SkipSingleChildStatement3(SingleChildStatement3 statement)
 	{
 	}
 
-	private static void SkipAsfNode(ExpressionStatement statement)
+	private static void SkipExpressionStatement(ExpressionStatement statement)
 	{
 	}
 
-	private static void SkipPwNode(CompoundStatement7 statement)
+	private static void SkipCompoundStatement7(CompoundStatement7 statement)
 	{
 	}
 
-	private static void SkipAscNode(WrapperStatement4 statement)
+	private static void SkipWrapperStatement4(WrapperStatement4 statement)
 	{
 	}
 
-	private static void SkipApuNode(SingleChildStatement statement)
+	private static void SkipSingleChildStatement(SingleChildStatement statement)
 	{
 	}
 
-	private static void SkipJyNode(DropEventNotificationStatement statement)
+	private static void SkipDropEventNotificationStatement(DropEventNotificationStatement statement)
 	{
 	}
 
-	private static void SkipZoNode(WrappedStatement10 statement)
+	private static void SkipWrappedStatement10(WrappedStatement10 statement)
 	{
 	}
 
-	private static void SkipWzNode(ContractStatement statement)
+	private static void SkipContractStatement(ContractStatement statement)
 	{
 	}
 
-	private static void SkipBhsNode(TsqlWrapperStatement statement)
+	private static void SkipTsqlWrapperStatement(TsqlWrapperStatement statement)
 	{
 	}
 
-	private static void SkipVoNode(WrapperStatement9 statement)
+	private static void SkipWrapperStatement9(WrapperStatement9 statement)
 	{
 	}
 
-	private void BindArvSource(BlockStatement4 statement)
+	private void BindBlockStatement4(BlockStatement4 statement)
 	{
 		// Each name is bound as an expression.
 		statement.Statements.ForEach(BindNode);
 	}
 
-	private static void SkipBgkNode(SingleNameStatement statement)
+	private static void SkipSingleNameStatement(SingleNameStatement statement)
 	{
 	}
 
-	private static void SkipAroNode(EmptyStatement3 statement)
+	private static void SkipEmptyStatement3(EmptyStatement3 statement)
 	{
 	}
 
-	private static void SkipAbdNode(WrappedStatement2 statement)
+	private static void SkipWrappedStatement2(WrappedStatement2 statement)
 	{
 	}
 }

@@ -1088,7 +1088,7 @@ public partial class SybaseBinder : BaseBinder
     /// <summary>
     /// Requires the upper-cased full name to be in antm and the name to be resolved already, since
     /// it only changes the kind on the existing Info. Arguments are then bound through
-    /// BindRjDefaultScope.
+    /// BindBuiltInArgument.
     /// </summary>
     private bool BindBuiltInProcedure(ExecuteAsStatement node)
     {
@@ -1100,7 +1100,7 @@ public partial class SybaseBinder : BaseBinder
             return false;
 
         node.Options.Info.AssignKind(ResolvedKind.BuiltInProcedure);
-        node.Arguments.ForEach(BindRjDefaultScope);
+        node.Arguments.ForEach(BindBuiltInArgument);
         return true;
     }
 

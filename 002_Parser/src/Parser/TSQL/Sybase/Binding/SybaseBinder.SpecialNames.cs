@@ -41,41 +41,41 @@ namespace Parser.TSQL.Sybase.Binding
         /// Empty handlers mark node kinds that bind nothing; their children are not visited from
         /// here.
         /// </summary>
-        static void EmptyHandler01(SingleChildStatement2 a) { }
+        static void SkipSingleChildStatement2(SingleChildStatement2 a) { }
 
-        static void EmptyHandler02(TargetStatement a) { }
+        static void SkipTargetStatement(TargetStatement a) { }
 
-        static void EmptyHandler03(WrapperStatement7 a) { }
+        static void SkipWrapperStatement7(WrapperStatement7 a) { }
 
-        static void EmptyHandler04(SkipStatementNode a) { }
+        static void SkipSkipStatementNode(SkipStatementNode a) { }
 
-        static void EmptyHandler05(BodyStatement a) { }
+        static void SkipBodyStatement(BodyStatement a) { }
 
-        static void EmptyHandler06(ListStatementNode a) { }
+        static void SkipListStatementNode(ListStatementNode a) { }
 
-        static void EmptyHandler07(SingleExpressionStatement2 a) { }
+        static void SkipSingleExpressionStatement2(SingleExpressionStatement2 a) { }
 
-        static void EmptyHandler08(SingleOperandStatement a) { }
+        static void SkipSingleOperandStatement(SingleOperandStatement a) { }
 
-        static void EmptyHandler09(FlagStatement2 a) { }
+        static void SkipFlagStatement2(FlagStatement2 a) { }
 
-        static void EmptyHandler10(StatementBlock a) { }
+        static void SkipStatementBlock(StatementBlock a) { }
 
-        static void EmptyHandler11(TableListStatement a) { }
+        static void SkipTableListStatement(TableListStatement a) { }
 
-        static void EmptyHandler12(ExpressionStatementNode a) { }
+        static void SkipExpressionStatementNode(ExpressionStatementNode a) { }
 
-        static void EmptyHandler13(WrappedStatement9 a) { }
+        static void SkipWrappedStatement9(WrappedStatement9 a) { }
 
-        static void EmptyHandler14(SingleNameStatement2 a) { }
+        static void SkipSingleNameStatement2(SingleNameStatement2 a) { }
 
-        static void EmptyHandler15(WrapperStatement8 a) { }
+        static void SkipWrapperStatement8(WrapperStatement8 a) { }
 
-        static void EmptyHandler16(ClauseNode3 a) { }
+        static void SkipClauseNode3(ClauseNode3 a) { }
 
-        static void EmptyHandler17(ItemListStatement a) { }
+        static void SkipItemListStatement(ItemListStatement a) { }
 
-        static void EmptyHandler18(FlaggedStatement a) { }
+        static void SkipFlaggedStatement(FlaggedStatement a) { }
 
         private void BindTableReference(OptionStatement4 a) =>
             BindTypeReference(a.Target, a);
@@ -88,18 +88,18 @@ namespace Parser.TSQL.Sybase.Binding
             a.Names.ForEach(b => ResolveObjectReference(b, ContextType.Trigger, a,
                 a.GetAllScope()));
 
-        static void EmptyHandler19(OptionalStatement2 a) { }
+        static void SkipOptionalStatement2(OptionalStatement2 a) { }
 
-        static void EmptyHandler20(FlaggedStatement3 a) { }
+        static void SkipFlaggedStatement3(FlaggedStatement3 a) { }
 
         private void BindFunctionItems(OptionStatement a) =>
             a.Options.ForEach(b => BindProcedureReference(b, a));
 
-        static void EmptyHandler21(StatementWrapper2 a) { }
+        static void SkipStatementWrapper2(StatementWrapper2 a) { }
 
-        static void EmptyHandler22(WrappedStatement5 a) { }
+        static void SkipWrappedStatement5(WrappedStatement5 a) { }
 
-        static void EmptyHandler23(WrappedStatement a) { }
+        static void SkipWrappedStatement(WrappedStatement a) { }
 
         /// <summary>
         /// Returns false and binds nothing when the call has no name, no object identifier or no
@@ -401,27 +401,27 @@ namespace Parser.TSQL.Sybase.Binding
         private void BindHeader(EncryptorOptionNode a) =>
             BindIdentifier(a.Value);
 
-        private void BindAfxItem(ContentNode a) =>
+        private void BindContentNode(ContentNode a) =>
             BindNode(a.Content);
 
-        internal static void EmptyHandler24(PlaceholderNode4 a) { }
+        internal static void SkipPlaceholderNode4(PlaceholderNode4 a) { }
 
-        internal static void EmptyHandler25(Marker a) { }
+        internal static void SkipMarker(Marker a) { }
 
-        internal static void EmptyHandler26(EmptyNode3 a) { }
+        internal static void SkipEmptyNode3(EmptyNode3 a) { }
 
-        internal static void EmptyHandler27(PlaceholderNode10 a) { }
+        internal static void SkipPlaceholderNode10(PlaceholderNode10 a) { }
 
-        internal static void EmptyHandler28(EmptyNode6 a) { }
+        internal static void SkipEmptyNode6(EmptyNode6 a) { }
 
-        internal static void EmptyHandler29(ConstraintNode3 a) { }
+        internal static void SkipConstraintNode3(ConstraintNode3 a) { }
 
-        internal static void EmptyHandler30(PlainNode a) { }
+        internal static void SkipPlainNode(PlainNode a) { }
 
         /// <summary>
         /// Only the left side is bound; the right side is not visited.
         /// </summary>
-        void BindRjName(FlaggedPairNode4 a)
+        void BindArgumentValue(FlaggedPairNode4 a)
         {
             BindNode(a.Left);
         }
@@ -435,7 +435,7 @@ namespace Parser.TSQL.Sybase.Binding
         /// <summary>
         /// null is passed as the first argument of BindProcedureParameter.
         /// </summary>
-        private void BindRjDefaultScope(FlaggedPairNode4 a) => BindProcedureParameter(null, a);
+        private void BindBuiltInArgument(FlaggedPairNode4 a) => BindProcedureParameter(null, a);
 
         /// <summary>
         /// Being a struct, this state must be passed by ref for AnonymousCounter changes to persist

@@ -136,33 +136,33 @@ public partial class SybaseBinder : BaseBinder
                 case OtherSingleChildStatement node: BindPartitionFunction(node); break;
                 case SingleOperandStatement2 node: SkipPartitionStatement(node); break;
                 case ItemListStatement3 node: BindItems(node); break;
-                case SingleChildStatement2 node: EmptyHandler01(node); break;
-                case TargetStatement node: EmptyHandler02(node); break;
-                case WrapperStatement7 node: EmptyHandler03(node); break;
-                case SkipStatementNode node: EmptyHandler04(node); break;
-                case BodyStatement node: EmptyHandler05(node); break;
-                case ListStatementNode node: EmptyHandler06(node); break;
-                case SingleExpressionStatement2 node: EmptyHandler07(node); break;
-                case SingleOperandStatement node: EmptyHandler08(node); break;
-                case FlagStatement2 node: EmptyHandler09(node); break;
-                case StatementBlock node: EmptyHandler10(node); break;
-                case TableListStatement node: EmptyHandler11(node); break;
-                case ExpressionStatementNode node: EmptyHandler12(node); break;
-                case WrappedStatement9 node: EmptyHandler13(node); break;
-                case SingleNameStatement2 node: EmptyHandler14(node); break;
-                case WrapperStatement8 node: EmptyHandler15(node); break;
-                case ClauseNode3 node: EmptyHandler16(node); break;
-                case ItemListStatement node: EmptyHandler17(node); break;
-                case FlaggedStatement node: EmptyHandler18(node); break;
+                case SingleChildStatement2 node: SkipSingleChildStatement2(node); break;
+                case TargetStatement node: SkipTargetStatement(node); break;
+                case WrapperStatement7 node: SkipWrapperStatement7(node); break;
+                case SkipStatementNode node: SkipSkipStatementNode(node); break;
+                case BodyStatement node: SkipBodyStatement(node); break;
+                case ListStatementNode node: SkipListStatementNode(node); break;
+                case SingleExpressionStatement2 node: SkipSingleExpressionStatement2(node); break;
+                case SingleOperandStatement node: SkipSingleOperandStatement(node); break;
+                case FlagStatement2 node: SkipFlagStatement2(node); break;
+                case StatementBlock node: SkipStatementBlock(node); break;
+                case TableListStatement node: SkipTableListStatement(node); break;
+                case ExpressionStatementNode node: SkipExpressionStatementNode(node); break;
+                case WrappedStatement9 node: SkipWrappedStatement9(node); break;
+                case SingleNameStatement2 node: SkipSingleNameStatement2(node); break;
+                case WrapperStatement8 node: SkipWrapperStatement8(node); break;
+                case ClauseNode3 node: SkipClauseNode3(node); break;
+                case ItemListStatement node: SkipItemListStatement(node); break;
+                case FlaggedStatement node: SkipFlaggedStatement(node); break;
                 case OptionStatement4 node: BindTableReference(node); break;
                 case DropStatement node: BindTableNames(node); break;
                 case DropTriggerStatement node: BindReferencedItems(node); break;
-                case OptionalStatement2 node: EmptyHandler19(node); break;
-                case FlaggedStatement3 node: EmptyHandler20(node); break;
+                case OptionalStatement2 node: SkipOptionalStatement2(node); break;
+                case FlaggedStatement3 node: SkipFlaggedStatement3(node); break;
                 case OptionStatement node: BindFunctionItems(node); break;
-                case StatementWrapper2 node: EmptyHandler21(node); break;
-                case WrappedStatement5 node: EmptyHandler22(node); break;
-                case WrappedStatement node: EmptyHandler23(node); break;
+                case StatementWrapper2 node: SkipStatementWrapper2(node); break;
+                case WrappedStatement5 node: SkipWrappedStatement5(node); break;
+                case WrappedStatement node: SkipWrappedStatement(node); break;
                 case CompoundStatement2 node: BindGrantTarget(node); break;
                 case CreateTriggerStatement node: BindProcedureScope(node); break;
                 case CreateStatementNode node: BindCreateLogin(node); break;
@@ -404,11 +404,11 @@ public partial class SybaseBinder : BaseBinder
     private void BindCheckTable(ColumnListClause node)
     {
         // The table is bound as a name reference before the column list, and each column then goes
-        // through BindAfxItem in list order.
+        // through BindContentNode in list order.
         BindNameReference(node.Table);
         foreach (var item in node.Columns)
         {
-            BindAfxItem(item);
+            BindContentNode(item);
         }
     }
 
@@ -430,7 +430,7 @@ public partial class SybaseBinder : BaseBinder
         BindIdentifier(node.End);
         foreach (var item in node.Ranges)
         {
-            EmptyHandler24(item);
+            SkipPlaceholderNode4(item);
         }
     }
 
@@ -465,7 +465,7 @@ public partial class SybaseBinder : BaseBinder
         BindIdentifier(node.Head);
         foreach (var item in node.Items)
         {
-            EmptyHandler25(item);
+            SkipMarker(item);
         }
     }
 
@@ -516,7 +516,7 @@ public partial class SybaseBinder : BaseBinder
         BindNode(node.Tail);
         foreach (var item in node.Items)
         {
-            EmptyHandler26(item);
+            SkipEmptyNode3(item);
         }
     }
 
@@ -526,7 +526,7 @@ public partial class SybaseBinder : BaseBinder
         BindNode(node.Second);
         foreach (var item in node.Items)
         {
-            EmptyHandler27(item);
+            SkipPlaceholderNode10(item);
         }
     }
 
@@ -536,7 +536,7 @@ public partial class SybaseBinder : BaseBinder
         BindNode(node.End);
         foreach (var item in node.Items)
         {
-            EmptyHandler28(item);
+            SkipEmptyNode6(item);
         }
     }
 
@@ -549,7 +549,7 @@ public partial class SybaseBinder : BaseBinder
         BindNode(node.Right);
         foreach (var item in node.Children)
         {
-            EmptyHandler29(item);
+            SkipConstraintNode3(item);
         }
     }
 
@@ -600,7 +600,7 @@ public partial class SybaseBinder : BaseBinder
         BindNode(node.ElseValue);
         foreach (var item in node.Items)
         {
-            EmptyHandler30(item);
+            SkipPlainNode(item);
         }
     }
 

@@ -1018,7 +1018,7 @@ namespace Parser.TSQL.Sybase.Binding
 
             // For the procedure whose name has id -322464298, each argument value is bound and its
             // parameter name is registered directly, with no lookup. For other built-ins,
-            // BindRjName binds each argument.
+            // BindArgumentValue binds each argument.
             if (name.FullName2.NameIs(StringResolver.GetString(-322464298)))
             {
                 foreach (FlaggedPairNode4 argument in statement.Arguments)
@@ -1029,7 +1029,7 @@ namespace Parser.TSQL.Sybase.Binding
             }
             else
             {
-                statement.Arguments.ForEach(BindRjName);
+                statement.Arguments.ForEach(BindArgumentValue);
             }
             return true;
         }

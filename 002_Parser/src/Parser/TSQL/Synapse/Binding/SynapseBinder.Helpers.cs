@@ -99,31 +99,31 @@ namespace Parser.TSQL.Synapse.Binding
         /// These handlers accept their node kind and do nothing, so such nodes add no contexts and
         /// bind no children.
         /// </summary>
-        internal static void IgnoreAxqNode(PlaceholderNode4 a)
+        internal static void IgnorePlaceholderNode4(PlaceholderNode4 a)
         {
         }
 
-        internal static void IgnoreAqnNode(Marker a)
+        internal static void IgnoreMarker(Marker a)
         {
         }
 
-        internal static void IgnoreAnyNode(EmptyNode3 a)
+        internal static void IgnoreEmptyNode3(EmptyNode3 a)
         {
         }
 
-        internal static void IgnoreYuNode(PlaceholderNode10 a)
+        internal static void IgnorePlaceholderNode10(PlaceholderNode10 a)
         {
         }
 
-        internal static void IgnoreAzvNode(EmptyNode6 a)
+        internal static void IgnoreEmptyNode6(EmptyNode6 a)
         {
         }
 
-        internal static void IgnoreKcNode(ConstraintNode3 a)
+        internal static void IgnoreConstraintNode3(ConstraintNode3 a)
         {
         }
 
-        internal static void IgnoreBarNode(PlainNode a)
+        internal static void IgnorePlainNode(PlainNode a)
         {
         }
 

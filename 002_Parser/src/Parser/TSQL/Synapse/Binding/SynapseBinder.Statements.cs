@@ -88,12 +88,12 @@ public partial class SynapseBinder: BaseBinder
     private void BindCloneDatabase(RangeClause a)
     {
         // Start and End are bound as identifiers, while each Ranges item is handed to
-        // IgnoreAxqNode rather than bound.
+        // IgnorePlaceholderNode4 rather than bound.
         BindIdentifier(a.Start);
         BindIdentifier(a.End);
 
         foreach (PlaceholderNode4 item in a.Ranges)
-            IgnoreAxqNode(item);
+            IgnorePlaceholderNode4(item);
     }
 
     private void BindDllNameFree(DbccDllNameFreeOption a)
@@ -119,12 +119,12 @@ public partial class SynapseBinder: BaseBinder
 
     private void BindFreeSystemCache(CommonTableBlock a)
     {
-        // Head is bound as an identifier, and the Items markers go to IgnoreAqnNode rather than
+        // Head is bound as an identifier, and the Items markers go to IgnoreMarker rather than
         // being bound.
         BindIdentifier(a.Head);
 
         foreach (Marker item in a.Items)
-            IgnoreAqnNode(item);
+            IgnoreMarker(item);
     }
 
     private void BindHelp(ListWrapperNode a)
@@ -163,13 +163,13 @@ public partial class SynapseBinder: BaseBinder
 
     private void BindShowContig(ArgumentListNode a)
     {
-        // Head and Tail are bound, and the list items are passed to IgnoreAnyNode instead of being
+        // Head and Tail are bound, and the list items are passed to IgnoreEmptyNode3 instead of being
         // resolved.
         BindNode(a.Head);
         BindNode(a.Tail);
 
         foreach (EmptyNode3 item in a.Items)
-            IgnoreAnyNode(item);
+            IgnoreEmptyNode3(item);
     }
 
     private void BindShowStatistics(OperandPairNode2 a)
@@ -177,10 +177,10 @@ public partial class SynapseBinder: BaseBinder
         BindNode(a.First);
         BindNode(a.Second);
 
-        // The two operands are bound, and each trailing item goes to IgnoreYuNode rather than
+        // The two operands are bound, and each trailing item goes to IgnorePlaceholderNode10 rather than
         // BindNode.
         foreach (PlaceholderNode10 item in a.Items)
-            IgnoreYuNode(item);
+            IgnorePlaceholderNode10(item);
     }
 
     private void BindShrinkDatabase(PairedListNode a)
@@ -189,7 +189,7 @@ public partial class SynapseBinder: BaseBinder
         BindNode(a.End);
 
         foreach (EmptyNode6 item in a.Items)
-            IgnoreAzvNode(item);
+            IgnoreEmptyNode6(item);
     }
 
     private void BindShrinkFile(BinaryExpressionNode a)
@@ -197,10 +197,10 @@ public partial class SynapseBinder: BaseBinder
         BindNode(a.Left);
         BindNode(a.Right);
 
-        // Left and Right are bound as expressions, and each child goes to IgnoreKcNode, so
+        // Left and Right are bound as expressions, and each child goes to IgnoreConstraintNode3, so
         // children produce no references.
         foreach (ConstraintNode3 item in a.Children)
-            IgnoreKcNode(item);
+            IgnoreConstraintNode3(item);
     }
 
     private void BindSqlPerf(WrapperNode7 a)
@@ -234,9 +234,9 @@ public partial class SynapseBinder: BaseBinder
         BindNode(a.ElseValue);
 
         // Operand, Condition and ElseValue are bound, and the plain Items are handed to
-        // IgnoreBarNode.
+        // IgnorePlainNode.
         foreach (PlainNode item in a.Items)
-            IgnoreBarNode(item);
+            IgnorePlainNode(item);
     }
 
     private void BindUserOptions(EmptyNode4 a)
