@@ -2,9 +2,10 @@
  * What a view model asks of one engine run (TableReplicator): which program and licence run it,
  * how it runs (interactive or from the command line, workers, row limit, parallel scanning,
  * idempotent copy), which tables it takes, and the execution options that every work item carries.
- * The planner reads it back through GetStorage (the execution options), hub (the program's name,
- * written at the head of the job log), hul (test the target), hup (the table selection), hur (the
- * tables named) and hut (whether any table is named).
+ * The planner reads it back through GetStorage (the execution options), GetAppName (the program's
+ * name, written at the head of the job log), GetTestTarget (test the target), GetTableSelection (the
+ * table selection), GetTablesSelected (the tables named) and HasTablesSelected (whether any table
+ * is named).
  */
 using Meta;
 using ReplicationEngine;
@@ -34,7 +35,7 @@ public sealed class ConversionRequest
 
     public void SetAppName(AppName value) => appName = value;
 
-    public AppName hub() => appName;
+    public AppName GetAppName() => appName;
 
     public void SetIsCommandLine(bool value) => isCommandLine = value;
 
@@ -48,20 +49,20 @@ public sealed class ConversionRequest
 
     public void SetTestTarget(bool value) => testTarget = value;
 
-    public bool hul() => testTarget;
+    public bool GetTestTarget() => testTarget;
 
     public void SetRowLimit(int value) => rowLimit = value;
 
     public void SetTableSelection(TableSelection value) => tableSelection = value;
 
-    public TableSelection hup() => tableSelection;
+    public TableSelection GetTableSelection() => tableSelection;
 
     /// <summary>Null when no explicit list was given.</summary>
     public void SetTablesSelected(QualifiedName[] value) => tablesSelected = value;
 
-    public QualifiedName[] hur() => tablesSelected ?? [];
+    public QualifiedName[] GetTablesSelected() => tablesSelected ?? [];
 
-    public bool hut() => tablesSelected is { Length: > 0 };
+    public bool HasTablesSelected() => tablesSelected is { Length: > 0 };
 
     public void SetParallelScanner(bool value) => parallelScanner = value;
 

@@ -52,12 +52,12 @@ public sealed partial class ReplicationPlanner
             // User did not select any tables, but some are excluded - so add in others
             if(this.Planner.GetTables().Length == 0)
             {
-                // Names from hur() that the catalog resolves are marked selected, and unresolved
+                // Names from GetTablesSelected() that the catalog resolves are marked selected, and unresolved
                 // names are skipped silently. The table set then becomes every catalog table
                 // currently marked selected, which can include tables selected earlier.
-                if(this.Planner.Plan.hut())
+                if(this.Planner.Plan.HasTablesSelected())
                 {
-                    foreach(var name in this.Planner.Plan.hur())
+                    foreach(var name in this.Planner.Plan.GetTablesSelected())
                     {
                         var table = this.Planner.Catalog.FindTable(name);
 
@@ -75,7 +75,7 @@ public sealed partial class ReplicationPlanner
                 }
             }
             // User did not explicitly add anything to whitelist - so add everything
-            else if(!this.Planner.Plan.hut() && this.Planner.Plan.hup() != TableSelection.Selected)
+            else if(!this.Planner.Plan.HasTablesSelected() && this.Planner.Plan.GetTableSelection() != TableSelection.Selected)
                 this.Planner.SetTables(this.Planner.Catalog.GetTables().ToArray());
         }
     }
@@ -178,9 +178,9 @@ public sealed partial class ReplicationPlanner
         internal bool ShouldFetchSchema()
         {
             // Fetching is skipped when both the anonymous and existing-tables options are on.
-            // Otherwise it happens unless the operation is FetchDdl and hul() is false.
+            // Otherwise it happens unless the operation is FetchDdl and GetTestTarget() is false.
             return (!this.Owner.Options.GetAllowAnonymous() || !this.Owner.Options.GetUseExistingTables()) &&
-                   (this.Owner.GetOperation() != ReplicationOperation.FetchDdl || this.Owner.Plan.hul());
+                   (this.Owner.GetOperation() != ReplicationOperation.FetchDdl || this.Owner.Plan.GetTestTarget());
         }
 
         /// <summary>

@@ -166,7 +166,7 @@ public sealed class ReplicationRunner
         // Only a recovery run waits on anything here, and the handler answers at once.
         planner.PrepareTablesAsync(
                 replicationOperation is not (ReplicationOperation.Conversion or ReplicationOperation.MetadataFetch or ReplicationOperation.FetchDdl),
-                request.hur(), request.hup())
+                request.GetTablesSelected(), request.GetTableSelection())
             .GetAwaiter().GetResult();
         _planner = planner;
 

@@ -67,7 +67,7 @@ public sealed class TableReplicator {
             string valueSeparator = StringResources.GetString(-1029262457);
             string lineEnd = StringResources.GetString(-1029243975);
             GetJob().WriteLine(separator, true);
-            GetJob().WriteLine(StringResources.GetString(-1029262550) + frmConsoleSet.hub(), true);
+            GetJob().WriteLine(StringResources.GetString(-1029262550) + frmConsoleSet.GetAppName(), true);
             GetJob().WriteLine($"{StringResources.GetString(-1029262511)}{Environment.ProcessId}{fieldSeparator}{DateTime.Now.ToString(StringResources.GetString(-1029262468))}{lineEnd}", true);
 
             var report = new StringBuilder(1024);
