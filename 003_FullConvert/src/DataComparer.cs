@@ -57,7 +57,7 @@ public static class DataComparer
         LoaderColumnMappingSet mapping, string[] keyColumns, string sourceWhere, string targetWhere, DataComparisonOptions options, string diffPath, int slice)
     {
         IDatabase source = context.GetSourceDatabase(sourceName?.DatabaseAlias);
-        IDatabase target = context.pem;
+        IDatabase target = context.TargetDatabase;
         string[] sourceNames = mapping.GetSourceColumnNames();
         string[] targetNames = mapping.GetTargetColumnNames();
         int[] keyOffsets = keyColumns.Select(key => System.Array.IndexOf(sourceNames, key)).ToArray();
@@ -66,10 +66,10 @@ public static class DataComparer
 
         string sourceSql = SortedSelect(source, sourceName, sourceNames, keyOffsets, sourceWhere);
         string targetSql = SortedSelect(target, targetName, targetNames, keyOffsets, targetWhere);
-        context.hiy(sourceSql, 1, 0);
-        context.hiy(targetSql, 0, 1);
+        context.LogStatement(sourceSql, 1, 0);
+        context.LogStatement(targetSql, 0, 1);
 
-        var statistics = new RecordStatistics { WorkItemId = context.pen.GetAttempt(), Slice = slice, SourceTableName = sourceName };
+        var statistics = new RecordStatistics { WorkItemId = context.CurrentItem.GetAttempt(), Slice = slice, SourceTableName = sourceName };
         var metadata = new DiffTableMetadata
         {
             TableName = (QualifiedNameModel)sourceName,
@@ -91,7 +91,7 @@ public static class DataComparer
             diff.Run(sourceReader, targetReader, context.GetCancellationToken());
             foreach (string message in diff.GetMessages())
             {
-                context.hiv(message, null);
+                context.ReportError(message, null);
             }
 
             foreach (string message in diff.GetWarnings())

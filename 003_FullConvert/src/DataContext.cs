@@ -3,7 +3,7 @@
  * work-item handlers in this part: DatabaseConnector2, SqlExecution, ShutdownHelper, TableCreator,
  * BoundaryQuery, CounterIncrement, ScriptRunner, DdlFetcher; and the ones added for the jobs: MetadataReader, TableDataLoader,
  * TargetObjectCreator, DataComparer, DataSynchronizer). A Connect item gives the worker its own connections: the
- * sources by alias (him) and the target (pem). hit carries out one WorkItem2 with the handler of its
+ * sources by alias (SetConnections) and the target (TargetDatabase). ExecuteAsync carries out one WorkItem2 with the handler of its
  * type and turns every outcome into a ResultTuple; the worker's log lines go to the run through the
  * gateway (failures as alerts, statements and trace lines as progress lines).
  */
@@ -43,42 +43,42 @@ public sealed class DataContext
     }
 
     /// <summary>The target database of the worker's connections.</summary>
-    public IDatabase pem;
+    public IDatabase TargetDatabase;
 
     /// <summary>The item the worker is carrying out; null between items.</summary>
-    public WorkItem2 pen;
+    public WorkItem2 CurrentItem;
 
     /// <summary>The first source database.</summary>
     public IDatabase SourceDatabase => sources.Values.FirstOrDefault();
 
     /// <summary>The worker's id, which CompletionEvent reports.</summary>
-    public Guid hja() => id;
+    public Guid GetId() => id;
 
     /// <summary>Marks the worker as taking items.</summary>
-    public void hje(bool value) => active = value;
+    public void SetActive(bool value) => active = value;
 
     /// <summary>Whether statements are written to the log (off for dry runs).</summary>
-    public void hji(bool value) => logStatements = value;
+    public void SetLogStatements(bool value) => logStatements = value;
 
     /// <summary>Whether the target is validated (checked by a connection).</summary>
-    public void hjk(bool value) => validate = value;
+    public void SetValidate(bool value) => validate = value;
 
     /// <summary>Keeps the worker's connections: the sources under their aliases, and the target.</summary>
-    public void him(IEnumerable<IDatabase> databases, IDatabase target)
+    public void SetConnections(IEnumerable<IDatabase> databases, IDatabase target)
     {
         sources.Clear();
         foreach (IDatabase database in databases)
         {
             sources[database.Name.DatabaseAlias ?? string.Empty] = database;
         }
-        pem = target;
+        TargetDatabase = target;
     }
 
-    public IEnumerable<IDatabase> hij() => sources.Values;
+    public IEnumerable<IDatabase> GetSourceDatabases() => sources.Values;
 
     /// <summary>The database that holds a table: the source of its alias, else the target.</summary>
     public IDatabase GetTargetDatabase(QualifiedName name) =>
-        name?.DatabaseAlias != null && sources.TryGetValue(name.DatabaseAlias, out IDatabase database) ? database : pem;
+        name?.DatabaseAlias != null && sources.TryGetValue(name.DatabaseAlias, out IDatabase database) ? database : TargetDatabase;
 
     /// <summary>The source under the alias (a null alias is the empty one), else the first source.</summary>
     public IDatabase GetSourceDatabase(string alias) =>
@@ -87,10 +87,10 @@ public sealed class DataContext
     public CancellationToken GetCancellationToken() => token;
 
     /// <summary>Lets running commands end before the connections close.</summary>
-    public Task hjl() => Task.CompletedTask;
+    public Task WaitForCommandsAsync() => Task.CompletedTask;
 
     /// <summary>A failure of the current item, with its stack trace.</summary>
-    public void hiv(string message, string stackTrace)
+    public void ReportError(string message, string stackTrace)
     {
         if (string.IsNullOrWhiteSpace(message) || token.IsCancellationRequested)
         {
@@ -99,8 +99,8 @@ public sealed class DataContext
         var alert = new AlertMessage { Message = message };
         alert.SetSourceName(Util.Helper.Shortened(id));
         alert.SetTrace(stackTrace);
-        alert.SetTableIndex(pen?.GetTargetId());
-        alert.SetWorkItemId(pen?.GetAttempt());
+        alert.SetTableIndex(CurrentItem?.GetTargetId());
+        alert.SetWorkItemId(CurrentItem?.GetAttempt());
         gateway.OnConfigChanged(alert);
     }
 
@@ -109,15 +109,15 @@ public sealed class DataContext
     {
         var warning = new ValueRecord { Message = message };
         warning.SetSourceName(Util.Helper.Shortened(id));
-        warning.SetTableIndex(pen?.GetTargetId());
+        warning.SetTableIndex(CurrentItem?.GetTargetId());
         gateway.OnStateChanged(warning);
     }
 
     /// <summary>A trace line of a database's logger.</summary>
-    public void hix(string name, string message) => gateway.OnProgress(new ProgressInfo { Message = name, Details = message });
+    public void LogTrace(string name, string message) => gateway.OnProgress(new ProgressInfo { Message = name, Details = message });
 
     /// <summary>A statement the worker ran.</summary>
-    public void hiy(string sql, int sourceLevel, int targetLevel)
+    public void LogStatement(string sql, int sourceLevel, int targetLevel)
     {
         if (!logStatements)
         {
@@ -130,7 +130,7 @@ public sealed class DataContext
     }
 
     /// <summary>An update line of a database's logger.</summary>
-    public void hiz(string name, string message)
+    public void LogUpdate(string name, string message)
     {
         var line = new ProgressInfo { Message = name, Details = message };
         line.SetIsHistory(true);
@@ -138,9 +138,9 @@ public sealed class DataContext
     }
 
     /// <summary>Carries out one item; a handler's exception becomes a failure (a cancellation once the run is cancelled).</summary>
-    public async Task<ResultTuple> hit(WorkItem2 item)
+    public async Task<ResultTuple> ExecuteAsync(WorkItem2 item)
     {
-        pen = item;
+        CurrentItem = item;
         ResultTuple result;
         try
         {
@@ -177,9 +177,9 @@ public sealed class DataContext
         // Reported while the item is still current, so the failure is filed under its table.
         if (result is { Failed: true, Cancelled: false })
         {
-            hiv(result.ErrorMessage, null);
+            ReportError(result.ErrorMessage, null);
         }
-        pen = null;
+        CurrentItem = null;
         return result;
     }
 }

@@ -27,9 +27,9 @@ public static class DataSynchronizer
     public static async Task<ResultTuple> SynchronizeDataAsync(DataContext context, TableLoadOptions table, ExecutionOptions options, IReportWriter reporter)
     {
         IDatabase source = context.GetSourceDatabase(table.SourceName?.DatabaseAlias);
-        IDatabase target = context.pem;
+        IDatabase target = context.TargetDatabase;
         TableStats stats = table.Policy;
-        stats.WorkItemId = context.pen.GetAttempt();
+        stats.WorkItemId = context.CurrentItem.GetAttempt();
         stats.SourceTableName = table.SourceName;
         int[] keyIndexes = table.GetMatchedMappingIndexes().ToArray();
         int[] valueIndexes = table.GetUnmatchedMappingIndexes().ToArray();
@@ -66,8 +66,8 @@ public static class DataSynchronizer
                 };
                 await using var loader = new ReplicationEngine.Loader(target, table.TargetName, table.ColumnMappings, MetadataLoader.ToLoaderMode(table.LoadMode))
                 {
-                    ReportError = e => context.hiv(e.Message, e.StackTrace),
-                    LogSql = sql => context.hiy(sql, 0, stats.Slice),
+                    ReportError = e => context.ReportError(e.Message, e.StackTrace),
+                    LogSql = sql => context.LogStatement(sql, 0, stats.Slice),
                     Cancellation = context.GetCancellationToken()
                 };
                 failed |= ((ResultTuple)await loader.Execute(reader)).Failed;
@@ -107,8 +107,8 @@ public static class DataSynchronizer
             writer.SetDryRun(options.SkipValidation);
             writer.SetUseTransactions(!target.Engine.IsNonTransactionableEngine() && !options.SkipValidation);
             writer.SetCancellationToken(context.GetCancellationToken());
-            writer.StatementCallback = sql => context.hiy(sql, 0, stats.Slice);
-            writer.ErrorCallback = e => context.hiv(e.Message, e.StackTrace);
+            writer.StatementCallback = sql => context.LogStatement(sql, 0, stats.Slice);
+            writer.ErrorCallback = e => context.ReportError(e.Message, e.StackTrace);
             writer.MessageCallback = context.ReportWarning;
             return writer;
         }

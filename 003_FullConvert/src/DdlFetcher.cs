@@ -60,7 +60,7 @@ internal static class DdlFetcher
     /// </summary>
     internal static async Task<ResultTuple> FetchDdlAsync(DataContext context, DdlTargetKey key, StoreGateway gateway)
     {
-        IDatabase database = key.IsTarget ? context.pem : context.GetSourceDatabase(key.Label);
+        IDatabase database = key.IsTarget ? context.TargetDatabase : context.GetSourceDatabase(key.Label);
         if(database is not IParsingDatabase db)
         {
             return ResultTuple.Failure($"Database {database?.Name} isn't {nameof(IParsingDatabase)}", nameof(FetchDdlAsync));

@@ -26,7 +26,7 @@ public static class SqlExecution
     /// </summary>
     public static async Task<ResultTuple> ExecuteRelationalSqlAsync(DataContext context, CleanupInfo request, ExecutionOptions options)
     {
-        IDatabase database = context.pem;
+        IDatabase database = context.TargetDatabase;
         if (database.IsRelational)
         {
             var queryString = database.Expanded(request.hhu());
@@ -137,11 +137,11 @@ public static class DatabaseConnector2
     public static async Task<ResultTuple> ConnectDatabasesAsync(DataContext context, ConnectRequest connectionTargets, ExecutionOptions options)
     {
         var connectTasks = new List<Task<ResultTuple>>();
-        // Falls back to 0 when context.pen is null. The same value is set on every source and on
+        // Falls back to 0 when context.CurrentItem is null. The same value is set on every source and on
         // the target.
-        int commandTimeout = context.pen?.Context.MaxRetries ?? 0;
-        context.hji(!options.Verbose);
-        context.hjk(!options.SkipValidation);
+        int commandTimeout = context.CurrentItem?.Context.MaxRetries ?? 0;
+        context.SetLogStatements(!options.Verbose);
+        context.SetValidate(!options.SkipValidation);
         var sources = new List<IDatabase>();
         // pft needs at least as many entries as pfu, because alias i is read for source i.
         for (int i = 0; i < connectionTargets.SourceConnections.Length; i++)
@@ -166,14 +166,14 @@ public static class DatabaseConnector2
         {
             connectTasks.Add(target.ConnectAsync());
         }
-        // All attempts run at once. If any ConnectAsync throws, the await rethrows and context.him
+        // All attempts run at once. If any ConnectAsync throws, the await rethrows and context.SetConnections
         // is never reached.
         await Task.WhenAll(connectTasks);
         // Read only after every attempt has finished, so each flag reflects the final connected
         // state.
         sources.ForEach((IDatabase a) => a.ShouldFixConnection = a.Connected);
         target.ShouldFixConnection = target.Connected;
-        context.him(sources, target);
+        context.SetConnections(sources, target);
         var message = new StringBuilder();
         if (!options.Verbose)
         {
@@ -209,13 +209,13 @@ public static class DatabaseConnector2
     private static void StartLogging(IDatabase database, bool isTarget, DataContext context)
     {
         // The target logs under a fixed resource label, and each source logs under its alias or
-        // name. Pair entries go to context.hix with the message wrapped around a shortened
-        // context.hja() value. Plain lines go to context.hiy with zero arguments, and updates go
-        // to context.hiz.
+        // name. Pair entries go to context.LogTrace with the message wrapped around a shortened
+        // context.GetId() value. Plain lines go to context.LogStatement with zero arguments, and updates go
+        // to context.LogUpdate.
         database.Logger.Start(
             isTarget ? StringResources.GetString(-1029266640) : database.Name.AliasOrName,
-            ((string, string) entry) => context.hix(entry.Item1, StringResources.GetString(-1029181242) + entry.Item2 + StringResources.GetString(-1029262523) + Util.Helper.Shortened(context.hja()) + StringResources.GetString(-1029243975)),
-            (string line) => context.hiy(line, 0, 0),
-            ((string, string) update) => context.hiz(update.Item1, update.Item2));
+            ((string, string) entry) => context.LogTrace(entry.Item1, StringResources.GetString(-1029181242) + entry.Item2 + StringResources.GetString(-1029262523) + Util.Helper.Shortened(context.GetId()) + StringResources.GetString(-1029243975)),
+            (string line) => context.LogStatement(line, 0, 0),
+            ((string, string) update) => context.LogUpdate(update.Item1, update.Item2));
     }
 }

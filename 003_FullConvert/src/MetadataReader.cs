@@ -31,7 +31,7 @@ public static class MetadataReader
     /// </summary>
     public static async Task<ResultTuple> ReadMetadataAsync(DataContext context, MetadataRequest request, StoreGateway gateway)
     {
-        IDatabase database = request.IsTarget ? context.pem : context.GetSourceDatabase(request.DatabaseName);
+        IDatabase database = request.IsTarget ? context.TargetDatabase : context.GetSourceDatabase(request.DatabaseName);
         try
         {
             await (request.SetsSection switch

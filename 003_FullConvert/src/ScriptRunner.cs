@@ -94,10 +94,10 @@ internal static class ScriptRunner
     /// </summary>
     internal static async Task<ResultTuple> RunScriptAsync(DataContext context, ScriptPayload script, ExecutionOptions options)
     {
-        IDatabase[] databases = script.IsTarget ? [context.pem] : context.hij().ToArray();
+        IDatabase[] databases = script.IsTarget ? [context.TargetDatabase] : context.GetSourceDatabases().ToArray();
         foreach (IDatabase database in databases)
         {
-            context.hiy(script.pbz, 0, 0);
+            context.LogStatement(script.pbz, 0, 0);
             ResultTuple result = options.SkipValidation ? ResultTuple.Success : await database.ExecuteSqlSafeAsync(script.pbz);
             if (result.Failed)
             {

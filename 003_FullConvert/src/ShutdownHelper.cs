@@ -5,15 +5,15 @@ internal static class ShutdownHelper
 {
     public static async Task<Util.ResultTuple> ShutdownAsync(DataContext server)
     {
-        await server.hjl().ConfigureAwait(false);
+        await server.WaitForCommandsAsync().ConfigureAwait(false);
         List<Task> shutdowntasks =
         [
-            server.pem?.DisconnectWithTimeout(true, server.hiv) ?? Task.CompletedTask
+            server.TargetDatabase?.DisconnectWithTimeout(true, server.ReportError) ?? Task.CompletedTask
         ];
 
-        foreach (var database in server.hij())
+        foreach (var database in server.GetSourceDatabases())
         {
-            shutdowntasks.Add(database?.DisconnectWithTimeout(true, server.hiv) ?? Task.CompletedTask);
+            shutdowntasks.Add(database?.DisconnectWithTimeout(true, server.ReportError) ?? Task.CompletedTask);
         }
 
         await Task.WhenAll(shutdowntasks).ConfigureAwait(false);

@@ -10,19 +10,19 @@ using ReplicationEngine;
 
 public static class TableCreator {
     public static async Task<Util.ResultTuple> CreateTableAsync(DataContext itemThread, NameMapping meteTable, ExecutionOptions rule, IReportWriter reporter) {
-        string sourceTableName = itemThread.pem.Expanded(meteTable.hha());
+        string sourceTableName = itemThread.TargetDatabase.Expanded(meteTable.hha());
         string sourceTableNameN = StringResources.GetString(-1029182566) + sourceTableName;
         // A skipped validation counts as success, so the second statement never runs in that case.
         var result = rule.SkipValidation
             ? Util.ResultTuple.Success
-            : await itemThread.pem.ExecuteSqlSafeAsync(sourceTableNameN, rule.MaxRetries);
+            : await itemThread.TargetDatabase.ExecuteSqlSafeAsync(sourceTableNameN, rule.MaxRetries);
 
         if (result.Failed) {
             sourceTableNameN = StringResources.GetString(-1029296800) + sourceTableName + StringResources.GetString(-1029182592);
-            result = await itemThread.pem.ExecuteSqlSafeAsync(sourceTableNameN, rule.MaxRetries);
+            result = await itemThread.TargetDatabase.ExecuteSqlSafeAsync(sourceTableNameN, rule.MaxRetries);
         }
 
-        itemThread.hiy(sourceTableNameN, 0, 0);
+        itemThread.LogStatement(sourceTableNameN, 0, 0);
         if (result.Failed) {
             await reporter.OnTableCreated(new TableCreationInfo(meteTable.hgy(), TableCreationStatus.FailedTruncating));
             result = Util.ResultTuple.Failure($"{StringResources.GetString(-1029182541)}{meteTable.hha()}{StringResources.GetString(-1029181845)}{result.ErrorMessage}{StringResources.GetString(-1029243285)}", StringResources.GetString(-1029181857));

@@ -33,7 +33,7 @@ public static class TableDataLoader
     public static async Task<ResultTuple> LoadTableDataAsync(DataContext context, LoadTableDataItem load, ExecutionOptions options, IReportWriter reporter)
     {
         TransferStatus status = load.Status ?? new TransferStatus();
-        status.WorkItemId = context.pen.GetAttempt();
+        status.WorkItemId = context.CurrentItem.GetAttempt();
         status.SourceTableName = load.SourceName;
         status.LoadMode = load.LoadMode;
         var statistics = new TransferStatistics
@@ -56,7 +56,7 @@ public static class TableDataLoader
         }
 
         IDatabase source = context.GetSourceDatabase(load.SourceName?.DatabaseAlias);
-        IDatabase target = context.pem;
+        IDatabase target = context.TargetDatabase;
         var mapping = new LoaderColumnMappingSet(load.SourceColumns, load.TargetColumns);
         string[] names = mapping.GetSourceColumnNames();
 
@@ -70,9 +70,9 @@ public static class TableDataLoader
         await using var loader = new ReplicationEngine.Loader(target, load.TableName, mapping, MetadataLoader.ToLoaderMode(load.LoadMode), statistics, load.WriterInfo)
         {
             ProgressCallback = Report,
-            ReportError = e => context.hiv(e.Message, e.StackTrace),
-            LogSql = sql => context.hiy(sql, 0, status.Slice),
-            LogSqlError = message => context.hix(load.TableName?.ToString(), message),
+            ReportError = e => context.ReportError(e.Message, e.StackTrace),
+            LogSql = sql => context.LogStatement(sql, 0, status.Slice),
+            LogSqlError = message => context.LogTrace(load.TableName?.ToString(), message),
             Cancellation = context.GetCancellationToken()
         };
         return (ResultTuple)await loader.Execute(transformer);

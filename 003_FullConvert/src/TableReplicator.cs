@@ -49,7 +49,7 @@ public sealed class TableReplicator {
         // DistributeChunks sends nothing.
         for (int index = 0; index < param.GetProjectSettings().GetRowLimit(); index++) {
             var threadItem = new DataContext(Guid.NewGuid(), 0, gateway, mainToken);
-            threadItem.hje(true);
+            threadItem.SetActive(true);
             workers.Add(threadItem);
             // The started task is not awaited; each loop runs until its channel wait returns false
             // or it sees cancellation.
@@ -114,8 +114,8 @@ public sealed class TableReplicator {
     /// item's attempt number; the outcome also carries the item type and the worker's result.
     /// </summary>
     private async Task SendItemAsync(DataContext threadItem, WorkItem2 transfer) {
-        await gateway.ProcessRequest(new CompletionEvent(threadItem.hja(), transfer.GetAttempt()));
-        var result = await threadItem.hit(transfer);
+        await gateway.ProcessRequest(new CompletionEvent(threadItem.GetId(), transfer.GetAttempt()));
+        var result = await threadItem.ExecuteAsync(transfer);
         await gateway.ProcessCommand(new WorkItemOutcome(transfer.GetAttempt(), transfer.Type, result));
     }
     /// <summary>

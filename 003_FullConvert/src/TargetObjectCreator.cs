@@ -3,7 +3,7 @@
  * target: CreateSchema, CreateTable, CreateIndex, DropMySqlTempIndex, CreateForeignKey, DropTable
  * and CreateSequence.
  * The statements come from the planner (table and index SQL) or from the target's own SQL builders
- * (schema, foreign key, drop); every statement goes to the run's statement log (hiy) and, unless
+ * (schema, foreign key, drop); every statement goes to the run's statement log (LogStatement) and, unless
  * the run only validates nothing (SkipValidation), is executed. Where the planner or the target
  * gives several statements for one object, they are tried in order until one succeeds. Table
  * creation and drop results go to the run through the gateway (OnTableCreated / ResolveName), as
@@ -28,7 +28,7 @@ public static class TargetObjectCreator
 {
     public static async Task<ResultTuple> CreateSchemaAsync(DataContext context, SchemaDefinition schema, ExecutionOptions options)
     {
-        string sql = context.pem.SchemaSql(schema.SchemaName);
+        string sql = context.TargetDatabase.SchemaSql(schema.SchemaName);
         if (sql.IsNullOrWhiteSpace())
         {
             return ResultTuple.Success;
@@ -44,7 +44,7 @@ public static class TargetObjectCreator
     /// </summary>
     public static async Task<ResultTuple> CreateTableAsync(DataContext context, TableDefinition table, ExecutionOptions options, IReportWriter reporter)
     {
-        IDatabase database = context.pem;
+        IDatabase database = context.TargetDatabase;
         ResultTuple result;
         if (table.Type == CreateTableType.Sql && database.IsRelational)
         {
@@ -103,7 +103,7 @@ public static class TargetObjectCreator
     /// <summary>Drops an index of a MySQL-family target's table (the temporary key of its auto-increment column).</summary>
     public static async Task<ResultTuple> DropIndexAsync(DataContext context, IndexDefinition2 index, ExecutionOptions options)
     {
-        ResultTuple result = await ExecuteAsync(context, $"ALTER TABLE {context.pem.Expanded(index.GetTargetObjectName())} DROP INDEX {context.pem.Expanded(index.GetIndexName())}", options);
+        ResultTuple result = await ExecuteAsync(context, $"ALTER TABLE {context.TargetDatabase.Expanded(index.GetTargetObjectName())} DROP INDEX {context.TargetDatabase.Expanded(index.GetIndexName())}", options);
         return result.Failed
             ? ResultTuple.Failure($"Dropping index {index.GetIndexName()} on {index.GetTargetObjectName()} failed: {result.ErrorMessage}", nameof(DropIndexAsync))
             : result;
@@ -130,7 +130,7 @@ public static class TargetObjectCreator
             constraint.AddFkColumn(columns[i], referenced[i]);
         }
 
-        ResultTuple result = await ExecuteFirstAsync(context, context.pem.ForeignKeySql(tableName, constraint), options);
+        ResultTuple result = await ExecuteFirstAsync(context, context.TargetDatabase.ForeignKeySql(tableName, constraint), options);
         return result.Failed
             ? ResultTuple.Failure($"Creating foreign key {constraint.ConstraintName} on {tableName} failed: {result.ErrorMessage}", nameof(CreateForeignKeyAsync))
             : result;
@@ -142,7 +142,7 @@ public static class TargetObjectCreator
     /// </summary>
     public static async Task<ResultTuple> DropTableAsync(DataContext context, NameMapping table, ExecutionOptions options, IReportWriter reporter)
     {
-        IDatabase database = context.pem;
+        IDatabase database = context.TargetDatabase;
         ResultTuple result;
         if (!database.IsRelational)
         {
@@ -151,7 +151,7 @@ public static class TargetObjectCreator
         else
         {
             string sql = database.TableDropDdl(table.hgy());
-            context.hiy(sql, 0, 0);
+            context.LogStatement(sql, 0, 0);
             result = options.SkipValidation ? ResultTuple.Success : await database.TableDrop(table.hgy(), 30);
         }
 
@@ -172,7 +172,7 @@ public static class TargetObjectCreator
     /// </summary>
     public static async Task<ResultTuple> CreateSequenceAsync(DataContext context, ObjectIdentity sequence, ExecutionOptions options)
     {
-        IDatabase database = context.pem;
+        IDatabase database = context.TargetDatabase;
         if (!sequence.Engine.IsPostgresEngine())
         {
             return ResultTuple.Success;
@@ -181,7 +181,7 @@ public static class TargetObjectCreator
         string table = database.Expanded(sequence.GetName());
         string column = database.Expanded(sequence.GetAlias());
         string sql = $"SELECT setval(pg_get_serial_sequence(@table, @column), COALESCE(MAX({column}), 0) + 1, false) FROM {table}";
-        context.hiy(sql, 0, 0);
+        context.LogStatement(sql, 0, 0);
         if (options.SkipValidation)
         {
             return ResultTuple.Success;
@@ -200,8 +200,8 @@ public static class TargetObjectCreator
 
     private static Task<ResultTuple> ExecuteAsync(DataContext context, string sql, ExecutionOptions options)
     {
-        context.hiy(sql, 0, 0);
-        return options.SkipValidation ? Task.FromResult(ResultTuple.Success) : context.pem.ExecuteSqlSafeAsync(sql);
+        context.LogStatement(sql, 0, 0);
+        return options.SkipValidation ? Task.FromResult(ResultTuple.Success) : context.TargetDatabase.ExecuteSqlSafeAsync(sql);
     }
 
     /// <summary>Runs the statements in order and stops at the first that succeeds; the first failure is kept when none does.</summary>
