@@ -30,17 +30,17 @@ internal static class ComparisonRunner
 			var item = new WorkItem2 { Type = WorkItemType.CompareByRowVersion };
 			item.SetTargetId(mapping.GetRetryCount());
 			item.Policy = table;
-			context.pfl(item);
+			context.EnqueueWorkItem(item);
 		}
 
 		// The pending count is raised by the full number of mappings before any item is submitted.
-		context.pfh(mappings.Length);
+		context.SetStepCount(mappings.Length);
 
 		foreach (var mapping in mappings) {
 			Schedule(mapping);
 		}
 
-		await context.pfp();
+		await context.WaitForIdleAsync();
 
 		return ResultTuple.Success;
 	}

@@ -12,7 +12,7 @@ internal static class DataLoadWorkflow
     {
         // Get data load items
         WorkItem2[] loadItems = (await context.WorkQueue(new[] { ReplicationEngine.WorkItems.WorkItemType.LoadTableData })).ToArray();
-        context.pfh(loadItems.Length);
+        context.SetStepCount(loadItems.Length);
 
         // Create cleanup items
         int generation = -1;
@@ -27,11 +27,11 @@ internal static class DataLoadWorkflow
             cleanupItem.SetGeneration(++generation);
             cleanupItem.Cleanup = cleanup;
 
-            context.pfl(cleanupItem);
+            context.EnqueueWorkItem(cleanupItem);
         }
 
         // Run queued work items
-        await context.pfp();
+        await context.WaitForIdleAsync();
         
         return ResultTuple.Success;    
     }

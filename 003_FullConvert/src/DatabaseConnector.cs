@@ -72,8 +72,8 @@ internal static class DatabaseConnector
     };
     WorkItem2 workItem = new WorkItem2() { Type = WorkItemType.Connect };
     workItem.SetSchedule(request);
-    context.pfl(workItem);
-    await context.pfp();
+    context.EnqueueWorkItem(workItem);
+    await context.WaitForIdleAsync();
   }
 
   internal static async ValueTask ValidateStorageAsync(IDatabase database)

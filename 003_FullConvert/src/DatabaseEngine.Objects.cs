@@ -44,7 +44,7 @@ internal static class TableProcessor
 
         // Reached only after every item has been added. If the switch above throws, this flush
         // never runs.
-        await context.pfp();
+        await context.WaitForIdleAsync();
         return ResultTuple.Success;
 
         void AddValidationWorkItem(TableReplicationConfig table, QualifiedName name)
@@ -53,7 +53,7 @@ internal static class TableProcessor
             var workItem = new WorkItem2 { Type = WorkItemType.DataValidationCompare };
             workItem.SetTargetId(table.GetRetryCount());
             workItem.Validation = options;
-            context.pfl(workItem);
+            context.EnqueueWorkItem(workItem);
         }
     }
 }

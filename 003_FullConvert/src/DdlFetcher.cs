@@ -18,7 +18,7 @@ internal static class DdlFetcher
         // Each database is handled on its own, so a failure for one is logged and the rest are
         // still queued.
         databases.ForEach(database => CreateFetchDdlItems(database, context));
-        await context.pfp();
+        await context.WaitForIdleAsync();
 
         // Success is returned no matter what was skipped or logged above.
         return ResultTuple.Success;
@@ -32,7 +32,7 @@ internal static class DdlFetcher
             {
                 // Databases that cannot parse DDL are reported through the status callback, if one
                 // is set, and produce no jobs.
-                context.pfr?.Invoke(default, $"Database {database.Name} isn't {nameof(IParsingDatabase)} ({database.Name.AliasedName})");
+                context.ReportMessage?.Invoke(default, $"Database {database.Name} isn't {nameof(IParsingDatabase)} ({database.Name.AliasedName})");
                 return;
             }
 
@@ -43,7 +43,7 @@ internal static class DdlFetcher
                 var key = new DdlTargetKey
                             { DdlType = ddlType, IsTarget = isTarget, Label = db.Name.DatabaseAlias };
                 var workItem = new WorkItem2 { Type = WorkItemType.FetchDdl, DdlFetch = key };
-                context.pfl(workItem);
+                context.EnqueueWorkItem(workItem);
             }
         }
         catch(Exception e)

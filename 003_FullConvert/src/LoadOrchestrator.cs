@@ -18,10 +18,10 @@ internal static class LoadOrchestrator
 			var item = new WorkItem2 { Type = WorkItemType.CompareData };
 			item.SetTargetId(table.GetRetryCount());
 			item.SetComparison(new ComparisonInfo { Stats = table.GetTargetStats() });
-			context.pfl(item);
+			context.EnqueueWorkItem(item);
 		}
 
-		await context.pfp();
+		await context.WaitForIdleAsync();
 	}
 
 	internal static Task AnalyzeTablesAsync(ReplicationProject3 project, TableReplicationConfig[] tables, ExportContext context, bool applyChanges, DataComparisonOptions options) =>

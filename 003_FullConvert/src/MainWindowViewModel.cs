@@ -143,7 +143,7 @@ public static class DatabaseConnector2
         context.SetLogStatements(!options.Verbose);
         context.SetValidate(!options.SkipValidation);
         var sources = new List<IDatabase>();
-        // pft needs at least as many entries as pfu, because alias i is read for source i.
+        // SourceAliases needs at least as many entries as SourceConnections, because alias i is read for source i.
         for (int i = 0; i < connectionTargets.SourceConnections.Length; i++)
         {
             IDatabase source = Creator.NewDatabase(WithFreeSshPort(connectionTargets.SourceConnections[i]));

@@ -3,8 +3,8 @@
  * value equality and a trace listener that forwards text to a delegate. ScheduleImport checks two
  * static name bags so that a non-sliced table is queued at most once per storage kind. It then
  * rebuilds the table's columns, fills DataImportSettings, asks the importer for the target engine
- * for its SQL scripts, and passes the work item to exportContext.pfo. A failure is reported
- * through exportContext.pfq rather than thrown.
+ * for its SQL scripts, and passes the work item to exportContext.EnqueueImport. A failure is reported
+ * through exportContext.ReportError rather than thrown.
  */
 using System;
 using System.Collections.Concurrent;
@@ -120,14 +120,14 @@ public static class ImportScheduler
                 };
                 src.SetImport(importRecord);
                 src.SetTargetId(table.GetRetryCount());
-                exportContext.pfo(src);
+                exportContext.EnqueueImport(src);
             }
         }
         catch (Exception ex)
         {
             // Reports the failure instead of rethrowing it. A name added to a bag before the
             // failure stays there, so later calls for that table return early.
-            exportContext.pfq(table?.GetRetryCount(), StringResources.GetString(-1029289959), ex);
+            exportContext.ReportError(table?.GetRetryCount(), StringResources.GetString(-1029289959), ex);
         }
         return Task.CompletedTask;
     }

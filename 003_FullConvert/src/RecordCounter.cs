@@ -1,6 +1,6 @@
 /*
- * Queues record-count work items, one per table or one per partition, through context.pfl. It then
- * awaits context.pfp once after every table has been visited and reports success.
+ * Queues record-count work items, one per table or one per partition, through context.EnqueueWorkItem. It then
+ * awaits context.WaitForIdleAsync once after every table has been visited and reports success.
  */
 using System.Threading.Tasks;
 using Meta;
@@ -50,7 +50,7 @@ public static class RecordCounter
             }
         }
 
-        await context.pfp.Invoke();
+        await context.WaitForIdleAsync.Invoke();
         return ResultTuple.Success;
     }
 
@@ -69,7 +69,7 @@ public static class RecordCounter
         workItem.SetTargetId(a.GetRetryCount());
         workItem.SetRecordCount(a3);
         WorkItem2 workItem2 = workItem;
-        // The null-conditional call drops the item without error when pfl is unset.
-        d.pfl?.Invoke(workItem2);
+        // The null-conditional call drops the item without error when EnqueueWorkItem is unset.
+        d.EnqueueWorkItem?.Invoke(workItem2);
     }
 }

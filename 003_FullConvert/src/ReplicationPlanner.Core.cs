@@ -59,13 +59,13 @@ public sealed partial class ReplicationPlanner
         tables = project.SelectedTables.ToArray();
         context = new ExportContext
         {
-            pfl = EnqueueSourceTarget,
-            pfm = EnqueueSourceTarget,
-            pfo = EnqueueSourceTarget,
-            pfh = Notifier.SetCounter,
-            pfr = ReportMessage,
-            pfq = ReportError,
-            pfp = WaitForIdleAsync,
+            EnqueueWorkItem = EnqueueSourceTarget,
+            EnqueueSecondaryWorkItem = EnqueueSourceTarget,
+            EnqueueImport = EnqueueSourceTarget,
+            SetStepCount = Notifier.SetCounter,
+            ReportMessage = ReportMessage,
+            ReportError = ReportError,
+            WaitForIdleAsync = WaitForIdleAsync,
             WorkQueue = GetQueuedItemsAsync
         };
     }

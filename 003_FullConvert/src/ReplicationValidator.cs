@@ -5,7 +5,7 @@
  * through LoadOrchestrator when any table asks for it. Each hash or count check becomes a source
  * fetch and a target fetch work item on the shared ExportContext queue, plus a second pair for the
  * external table when the warm range is cut off. Nothing here compares results; the code builds
- * loader options, enqueues the work, then awaits pfp.
+ * loader options, enqueues the work, then awaits WaitForIdleAsync.
  */
 using Meta;
 using Meta.Engines;
@@ -27,7 +27,7 @@ internal static class ReplicationValidator
     {
         // The total is two steps per input table, counted before filtering, so skipped tables
         // still count toward it.
-        context.pfh(tables.Length * 2);
+        context.SetStepCount(tables.Length * 2);
         IDatabase[] databases = project.GetDatabases();
         IDatabase database = project.GetPrimaryDatabase();
         ReplicationOptionsViewModel options = project.GetProjectSettings();
@@ -41,7 +41,7 @@ internal static class ReplicationValidator
         QueueTableHashValidations(databases, database, ordered, (ValueComparisonOptions) options, context);
         QueueRecordCountValidations(database, ordered, context);
         await RunRecordComparisonAsync(project, ordered, context);
-        await context.pfp();
+        await context.WaitForIdleAsync();
         // Success is returned whenever the awaited steps complete without throwing.
         return ResultTuple.Success;
     }
@@ -128,11 +128,11 @@ internal static class ReplicationValidator
         WorkItem2 sourceFetch = new WorkItem2 { Type = WorkItemType.DataValidationFetch };
         sourceFetch.SetTargetId(table.GetRetryCount());
         sourceFetch.Validation = source;
-        context.pfl(sourceFetch);
+        context.EnqueueWorkItem(sourceFetch);
         WorkItem2 targetFetch = new WorkItem2 { Type = WorkItemType.DataValidationFetch };
         targetFetch.SetTargetId(table.GetRetryCount());
         targetFetch.Validation = target;
-        context.pfl(targetFetch);
+        context.EnqueueWorkItem(targetFetch);
         if (!table.HasCutOffWarmRange())
             return;
         // Only Snowflake, Synapse and SQL Server (T-SQL) engines yield an external table name; any other engine
@@ -155,11 +155,11 @@ internal static class ReplicationValidator
         WorkItem2 sourceExternalFetch = new WorkItem2 { Type = WorkItemType.DataValidationFetch };
         sourceExternalFetch.SetTargetId(table.GetRetryCount());
         sourceExternalFetch.Validation = sourceExternal;
-        context.pfl(sourceExternalFetch);
+        context.EnqueueWorkItem(sourceExternalFetch);
         WorkItem2 targetExternalFetch = new WorkItem2 { Type = WorkItemType.DataValidationFetch };
         targetExternalFetch.SetTargetId(table.GetRetryCount());
         targetExternalFetch.Validation = targetExternal;
-        context.pfl(targetExternalFetch);
+        context.EnqueueWorkItem(targetExternalFetch);
     }
 
     private static string GetTablePath(IDatabase database, QualifiedName name)

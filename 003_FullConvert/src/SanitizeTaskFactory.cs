@@ -15,7 +15,7 @@ public static class SanitizeTaskFactory
 		item.SetSourceId(Random.Shared.Next());
 		item.SetTargetId(table.Stats.IdRunTable);
 		item.SetComparison(table);
-		context.pfl(item);
+		context.EnqueueWorkItem(item);
 		return ResultTuple.SuccessTask;
 	}
 }

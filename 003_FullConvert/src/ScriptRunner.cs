@@ -1,8 +1,8 @@
 /*
  * Reads up to two SQL script files and queues each non-empty one as a RunScript work item, first
  * the non-target script and then the target script. useAltPaths chooses which plan getters supply
- * the paths, and plan flags can turn each step off. context.pfp is awaited after each step.
- * Missing or empty files are reported through context.pfr and are not queued. A worker carries out
+ * the paths, and plan flags can turn each step off. context.WaitForIdleAsync is awaited after each step.
+ * Missing or empty files are reported through context.ReportMessage and are not queued. A worker carries out
  * a queued script with RunScriptAsync (added, issue 11).
  */
 using Meta.Interfaces;
@@ -25,13 +25,13 @@ internal static class ScriptRunner
         }
 
         // Awaited whether or not a script was queued, before the second step starts.
-        await context.pfp.Invoke();
+        await context.WaitForIdleAsync.Invoke();
         if (!plan.GetAllowAnonymous())
         {
             await LoadScriptAsync(useAltPaths ? plan.GetPassword() : plan.GetDatabase(), true, forceRefresh, context);
         }
 
-        await context.pfp.Invoke();
+        await context.WaitForIdleAsync.Invoke();
         return Util.Result.Successful;
     }
 
@@ -64,15 +64,15 @@ internal static class ScriptRunner
                 workItem.Type = WorkItemType.RunScript;
                 workItem.SetTransfer(payload2);
                 WorkItem2 workItem2 = workItem;
-                // isSecondary carries the plan's ForceRefresh and routes the item to pfm instead
-                // of pfl; both are called without a null check, so each must be set.
+                // isSecondary carries the plan's ForceRefresh and routes the item to EnqueueSecondaryWorkItem instead
+                // of EnqueueWorkItem; both are called without a null check, so each must be set.
                 if (isSecondary)
                 {
-                    context.pfm(workItem2);
+                    context.EnqueueSecondaryWorkItem(workItem2);
                 }
                 else
                 {
-                    context.pfl(workItem2);
+                    context.EnqueueWorkItem(workItem2);
                 }
             }
             else
@@ -81,10 +81,10 @@ internal static class ScriptRunner
             }
         }
 
-        // At most one message per call; pfr receives null as its first argument.
+        // At most one message per call; ReportMessage receives null as its first argument.
         if (message.HasContent())
         {
-            context.pfr(null, message);
+            context.ReportMessage(null, message);
         }
     }
 

@@ -1,6 +1,6 @@
 /*
  * Matches each replication table to a database by its alias and passes one export work item per
- * eligible table to pfl on the context. After the loop it passes the count to pfh and awaits pfp,
+ * eligible table to EnqueueWorkItem on the context. After the loop it passes the count to SetStepCount and awaits WaitForIdleAsync,
  * so that call comes only after every item has been handed over.
  */
 using System;
@@ -45,13 +45,13 @@ internal sealed class TableExporter
                 // The retry count set as the target id is the same value CreateTransferStatus
                 // stores as IdRunTable.
                 workItem.SetTargetId(table.GetRetryCount());
-                context.pfl(workItem);
+                context.EnqueueWorkItem(workItem);
                 cnt++;
             }
         }
         // Counts only tables that passed the export check, so this is zero when none did.
-        context.pfh(cnt);
-        await context.pfp();            
+        context.SetStepCount(cnt);
+        await context.WaitForIdleAsync();            
         return ResultTuple.Success;
     }
     
