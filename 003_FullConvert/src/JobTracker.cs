@@ -1,5 +1,5 @@
 /*
- * Tracks work items in three concurrent dictionaries keyed by each item's lju(), moving them from
+ * Tracks work items in three concurrent dictionaries keyed by each item's GetAttempt(), moving them from
  * pending to running on Start and from running to completed on Finish. Starting an item whose
  * IsGroupMember() is true first ensures a running IsGroupItem() item exists for its GetJobGroupId() group, and finishing the
  * last item of an idle group moves that group item to completed as well. Finish folds each item's
@@ -34,14 +34,14 @@ public sealed class JobTracker
 	private long baseBytes;
 
 	/// <summary>
-	/// The key selector uses lju(), so AddOrUpdate with an item whose lju() already exists replaces
+	/// The key selector uses GetAttempt(), so AddOrUpdate with an item whose GetAttempt() already exists replaces
 	/// that entry.
 	/// </summary>
-	private readonly ConcurrentDictionaryEx<int, WorkItem> pending = new ConcurrentDictionaryEx<int, WorkItem>( new Func<WorkItem, int>( a => a.lju() ) );
+	private readonly ConcurrentDictionaryEx<int, WorkItem> pending = new ConcurrentDictionaryEx<int, WorkItem>( new Func<WorkItem, int>( a => a.GetAttempt() ) );
 
-	private readonly ConcurrentDictionaryEx<int, WorkItem> completed = new ConcurrentDictionaryEx<int, WorkItem>( new Func<WorkItem, int>( a => a.lju() ) );
+	private readonly ConcurrentDictionaryEx<int, WorkItem> completed = new ConcurrentDictionaryEx<int, WorkItem>( new Func<WorkItem, int>( a => a.GetAttempt() ) );
 
-	private readonly ConcurrentDictionaryEx<int, WorkItem> running = new ConcurrentDictionaryEx<int, WorkItem>( new Func<WorkItem, int>( a => a.lju() ) );
+	private readonly ConcurrentDictionaryEx<int, WorkItem> running = new ConcurrentDictionaryEx<int, WorkItem>( new Func<WorkItem, int>( a => a.GetAttempt() ) );
 
 	/// <summary>
 	/// startLock serializes only EnsureParentRunning; statsLock serializes only the additions in
@@ -96,7 +96,7 @@ public sealed class JobTracker
 
 	public int FailedCount()
 	{
-		return completed.Values.Count( a => a.lke() );
+		return completed.Values.Count( a => a.HasFailed() );
 	}
 
 	public double PercentCompleted()
@@ -305,7 +305,7 @@ public sealed class JobTracker
 	public void Enqueue( WorkItem2 source )
 	{
 		var item = new WorkItem( source );
-		// An item whose lju() is already pending replaces the earlier one.
+		// An item whose GetAttempt() is already pending replaces the earlier one.
 		pending.AddOrUpdate( item );
 	}
 
@@ -360,7 +360,7 @@ public sealed class JobTracker
 			}
 
 			parent.Timer.Stop();
-			GetRunning().Remove( parent.lju() );
+			GetRunning().Remove( parent.GetAttempt() );
 			completed.AddOrUpdate( parent );
 
 			return item;

@@ -31,7 +31,7 @@ public sealed class WorkItem
     public Stopwatch Timer { get; } = new();
 
     /// <summary>The key JobTracker files the item under: its attempt number.</summary>
-    public int lju() => Definition.GetAttempt();
+    public int GetAttempt() => Definition.GetAttempt();
 
     /// <summary>
     /// True for the group item that stands for all slices of one job group. It only sums its
@@ -46,7 +46,7 @@ public sealed class WorkItem
     /// </summary>
     public bool IsTopLevel() => isGroup || !IsGroupMember();
 
-    public bool lke() => failed;
+    public bool HasFailed() => failed;
 
     public void SetFailed(bool value) => failed = value;
 
