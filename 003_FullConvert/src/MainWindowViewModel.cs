@@ -29,10 +29,10 @@ public static class SqlExecution
         IDatabase database = context.TargetDatabase;
         if (database.IsRelational)
         {
-            var queryString = database.Expanded(request.hhu());
+            var queryString = database.Expanded(request.GetTableName());
             // An empty filter gives a null clause, which concatenates as empty text, so the
             // statement then has no filter. A filter such as "id > 5" follows the resource prefix.
-            var whereClause = request.pel.HasContent() ? StringResources.GetString(-1029296765) + request.pel : null;
+            var whereClause = request.Condition.HasContent() ? StringResources.GetString(-1029296765) + request.Condition : null;
             var query = StringResources.GetString(-1029182952) + queryString + StringResources.GetString(-1029182592) + whereClause;
             await database.ExecuteSqlAsync(query, options.MaxRetries);
         }

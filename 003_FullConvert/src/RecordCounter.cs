@@ -58,11 +58,11 @@ public static class RecordCounter
     {
         // Joins the table's own filter with the partition filter; the partition filter is null for
         // single-partition tables.
-        string phk = Database.CombineWhere(a.MergedSourceWhere, b);
+        string filter = Database.CombineWhere(a.MergedSourceWhere, b);
         var a2 = new CountRequest();
-        a2.lmt(a.Name);
-        a2.phk = phk;
-        a2.lmx(c);
+        a2.SetTableName(a.Name);
+        a2.Filter = filter;
+        a2.SetPartition(c);
         CountRequest a3 = a2;
         var workItem = new WorkItem2();
         workItem.Type = WorkItemType.CountRecords;

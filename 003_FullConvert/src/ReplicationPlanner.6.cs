@@ -460,10 +460,10 @@ public sealed partial class ReplicationPlanner
             }
 
             DeltaCopyInfo source = new();
-            source.hhi(table.Name);
-            source.hhk(table.TargetName);
-            source.hhm(primaryKeys.ToArray());
-            source.hho(targetPrimaryKeys.ToArray());
+            source.SetSourceName(table.Name);
+            source.SetTargetName(table.TargetName);
+            source.SetSourceKeys(primaryKeys.ToArray());
+            source.SetTargetKeys(targetPrimaryKeys.ToArray());
             source.TargetWhereClause = table.MergedTargetWhere;
 
             WorkItem2 item = new() { Type = WorkItemType.DeltaCopyPreparation, Context = this.GetStorage() };

@@ -57,7 +57,7 @@ internal static class ScriptRunner
             {
                 var payload = new ScriptPayload();
                 payload.IsTarget = isTarget;
-                payload.pbz = a;
+                payload.Text = a;
                 payload.Message = StringResources.GetString(-1029181359) + (isTarget ? StringResources.GetString(-1029266640) : StringResources.GetString(-1029260617)) + StringResources.GetString(-1029181323);
                 ScriptPayload payload2 = payload;
                 var workItem = new WorkItem2();
@@ -97,8 +97,8 @@ internal static class ScriptRunner
         IDatabase[] databases = script.IsTarget ? [context.TargetDatabase] : context.GetSourceDatabases().ToArray();
         foreach (IDatabase database in databases)
         {
-            context.LogStatement(script.pbz, 0, 0);
-            ResultTuple result = options.SkipValidation ? ResultTuple.Success : await database.ExecuteSqlSafeAsync(script.pbz);
+            context.LogStatement(script.Text, 0, 0);
+            ResultTuple result = options.SkipValidation ? ResultTuple.Success : await database.ExecuteSqlSafeAsync(script.Text);
             if (result.Failed)
             {
                 return result;

@@ -10,7 +10,7 @@ using ReplicationEngine;
 
 public static class TableCreator {
     public static async Task<Util.ResultTuple> CreateTableAsync(DataContext itemThread, NameMapping meteTable, ExecutionOptions rule, IReportWriter reporter) {
-        string sourceTableName = itemThread.TargetDatabase.Expanded(meteTable.hha());
+        string sourceTableName = itemThread.TargetDatabase.Expanded(meteTable.GetSourceName());
         string sourceTableNameN = StringResources.GetString(-1029182566) + sourceTableName;
         // A skipped validation counts as success, so the second statement never runs in that case.
         var result = rule.SkipValidation
@@ -24,8 +24,8 @@ public static class TableCreator {
 
         itemThread.LogStatement(sourceTableNameN, 0, 0);
         if (result.Failed) {
-            await reporter.OnTableCreated(new TableCreationInfo(meteTable.hgy(), TableCreationStatus.FailedTruncating));
-            result = Util.ResultTuple.Failure($"{StringResources.GetString(-1029182541)}{meteTable.hha()}{StringResources.GetString(-1029181845)}{result.ErrorMessage}{StringResources.GetString(-1029243285)}", StringResources.GetString(-1029181857));
+            await reporter.OnTableCreated(new TableCreationInfo(meteTable.GetTargetName(), TableCreationStatus.FailedTruncating));
+            result = Util.ResultTuple.Failure($"{StringResources.GetString(-1029182541)}{meteTable.GetSourceName()}{StringResources.GetString(-1029181845)}{result.ErrorMessage}{StringResources.GetString(-1029243285)}", StringResources.GetString(-1029181857));
         }
 
         return result;

@@ -25,7 +25,7 @@ public static class TableDataLoader
     public static async Task<ResultTuple> CountRecordsAsync(DataContext context, CountRequest request, IReportWriter reporter)
     {
         IDatabase source = context.GetSourceDatabase(request.GetTableName()?.DatabaseAlias);
-        long count = await source.GetTableRecordCountAsync(request.GetTableName(), request.phk);
+        long count = await source.GetTableRecordCountAsync(request.GetTableName(), request.Filter);
         await reporter.ApplyMapping(new MappingSpec(request.GetTableName(), request.GetPartition(), count));
         return ResultTuple.Success;
     }

@@ -146,23 +146,23 @@ public static class TargetObjectCreator
         ResultTuple result;
         if (!database.IsRelational)
         {
-            result = options.SkipValidation ? ResultTuple.Success : database.DropTableFile(table.hgy());
+            result = options.SkipValidation ? ResultTuple.Success : database.DropTableFile(table.GetTargetName());
         }
         else
         {
-            string sql = database.TableDropDdl(table.hgy());
+            string sql = database.TableDropDdl(table.GetTargetName());
             context.LogStatement(sql, 0, 0);
-            result = options.SkipValidation ? ResultTuple.Success : await database.TableDrop(table.hgy(), 30);
+            result = options.SkipValidation ? ResultTuple.Success : await database.TableDrop(table.GetTargetName(), 30);
         }
 
         if (result.Ok)
         {
-            await reporter.ResolveName(table.hha());
+            await reporter.ResolveName(table.GetSourceName());
             return result;
         }
 
-        await reporter.OnTableCreated(new TableCreationInfo(table.hha(), TableCreationStatus.FailedDropping));
-        return ResultTuple.Failure($"Dropping table {table.hgy()} failed: {result.ErrorMessage}", nameof(DropTableAsync));
+        await reporter.OnTableCreated(new TableCreationInfo(table.GetSourceName(), TableCreationStatus.FailedDropping));
+        return ResultTuple.Failure($"Dropping table {table.GetTargetName()} failed: {result.ErrorMessage}", nameof(DropTableAsync));
     }
 
     /// <summary>

@@ -90,7 +90,7 @@ public sealed class IndexDefinition2
     public QualifiedName GetTargetObjectName() => targetObjectName;
 }
 
-/// <summary>Source and target name of a table to truncate or create (TableCreator reads them as hha and hgy).</summary>
+/// <summary>Source and target name of a table to truncate or create (TableCreator reads them as GetSourceName and GetTargetName).</summary>
 public sealed class NameMapping
 {
     private QualifiedName sourceName;
@@ -98,8 +98,8 @@ public sealed class NameMapping
 
     public void SetSourceName(QualifiedName value) => sourceName = value;
     public void SetTargetName(QualifiedName value) => targetName = value;
-    public QualifiedName hha() => sourceName;
-    public QualifiedName hgy() => targetName;
+    public QualifiedName GetSourceName() => sourceName;
+    public QualifiedName GetTargetName() => targetName;
 }
 
 /// <summary>A delta copy of one table: its names, the primary keys on each side, and the target filter.</summary>
@@ -112,10 +112,10 @@ public sealed class DeltaCopyInfo
 
     public string TargetWhereClause { get; set; }
 
-    public void hhi(QualifiedName value) => sourceName = value;
-    public void hhk(QualifiedName value) => targetName = value;
-    public void hhm(string[] value) => sourceKeys = value;
-    public void hho(string[] value) => targetKeys = value;
+    public void SetSourceName(QualifiedName value) => sourceName = value;
+    public void SetTargetName(QualifiedName value) => targetName = value;
+    public void SetSourceKeys(string[] value) => sourceKeys = value;
+    public void SetTargetKeys(string[] value) => targetKeys = value;
 }
 
 /// <summary>The connections a run opens: the source connections with their aliases, and the target.</summary>
@@ -133,10 +133,10 @@ public sealed class CountRequest
     private int partition;
 
     /// <summary>The filter the count runs with; null counts the whole table.</summary>
-    public string phk;
+    public string Filter;
 
-    public void lmt(QualifiedName value) => tableName = value;
-    public void lmx(int value) => partition = value;
+    public void SetTableName(QualifiedName value) => tableName = value;
+    public void SetPartition(int value) => partition = value;
     public QualifiedName GetTableName() => tableName;
     public int GetPartition() => partition;
 }
@@ -147,7 +147,7 @@ public sealed class ScriptPayload
     public bool IsTarget { get; set; }
 
     /// <summary>The script text.</summary>
-    public string pbz;
+    public string Text;
 
     public string Message { get; set; }
 }
@@ -191,15 +191,15 @@ public sealed class LoadTableDataItem
     public DirectTableWriterInfo WriterInfo { get; set; }
 }
 
-/// <summary>The cleanup after a table load: the table, its staging table, and the filter of the rows (MainWindowViewModel reads hhu and pel).</summary>
+/// <summary>The cleanup after a table load: the table, its staging table, and the filter of the rows (MainWindowViewModel reads GetTableName and Condition).</summary>
 public sealed class CleanupInfo(QualifiedName tableName, QualifiedName stagingTableName, string condition)
 {
     public QualifiedName StagingTableName { get; } = stagingTableName;
 
     /// <summary>The filter of the rows to remove; empty removes all.</summary>
-    public string pel = condition;
+    public string Condition = condition;
 
-    public QualifiedName hhu() => tableName;
+    public QualifiedName GetTableName() => tableName;
 }
 
 /// <summary>A comparison by row version: both tables, the version (key) column on each side with its type, and the target filter.</summary>
