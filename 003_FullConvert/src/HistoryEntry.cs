@@ -23,5 +23,5 @@ public sealed class HistoryEntry
     public DateTime GetDate() => date;
 
     /// <summary>The timestamp that LogDatabase writes.</summary>
-    public DateTime hsl() => date;
+    public DateTime GetTimestamp() => date;
 }

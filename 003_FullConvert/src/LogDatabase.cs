@@ -124,10 +124,10 @@ public static class LogDatabase
 
     public static void InsertEntry(HistoryEntry a)
     {
-        // The timestamp comes from hsl(); the other three values map to text columns.
+        // The timestamp comes from GetTimestamp(); the other three values map to text columns.
         CommandParameter[] command = new CommandParameter[4]
         {
-            new CommandParameter(StringResources.GetString(-1029264583), a.hsl(), ColumnType.DATETIME),
+            new CommandParameter(StringResources.GetString(-1029264583), a.GetTimestamp(), ColumnType.DATETIME),
             new CommandParameter(StringResources.GetString(-1029264599), a.Name, ColumnType.NVARCHAR),
             new CommandParameter(StringResources.GetString(-1029264551), a.Type, ColumnType.NVARCHAR),
             new CommandParameter(StringResources.GetString(-1029264563), a.Description, ColumnType.NVARCHAR)
