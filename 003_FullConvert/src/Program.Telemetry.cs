@@ -7,7 +7,7 @@ using System.Linq;
 using Util;
 
 public partial class ReplicationOptionsViewModel {
-	public string eon(ReplicationProjectType projectType) {
+	public string GetChangedOptionNames(ReplicationProjectType projectType) {
 		var defaults=new ReplicationOptionsViewModel(projectType).Model;
 		return string.Join(",",Model.OptionList.Where(o => defaults.FindOption(o.Name)?.ValueString!=o.ValueString).Select(o => o.Name));
 	}

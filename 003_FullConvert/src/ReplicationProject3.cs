@@ -1023,7 +1023,7 @@ public partial class ReplicationProject3(
              .AddIfNotZero("TablesRecreationCount", selectedTables.Count(t => t.TableCreation == TableCreation.Recreate))
              .AddIfNotZero("TablesTruncationCount", selectedTables.Count(t => t.TableCreation == TableCreation.ExpectExisting))
              .AddIfNotZero("TablesAnalysisCount", selectedTables.Count(static t => t.ManuallyMapped))
-             .Add(StringResources.GetString(-1029304425), this.GetProjectSettings().eon(this.Type));
+             .Add(StringResources.GetString(-1029304425), this.GetProjectSettings().GetChangedOptionNames(this.Type));
 
     return telemetry;
   }
