@@ -12,34 +12,34 @@ using Util;
 using Util.Options.Model;
 
 public sealed class ReplicationProject2 {
-	private readonly Guid dxj;
-	private readonly int dxk;
-	private readonly string dxl;
-	private readonly string dxm;
-	private readonly string dxn;
-	private readonly string dxo;
-	private ReplicationProjectType dxp;
-	private OptionData[] dxq;
-	private AliasedConnInfo[] dxr;
-	private ConnInfo dxs;
-	private ada[] dxt;
-	private TableSelection dxu;
+	private readonly Guid id;
+	private readonly int uid;
+	private readonly string app;
+	private readonly string version;
+	private readonly string name;
+	private readonly string description;
+	private ReplicationProjectType type;
+	private OptionData[] options;
+	private AliasedConnInfo[] sources;
+	private ConnInfo target;
+	private ada[] tables;
+	private TableSelection tableSelection;
 
 	/// <summary>
 	/// Lets the object be created empty and filled through initializers.
 	/// </summary>
 	public ReplicationProject2() {}
 
-	[System.Text.Json.Serialization.JsonPropertyName("Id")] public System.Guid Id { get => dxj; init => dxj = value; }
-	[System.Text.Json.Serialization.JsonPropertyName("Uid")] public int Uid { get => dxk; init => dxk = value; }
-	public string App { get => dxl; init => dxl = value; }
-	public string Version { get => dxm; init => dxm = value; }
-	public string Name { get => dxn; init => dxn = value; }
-	public string Description { get => dxo; init => dxo = value; }
-	public ReplicationProjectType Type { get => dxp; set => dxp = value; }
-	public OptionData[] Options { get => dxq; set => dxq = value; }
-	public AliasedConnInfo[] Sources { get => dxr; set => dxr = value; }
-	public ConnInfo Target { get => dxs; set => dxs = value; }
-	public ada[] Tables { get => dxt; set => dxt = value; }
-	public TableSelection TableSelection { get => dxu; set => dxu = value; }
+	[System.Text.Json.Serialization.JsonPropertyName("Id")] public System.Guid Id { get => id; init => id = value; }
+	[System.Text.Json.Serialization.JsonPropertyName("Uid")] public int Uid { get => uid; init => uid = value; }
+	public string App { get => app; init => app = value; }
+	public string Version { get => version; init => version = value; }
+	public string Name { get => name; init => name = value; }
+	public string Description { get => description; init => description = value; }
+	public ReplicationProjectType Type { get => type; set => type = value; }
+	public OptionData[] Options { get => options; set => options = value; }
+	public AliasedConnInfo[] Sources { get => sources; set => sources = value; }
+	public ConnInfo Target { get => target; set => target = value; }
+	public ada[] Tables { get => tables; set => tables = value; }
+	public TableSelection TableSelection { get => tableSelection; set => tableSelection = value; }
 }
