@@ -22,7 +22,7 @@ public sealed class ReplicationProject2 {
 	private OptionData[] options;
 	private AliasedConnInfo[] sources;
 	private ConnInfo target;
-	private ada[] tables;
+	private TableReplicationDefinition[] tables;
 	private TableSelection tableSelection;
 
 	/// <summary>
@@ -40,6 +40,6 @@ public sealed class ReplicationProject2 {
 	public OptionData[] Options { get => options; set => options = value; }
 	public AliasedConnInfo[] Sources { get => sources; set => sources = value; }
 	public ConnInfo Target { get => target; set => target = value; }
-	public ada[] Tables { get => tables; set => tables = value; }
+	public TableReplicationDefinition[] Tables { get => tables; set => tables = value; }
 	public TableSelection TableSelection { get => tableSelection; set => tableSelection = value; }
 }

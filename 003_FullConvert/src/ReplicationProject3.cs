@@ -729,7 +729,7 @@ public partial class ReplicationProject3(
   /// </summary>
   private ReplicationProject2 BuildProjectData(string? app, string? version)
   {
-    var tables = this.GetTables().Select(ToAdapter).ToArray();
+    var tables = this.GetTables().Select(ToDefinition).ToArray();
 
     return new ReplicationProject2
            {
@@ -756,12 +756,12 @@ public partial class ReplicationProject3(
   }
 
   /// <summary>
-  /// Copies every per-table setting into the ada record, including columns, indexes and
-  /// constraints; the cut-off column and values go into a nested aco record.
+  /// Copies every per-table setting into the TableReplicationDefinition record, including columns, indexes and
+  /// constraints; the cut-off column and values go into a nested CutOffSettings record.
   /// </summary>
-  private static ada ToAdapter(TableReplicationConfig table)
+  private static TableReplicationDefinition ToDefinition(TableReplicationConfig table)
   {
-    return new ada
+    return new TableReplicationDefinition
            {
              Name                         = table.Name,
              SourceTableData              = table.GetTableOptions(),
@@ -792,7 +792,7 @@ public partial class ReplicationProject3(
              Columns                      = table.GetColumns().Select(ToColumnModel).ToArray(),
              Indexes                      = table.GetIndexes(),
              Constraints                  = table.GetConstraints(),
-             CutOff                       = new aco
+             CutOff                       = new CutOffSettings
                                             {
                                               ColumnName         = table.CutOffColumnName,
                                               WarmValue          = table.CutOffWarmValue,

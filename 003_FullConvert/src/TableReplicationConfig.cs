@@ -3,7 +3,7 @@
  * target name, whether it is selected or mapped by hand, how the target table is created and
  * loaded, its columns (CustomizedColumn), indexes, comparison key, where clauses, slicing and
  * cut-off settings, and the figures the last run left on it (Status, source and target stats).
- * ReplicationProject3 saves it as an ada record and LoadFromDefinition reads that record back.
+ * ReplicationProject3 saves it as a TableReplicationDefinition record and LoadFromDefinition reads that record back.
  */
 #nullable disable
 
@@ -292,10 +292,10 @@ public sealed partial class TableReplicationConfig
     #endregion
 
     /// <summary>
-    /// Takes every setting of a saved table (ReplicationProject3.ToAdapter writes the same fields);
+    /// Takes every setting of a saved table (ReplicationProject3.ToDefinition writes the same fields);
     /// the saved columns become the table's columns.
     /// </summary>
-    public void LoadFromDefinition(ada definition)
+    public void LoadFromDefinition(TableReplicationDefinition definition)
     {
         Name = definition.Name;
         TargetName = definition.TargetName ?? definition.Name;

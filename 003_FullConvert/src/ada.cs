@@ -1,7 +1,7 @@
 /*
  * The saved form of one TableReplicationConfig inside a ReplicationProject2 (the project file):
- * ReplicationProject3.ToAdapter writes it and TableReplicationConfig.LoadFromDefinition reads it
- * back. aco holds the table's cut-off column and values, TargetColumnSettings one column's target
+ * ReplicationProject3.ToDefinition writes it and TableReplicationConfig.LoadFromDefinition reads it
+ * back. CutOffSettings holds the table's cut-off column and values, TargetColumnSettings one column's target
  * settings.
  */
 #nullable disable
@@ -11,7 +11,7 @@ using Meta.FileStorage;
 
 using ReplicationEngine.Options;
 
-public sealed class ada
+public sealed class TableReplicationDefinition
 {
     public QualifiedName Name { get; set; }
 
@@ -71,10 +71,10 @@ public sealed class ada
 
     public ColumnMapping[] Constraints { get; set; }
 
-    public aco CutOff { get; set; }
+    public CutOffSettings CutOff { get; set; }
 }
 
-public sealed class aco
+public sealed class CutOffSettings
 {
     public string ColumnName { get; set; }
 
