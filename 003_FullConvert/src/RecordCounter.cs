@@ -54,22 +54,20 @@ public static class RecordCounter
         return ResultTuple.Success;
     }
 
-    private static void QueueCountRecords(TableReplicationConfig a, string b, int c, ExportContext d)
+    private static void QueueCountRecords(TableReplicationConfig table, string partitionFilter, int partition, ExportContext context)
     {
         // Joins the table's own filter with the partition filter; the partition filter is null for
         // single-partition tables.
-        string filter = Database.CombineWhere(a.MergedSourceWhere, b);
-        var a2 = new CountRequest();
-        a2.SetTableName(a.Name);
-        a2.Filter = filter;
-        a2.SetPartition(c);
-        CountRequest a3 = a2;
+        string filter = Database.CombineWhere(table.MergedSourceWhere, partitionFilter);
+        var request = new CountRequest();
+        request.SetTableName(table.Name);
+        request.Filter = filter;
+        request.SetPartition(partition);
         var workItem = new WorkItem2();
         workItem.Type = WorkItemType.CountRecords;
-        workItem.SetTargetId(a.GetRetryCount());
-        workItem.SetRecordCount(a3);
-        WorkItem2 workItem2 = workItem;
+        workItem.SetTargetId(table.GetRetryCount());
+        workItem.SetRecordCount(request);
         // The null-conditional call drops the item without error when EnqueueWorkItem is unset.
-        d.EnqueueWorkItem?.Invoke(workItem2);
+        context.EnqueueWorkItem?.Invoke(workItem);
     }
 }
