@@ -92,7 +92,7 @@ public sealed partial class ReplicationPlanner
 
             // When set, every queued index is followed by a wait, so indexes are created one at a
             // time.
-            bool avs = Meta.EngineTypeExtensions.IsSingleWorkerMetaIndexEngine(GetEngine());
+            bool singleWorkerIndexes = Meta.EngineTypeExtensions.IsSingleWorkerMetaIndexEngine(GetEngine());
             // Sorts by index type descending, then subtype, then target name, which fixes the
             // order in which indexes are queued.
             IOrderedEnumerable<(TableReplicationConfig, IndexDefinition3)> source = from i in list
@@ -200,7 +200,7 @@ public sealed partial class ReplicationPlanner
                             }
 
                             EnqueueSourceTarget(workItem2);
-                            if (avs)
+                            if (singleWorkerIndexes)
                             {
                                 await WaitForIdleAsync();
                             }

@@ -137,7 +137,7 @@ public sealed partial class ReplicationPlanner
 		Notifier.SetCounter(sArr.Length);
 		foreach (var name in sArr)
 		{
-			var ecn = new SchemaDefinition
+			var schema = new SchemaDefinition
 			{
 				SchemaName = GetPrimaryDatabase().Expanded(name)
 			};
@@ -146,7 +146,7 @@ public sealed partial class ReplicationPlanner
 				Type = WorkItemType.CreateSchema,
 				Context = GetStorage()
 			};
-			wi.SetSchema(ecn);
+			wi.SetSchema(schema);
 			EnqueueSourceTarget(wi);
 		}
 

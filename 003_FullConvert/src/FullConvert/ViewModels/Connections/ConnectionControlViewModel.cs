@@ -274,8 +274,8 @@ namespace FullConvert.ViewModels.Connections
                     // appear.
                     try
                     {
-                        var nis = new ConnectionFavoriteViewModel(favorite, this) {Icon = StringResources.GetString(-1029248022)};
-                        Favorites.Add(nis);
+                        var favoriteItem = new ConnectionFavoriteViewModel(favorite, this) {Icon = StringResources.GetString(-1029248022)};
+                        Favorites.Add(favoriteItem);
                     }
                     catch (Exception e)
                     {
