@@ -716,7 +716,7 @@ internal sealed partial class AlterStatementParser3
 	}
 
 
-    // ported from TSqlClauseParser (TSqlClauseParser.13.cs)
+    // ported from TSqlClauseParser (TSqlClauseParser.TableSources.cs)
     /// <summary>Parses [ FOREIGN KEY ( column [ ,...n ] ) ] REFERENCES table [ ( column [ ,...n ] ) ] [ ON { DELETE | UPDATE } action ]... [ NOT FOR REPLICATION ]</summary>
     private bool ParseForeignKeyConstraint(out ForeignKeyConstraint constraint)
     {
