@@ -58,7 +58,7 @@ internal sealed partial class AlterStatementParser
         return true;
     }
 
-	// from AlterStatementParser2 (AlterStatementParser2.12.cs)
+	// from AlterStatementParser2 (AlterStatementParser2.QueryHints.cs)
 	/// <summary>
 	/// COMPRESS_ALL_ROW_GROUPS = ON|OFF fills PrimaryValue and LOB_COMPACTION = ON|OFF fills
 	/// SecondaryValue, so one option node only ever has one of them set.

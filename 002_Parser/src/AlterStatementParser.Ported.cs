@@ -115,7 +115,7 @@ internal sealed partial class AlterStatementParser
         return true;
     }
 
-	// from AlterStatementParser2 (AlterStatementParser2.3.cs)
+	// from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
 	/// <summary>
 	/// Parses one audit option in the form KEYWORD = value. The value's kind depends on the
 	/// keyword: a number for QUEUE_DELAY, one of three keywords for ON_FAILURE, and ON/OFF for
@@ -176,7 +176,7 @@ internal sealed partial class AlterStatementParser
 		return true;
 	}
 
-	// from AlterStatementParser2 (AlterStatementParser2.3.cs)
+	// from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
 	private bool ParseBackupDevice(out BackupDeviceNode node)
 	{
 		node = new BackupDeviceNode(LookAheadToken.TextRange);
@@ -459,7 +459,7 @@ internal sealed partial class AlterStatementParser
         return true;
     }
 
-	// from AlterStatementParser2 (AlterStatementParser2.3.cs, ParseServiceBindingStatement): BULK INSERT, the
+	// from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs, ParseServiceBindingStatement): BULK INSERT, the
 	// options read by this class's MatchBulkInsertOptionType
 	/// <summary>
 	/// Parses BULK INSERT target FROM 'source' followed by an optional WITH (item, item, …). For

@@ -1,6 +1,6 @@
 /*
  * OR, the loosest operator, which the warehouse parser's precedence climbing (ParseExpression in
- * AlterStatementParser2.8.cs) leaves out: a chain of AND-level operands joined by OR, grouped to
+ * AlterStatementParser2.OperatorPrecedence.cs) leaves out: a chain of AND-level operands joined by OR, grouped to
  * the left, as the sibling parsers build it. "a = 1 AND b = 2 OR c = 3" gives
  * ((a = 1 AND b = 2) OR c = 3). ParseDefaultableExpression is a value that may also be the
  * keyword DEFAULT (INSERT ... VALUES, UPDATE ... SET, EXECUTE arguments), which the tree keeps as a

@@ -600,7 +600,7 @@ internal sealed partial class AlterStatementParser3
         return true;
     }
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
 	/// <summary>
 	/// Consumes whatever token is next, with no check, and wraps it as a pass-through statement one
 	/// token long. It always returns true, so the caller must ensure a token exists.
@@ -613,7 +613,7 @@ internal sealed partial class AlterStatementParser3
 		return true;
 	}
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
 	/// <summary>
 	/// Like ParseAnyToken, this consumes one token unconditionally and always succeeds, but wraps
 	/// it as a PlainStatement2.
@@ -626,7 +626,7 @@ internal sealed partial class AlterStatementParser3
 		return true;
 	}
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
 	/// <summary>
 	/// Parses BULK INSERT target FROM 'source' followed by an optional WITH (item, item, …). For
 	/// example, BULK INSERT dbo.t FROM 'f.csv' WITH (a, b) sets Head to the multi-part name, sets
@@ -678,7 +678,7 @@ internal sealed partial class AlterStatementParser3
 		return true;
 	}
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.14.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.StatementDispatch.cs)
   /// <summary>
   /// Consumes the next token whatever its kind and wraps its text as a quoted string literal. It
   /// never fails, so the caller must already have checked that a string literal is ahead.
@@ -692,7 +692,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
 	/// <summary>
 	/// Parses a block: an opening token consumed unchecked, a statement list, then a required END.
 	/// The caller is expected to have verified the opening keyword.
@@ -1103,7 +1103,7 @@ internal sealed partial class AlterStatementParser3
         return true;
     }
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
     /// <summary>
     /// A niladic system value written as a keyword (CURRENT_TIMESTAMP, CURRENT_USER, USER,
     /// SYSTEM_USER, SESSION_USER) or a variable, its token kept as the name in Inner9.

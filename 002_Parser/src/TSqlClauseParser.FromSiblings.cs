@@ -459,7 +459,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser2 (AlterStatementParser2.9.cs)
+    // from AlterStatementParser2 (AlterStatementParser2.ForAndFullTextClauses.cs)
     /// <summary>
     /// Parse for_clause:
     ///   FOR BROWSE
@@ -711,7 +711,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser2 (AlterStatementParser2.9.cs)
+    // from AlterStatementParser2 (AlterStatementParser2.ForAndFullTextClauses.cs)
     /// <summary>
     /// Parse fetch_cursor:
     ///   FETCH
