@@ -310,23 +310,23 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
             // The following kinds are handed to shared helpers. As everywhere here, a false from a
             // helper ends the statement with value still null.
             case TokenId.Resource:
-                if( ParseNamedBinding( out var dropResourcePoolStatement ) ) value = dropResourcePoolStatement;
+                if( ParseDropResourcePool( out var dropResourcePoolStatement ) ) value = dropResourcePoolStatement;
                 else return false;
                 break;
             case TokenId.Role:
-                if( ParseOptionalIfNameClause( out var dropRoleStatement ) ) value = dropRoleStatement;
+                if( ParseDropRole( out var dropRoleStatement ) ) value = dropRoleStatement;
                 else return false;
                 break;
             case TokenId.Route:
-                if( ParseNameOnlyClause( out var dropRouteStatement ) ) value = dropRouteStatement;
+                if( ParseDropRoute( out var dropRouteStatement ) ) value = dropRouteStatement;
                 else return false;
                 break;
             case TokenId.Rule:
-                if( ParseIfExpressionList( out var dropRuleStatement ) ) value = dropRuleStatement;
+                if( ParseDropRule( out var dropRuleStatement ) ) value = dropRuleStatement;
                 else return false;
                 break;
             case TokenId.Schema:
-                if( ParseSingleNameClause( out var dropSchemaStatement ) ) value = dropSchemaStatement;
+                if( ParseDropSchema( out var dropSchemaStatement ) ) value = dropSchemaStatement;
                 else return false;
                 break;
 
@@ -337,7 +337,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 break;
 
             case TokenId.Security:
-                if( ParseTokenIfExpression( out var dropSecurityPolicy ) ) value = dropSecurityPolicy;
+                if( ParseDropSecurityPolicy( out var dropSecurityPolicy ) ) value = dropSecurityPolicy;
                 else return false;
                 break;
 
@@ -347,7 +347,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 break;
 
             case TokenId.Sequence:
-                if( ParseIfExpressionListAlt( out var dropSequenceStatement ) ) value = dropSequenceStatement;
+                if( ParseDropSequence( out var dropSequenceStatement ) ) value = dropSequenceStatement;
                 else return false;
                 break;
 
@@ -365,19 +365,19 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                         Advance();
                         if( GetLookAheadTokenKind() == TokenId.Specification )
                         {
-                            if( ParseNameClauseU( out var dropServerAuditSpecStatement ) ) value = dropServerAuditSpecStatement;
+                            if( ParseDropServerAuditSpecification( out var dropServerAuditSpecStatement ) ) value = dropServerAuditSpecStatement;
                             else return false;
                         }
                         else if( AheadIsIdentifier() )
                         {
-                            if( ParseNameReference( out var dropServerAuditStatement ) ) value = dropServerAuditStatement;
+                            if( ParseDropServerAudit( out var dropServerAuditStatement ) ) value = dropServerAuditStatement;
                             else return false;
                         }
                         else return false;
                         break;
 
                     case TokenId.Role:
-                        if( ParseNameClauseV( out var dropServerRoleStatement ) ) value = dropServerRoleStatement;
+                        if( ParseDropServerRole( out var dropServerRoleStatement ) ) value = dropServerRoleStatement;
                         else return false;
                         break;
 
@@ -388,7 +388,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                 break;
 
             case TokenId.Service:
-                if( ParseNameClauseW( out var dropServiceStatement ) ) value = dropServiceStatement;
+                if( ParseDropService( out var dropServiceStatement ) ) value = dropServiceStatement;
                 else return false;
                 break;
 
@@ -408,7 +408,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                     switch( tokenId )
                     {
                         case TokenId.Statistics:
-                            if( ParseExpressionList( out ItemListStatement dropStatisticsStatement ) ) value = dropStatisticsStatement;
+                            if( ParseDropStatistics( out ItemListStatement dropStatisticsStatement ) ) value = dropStatisticsStatement;
                             else
                                 return false;
                             break;
@@ -420,13 +420,13 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                             break;
 
                         case TokenId.Synonym:
-                            if( ParseIfSingleExpression( out var dropSynonymStatement ) ) value = dropSynonymStatement;
+                            if( ParseDropSynonym( out var dropSynonymStatement ) ) value = dropSynonymStatement;
                             else
                                 return false;
                             break;
 
                         case TokenId.Table:
-                            if( ParseIfExpressionListB( out var dropTableStatement ) ) value = dropTableStatement;
+                            if( ParseDropTable( out var dropTableStatement ) ) value = dropTableStatement;
                             else
                                 return false;
                             break;
@@ -438,19 +438,19 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                             break;
 
                         case TokenId.Type:
-                            if( ParseSingleExpressionClause( out var dropTypeStatement ) ) value = dropTypeStatement;
+                            if( ParseDropType( out var dropTypeStatement ) ) value = dropTypeStatement;
                             else
                                 return false;
                             break;
 
                         case TokenId.User:
-                            if( ParseIfNameClause( out var dropUserStatement ) ) value = dropUserStatement;
+                            if( ParseDropUser( out var dropUserStatement ) ) value = dropUserStatement;
                             else
                                 return false;
                             break;
 
                         case TokenId.View:
-                            if( ParseIfExpressionListC( out var dropViewStatement ) ) value = dropViewStatement;
+                            if( ParseDropView( out var dropViewStatement ) ) value = dropViewStatement;
                             else
                                 return false;
                             break;
@@ -462,13 +462,13 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
                             switch( subTokenId )
                             {
                                 case TokenId.Group:
-                                    if( ParseNameClauseI( out var dropWorkloadGroupStatement ) ) value = dropWorkloadGroupStatement;
+                                    if( ParseDropWorkloadGroup( out var dropWorkloadGroupStatement ) ) value = dropWorkloadGroupStatement;
                                     else
                                         return false;
                                     break;
 
                                 case TokenId.Classifier:
-                                    if( ParseNameClauseH( out var dropWorkloadClassifierStatement ) ) value = dropWorkloadClassifierStatement;
+                                    if( ParseDropWorkloadClassifier( out var dropWorkloadClassifierStatement ) ) value = dropWorkloadClassifierStatement;
                                     else
                                         return false;
                                     break;

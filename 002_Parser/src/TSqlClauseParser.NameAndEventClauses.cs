@@ -18,7 +18,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// The caller leaves the lookahead on the clause's first keyword; that keyword is skipped
 	/// without a check, and Pool must follow before the name.
 	/// </summary>
-	private bool ParseNamedBinding(out WrapperStatement7 node)
+	private bool ParseDropResourcePool(out WrapperStatement7 node)
 	{
 		node = new WrapperStatement7(LookAheadToken.TextRange);
 		Advance();
@@ -37,7 +37,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// Reads a skipped keyword, an optional IF EXISTS and one object name; SetIsOrdered(true)
 	/// records that IF EXISTS was present, and without it the node keeps its default.
 	/// </summary>
-	private bool ParseOptionalIfNameClause(out SkipStatementNode node)
+	private bool ParseDropRole(out SkipStatementNode node)
 	{
 		node = new SkipStatementNode(LookAheadToken.TextRange);
 		Advance();
@@ -58,10 +58,10 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 		return true;
 	}
 	/// <summary>
-	/// Same shape as ParseNamedBinding but with no required keyword between the skipped token and
+	/// Same shape as ParseDropResourcePool but with no required keyword between the skipped token and
 	/// the name.
 	/// </summary>
-	private bool ParseNameOnlyClause(out BodyStatement node)
+	private bool ParseDropRoute(out BodyStatement node)
 	{
 		node = new BodyStatement(LookAheadToken.TextRange);
 		Advance();
@@ -76,7 +76,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// Skipped keyword, optional IF EXISTS recorded by SetEnabled, then one or more comma-separated
 	/// column references; for "x IF EXISTS a, b.c" Items ends with two entries.
 	/// </summary>
-	private bool ParseIfExpressionList(out ListStatementNode node)
+	private bool ParseDropRule(out ListStatementNode node)
 	{
 		node = new ListStatementNode(LookAheadToken.TextRange);
 		Advance();
@@ -104,7 +104,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 		node.EndOffset = Token.EndOffset;
 		return true;
 	}
-	private bool ParseSingleNameClause(out SingleExpressionStatement2 node)
+	private bool ParseDropSchema(out SingleExpressionStatement2 node)
 	{
 		node = new SingleExpressionStatement2(LookAheadToken.TextRange);
 		Advance();
@@ -119,7 +119,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// After the skipped keyword, Policy is required; then come an optional IF EXISTS, recorded by
 	/// SetFlag, and exactly one column reference stored as Target.
 	/// </summary>
-	private bool ParseTokenIfExpression(out FlagStatement2 node)
+	private bool ParseDropSecurityPolicy(out FlagStatement2 node)
 	{
 		node = new FlagStatement2(LookAheadToken.TextRange);
 		Advance();
@@ -140,10 +140,10 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 		return true;
 	}
 	/// <summary>
-	/// Same grammar as ParseIfExpressionList; IF EXISTS is recorded through SetAll and the names go
+	/// Same grammar as ParseDropRule; IF EXISTS is recorded through SetAll and the names go
 	/// into Items of a TableListStatement.
 	/// </summary>
-	private bool ParseIfExpressionListAlt(out TableListStatement node)
+	private bool ParseDropSequence(out TableListStatement node)
 	{
 		node = new TableListStatement(LookAheadToken.TextRange);
 		Advance();
@@ -173,7 +173,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// Unlike its neighbours, this method skips no leading token, so the name must be the current
 	/// lookahead.
 	/// </summary>
-	private bool ParseNameReference(out WrappedStatement9 node)
+	private bool ParseDropServerAudit(out WrappedStatement9 node)
 	{
 		node = new WrappedStatement9(LookAheadToken.TextRange);
 		SimpleName name;
@@ -186,7 +186,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// <summary>
 	/// Skips one token and stores the following object name in Expression.
 	/// </summary>
-	private bool ParseNameClauseU(out ExpressionStatementNode node)
+	private bool ParseDropServerAuditSpecification(out ExpressionStatementNode node)
 	{
 		node = new ExpressionStatementNode(LookAheadToken.TextRange);
 		Advance();
@@ -200,7 +200,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// <summary>
 	/// Skips one token and stores the following object name in Name.
 	/// </summary>
-	private bool ParseNameClauseV(out SingleNameStatement2 node)
+	private bool ParseDropServerRole(out SingleNameStatement2 node)
 	{
 		node = new SingleNameStatement2(LookAheadToken.TextRange);
 		Advance();
@@ -214,7 +214,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// <summary>
 	/// Skips one token and stores the following object name in Inner.
 	/// </summary>
-	private bool ParseNameClauseW(out WrapperStatement8 node)
+	private bool ParseDropService(out WrapperStatement8 node)
 	{
 		node = new WrapperStatement8(LookAheadToken.TextRange);
 		Advance();
@@ -263,7 +263,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// Skipped keyword followed by a non-empty comma list of column references, with no IF EXISTS
 	/// form.
 	/// </summary>
-	private bool ParseExpressionList(out ItemListStatement node)
+	private bool ParseDropStatistics(out ItemListStatement node)
 	{
 		node = new ItemListStatement(LookAheadToken.TextRange);
 		Advance();
@@ -286,7 +286,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// Optional IF EXISTS, recorded by SetIsEnabled, then exactly one column reference stored as
 	/// Target.
 	/// </summary>
-	private bool ParseIfSingleExpression(out OptionStatement4 node)
+	private bool ParseDropSynonym(out OptionStatement4 node)
 	{
 		node = new OptionStatement4(LookAheadToken.TextRange);
 		Advance();
@@ -308,7 +308,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// Optional IF EXISTS sets SetIfExists, and each comma-separated name is added to DropTargets
 	/// in source order.
 	/// </summary>
-	private bool ParseIfExpressionListB(out DropStatement node)
+	private bool ParseDropTable(out DropStatement node)
 	{
 		node = new DropStatement(LookAheadToken.TextRange);
 		Advance();
@@ -394,7 +394,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// <summary>
 	/// Optional IF EXISTS, recorded by SetEnabled, then a single column reference stored in Body.
 	/// </summary>
-	private bool ParseSingleExpressionClause(out OptionalStatement2 node)
+	private bool ParseDropType(out OptionalStatement2 node)
 	{
 		node = new OptionalStatement2(LookAheadToken.TextRange);
 		Advance();
@@ -413,10 +413,10 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 		return true;
 	}
 	/// <summary>
-	/// Same grammar as ParseOptionalIfNameClause, but IF EXISTS is recorded with SetFlag and the
+	/// Same grammar as ParseDropRole, but IF EXISTS is recorded with SetFlag and the
 	/// object name goes into Body.
 	/// </summary>
-	private bool ParseIfNameClause(out FlaggedStatement3 node)
+	private bool ParseDropUser(out FlaggedStatement3 node)
 	{
 		node = new FlaggedStatement3(LookAheadToken.TextRange);
 		Advance();
@@ -438,7 +438,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 	/// Optional IF EXISTS, recorded by SetIsEnabled, then a non-empty comma list collected into
 	/// Options.
 	/// </summary>
-	private bool ParseIfExpressionListC(out OptionStatement node)
+	private bool ParseDropView(out OptionStatement node)
 	{
 		node = new OptionStatement(LookAheadToken.TextRange);
 		Advance();
@@ -464,7 +464,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 		node.EndOffset = Token.EndOffset;
 		return true;
 	}
-	private bool ParseNameClauseH(out StatementWrapper2 node)
+	private bool ParseDropWorkloadClassifier(out StatementWrapper2 node)
 	{
 		node = new StatementWrapper2(LookAheadToken.TextRange);
 		Advance();
@@ -475,7 +475,7 @@ internal sealed partial class TSqlClauseParser : TSqlSemanticLookahead
 		node.EndOffset = Token.EndOffset;
 		return true;
 	}
-	private bool ParseNameClauseI(out WrappedStatement5 node)
+	private bool ParseDropWorkloadGroup(out WrappedStatement5 node)
 	{
 		node = new WrappedStatement5(LookAheadToken.TextRange);
 		Advance();
