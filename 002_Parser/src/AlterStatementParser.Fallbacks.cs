@@ -133,7 +133,7 @@ internal sealed partial class AlterStatementParser
     private bool TryReadEventSessionSpecServiceBroker(out ListNode3 node) => ReadItemText(new ListNode3(LookAheadToken.TextRange), out node);
     private bool TryReadExternalLanguageFileOption(out ClauseNode node) => ReadItemText(new ClauseNode(LookAheadToken.TextRange), out node);
 
-    // from TSqlClauseParser (TSqlClauseParser.NameAndEventClauses.cs); the names are read by ParseIdentifier2
+    // from TSqlClauseParser (TSqlClauseParser.DropsAndEventSessions.cs); the names are read by ParseIdentifier2
 	/// <summary>
 	/// Reads one object name and, if a dot follows, a second name. It then replaces Operand with a
 	/// single SimpleName built from both. For example, a first name starting at offset 20 and a
