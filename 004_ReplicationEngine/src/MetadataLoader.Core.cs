@@ -2,8 +2,8 @@
  * Added (issue 9): the core of MetadataLoader that its other pieces call and that no file held:
  * the constructor and fields, the run state (stage, temperature, tables, pending batch), the
  * database lookups, the work queue's drain (FinishPendingWorkAsync), the log records, and the stage
- * loop's missing parts. RunCoreAsync runs RunPipelineAsync (MetadataLoader.9.cs): the stage list
- * comes from StageBuilder (MetadataLoader.5.cs) and RunCurrentStageAsync runs the loader method
+ * loop's missing parts. RunCoreAsync runs RunPipelineAsync (MetadataLoader.TargetSchema.cs): the stage list
+ * comes from StageBuilder (MetadataLoader.StagePlanning.cs) and RunCurrentStageAsync runs the loader method
  * that exists for each stage. Queued items reach the workers through the callbacks that
  * MetadataSource wraps; each finished item comes back as DecrementPendingAndSignal.
  */
