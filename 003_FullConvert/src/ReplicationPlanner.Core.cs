@@ -2,7 +2,7 @@
  * The planner's own state, which its other parts use (issue 11): the run it plans (the request as
  * Plan, the project as Catalog, its options, the operation), the tables of the run, the stage it is
  * in, and the queue through which it hands work items to the replicator. EnqueueSourceTarget puts
- * an item on the queue and counts it as pending; WaitForIdleAsync (ReplicationPlanner.7.cs) hands
+ * an item on the queue and counts it as pending; WaitForIdleAsync (ReplicationPlanner.OrderedLoad.cs) hands
  * the queued batch to the replicator's batch handler and waits until OnWorkerCompleted has counted
  * every pending item back. Errors and messages go to the notifier (the run's ReplicationHandler).
  */
@@ -377,7 +377,7 @@ public sealed partial class ReplicationPlanner
         }
     }
 
-    /// <summary>The stage start: the stage clock restarts and the notifier hears of it (ReplicationPlanner.2.cs).</summary>
+    /// <summary>The stage start: the stage clock restarts and the notifier hears of it (ReplicationPlanner.IndexesAndForeignKeys.cs).</summary>
     private Task ExecuteStagesAsync() => ResetStageAsync();
 
     private Task OnStageCompletedAsync(ResultTuple result) =>
