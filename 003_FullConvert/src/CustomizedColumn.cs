@@ -1,5 +1,5 @@
 /*
- * One column of a table's mapping (issue 11), written from its callers: the source column it comes
+ * One column of a table's mapping, written from its callers: the source column it comes
  * from (SourceColumn, and OriginalColumn as first read), whether it is selected, and the target-side
  * settings the user can change (name, type, precision, scale, nullability, default, identity). The
  * project file loads these (ReplicationProject.LoadMappedColumn/LoadCustomizedColumn), the table

@@ -1,5 +1,5 @@
 /*
- * Added (issue 11): the CompareData work item of a worker (DataContext). Both tables are read in
+ * The CompareData work item of a worker (DataContext). Both tables are read in
  * the order of the comparison key, each side's values converted to the target's types
  * (TransformingReader), and this part's diff (DiffTableRunner) walks both in one merge pass:
  * rows only in the source are added, rows only in the target deleted, rows whose values differ

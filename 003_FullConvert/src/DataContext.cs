@@ -1,5 +1,5 @@
 /*
- * Added (issue 11): one worker of TableReplicator, written from its callers (TableReplicator, the
+ * One worker of TableReplicator, written from its callers (TableReplicator, the
  * work-item handlers in this part: DatabaseConnector2, SqlExecution, ShutdownHelper, TableCreator,
  * BoundaryQuery, CounterIncrement, ScriptRunner, DdlFetcher; and the ones added for the jobs: MetadataReader, TableDataLoader,
  * TargetObjectCreator, DataComparer, DataSynchronizer). A Connect item gives the worker its own connections: the

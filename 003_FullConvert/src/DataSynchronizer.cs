@@ -1,5 +1,5 @@
 /*
- * Added (issue 11): the SynchronizeData work item of a worker (DataContext). The table's slice is
+ * The SynchronizeData work item of a worker (DataContext). The table's slice is
  * compared first (DataComparer: the differences go to the diff files the replication review
  * reads), then applied to the target as the command filter allows: the deleted rows and the
  * changed columns through the engine's batch writer (004's BatchSqlWriter, which matches rows on

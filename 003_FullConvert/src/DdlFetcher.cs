@@ -1,6 +1,6 @@
 /*
  * For every database that can parse DDL, queues one schema-fetch job per DDL kind. It then flushes
- * the context's queue and waits for it. A worker carries out a job with FetchDdlAsync (added, issue 11).
+ * the context's queue and waits for it. A worker carries out a job with FetchDdlAsync.
  */
 using static Meta.Interfaces.IDatabase;
 using Meta;

@@ -1,5 +1,5 @@
 /*
- * The planner's queue as its job helpers see it (issue 11), written from its callers (TableExporter,
+ * The planner's queue as its job helpers see it, written from its callers (TableExporter,
  * ScriptRunner, RecordCounter, DdlFetcher, DatabaseConnector, ReplicationValidator, SanitizeTaskFactory,
  * DatabaseEngine.Objects, ComparisonRunner): the planner hands in its own members as delegates, so a
  * helper queues work items (EnqueueWorkItem; EnqueueSecondaryWorkItem for the second queue a forced

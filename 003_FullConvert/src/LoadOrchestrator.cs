@@ -1,5 +1,5 @@
 /*
- * Added (issue 11): the data comparison that a validation by record comparison and the planner's
+ * The data comparison that a validation by record comparison and the planner's
  * second pass over self-referencing tables start, written from those two callers. Each table gets
  * one CompareData work item that reports under the table's run id with the table's target
  * statistics; the call completes when the queued work is done. applyChanges is false at both

@@ -1,5 +1,5 @@
 /*
- * Added (issue 11): the ReadMetadata work item of a worker (DataContext). It reads one requested
+ * The ReadMetadata work item of a worker (DataContext). It reads one requested
  * section of a database's metadata on the worker's own connection (the target, or the source
  * named by the request's alias) and sends each part it read to the run as a ChangeNotice through
  * the gateway; ReplicationRunner.ApplyMetadata puts each notice into the project's database

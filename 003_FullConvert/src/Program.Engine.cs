@@ -1,5 +1,5 @@
 /*
- * Added (issue 11): the switches the planner reads from the project options that no option of
+ * The switches the planner reads from the project options that no option of
  * ReplicationOptions holds. Each answers with the value of an option left at its default (off).
  */
 public partial class ReplicationOptionsViewModel {

@@ -1,6 +1,6 @@
 /*
  * The small matchers the planner's parts build around one value and pass as method groups: a table,
- * column, index column or foreign key of a given name (issue 11).
+ * column, index column or foreign key of a given name.
  */
 #nullable disable
 

@@ -1,5 +1,5 @@
 /*
- * The planner's own state, which its other parts use (issue 11): the run it plans (the request as
+ * The planner's own state, which its other parts use: the run it plans (the request as
  * Plan, the project as Catalog, its options, the operation), the tables of the run, the stage it is
  * in, and the queue through which it hands work items to the replicator. EnqueueSourceTarget puts
  * an item on the queue and counts it as pending; WaitForIdleAsync (ReplicationPlanner.OrderedLoad.cs) hands

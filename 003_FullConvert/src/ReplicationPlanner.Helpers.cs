@@ -1,5 +1,5 @@
 /*
- * Added (issue 11): the planner's helper classes that its stages name and no file holds, written
+ * The planner's helper classes that its stages name and no file holds, written
  * from their callers: the schema step's context (CreateOrFetchSchemas), the drop of tables that are
  * recreated, in waves that follow the target's foreign keys (DropDeferredCreateTables), the data
  * copy of a set of tables (CopyTableData) and the queuing of one table's load per slice

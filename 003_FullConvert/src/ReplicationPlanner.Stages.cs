@@ -1,5 +1,5 @@
 /*
- * The planner's stages (issue 11): which stages an operation runs (GetProgressStages, from the
+ * The planner's stages: which stages an operation runs (GetProgressStages, from the
  * ProgressStagePlanner in ReplicationPlanner.StagePlanning.cs), what each stage does (ExecuteCurrentStage: one
  * of the planner's stage methods or one of the job helpers that queue work items through the
  * planner's ExportContext), the mapping of tables onto a database (ReplicateTablesAsync), and the

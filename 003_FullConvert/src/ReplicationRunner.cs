@@ -968,7 +968,7 @@ public sealed class ReplicationRunner
     public HashSet<int> GetFailedWorkItemIds() => _failedWorkItemIds;
 
     /// <summary>
-    /// Added (issue 11) for the progress screen, which calls it at each stage start so that the
+    /// For the progress screen, which calls it at each stage start so that the
     /// error count, the failed tables and both message dictionaries cover the current stage only.
     /// </summary>
     public void ClearWarningsAndErrors()

@@ -1,5 +1,5 @@
 /*
- * The obfuscator's hidden-resource accessor (PLAN.md, "Hidden strings"): the program reads the key bytes of
+ * The obfuscator's hidden-resource accessor: the program reads the key bytes of
  * its project files (ReplicationProject) and of its connection store (ConnectionStore) through it, and those
  * bytes are hidden from the reader. Nothing is decoded and no real key is made up: each read gives a
  * placeholder made from its name argument alone, the UTF-8 bytes of "#" and the name, the same on every call.

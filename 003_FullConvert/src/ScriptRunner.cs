@@ -3,7 +3,7 @@
  * the non-target script and then the target script. useAltPaths chooses which plan getters supply
  * the paths, and plan flags can turn each step off. context.WaitForIdleAsync is awaited after each step.
  * Missing or empty files are reported through context.ReportMessage and are not queued. A worker carries out
- * a queued script with RunScriptAsync (added, issue 11).
+ * a queued script with RunScriptAsync.
  */
 using Meta.Interfaces;
 using ReplicationEngine.WorkItems;

@@ -1,5 +1,5 @@
 /*
- * Accessors for the program's hidden text (PLAN.md, "Hidden strings"). The text is not decoded: each
+ * Accessors for the program's hidden text. The text is not decoded: each
  * id gives a placeholder made from the id alone, "#" and the id in invariant culture, the same on
  * every call and distinct for each id.
  */

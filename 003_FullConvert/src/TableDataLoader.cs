@@ -1,5 +1,5 @@
 /*
- * Added (issue 11): the work items of a worker (DataContext) that read table data from a source:
+ * The work items of a worker (DataContext) that read table data from a source:
  * CountRecords (the rows of a table or of one partition, sent to the run as a MappingSpec) and
  * LoadTableData (one slice of a table copied into its target table). The load reads the slice
  * with the source's table reader, converts the values for the target (TransformingReader) and

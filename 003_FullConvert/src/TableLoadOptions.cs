@@ -117,7 +117,7 @@ public sealed class TableLoadOptions : IEquatable<TableLoadOptions>
 
   public string ErrorTable { get; init; }
 
-  /// <summary>The folder the table's differences are written to and applied from (the project's diff folder; issue 11).</summary>
+  /// <summary>The folder the table's differences are written to and applied from (the project's diff folder).</summary>
   public string DiffPath { get; init; }
 
   /// <summary>

@@ -1,5 +1,5 @@
 /*
- * Added (issue 11): the work items of a worker (DataContext) that create or drop objects on the
+ * The work items of a worker (DataContext) that create or drop objects on the
  * target: CreateSchema, CreateTable, CreateIndex, DropMySqlTempIndex, CreateForeignKey, DropTable
  * and CreateSequence.
  * The statements come from the planner (table and index SQL) or from the target's own SQL builders

@@ -145,7 +145,7 @@ public sealed class WorkItem2
     public QualifiedName GetQualifiedName() =>
         synchronization?.SourceName ?? tableLoad?.TableName ?? metadata?.TableName ?? Validation?.TableName;
 
-    /// <summary>Added (issue 11) for the progress screen's row of the item: the table it works on, else its type.</summary>
+    /// <summary>For the progress screen's row of the item: the table it works on, else its type.</summary>
     public string GetTitle() => GetQualifiedName()?.ToString() ?? Type.ToString();
 
     /// <summary>The partition an export item read; its import runs for the same partition.</summary>

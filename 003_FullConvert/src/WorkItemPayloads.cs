@@ -1,5 +1,5 @@
 /*
- * The payloads a WorkItem2 carries, one per work-item type (issue 11): written from the places
+ * The payloads a WorkItem2 carries, one per work-item type: written from the places
  * that build them (ReplicationPlanner, ScriptRunner, RecordCounter, TableExporter, DatabaseConnector,
  * DataLoadWorkflow, ComparisonRunner) and the handlers that read them (MainWindowViewModel,
  * TableCreator, BoundaryQuery, SanitizeTaskFactory). Each holds only the values its callers set and read.
@@ -177,7 +177,7 @@ public sealed class LoadTableDataItem
     public QualifiedName TableName { get; set; }
     public QualifiedName StagingTableName { get; set; }
     public string SourceTableCondition { get; set; }
-    /// <summary>The load itself (issue 11, set by the planner's slice planner): the source table, its
+    /// <summary>The load itself (set by the planner's slice planner): the source table, its
     /// columns and column expressions, the target columns, the load mode and the slice's progress.</summary>
     public QualifiedName SourceName { get; set; }
     public TableColumn[] SourceColumns { get; set; }
@@ -225,7 +225,7 @@ public sealed class BoundarySpec(
 public sealed class ComparisonInfo
 {
     public TableStats Stats { get; set; }
-    /// <summary>The comparison of one table (issue 11, set by the planner's CompareData stage): both tables,
+    /// <summary>The comparison of one table (set by the planner's CompareData stage): both tables,
     /// the mapped column pairs, the source key columns the rows
     /// are matched on, both filters, what counts as a difference, and the folder the diff files go to.</summary>
     public QualifiedName SourceName { get; set; }

@@ -71,7 +71,7 @@ namespace ReplicationEngine
         ExportData = 46,
         ExportCleanup = 47,
         TableRecordCount = 50,
-        // Added (issue 9): loading into a data warehouse that can't take single inserts.
+        // Loading into a data warehouse that can't take single inserts.
         TransferData = 51,
     }
 }

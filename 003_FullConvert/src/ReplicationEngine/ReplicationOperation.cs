@@ -83,7 +83,7 @@ namespace ReplicationEngine
         [Description("Recovery")]
         Recovery = 90,
 
-        // Added (issue 9): the operations the console engine names that had no member.
+        // The operations the console engine names that had no member.
         [EnumMember(Value="import")]
         [Description("Import")]
         Import = 40,
@@ -112,7 +112,7 @@ namespace ReplicationEngine
         [Description("Row version replication")]
         RowVersionReplication = 39,
 
-        // Added (issue 11): runs that only trace the planner's table dependencies or the schema; they open no log files.
+        // Runs that only trace the planner's table dependencies or the schema; they open no log files.
         [EnumMember(Value="debug_dependencies")]
         [Description("Debug dependencies")]
         DebugDependencies = 91,

@@ -12,13 +12,13 @@ namespace ReplicationEngine
         FailedFindingExisting = 4,
         FailedDropping = 5,
         FailedTruncating = 6,
-        // Added (issue 9): the states the console engine sets before and instead of creating.
+        // The states the console engine sets before and instead of creating.
         Create = 7,
         Skipped = 8,
         SkippedMissing = 9,
         Partial = 10,
         NotCreated = 11,
-        // Added (issue 11, 003's planner): an unmapped table left as it is, or created without a mapping.
+        // The states 003's planner sets: an unmapped table left as it is, or created without a mapping.
         NotMapped = 12,
         CreateUnmapped = 13,
     }

@@ -8,7 +8,7 @@ namespace ReplicationEngine.Diff
         Deleted = 0,
         Added = 1,
         Changed = 2,
-        // Added (issue 9): a reader over whole rows, which reads the other values.
+        // A reader over whole rows, which reads the other values.
         FULL = 3
     }
 }

@@ -33,7 +33,7 @@ namespace ReplicationEngine.Options
         [EnumMember(Value="Append")]
         [Display(Name="Append records", Description="Do not tuch existing data. Copy all records from the source.")]
         Append = 3,
-        // Added (issue 9): the copy modes by storage temperature that the console engine names.
+        // The copy modes by storage temperature that the console engine names.
         [EnumMember(Value="FullHot")]
         FullHot = 4,
         [EnumMember(Value="FullWarm")]

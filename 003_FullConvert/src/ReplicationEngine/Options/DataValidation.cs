@@ -31,7 +31,7 @@ namespace ReplicationEngine.Options
         [Description("Record comparison")]
         [Display(Name = "Record comparison", Description = "Compares the row/column values of all data between source and target tables.")]
         RecordComparison = 4,
-        // Added (issue 9): a comparison of the key columns only.
+        // A comparison of the key columns only.
         [EnumMember(Value="KeyOnly")]
         [Description("Key comparison")]
         KeyOnly = 5
