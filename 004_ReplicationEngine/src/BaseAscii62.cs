@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): ExternalFileWriter names each file it writes after a sequence number, written
+ * ExternalFileWriter names each file it writes after a sequence number, written
  * in base 62 with the ASCII digits and letters (0-9, A-Z, a-z) so the names stay short.
  */
 public static class BaseAscii62

@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the sink that work-item handlers report to. ReplicationHandler implements it by
+ * The sink that work-item handlers report to. ReplicationHandler implements it by
  * forwarding progress and events to ReplicationEvents and table facts to the MetadataSource; the
  * members are the ones that class implements and the handlers call.
  */

@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the byte compression the licence cache and the legacy project files use: raw
+ * The byte compression the licence cache and the legacy project files use: raw
  * deflate of a payload, and one named item read from a zip archive.
  */
 using System.IO;

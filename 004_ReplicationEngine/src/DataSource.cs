@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the run's listener and store that MetadataSource and MetadataLoader report to.
+ * The run's listener and store that MetadataSource and MetadataLoader report to.
  * ReplicationEvents is the console's implementation: the stage, work-item and record calls are its
  * members. The console shows no progress bar and keeps no history of runs, so the progress counts
  * and the run record have default bodies that keep nothing.

@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the core of MetadataLoader that its other pieces call and that no file held:
+ * The core of MetadataLoader that its other pieces call and that no file held:
  * the constructor and fields, the run state (stage, temperature, tables, pending batch), the
  * database lookups, the work queue's drain (FinishPendingWorkAsync), the log records, and the stage
  * loop's missing parts. RunCoreAsync runs RunPipelineAsync (MetadataLoader.TargetSchema.cs): the stage list

@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the members of MetadataLoader.DelegateCache that the loader's queries pass as
+ * The members of MetadataLoader.DelegateCache that the loader's queries pass as
  * delegates and that no file held; each is the one-line test or projection its caller names.
  */
 using Meta;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the private steps of MetadataLoader that its stage methods call and no file
+ * The private steps of MetadataLoader that its stage methods call and no file
  * held: the staging pass's capture and restore of table state (MetadataLoader.TablesAndIndices.cs), the load
  * order by foreign keys (MetadataLoader.LoadStages.cs), the foreign-key work (collecting, grouping and
  * describing each key for the CreateForeignKey item), the engine-specific preparation, the

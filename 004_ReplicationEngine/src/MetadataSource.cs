@@ -971,7 +971,7 @@ public sealed class MetadataSource
     }
 
     /// <summary>
-    /// Added (issue 9): keeps a value fetched for validation, per table and side, until the compare
+    /// Keeps a value fetched for validation, per table and side, until the compare
     /// step reads it back through FindValidation.
     /// </summary>
     public Task StoreValidation(ValidationTask task)

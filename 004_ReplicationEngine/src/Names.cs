@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): keys that the console's source and target overrides (-s, -t "key=value;...") are
+ * Keys that the console's source and target overrides (-s, -t "key=value;...") are
  * read by. Program builds a new project from the database given under db, the key that
  * ProjectOverrideSettings.BasicallyValid also asks both sides for.
  */

@@ -159,7 +159,7 @@ public sealed class ProjectOverrideSettings : IProjectOverride
                         if (++i == args.Length) return NoParam(command);
                         SourcePath2(args[i]);
                         break;
-                    // Added (issue 10): the values Program reads that no switch above carries. These
+                    // The values Program reads that no switch above carries. These
                     // switch names are this build's own; the ones above stay hidden in ResourceStrings.
                     case "--activate":
                         if (++i == args.Length) return NoParam(command);
@@ -507,7 +507,7 @@ public sealed class ProjectOverrideSettings : IProjectOverride
         return result;
     }
 
-    // Added (issue 10): what the switches above marked "Added" store, read by Program.
+    // What the plain switches above (from --activate on) store, read by Program.
     private string activationCode;
     private string action;
     private bool loadSchema;

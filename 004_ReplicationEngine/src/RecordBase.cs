@@ -76,7 +76,7 @@ public abstract class RecordBase : IEquatable<RecordBase?>
         _label = value;
     }
 
-    // Settable (issue 9): the workers and the loader fill a new record's name after creating it.
+    // Settable: the workers and the loader fill a new record's name after creating it.
     public string Name
     {
         get;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the handler of WorkItemType.CreateIndex. MetadataLoader renders an index's
+ * The handler of WorkItemType.CreateIndex. MetadataLoader renders an index's
  * statements into the definition's Columns (and its target name into Filter): the full form first,
  * then its ANSI variant and forms with fewer columns. They are tried in order on the current
  * database until one succeeds, as BatchExecutor does with the forms of a foreign key. Each

@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the settings that the engine's stages read from the project options and that no
+ * The settings that the engine's stages read from the project options and that no
  * option of ReplicationOptions holds. Each answers with the value of an option left at its default
  * (a switch that is off, no size cap), or with the option that carries the same meaning.
  */

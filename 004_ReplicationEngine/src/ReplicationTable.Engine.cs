@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the CREATE TABLE text that the engine's table-creation work item carries
+ * The CREATE TABLE text that the engine's table-creation work item carries
  * (DiffTableDefinition's source schema, MetadataLoader.TargetWork.cs), which no file built. TableCreator runs
  * the whole statement first; when it fails it rebuilds the statement from the header
  * (GetTargetSchema), the per-column clauses and the closing text (GetSourceAlias).

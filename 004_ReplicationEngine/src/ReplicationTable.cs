@@ -1411,7 +1411,7 @@ public sealed partial class ReplicationTable {
 
   #endregion
 
-  // Added (issue 9): the table's number in the current run, which MetadataLoader assigns; work
+  // The table's number in the current run, which MetadataLoader assigns; work
   // items carry it as their source slice and log records as their table position.
   private int runId;
 

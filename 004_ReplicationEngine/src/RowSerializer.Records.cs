@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the record framing that SerializeRecord, SerializeDiff and ReadDiffRow use and no
+ * The record framing that SerializeRecord, SerializeDiff and ReadDiffRow use and no
  * file held. A record starts with its value count (7-bit encoded) and a presence bitmap, one bit a
  * value, set for each value that is not null; only the present values follow, each written by
  * WriteValue. The changed-column mask of a partial diff is a bitmap of the column count.

@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the table-fingerprint path of ValidationTasks, which ValidateAsync names and no
+ * The table-fingerprint path of ValidationTasks, which ValidateAsync names and no
  * file held. Each row of the compared columns is hashed with RowHashing and the row hashes are
  * summed, so the fingerprint does not depend on the order the rows come in. DataValidator compares
  * the source's and the target's fingerprints, which travel in the task's duration field.

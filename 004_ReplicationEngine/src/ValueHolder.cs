@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): small value boxes. ValueHolder<T> carries a value through the column-name
+ * Small value boxes. ValueHolder<T> carries a value through the column-name
  * grouping of MetadataLoader; Holder<T> is the JSON body that LicenseCache posts to the licence
  * server.
  */

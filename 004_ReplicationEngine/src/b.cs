@@ -33,7 +33,7 @@ public sealed record ReplicationOptions2
     public bool IsLocked { get; init; }
     public bool IsPaused { get; set; }
     public int Priority { get; set; }
-    // Added (issue 9): the settings that Program gives and the loader reads and that had no member.
+    // The settings that Program gives and the loader reads and that had no member.
     public int PageSize { get; init; }
     public bool IsInteractive { get; init; }
     public bool IncludeSchemaModification { get; init; }

@@ -10,7 +10,7 @@ using Xunit;
 namespace ReplicationEngine.Tests;
 
 /// <summary>
-/// The engine's jobs, started behind the licence check as PLAN.md says: a ReplicationProject3 with
+/// The engine's jobs, started behind the licence check: a ReplicationProject3 with
 /// its settings and a ReplicationOptions2 go to a ReplicationCoordinator, whose status task runs
 /// the stages. PostgreSQL and MariaDB are the servers .ci/run starts; every test uses names of its
 /// own.

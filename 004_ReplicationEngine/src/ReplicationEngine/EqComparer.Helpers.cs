@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the two helpers EqComparer names and no file held: the line-ending and null
+ * The two helpers EqComparer names and no file held: the line-ending and null
  * characters it normalizes strings with, and the reading of a spatial value's text (WKT such as
  * "POINT (1 2)" or "LINESTRING (0 0, 1 1)") into its numbers, in order, as x,y pairs.
  */

@@ -1,5 +1,5 @@
 /*
- * Added (issue 9): the direct writer that Loader asks IDatabase.GetDirectTableWriter for when the
+ * The direct writer that Loader asks IDatabase.GetDirectTableWriter for when the
  * source reads hierarchically (JSON and the like): besides rows it takes one hierarchy step at a time,
  * as the hierarchical reader's CurrentHierarchy gives it.
  */
