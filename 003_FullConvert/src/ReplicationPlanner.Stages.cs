@@ -80,7 +80,7 @@ public sealed partial class ReplicationPlanner
         ProgressStage.DropMySqlTempIndexes => DropMySqlTempIndexesAsync(),
         ProgressStage.CreatingSequences => CreateSequencesAsync(),
         ProgressStage.Disconnecting => DisconnectWorkersAsync(),
-        // The foreign keys of the created tables (the restored method's name hides it: ReplicationPlanner.restored.cs).
+        // The foreign keys of the created tables (the restored method's name hides it: ReplicationPlanner.DataMigrator.cs).
         ProgressStage.CreatingForeignKeys => UpdateTargetMetadata(),
         ProgressStage.ConversionCleanup => FinishConversionAsync(),
         ProgressStage.SynchronizeData => CleanupTableFkAsync(null, null),
