@@ -1,6 +1,6 @@
 /*
  * Turns resource samples into metric lines. Compare derives elapsed seconds from the two samples'
- * bep values in Stopwatch ticks, then adds two usage percentages, a CPU percentage, four
+ * timestamps in Stopwatch ticks, then adds two usage percentages, a CPU percentage, four
  * per-second rates in MiB and the memory lines. Snapshot reports only the memory lines of a single
  * sample. Every metric goes through Add, which drops missing values, so a list may hold fewer
  * lines than its capacity. Names and units come from bkk.
@@ -19,22 +19,22 @@ internal static class ComputeMetricBuilder
         // For example, a tick difference of 20,000,000 at a frequency of 10,000,000 gives 2
         // seconds. A zero or negative difference falls back to 1 so that rates never divide by
         // zero or turn negative.
-        double seconds = (double)(current.bep() - previous.bep()) / (double)Stopwatch.Frequency;
+        double seconds = (double)(current.GetTimestamp() - previous.GetTimestamp()) / (double)Stopwatch.Frequency;
         if (seconds <= 0.0)
         {
             seconds = 1.0;
         }
         List<ComputeMetric> list = new List<ComputeMetric>(12);
-        (double? busy, double? secondary) = ComputeMetricBuilder.GetCpuUsage(current.ber(), previous.ber());
+        (double? busy, double? secondary) = ComputeMetricBuilder.GetCpuUsage(current.GetCpuSnapshot(), previous.GetCpuSnapshot());
         // The thresholds are 2 for the percentages, 0.5 for rates, 16 for memory and 256 per path.
         // They are passed unchanged into each ComputeMetric.
         ComputeMetricBuilder.Add(list, ha.bkk(-1262931258), busy, 2.0, ha.bkk(-1262931416));
         ComputeMetricBuilder.Add(list, ha.bkk(-1262931421), secondary, 2.0, ha.bkk(-1262931416));
-        ComputeMetricBuilder.Add(list, ha.bkk(-1262931406), ComputeMetricBuilder.GetCpuPercent(current.bev().bim(), previous.bev().bim(), seconds), 2.0, ha.bkk(-1262931416));
-        ComputeMetricBuilder.Add(list, ha.bkk(-1262931456), ComputeMetricBuilder.GetRate(current.bev().bio(), previous.bev().bio(), seconds), 0.5, ha.bkk(-1262931416));
-        ComputeMetricBuilder.Add(list, ha.bkk(-1262931440), ComputeMetricBuilder.GetRate(current.bev().biq(), previous.bev().biq(), seconds), 0.5, ha.bkk(-1262931416));
-        ComputeMetricBuilder.Add(list, ha.bkk(-1262931357), ComputeMetricBuilder.GetRate(current.bex(), previous.bex(), seconds), 0.5, ha.bkk(-1262931416));
-        ComputeMetricBuilder.Add(list, ha.bkk(-1262931344), ComputeMetricBuilder.GetRate(current.bez(), previous.bez(), seconds), 0.5, ha.bkk(-1262931416));
+        ComputeMetricBuilder.Add(list, ha.bkk(-1262931406), ComputeMetricBuilder.GetCpuPercent(current.GetProcessCounters().GetCpuTime(), previous.GetProcessCounters().GetCpuTime(), seconds), 2.0, ha.bkk(-1262931416));
+        ComputeMetricBuilder.Add(list, ha.bkk(-1262931456), ComputeMetricBuilder.GetRate(current.GetProcessCounters().GetReadBytes(), previous.GetProcessCounters().GetReadBytes(), seconds), 0.5, ha.bkk(-1262931416));
+        ComputeMetricBuilder.Add(list, ha.bkk(-1262931440), ComputeMetricBuilder.GetRate(current.GetProcessCounters().GetWriteBytes(), previous.GetProcessCounters().GetWriteBytes(), seconds), 0.5, ha.bkk(-1262931416));
+        ComputeMetricBuilder.Add(list, ha.bkk(-1262931357), ComputeMetricBuilder.GetRate(current.GetBytesReceived(), previous.GetBytesReceived(), seconds), 0.5, ha.bkk(-1262931416));
+        ComputeMetricBuilder.Add(list, ha.bkk(-1262931344), ComputeMetricBuilder.GetRate(current.GetBytesSent(), previous.GetBytesSent(), seconds), 0.5, ha.bkk(-1262931416));
         ComputeMetricBuilder.AddMemory(list, current);
         return list;
     }
@@ -49,20 +49,20 @@ internal static class ComputeMetricBuilder
     private static void AddMemory(List<ComputeMetric> metrics, ComputeSample sample)
     {
         string text = ha.bkk(-1262931391);
-        var sampled = sample.bet();
-        long? bytes = sampled.HasValue ? sampled.GetValueOrDefault().bcf() : (long?)null;
+        var sampled = sample.GetMemory();
+        long? bytes = sampled.HasValue ? sampled.GetValueOrDefault().GetUsedPhysicalBytes() : (long?)null;
         // Bytes are converted to MiB, so 536,870,912 becomes 512. A missing sample value stays
         // null, and its line is then skipped.
         double? megabytes = bytes.HasValue ? (double)bytes.GetValueOrDefault() / 1048576.0 : (double?)null;
         ComputeMetricBuilder.Add(metrics, text, megabytes, 16.0, ha.bkk(-1262931923));
-        ComputeMetricBuilder.Add(metrics, ha.bkk(-1262931375), new double?((double)sample.bev().bik() / 1048576.0), 16.0, ha.bkk(-1262931923));
-        if (sample.ear == null)
+        ComputeMetricBuilder.Add(metrics, ha.bkk(-1262931375), new double?((double)sample.GetProcessCounters().GetWorkingSet() / 1048576.0), 16.0, ha.bkk(-1262931923));
+        if (sample.DriveFreeSpace == null)
         {
             return;
         }
         // One line is added per path entry, named with a fixed prefix plus the path without
         // trailing separators.
-        foreach ((string path, long size) in sample.ear)
+        foreach ((string path, long size) in sample.DriveFreeSpace)
         {
             ComputeMetricBuilder.Add(metrics, ha.bkk(-1262931028) + ComputeMetricBuilder.TrimPath(path), new double?((double)size / 1048576.0), 256.0, ha.bkk(-1262931923));
         }
@@ -85,24 +85,24 @@ internal static class ComputeMetricBuilder
         LinuxCpuSnapshot now = current.Value;
         LinuxCpuSnapshot before = previous.Value;
         // If either counter went backwards, or the first did not grow, no usage is reported. For
-        // example, if bcq grows by 1000 and bcs by 250, busy is (1 − 0.25) × 100 = 75.
-        if (now.bcq() <= before.bcq() || now.bcs() < before.bcs())
+        // example, if the total grows by 1000 and the idle count by 250, busy is (1 − 0.25) × 100 = 75.
+        if (now.GetTotal() <= before.GetTotal() || now.GetIdle() < before.GetIdle())
         {
             return (null, null);
         }
-        double elapsed = now.bcq() - before.bcq();
-        double busy = Math.Clamp((1.0 - (now.bcs() - before.bcs()) / elapsed) * 100.0, 0.0, 100.0);
+        double elapsed = now.GetTotal() - before.GetTotal();
+        double busy = Math.Clamp((1.0 - (now.GetIdle() - before.GetIdle()) / elapsed) * 100.0, 0.0, 100.0);
         double? secondary;
-        // The second value is the bcu growth as a share of the same elapsed span. It is null when
+        // The second value is the iowait growth as a share of the same elapsed span. It is null when
         // either side lacks it or it decreased.
-        if (now.bcu() == null || before.bcu() == null || now.bcu().GetValueOrDefault() < before.bcu().GetValueOrDefault())
+        if (now.GetIoWait() == null || before.GetIoWait() == null || now.GetIoWait().GetValueOrDefault() < before.GetIoWait().GetValueOrDefault())
         {
             secondary = null;
         }
         else
         {
-            ulong? nowValue = now.bcu();
-            ulong? beforeValue = before.bcu();
+            ulong? nowValue = now.GetIoWait();
+            ulong? beforeValue = before.GetIoWait();
             secondary = new double?(Math.Clamp((double)(nowValue.GetValueOrDefault() - beforeValue.GetValueOrDefault()) / elapsed * 100.0, 0.0, 100.0));
         }
         return (busy, secondary);

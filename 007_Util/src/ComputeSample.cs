@@ -14,25 +14,25 @@ internal sealed record ComputeMetric(string Name, double ValueNum, double Epsilo
 /// <summary>System CPU counters: total and idle (idle + iowait) jiffies, and iowait alone.</summary>
 internal readonly record struct LinuxCpuSnapshot(ulong Total, ulong Idle, ulong? IoWait)
 {
-    internal ulong bcq() => Total;
-    internal ulong bcs() => Idle;
-    internal ulong? bcu() => IoWait;
+    internal ulong GetTotal() => Total;
+    internal ulong GetIdle() => Idle;
+    internal ulong? GetIoWait() => IoWait;
 }
 
 /// <summary>System memory in bytes: physical total and available, and the same with the page file (swap) added.</summary>
 internal readonly record struct MemoryInfo(long TotalPhysicalBytes, long AvailablePhysicalBytes, long TotalPageFileBytes, long AvailablePageFileBytes)
 {
     /// <summary>Physical memory in use.</summary>
-    internal long bcf() => TotalPhysicalBytes - AvailablePhysicalBytes;
+    internal long GetUsedPhysicalBytes() => TotalPhysicalBytes - AvailablePhysicalBytes;
 }
 
 /// <summary>The process's own counters.</summary>
 internal readonly record struct ProcessCounters(TimeSpan? CpuTime, long? ReadBytes, long? WriteBytes, long WorkingSet)
 {
-    internal TimeSpan? bim() => CpuTime;
-    internal long? bio() => ReadBytes;
-    internal long? biq() => WriteBytes;
-    internal long bik() => WorkingSet;
+    internal TimeSpan? GetCpuTime() => CpuTime;
+    internal long? GetReadBytes() => ReadBytes;
+    internal long? GetWriteBytes() => WriteBytes;
+    internal long GetWorkingSet() => WorkingSet;
 }
 
 internal sealed class ComputeSample
@@ -53,29 +53,29 @@ internal sealed class ComputeSample
         _memory = OperatingSystem.IsWindows() ? WindowsNative.GetWindowsSystemMemory()
             : OperatingSystem.IsLinux() ? FileSystemReader.GetLinuxSystemMemory() : null;
         if (full)
-            ear = SystemProbe.GetReadyDrives().Select(d => (d.Name, d.AvailableFreeSpace)).ToArray();
+            DriveFreeSpace = SystemProbe.GetReadyDrives().Select(d => (d.Name, d.AvailableFreeSpace)).ToArray();
     }
 
     /// <summary>Takes a sample now; a full one also reads the drives.</summary>
     internal static ComputeSample TakeSample(bool full) => new(full);
 
     /// <summary>Stopwatch timestamp of the sample.</summary>
-    internal long bep() => _timestamp;
+    internal long GetTimestamp() => _timestamp;
 
-    internal LinuxCpuSnapshot? ber() => _cpu;
+    internal LinuxCpuSnapshot? GetCpuSnapshot() => _cpu;
 
-    internal ProcessCounters bev() => _process;
+    internal ProcessCounters GetProcessCounters() => _process;
 
     /// <summary>Bytes received on the real network interfaces.</summary>
-    internal long? bex() => _received;
+    internal long? GetBytesReceived() => _received;
 
     /// <summary>Bytes sent on the real network interfaces.</summary>
-    internal long? bez() => _sent;
+    internal long? GetBytesSent() => _sent;
 
-    internal MemoryInfo? bet() => _memory;
+    internal MemoryInfo? GetMemory() => _memory;
 
     /// <summary>Free bytes per ready drive (full samples only).</summary>
-    internal (string path, long size)[]? ear { get; }
+    internal (string path, long size)[]? DriveFreeSpace { get; }
 
     private static ProcessCounters ReadProcess()
     {
