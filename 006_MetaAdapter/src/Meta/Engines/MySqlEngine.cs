@@ -13,7 +13,7 @@ namespace Meta.Engines
         /// <summary>
         /// https://mariadb.com/kb/en/library/data-type-storage-requirements/
         /// </summary>
-        private readonly FrozenSet<ColumnType> eds = new[]
+        private readonly FrozenSet<ColumnType> defaultUnsupported = new[]
         {
             ColumnType.GEOMETRY,
             ColumnType.TINYBLOB_mysql,
@@ -33,7 +33,7 @@ namespace Meta.Engines
         /// <summary>
         /// https://mariadb.com/kb/en/library/string-data-types/
         /// </summary>
-        private readonly FrozenSet<ColumnType> edt = new[]
+        private readonly FrozenSet<ColumnType> nonIndexableTypes = new[]
         {
             ColumnType.TINYBLOB_mysql,
             ColumnType.BLOB,
@@ -75,9 +75,9 @@ namespace Meta.Engines
 
         public override bool SupportsCommentsCreation => true;
 
-        public FrozenSet<ColumnType> DefaultUnsupported => eds;
+        public FrozenSet<ColumnType> DefaultUnsupported => defaultUnsupported;
 
-        public override FrozenSet<ColumnType> NonIndexableTypes => edt;
+        public override FrozenSet<ColumnType> NonIndexableTypes => nonIndexableTypes;
 
         public override string? Escape(string? value) =>
             base.Escape(value)?.ReplaceSimple(@"\", @"\\");
