@@ -13,7 +13,7 @@ using System.Linq;
 using Meta;
 using Meta.Interfaces;
 using Util.Extensions;
-using Serg = Microsoft.Win32;
+using Microsoft.Win32;
 
 namespace MetaAdapter.Dbs.SqlServer;
 
@@ -310,7 +310,7 @@ public class SqlServer : Server
     {
 	    string[]? result = null;
 	    const string path = @"SOFTWARE\Microsoft\Microsoft SQL Server";
-	    using (var key = Serg.Registry.LocalMachine.OpenSubKey(path))
+	    using (var key = Registry.LocalMachine.OpenSubKey(path))
 	    {
 		    if (key != null)
 			    result = (string[]?)key.GetValue("InstalledInstances");
@@ -325,7 +325,7 @@ public class SqlServer : Server
     {
 	    string[]? result = null;
 	    const string path = @"SOFTWARE\Microsoft\Microsoft SQL Server\Instance Names\SQL";
-	    using (var key = Serg.Registry.LocalMachine.OpenSubKey(path))
+	    using (var key = Registry.LocalMachine.OpenSubKey(path))
 	    {
 		    if (key != null)
 			    result = key.GetValueNames();
