@@ -117,7 +117,7 @@ internal sealed class DbfHeader
 	}
 
 	/// <summary>
-	/// Added (issue 5): Visual FoxPro tables keep a memo's block number as a 4-byte integer; the
+	/// Visual FoxPro tables keep a memo's block number as a 4-byte integer; the
 	/// others as 10 ASCII digits.
 	/// </summary>
 	internal bool IsBinaryMemoFile() => HasExtendedHeader();

@@ -1,5 +1,5 @@
-// Added (issue 4): accessor of the program's hidden strings. The text is not decoded here: each call
-// returns a placeholder made from its argument alone ("#" + id, invariant culture), as PLAN.md says.
+// Accessor of the program's hidden strings. The text is not decoded here: each call
+// returns a placeholder made from its argument alone ("#" + id, invariant culture).
 using System.Globalization;
 
 public static class StringResolver

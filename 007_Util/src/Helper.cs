@@ -1,7 +1,7 @@
 /*
  * Shared helpers of every part: debug logging, application and assembly facts, value conversion,
  * string tests, size/unit formatting, random test values, file and process conveniences.
- * Written from what the callers in all parts use (issue 3); the members follow their call sites.
+ * Written from what the callers in all parts use; the members follow their call sites.
  * Members that the callers also write as x.Name(...) on a string, object, byte array, Guid, date or
  * span are extension methods, so both call forms reach the one member; AsString and AsBytes, which
  * callers also call by their bare name through `using static Util.Helper` (where extension methods

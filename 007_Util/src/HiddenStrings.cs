@@ -1,5 +1,5 @@
 /*
- * Placeholder accessors of the program's hidden text (PLAN.md: Hidden strings). The shipped decoder
+ * Placeholder accessors of the program's hidden text. The shipped decoder
  * (ha.cs, hc.cs) and the obfuscator's resource are not in the source, so nothing is decoded: each
  * accessor answers "#" + its argument (invariant culture), distinct per id and the same on every call.
  */

@@ -144,10 +144,10 @@ public abstract class BaseEngine : IEngine, IUnderstandsDefaultValue
     /// <summary>
     /// Creates a new instance of the <see cref="BaseEngine"/> class.
     /// </summary>
-    // Added (issue 4): the double quote that ANSI-style engines delimit identifiers with.
+    // The double quote that ANSI-style engines delimit identifiers with.
     protected const char QuotationMark = '"';
 
-    // Added (issue 4): the SQL null literal and the NUL character that engines strip from defaults.
+    // The SQL null literal and the NUL character that engines strip from defaults.
     protected const string NullStr = "NULL";
     protected virtual string SqlNull => NullStr;
     protected const string DBNullCharReplacement = "\0";

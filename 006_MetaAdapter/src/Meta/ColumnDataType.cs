@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the column type descriptor that the engines, adapters and model share. It holds
+ * The column type descriptor that the engines, adapters and model share. It holds
  * the engine it belongs to, the engine-neutral ColumnType and the sizes (-1 means not given), and
  * looks type names up in that engine's table of definitions (DatabaseTypes). Format is the size
  * format of the type in the engine's table: Unknown when the engine has no such type.

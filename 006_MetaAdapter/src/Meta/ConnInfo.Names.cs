@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the names ConnInfo writes and reads its settings under (XML elements, TOML keys,
+ * The names ConnInfo writes and reads its settings under (XML elements, TOML keys,
  * their coded values), the charsets it defaults to and the charset lists a side offers (code page
  * numbers, as the DBF, Paradox and CSV readers take them). A
  * setting is read back by its lower-case name, so each name is the lower-case rest of the constant's
@@ -136,7 +136,7 @@ public partial record ConnInfo
    public static readonly ImmutableArray<string> SybaseAseCharsets = [CHARSET_SYBASE_ASE_DEFAULT, .. CommonCharsets];
 }
 
-/// <summary>Added (issue 4): the names that the validators' messages give the settings they check.</summary>
+/// <summary>The names that the validators' messages give the settings they check.</summary>
 public partial record ConnInfo
 {
    public static class Validation

@@ -532,7 +532,7 @@ public partial record ConnInfo : IToReport
    [ToJson(IgnoreConditional = true)]
    public DbfTargetVersionType DbfTargetVersion { get; init; }
 
-   /// <summary>Added (issue 5): the file name pattern of a DBF folder's tables.</summary>
+   /// <summary>The file name pattern of a DBF folder's tables.</summary>
    [ToReport(false,false)]
    [ToJson(IgnoreConditional = true)]
    public string DbfSearchPattern { get; init; } = "*.dbf";

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the constants that PostgresConnInfo, OracleEngine and SqliteEngine name: the
+ * The constants that PostgresConnInfo, OracleEngine and SqliteEngine name: the
  * UTF-8 charset name, the prefix of a database in debugger text, SQL words, and the invariant date
  * formats of SQL literals.
  */
@@ -23,7 +23,7 @@ public static class MetaBase
     public const string DateTimeFormatMs = "yyyy-MM-dd HH:mm:ss.fff";
 }
 
-/// <summary>Added (issue 4): the names that storage settings show their kind of server with in debugger text.</summary>
+/// <summary>The names that storage settings show their kind of server with in debugger text.</summary>
 public static class MetaConstants
 {
     public static class Server

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the metadata-fetch section of Database that IDatabase declares and the adapters
+ * The metadata-fetch section of Database that IDatabase declares and the adapters
  * override: the index and foreign-key listings, the all-tables fetches (which by default go table by
  * table through the FetchSingleTable hooks), record counts and sizes, index and partition DDL, and
  * the capabilities an engine without its own override doesn't have (bulk loading, direct writers,

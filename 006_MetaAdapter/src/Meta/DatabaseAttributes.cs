@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): what an engine's type mapping may know about the target: the target database
+ * What an engine's type mapping may know about the target: the target database
  * (its version and capabilities), the source engine, the staging ("intermediate") route and the
  * storage of a data warehouse. DatabaseAttributes.New builds it from the target database.
  */

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the reserved words that Database.ReservedWords and BaseEngine check identifiers
+ * The reserved words that Database.ReservedWords and BaseEngine check identifiers
  * against (upper case): the SQL standard's reserved words, for every engine, and for MySQL and
  * MariaDB also DatabaseUnsupportedWords.MySql.
  */

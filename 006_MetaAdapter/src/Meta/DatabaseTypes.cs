@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the tables of type definitions per engine that ColumnDataType.FindDefinition and
+ * The tables of type definitions per engine that ColumnDataType.FindDefinition and
  * ToString read: the name a type is written with, its ColumnType and its size format. The first
  * definition of a ColumnType is the one written in DDL. Engines with no table of their own use the
  * ANSI table.

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): names that the engines use and no file held: the Access engine version the type
+ * Names that the engines use and no file held: the Access engine version the type
  * mapping tests for and the default-value words of the SQL Server family and Teradata.
  */
 namespace Meta

@@ -110,7 +110,7 @@ public enum AdvantageConnectionType
 	Client,
 	[Description("Direct")]
 	Direct,
-	// Added (issue 4): ConnInfo reads a non-direct Advantage connection as OverIp.
+	// ConnInfo reads a non-direct Advantage connection as OverIp.
 	[Description("Over IP")]
 	OverIp
 }

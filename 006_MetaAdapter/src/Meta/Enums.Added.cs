@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the enums that the files of this part use and no file declared. Each holds the
+ * The enums that the files of this part use and no file declared. Each holds the
  * members its callers name; the order and numbering carry no meaning unless a comment says so.
  */
 namespace Meta

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): more of the types that the files of this part use and no file declared: the
+ * More of the types that the files of this part use and no file declared: the
  * settings enums of single engines and formats, and small contracts with only the members their
  * callers use.
  */

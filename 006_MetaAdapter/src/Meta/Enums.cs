@@ -135,7 +135,7 @@ public enum ColumnType
 	UserDefinedType,
 	CSTRING,
 	REFCURSOR, //values in a cursor
-	// Added (issue 4): the engine-specific types that TableColumn, the engines and the adapters name.
+	// The engine-specific types that TableColumn, the engines and the adapters name.
 	SERIAL_MSACCESS, LONG_raw_mssql, NVARCHAR_MAX_sybase, NROWTEXT_advantage, ZONEDDATETIME_advantage, ZONEDTIME_advantage, SOUNDEX_advantage,
 	CISTRING, GeometryCollection_clickhouse, Enum16_clickhouse, MULTILINESTRING, SERIAL8_informix,
 	VARCHAR_MAX_sybase, NCHAR_sybase, NVARCHAR_sybase,
@@ -325,7 +325,7 @@ public enum EngineType
 	//synthetic megtypes for WPILInfo
 	[Description("VirtualSeeding")]
 	VirtualSeeding = 256,
-	// Added (issue 4): the engine variants that EngineTypeExtensions names, above every value in use.
+	// The engine variants that EngineTypeExtensions names, above every value in use.
 	SynapseDw = 300,
 	SpannerEmulator,
 	SqlServerXpress,

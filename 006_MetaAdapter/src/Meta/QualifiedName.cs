@@ -1069,7 +1069,7 @@ public sealed class QualifiedName : IComparable, IEquatable<QualifiedName>
     }
 
     /// <summary>
-    /// Added (issue 4): copies that replace a quoting flag, which callers written with
+    /// Copies that replace a quoting flag, which callers written with
     /// with-expressions ask for.
     /// </summary>
     public QualifiedName WithParentQuoted(bool parentQuoted) => new(this) { ParentQuoted = parentQuoted };

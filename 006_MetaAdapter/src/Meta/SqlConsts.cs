@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the SQL words that Trigger, Parameter and ParsingDatabase build and match
+ * The SQL words that Trigger, Parameter and ParsingDatabase build and match
  * statements with. Each constant is its own name as SQL writes it: underscores between words become
  * spaces, and a trailing underscore a trailing space.
  */

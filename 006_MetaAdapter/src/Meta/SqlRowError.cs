@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the report of a failed SQL statement that Database.FixConnection raises through
+ * The report of a failed SQL statement that Database.FixConnection raises through
  * its server: the error, the statement, the last statements the logger saw (DbLogger.PreviousEntries)
  * and the parameters. Whoever listens to Server.SqlRowError hears it.
  */

@@ -1,6 +1,6 @@
-// Added (issue 4): another accessor of the program's hidden strings (the Access and Advantage engines
+// Another accessor of the program's hidden strings (the Access and Advantage engines
 // call it). Like StringResolver it decodes nothing: it returns a placeholder made from its argument
-// alone ("#" + id, invariant culture), as PLAN.md says.
+// alone ("#" + id, invariant culture).
 using System.Globalization;
 
 namespace Meta;

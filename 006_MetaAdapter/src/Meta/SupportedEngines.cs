@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): which engines offer which connection options, as EngineTypeExtensions' sets and
+ * Which engines offer which connection options, as EngineTypeExtensions' sets and
  * the connection editors ask: SSL (the PostgreSQL family, whose settings carry PostgresSsl, and the
  * SQL Server family, with its server-certificate option), a charset of the connection's choosing
  * (the engines whose ConnInfo keeps a charset list) and a choice of authentication (the engines with

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the text pieces that AzureConnInfo builds storage addresses from (through the
+ * The text pieces that AzureConnInfo builds storage addresses from (through the
  * alias T): the path separator and the public Azure Data Lake and OneLake endpoint names.
  */
 namespace Meta.Tokens;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the target of change-data-capture events that IDatabase.GetCdcTarget hands back.
+ * The target of change-data-capture events that IDatabase.GetCdcTarget hands back.
  */
 using Util;
 

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the names that FabricSqlConnInfoValidator's messages give the settings it checks,
+ * The names that FabricSqlConnInfoValidator's messages give the settings it checks,
  * as the settings' Display attributes name them.
  */
 namespace Meta.ConnInfos;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): identifies the CockroachDB target while reusing the PostgreSQL engine's behaviour,
+ * Identifies the CockroachDB target while reusing the PostgreSQL engine's behaviour,
  * as GreenplumEngine does; CockroachServer and EngineTypeExtensions create it.
  */
 namespace Meta.Engines;

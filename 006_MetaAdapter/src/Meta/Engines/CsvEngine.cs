@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the engine of CSV files, which CsvReader types its columns with and CsvWriter
+ * The engine of CSV files, which CsvReader types its columns with and CsvWriter
  * renders values with. A CSV field holds plain text: SqlValue gives a value's invariant text (null
  * for a null value, which the writer leaves empty), with dates in ISO form and bytes in hex. As a
  * target, numbers and booleans keep their type and everything else becomes text (NTEXT), which the

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the Databricks engine that EngineTypeExtensions creates for EngineType.Databricks:
+ * The Databricks engine that EngineTypeExtensions creates for EngineType.Databricks:
  * identifiers in backticks, schemas supported, the base type mapping.
  */
 namespace Meta.Engines;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): DbCommand.ExecuteNonQuerySafeAsync (and below, IDataRecord.TryGetOrdinal and the console colour codes), which Database.ExecuteSqlSafeAsync awaits: it
+ * DbCommand.ExecuteNonQuerySafeAsync (and below, IDataRecord.TryGetOrdinal and the console colour codes), which Database.ExecuteSqlSafeAsync awaits: it
  * runs the command and reports success; a failure is left to the caller's handler, which repairs the
  * connection and turns it into a failed ResultTuple.
  */

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): IsNstDescriptor, which QualifiedName asks before it delimits a name part: a part
+ * IsNstDescriptor, which QualifiedName asks before it delimits a name part: a part
  * that starts with '$' is an engine's pseudo-column or descriptor ($IDENTITY, $ROWGUID, $node_id,
  * ...), which must stay bare.
  */

@@ -82,7 +82,7 @@ public abstract partial class Storage : IStorage, IConnValidation, IDisposable
 
   public abstract Stream GetReadStream(string fileName);
 
-  // Added (issue 4): IStorage's DirectoryCreate and GetWriteStream(string), which the storages override.
+  // IStorage's DirectoryCreate and GetWriteStream(string), which the storages override.
   public abstract Task DirectoryCreate(string subdirectory);
 
   public virtual Stream GetWriteStream(string filePath) => throw new NotSupportedException($"{StorageType} writes through SetWriteStream");

@@ -388,7 +388,7 @@ public interface IDatabase : IConnValidation, IAsyncDisposable
 
   // Properties
   public IEngine Engine { get; }
-  // Added (issue 4): the connection settings, which Database holds and IDatabaseList and the importers read.
+  // The connection settings, which Database holds and IDatabaseList and the importers read.
   ConnInfo Info { get; set; }
   public EngineType? EngineTypeIntermediate { get; set; }
   Server? ParentServer { get; }

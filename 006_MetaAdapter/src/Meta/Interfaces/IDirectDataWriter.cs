@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): a writer of one table's rows straight into a file (CSV, SIARD, DBF, ...), as
+ * A writer of one table's rows straight into a file (CSV, SIARD, DBF, ...), as
  * IDatabase.GetDirectTableWriter hands it back. Finish completes the table; DisposeAsync releases it.
  */
 namespace Meta.Interfaces;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the engine contract that BaseEngine implements and the callers reach through
+ * The engine contract that BaseEngine implements and the callers reach through
  * IDatabase.Engine: identity, delimiters, literal and identifier rules and type mapping.
  */
 using System.Collections.Frozen;

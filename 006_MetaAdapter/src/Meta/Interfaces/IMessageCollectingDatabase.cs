@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): a database that runs DDL and hands back the server's messages about the object it made, rather
+ * A database that runs DDL and hands back the server's messages about the object it made, rather
  * than throwing: OracleDatabase runs the DDL and then reads the object's compile errors.
  */
 namespace Meta.Interfaces;

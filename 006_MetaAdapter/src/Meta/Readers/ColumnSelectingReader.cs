@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): a reader over another reader that shows only the named columns, in the order
+ * A reader over another reader that shows only the named columns, in the order
  * given; names match case-insensitively. Original is the reader underneath.
  */
 using System.Data;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the message texts the connection validators report with, in FluentValidation's
+ * The message texts the connection validators report with, in FluentValidation's
  * placeholder form.
  */
 namespace Meta.Validators;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): what IDatabase.NewBulkLoader hands back and the loader drives: it streams the rows
+ * What IDatabase.NewBulkLoader hands back and the loader drives: it streams the rows
  * of a reader into the target table named in BulkLoaderSettings.
  */
 using System.Data;

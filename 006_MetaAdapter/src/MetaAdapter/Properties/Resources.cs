@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the schema texts that the SIARD writers put into an archive, which no file of the
+ * The schema texts that the SIARD writers put into an archive, which no file of the
  * first commit holds. SiardDb and SiardDb20 become header/database.xsd: a schema of the metadata
  * root that admits the elements SiardDatabaseWriter writes. ComposedTableSchema(21) become each
  * table's .xsd: a schema of the table's rows whose appinfo carries the meta table element with its

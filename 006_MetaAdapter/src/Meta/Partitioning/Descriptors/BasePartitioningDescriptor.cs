@@ -28,7 +28,7 @@ namespace Meta.Partitioning.Descriptors
             set => _columnNames = value;
         }
 
-        /// <summary>Added (issue 4): the single column a descriptor partitions on, as Partitioning.Clone reads it.</summary>
+        /// <summary>The single column a descriptor partitions on, as Partitioning.Clone reads it.</summary>
         public string? ColumnName => _columnNames?.FirstOrDefault();
 
         public bool IsRight

@@ -386,7 +386,7 @@ public partial class ValueGenerator
     /// <summary>
     /// Same range as GetRandValue_TIMESPAN, but it never uses the row index.
     /// </summary>
-    // Added (issue 4): a hierarchy id in its text form, one node per row: /1/, /2/, ...
+    // A hierarchy id in its text form, one node per row: /1/, /2/, ...
     private static string GetRandValue_HIERARCHYID(int? index) => $"/{(index ?? 0) + 1}/";
 
     private static TimeSpan GetRandValue_INTERVAL()

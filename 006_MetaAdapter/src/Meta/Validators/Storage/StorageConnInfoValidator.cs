@@ -20,7 +20,7 @@ namespace Meta.Validators.Storage
         /// type defaults to Unknown, so the staging-folder rule applies unless a caller names CSV
         /// or Parquet.
         /// </summary>
-        // Added (issue 4): the shared validator for storages of no particular engine, which Storage uses.
+        // The shared validator for storages of no particular engine, which Storage uses.
         public static StorageConnInfoValidator Validator { get; } = new();
 
         public StorageConnInfoValidator(EngineType type = EngineType.Unknown)

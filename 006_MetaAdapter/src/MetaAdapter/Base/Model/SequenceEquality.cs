@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): element-wise equality of two sequences that may be null, which TableModel compares
+ * Element-wise equality of two sequences that may be null, which TableModel compares
  * its column lists with: two nulls are equal, a null and a sequence are not.
  */
 namespace MetaAdapter.Base.Model;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the labels of the kinds of data that ValueTransformer's truncation warning names.
+ * The labels of the kinds of data that ValueTransformer's truncation warning names.
  */
 namespace MetaAdapter.Base.Readers;
 

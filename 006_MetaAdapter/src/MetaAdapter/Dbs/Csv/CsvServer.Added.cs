@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the constructor CsvDatabase calls: a CSV server for the settings, whose one
+ * The constructor CsvDatabase calls: a CSV server for the settings, whose one
  * connection (a CsvConn) is made when first asked for.
  */
 using Meta;

@@ -8,7 +8,7 @@ namespace MetaAdapter.Dbs.Excel;
 
 public class ExcelServer : Server
 {
-	// Added (issue 5): the constructor ExcelDatabase calls; the connection is made when first asked for.
+	// The constructor ExcelDatabase calls; the connection is made when first asked for.
 	public ExcelServer(ConnInfo info) : base(new ExcelEngine()) => _connectionLazy = new Lazy<Conn>(() => new ExcelConn(info));
 
 	// Deferred loading of connection.

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the FileMaker table that FileMakerDatabase.NewTable builds; its columns are
+ * The FileMaker table that FileMakerDatabase.NewTable builds; its columns are
  * FileMakerColumn objects.
  */
 using Meta;

@@ -10,7 +10,7 @@ namespace MetaAdapter.Dbs.Firebird;
 
 public class FirebirdServer : Server
 {
-	// Added (issue 5): the constructor FirebirdDatabase calls; the connection is made when first asked for.
+	// The constructor FirebirdDatabase calls; the connection is made when first asked for.
 	public FirebirdServer(ConnInfo info) : base(new FirebirdEngine()) => _connectionLazy = new Lazy<Conn>(() => new FirebirdConn(info));
 
 	Conn _connection = null;

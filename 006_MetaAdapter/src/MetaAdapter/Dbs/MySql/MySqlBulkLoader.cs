@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): streams the rows of a reader into one MySQL/MariaDB table with MySqlConnector's
+ * Streams the rows of a reader into one MySQL/MariaDB table with MySqlConnector's
  * bulk copy (LOAD DATA LOCAL INFILE), on the database's own connection and transaction. Source
  * column i goes to target column i (the bulk copy quotes the names itself); the callback hears the running row count every NotifyAfter rows.
  */

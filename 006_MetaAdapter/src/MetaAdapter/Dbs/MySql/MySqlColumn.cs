@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): a MySQL column, written in DDL as name, type (an ENUM or SET with its values),
+ * A MySQL column, written in DDL as name, type (an ENUM or SET with its values),
  * collation, NOT NULL, AUTO_INCREMENT and default, in that order.
  */
 using System.Text;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): one MySqlConnector connection whose connection string is built from the stored
+ * One MySqlConnector connection whose connection string is built from the stored
  * ConnInfo, through an SSH tunnel when one is set. Local infile is allowed, because the bulk loader
  * streams rows with LOAD DATA LOCAL INFILE, and zero dates are kept for GetValueSource to map.
  */

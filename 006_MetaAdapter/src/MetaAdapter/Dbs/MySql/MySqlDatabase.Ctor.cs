@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the constructor that MySqlDatabase.Creator, GetDatabase and MariaDbDatabase call:
+ * The constructor that MySqlDatabase.Creator, GetDatabase and MariaDbDatabase call:
  * the database named in the settings, on the given server or else a new MySqlServer.
  */
 using Meta;

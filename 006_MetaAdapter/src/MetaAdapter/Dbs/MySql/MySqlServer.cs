@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the MySQL server that MySqlDatabase and MariaDbServer stand on: it pairs the engine
+ * The MySQL server that MySqlDatabase and MariaDbServer stand on: it pairs the engine
  * with one MySqlConn built from the connection settings.
  */
 using Meta;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the MySQL table model, whose added columns are MySqlColumn objects.
+ * The MySQL table model, whose added columns are MySqlColumn objects.
  */
 using Meta;
 using Meta.Model;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the catalog names that NetezzaDatabase's queries are built from, which no file
+ * The catalog names that NetezzaDatabase's queries are built from, which no file
  * held: the database, schema and object-name columns of Netezza's system views, the views and the
  * key-data function the queries read, and the column aliases of the distribution query. They
  * follow the vendor's documented system views; with no Netezza server on this machine they are

@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the server NexusDbDatabase makes from the connection settings: the NexusDb engine and
+ * The server NexusDbDatabase makes from the connection settings: the NexusDb engine and
  * one NexusDbConn, made when first asked for.
  */
 using Meta;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the server NuoDbDatabase makes from the connection settings: the NuoDB engine and
+ * The server NuoDbDatabase makes from the connection settings: the NuoDB engine and
  * one NuoDbConn, made when first asked for; it also builds the client's connection string.
  */
 using System.Data.Common;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): ODBC driver names that OdbcDatabase tells engines apart by (OdbcConnection.Driver
+ * ODBC driver names that OdbcDatabase tells engines apart by (OdbcConnection.Driver
  * gives the driver's file name): the IBM Informix client driver.
  */
 namespace MetaAdapter.Dbs.Odbc;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the ODBC server that OdbcDatabase and the ODBC-based engines (Netezza, FileMaker,
+ * The ODBC server that OdbcDatabase and the ODBC-based engines (Netezza, FileMaker,
  * VerticaOdbc, ...) stand on: it pairs the engine with one OdbcConn built from the settings.
  */
 using Meta;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the server ParadoxDatabase makes from the connection settings: the Paradox engine and
+ * The server ParadoxDatabase makes from the connection settings: the Paradox engine and
  * one ParadoxConn, made when first asked for.
  */
 using Meta;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the server PervasiveDatabase makes from the connection settings: the Pervasive engine and
+ * The server PervasiveDatabase makes from the connection settings: the Pervasive engine and
  * one PervasiveConn, made when first asked for.
  */
 using Meta;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the members PostgresDatabase calls that no file held: the constructor its public
+ * The members PostgresDatabase calls that no file held: the constructor its public
  * constructor chains to (database name and server) and the table filter of its catalog queries.
  */
 using Meta;

@@ -150,7 +150,7 @@ public partial class PostgresDatabase : ParsingDatabase, IDatabaseList, IDatabas
 	/// </summary>
 	private readonly string tablesFilter;
 
-	// Added (issue 4): the Postgres section of the connection settings, which the constructor keeps.
+	// The Postgres section of the connection settings, which the constructor keeps.
 	private readonly Meta.Databases.Postgres.PostgresConnInfo dbInfo;
 
 	/// <summary>

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the PostgreSQL server that PostgresDatabase and GreenplumServer stand on: it pairs
+ * The PostgreSQL server that PostgresDatabase and GreenplumServer stand on: it pairs
  * the engine with one PostgresConn built from the connection settings.
  */
 using Meta;

@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the ODBC server that ProgressDatabase builds: the Progress engine with a
+ * The ODBC server that ProgressDatabase builds: the Progress engine with a
  * ProgressConn, as FileMakerServer does for FileMaker.
  */
 using Meta;

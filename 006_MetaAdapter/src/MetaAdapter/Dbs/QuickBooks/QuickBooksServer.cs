@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the ODBC server that QuickBooksDatabase builds: the QuickBooks engine with a
+ * The ODBC server that QuickBooksDatabase builds: the QuickBooks engine with a
  * QuickBooksConn, as FileMakerServer does for FileMaker.
  */
 using Meta;

@@ -91,7 +91,7 @@ public class SiardDatabase(SiardServer parentServer, string name) : Meta.Databas
     //  For XML documents it is possible that the encoding is not explicitly indicated, for example in an XML declaration. However Unicode indicates that when a BOM is given and no encoding indicated then the encoding of the BOM applies, i.e. options UTF-8 or UTF-16.
     public static Encoding TextEncoding => Encoding.UTF8;
 
-    /// <summary>Added (issue 5): the SIARD type of a column whose lob files hold raw bytes (SiardColumnXml).</summary>
+    /// <summary>The SIARD type of a column whose lob files hold raw bytes (SiardColumnXml).</summary>
     public const string BlobXmlDataType = "binary large object";
 
     /// <summary>
@@ -383,7 +383,7 @@ public class SiardDatabase(SiardServer parentServer, string name) : Meta.Databas
 
     #endregion
 
-    // Added (issue 5): a SIARD archive runs no SQL, so it hands out no ADO.NET commands, as the other
+    // A SIARD archive runs no SQL, so it hands out no ADO.NET commands, as the other
     // file engines (BaseFileDatabase) do.
     public override DbDataAdapter GetAdapter(string sql) => throw new NotSupportedException();
     public override DbCommandBuilder GetCommandBuilder(DbDataAdapter adapter) => throw new NotSupportedException();

@@ -11,7 +11,7 @@ namespace MetaAdapter.Dbs.SqlServerCe;
 
 public class SqlCeServer : Server
 {
-    // Added (issue 5): the constructor SqlCeDatabase calls; the connection is made when first asked for.
+    // The constructor SqlCeDatabase calls; the connection is made when first asked for.
     public SqlCeServer(ConnInfo info) : base(new SqlCeEngine()) => _connectionLazy = new Lazy<Conn>(() => new SqlCeConn(info));
 
     public override Conn Connection => _connectionLazy.Value;

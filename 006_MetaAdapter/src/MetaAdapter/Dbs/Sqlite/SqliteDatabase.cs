@@ -1,5 +1,5 @@
 /*
- * Added (issue 4): the SQLite adapter that 003's LogDatabase and Creator.NewDatabase(EngineType.SQLite)
+ * The SQLite adapter that 003's LogDatabase and Creator.NewDatabase(EngineType.SQLite)
  * create. The database is the file that ConnInfo.Database names. Tables and views come from
  * sqlite_master; columns, indexes and foreign keys from the table_info, index_list, index_info and
  * foreign_key_list pragmas. Rows are loaded with multi-row INSERT statements; Microsoft.Data.Sqlite

@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the scanner that SqliteParser stands on, which no file held. GetAllTokens splits
+ * The scanner that SqliteParser stands on, which no file held. GetAllTokens splits
  * the text of a SqliteTextReader into tokens with SqliteTokenId kinds and their offsets (end
  * exclusive, as SqliteParser slices them), leaving out whitespace and comments, and ends the array
  * with a DocumentEndx token, which the parser's IsAtEnd takes for the end. A word is a keyword when

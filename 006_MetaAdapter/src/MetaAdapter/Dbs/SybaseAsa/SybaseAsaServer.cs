@@ -10,7 +10,7 @@ namespace MetaAdapter.Dbs.SybaseAsa;
 
 public partial class SybaseAsaServer : Server
 {
-    // Added (issue 5): the constructor SybaseAsaDatabase calls; Name reads the settings it was made
+    // The constructor SybaseAsaDatabase calls; Name reads the settings it was made
     // from (ServerConn), and the connection is made when first asked for.
     public SybaseAsaServer(ConnInfo info) : base(new SybaseAsaEngine())
     {

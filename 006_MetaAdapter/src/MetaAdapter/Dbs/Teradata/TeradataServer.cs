@@ -9,7 +9,7 @@ namespace MetaAdapter.Dbs.Teradata;
 
 public class TeradataServer : Server
 {
-    // Added (issue 5): the constructor TeradataDatabase calls; the connection is made when first asked for.
+    // The constructor TeradataDatabase calls; the connection is made when first asked for.
     public TeradataServer(ConnInfo info) : base(new TeradataEngine()) => _connectionLazy = new Lazy<Conn>(() => new TeradataConn(info));
 
     public override Conn Connection => _connectionLazy.Value;

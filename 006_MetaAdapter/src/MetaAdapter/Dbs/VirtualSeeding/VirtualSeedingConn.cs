@@ -13,7 +13,7 @@ public class VirtualSeedingConn : Conn
         ConnectionInfo = info;
     }
 
-    // Added (issue 4): Conn's hooks; like the other in-process engines there is no connection string or SQL.
+    // Conn's hooks; like the other in-process engines there is no connection string or SQL.
     protected override string BuildConnectionString() => throw new NotSupportedException();
 
     public override IDataReader DataReader(string sql) => throw new NotSupportedException();

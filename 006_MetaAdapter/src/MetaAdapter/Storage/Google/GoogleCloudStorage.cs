@@ -37,7 +37,7 @@ public partial class GoogleCloudStorage
 
 	private readonly string _storageName;
 	private readonly string _bucketName;
-	// Added (issue 5): the settings the constructor keeps for making the client.
+	// The settings the constructor keeps for making the client.
 	private readonly GoogleCloudStorageConnInfo _googleCloudStorageConnInfo;
 	/// <summary>
 	/// Number of GetClient callers sharing this instance; changed only while _semaphore is held.
@@ -275,7 +275,7 @@ public partial class GoogleCloudStorage
 	/// </summary>
 	private string GetFileName(string fileName) => _storageName + fileName;
 
-	// Added (issue 5): a bucket has no folders to make; the object-name prefix of the subdirectory is
+	// A bucket has no folders to make; the object-name prefix of the subdirectory is
 	// fixed when the instance is made, as the cache keys instances by it.
 	public override void SetupDirectory(string? subDirectory = null) { }
 

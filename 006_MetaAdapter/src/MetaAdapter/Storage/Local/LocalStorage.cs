@@ -69,7 +69,7 @@ public class LocalStorage : Meta.FileStorage.Storage
     }
 
 
-    // Added (issue 4): IStorage.DirectoryCreate for a local folder under the storage path.
+    // IStorage.DirectoryCreate for a local folder under the storage path.
     public override Task DirectoryCreate(string subdirectory)
     {
         Directory.CreateDirectory(FileGetFullPath(subdirectory));

@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the header at the start of an ADT table's .adm memo file, of which AdtMemo needs
+ * The header at the start of an ADT table's .adm memo file, of which AdtMemo needs
  * only the block size. It is read as laid out in the FPT memo header the format derives from: the
  * next free block in bytes 0-3 and the block size in bytes 6-7, big-endian.
  */

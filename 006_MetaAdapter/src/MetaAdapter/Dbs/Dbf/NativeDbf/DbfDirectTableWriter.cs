@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the direct writer that DbfDatabase hands out, which no file held. It creates
+ * The direct writer that DbfDatabase hands out, which no file held. It creates
  * <folder>/<table>.dbf in the connection's dBase version (a dBase 3 table with memo fields takes
  * the memo variant), lays the header out from the loader columns (DbfHeader.Initialize), writes
  * each row through DbfRecord.Write and the memo companion through DbfMemo, and on Finish writes

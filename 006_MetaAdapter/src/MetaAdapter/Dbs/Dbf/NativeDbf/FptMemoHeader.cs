@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the 512-byte header of a FoxPro FPT memo file, as DbfMemo reads and writes it:
+ * The 512-byte header of a FoxPro FPT memo file, as DbfMemo reads and writes it:
  * the next free block (big-endian, bytes 0-3) and the block size (big-endian, bytes 6-7); the rest
  * stays zero.
  */

@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): writes one table's rows as a JSON array, one object a line keyed by column name,
+ * Writes one table's rows as a JSON array, one object a line keyed by column name,
  * into a file of the storage, as JsonDatabase hands it out for direct loads; JsonReader reads the
  * file as one document, a root array giving one record an element. GetFileName is where the file
  * goes, which JsonDatabase also reports as the table's path.

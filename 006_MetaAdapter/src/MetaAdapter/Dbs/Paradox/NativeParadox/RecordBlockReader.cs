@@ -1,10 +1,10 @@
 /*
- * Added (issue 5): hands ParadoxRecord a Paradox table's records one at a time from its data
+ * Hands ParadoxRecord a Paradox table's records one at a time from its data
  * blocks, which follow the header in the file. Each block is blockSize bytes: a 6-byte header (next
  * block, previous block, offset of the last record in the block) and then the records; a negative
  * last-record offset marks an empty block. Blocks are taken in file order. The record size is the
  * header's first word (ParadoxFileHeader.fieldCount). An encrypted table's blocks are decoded through
- * BlockScrambler, whose stand-in refuses them (issue 21).
+ * BlockScrambler, whose stand-in refuses them.
  */
 using System.IO;
 

@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the element and attribute names of SIARD's metadata.xml and table XML that
+ * The element and attribute names of SIARD's metadata.xml and table XML that
  * SiardTableReader looks up; they are the names SiardDatabaseWriter and SiardTableWriter write.
  * NotNull names the nullable element, so its text is the inverse of NotNull.
  */

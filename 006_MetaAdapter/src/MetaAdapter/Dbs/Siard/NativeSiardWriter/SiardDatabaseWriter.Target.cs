@@ -1,5 +1,5 @@
 /*
- * Added (issue 5): the archive that SiardDatabaseWriter fills, which its constructor sets.
+ * The archive that SiardDatabaseWriter fills, which its constructor sets.
  */
 namespace MetaAdapter.Dbs.Siard.NativeSiardWriter;
 
