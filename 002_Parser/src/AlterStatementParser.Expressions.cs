@@ -1,5 +1,5 @@
 /*
- * The operand of the SQL Server expression parser (ParseExpression(int) in AlterStatementParser.10.cs)
+ * The operand of the SQL Server expression parser (ParseExpression(int) in AlterStatementParser.ExpressionPrecedence.cs)
  * for what its literal-and-name primary (ParsePrimaryExpression) does not read: column references
  * (a, t.a, s.t.a, t.*), calls (f(x), dbo.f(x), COUNT(*), COALESCE(a, b), with an OVER clause), the built-in calls
  * this class parses by keyword (ParseFunctionCall(out TypedNodeBase): CAST, CONVERT, LEFT, RIGHT,

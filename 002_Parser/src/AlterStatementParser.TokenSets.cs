@@ -12,7 +12,7 @@ internal sealed partial class AlterStatementParser
 {
     /// <summary>
     /// The words that start a statement in this class, as its IsStatementStart lists them
-    /// (AlterStatementParser.20.cs): the statement keywords, END, GO, TRAN/TRANSACTION, TRY and
+    /// (AlterStatementParser.ObjectKindPredicates.cs): the statement keywords, END, GO, TRAN/TRANSACTION, TRY and
     /// ATOMIC after BEGIN, a label, a parenthesized query and an empty statement.
     /// </summary>
     private new static readonly byte[] StatementStartTokens = TokenSet(

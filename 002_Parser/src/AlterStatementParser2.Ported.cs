@@ -32,7 +32,7 @@ internal partial class AlterStatementParser2
         return true;
     }
 
-    // ported from AlterStatementParser3 (AlterStatementParser3.7.cs)
+    // ported from AlterStatementParser3 (AlterStatementParser3.CreateSecurity.cs)
 	/// <summary>
 	/// Skips the leading token and reads the user name. The source clause is entered only when the
 	/// lookahead is in CreateUserSourceStartSet or is an identifier, so a bare name or a name followed
@@ -150,7 +150,7 @@ internal partial class AlterStatementParser2
 		return true;
 	}
 
-    // ported from AlterStatementParser3 (AlterStatementParser3.7.cs)
+    // ported from AlterStatementParser3 (AlterStatementParser3.CreateSecurity.cs)
 	/// <summary>
 	/// No leading token is skipped: INSENSITIVE and SCROLL may come first, then CURSOR is required,
 	/// then the cursor options, FOR and the query.
@@ -318,7 +318,7 @@ internal partial class AlterStatementParser2
 		return true;
 	}
 
-    // ported from AlterStatementParser3 (AlterStatementParser3.7.cs)
+    // ported from AlterStatementParser3 (AlterStatementParser3.CreateSecurity.cs)
 	/// <summary>
 	/// Skips the leading token, then reads two multipart names joined by FOR. For example, "x a.b
 	/// FOR c.d.e" stores a.b as SynonymName and c.d.e as TargetName.
@@ -341,7 +341,7 @@ internal partial class AlterStatementParser2
 		return true;
 	}
 
-    // ported from AlterStatementParser3 (AlterStatementParser3.7.cs)
+    // ported from AlterStatementParser3 (AlterStatementParser3.CreateSecurity.cs)
 	/// <summary>
 	/// Every option is a keyword, then "=", then a value. The option type is set before "=" is
 	/// checked, so a node from a failed parse still carries its type.

@@ -1,6 +1,6 @@
 /*
  * MERGE and the DECLARE variable item of the Sybase parser, ported from the SQL Server parser
- * (Semantic.Statements.cs, AlterStatementParser.15.cs) and adapted to this class's own readers:
+ * (Semantic.Statements.cs, AlterStatementParser.SelectList.cs) and adapted to this class's own readers:
  * ParseMultipartName for names, ParseBooleanExpression for conditions and values,
  * ParseWithNameList for table hints, ParseIntoTargetList for OUTPUT and TryParseDataType for
  * types. The parts go into the slots the base printer and the binders read.

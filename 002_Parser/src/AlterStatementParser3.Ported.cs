@@ -184,7 +184,7 @@ internal sealed partial class AlterStatementParser3
         return true;
     }
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Reads one or more select elements separated by commas. The list ends at the first token that
   /// is not a comma, so FROM or any other following keyword is left for the caller.
@@ -206,7 +206,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   private bool ParseSelectColumnExpression(out AssignmentNode2 ast) {
     ast = new AssignmentNode2(LookAheadToken.TextRange);
     // Once AheadIsNamedArgument holds, the element must start with an identifier or a string
@@ -348,7 +348,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Reads one sequence option. The item kind records which clause was seen, and the value goes to
   /// a property chosen per clause: START WITH to Increment, RESTART WITH to CacheSize, INCREMENT BY
@@ -459,7 +459,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Reads one index option in the form NAME = value. Five options take ON or OFF through
   /// ParseOnOffOption, each stored in its own slot: ALLOW_ROW_LOCKS in SecondOption,
@@ -550,7 +550,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Skips the leading keyword unchecked, then requires a second token listed in
   /// CursorOptionTokens; that token is consumed but not stored. An optional name may follow: an
@@ -586,7 +586,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser (AlterStatementParser.12.cs)
+    // ported from AlterStatementParser (AlterStatementParser.GroupByAndInsert.cs)
     /// <summary>
     /// Consumes any next token as a SimpleName carrying its text and range. It never fails, so the
     /// kind check belongs to the caller.
@@ -890,7 +890,7 @@ internal sealed partial class AlterStatementParser3
 
 
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Skips the CASE keyword unchecked and reads the searched form: at least one WHEN ... THEN pair,
   /// an optional ELSE and the closing END. Conditions go to Items and results go to OtherItems, so
@@ -947,7 +947,7 @@ internal sealed partial class AlterStatementParser3
   }
 
 
-    // ported from AlterStatementParser (AlterStatementParser.14.cs)
+    // ported from AlterStatementParser (AlterStatementParser.QueryHints.cs)
     private bool ParseTokenWithOptionalValue(out PrintStatement result)
     {
         var token = LookAheadToken;

@@ -1,5 +1,5 @@
 /*
- * One option of a CREATE DATABASE statement (AThydra1StatementImpl.Hints, AlterStatementParser.5.cs ParseDatabaseOption).
+ * One option of a CREATE DATABASE statement (AThydra1StatementImpl.Hints, AlterStatementParser.CreateObjects.cs ParseDatabaseOption).
  */
 using Parser.Base;
 

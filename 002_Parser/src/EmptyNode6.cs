@@ -1,6 +1,6 @@
 /*
  * One WITH option of the statement that PairedListNode holds (ExtraAstNodes8.cs Items; filled by
- * ParsePageCheckOption in AlterStatementParser.8.cs, which is not written yet).
+ * ParsePageCheckOption in AlterStatementParser.DbccCommands.cs, which is not written yet).
  */
 using Parser.Base;
 

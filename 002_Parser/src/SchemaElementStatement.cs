@@ -1,5 +1,5 @@
 /*
- * One statement nested in a CREATE SCHEMA (GenericNodes.cs Hints, AlterStatementParser3.6.cs ParseSchemaElementStatement).
+ * One statement nested in a CREATE SCHEMA (GenericNodes.cs Hints, AlterStatementParser3.CreateObjects.cs ParseSchemaElementStatement).
  */
 using Parser.Base;
 

@@ -1,7 +1,7 @@
 /*
  * One option of an ADD SENSITIVITY CLASSIFICATION statement: the option kind, the rank kind for
  * RANK = NONE/LOW/MEDIUM/HIGH/CRITICAL, and the value expression that the parsers store in the
- * child the option names (ParseSensitivityOption in AlterStatementParser.15.cs and .bea.cs).
+ * child the option names (ParseSensitivityOption in AlterStatementParser.SelectList.cs and .bea.cs).
  */
 using Parser.Base;
 using Parser.TSQL.Base;

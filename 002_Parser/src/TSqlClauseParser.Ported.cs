@@ -15,7 +15,7 @@ internal sealed partial class TSqlClauseParser
     private static readonly byte[] RejectOptionTokens = TokenSet(
         TokenId.Reject_Type, TokenId.Reject_Value, TokenId.Reject_Sample_Value, TokenId.Rejected_Row_Location);
 
-    // from AlterStatementParser (AlterStatementParser.15.cs, ParseWindowFrame)
+    // from AlterStatementParser (AlterStatementParser.SelectList.cs, ParseWindowFrame)
   /// <summary>
   /// Reads the ROWS or RANGE keyword and records which one it was, then hands the bounds to
   /// ParseWindowFrameExtent, whose result becomes BoundValue. Any other leading token fails without
@@ -43,7 +43,7 @@ internal sealed partial class TSqlClauseParser
     return true;
   }
 
-    // from AlterStatementParser (AlterStatementParser.15.cs)
+    // from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Dispatches on the lookahead keyword without consuming it, which leaves the keyword for the
   /// chosen sub-parser. Each function kind stores its result in a different property: DataType for
@@ -81,7 +81,7 @@ internal sealed partial class TSqlClauseParser
     return true;
   }
 
-    // from AlterStatementParser (AlterStatementParser.15.cs)
+    // from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Reads a column name, a data type, an optional COLLATE name and an optional trailing
   /// expression. The name lands in FirstOperand, the type in Separator, the collation in
@@ -118,7 +118,7 @@ internal sealed partial class TSqlClauseParser
     return true;
   }
 
-    // from AlterStatementParser (AlterStatementParser.11.cs)
+    // from AlterStatementParser (AlterStatementParser.ForClauseAndFullText.cs)
     /// <summary>
     /// Reads a column name, a data type, an optional COLLATE name and an optional NULL or NOT NULL
     /// marker, in that fixed order. It returns false on the first missing part. The node is already
@@ -195,7 +195,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser (AlterStatementParser.15.cs)
+    // from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Reads one index option in the form NAME = value. Five options take ON or OFF through
   /// ParseOnOffOption, each stored in its own slot: ALLOW_ROW_LOCKS in SecondOption,
@@ -286,7 +286,7 @@ internal sealed partial class TSqlClauseParser
     return true;
   }
 
-    // from AlterStatementParser (AlterStatementParser.11.cs)
+    // from AlterStatementParser (AlterStatementParser.ForClauseAndFullText.cs)
     /// <summary>
     /// Skips the function keyword, then reads "( columns , expression [, LANGUAGE expression] )".
     /// Columns are a parenthesised list of multi-part names, a single name, or '*', and
@@ -408,7 +408,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser (AlterStatementParser.11.cs)
+    // from AlterStatementParser (AlterStatementParser.ForClauseAndFullText.cs)
     /// <summary>
     /// Skips the function keyword, then reads "( table , columns , source key [, LANGUAGE
     /// expression [, expression] | , expression] )". Columns are parsed with ParseSelectElement,
@@ -564,7 +564,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser (AlterStatementParser.11.cs)
+    // from AlterStatementParser (AlterStatementParser.ForClauseAndFullText.cs)
     /// <summary>
     /// Parses CONTAINSTABLE or FREETEXTTABLE as "( table , columns , search condition [, LANGUAGE
     /// expression] [, expression] )" followed by an optional alias. The function kind is set first.
@@ -732,7 +732,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser (AlterStatementParser.15.cs)
+    // from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Parses a rowset function, then an optional alias, then an optional parenthesised column-alias
   /// list that is looked for only when an alias is present. For OPENQUERY(...) AS q (c1, c2) the
@@ -789,7 +789,7 @@ internal sealed partial class TSqlClauseParser
     return true;
   }
 
-    // from AlterStatementParser (AlterStatementParser.11.cs)
+    // from AlterStatementParser (AlterStatementParser.ForClauseAndFullText.cs)
     /// <summary>
     /// Skips the current token, then reads "( option [, option]... )". At least one option is
     /// required, so "()" fails on the first ParseExternalTableOption call.
@@ -841,7 +841,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser (AlterStatementParser.11.cs)
+    // from AlterStatementParser (AlterStatementParser.ForClauseAndFullText.cs)
     /// <summary>
     /// Reads one option inside an external table's option list. DATA_SOURCE and FILE_FORMAT take "=
     /// identifier" and LOCATION takes "= string literal". Any token marked in RejectOptionTokens
@@ -958,7 +958,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser (AlterStatementParser.11.cs)
+    // from AlterStatementParser (AlterStatementParser.ForClauseAndFullText.cs)
     /// <summary>
     /// Reads one "keyword = value" reject setting. REJECT_TYPE accepts only PERCENTAGE or VALUE,
     /// REJECT_VALUE and REJECT_SAMPLE_VALUE take a full expression via ParseOrExpression, and
@@ -1139,7 +1139,7 @@ internal sealed partial class TSqlClauseParser
     /// <summary>TRAN and TRANSACTION (the SQL Server parser's CursorOptionTokens).</summary>
     private static readonly byte[] TransactionWordTokens = TokenSet(TokenId.Tran, TokenId.Transaction);
 
-    // from AlterStatementParser (AlterStatementParser.15.cs, ParseCursorOption): SAVE TRAN[SACTION] [name | @variable]
+    // from AlterStatementParser (AlterStatementParser.SelectList.cs, ParseCursorOption): SAVE TRAN[SACTION] [name | @variable]
   /// <summary>
   /// Skips the leading keyword unchecked, then requires a second token listed in
   /// TransactionWordTokens; that token is consumed but not stored. An optional name may follow: an
@@ -1204,7 +1204,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser (AlterStatementParser.11.cs, ParseParenthesizedArgument), over this class's
+    // from AlterStatementParser (AlterStatementParser.ForClauseAndFullText.cs, ParseParenthesizedArgument), over this class's
     // ParseWindowSpecification: FIRST_VALUE ( [expression] ) OVER ( ... )
     /// <summary>
     /// Skips the function name, then reads "( [expression] )" and the OVER clause, which is
@@ -1230,7 +1230,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser (AlterStatementParser.14.cs, TransactionStatement): ROLLBACK [TRAN[SACTION] [name | @variable]]
+    // from AlterStatementParser (AlterStatementParser.QueryHints.cs, TransactionStatement): ROLLBACK [TRAN[SACTION] [name | @variable]]
     /// <summary>
     /// Skips the leading keyword unchecked, then an optional TRAN or TRANSACTION; a name or variable
     /// (the SQL Server parser's NameStartBitmap) is read only after that word, and not when it is a
@@ -1254,7 +1254,7 @@ internal sealed partial class TSqlClauseParser
         return true;
     }
 
-    // from AlterStatementParser (AlterStatementParser.15.cs, ParsePivotClause): ROLLUP ( element, ... )
+    // from AlterStatementParser (AlterStatementParser.SelectList.cs, ParsePivotClause): ROLLUP ( element, ... )
   /// <summary>
   /// Skips the lookahead token without checking it, so the caller must already have matched the
   /// keyword. It then reads a parenthesised list of one or more column references into Items, with
