@@ -4,7 +4,8 @@
  * range and consumes tokens with Advance or TryConsumeToken. It returns false as soon as a
  * required token or sub-part is missing, and on success sets EndOffset from the last consumed
  * token. Many methods call Advance first without checking, so callers must already stand on the
- * right keyword. Lookup tables indexed by token id (baik, bahs, bajd and others) decide which
+ * right keyword. Lookup tables indexed by token id (StatisticsOptionStartTokens,
+ * SymmetricKeyOptionTokens, TableConstraintStartTokens and others) decide which
  * tokens may start a list item or branch. On failure the out node is still assigned, only partly
  * filled.
  */
@@ -192,13 +193,13 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         if (GetLookAheadTokenKind() == TokenId.With)
         {
             Advance();
-            // After WITH one option read by sgs is required; more are read while baik has a
+            // After WITH one option read by ParseStatisticsOption is required; more are read while StatisticsOptionStartTokens has a
             // nonzero entry for the lookahead token's id. The comma between options is optional,
             // so both "WITH a, b" and "WITH a b" pass, but once a comma is consumed another option
             // must follow.
             if (!ParseStatisticsOption(out StatisticsNode opt)) return false;
             item.Indexes.Add(opt);
-            while (baik[(int)LookAheadToken.Id] != 0)
+            while (StatisticsOptionStartTokens[(int)LookAheadToken.Id] != 0)
             {
                 if (GetLookAheadTokenKind() == TokenId.Comma)
                     Advance();
@@ -250,10 +251,10 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             if (!ParseIdentifier2(out var provider)) return false;
             item.Tail = provider;
         }
-        // WITH is required; options are parsed only when bahs has a nonzero entry for the token
+        // WITH is required; options are parsed only when SymmetricKeyOptionTokens has a nonzero entry for the token
         // after it, otherwise the method ends right after WITH.
         if (!TryConsumeToken(TokenId.With)) return false;
-        if (bahs[(int)LookAheadToken.Id] != 0)
+        if (SymmetricKeyOptionTokens[(int)LookAheadToken.Id] != 0)
         {
             if (!ParseSymmetricKeyOption(out var option)) return false;
             item.WhenClauses.Add(option);
@@ -312,7 +313,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     {
         item = new ColumnDefinitionNode4(this.LookAheadToken.TextRange);
         // The tests run in a fixed order and the first match wins: INDEX, a token with a nonzero
-        // bajd entry, AheadIsSpecialSuffix, PERIOD, and the plain identifier test last, so a token
+        // TableConstraintStartTokens entry, AheadIsSpecialSuffix, PERIOD, and the plain identifier test last, so a token
         // passing an earlier test never reaches the column-definition branch.
         if (GetLookAheadTokenKind() == TokenId.Index)
         {
@@ -323,7 +324,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             item.Name = idx;
             item.SetItemType(TableItemType.Index);
         }
-        else if (bajd[(int)LookAheadToken.Id] != 0)
+        else if (TableConstraintStartTokens[(int)LookAheadToken.Id] != 0)
         {
             if (!ParseTableConstraint(out OptionedNode cst)) return false;
             item.Options = cst;
@@ -369,7 +370,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             item.Name = idx;
             item.SetItemType(TableItemType.Index);
         }
-        else if (bajd[(int)LookAheadToken.Id] != 0)
+        else if (TableConstraintStartTokens[(int)LookAheadToken.Id] != 0)
         {
             if (!ParseTableConstraint(out OptionedNode cst)) return false;
             item.Options = cst;
@@ -393,24 +394,24 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         Advance();
         if (!ParseIdentifier2(out var tr_name)) return false;
         item.Name = tr_name;
-        // The whole source clause is optional: when bakw has no nonzero entry for the lookahead
+        // The whole source clause is optional: when UserSourceKindSet has no nonzero entry for the lookahead
         // and no identifier follows, parsing goes straight to WITH without SetUserTypeKind being
-        // called. If bakw accepts a token that matches none of the branches below, the statement
+        // called. If UserSourceKindSet accepts a token that matches none of the branches below, the statement
         // fails.
-        if (bakw[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
+        if (UserSourceKindSet[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
         {
             var id = GetLookAheadTokenKind();
             if (id is TokenId.For or TokenId.From)
             {
-                // FOR or FROM must also have a nonzero bakv entry, otherwise the statement fails.
-                if (bakv[(int)LookAheadToken.Id] != 0)
+                // FOR or FROM must also have a nonzero ForOrFromSet entry, otherwise the statement fails.
+                if (ForOrFromSet[(int)LookAheadToken.Id] != 0)
                     Advance();
                 else
                     return false;
-                // When baih accepts the token, the switch must find CERTIFICATE, ASYMMETRIC KEY or
-                // LOGIN, and any other token baih accepts fails; the name that follows is stored
+                // When UserSourceKindSet accepts the token, the switch must find CERTIFICATE, ASYMMETRIC KEY or
+                // LOGIN, and any other token UserSourceKindSet accepts fails; the name that follows is stored
                 // in DefaultValue.
-                if (baih[(int)LookAheadToken.Id] != 0)
+                if (UserSourceKindSet[(int)LookAheadToken.Id] != 0)
                 {
                     switch (GetLookAheadTokenKind())
                     {
@@ -453,14 +454,14 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             {
                 // An identifier right after the user name is kept in CheckValue and may be
                 // followed by FOR or FROM LOGIN and a login name kept in Extra. For "u p FROM
-                // LOGIN l", provided FROM passes bakv, CheckValue holds p and Extra holds l.
+                // LOGIN l", provided FROM passes ForOrFromSet, CheckValue holds p and Extra holds l.
                 if (!ParseIdentifier2(out var wp2)) return false;
                 item.CheckValue = wp2;
                 item.SetUserTypeKind(CreateUserType.WindowsPrincipal);
                 id = GetLookAheadTokenKind();
                 if (id is TokenId.For or TokenId.From)
                 {
-                    if (bakv[(int)LookAheadToken.Id] != 0)
+                    if (ForOrFromSet[(int)LookAheadToken.Id] != 0)
                         Advance();
                     else
                         return false;
@@ -620,9 +621,9 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         // the same setter.
         item.SetCursorType(CursorType.Default);
         item.SetUpdateMode(CursorUpdateMode.Unknown);
-        // The loop runs while bakn has a nonzero entry for the lookahead token's id; a token bakn
+        // The loop runs while CursorOptionSet has a nonzero entry for the lookahead token's id; a token CursorOptionSet
         // accepts that the switch does not list fails the whole statement.
-        while (bakn[(int)LookAheadToken.Id] != 0)
+        while (CursorOptionSet[(int)LookAheadToken.Id] != 0)
         {
             switch (GetLookAheadTokenKind())
             {
@@ -784,9 +785,9 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.Windows:
                 Advance();
-                // After WINDOWS one more token is consumed only when balo has a nonzero entry for
+                // After WINDOWS one more token is consumed only when WindowsOptionTokens has a nonzero entry for
                 // it; otherwise nothing further is read and the option still succeeds.
-                if (balo[(int)LookAheadToken.Id] != 0)
+                if (WindowsOptionTokens[(int)LookAheadToken.Id] != 0)
                     Advance();
                 break;
             default:

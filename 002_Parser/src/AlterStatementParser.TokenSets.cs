@@ -154,9 +154,6 @@ internal sealed partial class AlterStatementParser
     /// <summary>ALTER COLUMN: ADD / DROP of a column property.</summary>
     private new static readonly byte[] AlterColumnItemStartTokens = TokenSet(TokenId.Add, TokenId.Drop);
 
-    /// <summary>The table constraint starts, in a table element list.</summary>
-    private static readonly byte[] bajd = TableConstraintStartTokens;
-
     /// <summary>The words after which an index option list starts in a constraint (WITH, ON).</summary>
     private static readonly byte[] IndexOptionStartTokenSet = TokenSet(TokenId.With, TokenId.On);
 
@@ -232,9 +229,6 @@ internal sealed partial class AlterStatementParser
 
     // ---- cursors
 
-    /// <summary>The DECLARE CURSOR options the option loop reads (also READ ONLY / FOR UPDATE).</summary>
-    private static readonly byte[] bakn = CursorOptionSet;
-
     /// <summary>
     /// The second word its only caller (ParseCursorOption, the SAVE statement) requires: TRAN or
     /// TRANSACTION, as in SAVE TRAN name.
@@ -247,22 +241,16 @@ internal sealed partial class AlterStatementParser
     // ---- logins, users and keys
 
     /// <summary>The user sources that take a name (CERTIFICATE, ASYMMETRIC KEY, LOGIN).</summary>
-    private static readonly byte[] baih = UserSourceKindSet;
-    private static readonly byte[] bakw = UserSourceKindSet;
     private static readonly byte[] UserSourceStartTokens = UserSourceKindSet;
-
-    /// <summary>FOR and FROM before a user's source.</summary>
-    private static readonly byte[] bakv = ForOrFromSet;
 
     /// <summary>ALTER LOGIN ... PASSWORD = '...': what may follow the password (OLD_PASSWORD, MUST_CHANGE, UNLOCK).</summary>
     private static readonly byte[] PasswordSuffixTokens = TokenSet(TokenId.Old_Password, TokenId.Must_Change, TokenId.Unlock);
 
     /// <summary>The word WINDOWS may take after it in a principal option.</summary>
     private static readonly byte[] WindowsOptionTokens = TokenSet(TokenId.Identifier, TokenId.StringLiteral);
-    private static readonly byte[] balo = WindowsOptionTokens;
 
     /// <summary>CREATE SYMMETRIC KEY ... WITH: the key options (KEY_SOURCE, ALGORITHM, IDENTITY_VALUE, PROVIDER_KEY_NAME, CREATION_DISPOSITION).</summary>
-    private static readonly byte[] bahs = TokenSet(
+    private static readonly byte[] SymmetricKeyOptionTokens = TokenSet(
         TokenId.Key_Source, TokenId.Algorithm, TokenId.Identity_Value, TokenId.Provider_Key_Name, TokenId.Creation_Disposition);
 
     // ---- databases, files and server options
@@ -305,7 +293,6 @@ internal sealed partial class AlterStatementParser
         TokenId.Fullscan, TokenId.Sample, TokenId.Norecompute, TokenId.Incremental, TokenId.Maxdop, TokenId.Auto_Drop,
         TokenId.Persist_Sample_Percent, TokenId.Stats_Stream, TokenId.Rowcount, TokenId.Pagecount, TokenId.Columns,
         TokenId.All, TokenId.Index, TokenId.Comma);
-    private static readonly byte[] baik = StatisticsOptionStartTokens;
 
     /// <summary>ALTER SEQUENCE: the options after the first (as SequenceOptionStartTokens).</summary>
     private static readonly byte[] SequenceOptionTokens = SequenceOptionStartTokens;
