@@ -35,8 +35,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
                     // ParseOrExpression accepts a full expression here, so BATCHSIZE = 10 * 100
                     // parses just as a plain 1000 does.
-                    if (false == ParseOrExpression(out var Λ0)) return false;
-                    option.TableName = Λ0;
+                    if (false == ParseOrExpression(out var batchSize)) return false;
+                    option.TableName = batchSize;
                     break;
                 case TokenId.Check_Constraints:
                     Advance();
@@ -46,43 +46,43 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.CodePage);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ1)) return false;
-                    option.FirstRow = Λ1;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral codePage)) return false;
+                    option.FirstRow = codePage;
                     break;
                 case TokenId.Datafiletype:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.DataFileType);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ2)) return false;
-                    option.LastRow = Λ2;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral dataFileType)) return false;
+                    option.LastRow = dataFileType;
                     break;
                 case TokenId.Data_Source:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.DataSource);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ3)) return false;
-                    option.BatchSize = Λ3;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral dataSource)) return false;
+                    option.BatchSize = dataSource;
                     break;
                 case TokenId.Errorfile:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.ErrorFile);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ4)) return false;
-                    option.KeepNulls = Λ4;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral errorFile)) return false;
+                    option.KeepNulls = errorFile;
                     break;
                 case TokenId.Errorfile_Data_Source:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.ErrorFileDataSource);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ5)) return false;
-                    option.MaxErrors = Λ5;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral errorFileDataSource)) return false;
+                    option.MaxErrors = errorFileDataSource;
                     break;
                 case TokenId.Firstrow:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FirstRow);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseOrExpression(out var Λ6)) return false;
-                    option.DataFile = Λ6;
+                    if (false == ParseOrExpression(out var firstRow)) return false;
+                    option.DataFile = firstRow;
                     break;
                 case TokenId.Fire_Triggers:
                     Advance();
@@ -92,8 +92,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FormatFileDataSource);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ7)) return false;
-                    option.BatchSize = Λ7;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral formatFileDataSource)) return false;
+                    option.BatchSize = formatFileDataSource;
                     break;
                 case TokenId.Keepidentity:
                     Advance();
@@ -107,22 +107,22 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.KilobytesPerBatch);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseOrExpression(out var Λ8)) return false;
-                    option.FormatFile = Λ8;
+                    if (false == ParseOrExpression(out var kilobytesPerBatch)) return false;
+                    option.FormatFile = kilobytesPerBatch;
                     break;
                 case TokenId.Lastrow:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.LastRow);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseOrExpression(out var Λ9)) return false;
-                    option.FieldTerminator = Λ9;
+                    if (false == ParseOrExpression(out var lastRow)) return false;
+                    option.FieldTerminator = lastRow;
                     break;
                 case TokenId.Maxerrors:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.MaxErrors);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseOrExpression(out var Λ10)) return false;
-                    option.RowTerminator = Λ10;
+                    if (false == ParseOrExpression(out var maxErrors)) return false;
+                    option.RowTerminator = maxErrors;
                     break;
                 // ORDER takes a parenthesised, comma-separated list of sort keys, each appended to
                 // Options in source order. For example, ORDER (a ASC, b DESC) adds two entries.
@@ -130,14 +130,14 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.Order);
                     if (false == TryConsumeToken(TokenId.OpenParen)) return false;
-                    if (false == ParseSortKey(out var Λ11)) return false;
-                    option.Options.Add(Λ11);
+                    if (false == ParseSortKey(out var firstOrderColumn)) return false;
+                    option.Options.Add(firstOrderColumn);
                     // The loop keeps going while a comma follows, so a trailing comma before ")"
                     // makes ParseSortKey fail and the whole option fail.
                     while (GetLookAheadTokenKind() == TokenId.Comma) {
                         Advance();
-                        if (false == ParseSortKey(out var Λ12)) return false;
-                        option.Options.Add(Λ12);
+                        if (false == ParseSortKey(out var nextOrderColumn)) return false;
+                        option.Options.Add(nextOrderColumn);
                     }
                     if (false == TryConsumeToken(TokenId.CloseParen)) return false;
                     break;
@@ -145,8 +145,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.RowsPerBatch);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseOrExpression(out var Λ13)) return false;
-                    option.CodePage = Λ13;
+                    if (false == ParseOrExpression(out var rowsPerBatch)) return false;
+                    option.CodePage = rowsPerBatch;
                     break;
                 case TokenId.Tablock:
                     Advance();
@@ -156,36 +156,36 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.Format);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ14)) return false;
-                    option.FireTriggers = Λ14;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral format)) return false;
+                    option.FireTriggers = format;
                     break;
                 case TokenId.Fieldquote:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FieldQuote);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ15)) return false;
-                    option.KeepIdentity = Λ15;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral fieldQuote)) return false;
+                    option.KeepIdentity = fieldQuote;
                     break;
                 case TokenId.Formatfile:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FormatFile);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ16)) return false;
-                    option.TableLock = Λ16;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral formatFile)) return false;
+                    option.TableLock = formatFile;
                     break;
                 case TokenId.Fieldterminator:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.FieldTerminator);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ17)) return false;
-                    option.CheckConstraints = Λ17;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral fieldTerminator)) return false;
+                    option.CheckConstraints = fieldTerminator;
                     break;
                 case TokenId.Rowterminator:
                     Advance();
                     option.SetOptionType(BulkInsertOptionType.RowTerminator);
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseStringLiteral(out QuotedStringLiteral Λ18)) return false;
-                    option.OrderHint = Λ18;
+                    if (false == ParseStringLiteral(out QuotedStringLiteral rowTerminator)) return false;
+                    option.OrderHint = rowTerminator;
                     break;
                 // Any token that is not a known option keyword is left unconsumed, so the caller
                 // can try other alternatives from the same position.
@@ -205,13 +205,13 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         expression = new TypedPairNode(LookAheadToken.TextRange);
         Advance();
         if (false == TryConsumeToken(TokenId.OpenParen)) return false;
-        if (false == ParseOrExpression(out var Λ0)) return false;
+        if (false == ParseOrExpression(out var operand)) return false;
         // The cast operand becomes Key and the target data type becomes Value, so the node holds
         // both halves of expression AS type.
-        expression.Key = Λ0;
+        expression.Key = operand;
         if (false == TryConsumeToken(TokenId.As)) return false;
-        if (false == ParseDataType(out var Λ1)) return false;
-        expression.Value = Λ1;
+        if (false == ParseDataType(out var dataType)) return false;
+        expression.Value = dataType;
         if (false == TryConsumeToken(TokenId.CloseParen)) return false;
         expression.EndOffset = Token.EndOffset;
         return true;
@@ -236,8 +236,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 if (false == TryConsumeToken(TokenId.Equality)) return false;
                 // The retention amount is read through ParseKeyword rather than an expression
                 // parser, so only a single token is taken as the count.
-                if (false == ParseKeyword(out var Λ0)) return false;
-                option.Child = Λ0;
+                if (false == ParseKeyword(out var retention)) return false;
+                option.Child = retention;
                 // The unit keyword after the number must be a member of RetentionUnitTokenSet, and
                 // is consumed but not stored.
                 if (RetentionUnitTokenSet[(int)LookAheadToken.Id] == 0) return false;
@@ -256,30 +256,30 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         node = new ChildFiveNode(LookAheadToken.TextRange);
         Advance();
         if (false == TryConsumeToken(TokenId.OpenParen)) return false;
-        if (false == ParseOrExpression(out var Λ0)) return false;
-        node.First = Λ0;
+        if (false == ParseOrExpression(out var firstArgument)) return false;
+        node.First = firstArgument;
         // The optional COLLATE after the first argument is stored in Third, and the one after the
         // second argument in Fourth. A collation therefore stays tied to its argument even when
         // only one is present.
         if (GetLookAheadTokenKind() == TokenId.Collate) {
             Advance();
-            if (false == ParseIdentifier2(out var Λ1)) return false;
-            node.Third = Λ1;
+            if (false == ParseIdentifier2(out var firstCollation)) return false;
+            node.Third = firstCollation;
         }
         // Exactly two leading arguments are required. The comma between them is mandatory, while
         // the third argument is optional and lands in Fifth.
         if (false == TryConsumeToken(TokenId.Comma)) return false;
-        if (false == ParseOrExpression(out var Λ2)) return false;
-        node.Second = Λ2;
+        if (false == ParseOrExpression(out var secondArgument)) return false;
+        node.Second = secondArgument;
         if (GetLookAheadTokenKind() == TokenId.Collate) {
             Advance();
-            if (false == ParseIdentifier2(out var Λ3)) return false;
-            node.Fourth = Λ3;
+            if (false == ParseIdentifier2(out var secondCollation)) return false;
+            node.Fourth = secondCollation;
         }
         if (GetLookAheadTokenKind() == TokenId.Comma) {
             Advance();
-            if (false == ParseOrExpression(out var Λ4)) return false;
-            node.Fifth = Λ4;
+            if (false == ParseOrExpression(out var thirdArgument)) return false;
+            node.Fifth = thirdArgument;
         }
         if (false == TryConsumeToken(TokenId.CloseParen)) return false;
         node.EndOffset = Token.EndOffset;
@@ -296,8 +296,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         // The optional duration is taken only when the next token is an integer literal. Any other
         // token ends the statement, so CHECKPOINT on its own succeeds with Content left unset.
         if (GetLookAheadTokenKind() == TokenId.IntegerLiteral) {
-            if (false == ParseKeyword(out var Λ0)) return false;
-            statement.Content = Λ0;
+            if (false == ParseKeyword(out var duration)) return false;
+            statement.Content = duration;
         }
         statement.EndOffset = Token.EndOffset;
         return true;
@@ -313,14 +313,14 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         // forms before the cursor form can see them.
         var kind = GetLookAheadTokenKind();
         if (kind == TokenId.Master) {
-            if (false == ParseCloseMasterKey(out var Λ0)) return false;
-            statement = Λ0;
+            if (false == ParseCloseMasterKey(out var closeMasterKey)) return false;
+            statement = closeMasterKey;
         } else if (kind == TokenId.All || kind == TokenId.Symmetric) {
-            if (false == ParseCloseSymmetricKey(out var Λ1)) return false;
-            statement = Λ1;
+            if (false == ParseCloseSymmetricKey(out var closeSymmetricKey)) return false;
+            statement = closeSymmetricKey;
         } else if (CloseCursorStartTokenSet[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier()) {
-            if (false == ParseCloseCursor(out var Λ2)) return false;
-            statement = Λ2;
+            if (false == ParseCloseCursor(out var closeCursor)) return false;
+            statement = closeCursor;
         } else {
             return false;
         }
@@ -338,16 +338,16 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
             statement.SetEnabled(true);
         }
         if (AheadIsIdentifier()) {
-            if (false == ParseIdentifier2(out var Λ0)) return false;
-            statement.Body = Λ0;
+            if (false == ParseIdentifier2(out var cursorName)) return false;
+            statement.Body = cursorName;
         } else {
             switch (GetLookAheadTokenKind()) {
                 // A local variable is built through ParseTextKeyword. A temp variable token is
                 // consumed directly and wrapped as a SimpleName over the consumed token's text and
                 // range.
                 case TokenId.LocalVar:
-                    if (false == ParseTextKeyword(out var Λ1)) return false;
-                    statement.Body = Λ1;
+                    if (false == ParseTextKeyword(out var cursorVariable)) return false;
+                    statement.Body = cursorVariable;
                     break;
                 case TokenId.TempVar:
                     Advance();
@@ -388,12 +388,12 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                         // CLUSTERED INDEX requires a parenthesised list of at least one sort key,
                         // gathered into Options.
                         if (false == TryConsumeToken(TokenId.OpenParen)) return false;
-                        if (false == ParseSortKey(out var Λ0)) return false;
-                        option.Options.Add(Λ0);
+                        if (false == ParseSortKey(out var firstKey)) return false;
+                        option.Options.Add(firstKey);
                         while (GetLookAheadTokenKind() == TokenId.Comma) {
                             Advance();
-                            if (false == ParseSortKey(out var Λ1)) return false;
-                            option.Options.Add(Λ1);
+                            if (false == ParseSortKey(out var nextKey)) return false;
+                            option.Options.Add(nextKey);
                         }
                         if (false == TryConsumeToken(TokenId.CloseParen)) return false;
                         break;
@@ -408,12 +408,12 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                             // The ORDER list of a columnstore index holds plain identifiers rather
                             // than sort keys, so ASC or DESC after a column makes the closing
                             // parenthesis check fail.
-                            if (false == ParseIdentifier2(out var Λ2)) return false;
-                            option.Columns.Add(Λ2);
+                            if (false == ParseIdentifier2(out var firstColumn)) return false;
+                            option.Columns.Add(firstColumn);
                             while (GetLookAheadTokenKind() == TokenId.Comma) {
                                 Advance();
-                                if (false == ParseIdentifier2(out var Λ3)) return false;
-                                option.Columns.Add(Λ3);
+                                if (false == ParseIdentifier2(out var nextColumn)) return false;
+                                option.Columns.Add(nextColumn);
                             }
                             if (false == TryConsumeToken(TokenId.CloseParen)) return false;
                         }
@@ -443,8 +443,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         constraint = new ColumnConstraint3(LookAheadToken.TextRange);
         if (GetLookAheadTokenKind() == TokenId.Constraint) {
             Advance();
-            if (false == ParseMultiPartIdentifier(out var Λ0)) return false;
-            constraint.Expression = Λ0;
+            if (false == ParseMultiPartIdentifier(out var constraintName)) return false;
+            constraint.Expression = constraintName;
         }
         var kind = GetLookAheadTokenKind();
         if (kind == TokenId.Primary || kind == TokenId.Unique) {
@@ -483,12 +483,12 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
             // key, so a list such as (id DESC, code) keeps its ordering directions.
             if (GetLookAheadTokenKind() == TokenId.OpenParen) {
                 Advance();
-                if (false == ParseSortKey(out var Λ1)) return false;
-                constraint.ColumnEntries.Add(Λ1);
+                if (false == ParseSortKey(out var firstColumn)) return false;
+                constraint.ColumnEntries.Add(firstColumn);
                 while (GetLookAheadTokenKind() == TokenId.Comma) {
                     Advance();
-                    if (false == ParseSortKey(out var Λ2)) return false;
-                    constraint.ColumnEntries.Add(Λ2);
+                    if (false == ParseSortKey(out var nextColumn)) return false;
+                    constraint.ColumnEntries.Add(nextColumn);
                 }
                 if (false == TryConsumeToken(TokenId.CloseParen)) return false;
             }
@@ -503,15 +503,15 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                     if (GetLookAheadTokenKind() == TokenId.Bucket_Count) {
                         Advance();
                         if (false == TryConsumeToken(TokenId.Equality)) return false;
-                        if (false == ParseKeyword(out var Λ3)) return false;
-                        constraint.ForeignKey = Λ3;
+                        if (false == ParseKeyword(out var bucketCount)) return false;
+                        constraint.ForeignKey = bucketCount;
                     } else if (IndexOptionStartTokenSet[(int)LookAheadToken.Id] != 0) {
-                        if (false == ParseIndexDefinition(out var Λ4)) return false;
-                        constraint.ConstraintColumns.Add(Λ4);
+                        if (false == ParseIndexDefinition(out var firstIndexOption)) return false;
+                        constraint.ConstraintColumns.Add(firstIndexOption);
                         while (GetLookAheadTokenKind() == TokenId.Comma) {
                             Advance();
-                            if (false == ParseIndexDefinition(out var Λ5)) return false;
-                            constraint.ConstraintColumns.Add(Λ5);
+                            if (false == ParseIndexDefinition(out var nextIndexOption)) return false;
+                            constraint.ConstraintColumns.Add(nextIndexOption);
                         }
                     } else {
                         return false;
@@ -520,8 +520,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 } else if (kind == TokenId.Fillfactor) {
                     Advance();
                     if (false == TryConsumeToken(TokenId.Equality)) return false;
-                    if (false == ParseKeyword(out var Λ6)) return false;
-                    constraint.IndexName = Λ6;
+                    if (false == ParseKeyword(out var fillFactor)) return false;
+                    constraint.IndexName = fillFactor;
                 } else {
                     return false;
                 }
@@ -531,35 +531,35 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
             // to PartitionScheme. ON ps(col) thus leaves FileGroup null.
             if (GetLookAheadTokenKind() == TokenId.On) {
                 Advance();
-                if (false == ParseIdentifier2(out var Λ7)) return false;
-                constraint.FileGroup = Λ7;
+                if (false == ParseIdentifier2(out var fileGroup)) return false;
+                constraint.FileGroup = fileGroup;
                 if (GetLookAheadTokenKind() == TokenId.OpenParen) {
                     Advance();
                     constraint.DefaultValue = constraint.FileGroup;
                     constraint.FileGroup = null;
-                    if (false == ParseIdentifier2(out var Λ8)) return false;
-                    constraint.PartitionScheme = Λ8;
+                    if (false == ParseIdentifier2(out var partitionColumn)) return false;
+                    constraint.PartitionScheme = partitionColumn;
                     if (false == TryConsumeToken(TokenId.CloseParen)) return false;
                 }
             }
         } else if (kind == TokenId.Foreign || kind == TokenId.References) {
             // Both FOREIGN KEY and a bare REFERENCES are handed to the foreign key parser, whose
             // node is stored in CheckExpression before the type is set.
-            if (false == ParseForeignKeyConstraint(out var Λ9)) return false;
-            constraint.CheckExpression = Λ9;
+            if (false == ParseForeignKeyConstraint(out var foreignKey)) return false;
+            constraint.CheckExpression = foreignKey;
             constraint.SetConstraintType(ColumnConstraintType.ForeignKey);
         } else {
             // CHECK and DEFAULT are left for their own parsers to consume, so the keyword is not
             // advanced past here.
             switch (kind) {
                 case TokenId.Check:
-                    if (false == ParseCheckConstraint(out var Λ10)) return false;
-                    constraint.ConstraintName = Λ10;
+                    if (false == ParseCheckConstraint(out var check)) return false;
+                    constraint.ConstraintName = check;
                     constraint.SetConstraintType(ColumnConstraintType.Check);
                     break;
                 case TokenId.Default:
-                    if (false == ParseDefaultConstraint(out var Λ11)) return false;
-                    constraint.Reference = Λ11;
+                    if (false == ParseDefaultConstraint(out var defaultConstraint)) return false;
+                    constraint.Reference = defaultConstraint;
                     constraint.SetConstraintType(ColumnConstraintType.Default);
                     break;
                 default:
@@ -647,18 +647,18 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         // entries to Expressions.
         if (GetLookAheadTokenKind() == TokenId.OpenParen) {
             Advance();
-            if (false == ParseOrExpression(out var Λ0)) return false;
-            reference.Expressions.Add(Λ0);
+            if (false == ParseOrExpression(out var firstExpression)) return false;
+            reference.Expressions.Add(firstExpression);
             while (GetLookAheadTokenKind() == TokenId.Comma) {
                 Advance();
-                if (false == ParseOrExpression(out var Λ1)) return false;
-                reference.Expressions.Add(Λ1);
+                if (false == ParseOrExpression(out var nextExpression)) return false;
+                reference.Expressions.Add(nextExpression);
             }
             if (false == TryConsumeToken(TokenId.CloseParen)) return false;
         } else if (false == AheadIsTokenSequence(TokenId.OpenParen)) {
             // The bare form parses a single expression into a one-element Expressions list.
-            if (false == ParseOrExpression(out var Λ2)) return false;
-            reference.Expressions.Add(Λ2);
+            if (false == ParseOrExpression(out var expression)) return false;
+            reference.Expressions.Add(expression);
         } else {
             return false;
         }
@@ -672,23 +672,23 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         // The block's leading keyword is skipped unchecked, so the caller must already have
         // matched it.
         Advance();
-        if (false == ParseQueryOptions(out var Λ0)) return false;
-        block.Statements.Add(Λ0);
+        if (false == ParseQueryOptions(out var firstOption)) return false;
+        block.Statements.Add(firstOption);
         while (GetLookAheadTokenKind() == TokenId.Comma) {
             Advance();
-            if (false == ParseQueryOptions(out var Λ1)) return false;
-            block.Statements.Add(Λ1);
+            if (false == ParseQueryOptions(out var nextOption)) return false;
+            block.Statements.Add(nextOption);
         }
         // The optional BY tail is a comma-separated expression list kept in Trailers, separate
         // from the options in Statements.
         if (GetLookAheadTokenKind() == TokenId.By) {
             Advance();
-            if (false == ParseOrExpression(out var Λ2)) return false;
-            block.Trailers.Add(Λ2);
+            if (false == ParseOrExpression(out var firstTrailer)) return false;
+            block.Trailers.Add(firstTrailer);
             while (GetLookAheadTokenKind() == TokenId.Comma) {
                 Advance();
-                if (false == ParseOrExpression(out var Λ3)) return false;
-                block.Trailers.Add(Λ3);
+                if (false == ParseOrExpression(out var nextTrailer)) return false;
+                block.Trailers.Add(nextTrailer);
             }
         }
         block.EndOffset = Token.EndOffset;
@@ -701,8 +701,8 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
         // The start of the first operand is saved so that every binary node built in the loop
         // spans from the leftmost operand to the current end.
         var start = LookAheadToken.StartOffset;
-        if (false == ParseMultiplicativeExpression(out var Λ0)) return false;
-        expression = Λ0;
+        if (false == ParseMultiplicativeExpression(out var left)) return false;
+        expression = left;
         // Operators fold to the left. For a - b + c, the first pass builds (a - b) and the second
         // builds ((a - b) + c) with that node as Left. Bitwise AND shares this precedence level
         // with plus and minus.
@@ -728,11 +728,11 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
             }
             // The right operand is parsed at multiplicative level, which is what binds * and /
             // tighter. For example, a + b * c keeps b * c as the Right child.
-            if (false == ParseMultiplicativeExpression(out var Λ1)) return false;
+            if (false == ParseMultiplicativeExpression(out var right)) return false;
             var binary = new BinaryExpression2(new TextRange(start, Token.EndOffset));
             binary.SetOperatorType(operatorType);
             binary.Left = expression;
-            binary.Right = Λ1;
+            binary.Right = right;
             expression = binary;
         }
         expression.EndOffset = Token.EndOffset;
@@ -749,47 +749,47 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
             Advance();
             expression = new EmptyTypedNode(Token.TextRange);
         } else if (SignedOperandStartTokenSet[(int)LookAheadToken.Id] != 0) {
-            if (false == ParseSignedOperand(out var Λ0)) return false;
-            expression = Λ0;
+            if (false == ParseSignedOperand(out var signedOperand)) return false;
+            expression = signedOperand;
         } else if (kind == TokenId.LocalVar) {
-            if (false == ParseTextKeyword(out var Λ1)) return false;
-            expression = Λ1;
+            if (false == ParseTextKeyword(out var variable)) return false;
+            expression = variable;
         } else if (kind == TokenId.StringLiteral) {
-            if (false == ParseStringLiteral(out QuotedStringLiteral Λ2)) return false;
-            expression = Λ2;
+            if (false == ParseStringLiteral(out QuotedStringLiteral stringLiteral)) return false;
+            expression = stringLiteral;
             // A string literal may carry a COLLATE clause, and the collation name is stored in the
             // literal's Inner.
             if (GetLookAheadTokenKind() == TokenId.Collate) {
                 Advance();
-                if (false == ParseIdentifier2(out var Λ3)) return false;
-                expression.Inner = Λ3;
+                if (false == ParseIdentifier2(out var collation)) return false;
+                expression.Inner = collation;
             }
         } else if (kind == TokenId.False || kind == TokenId.True) {
-            if (false == ParseBooleanLiteral(out var Λ4)) return false;
-            expression = Λ4;
+            if (false == ParseBooleanLiteral(out var booleanLiteral)) return false;
+            expression = booleanLiteral;
         } else if (kind == TokenId.OpenBrace) {
-            if (false == ParseOdbcLiteral(out var Λ5)) return false;
-            expression = Λ5;
+            if (false == ParseOdbcLiteral(out var odbcLiteral)) return false;
+            expression = odbcLiteral;
         } else if (kind == TokenId.Default) {
-            if (false == ParseDefaultKeyword(out var Λ6)) return false;
-            expression = Λ6;
+            if (false == ParseDefaultKeyword(out var defaultKeyword)) return false;
+            expression = defaultKeyword;
         } else if (DateTimeFunctionTokenSet[(int)LookAheadToken.Id] != 0) {
-            if (false == ParseDateTimeFunction(out var Λ7)) return false;
-            expression = Λ7;
+            if (false == ParseDateTimeFunction(out var dateTimeFunction)) return false;
+            expression = dateTimeFunction;
         } else if (kind == TokenId.OpenParen) {
             // A parenthesised expression is parsed from the additive level and wrapped in a
             // DelegatingExpression whose range includes both parentheses. For example, (1 + 2)
             // spans five tokens.
             Advance();
-            if (false == ParseAdditiveExpression(out var Λ8)) return false;
-            expression = Λ8;
+            if (false == ParseAdditiveExpression(out var inner)) return false;
+            expression = inner;
             if (false == TryConsumeToken(TokenId.CloseParen)) return false;
             var wrapped = new DelegatingExpression(new TextRange(start, Token.EndOffset));
             wrapped.Inner6 = expression;
             expression = wrapped;
         } else if (AheadIsIdentifier()) {
-            if (false == ParseIdentifier2(out var Λ9)) return false;
-            expression = Λ9;
+            if (false == ParseIdentifier2(out var name)) return false;
+            expression = name;
         } else {
             return false;
         }
