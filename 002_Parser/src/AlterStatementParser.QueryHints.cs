@@ -802,7 +802,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         return true;
     }
 
-    private bool Routes(out RealLiteral2 result)
+    private bool ParseTextToken(out RealLiteral2 result)
     {
         // Consumes whichever token is next, with no kind check, and wraps its text and range in a
         // RealLiteral2. For that reason this method always returns true.
@@ -812,7 +812,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         return true;
     }
 
-    private bool SelectGroupByClause(out ForStatement result)
+    private bool ParseReceiveStatement(out ForStatement result)
     {
         // Parses the message-receiving shape: an unchecked leading keyword, an optional TOP
         // (expr), one or more select elements, FROM and a queue name, then an optional INTO
@@ -1162,7 +1162,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         return true;
     }
 
-    private bool ReturnStatement(out EmptyStatementNode result)
+    private bool ParseRevertStatement(out EmptyStatementNode result)
     {
         // Consumes exactly one token and returns a node with no children, so its range covers only
         // that token.

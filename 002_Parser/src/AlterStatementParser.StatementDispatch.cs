@@ -409,7 +409,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Revert)
                 {
-                    if (!ReturnStatement(out var revert))
+                    if (!ParseRevertStatement(out var revert))
                     {
                         return false;
                     }

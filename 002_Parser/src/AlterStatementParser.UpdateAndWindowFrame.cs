@@ -861,7 +861,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                             }
                         case TokenId.Receive:
                             {
-                                if (!SelectGroupByClause(out var receiveStatement)) return false;
+                                if (!ParseReceiveStatement(out var receiveStatement)) return false;
 
                                 pElement.Timeout = receiveStatement;
                                 pElement.SetWaitForType(WaitForType.Receive);

@@ -915,7 +915,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Right:
         {
-            if (!ParseBetween(out var right))
+            if (!ParseParenthesizedPair(out var right))
             {
                 return false;
             }

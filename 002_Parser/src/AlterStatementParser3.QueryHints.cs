@@ -780,7 +780,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// mandatory parentheses, one or more comma-separated select columns, a required FROM and name,
     /// an optional INTO kept as raw token text, and an optional WHERE clause.
     /// </summary>
-    private bool ParseDelete(out ForStatement node)
+    private bool ParseReceiveStatement(out ForStatement node)
     {
         node = new ForStatement(LookAheadToken.TextRange);
         Advance();
@@ -1100,7 +1100,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Consumes one token and returns a node that spans exactly that token; it always succeeds.
     /// </summary>
-    private bool ParseKeyword(out EmptyStatementNode node)
+    private bool ParseRevertStatement(out EmptyStatementNode node)
     {
         node = new EmptyStatementNode(LookAheadToken.TextRange);
         Advance();
@@ -1112,7 +1112,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Parses "&lt;keyword&gt; ( expression , expression )". Both operands and both parentheses are
     /// required, so a third operand fails at the closing parenthesis check.
     /// </summary>
-    private bool ParseBetween(out BinaryOperatorNode node)
+    private bool ParseParenthesizedPair(out BinaryOperatorNode node)
     {
         node = new BinaryOperatorNode(LookAheadToken.TextRange);
         Advance();
@@ -1133,7 +1133,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// fails. The name is read as a variable reference only when TransactionNameStartTokens allows
     /// its first token and AheadIsNameAndColon is false; otherwise Expression stays unset.
     /// </summary>
-    private bool ParseNullableOperand(out PrintStatement node)
+    private bool ParseTransactionStatement(out PrintStatement node)
     {
         node = new PrintStatement(LookAheadToken.TextRange);
         Advance();

@@ -342,7 +342,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt32;
                             break;
                         case TokenId.Rollback:
-                            if (!ParseNullableOperand(out var stmt33))
+                            if (!ParseTransactionStatement(out var stmt33))
                             {
                                 return false;
                             }
@@ -391,7 +391,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt39;
                             break;
                         case TokenId.Revert:
-                            if (!ParseKeyword(out var stmt40))
+                            if (!ParseRevertStatement(out var stmt40))
                             {
                                 return false;
                             }

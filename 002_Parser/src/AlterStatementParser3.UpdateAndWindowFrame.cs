@@ -944,7 +944,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                         break;
 
                     case TokenId.Receive:
-                        if (!ParseDelete(out var receive))
+                        if (!ParseReceiveStatement(out var receive))
                             return false;
 
                         result.Timeout = receive;
