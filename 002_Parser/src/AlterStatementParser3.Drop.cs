@@ -441,10 +441,10 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 }
                 statement = remoteServiceBinding;
                 break;
-            // RESOURCE as the first word is handed to ParsePrincipalClause. Its WrapperStatement7
+            // RESOURCE as the first word is handed to ParseDropResourcePool. Its WrapperStatement7
             // result is used like any other sub-parser's, and a false result passes straight up.
             case Parser.TSQL.Base.TokenId.Resource:
-                if (!ParsePrincipalClause(out resourcePool))
+                if (!ParseDropResourcePool(out resourcePool))
                 {
                     return false;
                 }
@@ -453,28 +453,28 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             // ROLE as the first word is handled here. ROLE after SERVER is handled in the SERVER
             // branch, so the two never compete.
             case Parser.TSQL.Base.TokenId.Role:
-                if (!ParseDropObjectStatement(out role))
+                if (!ParseDropRole(out role))
                 {
                     return false;
                 }
                 statement = role;
                 break;
             case Parser.TSQL.Base.TokenId.Route:
-                if (!ParseRenameClause(out route))
+                if (!ParseDropRoute(out route))
                 {
                     return false;
                 }
                 statement = route;
                 break;
             case Parser.TSQL.Base.TokenId.Rule:
-                if (!ParseGrantStatement(out rule))
+                if (!ParseDropRule(out rule))
                 {
                     return false;
                 }
                 statement = rule;
                 break;
             case Parser.TSQL.Base.TokenId.Schema:
-                if (!ParseRevokeClause(out schema))
+                if (!ParseDropSchema(out schema))
                 {
                     return false;
                 }
@@ -488,7 +488,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 statement = searchPropertyList;
                 break;
             case Parser.TSQL.Base.TokenId.Security:
-                if (!ParseSetOptionStatement(out securityPolicy))
+                if (!ParseDropSecurityPolicy(out securityPolicy))
                 {
                     return false;
                 }
@@ -502,7 +502,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 statement = sensitivityClassification;
                 break;
             case Parser.TSQL.Base.TokenId.Sequence:
-                if (!ParseExecuteStatement(out sequence))
+                if (!ParseDropSequence(out sequence))
                 {
                     return false;
                 }
@@ -525,7 +525,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                         Advance();
                         if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Specification)
                         {
-                            if (!ParseThrowStatement(out serverAuditSpecification))
+                            if (!ParseDropServerAuditSpecification(out serverAuditSpecification))
                             {
                                 return false;
                             }
@@ -533,7 +533,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                         }
                         else if (AheadIsIdentifier())
                         {
-                            if (!ParseReturnStatement(out serverAudit))
+                            if (!ParseDropServerAudit(out serverAudit))
                             {
                                 return false;
                             }
@@ -546,7 +546,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                         break;
                     // ROLE is not consumed here; the delegated method sees ROLE as its lookahead.
                     case Parser.TSQL.Base.TokenId.Role:
-                        if (!ParseReconfigureStatement(out serverRole))
+                        if (!ParseDropServerRole(out serverRole))
                         {
                             return false;
                         }
@@ -557,7 +557,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 }
                 break;
             case Parser.TSQL.Base.TokenId.Service:
-                if (!ParseCheckpointStatement(out service))
+                if (!ParseDropService(out service))
                 {
                     return false;
                 }
@@ -604,7 +604,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                         // The remaining kinds each begin with a single word, and each delegated
                         // method receives that word as lookahead.
                         case Parser.TSQL.Base.TokenId.Statistics:
-                            if (!ParseBackupDeviceList(out statistics))
+                            if (!ParseDropStatistics(out statistics))
                             {
                                 return false;
                             }
@@ -618,7 +618,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             statement = symmetricKey;
                             break;
                         case Parser.TSQL.Base.TokenId.Synonym:
-                            if (!ParseDeclareCursorStatement(out synonym))
+                            if (!ParseDropSynonym(out synonym))
                             {
                                 return false;
                             }
@@ -627,7 +627,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                         // TABLE here is always the first word after DROP, because EXTERNAL TABLE
                         // is caught in the EXTERNAL branch before this switch.
                         case Parser.TSQL.Base.TokenId.Table:
-                            if (!ParseSelectIntoClause(out table))
+                            if (!ParseDropTable(out table))
                             {
                                 return false;
                             }
@@ -641,21 +641,21 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             statement = trigger;
                             break;
                         case Parser.TSQL.Base.TokenId.Type:
-                            if (!ParseDropIndexStatement(out type))
+                            if (!ParseDropType(out type))
                             {
                                 return false;
                             }
                             statement = type;
                             break;
                         case Parser.TSQL.Base.TokenId.User:
-                            if (!ParseAlterRoleStatement(out user))
+                            if (!ParseDropUser(out user))
                             {
                                 return false;
                             }
                             statement = user;
                             break;
                         case Parser.TSQL.Base.TokenId.View:
-                            if (!ParseCreateSchemaStatement(out view))
+                            if (!ParseDropView(out view))
                             {
                                 return false;
                             }
@@ -670,7 +670,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             {
                                 case Parser.TSQL.Base.TokenId.Classifier:
                                     StatementWrapper2 workloadClassifier;
-                                    if (!ParseUseStatement(out workloadClassifier))
+                                    if (!ParseDropWorkloadClassifier(out workloadClassifier))
                                     {
                                         return false;
                                     }
@@ -678,7 +678,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                                     break;
                                 case Parser.TSQL.Base.TokenId.Group:
                                     WrappedStatement5 workloadGroup;
-                                    if (!ParseSetUserStatement(out workloadGroup))
+                                    if (!ParseDropWorkloadGroup(out workloadGroup))
                                     {
                                         return false;
                                     }

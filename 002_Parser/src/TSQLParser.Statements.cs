@@ -22,7 +22,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// becomes Body. Example: with the cursor on a keyword followed by "POOL p", Body is p and the
     /// node ends at p.
     /// </summary>
-    private bool ParsePrincipalClause(out WrapperStatement7 statement)
+    private bool ParseDropResourcePool(out WrapperStatement7 statement)
     {
         // The node is built before any check because the out parameter must be assigned on every
         // path, including the early false returns.
@@ -48,7 +48,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Consumes one leading keyword, an optional IF EXISTS recorded through SetIsOrdered, then
     /// exactly one simple identifier (not a dotted name), which goes to Expression.
     /// </summary>
-    private bool ParseDropObjectStatement(out SkipStatementNode statement)
+    private bool ParseDropRole(out SkipStatementNode statement)
     {
         statement = new SkipStatementNode(LookAheadToken.TextRange);
 
@@ -79,7 +79,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Skips one leading keyword and takes a single identifier as Body. No IF EXISTS form is
     /// accepted.
     /// </summary>
-    private bool ParseRenameClause(out BodyStatement statement)
+    private bool ParseDropRoute(out BodyStatement statement)
     {
         statement = new BodyStatement(LookAheadToken.TextRange);
 
@@ -99,7 +99,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// one or more multipart names in Items. Example: "IF EXISTS a, s.b" yields the enabled flag
     /// and two items, a and s.b.
     /// </summary>
-    private bool ParseGrantStatement(out ListStatementNode statement)
+    private bool ParseDropRule(out ListStatementNode statement)
     {
         statement = new ListStatementNode(LookAheadToken.TextRange);
 
@@ -140,9 +140,9 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
     /// <summary>
     /// Skips the leading keyword and stores one identifier in Expression. The shape matches
-    /// ParseThrowStatement but the node type differs.
+    /// ParseDropServerAuditSpecification but the node type differs.
     /// </summary>
-    private bool ParseRevokeClause(out SingleExpressionStatement2 statement)
+    private bool ParseDropSchema(out SingleExpressionStatement2 statement)
     {
         statement = new SingleExpressionStatement2(LookAheadToken.TextRange);
 
@@ -162,7 +162,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// EXISTS, so the order is keyword, POLICY, IF EXISTS, name. The flag goes through SetFlag and
     /// the single multipart name goes to Target.
     /// </summary>
-    private bool ParseSetOptionStatement(out FlagStatement2 statement)
+    private bool ParseDropSecurityPolicy(out FlagStatement2 statement)
     {
         statement = new FlagStatement2(LookAheadToken.TextRange);
 
@@ -192,10 +192,10 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Same list shape as ParseGrantStatement, but the IF EXISTS flag is recorded through SetAll on
+    /// Same list shape as ParseDropRule, but the IF EXISTS flag is recorded through SetAll on
     /// a TableListStatement.
     /// </summary>
-    private bool ParseExecuteStatement(out TableListStatement statement)
+    private bool ParseDropSequence(out TableListStatement statement)
     {
         statement = new TableListStatement(LookAheadToken.TextRange);
 
@@ -236,7 +236,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Unlike its neighbours this method does not Advance first: the identifier is the current
     /// lookahead token itself, so the node range and the name start at the same token.
     /// </summary>
-    private bool ParseReturnStatement(out WrappedStatement9 statement)
+    private bool ParseDropServerAudit(out WrappedStatement9 statement)
     {
         statement = new WrappedStatement9(LookAheadToken.TextRange);
 
@@ -252,7 +252,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Skips one leading keyword and stores one identifier as Expression.
     /// </summary>
-    private bool ParseThrowStatement(out ExpressionStatementNode statement)
+    private bool ParseDropServerAuditSpecification(out ExpressionStatementNode statement)
     {
         statement = new ExpressionStatementNode(LookAheadToken.TextRange);
 
@@ -270,7 +270,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Skips one leading keyword and stores one identifier as Name.
     /// </summary>
-    private bool ParseReconfigureStatement(out SingleNameStatement2 statement)
+    private bool ParseDropServerRole(out SingleNameStatement2 statement)
     {
         statement = new SingleNameStatement2(LookAheadToken.TextRange);
 
@@ -288,7 +288,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Skips one leading keyword and stores one identifier as Inner.
     /// </summary>
-    private bool ParseCheckpointStatement(out WrapperStatement8 statement)
+    private bool ParseDropService(out WrapperStatement8 statement)
     {
         statement = new WrapperStatement8(LookAheadToken.TextRange);
 
@@ -357,7 +357,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Skips one leading keyword and collects one or more comma-separated multipart names into
     /// Items, with no IF EXISTS form.
     /// </summary>
-    private bool ParseBackupDeviceList(out ItemListStatement statement)
+    private bool ParseDropStatistics(out ItemListStatement statement)
     {
         statement = new ItemListStatement(LookAheadToken.TextRange);
 
@@ -387,7 +387,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Optional IF EXISTS is recorded through SetIsEnabled, followed by exactly one multipart name
     /// in Target. A comma after it is not consumed here.
     /// </summary>
-    private bool ParseDeclareCursorStatement(out OptionStatement4 statement)
+    private bool ParseDropSynonym(out OptionStatement4 statement)
     {
         statement = new OptionStatement4(LookAheadToken.TextRange);
 
@@ -417,7 +417,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Builds a DropStatement: a leading keyword, optional IF EXISTS (SetIfExists), then one or
     /// more comma-separated multipart names in DropTargets.
     /// </summary>
-    private bool ParseSelectIntoClause(out DropStatement statement)
+    private bool ParseDropTable(out DropStatement statement)
     {
         statement = new DropStatement(LookAheadToken.TextRange);
 
@@ -532,7 +532,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// One leading keyword, optional IF EXISTS (SetEnabled), then a single multipart name stored as
     /// Body.
     /// </summary>
-    private bool ParseDropIndexStatement(out OptionalStatement2 statement)
+    private bool ParseDropType(out OptionalStatement2 statement)
     {
         statement = new OptionalStatement2(LookAheadToken.TextRange);
 
@@ -559,10 +559,10 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Same shape as ParseAlterRoleStatement's siblings but the target is a simple identifier, so a
+    /// Same shape as ParseDropUser's siblings but the target is a simple identifier, so a
     /// dotted name stops after its first part and the dot is left for the caller.
     /// </summary>
-    private bool ParseAlterRoleStatement(out FlaggedStatement3 statement)
+    private bool ParseDropUser(out FlaggedStatement3 statement)
     {
         statement = new FlaggedStatement3(LookAheadToken.TextRange);
 
@@ -592,7 +592,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Optional IF EXISTS is recorded through SetIsEnabled, and the comma-separated multipart names
     /// are gathered into Options.
     /// </summary>
-    private bool ParseCreateSchemaStatement(out OptionStatement statement)
+    private bool ParseDropView(out OptionStatement statement)
     {
         statement = new OptionStatement(LookAheadToken.TextRange);
 
@@ -632,7 +632,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Skips one leading keyword and stores one identifier as InnerStatement.
     /// </summary>
-    private bool ParseUseStatement(out StatementWrapper2 statement)
+    private bool ParseDropWorkloadClassifier(out StatementWrapper2 statement)
     {
         statement = new StatementWrapper2(LookAheadToken.TextRange);
 
@@ -650,7 +650,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Skips one leading keyword and stores one identifier as Body.
     /// </summary>
-    private bool ParseSetUserStatement(out WrappedStatement5 statement)
+    private bool ParseDropWorkloadGroup(out WrappedStatement5 statement)
     {
         statement = new WrappedStatement5(LookAheadToken.TextRange);
 
