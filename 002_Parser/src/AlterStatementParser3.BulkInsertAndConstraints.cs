@@ -634,7 +634,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Parse a key statement: MASTER KEY, ALL / SYMMETRIC keys, or a named key.
     /// </summary>
-    private bool ParseKeyStatement(out Parser.TSQL.Base.Ast.Statement statement)
+    private bool ParseCloseStatement(out Parser.TSQL.Base.Ast.Statement statement)
     {
         // statement stays null on every failure path, and each branch returns false before
         // EndOffset would be touched.
@@ -750,7 +750,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// </summary>
     private bool ParseUseMasterStatement(out SimpleStatement statement)
     {
-        // Advance consumes MASTER, which ParseKeyStatement already matched; KEY must follow or the
+        // Advance consumes MASTER, which ParseCloseStatement already matched; KEY must follow or the
         // rule fails.
         statement = new SimpleStatement(LookAheadToken.TextRange);
         Advance();

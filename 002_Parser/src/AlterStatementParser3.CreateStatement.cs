@@ -598,7 +598,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Wraps the single lookahead token in a PlainStatement and consumes it. It never fails, so
 	/// callers must have checked the token kind first.
 	/// </summary>
-	private bool ParseWildcard(out PlainStatement allUserFunction)
+	private bool ParseContinueStatement(out PlainStatement allUserFunction)
 	{
 		allUserFunction = new PlainStatement(LookAheadToken.TextRange);
 		Advance();

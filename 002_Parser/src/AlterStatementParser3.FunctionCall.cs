@@ -179,7 +179,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// keyword and the call still succeeds. After a literal, WITH must be followed by STATUSONLY,
     /// which sets the enabled flag; WITH followed by anything else fails.
     /// </summary>
-    private bool ParseStringLiteralOption(out StatementWithChild statement)
+    private bool ParseSetUserStatement(out StatementWithChild statement)
     {
         statement = new StatementWithChild(LookAheadToken.TextRange);
         Advance();
@@ -207,11 +207,11 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Same shape as ParseStringLiteralOption without the literal: keyword, then optional WITH
+    /// Same shape as ParseSetUserStatement without the literal: keyword, then optional WITH
     /// NOWAIT. NOWAIT is required after WITH but is not recorded, so the resulting statement
     /// carries only its span.
     /// </summary>
-    private bool ParseWithOption(out NoOpStatement statement)
+    private bool ParseShutdownStatement(out NoOpStatement statement)
     {
         statement = new NoOpStatement(LookAheadToken.TextRange);
         Advance();

@@ -189,7 +189,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// That routine accepts any token, so this method only fails when the input runs out in ways
     /// the token stream itself reports.
     /// </summary>
-    private bool ParseCollateClause(out ExpressionStatement3 node)
+    private bool ParseGotoStatement(out ExpressionStatement3 node)
     {
         node = new ExpressionStatement3(LookAheadToken.TextRange);
         Advance();
@@ -1164,7 +1164,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// range ends one character earlier. The text must be at least one character long, or Substring
     /// throws.
     /// </summary>
-    private bool ParseTrimmedIdentifier(out SingleChildStatement4 statement)
+    private bool ParseLabelStatement(out SingleChildStatement4 statement)
     {
         statement = new SingleChildStatement4(LookAheadToken.TextRange);
         Advance();

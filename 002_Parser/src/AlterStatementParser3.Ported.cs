@@ -557,7 +557,7 @@ internal sealed partial class AlterStatementParser3
   /// identifier goes through ParseIdentifier2, a local variable goes through ParseTextKeyword, and
   /// either one ends up in Child.
   /// </summary>
-  private bool ParseLocalVariableTarget(out SingleChildStatement5 ast) {
+  private bool ParseSaveStatement(out SingleChildStatement5 ast) {
     ast = new SingleChildStatement5(LookAheadToken.TextRange);
     Advance();
     // The table is indexed by token id, and a non-zero entry marks the token as allowed here. A
@@ -605,7 +605,7 @@ internal sealed partial class AlterStatementParser3
 	/// Consumes whatever token is next, with no check, and wraps it as a pass-through statement one
 	/// token long. It always returns true, so the caller must ensure a token exists.
 	/// </summary>
-	private bool ParseKeywordToken(out PassThroughStatement node)
+	private bool ParseGoStatement(out PassThroughStatement node)
 	{
 		node = new PassThroughStatement(LookAheadToken.TextRange);
 		Advance();
@@ -618,7 +618,7 @@ internal sealed partial class AlterStatementParser3
 	/// Like ParseAnyToken, this consumes one token unconditionally and always succeeds, but wraps
 	/// it as a PlainStatement2.
 	/// </summary>
-	private bool ParseEndKeyword(out PlainStatement2 node)
+	private bool ParseBreakStatement(out PlainStatement2 node)
 	{
 		node = new PlainStatement2(LookAheadToken.TextRange);
 		Advance();
@@ -632,7 +632,7 @@ internal sealed partial class AlterStatementParser3
 	/// example, BULK INSERT dbo.t FROM 'f.csv' WITH (a, b) sets Head to the multi-part name, sets
 	/// Tail to the string literal and adds two entries to Items.
 	/// </summary>
-	private bool ParseCreateRouteStatement(out BulkInsertStatement2 node)
+	private bool ParseBulkInsertStatement(out BulkInsertStatement2 node)
 	{
 		node = new BulkInsertStatement2(LookAheadToken.TextRange);
 		// The leading keyword is consumed unchecked. The caller must have matched it before
@@ -948,7 +948,7 @@ internal sealed partial class AlterStatementParser3
 
 
     // ported from AlterStatementParser (AlterStatementParser.QueryHints.cs)
-    private bool ParseTokenWithOptionalValue(out PrintStatement result)
+    private bool ParseBeginDistributedStatement(out PrintStatement result)
     {
         var token = LookAheadToken;
         // Consumes the leading keyword and then an optional TRAN or TRANSACTION. A name is looked
@@ -997,7 +997,7 @@ internal sealed partial class AlterStatementParser3
     /// handed to ParseSecurityStatement when the token is marked in SecurityNameStartTokens or is
     /// an identifier.
     /// </summary>
-    private bool ParseKeyStatement2(out Statement stmt)
+    private bool ParseOpenStatement(out Statement stmt)
     {
         stmt = null;
 

@@ -1075,7 +1075,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// AheadIsNameAndColon is false. Otherwise the node covers the keyword alone and Expression
     /// stays unset. Once tried, a failing expression fails the whole statement.
     /// </summary>
-    private bool ParseOptionalArgument(out SingleExpressionStatement node)
+    private bool ParseReturnStatement(out SingleExpressionStatement node)
     {
         node = new SingleExpressionStatement(LookAheadToken.TextRange);
         Advance();

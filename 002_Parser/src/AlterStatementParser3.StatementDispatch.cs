@@ -98,7 +98,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     break;
                 // A LabelName token forms a statement of its own.
                 case TokenId.LabelName:
-                    if (!ParseTrimmedIdentifier(out var stmt5))
+                    if (!ParseLabelStatement(out var stmt5))
                     {
                         return false;
                     }
@@ -136,7 +136,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     switch (GetLookAheadTokenKind())
                     {
                         case TokenId.Use:
-                            if (!ParseLabelStatement(out var stmt9))
+                            if (!ParseUseStatement(out var stmt9))
                             {
                                 return false;
                             }
@@ -150,7 +150,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt10;
                             break;
                         case TokenId.Bulk:
-                            if (!ParseCreateRouteStatement(out var stmt11))
+                            if (!ParseBulkInsertStatement(out var stmt11))
                             {
                                 return false;
                             }
@@ -171,14 +171,14 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt13;
                             break;
                         case TokenId.Print:
-                            if (!ParseExpressionList(out var stmt14))
+                            if (!ParsePrintStatement(out var stmt14))
                             {
                                 return false;
                             }
                             stmt = stmt14;
                             break;
                         case TokenId.Open:
-                            if (!ParseKeyStatement2(out var stmt15))
+                            if (!ParseOpenStatement(out var stmt15))
                             {
                                 return false;
                             }
@@ -199,7 +199,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt17;
                             break;
                         case TokenId.Close:
-                            if (!ParseKeyStatement(out var stmt18))
+                            if (!ParseCloseStatement(out var stmt18))
                             {
                                 return false;
                             }
@@ -213,21 +213,21 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt19;
                             break;
                         case TokenId.Break:
-                            if (!ParseEndKeyword(out var stmt20))
+                            if (!ParseBreakStatement(out var stmt20))
                             {
                                 return false;
                             }
                             stmt = stmt20;
                             break;
                         case TokenId.Continue:
-                            if (!ParseWildcard(out var stmt21))
+                            if (!ParseContinueStatement(out var stmt21))
                             {
                                 return false;
                             }
                             stmt = stmt21;
                             break;
                         case TokenId.Return:
-                            if (!ParseOptionalArgument(out var stmt22))
+                            if (!ParseReturnStatement(out var stmt22))
                             {
                                 return false;
                             }
@@ -248,14 +248,14 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt24;
                             break;
                         case TokenId.Go:
-                            if (!ParseKeywordToken(out var stmt25))
+                            if (!ParseGoStatement(out var stmt25))
                             {
                                 return false;
                             }
                             stmt = stmt25;
                             break;
                         case TokenId.Goto:
-                            if (!ParseCollateClause(out var stmt26))
+                            if (!ParseGotoStatement(out var stmt26))
                             {
                                 return false;
                             }
@@ -296,7 +296,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                                     stmt = beginTransaction;
                                     break;
                                 case TokenId.Distributed:
-                                    if (!ParseTokenWithOptionalValue(out var stmt29))
+                                    if (!ParseBeginDistributedStatement(out var stmt29))
                                     {
                                         return false;
                                     }
@@ -412,7 +412,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt42;
                             break;
                         case TokenId.Save:
-                            if (!ParseLocalVariableTarget(out var stmt43))
+                            if (!ParseSaveStatement(out var stmt43))
                             {
                                 return false;
                             }
@@ -426,14 +426,14 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt44;
                             break;
                         case TokenId.Throw:
-                            if (!ParseVariableAssignments(out var stmt45))
+                            if (!ParseThrowStatement(out var stmt45))
                             {
                                 return false;
                             }
                             stmt = stmt45;
                             break;
                         case TokenId.Enable:
-                            if (!ParseCreateTriggerStatement(out var stmt46))
+                            if (!ParseEnableTriggerStatement(out var stmt46))
                             {
                                 return false;
                             }
@@ -460,7 +460,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt48;
                             break;
                         case TokenId.Setuser:
-                            if (!ParseStringLiteralOption(out var stmt49))
+                            if (!ParseSetUserStatement(out var stmt49))
                             {
                                 return false;
                             }
@@ -521,7 +521,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 
                             break;
                         case TokenId.Shutdown:
-                            if (!ParseWithOption(out var stmt54))
+                            if (!ParseShutdownStatement(out var stmt54))
                             {
                                 return false;
                             }
@@ -541,7 +541,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             }
                             else if (AheadIsTokenSequence(TokenId.Identifier) && HasNoTrailingStatement())
                             {
-                                if (!ParseEventSessionEventList(out var stmt56))
+                                if (!ParseImplicitExecuteStatement(out var stmt56))
                                 {
                                     return false;
                                 }

@@ -1143,7 +1143,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// that token is not flagged, true is returned with all three parts unset and only the leading
     /// token consumed.
     /// </summary>
-    private bool ParseVariableAssignments(out DelimitedStatement result)
+    private bool ParseThrowStatement(out DelimitedStatement result)
     {
         result = new DelimitedStatement(LookAheadToken.TextRange);
         Advance();

@@ -703,7 +703,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Consumes one keyword, without checking it, and reads the identifier after it into Action.
     /// The node spans both tokens.
     /// </summary>
-    bool ParseLabelStatement(out TableActionStatement result)
+    bool ParseUseStatement(out TableActionStatement result)
     {
         result = new TableActionStatement(LookAheadToken.TextRange);
 

@@ -710,7 +710,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Example: "TRIGGER t1, t2 ON DATABASE" gives two entries in Statements and target type
     /// Database.
     /// </summary>
-    private bool ParseCreateTriggerStatement(out TriggerStatement4 statement)
+    private bool ParseEnableTriggerStatement(out TriggerStatement4 statement)
     {
         statement = new TriggerStatement4(LookAheadToken.TextRange);
 
@@ -1340,7 +1340,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// begin an argument according to the table or one of the lookahead checks. No parentheses are
     /// involved, and a name with no arguments is accepted.
     /// </summary>
-    private bool ParseEventSessionEventList(out ExecuteAsStatement statement)
+    private bool ParseImplicitExecuteStatement(out ExecuteAsStatement statement)
     {
         statement = new ExecuteAsStatement(LookAheadToken.TextRange);
 

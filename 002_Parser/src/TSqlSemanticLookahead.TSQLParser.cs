@@ -708,7 +708,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Consumes the leading token without checking, then reads one or more comma-separated
     /// expressions into Statements in source order; the first expression is mandatory.
     /// </summary>
-    private bool ParseExpressionList(out StatementList node)
+    private bool ParsePrintStatement(out StatementList node)
     {
         node = new StatementList(LookAheadToken.TextRange);
         Advance();
