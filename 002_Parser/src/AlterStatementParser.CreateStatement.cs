@@ -678,7 +678,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
   /// Consumes exactly one token of any kind and returns a PlainStatement covering just that token.
   /// The method always returns true.
   /// </summary>
-  private Boolean ParseEmptyStatement(out PlainStatement plainStatement)
+  private Boolean ParseContinueStatement(out PlainStatement plainStatement)
   {
     plainStatement = new PlainStatement(LookAheadToken.TextRange);
 

@@ -1,5 +1,5 @@
 /*
- * The DROP statements of the SQL Server dispatch (ParseDdlStatement, Sql2012_Statements.Parser_Drop.cs)
+ * The DROP statements of the SQL Server dispatch (ParseDropStatement, Sql2012_Statements.Parser_Drop.cs)
  * that its class did not hold, taken from the warehouse parser (AlterStatementParser2,
  * Parser.Statement.DDL.cs), where the same node types stand under other names; each is entered on
  * the object-kind keyword the dispatcher left (RESOURCE and SECURITY take their second word here).

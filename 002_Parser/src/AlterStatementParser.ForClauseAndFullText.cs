@@ -359,7 +359,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// followed by FROM, an optional GLOBAL, a cursor given as identifier, local variable or
     /// TempVar token, and an optional INTO list of variables.
     /// </summary>
-    private bool ParseFetchClause(out FetchStatement node)
+    private bool ParseFetchStatement(out FetchStatement node)
     {
         node = new FetchStatement(LookAheadToken.TextRange);
 

@@ -126,7 +126,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// literal after the keyword it still succeeds and Body stays unset; WITH is looked for only
     /// after a string, so keyword WITH NOWAIT with no string leaves WITH unconsumed.
     /// </summary>
-    private bool ParseStringOption(out StatementWithChild wfs)
+    private bool ParseSetUserStatement(out StatementWithChild wfs)
     {
         wfs = new StatementWithChild(LookAheadToken.TextRange);
 
@@ -161,7 +161,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Has the same shape as ParseStringOption without the string: it consumes the unchecked
+    /// Has the same shape as ParseSetUserStatement without the string: it consumes the unchecked
     /// leading keyword, then an optional WITH STATISTICS. The returned node carries only its range,
     /// so success means only that the tokens matched.
     /// </summary>

@@ -1418,7 +1418,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// After a leading token taken without a check, requires AS and an expression stored in Child.
     /// The range covers the leading token, AS and the expression.
     /// </summary>
-    private bool ParseConversion(out WrapperStatement result)
+    private bool ParseKillStatsStatement(out WrapperStatement result)
     {
         result = new WrapperStatement(LookAheadToken.TextRange);
         Advance();
@@ -1438,14 +1438,14 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         result.EndOffset = Token.EndOffset;
 
         return true;
-    }  // method ParseConversion
+    }  // method ParseKillStatsStatement
 
     /// <summary>
     /// Consumes one token and keeps all of its text except the last character, shrinking the range
     /// by one to match. A token "abcd" of length 4 yields the name "abc", with a range one
     /// character shorter than the token's.
     /// </summary>
-    private bool ParsePrefixedName(out SingleChildStatement4 result)
+    private bool ParseLabelStatement(out SingleChildStatement4 result)
     {
         result = new SingleChildStatement4(LookAheadToken.TextRange);
         Advance();
@@ -1455,7 +1455,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         result.EndOffset = Token.EndOffset;
 
         return true;
-    }  // method ParsePrefixedName
+    }  // method ParseLabelStatement
 
     /// <summary>
     /// After a leading token taken without a check, parses an open paren, one to three expressions

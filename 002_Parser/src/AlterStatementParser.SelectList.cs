@@ -236,7 +236,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
   /// identifier goes through ParseIdentifier2, a local variable goes through ParseTextKeyword, and
   /// either one ends up in Child.
   /// </summary>
-  private bool ParseCursorOption(out SingleChildStatement5 ast) {
+  private bool ParseSaveStatement(out SingleChildStatement5 ast) {
     ast = new SingleChildStatement5(LookAheadToken.TextRange);
     Advance();
     // The table is indexed by token id, and a non-zero entry marks the token as allowed here. A

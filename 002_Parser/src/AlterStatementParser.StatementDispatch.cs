@@ -104,7 +104,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             }
             else if (tokenId == TokenId.LabelName)
             {
-                if (!ParsePrefixedName(out var label))
+                if (!ParseLabelStatement(out var label))
                 {
                     return false;
                 }
@@ -112,7 +112,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
             }
             else if (tokenId == TokenId.Drop)
             {
-                if (!ParseDdlStatement(out var drop))
+                if (!ParseDropStatement(out var drop))
                 {
                     return false;
                 }
@@ -142,7 +142,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 tokenId = GetLookAheadTokenKind();
                 if (tokenId == TokenId.Use)
                 {
-                    if (!ParseLabelStatement(out var use))
+                    if (!ParseUseStatement(out var use))
                     {
                         return false;
                     }
@@ -190,7 +190,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Open)
                 {
-                    if (!ParseSecurityKeyStatement(out var open))
+                    if (!ParseOpenStatement(out var open))
                     {
                         return false;
                     }
@@ -198,7 +198,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Fetch)
                 {
-                    if (!ParseFetchClause(out var fetch))
+                    if (!ParseFetchStatement(out var fetch))
                     {
                         return false;
                     }
@@ -238,7 +238,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Continue)
                 {
-                    if (!ParseEmptyStatement(out var continueStatement))
+                    if (!ParseContinueStatement(out var continueStatement))
                     {
                         return false;
                     }
@@ -433,7 +433,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Save)
                 {
-                    if (!ParseCursorOption(out var save))
+                    if (!ParseSaveStatement(out var save))
                     {
                         return false;
                     }
@@ -449,7 +449,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Throw)
                 {
-                    if (!ParseKeyValueClause(out var throwStatement))
+                    if (!ParseThrowStatement(out var throwStatement))
                     {
                         return false;
                     }
@@ -491,7 +491,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Setuser)
                 {
-                    if (!ParseStringOption(out var setUser))
+                    if (!ParseSetUserStatement(out var setUser))
                     {
                         return false;
                     }
@@ -520,7 +520,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                             obj = killQuery;
                             break;
                         case TokenId.Stats:
-                            if (!ParseConversion(out var killStats))
+                            if (!ParseKillStatsStatement(out var killStats))
                             {
                                 return false;
                             }

@@ -1445,7 +1445,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     // Syntax
     //      <keyword> [ { expression | @variable } , { @variable | 'string' } , { expression | @variable } ]
     //********************************************************************
-    private bool ParseKeyValueClause(out DelimitedStatement ar)
+    private bool ParseThrowStatement(out DelimitedStatement ar)
     {
         // Parses a keyword with an optional three-part argument group. If the token after the
         // keyword is not marked in KeyValueTokens, the method succeeds with only the keyword

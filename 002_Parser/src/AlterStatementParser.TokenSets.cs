@@ -89,7 +89,7 @@ internal sealed partial class AlterStatementParser
     private static readonly byte[] TopLiteralTokens = TokenSet(TokenId.IntegerLiteral, TokenId.RealLiteral, TokenId.LocalVar);
 
     /// <summary>
-    /// What makes THROW take its argument list (ParseKeyValueClause): a first argument, a signed
+    /// What makes THROW take its argument list (ParseThrowStatement): a first argument, a signed
     /// number or a variable (THROW 50000, 'message', 1).
     /// </summary>
     private static readonly byte[] KeyValueTokens = Union(SignedOperandTokens, TokenSet(TokenId.LocalVar));
@@ -230,7 +230,7 @@ internal sealed partial class AlterStatementParser
     // ---- cursors
 
     /// <summary>
-    /// The second word its only caller (ParseCursorOption, the SAVE statement) requires: TRAN or
+    /// The second word its only caller (ParseSaveStatement, the SAVE statement) requires: TRAN or
     /// TRANSACTION, as in SAVE TRAN name.
     /// </summary>
     private static readonly byte[] CursorOptionTokens = TokenSet(TokenId.Tran, TokenId.Transaction);

@@ -642,7 +642,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// <summary>
     /// Skips the leading keyword, then reads exactly one identifier into Action.
     /// </summary>
-    private bool ParseLabelStatement(out TableActionStatement pElement)
+    private bool ParseUseStatement(out TableActionStatement pElement)
     {
         pElement = new TableActionStatement(LookAheadToken.TextRange);
         Advance();

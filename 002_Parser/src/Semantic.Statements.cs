@@ -1256,7 +1256,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// handed to ParseSecurityStatement when the token is marked in SecurityNameStartTokens or is
     /// an identifier.
     /// </summary>
-    private bool ParseSecurityKeyStatement(out Statement stmt)
+    private bool ParseOpenStatement(out Statement stmt)
     {
         stmt = null;
 

@@ -1,6 +1,6 @@
 /*
  * Turns the tokens of a DROP statement into a syntax tree node, with one node type for each kind
- * of object being dropped. ParseDdlStatement consumes the leading keyword and peeks at the next
+ * of object being dropped. ParseDropStatement consumes the leading keyword and peeks at the next
  * token. For two-word object kinds such as EXTERNAL, PARTITION or SERVER, it consumes that word as
  * well and peeks again, then hands off to exactly one per-kind parser. Each per-kind parser starts
  * its node at the range of the lookahead token it is entered on, consumes that keyword, and reads
@@ -26,7 +26,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 	/// final default branch covers the keywords late in the alphabet.
 	/// </summary>
 	[SuppressMessage("Style", "IDE0060:Remove unused parameter", Justification="In cases where the method bodies are emitted for very few rules, dependent on the grammar, some parameters go unused.")]
-	private bool ParseDdlStatement(out Statement result)
+	private bool ParseDropStatement(out Statement result)
 	{
 		result = default;
 		#region ""DROP""

@@ -1139,7 +1139,7 @@ internal sealed partial class TSqlClauseParser
     /// <summary>TRAN and TRANSACTION (the SQL Server parser's CursorOptionTokens).</summary>
     private static readonly byte[] TransactionWordTokens = TokenSet(TokenId.Tran, TokenId.Transaction);
 
-    // from AlterStatementParser (AlterStatementParser.SelectList.cs, ParseCursorOption): SAVE TRAN[SACTION] [name | @variable]
+    // from AlterStatementParser (AlterStatementParser.SelectList.cs, ParseSaveStatement): SAVE TRAN[SACTION] [name | @variable]
   /// <summary>
   /// Skips the leading keyword unchecked, then requires a second token listed in
   /// TransactionWordTokens; that token is consumed but not stored. An optional name may follow: an
