@@ -313,7 +313,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// storing the multipart name in Identifier and the expression in Expression. The caller must
     /// already have matched that leading token.
     /// </summary>
-    private bool ParseSetOption(out IdentifierExpressionPair result)
+    private bool ParseCreateDefault(out IdentifierExpressionPair result)
     {
         result = new IdentifierExpressionPair(LookAheadToken.TextRange);
         Advance();
@@ -341,10 +341,10 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Uses the same grammar as ParseSetOption, name AS expression, but fills an AssignmentNode7
+    /// Uses the same grammar as ParseCreateDefault, name AS expression, but fills an AssignmentNode7
     /// with Name and Argument.
     /// </summary>
-    private bool ParseAssignmentOption(out AssignmentNode7 result)
+    private bool ParseCreateRule(out AssignmentNode7 result)
     {
         result = new AssignmentNode7(LookAheadToken.TextRange);
         Advance();
@@ -380,7 +380,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// order. A clause out of that order ends parsing early with success and is left for the
     /// caller.
     /// </summary>
-    private bool ParseCreateRoute(out TableSourceClause result)
+    private bool ParseCreateEndpoint(out TableSourceClause result)
     {
         var start = LookAheadToken;
         result = new TableSourceClause(start.TextRange);
@@ -673,7 +673,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// file option lists into a CreateExternalLanguageStatement. FROM is required, and at least one
     /// file option list must follow it.
     /// </summary>
-    private bool ParseCreateRole(out CreateExternalLanguageStatement result)
+    private bool ParseCreateExternalLanguage(out CreateExternalLanguageStatement result)
     {
         result = new CreateExternalLanguageStatement(LookAheadToken.TextRange);
         Advance();
@@ -801,7 +801,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// or DEFAULT, followed by an optional WITH ( ... ) list of resource pool options collected
     /// into Items.
     /// </summary>
-    private bool ParseAlterDatabaseModify(out ListStatementNode2 result)
+    private bool ParseCreateExternalResourcePool(out ListStatementNode2 result)
     {
         result = new ListStatementNode2(LookAheadToken.TextRange);
         Advance();
@@ -876,7 +876,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// ParseResourcePoolDefinition into Entries. Only ParseIdentifier2 reads the name here, with no
     /// separate DEFAULT branch.
     /// </summary>
-    private bool ParseCreateAudit(out AlterResourcePoolAffinityStatement result)
+    private bool ParseCreateResourcePool(out AlterResourcePoolAffinityStatement result)
     {
         result = new AlterResourcePoolAffinityStatement(LookAheadToken.TextRange);
         Advance();
@@ -935,7 +935,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// name goes to First, an optional FROM source to Second and an optional AUTHORIZATION owner to
     /// Third, in that fixed order.
     /// </summary>
-    private bool ParseCreateUser(out ConditionalStatement5 result)
+    private bool ParseCreateFullTextStoplist(out ConditionalStatement5 result)
     {
         result = new ConditionalStatement5(LookAheadToken.TextRange);
         Advance();
@@ -1030,7 +1030,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Consumes the leading keyword without checking it, reads a single-part name into
     /// ThenStatement and an optional AUTHORIZATION owner into ElseStatement, and stops there.
     /// </summary>
-    private bool ParseCreateSynonym(out TwoBranchStatement result)
+    private bool ParseCreateRole(out TwoBranchStatement result)
     {
         result = new TwoBranchStatement(LookAheadToken.TextRange);
         Advance();
@@ -1673,7 +1673,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// forms, name [AUTHORIZATION owner] or AUTHORIZATION owner. Left holds the name and Right the
     /// owner, so AUTHORIZATION o leaves Left unset and sets Right to o.
     /// </summary>
-    private bool ParseCreatePrincipal(out TableHintList result)
+    private bool ParseCreateSchema(out TableHintList result)
     {
         var startToken = LookAheadToken;
         result = new TableHintList(startToken.TextRange);
@@ -1733,7 +1733,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// SequenceName, an optional AS data type into Options, and then any number of sequence options
     /// into OptionList.
     /// </summary>
-    private bool ParseCreateTrigger(out CreateSequenceStatement2 result)
+    private bool ParseCreateSequence(out CreateSequenceStatement2 result)
     {
         result = new CreateSequenceStatement2(LookAheadToken.TextRange);
         Advance();

@@ -150,7 +150,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 	/// Skips the leading token and reads a required name; an optional AUTHORIZATION owner fills
 	/// RightExpression, which stays unset otherwise.
 	/// </summary>
-	private bool ParseCreateSchema(out PairedExpressionNode node) {
+	private bool ParseCreateServerRole(out PairedExpressionNode node) {
 		node = new PairedExpressionNode(this.LookAheadToken.TextRange);
 		this.Advance();
 
@@ -261,7 +261,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 	/// variable. Optional AUTHORIZATION and FROM PROVIDER clauses fill ElseResult and Tail, and
 	/// WITH is mandatory.
 	/// </summary>
-	private bool ParseCreateAssembly(out CaseStatement node) {
+	private bool ParseCreateSymmetricKey(out CaseStatement node) {
 		node = new CaseStatement(this.LookAheadToken.TextRange);
 		this.Advance();
 
@@ -347,7 +347,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 	/// Skips the leading token, then reads two multipart names joined by FOR. For example, "x a.b
 	/// FOR c.d.e" stores a.b as SynonymName and c.d.e as TargetName.
 	/// </summary>
-	private bool ParseNameAssignment(out CreateSynonymStatement node) {
+	private bool ParseCreateSynonym(out CreateSynonymStatement node) {
 		node = new CreateSynonymStatement(this.LookAheadToken.TextRange);
 		this.Advance();
 

@@ -840,12 +840,12 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				break;
 
 			case Parser.TSQL.Base.TokenId.Default:
-				if (!ParseSetOption(out IdentifierExpressionPair defaultStatement)) return false;
+				if (!ParseCreateDefault(out IdentifierExpressionPair defaultStatement)) return false;
 				statement = defaultStatement;
 				break;
 
 			case Parser.TSQL.Base.TokenId.Endpoint:
-				if (!ParseCreateRoute(out TableSourceClause endpoint)) return false;
+				if (!ParseCreateEndpoint(out TableSourceClause endpoint)) return false;
 				statement = endpoint;
 				break;
 
@@ -885,7 +885,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 						break;
 
 					case Parser.TSQL.Base.TokenId.Language:
-						if (!ParseCreateRole(out CreateExternalLanguageStatement language)) return false;
+						if (!ParseCreateExternalLanguage(out CreateExternalLanguageStatement language)) return false;
 						statement = language;
 						break;
 
@@ -895,7 +895,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 						break;
 
 					case Parser.TSQL.Base.TokenId.Resource:
-						if (!ParseAlterDatabaseModify(out ListStatementNode2 resourcePool)) return false;
+						if (!ParseCreateExternalResourcePool(out ListStatementNode2 resourcePool)) return false;
 						statement = resourcePool;
 						break;
 
@@ -925,7 +925,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 						break;
 
 					case Parser.TSQL.Base.TokenId.Stoplist:
-						if (!ParseCreateUser(out ConditionalStatement5 fulltextStop)) return false;
+						if (!ParseCreateFullTextStoplist(out ConditionalStatement5 fulltextStop)) return false;
 						statement = fulltextStop;
 						break;
 
@@ -992,12 +992,12 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 						break;
 
 					case Parser.TSQL.Base.TokenId.Resource:
-						if (!ParseCreateAudit(out AlterResourcePoolAffinityStatement resource)) return false;
+						if (!ParseCreateResourcePool(out AlterResourcePoolAffinityStatement resource)) return false;
 						statement = resource;
 						break;
 
 					case Parser.TSQL.Base.TokenId.Role:
-						if (!ParseCreateSynonym(out TwoBranchStatement role)) return false;
+						if (!ParseCreateRole(out TwoBranchStatement role)) return false;
 						statement = role;
 						break;
 
@@ -1007,12 +1007,12 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 						break;
 
 					case Parser.TSQL.Base.TokenId.Rule:
-						if (!ParseAssignmentOption(out AssignmentNode7 rule)) return false;
+						if (!ParseCreateRule(out AssignmentNode7 rule)) return false;
 						statement = rule;
 						break;
 
 					case Parser.TSQL.Base.TokenId.Schema:
-						if (!ParseCreatePrincipal(out TableHintList schemaStatement)) return false;
+						if (!ParseCreateSchema(out TableHintList schemaStatement)) return false;
 						statement = schemaStatement;
 						break;
 
@@ -1032,7 +1032,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 						break;
 
 					case Parser.TSQL.Base.TokenId.Sequence:
-						if (!ParseCreateTrigger(out CreateSequenceStatement2 sequence)) return false;
+						if (!ParseCreateSequence(out CreateSequenceStatement2 sequence)) return false;
 						statement = sequence;
 						break;
 
@@ -1064,7 +1064,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 								break;
 
 							case Parser.TSQL.Base.TokenId.Role:
-								if (!ParseCreateSchema(out PairedExpressionNode roleStatement)) return false;
+								if (!ParseCreateServerRole(out PairedExpressionNode roleStatement)) return false;
 								statement = roleStatement;
 								break;
 
@@ -1091,12 +1091,12 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 						break;
 
 					case Parser.TSQL.Base.TokenId.Symmetric:
-						if (!ParseCreateAssembly(out CaseStatement symmetricKey)) return false;
+						if (!ParseCreateSymmetricKey(out CaseStatement symmetricKey)) return false;
 						statement = symmetricKey;
 						break;
 
 					case Parser.TSQL.Base.TokenId.Synonym:
-						if (!ParseNameAssignment(out CreateSynonymStatement synonym)) return false;
+						if (!ParseCreateSynonym(out CreateSynonymStatement synonym)) return false;
 						statement = synonym;
 						break;
 
