@@ -351,7 +351,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Skips one keyword, then reads a possibly multi-part name, the mandatory AS and one
     /// expression from ParseOrExpression. The name and the expression are stored in the pair node.
     /// </summary>
-    private bool ParseCreateSymmetricKey(out IdentifierExpressionPair symmetricKey)
+    private bool ParseCreateDefault(out IdentifierExpressionPair symmetricKey)
     {
         symmetricKey = new IdentifierExpressionPair(LookAheadToken.TextRange);
 
@@ -740,7 +740,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// optional AUTHORIZATION owner. It then requires FROM followed by one or more comma-separated
     /// file option groups, collected in Items.
     /// </summary>
-    private bool ParseCreateSecurityPolicy(out CreateExternalLanguageStatement externalLanguage)
+    private bool ParseCreateExternalLanguage(out CreateExternalLanguageStatement externalLanguage)
     {
         externalLanguage = new CreateExternalLanguageStatement(LookAheadToken.TextRange);
 
@@ -804,7 +804,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// pool name or DEFAULT. An optional WITH list of parameters, which must be parenthesized,
     /// follows and goes into Items.
     /// </summary>
-    private bool ParseCreateStatistics(out ListStatementNode2 resourcePool)
+    private bool ParseCreateExternalResourcePool(out ListStatementNode2 resourcePool)
     {
         resourcePool = new ListStatementNode2(LookAheadToken.TextRange);
 
@@ -980,7 +980,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Parses a user definition after its keyword: a name, then an optional FROM source and an
     /// optional AUTHORIZATION owner, in that order.
     /// </summary>
-    private bool ParseCreateUser(out ConditionalStatement5 createUser)
+    private bool ParseCreateFullTextStoplist(out ConditionalStatement5 createUser)
     {
         createUser = new ConditionalStatement5(LookAheadToken.TextRange);
 
@@ -1494,7 +1494,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// ;number, optional parameters, optional WITH options, an optional FOR REPLICATION and the
     /// mandatory AS. It then chooses a body by looking ahead.
     /// </summary>
-    private bool ParseCreateTrigger(out CreateProcedureStatement createProcedureStatement)
+    private bool ParseCreateProcedure(out CreateProcedureStatement createProcedureStatement)
     {
         createProcedureStatement = new CreateProcedureStatement(LookAheadToken.TextRange);
 
@@ -1736,7 +1736,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// name, which is stored in Scheduler. An optional WITH list of pool definitions follows and
     /// goes into Entries. The name is always required; there is no DEFAULT branch here.
     /// </summary>
-    private bool ParseCreateEventSession(out AlterResourcePoolAffinityStatement resourcePool)
+    private bool ParseCreateResourcePool(out AlterResourcePoolAffinityStatement resourcePool)
     {
         resourcePool = new AlterResourcePoolAffinityStatement(LookAheadToken.TextRange);
 
@@ -1801,7 +1801,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Reads a keyword, a service name into ThenStatement and an optional AUTHORIZATION owner into
     /// ElseStatement. Parsing stops there, and any further clauses are left for the caller.
     /// </summary>
-    private bool ParseCreateService(out TwoBranchStatement service)
+    private bool ParseCreateRole(out TwoBranchStatement service)
     {
         service = new TwoBranchStatement(LookAheadToken.TextRange);
 
@@ -1835,10 +1835,10 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     #region Alter Symmetric Key
 
     /// <summary>
-    /// Follows the same steps as ParseCreateSymmetricKey but builds an AssignmentNode7. It skips a
+    /// Follows the same steps as ParseCreateDefault but builds an AssignmentNode7. It skips a
     /// keyword, reads a multi-part Name, requires AS and stores an expression in Argument.
     /// </summary>
-    private bool ParseAlterSymmetricKey(out AssignmentNode7 symmetricKey)
+    private bool ParseCreateRule(out AssignmentNode7 symmetricKey)
     {
         symmetricKey = new AssignmentNode7(LookAheadToken.TextRange);
 
@@ -1947,7 +1947,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// AS data type, stored in Options. Any number of sequence options follow and go into
     /// OptionList.
     /// </summary>
-    private bool ParseCreateProcedure(out CreateSequenceStatement2 createSequenceStatement)
+    private bool ParseCreateSequence(out CreateSequenceStatement2 createSequenceStatement)
     {
         createSequenceStatement = new CreateSequenceStatement2(LookAheadToken.TextRange);
 

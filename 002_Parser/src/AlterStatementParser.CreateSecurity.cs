@@ -125,7 +125,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     #region NAME WITH AUTHORIZATION
 
     /// <summary>Parse: keyword name [AUTHORIZATION owner]</summary>
-    private bool ParseNameWithAuthorization(out PairedExpressionNode item)
+    private bool ParseCreateServerRole(out PairedExpressionNode item)
     {
         item = new PairedExpressionNode(this.LookAheadToken.TextRange);
         // The leading keyword is consumed unchecked; the name goes to LeftExpression, and

@@ -780,7 +780,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
       // PROC and PROCEDURE share one parser.
       if (objectTokenId == TokenId.Proc || objectTokenId == TokenId.Procedure)
       {
-        if (!ParseCreateTrigger(out CreateProcedureStatement procedure))
+        if (!ParseCreateProcedure(out CreateProcedureStatement procedure))
           return false;
 
         statement = procedure;
@@ -1026,7 +1026,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
         case TokenId.Default:
           {
-            if (!ParseCreateSymmetricKey(out IdentifierExpressionPair defaultObject))
+            if (!ParseCreateDefault(out IdentifierExpressionPair defaultObject))
               return false;
 
             statement = defaultObject;
@@ -1101,7 +1101,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Language:
                 {
-                  if (!ParseCreateSecurityPolicy(out CreateExternalLanguageStatement language))
+                  if (!ParseCreateExternalLanguage(out CreateExternalLanguageStatement language))
                     return false;
 
                   statement = language;
@@ -1119,7 +1119,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Resource:
                 {
-                  if (!ParseCreateStatistics(out ListStatementNode2 resourcePool))
+                  if (!ParseCreateExternalResourcePool(out ListStatementNode2 resourcePool))
                     return false;
 
                   statement = resourcePool;
@@ -1169,7 +1169,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Stoplist:
                 {
-                  if (!ParseCreateUser(out ConditionalStatement5 stoplist))
+                  if (!ParseCreateFullTextStoplist(out ConditionalStatement5 stoplist))
                     return false;
 
                   statement = stoplist;
@@ -1277,7 +1277,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Resource:
                 {
-                  if (!ParseCreateEventSession(out AlterResourcePoolAffinityStatement resourcePool))
+                  if (!ParseCreateResourcePool(out AlterResourcePoolAffinityStatement resourcePool))
                     return false;
 
                   statement = resourcePool;
@@ -1286,7 +1286,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Role:
                 {
-                  if (!ParseCreateService(out TwoBranchStatement role))
+                  if (!ParseCreateRole(out TwoBranchStatement role))
                     return false;
 
                   statement = role;
@@ -1304,7 +1304,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Rule:
                 {
-                  if (!ParseAlterSymmetricKey(out AssignmentNode7 rule))
+                  if (!ParseCreateRule(out AssignmentNode7 rule))
                     return false;
 
                   statement = rule;
@@ -1349,7 +1349,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
               case TokenId.Sequence:
                 {
-                  if (!ParseCreateProcedure(out CreateSequenceStatement2 sequence))
+                  if (!ParseCreateSequence(out CreateSequenceStatement2 sequence))
                     return false;
 
                   statement = sequence;
@@ -1394,7 +1394,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
                     case TokenId.Role:
                       {
-                        if (!ParseNameWithAuthorization(out PairedExpressionNode serverRole))
+                        if (!ParseCreateServerRole(out PairedExpressionNode serverRole))
                           return false;
 
                         statement = serverRole;
