@@ -20,7 +20,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Operand and consumes the rest. Without the parenthesis only the command keyword is consumed
     /// and the span covers just that keyword.
     /// </summary>
-    private bool ParseCheckTable(out SingleChildNode statement)
+    private bool ParseDbccCheckAlloc(out SingleChildNode statement)
     {
         // The node starts at the command keyword still in lookahead, so the caller must have
         // positioned the reader there; the next Advance consumes it unchecked. On any false return
@@ -134,7 +134,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
     /// <summary>
     /// Reads an optional parenthesized database expression into Value, then an optional WITH
-    /// NO_INFOMSGS. Unlike ParseCheckTable, WITH is checked whether or not the parenthesis was
+    /// NO_INFOMSGS. Unlike ParseDbccCheckAlloc, WITH is checked whether or not the parenthesis was
     /// present, so both CHECKCATALOG WITH NO_INFOMSGS and CHECKCATALOG (db) are accepted.
     /// </summary>
     private bool ParseCheckCatalog(out ValueNode statement)
@@ -242,7 +242,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Has the same argument shape as ParseCheckTable, with the database expression in Single, but
+    /// Has the same argument shape as ParseDbccCheckAlloc, with the database expression in Single, but
     /// the WITH options form an open list. ParseCheckDbOption is called once and again after each
     /// comma, and each result is appended to Items in source order. For (db) WITH PHYSICAL_ONLY,
     /// MAXDOP = 4, Items ends with two nodes, the second holding 4 as Inner.
@@ -264,7 +264,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
             statement.Single = databaseName;
 
-            // As in ParseCheckTable, one of four keywords may follow the comma, consumed without
+            // As in ParseDbccCheckAlloc, one of four keywords may follow the comma, consumed without
             // being stored on the node.
             if (this.GetLookAheadTokenKind() == TokenId.Comma)
             {
@@ -611,7 +611,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// into Table rather than as a general expression. Options after WITH are read by
     /// ParseCheckAllocOption and collected in Columns.
     /// </summary>
-    private bool ParseCheckAlloc(out ColumnListClause statement)
+    private bool ParseDbccCheckTable(out ColumnListClause statement)
     {
         statement = new ColumnListClause(this.LookAheadToken.TextRange);
 
@@ -760,7 +760,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Two expressions are required inside the parentheses and a third is optional. (a, b) fills
     /// First and Second, (a, b, c) also fills Third, and (a) fails at the required comma.
     /// </summary>
-    private bool ParseTableComparison(out TriplePartNode statement)
+    private bool ParseDbccCleanTable(out TriplePartNode statement)
     {
         statement = new TriplePartNode(this.LookAheadToken.TextRange);
 
@@ -941,7 +941,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// FirstChild. A fourth argument leaves a comma where the closing parenthesis is required,
     /// which fails.
     /// </summary>
-    private bool ParseSpaceUsage(out ThreeChildNode statement)
+    private bool ParseDbccDbReindex(out ThreeChildNode statement)
     {
         statement = new ThreeChildNode(this.LookAheadToken.TextRange);
 
@@ -1008,7 +1008,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// The command takes no arguments, only an optional WITH NO_INFOMSGS. A parenthesis after the
     /// keyword is not read here and is left for the caller.
     /// </summary>
-    private bool ParseSimpleWith(out PlaceholderNode8 statement)
+    private bool ParseDbccDropCleanBuffers(out PlaceholderNode8 statement)
     {
         statement = new PlaceholderNode8(this.LookAheadToken.TextRange);
 
@@ -1034,7 +1034,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Reads one optional parenthesized expression into Inner, then an optional WITH NO_INFOMSGS,
     /// which is checked whether or not the parenthesis was present.
     /// </summary>
-    private bool ParseOptionalArg(out WrapperNode2 statement)
+    private bool ParseDbccFreeProcCache(out WrapperNode2 statement)
     {
         statement = new WrapperNode2(this.LookAheadToken.TextRange);
 
@@ -1074,10 +1074,10 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Follows the same grammar as ParseSimpleWith: the keyword, then only an optional WITH
+    /// Follows the same grammar as ParseDbccDropCleanBuffers: the keyword, then only an optional WITH
     /// NO_INFOMSGS.
     /// </summary>
-    private bool ParseWithOnly(out EmptyNode5 statement)
+    private bool ParseDbccFreeSessionCache(out EmptyNode5 statement)
     {
         statement = new EmptyNode5(this.LookAheadToken.TextRange);
 
@@ -1104,7 +1104,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// itself is not stored. An optional name after a comma goes to Head, and WITH options read by
     /// ParseRemoveOption are appended to Items.
     /// </summary>
-    private bool ParseTraceFlag(out CommonTableBlock statement)
+    private bool ParseDbccFreeSystemCache(out CommonTableBlock statement)
     {
         statement = new CommonTableBlock(this.LookAheadToken.TextRange);
 
@@ -1209,7 +1209,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Reads exactly one expression between required parentheses and keeps it in Clause. A comma
     /// inside the parentheses fails at the closing-parenthesis check.
     /// </summary>
-    private bool ParseInputBuffer(out ListWrapperNode statement)
+    private bool ParseDbccHelp(out ListWrapperNode statement)
     {
         statement = new ListWrapperNode(this.LookAheadToken.TextRange);
 
@@ -1252,7 +1252,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Reads one required and one optional expression: (a) sets First only, and (a, b) sets both.
     /// Anything after the second argument other than the closing parenthesis fails.
     /// </summary>
-    private bool ParsePairArg(out PairNode9 statement)
+    private bool ParseDbccInputBuffer(out PairNode9 statement)
     {
         statement = new PairNode9(this.LookAheadToken.TextRange);
 
@@ -1308,7 +1308,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// (a, b, c, d) fills all four, because the fourth is only tried after a third was read. (a)
     /// fails at the required comma.
     /// </summary>
-    private bool ParseMultiArg(out FourPartNode2 statement)
+    private bool ParseDbccIndexDefrag(out FourPartNode2 statement)
     {
         statement = new FourPartNode2(this.LookAheadToken.TextRange);
 
@@ -1387,7 +1387,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Everything after the keyword is optional, but both trailing options are only looked for once
     /// a parenthesized target was read into Target.
     /// </summary>
-    private bool ParseShowStats(out ChildWrapperNode2 statement)
+    private bool ParseDbccOpenTran(out ChildWrapperNode2 statement)
     {
         statement = new ChildWrapperNode2(this.LookAheadToken.TextRange);
 
@@ -1440,9 +1440,9 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 
     /// <summary>
     /// Reads a required Left and an optional Right after a comma, in the same shape as
-    /// ParsePairArg, then an optional WITH NO_INFOMSGS.
+    /// ParseDbccInputBuffer, then an optional WITH NO_INFOMSGS.
     /// </summary>
-    private bool ParseOptionalPair(out ConditionPairNode statement)
+    private bool ParseDbccOutputBuffer(out ConditionPairNode statement)
     {
         statement = new ConditionPairNode(this.LookAheadToken.TextRange);
 
@@ -1494,9 +1494,9 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     }
 
     /// <summary>
-    /// Follows the same grammar as ParseSimpleWith and builds an EmptyNode7.
+    /// Follows the same grammar as ParseDbccDropCleanBuffers and builds an EmptyNode7.
     /// </summary>
-    private bool ParseSimpleOption(out EmptyNode7 statement)
+    private bool ParseDbccProcCache(out EmptyNode7 statement)
     {
         statement = new EmptyNode7(this.LookAheadToken.TextRange);
 
@@ -1523,7 +1523,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// ParseIdentifier2 into Tail. WITH options from ParseIndexOption are appended to Items, and
     /// WITH is checked even when no parenthesis was given.
     /// </summary>
-    private bool ParseShowMemory(out ArgumentListNode statement)
+    private bool ParseDbccShowContig(out ArgumentListNode statement)
     {
         statement = new ArgumentListNode(this.LookAheadToken.TextRange);
 
@@ -1747,7 +1747,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// is always read as an expression into End, so the mode keyword is taken from the third
     /// position, as in (a, b, m).
     /// </summary>
-    private bool ParsePageCheck(out PairedListNode statement)
+    private bool ParseDbccShrinkDatabase(out PairedListNode statement)
     {
         statement = new PairedListNode(this.LookAheadToken.TextRange);
 

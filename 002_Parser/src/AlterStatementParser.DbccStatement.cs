@@ -30,7 +30,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
 
         switch (GetLookAheadTokenKind()) {
             case TokenId.Checkalloc:
-                if (!ParseCheckTable(out var checkAllocOption))
+                if (!ParseDbccCheckAlloc(out var checkAllocOption))
                     return false;
                 ret.Argument = checkAllocOption;
                 ret.SetDbccType(DbccType.CheckAlloc);
@@ -66,13 +66,13 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 ret.SetDbccType(DbccType.CheckIdent);
                 break;
             case TokenId.Checktable:
-                if (!ParseCheckAlloc(out var checkTableOption))
+                if (!ParseDbccCheckTable(out var checkTableOption))
                     return false;
                 ret.Flag = checkTableOption;
                 ret.SetDbccType(DbccType.CheckTable);
                 break;
             case TokenId.Cleantable:
-                if (!ParseTableComparison(out var cleanTableOption))
+                if (!ParseDbccCleanTable(out var cleanTableOption))
                     return false;
                 ret.Table = cleanTableOption;
                 ret.SetDbccType(DbccType.CleanTable);
@@ -84,67 +84,67 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 ret.SetDbccType(DbccType.CloneDatabase);
                 break;
             case TokenId.Dbreindex:
-                if (!ParseSpaceUsage(out var dBReindexOption))
+                if (!ParseDbccDbReindex(out var dBReindexOption))
                     return false;
                 ret.Column = dBReindexOption;
                 ret.SetDbccType(DbccType.DbReindex);
                 break;
             case TokenId.Dropcleanbuffers:
-                if (!ParseSimpleWith(out var dropCleanBufferOption))
+                if (!ParseDbccDropCleanBuffers(out var dropCleanBufferOption))
                     return false;
                 ret.Result = dropCleanBufferOption;
                 ret.SetDbccType(DbccType.DropCleanBuffers);
                 break;
             case TokenId.Freeproccache:
-                if (!ParseOptionalArg(out var freeProcCacheOption))
+                if (!ParseDbccFreeProcCache(out var freeProcCacheOption))
                     return false;
                 ret.Trace = freeProcCacheOption;
                 ret.SetDbccType(DbccType.FreeProcCache);
                 break;
             case TokenId.Freesessioncache:
-                if (!ParseWithOnly(out var freeSessionCacheOption))
+                if (!ParseDbccFreeSessionCache(out var freeSessionCacheOption))
                     return false;
                 ret.Row = freeSessionCacheOption;
                 ret.SetDbccType(DbccType.FreeSessionCache);
                 break;
             case TokenId.Freesystemcache:
-                if (!ParseTraceFlag(out var freeSystemCacheOption))
+                if (!ParseDbccFreeSystemCache(out var freeSystemCacheOption))
                     return false;
                 ret.Schema = freeSystemCacheOption;
                 ret.SetDbccType(DbccType.FreeSystemCache);
                 break;
             case TokenId.Help:
-                if (!ParseInputBuffer(out var helpOption))
+                if (!ParseDbccHelp(out var helpOption))
                     return false;
                 ret.Database = helpOption;
                 ret.SetDbccType(DbccType.Help);
                 break;
             case TokenId.Indexdefrag:
-                if (!ParseMultiArg(out var indexDefragOption))
+                if (!ParseDbccIndexDefrag(out var indexDefragOption))
                     return false;
                 ret.Check = indexDefragOption;
                 ret.SetDbccType(DbccType.IndexDefrag);
                 break;
             case TokenId.Inputbuffer:
-                if (!ParsePairArg(out var inputBufferOption))
+                if (!ParseDbccInputBuffer(out var inputBufferOption))
                     return false;
                 ret.Repair = inputBufferOption;
                 ret.SetDbccType(DbccType.IndexBuffer);
                 break;
             case TokenId.Opentran:
-                if (!ParseShowStats(out var openTranOption))
+                if (!ParseDbccOpenTran(out var openTranOption))
                     return false;
                 ret.Report = openTranOption;
                 ret.SetDbccType(DbccType.OpenTran);
                 break;
             case TokenId.Outputbuffer:
-                if (!ParseOptionalPair(out var outputBufferOption))
+                if (!ParseDbccOutputBuffer(out var outputBufferOption))
                     return false;
                 ret.Summary = outputBufferOption;
                 ret.SetDbccType(DbccType.OutputBuffer);
                 break;
             case TokenId.Proccache:
-                if (!ParseSimpleOption(out var procCacheOption))
+                if (!ParseDbccProcCache(out var procCacheOption))
                     return false;
                 ret.Limit = procCacheOption;
                 ret.SetDbccType(DbccType.ProcCache);
@@ -156,13 +156,13 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
                 ret.SetDbccType(DbccType.ShowStatistics);
                 break;
             case TokenId.Showcontig:
-                if (!ParseShowMemory(out var showContigOption))
+                if (!ParseDbccShowContig(out var showContigOption))
                     return false;
                 ret.Sort = showContigOption;
                 ret.SetDbccType(DbccType.ShowContig);
                 break;
             case TokenId.Shrinkdatabase:
-                if (!ParsePageCheck(out var shrinkDatabaseOption))
+                if (!ParseDbccShrinkDatabase(out var shrinkDatabaseOption))
                     return false;
                 ret.Group = shrinkDatabaseOption;
                 ret.SetDbccType(DbccType.ShrinkDatabase);

@@ -605,7 +605,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Requires two expressions separated by a required token, then allows an optional third after
 	/// a comma. They fill First, Second and Third in source order.
 	/// </summary>
-	private bool ParseColumnPair(out TriplePartNode node)
+	private bool ParseDbccCleanTable(out TriplePartNode node)
 	{
 		node = new TriplePartNode(LookAheadToken.TextRange);
 		Advance();
@@ -663,7 +663,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Both arguments are identifiers from ParseIdentifier2, not expressions, and they are stored
 	/// in Start and End. Options after WITH come from ParseRangeOption and go into Ranges.
 	/// </summary>
-	private bool ParseBoundedRange(out RangeClause node)
+	private bool ParseDbccCloneDatabase(out RangeClause node)
 	{
 		node = new RangeClause(LookAheadToken.TextRange);
 		Advance();
@@ -750,7 +750,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Requires one expression and allows up to two more, each gated by a comma. Example: a, b
 	/// gives FirstChild a and SecondChild b and leaves ThirdChild untouched.
 	/// </summary>
-	private bool ParseFreeSpace(out ThreeChildNode node)
+	private bool ParseDbccDbReindex(out ThreeChildNode node)
 	{
 		node = new ThreeChildNode(LookAheadToken.TextRange);
 		Advance();
@@ -808,7 +808,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Takes no arguments: only the keyword and an optional WITH followed by one required token.
 	/// The node therefore spans one token, or three when the WITH part is present.
 	/// </summary>
-	private bool ParseFlushOption(out PlaceholderNode8 node)
+	private bool ParseDbccDropCleanBuffers(out PlaceholderNode8 node)
 	{
 		node = new PlaceholderNode8(LookAheadToken.TextRange);
 		Advance();
@@ -859,9 +859,9 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	}
 
 	/// <summary>
-	/// Uses the same keyword-plus-optional-WITH shape as ParseFlushOption.
+	/// Uses the same keyword-plus-optional-WITH shape as ParseDbccDropCleanBuffers.
 	/// </summary>
-	private bool ParseShrinkLog(out EmptyNode5 node)
+	private bool ParseDbccFreeSessionCache(out EmptyNode5 node)
 	{
 		node = new EmptyNode5(LookAheadToken.TextRange);
 		Advance();
@@ -881,7 +881,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// The first argument must be a string literal whose upper-cased text equals a resolved
 	/// constant. Any other literal rejects the command even though it parsed as a string.
 	/// </summary>
-	private bool ParseLiteralCommand(out CommonTableBlock node)
+	private bool ParseDbccFreeSystemCache(out CommonTableBlock node)
 	{
 		node = new CommonTableBlock(LookAheadToken.TextRange);
 		// The literal is only read after ParseStringLiteral has succeeded.
@@ -966,7 +966,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// <summary>
 	/// Accepts exactly one expression between the required tokens and stores it in Clause.
 	/// </summary>
-	private bool ParsePageCommand(out ListWrapperNode node)
+	private bool ParseDbccHelp(out ListWrapperNode node)
 	{
 		node = new ListWrapperNode(LookAheadToken.TextRange);
 		Advance();
@@ -1001,7 +1001,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Requires an expression in First and allows an optional second in Second, followed by the
 	/// required token and an optional WITH.
 	/// </summary>
-	private bool ParseRowCount(out PairNode9 node)
+	private bool ParseDbccInputBuffer(out PairNode9 node)
 	{
 		node = new PairNode9(LookAheadToken.TextRange);
 		Advance();
@@ -1046,7 +1046,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// and a fourth is only looked for after the third. Example: a, b, c, d fills FirstPart through
 	/// FourthPart, while a, b fills only the first two.
 	/// </summary>
-	private bool ParseRangeBounds(out FourPartNode2 node)
+	private bool ParseDbccIndexDefrag(out FourPartNode2 node)
 	{
 		node = new FourPartNode2(LookAheadToken.TextRange);
 		Advance();
@@ -1112,7 +1112,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// The argument list, the WITH part and the comma-led token all sit inside the parenthesized
 	/// branch. Without arguments, the method succeeds after the keyword alone.
 	/// </summary>
-	private bool ParseShowContig(out ChildWrapperNode2 node)
+	private bool ParseDbccOpenTran(out ChildWrapperNode2 node)
 	{
 		node = new ChildWrapperNode2(LookAheadToken.TextRange);
 		Advance();
@@ -1156,7 +1156,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// <summary>
 	/// Requires an expression in Left and allows an optional second in Right.
 	/// </summary>
-	private bool ParseShrinkFileGroup(out ConditionPairNode node)
+	private bool ParseDbccOutputBuffer(out ConditionPairNode node)
 	{
 		node = new ConditionPairNode(LookAheadToken.TextRange);
 		Advance();
@@ -1197,10 +1197,10 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	}
 
 	/// <summary>
-	/// Has the same keyword-plus-optional-WITH shape as ParseFlushOption, so the node spans one
+	/// Has the same keyword-plus-optional-WITH shape as ParseDbccDropCleanBuffers, so the node spans one
 	/// token or three.
 	/// </summary>
-	private bool ParseUnpinTable(out EmptyNode7 node)
+	private bool ParseDbccProcCache(out EmptyNode7 node)
 	{
 		node = new EmptyNode7(LookAheadToken.TextRange);
 		Advance();
@@ -1220,7 +1220,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Stores an optional expression in Head and an optional identifier in Tail, both inside the
 	/// argument list. Options go through ParseShowStatsOption into Items.
 	/// </summary>
-	private bool ParseShowStatistics(out ArgumentListNode node)
+	private bool ParseDbccShowContig(out ArgumentListNode node)
 	{
 		node = new ArgumentListNode(LookAheadToken.TextRange);
 		Advance();
@@ -1308,7 +1308,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Requires two identifiers, stored in First and Second, separated by the required separator
 	/// token.
 	/// </summary>
-	private bool ParseStatsCompare(out OperandPairNode2 node)
+	private bool ParseDbccShowStatistics(out OperandPairNode2 node)
 	{
 		node = new OperandPairNode2(LookAheadToken.TextRange);
 		Advance();
@@ -1398,7 +1398,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Requires an expression in Start. The first comma always leads to an expression, stored in
 	/// End.
 	/// </summary>
-	private bool ParseStatsHistogram(out PairedListNode node)
+	private bool ParseDbccShrinkDatabase(out PairedListNode node)
 	{
 		node = new PairedListNode(LookAheadToken.TextRange);
 		Advance();
@@ -1474,7 +1474,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Requires an expression in Left. After a comma the second item is either the Emptyfile
 	/// keyword, which is consumed but not stored, or an expression stored in Right.
 	/// </summary>
-	private bool ParseUpdateUsage(out BinaryExpressionNode node)
+	private bool ParseDbccShrinkFile(out BinaryExpressionNode node)
 	{
 		node = new BinaryExpressionNode(LookAheadToken.TextRange);
 		Advance();
@@ -1514,7 +1514,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 				return false;
 			}
 		}
-		// Uses the same trailing-flag rule as ParseStatsHistogram: the flagged token is only
+		// Uses the same trailing-flag rule as ParseDbccShrinkDatabase: the flagged token is only
 		// reachable as a third item, after a second argument.
 		if (GetLookAheadTokenKind() == Parser.TSQL.Base.TokenId.Comma)
 		{

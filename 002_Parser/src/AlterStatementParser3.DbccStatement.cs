@@ -73,25 +73,25 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             result.SetDbccType(DbccType.CheckTable);
             break;
         case TokenId.Cleantable:
-            if (!ParseColumnPair(out TriplePartNode cleanTable))
+            if (!ParseDbccCleanTable(out TriplePartNode cleanTable))
                 return false;
             result.Table = cleanTable;
             result.SetDbccType(DbccType.CleanTable);
             break;
         case TokenId.Clonedatabase:
-            if (!ParseBoundedRange(out RangeClause cloneDatabase))
+            if (!ParseDbccCloneDatabase(out RangeClause cloneDatabase))
                 return false;
             result.SecondaryIndex = cloneDatabase;
             result.SetDbccType(DbccType.CloneDatabase);
             break;
         case TokenId.Dbreindex:
-            if (!ParseFreeSpace(out ThreeChildNode dbReindex))
+            if (!ParseDbccDbReindex(out ThreeChildNode dbReindex))
                 return false;
             result.Column = dbReindex;
             result.SetDbccType(DbccType.DbReindex);
             break;
         case TokenId.Dropcleanbuffers:
-            if (!ParseFlushOption(out PlaceholderNode8 dropCleanBuffers))
+            if (!ParseDbccDropCleanBuffers(out PlaceholderNode8 dropCleanBuffers))
                 return false;
             result.Result = dropCleanBuffers;
             result.SetDbccType(DbccType.DropCleanBuffers);
@@ -103,73 +103,73 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             result.SetDbccType(DbccType.FreeProcCache);
             break;
         case TokenId.Freesessioncache:
-            if (!ParseShrinkLog(out EmptyNode5 freeSessionCache))
+            if (!ParseDbccFreeSessionCache(out EmptyNode5 freeSessionCache))
                 return false;
             result.Row = freeSessionCache;
             result.SetDbccType(DbccType.FreeSessionCache);
             break;
         case TokenId.Freesystemcache:
-            if (!ParseLiteralCommand(out CommonTableBlock freeSystemCache))
+            if (!ParseDbccFreeSystemCache(out CommonTableBlock freeSystemCache))
                 return false;
             result.Schema = freeSystemCache;
             result.SetDbccType(DbccType.FreeSystemCache);
             break;
         case TokenId.Help:
-            if (!ParsePageCommand(out ListWrapperNode help))
+            if (!ParseDbccHelp(out ListWrapperNode help))
                 return false;
             result.Database = help;
             result.SetDbccType(DbccType.Help);
             break;
         case TokenId.Indexdefrag:
-            if (!ParseRangeBounds(out FourPartNode2 indexDefrag))
+            if (!ParseDbccIndexDefrag(out FourPartNode2 indexDefrag))
                 return false;
             result.Check = indexDefrag;
             result.SetDbccType(DbccType.IndexDefrag);
             break;
         case TokenId.Inputbuffer:
-            if (!ParseRowCount(out PairNode9 inputBuffer))
+            if (!ParseDbccInputBuffer(out PairNode9 inputBuffer))
                 return false;
             result.Repair = inputBuffer;
             result.SetDbccType(DbccType.IndexBuffer);
             break;
         case TokenId.Opentran:
-            if (!ParseShowContig(out ChildWrapperNode2 openTran))
+            if (!ParseDbccOpenTran(out ChildWrapperNode2 openTran))
                 return false;
             result.Report = openTran;
             result.SetDbccType(DbccType.OpenTran);
             break;
         case TokenId.Outputbuffer:
-            if (!ParseShrinkFileGroup(out ConditionPairNode outputBuffer))
+            if (!ParseDbccOutputBuffer(out ConditionPairNode outputBuffer))
                 return false;
             result.Summary = outputBuffer;
             result.SetDbccType(DbccType.OutputBuffer);
             break;
         case TokenId.Proccache:
-            if (!ParseUnpinTable(out EmptyNode7 procCache))
+            if (!ParseDbccProcCache(out EmptyNode7 procCache))
                 return false;
             result.Limit = procCache;
             result.SetDbccType(DbccType.ProcCache);
             break;
         case TokenId.Show_Statistics:
-            if (!ParseStatsCompare(out OperandPairNode2 showStatistics))
+            if (!ParseDbccShowStatistics(out OperandPairNode2 showStatistics))
                 return false;
             result.Filter = showStatistics;
             result.SetDbccType(DbccType.ShowStatistics);
             break;
         case TokenId.Showcontig:
-            if (!ParseShowStatistics(out ArgumentListNode showContig))
+            if (!ParseDbccShowContig(out ArgumentListNode showContig))
                 return false;
             result.Sort = showContig;
             result.SetDbccType(DbccType.ShowContig);
             break;
         case TokenId.Shrinkdatabase:
-            if (!ParseStatsHistogram(out PairedListNode shrinkDatabase))
+            if (!ParseDbccShrinkDatabase(out PairedListNode shrinkDatabase))
                 return false;
             result.Group = shrinkDatabase;
             result.SetDbccType(DbccType.ShrinkDatabase);
             break;
         case TokenId.Shrinkfile:
-            if (!ParseUpdateUsage(out BinaryExpressionNode shrinkFile))
+            if (!ParseDbccShrinkFile(out BinaryExpressionNode shrinkFile))
                 return false;
             result.SecurityTarget = shrinkFile;
             result.SetDbccType(DbccType.ShrinkFile);

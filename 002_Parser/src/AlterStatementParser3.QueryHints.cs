@@ -831,7 +831,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// both words are present; WITH followed by anything else fails rather than being left for the
     /// caller.
     /// </summary>
-    private bool ParseRowCount(out FlaggedStatement4 node)
+    private bool ParseReconfigureStatement(out FlaggedStatement4 node)
     {
         node = new FlaggedStatement4(LookAheadToken.TextRange);
         Advance();

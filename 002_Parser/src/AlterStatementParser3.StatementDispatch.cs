@@ -370,7 +370,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt36;
                             break;
                         case TokenId.Reconfigure:
-                            if (!ParseRowCount(out FlaggedStatement4 stmt37))
+                            if (!ParseReconfigureStatement(out FlaggedStatement4 stmt37))
                             {
                                 return false;
                             }
