@@ -1635,7 +1635,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Reads a multi-part name into Table, then one or more sequence options written back to back,
     /// with no separators.
     /// </summary>
-    private bool ParseAlterNamedItemList(out ConstraintListStatement a)
+    private bool ParseAlterSequence(out ConstraintListStatement a)
     {
         Token st = LookAheadToken;
         a = new(st.TextRange);

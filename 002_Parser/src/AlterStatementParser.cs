@@ -380,7 +380,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 							else if(scopedKind==Parser.TSQL.Base.TokenId.Credential)
 							{
 								ArgumentStatement scopedCredential;
-								if(!ParseIdentifierStatement(out scopedCredential))
+								if(!ParseAlterDatabaseScopedCredential(out scopedCredential))
 								{
 									return false;
 								}
@@ -432,7 +432,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 				case Parser.TSQL.Base.TokenId.Endpoint:
 				{
 					BulkLoadNode endpoint;
-					if(!ParseCreateEndpoint(out endpoint))
+					if(!ParseAlterEndpoint(out endpoint))
 					{
 						return false;
 					}
@@ -460,7 +460,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 						case Parser.TSQL.Base.TokenId.Data:
 						{
 							ValuesStatement dataSource;
-							if(!ParseCreateExternalDataSource(out dataSource))
+							if(!ParseAlterExternalDataSource(out dataSource))
 							{
 								return false;
 							}
@@ -490,7 +490,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 						case Parser.TSQL.Base.TokenId.Resource:
 						{
 							DropTableStatement resourcePool;
-							if(!ParseWithOptions(out resourcePool))
+							if(!ParseAlterExternalResourcePool(out resourcePool))
 							{
 								return false;
 							}
@@ -719,7 +719,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 				case Parser.TSQL.Base.TokenId.Sequence:
 				{
 					ConstraintListStatement sequence;
-					if(!ParseAlterNamedItemList(out sequence))
+					if(!ParseAlterSequence(out sequence))
 					{
 						return false;
 					}

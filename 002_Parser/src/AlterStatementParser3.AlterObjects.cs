@@ -1184,7 +1184,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// parenthesized, comma-separated option list. Each option is read by ParseResourcePoolOption
     /// and appended to Items.
     /// </summary>
-    private bool ParseAlterFulltextCatalog(out ValueListStatement result)
+    private bool ParseAlterResourcePool(out ValueListStatement result)
     {
         result = new ValueListStatement(LookAheadToken.TextRange);
         Advance();
@@ -1523,7 +1523,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// options written back to back give two Constraints entries, and a name with no option fails
     /// on the first call.
     /// </summary>
-    private bool ParseAlterSearchPropertyList(out ConstraintListStatement result)
+    private bool ParseAlterSequence(out ConstraintListStatement result)
     {
         var t0 = LookAheadToken;
         result = new ConstraintListStatement(t0.TextRange);

@@ -555,7 +555,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// bare name succeeds. The order is fixed: if the list comes before ON QUEUE, the list is
     /// parsed and the ON token is left for the caller.
     /// </summary>
-    private bool ParseIndexDefinition(out InsertStatement3 item)
+    private bool ParseAlterService(out InsertStatement3 item)
     {
         item = new InsertStatement3(LookAheadToken.TextRange);
 
@@ -1322,7 +1322,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// accepts two optional parts in fixed order. These are WITH ( settings ) and USING followed by
     /// a pool name or DEFAULT. If USING comes before WITH, the WITH token is left for the caller.
     /// </summary>
-    private bool ParseCreateWorkloadGroup(out IfStatement2 item)
+    private bool ParseAlterWorkloadGroup(out IfStatement2 item)
     {
         item = new IfStatement2(LookAheadToken.TextRange);
 

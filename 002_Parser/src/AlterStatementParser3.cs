@@ -178,9 +178,9 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             switch (scopedKind)
                             {
                                 case Parser.TSQL.Base.TokenId.Configuration: { AlterScopedConfigurationStatement scopedConfiguration; if (!ParseAlterDatabaseScopedConfiguration(out scopedConfiguration)) { return false; } result = scopedConfiguration; break; }
-                                // The scoped credential form delegates to ParseOwnerClause, and
+                                // The scoped credential form delegates to ParseAlterDatabaseScopedCredential, and
                                 // its result is stored as the statement.
-                                case Parser.TSQL.Base.TokenId.Credential: { ArgumentStatement scopedCredential; if (!ParseOwnerClause(out scopedCredential)) { return false; } result = scopedCredential; break; }
+                                case Parser.TSQL.Base.TokenId.Credential: { ArgumentStatement scopedCredential; if (!ParseAlterDatabaseScopedCredential(out scopedCredential)) { return false; } result = scopedCredential; break; }
                                 // Any other word after SCOPED rejects the whole statement, with
                                 // ALTER, DATABASE and SCOPED already consumed.
                                 default: return false;
@@ -209,8 +209,8 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                     }
                     break;
                 }
-                // The ENDPOINT form delegates to ParseAuthorizedDefinition.
-                case Parser.TSQL.Base.TokenId.Endpoint: { BulkLoadNode endpoint; if (!ParseAuthorizedDefinition(out endpoint)) { return false; } result = endpoint; break; }
+                // The ENDPOINT form delegates to ParseAlterEndpoint.
+                case Parser.TSQL.Base.TokenId.Endpoint: { BulkLoadNode endpoint; if (!ParseAlterEndpoint(out endpoint)) { return false; } result = endpoint; break; }
                 case Parser.TSQL.Base.TokenId.Event: { AlterEventSessionStatement eventSession; if (!ParseAlterEventSession(out eventSession)) { return false; } result = eventSession; break; }
                 // EXTERNAL is consumed so the next word can pick DATA, LANGUAGE, LIBRARY or
                 // RESOURCE. Any other word returns false.
@@ -223,9 +223,9 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                         case Parser.TSQL.Base.TokenId.Data: { ValuesStatement dataSource; if (!ParseExternalDataSourceStatement(out dataSource)) { return false; } result = dataSource; break; }
                         case Parser.TSQL.Base.TokenId.Language: { AlterExternalLanguageStatement language; if (!ParseAlterExternalLanguage(out language)) { return false; } result = language; break; }
                         case Parser.TSQL.Base.TokenId.Library: { CaseNode library; if (!ParseAlterExternalLibrary(out library)) { return false; } result = library; break; }
-                        // EXTERNAL RESOURCE delegates to ParseAlterResourcePoolClause, with the
+                        // EXTERNAL RESOURCE delegates to ParseAlterExternalResourcePool, with the
                         // lookahead still on RESOURCE.
-                        case Parser.TSQL.Base.TokenId.Resource: { DropTableStatement resourcePool; if (!ParseAlterResourcePoolClause(out resourcePool)) { return false; } result = resourcePool; break; }
+                        case Parser.TSQL.Base.TokenId.Resource: { DropTableStatement resourcePool; if (!ParseAlterExternalResourcePool(out resourcePool)) { return false; } result = resourcePool; break; }
                         default: return false;
                     }
                     break;
@@ -276,7 +276,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                         case Parser.TSQL.Base.TokenId.Governor: { AlterResourceGovernorStatement governor; if (!ParseAlterResourceGovernor(out governor)) { return false; } result = governor; break; }
                         // The POOL keyword is routed to ParseAlterFulltextCatalog, and its
                         // ValueListStatement becomes the result.
-                        case Parser.TSQL.Base.TokenId.Pool: { ValueListStatement pool; if (!ParseAlterFulltextCatalog(out pool)) { return false; } result = pool; break; }
+                        case Parser.TSQL.Base.TokenId.Pool: { ValueListStatement pool; if (!ParseAlterResourcePool(out pool)) { return false; } result = pool; break; }
                         default: return false;
                     }
                     break;
@@ -285,9 +285,9 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 case Parser.TSQL.Base.TokenId.Route: { AlterIndexStatement3 route; if (!ParseAlterRoute(out route)) { return false; } result = route; break; }
                 case Parser.TSQL.Base.TokenId.Search: { AlterSearchPropertyListStatement searchList; if (!ParseAlterSearchProperty(out searchList)) { return false; } result = searchList; break; }
                 case Parser.TSQL.Base.TokenId.Security: { UpdateStatement securityPolicy; if (!ParseAlterSecurityPolicy(out securityPolicy)) { return false; } result = securityPolicy; break; }
-                // SEQUENCE is routed to ParseAlterSearchPropertyList, and its
+                // SEQUENCE is routed to ParseAlterSequence, and its
                 // ConstraintListStatement becomes the result.
-                case Parser.TSQL.Base.TokenId.Sequence: { ConstraintListStatement sequence; if (!ParseAlterSearchPropertyList(out sequence)) { return false; } result = sequence; break; }
+                case Parser.TSQL.Base.TokenId.Sequence: { ConstraintListStatement sequence; if (!ParseAlterSequence(out sequence)) { return false; } result = sequence; break; }
                 // SERVER is consumed, and the next word selects among AUDIT, CONFIGURATION and
                 // ROLE.
                 case Parser.TSQL.Base.TokenId.Server:
@@ -321,9 +321,9 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 {
                     Advance();
                     // The sequence test runs before the identifier test, so input matching the
-                    // sequence never reaches ParseIndexDefinition.
+                    // sequence never reaches ParseAlterService.
                     if (AheadIsTokenSequence((Parser.TSQL.Base.TokenId)(short)1092)) { AlterServiceMasterKeyStatement serviceMasterKey; if (!ParseAlterServiceMasterKey(out serviceMasterKey)) { return false; } result = serviceMasterKey; }
-                    else if (AheadIsIdentifier()) { InsertStatement3 service; if (!ParseIndexDefinition(out service)) { return false; } result = service; }
+                    else if (AheadIsIdentifier()) { InsertStatement3 service; if (!ParseAlterService(out service)) { return false; } result = service; }
                     else { return false; }
                     break;
                 }
@@ -331,7 +331,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 case Parser.TSQL.Base.TokenId.User: { BlockStatement5 user; if (!ParseAlterUser(out user)) { return false; } result = user; break; }
                 // WORKLOAD is routed to ParseCreateWorkloadGroup, and its IfStatement2 becomes the
                 // result.
-                case Parser.TSQL.Base.TokenId.Workload: { IfStatement2 workloadGroup; if (!ParseCreateWorkloadGroup(out workloadGroup)) { return false; } result = workloadGroup; break; }
+                case Parser.TSQL.Base.TokenId.Workload: { IfStatement2 workloadGroup; if (!ParseAlterWorkloadGroup(out workloadGroup)) { return false; } result = workloadGroup; break; }
                 case Parser.TSQL.Base.TokenId.Xml: { AssignmentStatement3 xmlSchema; if (!ParseAlterXmlSchemaCollection(out xmlSchema)) { return false; } result = xmlSchema; break; }
                 // An unknown object keyword returns false with only the leading token consumed.
                 default: return false;

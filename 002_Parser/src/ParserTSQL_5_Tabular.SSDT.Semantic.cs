@@ -750,7 +750,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Consumes the introducing keyword without checking its kind, then requires exactly one
 	/// identifier for Argument. The caller must already have confirmed the keyword.
 	/// </summary>
-	private bool ParseOwnerClause(out ArgumentStatement resultOut)
+	private bool ParseAlterDatabaseScopedCredential(out ArgumentStatement resultOut)
 	{
 		resultOut = new ArgumentStatement(LookAheadToken.TextRange);
 		
@@ -769,7 +769,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// AUTHORIZATION owner, STATE = state, AS TCP protocol options, FOR payload. A clause written
 	/// out of this order is left unconsumed for the caller.
 	/// </summary>
-	private bool ParseAuthorizedDefinition(out BulkLoadNode resultOut)
+	private bool ParseAlterEndpoint(out BulkLoadNode resultOut)
 	{
 		TokenId tempTokenId;
 		resultOut = new BulkLoadNode(LookAheadToken.TextRange);
@@ -1019,7 +1019,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// Skips the leading keyword, requires POOL, then takes either a pool name or DEFAULT. DEFAULT
 	/// is consumed without setting Name, so an unset Name marks the default pool.
 	/// </summary>
-	private bool ParseAlterResourcePoolClause(out DropTableStatement resultOut)
+	private bool ParseAlterExternalResourcePool(out DropTableStatement resultOut)
 	{
 		resultOut = new DropTableStatement(LookAheadToken.TextRange);
 		Advance();

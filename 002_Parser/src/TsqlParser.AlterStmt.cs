@@ -676,7 +676,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
   /// Skips the keyword the caller matched and reads exactly one identifier into Argument. Nothing
   /// after the identifier is examined.
   /// </summary>
-  private bool ParseIdentifierStatement(out ArgumentStatement node) {
+  private bool ParseAlterDatabaseScopedCredential(out ArgumentStatement node) {
     node = new ArgumentStatement(LookAheadToken.TextRange);
     Advance();
     if (!ParseIdentifier2(out SimpleName identifier)) {
@@ -692,7 +692,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
   /// clause is tested only once and in this order, a clause written out of order is left unconsumed
   /// and the method still returns true, leaving that token to the caller.
   /// </summary>
-  private bool ParseCreateEndpoint(out BulkLoadNode node) {
+  private bool ParseAlterEndpoint(out BulkLoadNode node) {
     node = new BulkLoadNode(LookAheadToken.TextRange);
     Advance();
     if (!ParseIdentifier2(out SimpleName identifier1)) {
@@ -767,7 +767,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
   /// CREDENTIAL = c" two RangeNode2 items are added. Repeated option keywords are not rejected, and
   /// each one becomes its own entry.
   /// </summary>
-  private bool ParseCreateExternalDataSource(out ValuesStatement node) {
+  private bool ParseAlterExternalDataSource(out ValuesStatement node) {
     node = new ValuesStatement(LookAheadToken.TextRange);
     Advance();
     if (!TryConsumeToken(TokenId.Source)) {
@@ -902,7 +902,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
   /// optional parenthesised, comma-separated list of resource pool parameters follows, and each one
   /// is added to Items in order.
   /// </summary>
-  private bool ParseWithOptions(out DropTableStatement node) {
+  private bool ParseAlterExternalResourcePool(out DropTableStatement node) {
     node = new DropTableStatement(LookAheadToken.TextRange);
     Advance();
     if (!TryConsumeToken(TokenId.Pool)) {
