@@ -471,7 +471,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
     /// into Left and a local variable goes into Right, so a consumer must check both sides. Any
     /// other token fails the parse.
     /// </summary>
-    private bool ParseExecuteStatement(out ComparisonStatement ret) {
+    private bool ParseDeallocateStatement(out ComparisonStatement ret) {
         ret = new ComparisonStatement(LookAheadToken.TextRange);
         Advance();
 

@@ -232,7 +232,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Consumes one leading token without checking it, then a name through ParseIdentifier2 stored
     /// in Value. The node's range spans both the leading token and the name.
     /// </summary>
-    private bool ParseColumnReference(out ExpressionStatement3 result)
+    private bool ParseGotoStatement(out ExpressionStatement3 result)
     {
         result = new ExpressionStatement3(LookAheadToken.TextRange);
         Advance();
@@ -247,7 +247,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         result.EndOffset = Token.EndOffset;
 
         return true;
-    }  // method ParseColumnReference
+    }  // method ParseGotoStatement
 
     /// <summary>
     /// Parses GROUP BY. The first token is consumed without a check and BY is required. A GROUPING

@@ -1034,7 +1034,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 	/// Skips the current token, then collects one or more comma-separated expressions into
 	/// Statements in source order.
 	/// </summary>
-	private bool ParseExpressionList(out StatementList list)
+	private bool ParsePrintStatement(out StatementList list)
 	{
 		list = new StatementList(base.LookAheadToken.TextRange);
 		this.Advance();

@@ -58,7 +58,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         {
             // UPDATE followed by STATISTICS is caught here, ahead of the plain UPDATE test below,
             // so only the two-token form reaches this parser.
-            if (!ParseExecuteStatement(out ContainerStatement? ret))
+            if (!ParseUpdateStatisticsStatement(out ContainerStatement? ret))
             {
                 return false;
             }
@@ -182,7 +182,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Print)
                 {
-                    if (!ParseExpressionList(out StatementList print))
+                    if (!ParsePrintStatement(out StatementList print))
                     {
                         return false;
                     }
@@ -206,7 +206,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Deallocate)
                 {
-                    if (!ParseExecuteStatement(out ComparisonStatement deallocate))
+                    if (!ParseDeallocateStatement(out ComparisonStatement deallocate))
                     {
                         return false;
                     }
@@ -278,7 +278,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Goto)
                 {
-                    if (!ParseColumnReference(out ExpressionStatement3 gotoStatement))
+                    if (!ParseGotoStatement(out ExpressionStatement3 gotoStatement))
                     {
                         return false;
                     }

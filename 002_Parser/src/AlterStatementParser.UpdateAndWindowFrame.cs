@@ -563,7 +563,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Parses the UPDATE STATISTICS shape: a keyword skipped unchecked, a required STATISTICS, then
     /// the table name in TargetName.
     /// </summary>
-    private bool ParseExecuteStatement(out ContainerStatement pElement)
+    private bool ParseUpdateStatisticsStatement(out ContainerStatement pElement)
     {
         pElement = new ContainerStatement(LookAheadToken.TextRange);
 

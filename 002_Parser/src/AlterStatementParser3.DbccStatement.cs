@@ -519,7 +519,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// while a LocalVar token is read by ParseRawTokenText into Right, so on success exactly one
     /// side is set.
     /// </summary>
-    private bool ParseVariableReference(out ComparisonStatement result)
+    private bool ParseDeallocateStatement(out ComparisonStatement result)
     {
         result = new ComparisonStatement(LookAheadToken.TextRange);
 

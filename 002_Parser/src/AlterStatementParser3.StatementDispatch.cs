@@ -52,10 +52,10 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         else if (AheadIsTokenSequence(TokenId.Update, TokenId.Statistics))
         {
-            // UPDATE STATISTICS (ParseTableSourceWithHints skips UPDATE and requires STATISTICS).
+            // UPDATE STATISTICS (ParseUpdateStatisticsStatement skips UPDATE and requires STATISTICS).
             // This needs two tokens to match, so an UPDATE followed by any other word reaches the
             // Update case in the switch below.
-            if (!ParseTableSourceWithHints(out var stmt0))
+            if (!ParseUpdateStatisticsStatement(out var stmt0))
             {
                 return false;
             }
@@ -192,7 +192,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt16;
                             break;
                         case TokenId.Deallocate:
-                            if (!ParseVariableReference(out ComparisonStatement stmt17))
+                            if (!ParseDeallocateStatement(out ComparisonStatement stmt17))
                             {
                                 return false;
                             }

@@ -619,7 +619,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// one entry, a parenthesized list gives one per name, and with neither Parameters stays empty.
     /// Options go to Arguments.
     /// </summary>
-    bool ParseTableSourceWithHints(out ContainerStatement result)
+    bool ParseUpdateStatisticsStatement(out ContainerStatement result)
     {
         result = new ContainerStatement(LookAheadToken.TextRange);
 
