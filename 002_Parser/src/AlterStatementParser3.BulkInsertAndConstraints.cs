@@ -414,7 +414,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Parse "( expression AS data-type )".
     /// </summary>
-    private bool ParseTableOption(out TypedPairNode option)
+    private bool ParseCastExpression(out TypedPairNode option)
     {
         // The span starts at the leading keyword, which Advance consumes without checking its
         // kind; the caller must already have matched it.
@@ -605,7 +605,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Parse a keyword optionally followed by an integer literal.
     /// </summary>
-    private bool ParseIdentityOption(out CheckpointStatement statement)
+    private bool ParseCheckpointStatement(out CheckpointStatement statement)
     {
         // The keyword is consumed unconditionally and the integer is optional: the keyword
         // followed by 30 sets Content to 30, while the bare keyword succeeds with Content left
@@ -642,12 +642,12 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         // Consumes the leading keyword that brought the caller here, then dispatches on the token
         // after it.
         Advance();
-        // MASTER is checked first and handed unconsumed to ParseUseMasterStatement, which expects
+        // MASTER is checked first and handed unconsumed to ParseCloseMasterKey, which expects
         // MASTER followed by KEY.
         if (GetLookAheadTokenKind() == TokenId.Master)
         {
             SimpleStatement masterKey;
-            if (!ParseUseMasterStatement(out masterKey))
+            if (!ParseCloseMasterKey(out masterKey))
             {
                 return false;
             }
@@ -670,7 +670,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             else if (KeyNameFirstSet[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier())
             {
                 FlaggedStatement2 namedKey;
-                if (!ParseVariableReference(out namedKey))
+                if (!ParseCloseCursor(out namedKey))
                 {
                     return false;
                 }
@@ -690,7 +690,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Parse [GLOBAL] followed by an identifier, a local variable or a temporary variable.
     /// </summary>
-    private bool ParseVariableReference(out FlaggedStatement2 reference)
+    private bool ParseCloseCursor(out FlaggedStatement2 reference)
     {
         reference = new FlaggedStatement2(LookAheadToken.TextRange);
         // GLOBAL is an optional prefix recorded only as the enabled flag; for example "GLOBAL k"
@@ -748,7 +748,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Parse MASTER KEY.
     /// </summary>
-    private bool ParseUseMasterStatement(out SimpleStatement statement)
+    private bool ParseCloseMasterKey(out SimpleStatement statement)
     {
         // Advance consumes MASTER, which ParseCloseStatement already matched; KEY must follow or the
         // rule fails.

@@ -816,7 +816,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         {
             // Each case pairs a keyword with the routine that parses it; for CAST that routine is
             // ParseTableOption.
-            if (!ParseTableOption(out TypedPairNode cast))
+            if (!ParseCastExpression(out TypedPairNode cast))
             {
                 return false;
             }

@@ -1141,7 +1141,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Consumes the keyword unchecked and requires OF followed by an expression, which becomes the
     /// single child.
     /// </summary>
-    private bool ParseCursorOption(out WrapperStatement statement)
+    private bool ParseKillStatsStatement(out WrapperStatement statement)
     {
         statement = new WrapperStatement(LookAheadToken.TextRange);
         Advance();

@@ -377,7 +377,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             stmt = stmt37;
                             break;
                         case TokenId.Checkpoint:
-                            if (!ParseIdentityOption(out var stmt38))
+                            if (!ParseCheckpointStatement(out var stmt38))
                             {
                                 return false;
                             }
@@ -488,7 +488,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                                     stmt = stmt51;
                                     break;
                                 case TokenId.Stats:
-                                    if (!ParseCursorOption(out var stmt52))
+                                    if (!ParseKillStatsStatement(out var stmt52))
                                     {
                                         return false;
                                     }
