@@ -466,7 +466,7 @@ internal sealed partial class AlterStatementParser
 	/// example, BULK INSERT dbo.t FROM 'f.csv' WITH (a, b) sets Head to the multi-part name, sets
 	/// Tail to the string literal and adds two entries to Items.
 	/// </summary>
-	private bool ParseCreateFileStatement(out BulkInsertStatement2 node)
+	private bool ParseBulkInsertStatement(out BulkInsertStatement2 node)
 	{
 		node = new BulkInsertStatement2(LookAheadToken.TextRange);
 		// The leading keyword is consumed unchecked. The caller must have matched it before

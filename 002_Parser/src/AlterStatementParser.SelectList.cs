@@ -177,7 +177,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     ast = new RowsetFunctionNode(LookAheadToken.TextRange);
     switch (GetLookAheadTokenKind()) {
       case TokenId.Openrowset:
-        if (!ParseBulkInsertStatement(out ScriptBlockNode openRowset)) {
+        if (!ParseOpenRowsetCall(out ScriptBlockNode openRowset)) {
           return false;
         }
         ast.DataType = openRowset;

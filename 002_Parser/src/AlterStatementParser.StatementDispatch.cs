@@ -158,7 +158,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 }
                 else if (tokenId == TokenId.Bulk)
                 {
-                    if (!ParseCreateFileStatement(out var bulkInsert))
+                    if (!ParseBulkInsertStatement(out var bulkInsert))
                     {
                         return false;
                     }

@@ -1562,7 +1562,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// either FORMATFILE = 'file' with optional bulk options or one of SINGLE_BLOB, SINGLE_CLOB or
     /// SINGLE_NCLOB.
     /// </summary>
-    private bool ParseBulkInsertStatement(out ScriptBlockNode sbn)
+    private bool ParseOpenRowsetCall(out ScriptBlockNode sbn)
     {
         sbn = new ScriptBlockNode(LookAheadToken.TextRange);
 
