@@ -1,5 +1,5 @@
 /*
- * The data-change table reference of a Db2 FROM clause (FINAL/NEW/OLD TABLE around an INSERT, UPDATE, DELETE or MERGE), stored in the table reference's Hints (Db2SemanticParser.3.cs): the
+ * The data-change table reference of a Db2 FROM clause (FINAL/NEW/OLD TABLE around an INSERT, UPDATE, DELETE or MERGE), stored in the table reference's Hints (Db2SemanticParser.Clauses.cs): the
  * data-change statement in Statement.
  */
 using Parser.Base;
