@@ -749,7 +749,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.Try_Cast:
                 HeadBodyNode tryCastCall;
-                if (!ParseColumnArgumentCall(out tryCastCall))
+                if (!ParseTryCastFunction(out tryCastCall))
                     return false;
                 n = tryCastCall;
                 break;
@@ -779,7 +779,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.Identity:
                 IdentityFunction2 identityFunctionCall;
-                if (!ParseRankFunction(out identityFunctionCall))
+                if (!ParseIdentityFunction(out identityFunctionCall))
                     return false;
                 n = identityFunctionCall;
                 break;

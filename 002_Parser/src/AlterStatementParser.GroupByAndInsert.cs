@@ -731,7 +731,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Operand, First and Second. "f(int)" leaves First and Second unset. "f(int, 1)" fails,
     /// because the second comma is required once the first appears.
     /// </summary>
-    private bool ParseRankFunction(out IdentityFunction2 result)
+    private bool ParseIdentityFunction(out IdentityFunction2 result)
     {
         result = new IdentityFunction2(LookAheadToken.TextRange);
         Advance();
@@ -783,7 +783,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         result.EndOffset = Token.EndOffset;
 
         return true;
-    }  // method ParseRankFunction
+    }  // method ParseIdentityFunction
 
     /// <summary>
     /// Consumes the leading keyword, then parses the condition with ParseExpression and one

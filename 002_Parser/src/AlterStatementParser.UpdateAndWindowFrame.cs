@@ -161,7 +161,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// unchecked, the expression goes to Head and the type to Body. AS and both parentheses are
     /// required.
     /// </summary>
-    private bool ParseColumnArgumentCall(out HeadBodyNode pElement)
+    private bool ParseTryCastFunction(out HeadBodyNode pElement)
     {
         pElement = new HeadBodyNode(LookAheadToken.TextRange);
 

@@ -813,7 +813,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead {
 
 		// The optional WITH list is parsed before the query, but it can only be attached once the
 		// query node exists; withClause stays null when there is no WITH.
-		if (this.GetLookAheadTokenKind() == TokenId.With && !this.ParseOptionalVariableList(out withClause)) return false;
+		if (this.GetLookAheadTokenKind() == TokenId.With && !this.ParseWithXmlNamespacesClause(out withClause)) return false;
 
 		SelectStatement query;
 		if (!this.ParseQueryExpressionWithOption(out query)) return false;

@@ -879,7 +879,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Try_Cast:
         {
-            if (!ParseCryptoKeyClause(out var tryCast))
+            if (!ParseTryCastFunction(out var tryCast))
             {
                 return false;
             }

@@ -85,7 +85,7 @@ internal sealed partial class AlterStatementParser3
     private bool ParseWithCteStmt(out Statement statement)
     {
         statement = null;
-        if (!ParseOptionalVariableList(out ListNode with)) return false;
+        if (!ParseWithXmlNamespacesClause(out ListNode with)) return false;
         if (AheadIsTokenSequence(TokenId.Select) || AheadIsTokenSequence(TokenId.OpenParen, TokenId.Select))
         {
             if (!ParseQueryExpressionWithOption(out SelectStatement select)) return false;

@@ -178,7 +178,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// the type in Body. The keyword is consumed without being checked. Every later part is
     /// required, so a missing AS or closing parenthesis fails.
     /// </summary>
-    bool ParseCryptoKeyClause(out HeadBodyNode result)
+    bool ParseTryCastFunction(out HeadBodyNode result)
     {
         result = new HeadBodyNode(LookAheadToken.TextRange);
 
@@ -1287,7 +1287,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// after the keyword passes neither the start table nor the identifier test, no first element
     /// is read. The method then goes straight to the comma loop and can succeed with an empty list.
     /// </summary>
-    bool ParseOptionalVariableList(out ListNode result)
+    bool ParseWithXmlNamespacesClause(out ListNode result)
     {
         Token tkn = LookAheadToken;
         result = new ListNode(tkn.TextRange);
