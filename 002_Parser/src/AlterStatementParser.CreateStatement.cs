@@ -547,7 +547,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
   /// IndexColumns, Filegroup, PartitionScheme and Compression. The leading keyword is consumed
   /// without checking its kind.
   /// </summary>
-  private Boolean ParseFreeTextTableArguments(out IndexDefinition2 indexDefinition)
+  private Boolean ParseContainsTableFunction(out IndexDefinition2 indexDefinition)
   {
     indexDefinition = new IndexDefinition2(LookAheadToken.TextRange);
 

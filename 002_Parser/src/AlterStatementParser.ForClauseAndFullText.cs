@@ -1145,7 +1145,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// expression [, expression] | , expression] )". Columns are parsed with ParseSelectElement,
     /// either as a parenthesised list or as one element.
     /// </summary>
-    private bool ParseSemanticTableFunction(out TableOptionsNode3 node)
+    private bool ParseFreeTextTableFunction(out TableOptionsNode3 node)
     {
         node = new TableOptionsNode3(LookAheadToken.TextRange);
 

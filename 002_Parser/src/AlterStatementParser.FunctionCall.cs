@@ -725,13 +725,13 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.Containstable:
                 IndexDefinition2 containsFunctionTableExpression;
-                if (!ParseFreeTextTableArguments(out containsFunctionTableExpression))
+                if (!ParseContainsTableFunction(out containsFunctionTableExpression))
                     return false;
                 n = containsFunctionTableExpression;
                 break;
             case TokenId.Freetexttable:
                 TableOptionsNode3 freetextFunctionTableExpression;
-                if (!ParseSemanticTableFunction(out freetextFunctionTableExpression))
+                if (!ParseFreeTextTableFunction(out freetextFunctionTableExpression))
                     return false;
                 n = freetextFunctionTableExpression;
                 break;

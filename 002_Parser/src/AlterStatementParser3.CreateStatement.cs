@@ -509,7 +509,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// expressions in IndexColumns and the search condition in Filegroup. An optional LANGUAGE
 	/// argument goes to PartitionScheme and an optional trailing expression to Compression.
 	/// </summary>
-	private bool ParseFreeTextClause(out IndexDefinition2 rank)
+	private bool ParseContainsTableFunction(out IndexDefinition2 rank)
 	{
 		rank = new IndexDefinition2(LookAheadToken.TextRange);
 		Advance();

@@ -1110,7 +1110,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// column expressions to Items and the third argument to FirstBound. The optional tail fills
     /// SecondBound and ThirdBound as described below.
     /// </summary>
-    private bool ParseOpenQueryClause(out TableOptionsNode3 RealObjectField)
+    private bool ParseFreeTextTableFunction(out TableOptionsNode3 RealObjectField)
     {
         RealObjectField = new TableOptionsNode3(LookAheadToken.TextRange);
 

@@ -843,7 +843,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Containstable:
         {
-            if (!ParseFreeTextClause(out var containsTable))
+            if (!ParseContainsTableFunction(out var containsTable))
             {
                 return false;
             }
@@ -852,7 +852,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Freetexttable:
         {
-            if (!ParseOpenQueryClause(out var freeTextTable))
+            if (!ParseFreeTextTableFunction(out var freeTextTable))
             {
                 return false;
             }
