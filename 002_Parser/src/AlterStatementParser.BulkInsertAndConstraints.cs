@@ -251,7 +251,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead {
     }
 
     // Parses name ( expr [COLLATE c], expr [COLLATE c] [, expr] )
-    private bool ParseCollatedComparison(out ChildFiveNode node) {
+    private bool ParseCharIndexFunction(out ChildFiveNode node) {
         // Assumes the lookahead is the function name, which is skipped without checking.
         node = new ChildFiveNode(LookAheadToken.TextRange);
         Advance();

@@ -689,7 +689,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     return true;
   }
 
-  private Boolean ParseOpenRowsetArguments(out PredicateExpression predicateExpression)
+  private Boolean ParseConvertFunction(out PredicateExpression predicateExpression)
   {
     predicateExpression = new PredicateExpression(LookAheadToken.TextRange);
 

@@ -704,7 +704,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// with Right unset. ParseOverClause must succeed, so its failure fails the whole call even
     /// after ')' was read.
     /// </summary>
-    private bool ParseParenthesizedArgument(out ComparisonNode2 node)
+    private bool ParseFirstValueCall(out ComparisonNode2 node)
     {
         node = new ComparisonNode2(LookAheadToken.TextRange);
 
@@ -1205,7 +1205,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         else if (ExpressionStartTokens[(int)LookAheadToken.Id] != 0 || AheadIsIdentifier() || AheadIsTableFunctionCall() || AheadIsExpressionStart() || AheadIsNamedArgument() || AheadIsCompoundAssignment() || AheadIsStatementKeyword() || AheadIsRankingFunctionCall())
         {
             // The single-element lookahead test also admits named arguments and compound
-            // assignments, which the argument test in ParseParenthesizedArgument does not.
+            // assignments, which the argument test in ParseFirstValueCall does not.
             if (!ParseSelectElement(out column))
             {
                 return false;

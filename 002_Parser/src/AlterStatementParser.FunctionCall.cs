@@ -737,13 +737,13 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.Convert:
                 PredicateExpression convertCall;
-                if (!ParseOpenRowsetArguments(out convertCall))
+                if (!ParseConvertFunction(out convertCall))
                     return false;
                 n = convertCall;
                 break;
             case TokenId.Parse:
                 HeadMiddleTailNode parseCall;
-                if (!ParseEncryptionClause(out parseCall))
+                if (!ParseParseFunction(out parseCall))
                     return false;
                 n = parseCall;
                 break;
@@ -755,25 +755,25 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.Try_Convert:
                 TryConvertFunction tryConvertCall;
-                if (!ParseTwoArgumentCall(out tryConvertCall))
+                if (!ParseTryConvertFunction(out tryConvertCall))
                     return false;
                 n = tryConvertCall;
                 break;
             case TokenId.Try_Parse:
                 JoinClause tryParseCall;
-                if (!ParseEncryptionKeyClause(out tryParseCall))
+                if (!ParseTryParseFunction(out tryParseCall))
                     return false;
                 n = tryParseCall;
                 break;
             case TokenId.Left:
                 BinaryTypedNode leftFunctionCall;
-                if (!ParseFunctionCall(out leftFunctionCall))
+                if (!ParseLeftFunction(out leftFunctionCall))
                     return false;
                 n = leftFunctionCall;
                 break;
             case TokenId.Right:
                 BinaryOperatorNode rightFunctionCall;
-                if (!ParenthesizedPair(out rightFunctionCall))
+                if (!ParseRightFunction(out rightFunctionCall))
                     return false;
                 n = rightFunctionCall;
                 break;
@@ -785,13 +785,13 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.Charindex:
                 ChildFiveNode charIndexCall;
-                if (!ParseCollatedComparison(out charIndexCall))
+                if (!ParseCharIndexFunction(out charIndexCall))
                     return false;
                 n = charIndexCall;
                 break;
             case TokenId.Update:
                 WrappedNode5 updateCall;
-                if (!ParseParenthesizedItem(out updateCall))
+                if (!ParseUpdateFunction(out updateCall))
                     return false;
                 n = updateCall;
                 break;
@@ -829,7 +829,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.Ntile:
                 WrappedOperandNode ntileCall;
-                if (!ParseOverFunctionCall(out ntileCall))
+                if (!ParseNtileCall(out ntileCall))
                     return false;
                 n = ntileCall;
                 break;
@@ -841,25 +841,25 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.First_Value:
                 ComparisonNode2 firstValueCall;
-                if (!ParseParenthesizedArgument(out firstValueCall))
+                if (!ParseFirstValueCall(out firstValueCall))
                     return false;
                 n = firstValueCall;
                 break;
             case TokenId.Lag:
                 ChildQuadNode lagCall;
-                if (!ParseCompositeFunction(out lagCall))
+                if (!ParseLagCall(out lagCall))
                     return false;
                 n = lagCall;
                 break;
             case TokenId.Last_Value:
                 ColumnDefinitionNode5 lastValueCall;
-                if (!ParseEmptyArgsFunction(out lastValueCall))
+                if (!ParseLastValueCall(out lastValueCall))
                     return false;
                 n = lastValueCall;
                 break;
             case TokenId.Lead:
                 ScopedBlock leadCall;
-                if (!ParseTernaryFunction(out leadCall))
+                if (!ParseLeadCall(out leadCall))
                     return false;
                 n = leadCall;
                 break;
@@ -871,7 +871,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.String_Agg:
                 BinaryConditionNode stringAggCall;
-                if (!ParseWithinPredicate(out stringAggCall))
+                if (!ParseStringAggFunction(out stringAggCall))
                     return false;
                 n = stringAggCall;
                 break;
@@ -906,13 +906,13 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
                 break;
             case TokenId.DollarPartition:
                 SubqueryStatement partitionFunctionCall;
-                if (!ParseFileGroupClause(out partitionFunctionCall))
+                if (!ParsePartitionFunctionCall(out partitionFunctionCall))
                     return false;
                 n = partitionFunctionCall;
                 break;
             case TokenId.Isjson:
                 ParenthesizedNode5 isjsonCall;
-                if (!ParseArgumentPair(out isjsonCall))
+                if (!ParseIsJsonFunction(out isjsonCall))
                     return false;
                 n = isjsonCall;
                 break;

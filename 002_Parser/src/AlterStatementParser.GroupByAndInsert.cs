@@ -1130,7 +1130,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// consumed, and the node keeps only the expression in Inner8. A comma followed by a token
     /// outside the table fails.
     /// </summary>
-    private bool ParseArgumentPair(out ParenthesizedNode5 result)
+    private bool ParseIsJsonFunction(out ParenthesizedNode5 result)
     {
         result = new ParenthesizedNode5(LookAheadToken.TextRange);
         Advance();
@@ -1170,7 +1170,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         result.EndOffset = Token.EndOffset;
 
         return true;
-    }  // method ParseArgumentPair
+    }  // method ParseIsJsonFunction
 
     /// <summary>
     /// Parses EXCEPT, INTERSECT, UNION or UNION ALL, then the query that follows into Source. UNION
@@ -1464,7 +1464,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// FourthChild, and the OVER clause to SecondChild. "f(a, b)" followed by an OVER clause leaves
     /// FourthChild unset.
     /// </summary>
-    private bool ParseCompositeFunction(out ChildQuadNode result)
+    private bool ParseLagCall(out ChildQuadNode result)
     {
         result = new ChildQuadNode(LookAheadToken.TextRange);
         Advance();
@@ -1525,14 +1525,14 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         result.EndOffset = Token.EndOffset;
 
         return true;
-    }  // method ParseCompositeFunction
+    }  // method ParseLagCall
 
     /// <summary>
     /// Follows the same pattern with zero or one argument. The parentheses are required, the single
     /// expression is optional and stored in DataType, and the OVER clause goes to ColumnName. "f()"
     /// and "f(x)" both get past the parentheses, while "f(x, y)" fails at the close paren.
     /// </summary>
-    private bool ParseEmptyArgsFunction(out ColumnDefinitionNode5 result)
+    private bool ParseLastValueCall(out ColumnDefinitionNode5 result)
     {
         result = new ColumnDefinitionNode5(LookAheadToken.TextRange);
         Advance();
@@ -1569,14 +1569,14 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         result.EndOffset = Token.EndOffset;
 
         return true;
-    }  // method ParseEmptyArgsFunction
+    }  // method ParseLastValueCall
 
     /// <summary>
     /// Parses one required argument and up to two more, stored in Condition, ElseBranch and
     /// Finalizer in that order, followed by the OVER clause in Body. "f(a)", "f(a, b)" and "f(a, b,
     /// c)" are accepted, and a fourth argument fails at the close paren.
     /// </summary>
-    private bool ParseTernaryFunction(out ScopedBlock result)
+    private bool ParseLeadCall(out ScopedBlock result)
     {
         result = new ScopedBlock(LookAheadToken.TextRange);
         Advance();
@@ -1635,7 +1635,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         result.EndOffset = Token.EndOffset;
 
         return true;
-    }  // method ParseTernaryFunction
+    }  // method ParseLeadCall
 
     /// <summary>
     /// After a leading token taken without a check, requires an equals sign and a multipart view
@@ -1754,7 +1754,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// ParseTwoArgumentFunction there is no optional third, so "f(a, b, c)" fails at the close
     /// paren.
     /// </summary>
-    private bool ParseFunctionCall(out BinaryTypedNode result)
+    private bool ParseLeftFunction(out BinaryTypedNode result)
     {
         result = new BinaryTypedNode(LookAheadToken.TextRange);
         Advance();
@@ -1793,7 +1793,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         result.EndOffset = Token.EndOffset;
 
         return true;
-    }  // method ParseFunctionCall
+    }  // method ParseLeftFunction
 
     /// <summary>
     /// Consumes any next token as a SimpleName carrying its text and range. It never fails, so the

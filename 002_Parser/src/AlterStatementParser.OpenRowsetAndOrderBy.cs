@@ -779,7 +779,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 	/// Parses KEYWORD ( expression AS data type [USING 'string'] ), filling Head, Middle and Tail;
 	/// AS and both parentheses are required, and Tail stays unset without USING.
 	/// </summary>
-	private bool ParseEncryptionClause(out HeadMiddleTailNode node)
+	private bool ParseParseFunction(out HeadMiddleTailNode node)
 	{
 		node = new HeadMiddleTailNode(base.LookAheadToken.TextRange);
 		this.Advance();
@@ -843,7 +843,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
 	/// Skips the current token, requires a '.', then parses query options into Subquery; a missing
 	/// dot fails before any option is read.
 	/// </summary>
-	private bool ParseFileGroupClause(out SubqueryStatement statement)
+	private bool ParsePartitionFunctionCall(out SubqueryStatement statement)
 	{
 		statement = new SubqueryStatement(base.LookAheadToken.TextRange);
 		this.Advance();

@@ -1172,7 +1172,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
         return true;
     }
 
-    private bool ParenthesizedPair(out BinaryOperatorNode result)
+    private bool ParseRightFunction(out BinaryOperatorNode result)
     {
         // Consumes the leading keyword without checking it, then requires '(' expr ',' expr ')'.
         // The two expressions are stored in LeftOperand and RightOperand in order.

@@ -703,7 +703,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// consumed by Advance without a kind check, so the caller must have dispatched on it already.
     /// The node's text range starts at that token.
     /// </summary>
-    private bool ParseWithinPredicate(out BinaryConditionNode obj)
+    private bool ParseStringAggFunction(out BinaryConditionNode obj)
     {
         obj = new BinaryConditionNode(LookAheadToken.TextRange);
         Advance();

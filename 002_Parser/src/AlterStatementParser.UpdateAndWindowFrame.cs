@@ -189,7 +189,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Parses keyword ( data type , value [, third argument] ), the TRY_CONVERT shape. The type
     /// goes to Source and the value to Left.
     /// </summary>
-    private bool ParseTwoArgumentCall(out TryConvertFunction pElement)
+    private bool ParseTryConvertFunction(out TryConvertFunction pElement)
     {
         pElement = new TryConvertFunction(LookAheadToken.TextRange);
 
@@ -228,7 +228,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Parses keyword ( expression AS data type [USING string] ), the PARSE shape. The expression
     /// goes to Source and the type to JoinedTable.
     /// </summary>
-    private bool ParseEncryptionKeyClause(out JoinClause pElement)
+    private bool ParseTryParseFunction(out JoinClause pElement)
     {
         pElement = new JoinClause(LookAheadToken.TextRange);
 
@@ -337,7 +337,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Parses keyword ( multi-part name ) and keeps the name in Inner7. The keyword is skipped
     /// without checking its kind.
     /// </summary>
-    private bool ParseParenthesizedItem(out WrappedNode5 pElement)
+    private bool ParseUpdateFunction(out WrappedNode5 pElement)
     {
         pElement = new WrappedNode5(LookAheadToken.TextRange);
 

@@ -532,7 +532,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// <summary>
     /// Parse "( expression [COLLATE name] , expression [COLLATE name] [, expression] )".
     /// </summary>
-    private bool ParseBetweenPredicate(out ChildFiveNode node)
+    private bool ParseCharIndexFunction(out ChildFiveNode node)
     {
         // Advance consumes the function keyword before the parentheses without checking it; the
         // caller has already matched it.

@@ -613,7 +613,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
 	/// an optional COLLATE clause stored in Inner follow, so the node's range covers the collation
 	/// name when one is present.
 	/// </summary>
-	private bool ParseOpenRowsetArguments(out PredicateExpression schemaName)
+	private bool ParseConvertFunction(out PredicateExpression schemaName)
 	{
 		schemaName = new PredicateExpression(LookAheadToken.TextRange);
 		Advance();

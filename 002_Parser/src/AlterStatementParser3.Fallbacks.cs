@@ -50,7 +50,7 @@ internal sealed partial class AlterStatementParser3
     private bool ParsePercentileFunction(out PercentileFunction node) => ReadCallText(new PercentileFunction(LookAheadToken.TextRange), out node);
     private bool ParseCumeDistFunction(out SingleChildNode4 node) => ReadCallText(new SingleChildNode4(LookAheadToken.TextRange), out node);
     private bool ParsePercentRankFunction(out ParenthesizedNode2 node) => ReadCallText(new ParenthesizedNode2(LookAheadToken.TextRange), out node);
-    private bool ParseRankingFunctionCall(out ChildQuadNode node) => ReadCallText(new ChildQuadNode(LookAheadToken.TextRange), out node);
+    private bool ParseNtileFunction(out ChildQuadNode node) => ReadCallText(new ChildQuadNode(LookAheadToken.TextRange), out node);
     private bool ParseStringAggFunction(out ChildFiveNode node) => ReadCallText(new ChildFiveNode(LookAheadToken.TextRange), out node);
     private bool ParseJsonObjectFunction(out QueryOptionsNode node) => ReadCallText(new QueryOptionsNode(LookAheadToken.TextRange), out node);
     private bool ParseNextValueFor(out ExpressionPairNode node) => ReadCallText(new ExpressionPairNode(LookAheadToken.TextRange), out node);

@@ -679,7 +679,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Parses "keyword ( [expression] )" followed by a mandatory clause read by ParseOverClause.
     /// The optional argument goes to Right and that clause to Left.
     /// </summary>
-    private bool ParseReturnClause(out ComparisonNode2 RealObjectField)
+    private bool ParseFirstValueFunction(out ComparisonNode2 RealObjectField)
     {
         RealObjectField = new ComparisonNode2(LookAheadToken.TextRange);
 

@@ -861,7 +861,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Convert:
         {
-            if (!ParseOpenRowsetArguments(out var convert))
+            if (!ParseConvertFunction(out var convert))
             {
                 return false;
             }
@@ -870,7 +870,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Parse:
         {
-            if (!ParseEncryptionClause(out var parse))
+            if (!ParseParseFunction(out var parse))
             {
                 return false;
             }
@@ -888,7 +888,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Try_Convert:
         {
-            if (!ParseTwoArgumentFunction(out var tryConvert))
+            if (!ParseTryConvertFunction(out var tryConvert))
             {
                 return false;
             }
@@ -897,7 +897,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Try_Parse:
         {
-            if (!ParseCryptoKeyUsing(out var tryParse))
+            if (!ParseTryParseFunction(out var tryParse))
             {
                 return false;
             }
@@ -906,7 +906,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Left:
         {
-            if (!ParseColumnPairFunction(out var left))
+            if (!ParseLeftFunction(out var left))
             {
                 return false;
             }
@@ -915,7 +915,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Right:
         {
-            if (!ParseParenthesizedPair(out var right))
+            if (!ParseRightFunction(out var right))
             {
                 return false;
             }
@@ -933,7 +933,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Charindex:
         {
-            if (!ParseBetweenPredicate(out var charIndex))
+            if (!ParseCharIndexFunction(out var charIndex))
             {
                 return false;
             }
@@ -942,7 +942,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
         }
         case TokenId.Update:
         {
-            if (!ParseParenthesizedIdentifier(out var update))
+            if (!ParseUpdateFunction(out var update))
             {
                 return false;
             }
@@ -1038,7 +1038,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             }
             case TokenId.Ntile:
             {
-                if (!ParseRankingFunctionCall(out var ntile))
+                if (!ParseNtileFunction(out var ntile))
                 {
                     return false;
                 }
@@ -1056,7 +1056,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             }
             case TokenId.First_Value:
             {
-                if (!ParseReturnClause(out var firstValue))
+                if (!ParseFirstValueFunction(out var firstValue))
                 {
                     return false;
                 }
@@ -1065,7 +1065,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             }
             case TokenId.Lag:
             {
-                if (!ParseBoundedFunctionCall(out var lag))
+                if (!ParseLagFunction(out var lag))
                 {
                     return false;
                 }
@@ -1074,7 +1074,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             }
             case TokenId.Last_Value:
             {
-                if (!ParseArgumentListFunction(out var lastValue))
+                if (!ParseLastValueFunction(out var lastValue))
                 {
                     return false;
                 }
@@ -1083,7 +1083,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             }
             case TokenId.Lead:
             {
-                if (!ParseFunctionWithOptionalArgs(out var lead))
+                if (!ParseLeadFunction(out var lead))
                 {
                     return false;
                 }
@@ -1152,7 +1152,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             }
             case TokenId.DollarPartition:
             {
-                if (!ParseFilegroupClause(out var partition))
+                if (!ParsePartitionFunctionCall(out var partition))
                 {
                     return false;
                 }
@@ -1161,7 +1161,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
             }
             case TokenId.Isjson:
             {
-                if (!ParseSizeOption(out var isJson))
+                if (!ParseIsJsonFunction(out var isJson))
                 {
                     return false;
                 }

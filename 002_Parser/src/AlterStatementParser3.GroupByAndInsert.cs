@@ -910,7 +910,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// argument after a comma must be a token listed in SizeOptionTokens. That token is consumed,
     /// but the node keeps only the expression.
     /// </summary>
-    private bool ParseSizeOption(out ParenthesizedNode5 node)
+    private bool ParseIsJsonFunction(out ParenthesizedNode5 node)
     {
         node = new ParenthesizedNode5(LookAheadToken.TextRange);
         Advance();
@@ -1182,7 +1182,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// ThirdChild and FourthChild in that order and the OVER clause to SecondChild; "(a, b)" leaves
     /// FourthChild null.
     /// </summary>
-    private bool ParseBoundedFunctionCall(out ChildQuadNode call)
+    private bool ParseLagFunction(out ChildQuadNode call)
     {
         call = new ChildQuadNode(LookAheadToken.TextRange);
         Advance();
@@ -1232,7 +1232,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// followed by a required OVER clause. Empty parentheses are accepted and leave the argument
     /// null.
     /// </summary>
-    private bool ParseArgumentListFunction(out ColumnDefinitionNode5 function)
+    private bool ParseLastValueFunction(out ColumnDefinitionNode5 function)
     {
         function = new ColumnDefinitionNode5(LookAheadToken.TextRange);
         Advance();
@@ -1267,7 +1267,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// separated by commas, followed by ")" and a required OVER clause. Each extra argument is only
     /// tried when a comma follows the one before it.
     /// </summary>
-    private bool ParseFunctionWithOptionalArgs(out ScopedBlock function)
+    private bool ParseLeadFunction(out ScopedBlock function)
     {
         function = new ScopedBlock(LookAheadToken.TextRange);
         Advance();
@@ -1400,7 +1400,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Consumes the function keyword unchecked and requires exactly two comma-separated expressions
     /// in parentheses. One argument or three arguments both fail.
     /// </summary>
-    private bool ParseColumnPairFunction(out BinaryTypedNode function)
+    private bool ParseLeftFunction(out BinaryTypedNode function)
     {
         function = new BinaryTypedNode(LookAheadToken.TextRange);
         Advance();

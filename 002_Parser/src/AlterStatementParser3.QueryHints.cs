@@ -1112,7 +1112,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Parses "&lt;keyword&gt; ( expression , expression )". Both operands and both parentheses are
     /// required, so a third operand fails at the closing parenthesis check.
     /// </summary>
-    private bool ParseParenthesizedPair(out BinaryOperatorNode node)
+    private bool ParseRightFunction(out BinaryOperatorNode node)
     {
         node = new BinaryOperatorNode(LookAheadToken.TextRange);
         Advance();

@@ -213,7 +213,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// first. Source gets the type, Left the value and Right the optional third argument. For
     /// CONVERT(varchar(10), d, 112), Right holds 112; without the second comma Right stays unset.
     /// </summary>
-    bool ParseTwoArgumentFunction(out TryConvertFunction result)
+    bool ParseTryConvertFunction(out TryConvertFunction result)
     {
         result = new TryConvertFunction(LookAheadToken.TextRange);
 
@@ -258,7 +258,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// target type and culture in Source, JoinedTable and JoinCondition. The culture is read by
     /// ParseQuotedString, so any other kind of token after USING fails.
     /// </summary>
-    bool ParseCryptoKeyUsing(out JoinClause result)
+    bool ParseTryParseFunction(out JoinClause result)
     {
         result = new JoinClause(LookAheadToken.TextRange);
 
@@ -375,7 +375,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Parses keyword ( multipart name ) into Inner7. The keyword is consumed without being
     /// checked, and both parentheses and the name are required.
     /// </summary>
-    bool ParseParenthesizedIdentifier(out WrappedNode5 result)
+    bool ParseUpdateFunction(out WrappedNode5 result)
     {
         result = new WrappedNode5(LookAheadToken.TextRange);
 

@@ -917,7 +917,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Operand. A second argument fails at the closing-parenthesis check because a comma is found
     /// instead.
     /// </summary>
-    private bool ParseOverFunctionCall(out WrappedOperandNode won)
+    private bool ParseNtileCall(out WrappedOperandNode won)
     {
         won = new WrappedOperandNode(LookAheadToken.TextRange);
 

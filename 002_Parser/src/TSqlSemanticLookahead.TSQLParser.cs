@@ -520,7 +520,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// optional USING string literal, and ')'. The data type is mandatory, so when TryParseDataType
     /// fails the whole call fails.
     /// </summary>
-    private bool ParseEncryptionClause(out HeadMiddleTailNode node)
+    private bool ParseParseFunction(out HeadMiddleTailNode node)
     {
         node = new HeadMiddleTailNode(LookAheadToken.TextRange);
         Advance();
@@ -562,7 +562,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Consumes the leading token without checking and requires a dot before parsing query options
     /// into Subquery; a missing dot fails before any options are read.
     /// </summary>
-    private bool ParseFilegroupClause(out SubqueryStatement node)
+    private bool ParsePartitionFunctionCall(out SubqueryStatement node)
     {
         node = new SubqueryStatement(LookAheadToken.TextRange);
         Advance();
