@@ -184,7 +184,7 @@ internal sealed partial class AlterStatementParser3
         return true;
     }
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Reads one or more select elements separated by commas. The list ends at the first token that
   /// is not a comma, so FROM or any other following keyword is left for the caller.
@@ -206,7 +206,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   private bool ParseSelectColumnExpression(out AssignmentNode2 ast) {
     ast = new AssignmentNode2(LookAheadToken.TextRange);
     // Once AheadIsNamedArgument holds, the element must start with an identifier or a string
@@ -348,7 +348,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Reads one sequence option. The item kind records which clause was seen, and the value goes to
   /// a property chosen per clause: START WITH to Increment, RESTART WITH to CacheSize, INCREMENT BY
@@ -459,7 +459,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Reads one index option in the form NAME = value. Five options take ON or OFF through
   /// ParseOnOffOption, each stored in its own slot: ALLOW_ROW_LOCKS in SecondOption,
@@ -550,14 +550,14 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Skips the leading keyword unchecked, then requires a second token listed in
   /// CursorOptionTokens; that token is consumed but not stored. An optional name may follow: an
   /// identifier goes through ParseIdentifier2, a local variable goes through ParseTextKeyword, and
   /// either one ends up in Child.
   /// </summary>
-  private bool ParseLocalVariableTarget(out SingleChildStatement5 ast) {
+  private bool ParseSaveStatement(out SingleChildStatement5 ast) {
     ast = new SingleChildStatement5(LookAheadToken.TextRange);
     Advance();
     // The table is indexed by token id, and a non-zero entry marks the token as allowed here. A
@@ -586,7 +586,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser (AlterStatementParser.12.cs)
+    // ported from AlterStatementParser (AlterStatementParser.GroupByAndInsert.cs)
     /// <summary>
     /// Consumes any next token as a SimpleName carrying its text and range. It never fails, so the
     /// kind check belongs to the caller.
@@ -600,12 +600,12 @@ internal sealed partial class AlterStatementParser3
         return true;
     }
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
 	/// <summary>
 	/// Consumes whatever token is next, with no check, and wraps it as a pass-through statement one
 	/// token long. It always returns true, so the caller must ensure a token exists.
 	/// </summary>
-	private bool ParseKeywordToken(out PassThroughStatement node)
+	private bool ParseGoStatement(out PassThroughStatement node)
 	{
 		node = new PassThroughStatement(LookAheadToken.TextRange);
 		Advance();
@@ -613,12 +613,12 @@ internal sealed partial class AlterStatementParser3
 		return true;
 	}
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
 	/// <summary>
 	/// Like ParseAnyToken, this consumes one token unconditionally and always succeeds, but wraps
 	/// it as a PlainStatement2.
 	/// </summary>
-	private bool ParseEndKeyword(out PlainStatement2 node)
+	private bool ParseBreakStatement(out PlainStatement2 node)
 	{
 		node = new PlainStatement2(LookAheadToken.TextRange);
 		Advance();
@@ -626,13 +626,13 @@ internal sealed partial class AlterStatementParser3
 		return true;
 	}
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
 	/// <summary>
 	/// Parses BULK INSERT target FROM 'source' followed by an optional WITH (item, item, …). For
 	/// example, BULK INSERT dbo.t FROM 'f.csv' WITH (a, b) sets Head to the multi-part name, sets
 	/// Tail to the string literal and adds two entries to Items.
 	/// </summary>
-	private bool ParseCreateRouteStatement(out BulkInsertStatement2 node)
+	private bool ParseBulkInsertStatement(out BulkInsertStatement2 node)
 	{
 		node = new BulkInsertStatement2(LookAheadToken.TextRange);
 		// The leading keyword is consumed unchecked. The caller must have matched it before
@@ -678,7 +678,7 @@ internal sealed partial class AlterStatementParser3
 		return true;
 	}
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.14.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.StatementDispatch.cs)
   /// <summary>
   /// Consumes the next token whatever its kind and wraps its text as a quoted string literal. It
   /// never fails, so the caller must already have checked that a string literal is ahead.
@@ -692,7 +692,7 @@ internal sealed partial class AlterStatementParser3
     return true;
   }
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
 	/// <summary>
 	/// Parses a block: an opening token consumed unchecked, a statement list, then a required END.
 	/// The caller is expected to have verified the opening keyword.
@@ -716,7 +716,7 @@ internal sealed partial class AlterStatementParser3
 	}
 
 
-    // ported from TSqlClauseParser (TSqlClauseParser.13.cs)
+    // ported from TSqlClauseParser (TSqlClauseParser.TableSources.cs)
     /// <summary>Parses [ FOREIGN KEY ( column [ ,...n ] ) ] REFERENCES table [ ( column [ ,...n ] ) ] [ ON { DELETE | UPDATE } action ]... [ NOT FOR REPLICATION ]</summary>
     private bool ParseForeignKeyConstraint(out ForeignKeyConstraint constraint)
     {
@@ -890,7 +890,7 @@ internal sealed partial class AlterStatementParser3
 
 
 
-    // ported from AlterStatementParser (AlterStatementParser.15.cs)
+    // ported from AlterStatementParser (AlterStatementParser.SelectList.cs)
   /// <summary>
   /// Skips the CASE keyword unchecked and reads the searched form: at least one WHEN ... THEN pair,
   /// an optional ELSE and the closing END. Conditions go to Items and results go to OtherItems, so
@@ -947,8 +947,8 @@ internal sealed partial class AlterStatementParser3
   }
 
 
-    // ported from AlterStatementParser (AlterStatementParser.14.cs)
-    private bool ParseTokenWithOptionalValue(out PrintStatement result)
+    // ported from AlterStatementParser (AlterStatementParser.QueryHints.cs)
+    private bool ParseBeginDistributedStatement(out PrintStatement result)
     {
         var token = LookAheadToken;
         // Consumes the leading keyword and then an optional TRAN or TRANSACTION. A name is looked
@@ -997,7 +997,7 @@ internal sealed partial class AlterStatementParser3
     /// handed to ParseSecurityStatement when the token is marked in SecurityNameStartTokens or is
     /// an identifier.
     /// </summary>
-    private bool ParseKeyStatement2(out Statement stmt)
+    private bool ParseOpenStatement(out Statement stmt)
     {
         stmt = null;
 
@@ -1103,7 +1103,7 @@ internal sealed partial class AlterStatementParser3
         return true;
     }
 
-    // ported from AlterStatementParser2 (AlterStatementParser2.3.cs)
+    // ported from AlterStatementParser2 (AlterStatementParser2.AuditAndBackupOptions.cs)
     /// <summary>
     /// A niladic system value written as a keyword (CURRENT_TIMESTAMP, CURRENT_USER, USER,
     /// SYSTEM_USER, SESSION_USER) or a variable, its token kept as the name in Inner9.

@@ -917,7 +917,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// Operand. A second argument fails at the closing-parenthesis check because a comma is found
     /// instead.
     /// </summary>
-    private bool ParseOverFunctionCall(out WrappedOperandNode won)
+    private bool ParseNtileCall(out WrappedOperandNode won)
     {
         won = new WrappedOperandNode(LookAheadToken.TextRange);
 
@@ -1256,7 +1256,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// handed to ParseSecurityStatement when the token is marked in SecurityNameStartTokens or is
     /// an identifier.
     /// </summary>
-    private bool ParseSecurityKeyStatement(out Statement stmt)
+    private bool ParseOpenStatement(out Statement stmt)
     {
         stmt = null;
 
@@ -1562,7 +1562,7 @@ internal sealed partial class AlterStatementParser : TSqlSemanticLookahead
     /// either FORMATFILE = 'file' with optional bulk options or one of SINGLE_BLOB, SINGLE_CLOB or
     /// SINGLE_NCLOB.
     /// </summary>
-    private bool ParseBulkInsertStatement(out ScriptBlockNode sbn)
+    private bool ParseOpenRowsetCall(out ScriptBlockNode sbn)
     {
         sbn = new ScriptBlockNode(LookAheadToken.TextRange);
 

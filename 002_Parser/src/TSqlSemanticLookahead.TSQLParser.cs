@@ -520,7 +520,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// optional USING string literal, and ')'. The data type is mandatory, so when TryParseDataType
     /// fails the whole call fails.
     /// </summary>
-    private bool ParseEncryptionClause(out HeadMiddleTailNode node)
+    private bool ParseParseFunction(out HeadMiddleTailNode node)
     {
         node = new HeadMiddleTailNode(LookAheadToken.TextRange);
         Advance();
@@ -562,7 +562,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Consumes the leading token without checking and requires a dot before parsing query options
     /// into Subquery; a missing dot fails before any options are read.
     /// </summary>
-    private bool ParseFilegroupClause(out SubqueryStatement node)
+    private bool ParsePartitionFunctionCall(out SubqueryStatement node)
     {
         node = new SubqueryStatement(LookAheadToken.TextRange);
         Advance();
@@ -708,7 +708,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
     /// Consumes the leading token without checking, then reads one or more comma-separated
     /// expressions into Statements in source order; the first expression is mandatory.
     /// </summary>
-    private bool ParseExpressionList(out StatementList node)
+    private bool ParsePrintStatement(out StatementList node)
     {
         node = new StatementList(LookAheadToken.TextRange);
         Advance();

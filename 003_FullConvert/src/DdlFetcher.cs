@@ -1,6 +1,6 @@
 /*
  * For every database that can parse DDL, queues one schema-fetch job per DDL kind. It then flushes
- * the context's queue and waits for it. A worker carries out a job with FetchDdlAsync (added, issue 11).
+ * the context's queue and waits for it. A worker carries out a job with FetchDdlAsync.
  */
 using static Meta.Interfaces.IDatabase;
 using Meta;
@@ -18,7 +18,7 @@ internal static class DdlFetcher
         // Each database is handled on its own, so a failure for one is logged and the rest are
         // still queued.
         databases.ForEach(database => CreateFetchDdlItems(database, context));
-        await context.pfp();
+        await context.WaitForIdleAsync();
 
         // Success is returned no matter what was skipped or logged above.
         return ResultTuple.Success;
@@ -32,7 +32,7 @@ internal static class DdlFetcher
             {
                 // Databases that cannot parse DDL are reported through the status callback, if one
                 // is set, and produce no jobs.
-                context.pfr?.Invoke(default, $"Database {database.Name} isn't {nameof(IParsingDatabase)} ({database.Name.AliasedName})");
+                context.ReportMessage?.Invoke(default, $"Database {database.Name} isn't {nameof(IParsingDatabase)} ({database.Name.AliasedName})");
                 return;
             }
 
@@ -43,7 +43,7 @@ internal static class DdlFetcher
                 var key = new DdlTargetKey
                             { DdlType = ddlType, IsTarget = isTarget, Label = db.Name.DatabaseAlias };
                 var workItem = new WorkItem2 { Type = WorkItemType.FetchDdl, DdlFetch = key };
-                context.pfl(workItem);
+                context.EnqueueWorkItem(workItem);
             }
         }
         catch(Exception e)
@@ -60,7 +60,7 @@ internal static class DdlFetcher
     /// </summary>
     internal static async Task<ResultTuple> FetchDdlAsync(DataContext context, DdlTargetKey key, StoreGateway gateway)
     {
-        IDatabase database = key.IsTarget ? context.pem : context.GetSourceDatabase(key.Label);
+        IDatabase database = key.IsTarget ? context.TargetDatabase : context.GetSourceDatabase(key.Label);
         if(database is not IParsingDatabase db)
         {
             return ResultTuple.Failure($"Database {database?.Name} isn't {nameof(IParsingDatabase)}", nameof(FetchDdlAsync));

@@ -1,6 +1,6 @@
 /*
- * Queues record-count work items, one per table or one per partition, through context.pfl. It then
- * awaits context.pfp once after every table has been visited and reports success.
+ * Queues record-count work items, one per table or one per partition, through context.EnqueueWorkItem. It then
+ * awaits context.WaitForIdleAsync once after every table has been visited and reports success.
  */
 using System.Threading.Tasks;
 using Meta;
@@ -50,26 +50,24 @@ public static class RecordCounter
             }
         }
 
-        await context.pfp.Invoke();
+        await context.WaitForIdleAsync.Invoke();
         return ResultTuple.Success;
     }
 
-    private static void QueueCountRecords(TableReplicationConfig a, string b, int c, ExportContext d)
+    private static void QueueCountRecords(TableReplicationConfig table, string partitionFilter, int partition, ExportContext context)
     {
         // Joins the table's own filter with the partition filter; the partition filter is null for
         // single-partition tables.
-        string phk = Database.CombineWhere(a.MergedSourceWhere, b);
-        var a2 = new CountRequest();
-        a2.lmt(a.Name);
-        a2.phk = phk;
-        a2.lmx(c);
-        CountRequest a3 = a2;
+        string filter = Database.CombineWhere(table.MergedSourceWhere, partitionFilter);
+        var request = new CountRequest();
+        request.SetTableName(table.Name);
+        request.Filter = filter;
+        request.SetPartition(partition);
         var workItem = new WorkItem2();
         workItem.Type = WorkItemType.CountRecords;
-        workItem.SetTargetId(a.GetRetryCount());
-        workItem.SetRecordCount(a3);
-        WorkItem2 workItem2 = workItem;
-        // The null-conditional call drops the item without error when pfl is unset.
-        d.pfl?.Invoke(workItem2);
+        workItem.SetTargetId(table.GetRetryCount());
+        workItem.SetRecordCount(request);
+        // The null-conditional call drops the item without error when EnqueueWorkItem is unset.
+        context.EnqueueWorkItem?.Invoke(workItem);
     }
 }
