@@ -86,7 +86,7 @@ public sealed class PostgresJobsTests : IDisposable
     [Fact]
     public void A_domain_is_loaded_with_its_base_type()
     {
-        // format_type(0, null) gives '-', not null, so the domain's base type was never reached
+        // format_type(0, null) gives '-', not null: a domain's base type is read through typbasetype
         Exec($"create domain {_schema}.code as varchar(20)");
         var db = Connect();
         db.FetchUserDataTypes();
