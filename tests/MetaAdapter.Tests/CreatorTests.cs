@@ -1,5 +1,8 @@
+using System.Data.Common;
+using System.Text.RegularExpressions;
 using Meta;
 using Meta.ConnInfos;
+using MetaAdapter.Dbs.Db2.iSeries;
 using Xunit;
 
 namespace MetaAdapter.Tests;
@@ -76,5 +79,27 @@ public sealed class CreatorTests
         Assert.Throws<InvalidOperationException>(db.Connect);
         var parts = new System.Data.Common.DbConnectionStringBuilder { ConnectionString = db.NativeConnection.ConnectionString };
         Assert.Equal("|DataDirectory|orders.vdb5", parts["Data Source"]);
+    }
+
+    // Hidden keywords are read as their #id placeholders; each is made a keyword of its own, "k" and the id.
+    static DbConnectionStringBuilder Parse(string connectionString)
+        => new() { ConnectionString = Regex.Replace(connectionString, "#(\\d+)", ";k$1=") };
+
+    [Fact]
+    public void The_DB2_iSeries_connection_string_keeps_a_password_with_a_semicolon_whole()
+    {
+        var info = new ConnInfo(EngineType.DB2iSeries) { Server = "as400", Port = 446, Database = "orders", Username = "tester", Password = "pa;ss" };
+        Assert.Equal("pa;ss", Parse(Db2iSeriesConn.GetConnectionString(info))["k1332243389"]);
+    }
+
+    [Theory]
+    [InlineData(EngineType.Advantage)]
+    [InlineData(EngineType.SQLCE)]
+    [InlineData(EngineType.VistaDB)]
+    public void The_connection_string_keeps_a_password_with_a_semicolon_whole(EngineType engine)
+    {
+        var conn = Creator.NewDatabase(new ConnInfo(engine) { Database = "orders", Username = "tester", Password = "pa;ss" }).ParentServer!.Connection;
+        conn.UseDatabase("orders");
+        Assert.Contains("pa;ss", Parse(conn.NativeConnectionString).Values.Cast<object>());
     }
 }

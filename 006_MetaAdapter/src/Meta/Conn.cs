@@ -9,6 +9,7 @@ using System.Data;
 using System.Data.Common;
 using System.Diagnostics.CodeAnalysis;
 using System.Linq;
+using System.Text;
 using Util.Extensions;
 
 namespace Meta;
@@ -104,4 +105,19 @@ public abstract class Conn
     /// </summary>
     [return: NotNullIfNotNull(nameof(value))]
     protected string? ConnElement(string key, string? value) => !value.HasContent() ? null : key + "=" + value + ";";
+
+    /// <summary>
+    /// Writes one value of a key=value pair by the connection-string quoting rules, so that a parser
+    /// reads back the same value, e.g. QuoteValue("pa;ss") gives "\"pa;ss\"" and QuoteValue("sa") "sa";
+    /// null stays null.
+    /// </summary>
+    [return: NotNullIfNotNull(nameof(value))]
+    protected static string? QuoteValue(string? value)
+    {
+        if (value is null)
+            return null;
+        var pair = new StringBuilder();
+        DbConnectionStringBuilder.AppendKeyValuePair(pair, "k", value);
+        return pair.ToString(2, pair.Length - 2);
+    }
 }

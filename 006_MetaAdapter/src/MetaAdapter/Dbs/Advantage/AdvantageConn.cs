@@ -46,6 +46,6 @@ public class AdvantageConn : Conn
         string?
           localPart = ConnectionInfo.AdvantageIsLocal ? StringResolver.GetString(1332243411) : null,
           exclusivePart = ConnectionInfo.AdvantageExclusiveFileLock ? StringResolver.GetString(1332243444) : null;
-        return $@"{StringResolver.GetString(1332243329)}{ConnectionInfo.Database}{StringResolver.GetString(1332243372)}{ConnectionInfo.Username}{StringResolver.GetString(1332243389)}{ConnectionInfo.Password}{StringResolver.GetString(1332242510)}{localPart}{exclusivePart}";
+        return $@"{StringResolver.GetString(1332243329)}{QuoteValue(ConnectionInfo.Database)}{StringResolver.GetString(1332243372)}{QuoteValue(ConnectionInfo.Username)}{StringResolver.GetString(1332243389)}{QuoteValue(ConnectionInfo.Password)}{StringResolver.GetString(1332242510)}{localPart}{exclusivePart}";
     }
 }

@@ -39,8 +39,8 @@ public class SqlCeConn : Conn
 		var max = ConnectionInfo.MaxDatabaseSize == 0
 			? null
 			: $";Max Database Size={ConnectionInfo.MaxDatabaseSize}";
-		var pwd = ConnectionInfo.Password.IsNullOrEmpty() ? null : $";Password={ConnectionInfo.Password}";
-		return $"Data Source={ConnectionInfo.Database}{pwd}{max}";
+		var pwd = ConnectionInfo.Password.IsNullOrEmpty() ? null : $";Password={QuoteValue(ConnectionInfo.Password)}";
+		return $"Data Source={QuoteValue(ConnectionInfo.Database)}{pwd}{max}";
 	}
 
 	/// <summary>

@@ -21,8 +21,8 @@ namespace MetaAdapter.Dbs.VistaDb
         /// non-exclusively for reading and writing; a Password part is added only when one is set.
         /// </summary>
         protected sealed override string BuildConnectionString()
-        => @$"Data Source=|DataDirectory|{this.ConnectionInfo.Database};Open Mode=NonexclusiveReadWrite;" + 
-          (!string.IsNullOrEmpty(this.ConnectionInfo.Password) ? @$"Password={this.ConnectionInfo.Password};" : "");
+        => @$"Data Source={QuoteValue("|DataDirectory|" + this.ConnectionInfo.Database)};Open Mode=NonexclusiveReadWrite;" + 
+          (!string.IsNullOrEmpty(this.ConnectionInfo.Password) ? @$"Password={QuoteValue(this.ConnectionInfo.Password)};" : "");
 
         /// <summary>
         /// Casts the base DbConnection, so that connection must be a VistaDBConnection.

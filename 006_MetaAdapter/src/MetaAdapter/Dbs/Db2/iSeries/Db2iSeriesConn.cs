@@ -31,15 +31,15 @@ public class Db2iSeriesConn : OleDbConn
 
 		// The certificate segment is an empty string unless Encrypted is set.
 		var sslCert = info.Encrypted ? 
-			$"{StringResolver.GetString(1332236947)}{info.SslCertificate}" : 
+			$"{StringResolver.GetString(1332236947)}{QuoteValue(info.SslCertificate)}" : 
 			string.Empty;
 
 		// The pieces are joined in a fixed order, with the certificate segment always last.
-		return StringResolver.GetString(1332237132) + server +
+		return StringResolver.GetString(1332237132) + QuoteValue(server) +
 			StringResolver.GetString(1332237061) + port +
-			StringResolver.GetString(1332237074) + info.Database +
-			StringResolver.GetString(1332237114) + info.Username +
-			StringResolver.GetString(1332243389) + info.Password +
+			StringResolver.GetString(1332237074) + QuoteValue(info.Database) +
+			StringResolver.GetString(1332237114) + QuoteValue(info.Username) +
+			StringResolver.GetString(1332243389) + QuoteValue(info.Password) +
 			StringResolver.GetString(1332330969) + sslCert;
 	}
 }
