@@ -268,7 +268,7 @@ internal sealed partial class AlterStatementParser2 : TSqlSemanticLookahead
                 {
                     case TokenId.Percentage:
                         Advance();
-                        node.SetRejectType(RejectTypeType.Value);
+                        node.SetRejectType(RejectTypeType.Percentage);
                         break;
                     case TokenId.Value:
                         Advance();

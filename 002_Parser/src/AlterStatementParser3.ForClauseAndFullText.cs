@@ -269,7 +269,7 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                 if (TypeIdifier == Parser.TSQL.Base.TokenId.Percentage)
                 {
                     Advance();
-                    RealObjectField.SetRejectType(Parser.TSQL.Base.RejectTypeType.Value);
+                    RealObjectField.SetRejectType(Parser.TSQL.Base.RejectTypeType.Percentage);
 
                 }
                 else if (TypeIdifier == Parser.TSQL.Base.TokenId.Value)

@@ -322,4 +322,15 @@ public class FabricTests
 
         Assert.Equal(count, text.Split(part).Length - 1);
     }
+
+    // REJECT_TYPE = PERCENTAGE is kept as such
+    [Fact]
+    public void External_table_keeps_reject_type_percentage()
+    {
+        var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
+            "CREATE EXTERNAL TABLE dbo.e (id INT) WITH (LOCATION = '/x', DATA_SOURCE = ds, FILE_FORMAT = ff, REJECT_TYPE = PERCENTAGE, REJECT_VALUE = 5)");
+
+        var reject = Assert.Single(unit.Statements[0].GetAllChildrenRecursivelyOfType<RejectClause>(), r => r.GetRejectType() != RejectTypeType.Invalid);
+        Assert.Equal(RejectTypeType.Percentage, reject.GetRejectType());
+    }
 }
