@@ -151,4 +151,20 @@ public class TSqlBindingTests
         Assert.Equal(["a"], binder.GetUnresolvedReferences(unit.Statements.Cast<IStatement>().ToArray())
             .Select(u => sql.Substring(u.Range.Offset, u.Range.Length)));
     }
+
+    // a name qualified with a linked database is looked up there, whatever the case of its name
+    [Fact]
+    public void SqlServerBinder_resolves_a_table_of_a_linked_database_named_in_mixed_case()
+    {
+        var sales = new Parser.TSQL.SqlServer.Binding.SqlServerContextManager(Parser.TSQL.SqlServer.Binding.SqlServerBinder.SharedMasterContext);
+        sales.SetDatabaseName("Sales");
+        Assert.True(new Parser.TSQL.SqlServer.Binding.SqlServerBinder(sales).Bind(Parser.TSQL.SqlServer.Api.ParseScript("CREATE TABLE dbo.orders (id INT);")));
+        var context = new Parser.TSQL.SqlServer.Binding.SqlServerContextManager(Parser.TSQL.SqlServer.Binding.SqlServerBinder.SharedMasterContext);
+        context.Link(sales);
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("SELECT id FROM Sales.dbo.orders;");
+        var binder = new Parser.TSQL.SqlServer.Binding.SqlServerBinder(context);
+
+        Assert.True(binder.Bind(unit));
+        Assert.Empty(binder.GetUnresolvedReferences(unit.Statements.Cast<IStatement>().ToArray()));
+    }
 }

@@ -417,12 +417,12 @@ public partial class BaseContextManager
     #region Linked Databases
 
     /// <summary>
-    /// Keys the linked context by its current database name; Dictionary.Add throws if a context
-    /// with the same name is already linked.
+    /// Keys the linked context by its current database name, compared in any case; Dictionary.Add
+    /// throws if a context with the same name is already linked.
     /// </summary>
     public void Link( BaseContextManager sqlServerContext )
     {
-        _linked ??= [];
+        _linked ??= new(StringComparer.OrdinalIgnoreCase);
         _linked.Add( sqlServerContext._dbName, sqlServerContext );
     }
 
@@ -458,8 +458,8 @@ public partial class BaseContextManager
     }
 
     /// <summary>
-    /// Looks up the exact key a context was linked under; returns null when nothing is linked or no
-    /// context matches.
+    /// Looks up the context linked under this database name, in any case; returns null when nothing
+    /// is linked or no context matches.
     /// </summary>
     internal BaseContextManager? GetLinkedContext( string lower )
     {
