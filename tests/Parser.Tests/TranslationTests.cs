@@ -183,4 +183,17 @@ public class TranslationTests
 
         Assert.All(back.Statements, s => Assert.Equal(2, Helper.FindNodes<Parser.TSQL.Base.Ast.QuerySpecification>(s).Length));
     }
+
+    // each variable of a DECLARE goes to Omni under the declaration, so a walk up from it finds it
+    [Fact]
+    public void The_variables_of_a_declare_go_to_Omni_under_their_declaration()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("DECLARE @a INT = 1, @b INT;");
+
+        var omni = Parser.TSQL.SqlServer.Api.AsOmni(unit.Statements.Cast<Parser.TSQL.Base.Ast.Statement>());
+
+        var declaration = Assert.IsType<Parser.Omni.Ast.VariableDeclaration>(Assert.Single(omni));
+        Assert.Equal(2, declaration.Items.Length);
+        Assert.All(declaration.Items, i => Assert.Same(declaration, i.Name.FindParentOfType<Parser.Omni.Ast.VariableDeclaration>()));
+    }
 }

@@ -8,10 +8,10 @@ namespace Parser.Omni.Ast;
 public sealed class VariableDeclaration(TextRange textRange) : ItemDeclaration(textRange)
 {
     /// <summary>
-    /// Defaults to an empty array, so a node built without items visits none of its own. Null
-    /// entries are skipped.
+    /// Defaults to an empty array, so a node built without items visits none of its own. Each
+    /// non-null item is linked to this node; null entries are skipped.
     /// </summary>
-    public VariableDeclarationItem[] Items { get; init; } = [];
+    [Child] public VariableDeclarationItem[] Items { get; init { field = value; if (value is not null) foreach (var i in value) i?.SetParentNode(this); } } = [];
     public override string NodeName { get; } = nameof(VariableDeclaration).ToUpper();
 
     public override void AcceptChildren<TVisitor>(ref TVisitor visitor)
