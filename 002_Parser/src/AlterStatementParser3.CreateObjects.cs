@@ -181,10 +181,6 @@ internal sealed partial class AlterStatementParser3 : TSqlSemanticLookahead
                             return false;
                     }
                 }
-                else
-                {
-                    return false;
-                }
             }
         }
 

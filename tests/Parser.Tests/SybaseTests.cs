@@ -444,6 +444,19 @@ public class SybaseTests
     }
 
     [Fact]
+    public void A_create_database_on_file_specs_may_end_there_or_go_on_with_collate()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE DATABASE d1 ON (NAME = d1_dat, FILENAME = 'd1.mdf')\nGO\n"
+            + "CREATE DATABASE d2 ON (NAME = d2_dat, FILENAME = 'd2.mdf') COLLATE Latin1_General_CI_AS");
+
+        var databases = unit.Statements.OfType<ProcedureDefinition2>().ToList();
+        Assert.Equal(["d1", "d2"], databases.Select(d => d.Block.ObjectIdentifier.Name));
+        Assert.All(databases, d => Assert.Single(d.Parameters));
+        Assert.Equal("Latin1_General_CI_AS", databases[1].Value.Name);
+    }
+
+    [Fact]
     public void Go_ends_a_procedure_body()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript("CREATE PROCEDURE p AS SELECT 1\nGO\nSELECT 2");
