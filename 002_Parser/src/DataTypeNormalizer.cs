@@ -14,8 +14,8 @@ internal static class DataTypeNormalizer
     internal static DataTypeReference NormalizeDataType(DataTypeReference dataType)
     {
         // A missing first child means length 1, and a missing second child means scale 0. For
-        // example, a bare nvarchar has length 1 and comes out as varchar(2), and a bare decimal
-        // comes out as numeric(1, 0).
+        // example, a bare nvarchar has length 1 and comes out as varchar(2); a bare decimal takes
+        // its default precision 18 instead and comes out as numeric(18, 0).
         int length = (int?)dataType.FirstChild?.AsDecimal() ?? 1;
         int scale = (int?)dataType.SecondChild?.AsDecimal() ?? 0;
 
@@ -61,7 +61,7 @@ internal static class DataTypeNormalizer
             }
             // Precision and scale carry over unchanged, so decimal(18, 4) becomes numeric(18, 4).
             case DataType.Decimal:
-                return DataTypeReference.Create(DataType.Numeric, NumericLiteral.FromValue(length), NumericLiteral.FromValue(scale));
+                return DataTypeReference.Create(DataType.Numeric, NumericLiteral.FromValue(dataType.FirstChild == null ? 18 : length), NumericLiteral.FromValue(scale));
             // Character counts are doubled into byte counts and clamped to the range 0 to 8000. So
             // nchar(10) gives char(20), while nchar(4000) and nchar(5000) both give char(8000).
             case DataType.NChar:

@@ -16,7 +16,7 @@ internal static class DataTypeNormalizer3
       var dec = n.SecondChild?.AsDecimal();
 
       // The AsDecimal results are cast to int; a missing length gives 1 and a missing scale gives
-      // 0, so a bare DECIMAL becomes NUMERIC(1,0).
+      // 0. A bare DECIMAL takes its default precision 18 instead and becomes NUMERIC(18,0).
       var sze   = (int)(len ?? 1);
       var scale = (int)(dec ?? 0);
 
@@ -54,7 +54,7 @@ internal static class DataTypeNormalizer3
 
          case DataType.Decimal:
 
-            return DataTypeSpec.Create2(DataType.Numeric, NumericLiteral.FromValue(sze), NumericLiteral.FromValue(scale));
+            return DataTypeSpec.Create2(DataType.Numeric, NumericLiteral.FromValue(len == null ? 18 : sze), NumericLiteral.FromValue(scale));
 
 
          case DataType.NChar:

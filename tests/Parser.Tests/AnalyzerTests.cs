@@ -125,6 +125,15 @@ public class AnalyzerTests
             + " SELECT" + StringResolver.GetString(-322571593) + "(5) id FROM dbo.t END", ddl);
     }
 
+    // a DECIMAL with no precision keeps the default precision 18 in the type put before it
+    [Fact]
+    public void RefactorToFabricWarehouse_of_a_sybase_table_gives_a_bare_decimal_its_default_precision()
+    {
+        var ddl = Parser.TSQL.Sybase.Transformation.RefactorToFabricWarehouse.Transform("CREATE TABLE dbo.t (id INT NOT NULL, amount DECIMAL)");
+
+        Assert.Contains("18", ddl[..ddl.IndexOf("DECIMAL")]);
+    }
+
     [Fact]
     public void RefactorToFabricWarehouse_of_a_sybase_insert_adds_the_identity_column_of_a_table_in_the_script()
     {

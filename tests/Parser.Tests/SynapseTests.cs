@@ -215,6 +215,15 @@ public class SynapseTests
         Assert.NotEqual(create, table);
         Assert.Equal(selects, string.Join("\n", lines.Skip(1).SkipWhile(l => l.Trim().Length == 0)));
     }
+
+    // a DECIMAL with no precision keeps the default precision 18 in the type put before it
+    [Fact]
+    public void RefactorToFabricWarehouse_gives_a_bare_decimal_its_default_precision()
+    {
+        var ddl = Parser.TSQL.Synapse.Transformation.RefactorToFabricWarehouse.Transform("CREATE TABLE dbo.t (id INT NOT NULL, amount DECIMAL);");
+
+        Assert.Contains("18", ddl[..ddl.IndexOf("DECIMAL")]);
+    }
     [Fact]
     public void Readers_taken_from_the_sibling_parsers_fill_their_nodes()
     {
