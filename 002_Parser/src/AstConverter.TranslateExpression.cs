@@ -398,16 +398,17 @@ internal partial class AstConverter
             // ReSharper disable once RedundantEmptyArrayCreationExpression
             return [];
 
-        // Only the cursor identifier is set in the initializer. The absolute flag, the step
-        // expression and the INTO targets are applied afterwards.
+        // Only the cursor identifier is set in the initializer. The absolute flag, the direction,
+        // the step expression and the INTO targets are applied afterwards.
         var fp = new FetchStatement(fetchCursor.TextRange)
         {
             CursorExpression = ToTsqlIdentifier(fetchCursor.Cursor),
         };
 
         // The Omni Global flag is carried over as the absolute flag, and ToOmniFetchCursor reads
-        // it back into Global, so the pair round-trips.
+        // it back into Global, so the pair round-trips; the direction likewise.
         fp.SetIsAbsolute(fetchCursor.Global);
+        fp.SetFetchMode(ToTsqlFetchMode(fetchCursor.Mode));
         // A null step number translates to null through the null arm of TranslateExpression,
         // leaving VariableNode empty.
         fp.VariableNode = TranslateExpression(fetchCursor.StepNumber);

@@ -174,6 +174,31 @@ internal partial class AstConverter
     }
 
     /// <summary>
+    /// Reverse of ToOmniFetchMode over the seven Omni members, so a fetch direction round-trips.
+    /// </summary>
+    internal TSQL.Base.FetchMode ToTsqlFetchMode(Omni.FetchMode x)
+    {
+        switch (x)
+        {
+            case Omni.FetchMode.Unspecified:
+                return TSQL.Base.FetchMode.Unspecified;
+            case Omni.FetchMode.Next:
+                return TSQL.Base.FetchMode.Next;
+            case Omni.FetchMode.Prior:
+                return TSQL.Base.FetchMode.Prior;
+            case Omni.FetchMode.First:
+                return TSQL.Base.FetchMode.First;
+            case Omni.FetchMode.Last:
+                return TSQL.Base.FetchMode.Last;
+            case Omni.FetchMode.Absolute:
+                return TSQL.Base.FetchMode.Absolute;
+            case Omni.FetchMode.Relative:
+                return TSQL.Base.FetchMode.Relative;
+        }
+        throw new ArgumentOutOfRangeException(StringResolver.GetString(-322562554), x, null);
+    }
+
+    /// <summary>
     /// Translates the kind of full-text table function, FreeTextTable or ContainsTable, and keeps
     /// Invalid as its own value. Any other value throws.
     /// </summary>

@@ -196,4 +196,17 @@ public class TranslationTests
         Assert.Equal(2, declaration.Items.Length);
         Assert.All(declaration.Items, i => Assert.Same(declaration, i.Name.FindParentOfType<Parser.Omni.Ast.VariableDeclaration>()));
     }
+
+    // a SQL Server statement translated to Omni and back prints as the parsed one
+    [Theory]
+    [InlineData("FETCH PRIOR FROM c INTO @a;")]
+    public void A_SQL_Server_statement_goes_through_Omni_and_back_as_it_was_written(string sql)
+    {
+        var statements = Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(Parser.TSQL.SqlServer.Api.AsOmni(statements));
+
+        Assert.Equal(new Parser.TSQL.SqlServer.StringOutput().Script(statements.Cast<AstNode>()),
+            new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()));
+    }
 }
