@@ -18,8 +18,8 @@ internal partial class AstConverter
     /// <summary>
     /// Always returns an array of exactly one statement, except for null input, which gives an
     /// empty array rather than null. The array shape lets ToStatements return either branch
-    /// directly. The translated procedure name is stored in Options, which is where ToProcedureCall
-    /// reads it back.
+    /// directly. The translated procedure name is stored in Options and the return variable in
+    /// Principal, which is where ToProcedureCall reads them back.
     /// </summary>
     internal ExecuteAsStatement[] ConvertProcedureCall(Parser.Omni.Ast.ProcedureCall expression)
     {
@@ -29,7 +29,7 @@ internal partial class AstConverter
         }
 
         var procedureName = ToInternalFullName(expression.ProcedureName);
-        var result = new ExecuteAsStatement(expression.TextRange) { Options = procedureName };
+        var result = new ExecuteAsStatement(expression.TextRange) { Options = procedureName, Principal = ToTsqlIdentifier(expression.ReturnVariable) };
         var dynamicSql = expression.DynamicSql;
 
         // Dynamic SQL wins over parameters. When it is non-empty, the statement is marked

@@ -200,6 +200,7 @@ public class TranslationTests
     // a SQL Server statement translated to Omni and back prints as the parsed one
     [Theory]
     [InlineData("FETCH PRIOR FROM c INTO @a;")]
+    [InlineData("EXEC @r = dbo.p 1;")]
     public void A_SQL_Server_statement_goes_through_Omni_and_back_as_it_was_written(string sql)
     {
         var statements = Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
