@@ -344,8 +344,9 @@ internal partial class AstConverter
 			OperatorType.BitwiseXor => Level2.OperatorType.BitwiseXor,
 			OperatorType.NotGreaterThan => Level2.OperatorType.NotGreaterThan,
 			OperatorType.NotLessThan => Level2.OperatorType.NotLessThan,
-			OperatorType.OldStyleLeftJoin => Level2.OperatorType.OldStyleLeftJoin,
-			OperatorType.OldStyleRightJoin => Level2.OperatorType.OldStyleRightJoin,
+			// The old-style join operators cross back, as ToOmniOperatorType crossed them.
+			OperatorType.OldStyleLeftJoin => Level2.OperatorType.OldStyleRightJoin,
+			OperatorType.OldStyleRightJoin => Level2.OperatorType.OldStyleLeftJoin,
 			OperatorType.Concatenation => Level2.OperatorType.Addition,
 			OperatorType.IntegerDivision => Level2.OperatorType.Division,
 			_ => throw new ArgumentOutOfRangeException(

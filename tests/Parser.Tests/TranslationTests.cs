@@ -201,6 +201,7 @@ public class TranslationTests
     [Theory]
     [InlineData("FETCH PRIOR FROM c INTO @a;")]
     [InlineData("EXEC @r = dbo.p 1;")]
+    [InlineData("UPDATE a SET z = 1 FROM a, b WHERE a.x *= b.y;")]
     public void A_SQL_Server_statement_goes_through_Omni_and_back_as_it_was_written(string sql)
     {
         var statements = Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();

@@ -1157,8 +1157,8 @@ namespace Parser.Omni
         Modulo, // %
         BitwiseOr, // |
         BitwiseXor, // ^
-        OldStyleLeftJoin, // *=
-        OldStyleRightJoin, // =*
+        OldStyleLeftJoin, // T-SQL =*
+        OldStyleRightJoin, // T-SQL *=
         Prior, // Unary for connect by
         Concatenation,
         Exponentiation, // **
