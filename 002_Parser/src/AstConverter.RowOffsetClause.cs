@@ -42,7 +42,7 @@ internal partial class AstConverter
                 startRet = new FrameStart(extent.TextRange)
                 {
                     OffsetStart = start == FrameStartType.OffsetPreceding
-                        ? ToOmniExpression(extent.Start.Bound)
+                        ? ToOmniExpression(betweenExtent.First.Offset)
                         : null,
                     Type = start,
                 };
