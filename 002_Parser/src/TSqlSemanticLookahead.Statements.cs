@@ -220,7 +220,7 @@ internal abstract partial class TSqlSemanticLookahead
 
     protected bool ParseEndConversation(out DeleteStatementNode node) => ParseStatementText(new DeleteStatementNode(LookAheadToken.TextRange), false, out node);
 
-    protected bool ParseFileSpec(out SizeSpecification node) => ParseStatementText(new SizeSpecification(LookAheadToken.TextRange), false, out node);
+    protected bool ParseFileSpec(out SizeSpecification node) => ReadParenthesizedText(new SizeSpecification(LookAheadToken.TextRange), out node);
 
     protected bool ParseGetConversationGroupStatement(out TwoPartStatement2 node) => ParseStatementText(new TwoPartStatement2(LookAheadToken.TextRange), false, out node);
 

@@ -341,4 +341,15 @@ public class SqlServerTests
         Assert.Equal((2, 5), (checks[0].MinLength, checks[0].MaxLength));
         Assert.Equal(("b", "a", 1, "c"), (checks[1].ColumnName.ToString(), checks[1].MinColumnRef, checks[1].MinColumnRefOffsetDays, checks[1].MaxColumnRef));
     }
+
+    [Fact]
+    public void A_create_database_keeps_its_data_and_log_file_specs()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript(
+            "CREATE DATABASE d1 ON (NAME = d1_dat, FILENAME = 'd1.mdf'), (NAME = d1_b, FILENAME = 'd1b.ndf') LOG ON (NAME = d1_log, FILENAME = 'd1.ldf') COLLATE Latin1_General_CI_AS;");
+
+        var database = Assert.IsType<ExecuteStatement>(Assert.Single(unit.Statements));
+        Assert.Equal(2, database.Clauses.Count);
+        Assert.Single(database.OptionClauses);
+    }
 }
