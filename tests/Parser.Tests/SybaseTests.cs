@@ -444,6 +444,19 @@ public class SybaseTests
     }
 
     [Fact]
+    public void A_create_database_on_file_specs_may_end_there_or_go_on_with_collate()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE DATABASE d1 ON (NAME = d1_dat, FILENAME = 'd1.mdf')\nGO\n"
+            + "CREATE DATABASE d2 ON (NAME = d2_dat, FILENAME = 'd2.mdf') COLLATE Latin1_General_CI_AS");
+
+        var databases = unit.Statements.OfType<ProcedureDefinition2>().ToList();
+        Assert.Equal(["d1", "d2"], databases.Select(d => d.Block.ObjectIdentifier.Name));
+        Assert.All(databases, d => Assert.Single(d.Parameters));
+        Assert.Equal("Latin1_General_CI_AS", databases[1].Value.Name);
+    }
+
+    [Fact]
     public void Go_ends_a_procedure_body()
     {
         var unit = Parser.TSQL.Sybase.Api.ParseScript("CREATE PROCEDURE p AS SELECT 1\nGO\nSELECT 2");
@@ -465,5 +478,16 @@ public class SybaseTests
 
         // t1 is declared nowhere, so it and its column are unknown; the parameter @a resolves.
         Assert.Equal(["id", "t1", "id"], unresolved.Select(u => u.Reference.ToString()));
+    }
+
+    // REJECT_TYPE = PERCENTAGE is kept as such
+    [Fact]
+    public void External_table_keeps_reject_type_percentage()
+    {
+        var unit = Parser.TSQL.Sybase.Api.ParseScript(
+            "CREATE EXTERNAL TABLE dbo.e (id INT) WITH (LOCATION = '/x', DATA_SOURCE = ds, FILE_FORMAT = ff, REJECT_TYPE = PERCENTAGE, REJECT_VALUE = 5)");
+
+        var reject = Assert.Single(unit.Statements[0].GetAllChildrenRecursivelyOfType<RejectClause>(), r => r.GetRejectType() != RejectTypeType.Invalid);
+        Assert.Equal(RejectTypeType.Percentage, reject.GetRejectType());
     }
 }

@@ -183,4 +183,32 @@ public class TranslationTests
 
         Assert.All(back.Statements, s => Assert.Equal(2, Helper.FindNodes<Parser.TSQL.Base.Ast.QuerySpecification>(s).Length));
     }
+
+    // each variable of a DECLARE goes to Omni under the declaration, so a walk up from it finds it
+    [Fact]
+    public void The_variables_of_a_declare_go_to_Omni_under_their_declaration()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("DECLARE @a INT = 1, @b INT;");
+
+        var omni = Parser.TSQL.SqlServer.Api.AsOmni(unit.Statements.Cast<Parser.TSQL.Base.Ast.Statement>());
+
+        var declaration = Assert.IsType<Parser.Omni.Ast.VariableDeclaration>(Assert.Single(omni));
+        Assert.Equal(2, declaration.Items.Length);
+        Assert.All(declaration.Items, i => Assert.Same(declaration, i.Name.FindParentOfType<Parser.Omni.Ast.VariableDeclaration>()));
+    }
+
+    // a SQL Server statement translated to Omni and back prints as the parsed one
+    [Theory]
+    [InlineData("FETCH PRIOR FROM c INTO @a;")]
+    [InlineData("EXEC @r = dbo.p 1;")]
+    [InlineData("UPDATE a SET z = 1 FROM a, b WHERE a.x *= b.y;")]
+    public void A_SQL_Server_statement_goes_through_Omni_and_back_as_it_was_written(string sql)
+    {
+        var statements = Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(Parser.TSQL.SqlServer.Api.AsOmni(statements));
+
+        Assert.Equal(new Parser.TSQL.SqlServer.StringOutput().Script(statements.Cast<AstNode>()),
+            new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()));
+    }
 }
