@@ -55,8 +55,8 @@ internal static class AstEnumConverter
     }
 
     /// <summary>
-    /// Only the T-SQL to Omni direction exists for fetch modes; Unspecified maps to Unspecified
-    /// rather than throwing, so an unset mode still converts.
+    /// Only the T-SQL to Omni direction of fetch modes is here (AstConverter.ToTsqlFetchMode goes
+    /// back); Unspecified maps to Unspecified rather than throwing, so an unset mode still converts.
     /// </summary>
     internal static Parser.Omni.FetchMode ToOmniFetchMode(Parser.TSQL.Base.FetchMode mode)
     {
