@@ -125,6 +125,20 @@ public class AnalyzerTests
             + " SELECT" + StringResolver.GetString(-322571593) + "(5) id FROM dbo.t END", ddl);
     }
 
+    // a key added by ALTER TABLE follows its own table's DDL only
+    [Theory]
+    [InlineData("Sybase")]
+    [InlineData("Fabric")]
+    public void RefactorToFabricWarehouse_appends_a_key_added_by_alter_table_to_its_own_table_only(string dialect)
+    {
+        const string sql = "CREATE TABLE dbo.a (id INT NOT NULL);\nCREATE TABLE dbo.b (id INT NOT NULL);\nALTER TABLE dbo.a ADD CONSTRAINT pk1 PRIMARY KEY (id);";
+        var ddl = dialect == "Sybase" ? Parser.TSQL.Sybase.Transformation.RefactorToFabricWarehouse.Transform(sql)
+            : Parser.TSQL.FabricWarehouse.Transformation.RefactorToFabricWarehouse.Transform(sql);
+
+        Assert.Equal(1, ddl.Split("pk1").Length - 1);
+        Assert.InRange(ddl.IndexOf("pk1"), 0, ddl.IndexOf("CREATE TABLE dbo.b"));
+    }
+
     // a DECIMAL with no precision keeps the default precision 18 in the type put before it
     [Fact]
     public void RefactorToFabricWarehouse_of_a_sybase_table_gives_a_bare_decimal_its_default_precision()

@@ -100,9 +100,9 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
     /// <summary>
     /// ALTER TABLE statements are never translated on their own. They are pulled out first and
     /// handed to every statement, and TransformFinal appends the ones carrying primary, foreign or
-    /// unique key constraints to the output of each table definition. When context is null, every
-    /// statement gets its own new context, so temp-table ranges and helper variables do not carry
-    /// from one statement to the next.
+    /// unique key constraints to the output of their table's definition. When context is null,
+    /// every statement gets its own new context, so temp-table ranges and helper variables do not
+    /// carry from one statement to the next.
     /// </summary>
     public static IReadOnlyList<TranslatedStatement> Transform(IEnumerable<Statement> statements, BaseLexer lex,
         TransformationOptions options = null!, TransformationContext context = null!)
@@ -1083,8 +1083,9 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
 
     /// <summary>
     /// A non-table statement yields one entry, named by its declared name if it has one. A table
-    /// yields its definition, followed by every batch ALTER TABLE that carries a primary, foreign
-    /// or unique key constraint, and then possibly a second entry for its collation view.
+    /// yields its definition, followed by every batch ALTER TABLE of that table that carries a
+    /// primary, foreign or unique key constraint, and then possibly a second entry for its
+    /// collation view.
     /// </summary>
     private IReadOnlyList<TranslatedStatement> TransformFinal(Statement stmt, string definition,
         AlterTableStatement3[] alterTables, TransformationOptions options)
@@ -1107,7 +1108,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             c.GetTableItemType() == TableItemType.Constraint &&
             c.Definition.GetConstraintType() is AlterTableConstraintType.PrimaryKey
                 or AlterTableConstraintType.ForeignKey
-                or AlterTableConstraintType.Unique)));
+                or AlterTableConstraintType.Unique) && GetEffectiveName(x.TableName).Equals(GetEffectiveName(table.TableName))));
 
         if (constraints.Count > 0)
         {

@@ -121,7 +121,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         {
             // Alter-table statements produce no output of their own. Those containing a primary,
             // unique or foreign key constraint are re-emitted by AssignProceduresTranslator after
-            // create-table output, and the rest do not appear in the result.
+            // their table's create-table output, and the rest do not appear in the result.
             if (statement is AlterTableStatement3)
                 continue;
             // A fresh instance per statement. State that must carry from one statement to the next
@@ -838,9 +838,10 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
         // Add key constraints of the alter table statements
         var constraintsToMove = alterTableStatements.Where(s => s.ConstraintItems.Any(c =>
             c.GetTableItemType() == TableItemType.Constraint
-            && c.Definition.GetConstraintType() is AlterTableConstraintType.PrimaryKey or AlterTableConstraintType.Unique or AlterTableConstraintType.ForeignKey));
-        // Every alter-table statement of the script that holds a primary, unique or foreign key
-        // constraint item is appended here as a whole.
+            && c.Definition.GetConstraintType() is AlterTableConstraintType.PrimaryKey or AlterTableConstraintType.Unique or AlterTableConstraintType.ForeignKey)
+            && GetEffectiveName(s.TableName).Equals(GetEffectiveName(table.Name)));
+        // Every alter-table statement of the script on this table that holds a primary, unique or
+        // foreign key constraint item is appended here as a whole.
         constraints.AddRange(constraintsToMove);
         // A fixed separator line goes between the body and the first constraint. AppendTableItems
         // puts the same separator between the constraints.

@@ -103,8 +103,8 @@ namespace Parser.TSQL.Synapse.Transformation
             options ??= new(); //make sure initialized
             var sts = statements.ToArray();
             // Collected before the loop so that each CREATE TABLE result can have the batch's
-            // key-constraint ALTER TABLE statements appended, whether they appear before or after
-            // it.
+            // key-constraint ALTER TABLE statements on its table appended, whether they appear
+            // before or after it.
             var alterTables = sts.OfType<AlterTableStatement3>().ToArray();
             foreach (Statement st in sts)
             {
@@ -895,8 +895,8 @@ namespace Parser.TSQL.Synapse.Transformation
         /// <summary>
         /// A statement other than a table yields one entry, named after its declared object when it
         /// has one. A CREATE TABLE yields its DDL, followed after a fixed separator line by every
-        /// ALTER TABLE in the batch that has a primary key, foreign key or unique constraint item,
-        /// and then by its redirection view when one is built.
+        /// ALTER TABLE of that table in the batch that has a primary key, foreign key or unique
+        /// constraint item, and then by its redirection view when one is built.
         /// </summary>
         private IReadOnlyList<TranslatedStatement> BuildTranslatedStatements(Statement statement, string ddl, AlterTableStatement3[] alterTables, TransformationOptions options)
         {
@@ -912,7 +912,8 @@ namespace Parser.TSQL.Synapse.Transformation
             StringBuilder builder = new();
             builder.AppendLine(ddl);
             constraints.AddRange(alterTables.Where(a => a.ConstraintItems.Any(b => b.GetTableItemType() == TableItemType.Constraint
-                && b.Definition.GetConstraintType() is AlterTableConstraintType.PrimaryKey or AlterTableConstraintType.ForeignKey or AlterTableConstraintType.Unique)));
+                && b.Definition.GetConstraintType() is AlterTableConstraintType.PrimaryKey or AlterTableConstraintType.ForeignKey or AlterTableConstraintType.Unique)
+                && GetEffectiveName(a.TableName).Equals(GetEffectiveName(createTable.TableName))));
             if (constraints.Count > 0)
             {
                 builder.AppendLine(StringResolver.GetString(-322481757));
