@@ -78,11 +78,14 @@ public class FabricTests
         Assert.Equal([2, 1, 0], sets.Select(s => Assert.Single(s.Items).Members.Count));
     }
 
-    [Fact]
-    public void Cleanup_makes_the_column_of_a_primary_key_added_by_alter_table_not_null()
+    // the key column may be declared without nullability or explicitly NULL
+    [Theory]
+    [InlineData("id INT")]
+    [InlineData("id INT NULL")]
+    public void Cleanup_makes_the_column_of_a_primary_key_added_by_alter_table_not_null(string column)
     {
         var unit = Parser.TSQL.FabricWarehouse.Api.ParseScript(
-            "CREATE TABLE dbo.t1 (id INT, name VARCHAR(20));\n"
+            "CREATE TABLE dbo.t1 (" + column + ", name VARCHAR(20));\n"
             + "ALTER TABLE DBO.T1 ADD CONSTRAINT pk1 PRIMARY KEY NONCLUSTERED (id) NOT ENFORCED;\n"
             + "ALTER TABLE dbo.t1 DROP COLUMN name;");
         var statements = unit.Statements.Where(s => s is not EmptyStatement).ToList();

@@ -153,7 +153,7 @@ namespace Parser.TSQL.FabricWarehouse
                         NullabilityType ntype = col.GetNullability();
                         // Any other nullability value is left unchanged, and every column whose
                         // name matches, ignoring case, is updated.
-                        if (ntype == NullabilityType.Invalid || ntype == NullabilityType.NotSpecified)
+                        if (ntype == NullabilityType.Invalid || ntype == NullabilityType.NotSpecified || ntype == NullabilityType.Null)
                         {
                             col.SetNullability(NullabilityType.NotNull);
                         }
