@@ -230,6 +230,16 @@ public class PrinterTests
         Assert.True(string.IsNullOrWhiteSpace(text[first..text.IndexOf(go, first, System.StringComparison.Ordinal)].Replace("Space", "")));
     }
 
+    // a column whose only constraint is left out of the DDL without constraints leaves the indent as it
+    // found it, so the closing parenthesis stands at the margin
+    [Fact]
+    public void Ddl_without_constraints_of_a_column_with_only_a_check_closes_at_the_margin()
+    {
+        var table = (CreateTableStatement7)Parser.TSQL.SqlServer.Api.ParseScript("CREATE TABLE t (a INT CHECK (a > 0), b INT)").Statements[0];
+
+        Assert.EndsWith("\n)", table.ToDdlNoConstraints().TrimEnd());
+    }
+
     // XML(CONTENT|DOCUMENT schema) keeps its keyword, old-style RAISERROR gets no closing parenthesis,
     // DROP INDEX separates its indexes and a GROUPING SETS item keeps its sets
     [Theory]

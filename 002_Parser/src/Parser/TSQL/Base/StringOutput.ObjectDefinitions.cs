@@ -1191,13 +1191,12 @@ namespace Parser.TSQL.Base
 						printed = true;
 					}
 				}
-				// TrimPosition and DecreaseLevel run only when at least one constraint was
-				// printed.
+				// TrimPosition runs only when at least one constraint was printed.
 				if (printed)
 				{
 					this.TrimPosition();
-					this.DecreaseLevel();
 				}
+				this.DecreaseLevel();
 			}
 			// The not-null keyword requires both NotNull and a null Collation.
 			if (column.GetNullability() == NullabilityType.NotNull && column.Collation == null)
