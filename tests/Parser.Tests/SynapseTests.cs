@@ -344,13 +344,15 @@ public class SynapseTests
         Assert.Contains("zz", warehouse);
     }
 
-    // OUTPUT ... INTO is written once
-    [Fact]
-    public void The_printer_writes_an_output_into_list_once()
+    // OUTPUT ... INTO is written once, IDENTITY_INSERT's table and ON are apart
+    [Theory]
+    [InlineData("DELETE FROM dbo.t OUTPUT deleted.id INTO @x WHERE id = 1", "deleted#-322504098id", 1)]
+    [InlineData("SET IDENTITY_INSERT dbo.t ON", "tSpaceON", 1)]
+    public void The_printer_writes_output_into_and_identity_insert_as_read(string sql, string part, int count)
     {
         var text = Parser.TSQL.Synapse.StringOutput.ScriptStatements(
-            Parser.TSQL.Synapse.Api.ParseScript("DELETE FROM dbo.t OUTPUT deleted.id INTO @x WHERE id = 1").Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>());
+            Parser.TSQL.Synapse.Api.ParseScript(sql).Statements.Cast<Parser.Base.Interfaces.Ast.IStatement>());
 
-        Assert.Equal(1, text.Split("deleted#-322504098id").Length - 1);
+        Assert.Equal(count, text.Split(part).Length - 1);
     }
 }

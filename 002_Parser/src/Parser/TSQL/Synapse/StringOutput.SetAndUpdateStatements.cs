@@ -141,6 +141,7 @@ namespace Parser.TSQL.Synapse
                 case SetType.IdentityInsert:
                     KeywordSpace(StringResolver.GetString(-322478703));
                     WriteExpression(statement.Body);
+                    Space();
                     PrintOnOffOption(statement.Target);
                     Space();
                     break;
