@@ -492,8 +492,8 @@ internal static class DataTypeMapper2
         int precision;
         int scale;
         // The first argument of the type, truncated to int by the cast, or 1 when the type has no
-        // first argument. For example, decimal with no arguments becomes numeric(1,0), and binary
-        // with no length becomes varbinary(1).
+        // first argument. For example, binary with no length becomes varbinary(1); decimal with no
+        // arguments takes its default precision 18 instead and becomes numeric(18,0).
         precision = (int?)dt.FirstChild?.AsDecimal() ?? 1;
         // The second argument, or 0 when absent. For example, decimal(10) maps to numeric(10,0).
         scale = (int?)dt.SecondChild?.AsDecimal() ?? 0;
@@ -526,7 +526,7 @@ internal static class DataTypeMapper2
             DataType.SmallMoney => DataTypeSpecifier.Create4(DataType.Numeric, NumericLiteral.FromValue(10), NumericLiteral.FromValue(4)),
 
             // decimal -> numeric
-            DataType.Decimal => DataTypeSpecifier.Create4(DataType.Numeric, NumericLiteral.FromValue(precision), NumericLiteral.FromValue(scale)),
+            DataType.Decimal => DataTypeSpecifier.Create4(DataType.Numeric, NumericLiteral.FromValue(dt.FirstChild == null ? 18 : precision), NumericLiteral.FromValue(scale)),
 
             // nchar -> char(clamp(2 * val, 0, 8000))
             DataType.NChar =>

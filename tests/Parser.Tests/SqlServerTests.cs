@@ -352,4 +352,14 @@ public class SqlServerTests
         Assert.Equal(2, database.Clauses.Count);
         Assert.Single(database.OptionClauses);
     }
+
+    // a DECIMAL with no precision maps to NUMERIC with the default precision 18
+    [Fact]
+    public void MapToSupportedType_gives_a_bare_decimal_its_default_precision()
+    {
+        var unit = Parser.TSQL.SqlServer.Api.ParseScript("CREATE TABLE dbo.t (amount DECIMAL)");
+
+        var mapped = DataTypeMapper2.MapToSupportedType(Assert.IsType<DataTypeSpecifier>(Assert.IsType<CreateTableStatement7>(Assert.Single(unit.Statements)).GetColumns()[0].DataType));
+        Assert.Equal((DataType.Numeric, "18", "0"), (mapped.GetDataType(), mapped.FirstChild.GetName(), mapped.SecondChild.GetName()));
+    }
 }
