@@ -439,8 +439,9 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 		return true;
 	}
 	/// <summary>
-	/// Reads a target followed by either "= expression" or a parenthesized expression list. The
-	/// list may be empty, and any other token after the target fails.
+	/// Reads a target followed by either "= expression" or a parenthesized expression list, whose
+	/// values go to Value as one parenthesized expression. The list may be empty, and any other
+	/// token after the target fails.
 	/// </summary>
 	private bool ParseAssignment(out AssignmentValueNode? assignment) {
 		assignment = new AssignmentValueNode(LookAheadToken.TextRange);
@@ -452,15 +453,20 @@ internal sealed partial class TeradataSemanticParser : BaseSemantic
 			if (!ParseOrExpression(out Expression? value)) return false;
 			assignment.Value = value;
 		} else if (IsCurrentToken(TokenId.OpenParen)) {
+			var list = new TeradataParenthesizedExpression(LookAheadToken.TextRange);
 			Advance();
 			if (GetParseTable05()[LookAheadToken.Id] != 0 || IsCurrentToken(TokenId.Case) || IsCurrentToken(TokenId.UnicodeIdentifier) || IsPlainColumnName() || IsSelectItemStart() || IsSubqueryStart()) {
 				if (!ParseOrExpression(out listValue)) return false;
+				list.Operand = listValue;
 				while (PeekTokenKind() == TokenId.Comma) {
 					Advance();
 					if (!ParseOrExpression(out listValue)) return false;
+					list.Items.Add(listValue);
 				}
+				assignment.Value = list;
 			}
 			if (!ExpectToken(TokenId.CloseParen)) return false;
+			list.EndOffset = Token.EndOffset;
 		} else return false;
 		assignment.EndOffset = Token.EndOffset;
 		return true;

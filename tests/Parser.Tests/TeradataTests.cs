@@ -210,6 +210,17 @@ public class TeradataTests
         Assert.Equal(sql, Parser.Teradata.Api.ReEmit(sql));
     }
 
+    // a MERGE's UPDATE SET target followed by a parenthesized value list keeps every value
+    [Fact]
+    public void Merge_update_set_with_a_value_list_keeps_the_values()
+    {
+        var unit = Parser.Teradata.Api.ParseScript("MERGE INTO t USING u ON t.id = u.id WHEN MATCHED THEN UPDATE SET x (1, 2, 3);");
+
+        Assert.Empty(unit.SyntaxErrors);
+        var list = Assert.IsType<TeradataParenthesizedExpression>(Assert.Single(Parser.Base.Helper.FindNodes<AssignmentValueNode>(unit.Statements[0])).Value);
+        Assert.Equal(["1", "2", "3"], list.Items.Prepend(list.Operand).Select(e => ((NamedNodeBase)e).GetText()));
+    }
+
     // IS [NOT] NULL, [NOT] LIKE, CAST(x AS type) and DATE 'literal' print back as read
     [Fact]
     public void ReEmit_prints_null_tests_like_cast_and_date_literals()
