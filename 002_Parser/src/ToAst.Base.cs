@@ -506,12 +506,14 @@ internal partial class AstConverter
 
     /// <summary>
     /// Virtual, so a derived converter can supply its own nullability constraint node. This version
-    /// returns a node with only its range and its constraint type set.
+    /// returns a node with its range, its constraint type and the NOT NULL flag, which goes through
+    /// SetClustered as the T-SQL parsers store it for ALTER COLUMN.
     /// </summary>
-    protected virtual ColumnConstraintNode TransformNullability(TextRange textRange, bool isNullable)
+    protected virtual ColumnConstraintNode TransformNullability(TextRange textRange, bool notNull)
     {
-        var Constraint = new ColumnConstraintNode(textRange);
+        var Constraint = new ColumnConstraint3(textRange);
         Constraint.SetConstraintType(ColumnConstraintType.Nullability);
+        Constraint.SetClustered(notNull);
         return Constraint;
     }
 }

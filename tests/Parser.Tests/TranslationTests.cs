@@ -44,6 +44,27 @@ public class TranslationTests
         Assert.Throws<TranspilationNotImplementedException>(() => new AstConverter().ConvertStatement(omni));
     }
 
+    // an Omni ALTER COLUMN ... NOT NULL and ... NULL stay apart in the base converter's T-SQL nodes
+    [Fact]
+    public void The_base_converter_keeps_not_null_apart_from_null_in_an_alter_column()
+    {
+        Parser.Omni.Ast.AlterTableItem Nullability(bool notNull) => new(TextRange.Empty)
+        {
+            Type = Parser.Omni.AlterTableItemType.AlterColumnNullability,
+            ColumnName = new Parser.Omni.Ast.Identifier(TextRange.Empty) { Name = "c" },
+            NotNull = notNull,
+        };
+        var omni = new Parser.Omni.Ast.AlterTable(TextRange.Empty)
+        {
+            TableName = new Parser.Omni.Ast.FullName(TextRange.Empty) { Obj = new Parser.Omni.Ast.Identifier(TextRange.Empty) { Name = "t" } },
+            Items = [Nullability(true), Nullability(false)],
+        };
+
+        var statements = new AstConverter().ConvertAlterTable(omni);
+
+        Assert.Equal([true, false], statements.Select(s => Assert.IsType<ColumnConstraint3>(Assert.Single(s.Storage.Defaults)).GetClustered()));
+    }
+
     [Fact]
     public void Transform_moves_the_key_constraints_of_a_create_table_into_alter_table_statements()
     {
