@@ -145,6 +145,7 @@ internal sealed class DiffTableRunner : DiffOperation
 
                 while (!readers.cancellationToken.IsCancellationRequested)
                 {
+                    int comparison = 0;
                     try
                     {
                         // Both streams must be sorted in the order rowComparer uses. For example,
@@ -152,7 +153,7 @@ internal sealed class DiffTableRunner : DiffOperation
                         // are compared; 2 is less than 3, so 2 is added and the source advances to
                         // 4; 4 is greater than 3, so 3 is deleted and the target advances to 4; 4
                         // equals 4 and the values are compared.
-                        int comparison = rowComparer.Compare(rowBuffer.CurrentValues, rowBuffer.OtherValues);
+                        comparison = rowComparer.Compare(rowBuffer.CurrentValues, rowBuffer.OtherValues);
 
                         if (comparison == 0)
                         {
@@ -244,23 +245,18 @@ internal sealed class DiffTableRunner : DiffOperation
                     catch (Exception ex)
                     {
                         // A failure on one row pair is logged and counted without stopping the
-                        // comparison. Both readers are then advanced, and the buffer is reloaded
-                        // only for the sides that still have a row.
+                        // comparison. The side of the failed row is then advanced (the source after
+                        // an added row, the target after a deleted one, both after a pair), and the
+                        // loop goes on only while both sides have a row; otherwise the leftover-row
+                        // step writes the rest.
                         stats.FailedRecords++;
                         GetMessages().Add(ex.Message);
 
-                        // Advance both readers
-                        if (TryReadSource(ref readers) & TryReadTarget(ref readers))
+                        if (comparison < 0 ? TryReadSource(ref readers)
+                            : comparison > 0 ? TryReadTarget(ref readers)
+                            : TryReadSource(ref readers) & TryReadTarget(ref readers))
                         {
                             rowBuffer.LoadValues(readers.leftReader, readers.rightReader);
-                        }
-                        else if (readers.leftHasRow)
-                        {
-                            rowBuffer.LoadCurrentValues(readers.leftReader);
-                        }
-                        else if (readers.rightHasRow)
-                        {
-                            rowBuffer.LoadOtherValues(readers.rightReader);
                         }
                         else
                         {

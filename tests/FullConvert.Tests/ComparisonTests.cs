@@ -45,7 +45,36 @@ public class ComparisonTests(ITestOutputHelper output)
         }
     }
 
+    // A source row whose value the target's column can't take fails alone: the unmatched target rows
+    // around it are still compared or deleted, and no row is compared again with one already passed.
+    [Theory]
+    [InlineData("(1, 5), (2, 6), (3, 'bad'), (4, 8), (5, 9)", "(1, 5), (4, 8), (5, 9)", 3, 1, 0)]
+    [InlineData("(1, 5), (2, 'bad')", "(1, 5), (2, 6), (3, 7)", 1, 0, 1)]
+    public async Task AFailedRowIsCountedAndTheComparisonGoesOnWithTheRightRows(string sourceRows, string targetRows, long equal, long added, long deleted)
+    {
+        string items = $"fc3_fail_{Guid.NewGuid():N}"[..18];
+        string dir = Directory.CreateTempSubdirectory("fc-cmp-").FullName;
+        string sourceFile = Sqlite(dir, "source.db", items, sourceRows, "INT");
+        string targetFile = Sqlite(dir, "target.db", items, targetRows, "INT");
+        var stats = (await CompareAsync(sourceFile, new ConnInfo { Type = EngineType.SQLite, Database = targetFile })).Compared.GetSourceStats();
+        Assert.Equal((equal, added, 0L, deleted, 1L), (stats.EqualRecords, stats.AddedRecords, stats.ChangedRecords, stats.DeletedRecords, stats.FailedRecords));
+    }
+
     private async Task CompareAndReadTheDiffsAsync(string sourceFile, ConnInfo target)
+    {
+        var (project, compared) = await CompareAsync(sourceFile, target);
+        var stats = compared.GetSourceStats();
+        Assert.Equal((1L, 1L, 1L, 1L), (stats.EqualRecords, stats.AddedRecords, stats.ChangedRecords, stats.DeletedRecords));
+        using var added = new engine004::DiffDataReader(project.GetProjectTempFile(), compared.Name, 0, DiffMode.Added);
+        Assert.True(added.Read());
+        // as DiffRowViewModelProvider reads them: an added row's source values, a deleted row's target values
+        Assert.Equal((3L, "c"), (Convert.ToInt64(added.GetBuffer().CurrentValues[0]), added.GetBuffer().CurrentValues[1]));
+        using var deleted = new engine004::DiffDataReader(project.GetProjectTempFile(), compared.Name, 0, DiffMode.Deleted);
+        Assert.True(deleted.Read());
+        Assert.Equal((4L, "d"), (Convert.ToInt64(deleted.GetBuffer().OtherValues[0]), deleted.GetBuffer().OtherValues[1]));
+    }
+
+    private async Task<(ReplicationProject3 Project, TableReplicationConfig Compared)> CompareAsync(string sourceFile, ConnInfo target)
     {
         var project = new ReplicationProject3();
         project.SetProjectUuid(Guid.NewGuid());
@@ -73,26 +102,17 @@ public class ComparisonTests(ITestOutputHelper output)
         foreach (var e in replicator.GetJob().GetSuccessMessages()) output.WriteLine($"ERR {e.Key}: {string.Join(" | ", e.Value)}");
 
         Assert.True(result.Ok, result.ErrorMessage);
-        var compared = Assert.Single(project.GetTables());
-        var stats = compared.GetSourceStats();
-        Assert.Equal((1L, 1L, 1L, 1L), (stats.EqualRecords, stats.AddedRecords, stats.ChangedRecords, stats.DeletedRecords));
-        using var added = new engine004::DiffDataReader(project.GetProjectTempFile(), compared.Name, 0, DiffMode.Added);
-        Assert.True(added.Read());
-        // as DiffRowViewModelProvider reads them: an added row's source values, a deleted row's target values
-        Assert.Equal((3L, "c"), (Convert.ToInt64(added.GetBuffer().CurrentValues[0]), added.GetBuffer().CurrentValues[1]));
-        using var deleted = new engine004::DiffDataReader(project.GetProjectTempFile(), compared.Name, 0, DiffMode.Deleted);
-        Assert.True(deleted.Read());
-        Assert.Equal((4L, "d"), (Convert.ToInt64(deleted.GetBuffer().OtherValues[0]), deleted.GetBuffer().OtherValues[1]));
+        return (project, Assert.Single(project.GetTables()));
     }
 
-    private static string Sqlite(string dir, string name, string table, string rows)
+    private static string Sqlite(string dir, string name, string table, string rows, string nameType = "TEXT")
     {
         string file = Path.Combine(dir, name);
         using (var conn = new SqliteConnection($"Data Source={file}"))
         {
             conn.Open();
             using var cmd = conn.CreateCommand();
-            cmd.CommandText = $"CREATE TABLE {table} (id INTEGER PRIMARY KEY, name TEXT NOT NULL); INSERT INTO {table} VALUES {rows};";
+            cmd.CommandText = $"CREATE TABLE {table} (id INTEGER PRIMARY KEY, name {nameType} NOT NULL); INSERT INTO {table} VALUES {rows};";
             cmd.ExecuteNonQuery();
         }
         SqliteConnection.ClearAllPools();
