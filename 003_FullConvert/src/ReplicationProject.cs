@@ -120,7 +120,7 @@ public sealed class ReplicationProject : ReplicationProject3
 					{
 						if (projectName == StringResources.GetString(-1029260485))
 						{
-							LoadUpdGa(nodes, filePath, null);
+							project = LoadUpdGa(nodes, filePath, null);
 						}
 					}
 					else if (format == StringResources.GetString(-1029260461) &&
