@@ -248,17 +248,22 @@ public class WelcomeViewModel : NotifyingModel
             return;
 
         IsCheckingForUpdates = true;
-        var installerFound = await InstallerExists();
-        if (!installerFound)
+        try
         {
-            if (UpdateAvailable)
+            var installerFound = await InstallerExists();
+            if (!installerFound)
             {
-                if (_main.Settings.ConfigIvSaveMismatches)
-                    await DownloadUpdate().ConfigureAwait(false);
+                if (UpdateAvailable)
+                {
+                    if (_main.Settings.ConfigIvSaveMismatches)
+                        await DownloadUpdate().ConfigureAwait(false);
+                }
             }
         }
-
-        IsCheckingForUpdates = false;
+        finally
+        {
+            IsCheckingForUpdates = false;
+        }
     }
 
 
