@@ -142,12 +142,21 @@ internal sealed class DiffTableRunner : DiffOperation
             if (TryReadSource(ref readers) & TryReadTarget(ref readers))
             {
                 rowBuffer.LoadValues(readers.leftReader, readers.rightReader);
+                int comparison = 0;
+                bool reload = false;
 
                 while (!readers.cancellationToken.IsCancellationRequested)
                 {
-                    int comparison = 0;
                     try
                     {
+                        // The rows reached after a failure are loaded here, so that a failure on
+                        // them is handled like any other row's.
+                        if (reload)
+                        {
+                            reload = false;
+                            rowBuffer.LoadValues(readers.leftReader, readers.rightReader);
+                        }
+
                         // Both streams must be sorted in the order rowComparer uses. For example,
                         // with source keys 1,2,4 and target keys 1,3,4: 1 equals 1 and the values
                         // are compared; 2 is less than 3, so 2 is added and the source advances to
@@ -245,10 +254,10 @@ internal sealed class DiffTableRunner : DiffOperation
                     catch (Exception ex)
                     {
                         // A failure on one row pair is logged and counted without stopping the
-                        // comparison. The side of the failed row is then advanced (the source after
-                        // an added row, the target after a deleted one, both after a pair), and the
-                        // loop goes on only while both sides have a row; otherwise the leftover-row
-                        // step writes the rest.
+                        // comparison. The side that last moved to the failed row is then advanced
+                        // (the source after an added row, the target after a deleted one, both
+                        // after a pair), and the loop goes on only while both sides have a row;
+                        // otherwise the leftover-row step writes the rest.
                         stats.FailedRecords++;
                         GetMessages().Add(ex.Message);
 
@@ -256,7 +265,7 @@ internal sealed class DiffTableRunner : DiffOperation
                             : comparison > 0 ? TryReadTarget(ref readers)
                             : TryReadSource(ref readers) & TryReadTarget(ref readers))
                         {
-                            rowBuffer.LoadValues(readers.leftReader, readers.rightReader);
+                            reload = true;
                         }
                         else
                         {

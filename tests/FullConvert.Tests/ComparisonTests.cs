@@ -50,14 +50,15 @@ public class ComparisonTests(ITestOutputHelper output)
     [Theory]
     [InlineData("(1, 5), (2, 6), (3, 'bad'), (4, 8), (5, 9)", "(1, 5), (4, 8), (5, 9)", 3, 1, 0)]
     [InlineData("(1, 5), (2, 'bad')", "(1, 5), (2, 6), (3, 7)", 1, 0, 1)]
-    public async Task AFailedRowIsCountedAndTheComparisonGoesOnWithTheRightRows(string sourceRows, string targetRows, long equal, long added, long deleted)
+    [InlineData("(1, 5), (2, 'bad'), (3, 'bad'), (4, 8)", "(1, 5), (2, 6), (3, 7), (4, 8)", 2, 0, 0, 2)]
+    public async Task AFailedRowIsCountedAndTheComparisonGoesOnWithTheRightRows(string sourceRows, string targetRows, long equal, long added, long deleted, long failed = 1)
     {
         string items = $"fc3_fail_{Guid.NewGuid():N}"[..18];
         string dir = Directory.CreateTempSubdirectory("fc-cmp-").FullName;
         string sourceFile = Sqlite(dir, "source.db", items, sourceRows, "INT");
         string targetFile = Sqlite(dir, "target.db", items, targetRows, "INT");
         var stats = (await CompareAsync(sourceFile, new ConnInfo { Type = EngineType.SQLite, Database = targetFile })).Compared.GetSourceStats();
-        Assert.Equal((equal, added, 0L, deleted, 1L), (stats.EqualRecords, stats.AddedRecords, stats.ChangedRecords, stats.DeletedRecords, stats.FailedRecords));
+        Assert.Equal((equal, added, 0L, deleted, failed), (stats.EqualRecords, stats.AddedRecords, stats.ChangedRecords, stats.DeletedRecords, stats.FailedRecords));
     }
 
     private async Task CompareAndReadTheDiffsAsync(string sourceFile, ConnInfo target)
