@@ -58,7 +58,8 @@ public sealed class WorkItemContext
 	}
 
 	/// <summary>
-	/// Forces single-slice handling and writes Slice 0 onto the object that GetSlice returns.
+	/// Forces single-slice handling, takes its own copies of the work item's result and table, and
+	/// writes Slice 0 onto the object that GetSlice returns.
 	/// </summary>
 	public WorkItemContext(WorkItemState work, bool slicingDisabled)
 		: this(work)
@@ -66,6 +67,8 @@ public sealed class WorkItemContext
 		SetSlicingDisabled(slicingDisabled);
 		singleSliceMode = true;
 		multipleSlices = false;
+		StoreCurrentResult(Util.Extensions.ObjectExtensions.Clone(GetCurrentResult()));
+		StoreCurrentTable(Util.Extensions.ObjectExtensions.Clone(GetCurrentTable()));
 		if (GetSlice() != null) GetSlice().Slice = 0;
 	}
 

@@ -468,4 +468,39 @@ public sealed partial class EngineJobTests : IDisposable
         Assert.True(result.Ok, result.ErrorMessage);
         Assert.Equal("13:45:10.123", MariaScalar($"select cast(tm as char) from {table}"));
     }
+
+    [Fact]
+    public void JobTracker_FirstSliceOfAGroup_AddsTheGroupEntryBesideTheSlices()
+    {
+        // The group entry was copied through JSON, which keeps none of the work item's fields:
+        // starting the first slice threw and no group entry was made.
+        static WorkItemState Slice(int id, int slice)
+        {
+            var item = new WorkItemState();
+            item.SetWorkItemType(ReplicationEngine.WorkItems.WorkItemType.LoadTableData);
+            item.SetRetryCount(id);
+            item.SetTargetPartition(7);
+            item.SetLoadTableInfo(new LoadRequest
+            {
+                SourceTable = new("t"), TargetTable = new("t"), ColumnMappings = null!, KeyColumns = [], IsDryRun = false, LoadBehavior = default,
+                Log = new TransferStatistics { Slice = slice, Slices = 2, RecordsTotal = 10, RecordsGroup = 20 },
+            });
+            return item;
+        }
+        var tracker = new FullConvertConsole.JobTracker();
+        tracker.Enqueue(Slice(5, 1));
+        tracker.Enqueue(Slice(6, 2));
+
+        tracker.StartJob(5);
+        tracker.StartJob(6);
+
+        var group = tracker.FindByGroupId(7)!;
+        Assert.Equal(20, group.GetSlice().RecordsTotal);
+        Assert.Equal(3, tracker.GetRunningCount());
+        Assert.Equal((1, 10L), (tracker.FindJob(5)!.GetSlice().Slice, tracker.FindJob(5)!.GetSlice().RecordsTotal));
+        tracker.CompleteJob(5);
+        tracker.CompleteJob(6);
+        Assert.Equal(0, tracker.GetRunningCount());
+        Assert.Same(group, tracker.FindQueuedByParentId(7));
+    }
 }

@@ -228,7 +228,7 @@ public sealed class JobTracker
             using var scope = groupLock.EnterScope();
             if (FindByGroupId(job.GetJobGroupId()) == null)
             {
-                var groupItem = ObjectExtensions.Clone(job.WorkItem);
+                var groupItem = job.WorkItem.Clone();
                 groupItem.SetRetryCount(Random.Shared.Next());
                 var groupJob = new WorkItemContext(groupItem, true);
                 groupJob.Timer.Restart();
