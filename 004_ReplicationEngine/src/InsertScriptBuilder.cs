@@ -69,8 +69,9 @@ public static class InsertScriptBuilder
 
         // A rejected row adds nothing to result, so the loop draws again. This only finishes if
         // the key column types can produce enough distinct value combinations; a single Boolean
-        // key, for example, has only two.
-        while (result.Count < rows)
+        // key, for example, has only two. The rows are counted after the before-load entry.
+        var firstInsert = result.Count;
+        while (result.Count - firstInsert < rows)
         {
             for (var index = 0; index < columns.Count; index++)
             {

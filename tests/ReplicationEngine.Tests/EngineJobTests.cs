@@ -503,4 +503,22 @@ public sealed partial class EngineJobTests : IDisposable
         Assert.Equal(0, tracker.GetRunningCount());
         Assert.Same(group, tracker.FindQueuedByParentId(7));
     }
+
+    [Fact]
+    public void InsertScript_ForATableWithAnIdentity_HoldsTheRequestedNumberOfInserts()
+    {
+        // SQL Server wraps the rows in identity_insert on and off; the first entry was counted as
+        // a row, so one INSERT fewer was made.
+        var db = Creator.NewDatabase(new ConnInfo(EngineType.SQLServer) { Username = "tester" });
+        var source = Creator.NewColumn(db.Engine, "id");
+        source.DataType = new ColumnDataType(db.Engine.Type, new SimpleDataType(ColumnType.I4));
+        var target = Creator.NewColumn(db.Engine, "id");
+        target.Incrementing = true;
+        var column = new ColumnDefinition("id") { SourceColumn2 = source, TargetColumn2 = target };
+
+        var script = InsertScriptBuilder.BuildInsertStatements(db, new QualifiedName("dbo", "t"), [column], ["id"], 3, new InsertScriptBuilder.JoinOptions());
+
+        Assert.Equal(5, script.Length);
+        Assert.Equal(3, script.Count(sql => sql.StartsWith("INSERT")));
+    }
 }
