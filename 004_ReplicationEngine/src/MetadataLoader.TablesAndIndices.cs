@@ -116,12 +116,12 @@ public sealed partial class MetadataLoader {
 				if (tgtInds.Length == 0) break;
 			}
 
-			// Non-primary SQL Server indexes go to the dispatcher with the statement from the
-			// last, empty-column pass and never reach the queue below.
+			// Non-primary SQL Server indexes go to the dispatcher with the first stored statement,
+			// that of the longest column list, and never reach the queue below.
 			if (GetEngineType() == EngineType.SQLServer && !locInd.Type.IsPrimary()) {
 				var descriptor = new TableDescriptor();
 				descriptor.SetTableName(locTab.GetSourceName());
-				descriptor.Alias = createSql;
+				descriptor.Alias = indSqlCreates.FirstOrDefault();
 				messageDispatcher.AddSpIndex(descriptor);
 
 				continue;
