@@ -472,8 +472,7 @@ public sealed partial class EngineJobTests : IDisposable
     [Fact]
     public void JobTracker_FirstSliceOfAGroup_AddsTheGroupEntryBesideTheSlices()
     {
-        // The group entry was copied through JSON, which keeps none of the work item's fields:
-        // starting the first slice threw and no group entry was made.
+        // Starting the first slice adds one group entry with its own copy of the slice's figures.
         static WorkItemState Slice(int id, int slice)
         {
             var item = new WorkItemState();
@@ -507,8 +506,7 @@ public sealed partial class EngineJobTests : IDisposable
     [Fact]
     public void InsertScript_ForATableWithAnIdentity_HoldsTheRequestedNumberOfInserts()
     {
-        // SQL Server wraps the rows in identity_insert on and off; the first entry was counted as
-        // a row, so one INSERT fewer was made.
+        // SQL Server wraps the rows in identity_insert on and off, which are not rows.
         var db = Creator.NewDatabase(new ConnInfo(EngineType.SQLServer) { Username = "tester" });
         var source = Creator.NewColumn(db.Engine, "id");
         source.DataType = new ColumnDataType(db.Engine.Type, new SimpleDataType(ColumnType.I4));
