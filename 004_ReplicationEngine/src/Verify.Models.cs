@@ -141,17 +141,28 @@ internal
             {
                 rowBuffer.LoadValues(source,
                     target);
+                var comparison = 0;
+                var reload = false;
 
                 while (!cancellationToken.IsCancellationRequested)
                 {
                     try
                     {
+                        // The rows reached after a failure are loaded here, so that a failure on
+                        // them is handled like any other row's.
+                        if (reload)
+                        {
+                            reload = false;
+                            rowBuffer.LoadValues(source,
+                                target);
+                        }
+
                         // Example with source keys 1, 2, 4 and target keys 2, 3: 1 against 2 is
                         // negative, so 1 is added and only the source moves; 2 against 2 is zero,
                         // so the rows are checked for changes and both move; 4 against 3 is
                         // positive, so 3 is deleted, the target ends and the loop exits, leaving 4
                         // for the source drain.
-                        var comparison = rowComparer.Compare(rowBuffer.CurrentValues,
+                        comparison = rowComparer.Compare(rowBuffer.CurrentValues,
                             rowBuffer.OtherValues);
 
                         if (comparison is 0)
@@ -249,32 +260,22 @@ internal
                     }
                     catch (Exception ex)
                     {
-                        // A failed row is counted and both sides advance; if one reader has ended,
-                        // the loop continues with the side that still has a row.
+                        // A failed row is counted and the side that last moved to it advances (the
+                        // source after an added row, the target after a deleted one, both after a
+                        // pair); once a side has ended, the drains below write the rest.
                         stats.FailedRecords++;
                         GetMessages().Add(ex.Message);
 
-                        if (ReadSource(source,
+                        if (comparison < 0 ? ReadSource(source,
+                                ref sourceHasRow)
+                            : comparison > 0 ? ReadTarget(target,
+                                ref targetHasRow)
+                            : ReadSource(source,
                                 ref sourceHasRow) &
-                            ReadTarget(target,
+                              ReadTarget(target,
                                 ref targetHasRow))
                         {
-                            rowBuffer.LoadValues(source,
-                                target);
-
-                            continue;
-                        }
-
-                        if (sourceHasRow)
-                        {
-                            rowBuffer.LoadCurrentValues(source);
-
-                            continue;
-                        }
-
-                        if (targetHasRow)
-                        {
-                            rowBuffer.LoadOtherValues(target);
+                            reload = true;
 
                             continue;
                         }
