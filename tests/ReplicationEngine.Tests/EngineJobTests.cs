@@ -468,4 +468,55 @@ public sealed partial class EngineJobTests : IDisposable
         Assert.True(result.Ok, result.ErrorMessage);
         Assert.Equal("13:45:10.123", MariaScalar($"select cast(tm as char) from {table}"));
     }
+
+    [Fact]
+    public void JobTracker_FirstSliceOfAGroup_AddsTheGroupEntryBesideTheSlices()
+    {
+        // Starting the first slice adds one group entry with its own copy of the slice's figures.
+        static WorkItemState Slice(int id, int slice)
+        {
+            var item = new WorkItemState();
+            item.SetWorkItemType(ReplicationEngine.WorkItems.WorkItemType.LoadTableData);
+            item.SetRetryCount(id);
+            item.SetTargetPartition(7);
+            item.SetLoadTableInfo(new LoadRequest
+            {
+                SourceTable = new("t"), TargetTable = new("t"), ColumnMappings = null!, KeyColumns = [], IsDryRun = false, LoadBehavior = default,
+                Log = new TransferStatistics { Slice = slice, Slices = 2, RecordsTotal = 10, RecordsGroup = 20 },
+            });
+            return item;
+        }
+        var tracker = new FullConvertConsole.JobTracker();
+        tracker.Enqueue(Slice(5, 1));
+        tracker.Enqueue(Slice(6, 2));
+
+        tracker.StartJob(5);
+        tracker.StartJob(6);
+
+        var group = tracker.FindByGroupId(7)!;
+        Assert.Equal(20, group.GetSlice().RecordsTotal);
+        Assert.Equal(3, tracker.GetRunningCount());
+        Assert.Equal((1, 10L), (tracker.FindJob(5)!.GetSlice().Slice, tracker.FindJob(5)!.GetSlice().RecordsTotal));
+        tracker.CompleteJob(5);
+        tracker.CompleteJob(6);
+        Assert.Equal(0, tracker.GetRunningCount());
+        Assert.Same(group, tracker.FindQueuedByParentId(7));
+    }
+
+    [Fact]
+    public void InsertScript_ForATableWithAnIdentity_HoldsTheRequestedNumberOfInserts()
+    {
+        // SQL Server wraps the rows in identity_insert on and off, which are not rows.
+        var db = Creator.NewDatabase(new ConnInfo(EngineType.SQLServer) { Username = "tester" });
+        var source = Creator.NewColumn(db.Engine, "id");
+        source.DataType = new ColumnDataType(db.Engine.Type, new SimpleDataType(ColumnType.I4));
+        var target = Creator.NewColumn(db.Engine, "id");
+        target.Incrementing = true;
+        var column = new ColumnDefinition("id") { SourceColumn2 = source, TargetColumn2 = target };
+
+        var script = InsertScriptBuilder.BuildInsertStatements(db, new QualifiedName("dbo", "t"), [column], ["id"], 3, new InsertScriptBuilder.JoinOptions());
+
+        Assert.Equal(5, script.Length);
+        Assert.Equal(3, script.Count(sql => sql.StartsWith("INSERT")));
+    }
 }
