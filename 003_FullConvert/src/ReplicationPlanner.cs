@@ -204,61 +204,72 @@ public sealed partial class ReplicationPlanner
         ((OptionValue<TableCreation>)this.Options.Model.TableCreation).Value = TableCreation.Recreate;
         ((OptionValue<DataCopying>)this.Options.Model.DataCopying).Value = DataCopying.Everything;
         ((OptionValue<string>)this.Options.Model.ThreadPrefixOption()).Value = string.Empty;
-        // The first pass targets the intermediate database, with the whole catalog as context and
-        // only the selected tables as work.
-        await this.ReplicateTablesAsync(database, this.Catalog.GetTables().ToArray(), tables, true);
-        foreach (TableReplicationConfig table in tables)
+        try
         {
-            NameMatcher matcher = new NameMatcher();
-            matcher.table = table;
-            // First throws InvalidOperationException if no snapshot entry matches the table, and
-            // likewise at the column lookup below.
-            IReadOnlyList<CustomizedColumn> originalColumns = tableStates.First(matcher.HasName).Columns;
-            foreach (CustomizedColumn column in matcher.table.GetColumns())
+            try
             {
-                ColumnBinding binding = new ColumnBinding();
-                binding.target = column;
-                CustomizedColumn original = originalColumns.First(binding.MatchesName);
-                // On Synapse engines, the target column name is sanitized for the storage format
-                // of the primary database; elsewhere it is kept unchanged.
-                string targetName = this.GetEngineKind().IsSynapseEngine()
-                    ? SynapseEngine.SanitizeColumnName(
-                        binding.target.TargetName,
-                        this.GetPrimaryDatabase().Info.StorageConnInfo.StorageFormat)
-                    : binding.target.TargetName;
-                binding.target.TargetName = targetName;
-                if (binding.target.SourceColumn is not null)
+                // The first pass targets the intermediate database, with the whole catalog as context and
+                // only the selected tables as work.
+                await this.ReplicateTablesAsync(database, this.Catalog.GetTables().ToArray(), tables, true);
+                foreach (TableReplicationConfig table in tables)
                 {
-                    // The source column is renamed to the final target name. Its eventual type
-                    // comes from the snapshot column of the same name, or the default when that
-                    // column has no source column.
-                    binding.target.SourceColumn.Name = targetName;
-                    binding.target.SourceColumn.EventualFinalType = original.SourceColumn?.EventualFinalType ?? default;
+                    NameMatcher matcher = new NameMatcher();
+                    matcher.table = table;
+                    // First throws InvalidOperationException if no snapshot entry matches the table, and
+                    // likewise at the column lookup below.
+                    IReadOnlyList<CustomizedColumn> originalColumns = tableStates.First(matcher.HasName).Columns;
+                    foreach (CustomizedColumn column in matcher.table.GetColumns())
+                    {
+                        ColumnBinding binding = new ColumnBinding();
+                        binding.target = column;
+                        CustomizedColumn original = originalColumns.First(binding.MatchesName);
+                        // On Synapse engines, the target column name is sanitized for the storage format
+                        // of the primary database; elsewhere it is kept unchanged.
+                        string targetName = this.GetEngineKind().IsSynapseEngine()
+                            ? SynapseEngine.SanitizeColumnName(
+                                binding.target.TargetName,
+                                this.GetPrimaryDatabase().Info.StorageConnInfo.StorageFormat)
+                            : binding.target.TargetName;
+                        binding.target.TargetName = targetName;
+                        if (binding.target.SourceColumn is not null)
+                        {
+                            // The source column is renamed to the final target name. Its eventual type
+                            // comes from the snapshot column of the same name, or the default when that
+                            // column has no source column.
+                            binding.target.SourceColumn.Name = targetName;
+                            binding.target.SourceColumn.EventualFinalType = original.SourceColumn?.EventualFinalType ?? default;
+                        }
+                    }
                 }
             }
-        }
-        ReadOnlySpanExtensions.ForEach<TableStateSnapshot>(
-            tableStates,
-            a =>
+            finally
             {
-                // Restores target name, status, mapping flag and creation mode from the snapshot,
-                // undoing whatever the first pass and ResetToRecreate changed.
-                a.Table.TargetName = a.TargetName;
-                a.Table.Status.SetTableStatus(a.Status);
-                a.Table.ManuallyMapped = a.ManuallyMapped;
-                a.Table.TableCreation = a.TableCreation;
-            });
-        ((OptionValue<TableCreation>)this.Options.Model.TableCreation).Value = savedTableCreation;
-        ((OptionValue<DataCopying>)this.Options.Model.DataCopying).Value = savedDataCopying;
-        ((OptionValue<string>)this.Options.Model.ThreadPrefixOption()).Value = savedFilter;
-        // The sequence is post-processing, then ApplyColumnTargets, then the second pass into the
-        // primary database, then RestoreTargetName.
-        await this.RunPostProcessAsync();
-        ReadOnlySpanExtensions.ForEach<TableStateSnapshot>(tableStates, DelegateCache.Instance.ApplyColumnTargets);
-        await this.ReplicateTablesAsync(this.GetPrimaryDatabase(), this.Catalog.GetTables().ToArray(), tables, true);
-        ReadOnlySpanExtensions.ForEach<TableStateSnapshot>(tableStates, DelegateCache.Instance.RestoreTargetName);
-        // Disconnect is reached only when every earlier await completes without throwing.
-        database.Disconnect();
+                ReadOnlySpanExtensions.ForEach<TableStateSnapshot>(
+                    tableStates,
+                    a =>
+                    {
+                        // Restores target name, status, mapping flag and creation mode from the snapshot,
+                        // undoing whatever the first pass and ResetToRecreate changed.
+                        a.Table.TargetName = a.TargetName;
+                        a.Table.Status.SetTableStatus(a.Status);
+                        a.Table.ManuallyMapped = a.ManuallyMapped;
+                        a.Table.TableCreation = a.TableCreation;
+                    });
+                ((OptionValue<TableCreation>)this.Options.Model.TableCreation).Value = savedTableCreation;
+                ((OptionValue<DataCopying>)this.Options.Model.DataCopying).Value = savedDataCopying;
+                ((OptionValue<string>)this.Options.Model.ThreadPrefixOption()).Value = savedFilter;
+            }
+            // The sequence is post-processing, then ApplyColumnTargets, then the second pass into the
+            // primary database, then RestoreTargetName.
+            await this.RunPostProcessAsync();
+            ReadOnlySpanExtensions.ForEach<TableStateSnapshot>(tableStates, DelegateCache.Instance.ApplyColumnTargets);
+            await this.ReplicateTablesAsync(this.GetPrimaryDatabase(), this.Catalog.GetTables().ToArray(), tables, true);
+            ReadOnlySpanExtensions.ForEach<TableStateSnapshot>(tableStates, DelegateCache.Instance.RestoreTargetName);
+        }
+        finally
+        {
+            database.Disconnect();
+        }
         return ResultTuple.Success;
     }
 
