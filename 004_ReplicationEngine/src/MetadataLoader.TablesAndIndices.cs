@@ -257,69 +257,73 @@ public sealed partial class MetadataLoader {
 		replicationOptions.SetDataCopying(DataCopying.Everything);
 		replicationOptions.SetTempPath(string.Empty);
 
-		// First pass: all tables are created in the temporary database.
-		await ProcessTablesAsync(tempDb, metaContext.GetTables().ToArray(), allTablesExportable, true);
+		try {
+			try {
+				// First pass: all tables are created in the temporary database.
+				await ProcessTablesAsync(tempDb, metaContext.GetTables().ToArray(), allTablesExportable, true);
 
-		foreach (var table in allTablesExportable) {
-			// First throws if a table or column has no captured plan entry, so the plans must
-			// cover every exportable table and its mappings.
-			var plannedColumns = tablePlans.First(plan => MatchesKey(plan, table)).Columns;
+				foreach (var table in allTablesExportable) {
+					// First throws if a table or column has no captured plan entry, so the plans must
+					// cover every exportable table and its mappings.
+					var plannedColumns = tablePlans.First(plan => MatchesKey(plan, table)).Columns;
 
-			foreach (var col in table.GetColumnMappings()) {
-				var planned = plannedColumns.First(p => MatchesColumnName(p, col));
+					foreach (var col in table.GetColumnMappings()) {
+						var planned = plannedColumns.First(p => MatchesColumnName(p, col));
 
-				// Synapse targets sanitize the data type with the storage format; other engines
-				// keep it unchanged.
-				string sanitizedName = GetEngineType().IsSynapseEngine()
-										   ? SynapseEngine.SanitizeColumnName(col.GetDataType(), GetDatabase().Info.StorageConnInfo.StorageFormat)
-										   : col.GetDataType();
+						// Synapse targets sanitize the data type with the storage format; other engines
+						// keep it unchanged.
+						string sanitizedName = GetEngineType().IsSynapseEngine()
+												   ? SynapseEngine.SanitizeColumnName(col.GetDataType(), GetDatabase().Info.StorageConnInfo.StorageFormat)
+												   : col.GetDataType();
 
-				col.SetDataType(sanitizedName);
+						col.SetDataType(sanitizedName);
 
-				if (col.TargetColumn2 is not null) {
-					col.TargetColumn2.Name = sanitizedName;
+						if (col.TargetColumn2 is not null) {
+							col.TargetColumn2.Name = sanitizedName;
 
-					// the original column type is still needed after the objects were created
-					col.TargetColumn2.EventualFinalType = planned.TargetColumn2?.EventualFinalType ?? 0;
+							// the original column type is still needed after the objects were created
+							col.TargetColumn2.EventualFinalType = planned.TargetColumn2?.EventualFinalType ?? 0;
+						}
+					}
+				}
+			} finally {
+				// Restores the name, progress status, skip flag and creation mode captured before staging.
+				foreach (var plan in tablePlans) {
+					plan.Table.SetTargetName(plan.Name);
+					plan.Table.GetProgressCounters().SetStatus(plan.Status);
+					plan.Table.SetIsSelected(!plan.NeedsSkipping);
+					plan.Table.SetTableCreation(plan.Mode);
+				}
+
+				replicationOptions.SetTableCreation(opt_tc);
+				replicationOptions.SetDataCopying(opt_icm);
+				replicationOptions.SetTempPath(opt_Imaging_Dst);
+			}
+
+			// Foreign keys are created once the options are back to the user's values and before the
+			// real tables are built.
+			await SyncForeignKeysAsync();
+
+			// Mappings are rebuilt from the captured columns, so the second pass starts from the
+			// pre-staging definitions.
+			foreach (var plan in tablePlans) {
+				plan.Table.ClearColumnMappings();
+				foreach (var column in plan.Columns) {
+					ApplyColumn(plan, column);
 				}
 			}
-		}
 
-		// Restores the name, progress status, skip flag and creation mode captured before staging.
-		foreach (var plan in tablePlans) {
-			plan.Table.SetTargetName(plan.Name);
-			plan.Table.GetProgressCounters().SetStatus(plan.Status);
-			plan.Table.SetIsSelected(!plan.NeedsSkipping);
-			plan.Table.SetTableCreation(plan.Mode);
-		}
+			// Second pass: the same tables are built in the real target database.
+			await ProcessTablesAsync(GetDatabase(), metaContext.GetTables().ToArray(), allTablesExportable, true);
 
-		replicationOptions.SetTableCreation(opt_tc);
-		replicationOptions.SetDataCopying(opt_icm);
-		replicationOptions.SetTempPath(opt_Imaging_Dst);
-
-		// Foreign keys are created once the options are back to the user's values and before the
-		// real tables are built.
-		await SyncForeignKeysAsync();
-
-		// Mappings are rebuilt from the captured columns, so the second pass starts from the
-		// pre-staging definitions.
-		foreach (var plan in tablePlans) {
-			plan.Table.ClearColumnMappings();
-			foreach (var column in plan.Columns) {
-				ApplyColumn(plan, column);
+			foreach (var plan in tablePlans) {
+				RestoreName(plan);
 			}
+		} finally {
+			// The temporary database stays connected until both passes and foreign-key creation are
+			// done, or one of them fails.
+			tempDb.Disconnect();
 		}
-
-		// Second pass: the same tables are built in the real target database.
-		await ProcessTablesAsync(GetDatabase(), metaContext.GetTables().ToArray(), allTablesExportable, true);
-
-		foreach (var plan in tablePlans) {
-			RestoreName(plan);
-		}
-
-		// The temporary database stays connected until both passes and foreign-key creation are
-		// done.
-		tempDb.Disconnect();
 
 		return ResultTuple.Success;
 	}
