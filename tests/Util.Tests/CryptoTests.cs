@@ -31,6 +31,38 @@ public class CryptoTests
         Assert.Equal(string.Empty, await SecretsManager.RetrieveSecretAsUtf8("db-password"));
     }
 
+    // Holds each lookup until a second one arrives (or a while passes), and counts what is stored.
+    sealed class MeetingStore(ISecretsStore inner) : ISecretsStore
+    {
+        int _lookups;
+        readonly ManualResetEventSlim _met = new();
+        public int Stores;
+        public Task Store(Secret item) { Interlocked.Increment(ref Stores); return inner.Store(item); }
+        public Task<Secret?> Retrieve(string secretKey)
+        {
+            if (Interlocked.Increment(ref _lookups) == 2) _met.Set();
+            _met.Wait(TimeSpan.FromSeconds(2));
+            return inner.Retrieve(secretKey);
+        }
+        public Task Delete(string secretKey) => inner.Delete(secretKey);
+        public Task<bool> Exists(string secretKey) => inner.Exists(secretKey);
+    }
+
+    [Fact]
+    public async Task MasterKey_FirstGetOnTwoThreads_MakesAndStoresOneKey()
+    {
+        // Callers that ask for the master key at once all get the one key that the store keeps.
+        var store = new MeetingStore(new FileSecretsStore(Path.Combine(Path.GetTempPath(), "util-tests", Guid.NewGuid().ToString("N"))));
+        SecretsManager.Setup(store);
+
+        var keys = await Task.WhenAll(Task.Factory.StartNew(MasterKey.Get, TaskCreationOptions.LongRunning),
+                                      Task.Factory.StartNew(MasterKey.Get, TaskCreationOptions.LongRunning));
+
+        Assert.Equal(1, store.Stores);
+        Assert.Equal(keys[0], keys[1]);
+        Assert.Equal(await SecretsManager.RetrieveSecret("master"), keys[0]);
+    }
+
     [Fact]
     public void Hasher_VerifiesOnlyTheSamePassword()
     {

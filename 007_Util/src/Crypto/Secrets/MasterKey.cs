@@ -20,6 +20,7 @@ public static class MasterKey
                                                                     .Concat([.. Enumerable.Range('0', 10).Select(c => (char)c)])
                                                                     .Concat(['+', '/', '!', '@', '#', '$', '%', '^', '&', '*', '(', ')', '[', ']', '{', '}', '<', '>', '?','/', '.' , ',' , ';' , ':' , '"' , '"' , '_' , '|' , '~' , '\\' , '-' , '+' , '='])];
     private static byte[]? _masterKey;
+    private static readonly SemaphoreSlim _createLock = new(1, 1);
 
     /// <summary>
     /// Creates a new master key if one does not already exist.
@@ -37,19 +38,27 @@ public static class MasterKey
     public static async Task CreateIfNotExistsAsync(string? password = null)
 #pragma warning restore CA1716 // Identifiers should not match keywords
     {
-        _masterKey = await SecretsManager.RetrieveSecret("master");
-        if (_masterKey is not null)
+        await _createLock.WaitAsync();
+        try
         {
-            return;
+            _masterKey = await SecretsManager.RetrieveSecret("master");
+            if (_masterKey is not null)
+            {
+                return;
+            }
+            if (string.IsNullOrEmpty(password))
+            {
+                password = RandomNumberGenerator.GetString(CustomEnglishCharacters, 32);
+            }
+            // The key is the NewHash byte output, so because of the random salt even a repeated
+            // password gives a different key each time.
+            _masterKey = Hasher.NewHash(password);
+            await SecretsManager.StoreSecret("master", _masterKey);
         }
-        if (string.IsNullOrEmpty(password))
+        finally
         {
-            password = RandomNumberGenerator.GetString(CustomEnglishCharacters, 32);
+            _createLock.Release();
         }
-        // The key is the NewHash byte output, so because of the random salt even a repeated
-        // password gives a different key each time.
-        _masterKey = Hasher.NewHash(password);
-        await SecretsManager.StoreSecret("master", _masterKey);
     }
     public static byte[]? Get()
     {
