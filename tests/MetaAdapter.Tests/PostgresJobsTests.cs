@@ -58,6 +58,17 @@ public sealed class PostgresJobsTests : IDisposable
     }
 
     [Fact]
+    public void A_generic_profile_gives_the_connection_its_ssl_key()
+    {
+        // the SSL client key of a generic profile is the key the connection presents, not its SSH key
+        var info = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test",
+                                                       SslCertificate = "client.crt", SslKey = "client.key", SshKeyFile = "tunnel.key" };
+        info.FillDbConnInfos();
+        var db = Creator.NewDatabase(info);
+        Assert.Equal("client.key", new NpgsqlConnectionStringBuilder(db.NativeConnection.ConnectionString).SslKey);
+    }
+
+    [Fact]
     public async Task Loads_schemas_tables_columns_indexes_constraints_and_sequences()
     {
         var db = Connect();

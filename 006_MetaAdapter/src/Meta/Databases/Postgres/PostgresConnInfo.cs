@@ -255,7 +255,7 @@ public record PostgresConnInfo : ISerializableFragment, IToReport
             : PostgresSslMode.Optional;
 
         Ssl.CertificateFile = info.SslCertificate;
-        Ssl.KeyFile = info.SshKeyFile;
+        Ssl.KeyFile = info.SslKey;
         Ssl.KeyPassword = info.SslCertificatePassword;
 
         // The encoding is copied only when it has content and appears in Charsets; otherwise the
