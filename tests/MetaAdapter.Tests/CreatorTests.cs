@@ -54,6 +54,26 @@ public sealed class CreatorTests
     }
 
     [Fact]
+    public void A_NuoDB_target_takes_unsigned_integers_in_a_wider_signed_type()
+    {
+        // an unsigned column's top values lie past the signed type of its size
+        var engine = Creator.NewDatabase(new ConnInfo(EngineType.NuoDb))!.Engine;
+        Assert.Equal(ColumnType.I4, engine.SanitizedDataType(new ColumnDataType(EngineType.MySQL, ColumnType.UI2)).ColumnType);
+        Assert.Equal(ColumnType.I8, engine.SanitizedDataType(new ColumnDataType(EngineType.MySQL, ColumnType.UI4)).ColumnType);
+    }
+
+    [Fact]
+    public void An_Access_target_takes_a_binary_column_longer_than_a_field_as_a_BLOB()
+    {
+        // a binary field holds at most 255 bytes, as a text field 255 characters; a longer one is a BLOB
+        var engine = new Meta.Engines.AccessEngine();
+        Assert.Equal(ColumnType.BLOB, engine.SanitizedDataType(new ColumnDataType(EngineType.MySQL, ColumnType.VARBINARY) { Precision = 4000 }).ColumnType);
+        Assert.Equal(ColumnType.BLOB, engine.SanitizedDataType(new ColumnDataType(EngineType.MySQL, ColumnType.BINARY) { Precision = 4000 }).ColumnType);
+        var small = engine.SanitizedDataType(new ColumnDataType(EngineType.MySQL, ColumnType.VARBINARY) { Precision = 16 });
+        Assert.Equal((ColumnType.VARBINARY, 16), (small.ColumnType, small.Precision));
+    }
+
+    [Fact]
     public void NewDatabase_makes_the_cloud_SQL_Server_adapter_for_a_service_principal_not_yet_given_its_client()
     {
         // The client id and secret are not taken from the plain profile fields, so they are unset here.

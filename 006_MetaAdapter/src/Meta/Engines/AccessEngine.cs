@@ -163,9 +163,9 @@ namespace Meta.Engines
 					o.Precision  = 255;
 					break;
 				case ColumnType.VARBINARY:
-					// Only a VARBINARY whose precision exceeds Int32.MaxValue becomes a sizeless
-					// BLOB through the recursive call; smaller ones keep type and size.
-					if (o.PrecisionIsLarger(Int32.MaxValue))
+					// A VARBINARY longer than 255, the field limit that VARCHAR has above, becomes a
+					// sizeless BLOB through the recursive call; smaller ones keep type and size.
+					if (o.PrecisionIsLarger(255))
 					{
 						o.ColumnType = ColumnType.BLOB;
 						o            = SanitizedDataType(o, attributes);

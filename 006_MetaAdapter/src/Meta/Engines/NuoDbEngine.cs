@@ -39,25 +39,25 @@ namespace Meta.Engines
 
             switch (t)
             {
-                // All one- and two-byte integers become I2 with their sizes cleared.
+                // One-byte and signed two-byte integers become I2 with their sizes cleared.
                 case ColumnType.UI1:
                 case ColumnType.I1:
                 case ColumnType.I2:
-                case ColumnType.UI2:
                     scdt.ColumnType = ColumnType.I2;
                     scdt.ClearSizes();
                     break;
 
-                // UI4 joins I4 here, and UI8 joins I8 below.
+                // UI2 joins I4 here, and UI4 and UI8 join I8 below.
+                case ColumnType.UI2:
                 case ColumnType.I3:
                 case ColumnType.UI3:
                 case ColumnType.I4:
-                case ColumnType.UI4:
                 case ColumnType.YEAR:
                     scdt.ColumnType = ColumnType.I4;
                     scdt.ClearSizes();
                     break;
 
+                case ColumnType.UI4:
                 case ColumnType.I8:
                 case ColumnType.UI8:
                     scdt.ColumnType = ColumnType.I8;
