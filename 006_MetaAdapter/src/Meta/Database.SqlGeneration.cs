@@ -38,6 +38,8 @@ namespace Meta
             set => commandTimeoutOverride = value;
         }
 
+        int IDatabase.MaxPacketSize => MaxPacketSize ?? int.MaxValue;
+
         public int? CompatibilityLevel
         {
             get => compatibilityLevel;
