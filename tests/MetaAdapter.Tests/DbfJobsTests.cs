@@ -46,6 +46,29 @@ public sealed class DbfJobsTests : IDisposable
         Assert.Equal(["1:Ann:first", "2:Bob:"], rows);
     }
 
+    /// <summary>A field's precision is its stored width: a character field wider than 38 and a numeric field with decimals read back with the width and decimals they were written with.</summary>
+    [Fact]
+    public async Task Reads_each_field_with_its_written_width()
+    {
+        var info = new ConnInfo(EngineType.DBF) { Database = _folder };
+        var db = Creator.NewDatabase(info);
+        db.Connect();
+        var columns = new[]
+        {
+            new LoaderColumnInfo { Name = "name", DataType = new SimpleDataType(ColumnType.VARCHAR) { Precision = 60 } },
+            new LoaderColumnInfo { Name = "amount", DataType = new SimpleDataType(ColumnType.DECIMAL) { Precision = 10, Scale = 2 } }
+        };
+        await using (var writer = db.GetDirectTableWriter(info, new QualifiedName("orders", false), columns, null, null))
+        {
+            await writer.WriteRow([new string('x', 60), 12.5m], 0);
+        }
+
+        db.FetchTables(false);
+        var table = Assert.Single(db.Tables);
+        db.FetchSingleTableColumns(table, false);
+        Assert.Equal(["60,0", "10,2"], table.Columns.Select(c => $"{c.DataType.Precision},{c.DataType.Scale}"));
+    }
+
     [Fact]
     public async Task Writes_a_currency_column_and_reads_it_back()
     {

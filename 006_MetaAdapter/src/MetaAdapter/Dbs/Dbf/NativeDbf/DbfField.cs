@@ -87,12 +87,13 @@ namespace MetaAdapter.Dbs.Dbf.NativeDbf
         internal SimpleDataType DataType;
 
         /// <summary>
-        /// Adds the decimal count to the length and caps the result at 38. N with length 10 and 2
-        /// decimals gives 12, and C with length 254 gives 38.
+        /// The precision is the stored length, which already holds an N field's decimals, so N with
+        /// length 10 and 2 decimals gives 10, and C with length 254 gives 254; the writer takes it
+        /// back as the length.
         /// </summary>
         private static int ComputePrecision(int col, int scale)
         {
-            return Math.Min(38, col + scale);
+            return col;
         }
 
         /// <summary>
