@@ -53,6 +53,18 @@ public sealed class CreatorTests
         Assert.Equal(engine, db.Engine.Type);
     }
 
+    /// <summary>The Firebird comment statements give the comment and, below version 2, the names they look up as quoted literals.</summary>
+    [Theory]
+    [InlineData(null, "UPDATE RDB$RELATIONS SET RDB$DESCRIPTION = 'it''s' WHERE RDB$RELATION_NAME = 'ORDERS'",
+        "UPDATE RDB$RELATION_FIELDS SET RDB$DESCRIPTION = 'it''s' WHERE RDB$RELATION_NAME = 'ORDERS' and RDB$FIELD_NAME = 'ID'")]
+    [InlineData("3.0", "COMMENT ON TABLE ORDERS IS 'it''s'", "COMMENT ON COLUMN ORDERS.ID IS 'it''s'")]
+    public void The_Firebird_comment_statements_quote_their_literals(string version, string table, string column)
+    {
+        var db = Creator.NewDatabase(new ConnInfo(EngineType.Firebird) { Server = "localhost", Port = 3050, Database = "orders.fdb", Username = "tester" });
+        db.ParentServer!.Version = version;
+        Assert.Equal([table, column], [db.TableCommentSql(new QualifiedName("ORDERS"), "it's"), db.ColumnCommentSql(new QualifiedName("ORDERS"), "ID", "it's")]);
+    }
+
     [Fact]
     public void A_NuoDB_target_takes_unsigned_integers_in_a_wider_signed_type()
     {

@@ -334,11 +334,11 @@ public class
 		if (!IsCommentDdlSupported)
 		{
 			return
-				$"UPDATE RDB$RELATIONS SET RDB$DESCRIPTION = {Escape(comment)} WHERE RDB$RELATION_NAME = {tableName}";
+				$"UPDATE RDB$RELATIONS SET RDB$DESCRIPTION = '{Escape(comment)}' WHERE RDB$RELATION_NAME = '{Escape(tableName.Name)}'";
 		}
 
 		return
-			$"COMMENT ON TABLE {Expanded(tableName)} IS {Escape(comment)}";
+			$"COMMENT ON TABLE {Expanded(tableName)} IS '{Escape(comment)}'";
 	}
 
 	/// <inheritdoc />
@@ -351,11 +351,11 @@ public class
 		if (!IsCommentDdlSupported)
 		{
 			return
-				$"UPDATE RDB$RELATION_FIELDS SET RDB$DESCRIPTION = {Escape(comment)} WHERE RDB$RELATION_NAME = {tableName} and RDB$FIELD_NAME = {columnName}";
+				$"UPDATE RDB$RELATION_FIELDS SET RDB$DESCRIPTION = '{Escape(comment)}' WHERE RDB$RELATION_NAME = '{Escape(tableName.Name)}' and RDB$FIELD_NAME = '{Escape(columnName)}'";
 		}
 
 		return
-			$"COMMENT ON COLUMN {Expanded(tableName)}.{Expanded(columnName)} IS {Escape(comment)}";
+			$"COMMENT ON COLUMN {Expanded(tableName)}.{Expanded(columnName)} IS '{Escape(comment)}'";
 	}
 
 	/// <inheritdoc />
