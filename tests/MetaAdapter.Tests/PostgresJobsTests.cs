@@ -181,6 +181,15 @@ public sealed class PostgresJobsTests : IDisposable
         Assert.Equal(@"it's a \ b", cmd.ExecuteScalar());
     }
 
+    /// <summary>A key tracker renders the key value it holds, so a keyset filter on it selects the rows past that key.</summary>
+    [Fact]
+    public void A_key_tracker_renders_the_key_value_it_holds()
+    {
+        var db = Connect();
+        var tracker = new PkValueTracker(new QualifiedName("id"), ColumnType.I4, (Database)db) { Value = 1 };
+        Assert.Equal(1L, db.ExecuteScalar($"select count(*) from {_schema}.parent where id > {tracker.ParamValue}"));
+    }
+
     [Fact]
     public void A_bit_value_is_written_as_a_boolean_cast()
     {

@@ -8,7 +8,7 @@ public class PkValueTracker
 {
    private readonly ColumnType _kind;
    private readonly Database _db;
-   private readonly object val;
+   private object val;
 
    public PkValueTracker(QualifiedName keyName, ColumnType keyType, Database db)
    {
@@ -19,6 +19,11 @@ public class PkValueTracker
    }
 
    public QualifiedName KeyName { get; }
+
+   /// <summary>
+   /// The key's value, which ParamValue renders; null until it is set.
+   /// </summary>
+   public object Value { get => val; set => val = value; }
 
    /// <summary>
    /// For GUID keys held as a byte array, the bytes are first parsed into a Guid passed by ref. Any
