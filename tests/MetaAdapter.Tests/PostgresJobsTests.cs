@@ -181,6 +181,20 @@ public sealed class PostgresJobsTests : IDisposable
         Assert.Equal(@"it's a \ b", cmd.ExecuteScalar());
     }
 
+    /// <summary>The alter statement of a view taken from Views drops that view and then gives its definition.</summary>
+    [Fact]
+    public async Task The_alter_statement_of_a_view_drops_it_first()
+    {
+        Exec($"create view {_schema}.v_parent as select id from {_schema}.parent");
+        var db = (IParsingDatabase)Connect();
+        await db.FetchViewsDdl();
+        var view = db.Views.Single(v => v.Name.Parent == _schema);
+        var ddl = db.GetAlterViewDdl(view).Split(Environment.NewLine, 2);
+        Assert.Equal(view.Definition + Environment.NewLine, ddl[1]);
+        db.ExecuteSql(ddl[0]);
+        Assert.Equal(0L, db.ExecuteScalar($"select count(*) from pg_views where schemaname = '{_schema}'"));
+    }
+
     /// <summary>A key tracker renders the key value it holds, so a keyset filter on it selects the rows past that key.</summary>
     [Fact]
     public void A_key_tracker_renders_the_key_value_it_holds()

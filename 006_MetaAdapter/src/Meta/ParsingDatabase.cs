@@ -123,7 +123,7 @@ namespace Meta
 			return Task.CompletedTask;
 		}
 
-		public virtual String GetAlterViewDdl(Procedure item)
+		public virtual String GetAlterViewDdl(View item)
 		{
 			StringBuilder sb = new StringBuilder();
 			// Puts the drop statement for the item's name on its own line, then its Definition. A
@@ -135,9 +135,8 @@ namespace Meta
 
 		public virtual String DropViewDdl(QualifiedName name)
 		{
-			// Joins the constant, the engine-expanded name and the engine's delimiter, with no
-			// separator added here.
-			return StandardSqlConsts.DROP_VIEW + Expanded(name) + Engine.StatementDelimiter;
+			// Joins the constant, a space, the engine-expanded name and the engine's delimiter.
+			return StandardSqlConsts.DROP_VIEW + " " + Expanded(name) + Engine.StatementDelimiter;
 		}
 		#endregion
 
@@ -200,7 +199,7 @@ namespace Meta
 
 		public virtual String DropProcedureDdl(QualifiedName name)
 		{
-			return StandardSqlConsts.DROP_PROCEDURE + Expanded(name) + Engine.StatementDelimiter;
+			return StandardSqlConsts.DROP_PROCEDURE + " " + Expanded(name) + Engine.StatementDelimiter;
 		}
 
 		public virtual String GetAlterProcedureDdl(Procedure item)
@@ -282,7 +281,7 @@ namespace Meta
 
 		public virtual String DropFunctionDdl(QualifiedName name)
 		{
-			return StandardSqlConsts.DROP_FUNCTION + Expanded(name) + Engine.StatementDelimiter;
+			return StandardSqlConsts.DROP_FUNCTION + " " + Expanded(name) + Engine.StatementDelimiter;
 		}
 
 		public virtual String GetAlterFunctionDdl(Function item)

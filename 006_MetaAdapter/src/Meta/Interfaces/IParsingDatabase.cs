@@ -27,7 +27,7 @@ public interface IParsingDatabase : IDatabase
   View GetOrAddView(QualifiedName name);
 
   Task FetchViewsDdl();
-  string? GetAlterViewDdl(Procedure item);
+  string? GetAlterViewDdl(View item);
   string? DropViewDdl(QualifiedName name);
 
   IEnumerable<Procedure> Procedures { get; }
