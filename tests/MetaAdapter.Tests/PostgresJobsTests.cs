@@ -181,6 +181,22 @@ public sealed class PostgresJobsTests : IDisposable
         Assert.Equal(@"it's a \ b", cmd.ExecuteScalar());
     }
 
+    /// <summary>A trigger read again from the same database, its user unset, compares equal to the one read before.</summary>
+    [Fact]
+    public async Task A_trigger_read_twice_compares_equal()
+    {
+        Exec($"""
+            create function {_schema}.touch() returns trigger language plpgsql as $$ begin return new; end $$;
+            create trigger trg_touch before insert on {_schema}.parent for each row execute function {_schema}.touch();
+            """);
+        var first = Connect();
+        var second = Connect();
+        await ((IParsingDatabase)first).FetchTriggersDdl();
+        await ((IParsingDatabase)second).FetchTriggersDdl();
+        var trigger = first.Triggers.Single(t => t.Name.Parent == _schema);
+        Assert.True(trigger.EqualTo(second.Triggers.Single(t => t.Name.Parent == _schema)));
+    }
+
     /// <summary>The alter statement of a view taken from Views drops that view and then gives its definition.</summary>
     [Fact]
     public async Task The_alter_statement_of_a_view_drops_it_first()

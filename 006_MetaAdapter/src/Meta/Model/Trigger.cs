@@ -299,7 +299,7 @@ namespace Meta.Model
 		/// <summary>
 		/// Compares name, user, timing, the set of activating events in any order, and body.
 		/// Definition, table, dates, sequence number and the disabled and replication flags play no
-		/// part. A null user on the reference counts as an empty string.
+		/// part. A null user on either side counts as an empty string.
 		/// </summary>
 		public bool EqualTo(Trigger reference)
 		{
@@ -308,7 +308,7 @@ namespace Meta.Model
 			if (Name != reference.Name)
 				return false;
 
-			if (User != b)
+			if ((User ?? String.Empty) != b)
 				return false;
 
 			if (TriggerTime != reference.TriggerTime)
