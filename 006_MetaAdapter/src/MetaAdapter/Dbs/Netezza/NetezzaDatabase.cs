@@ -317,7 +317,7 @@ public partial class NetezzaDatabase : OdbcDatabase
 				not ( attnotnull or attisdist ) as nullable,
 				description,
 				adsrc,
-				typname,
+				{TableColumnsSystem}.atttypid,
 				atttypmod,
 				attlen
 
@@ -348,7 +348,7 @@ public partial class NetezzaDatabase : OdbcDatabase
 
 			var description = ((object)reader[@"description"]).ToNullableString();
 			var defaultValue = ((object)reader[@"adsrc"]).ToNullableString();
-			int dataTypePackedRepresentation = reader[@"typname"].ToInteger();
+			int dataTypePackedRepresentation = reader[@"atttypid"].ToInteger();
 			var dataTypePrecision = reader[@"atttypmod"].ToNullableInteger();
 			var dataTypeScale = reader[@"attlen"].ToNullableInteger();
 
@@ -358,7 +358,7 @@ public partial class NetezzaDatabase : OdbcDatabase
 
             var tableColumn = currentTable.AddColumn(columnName);
             tableColumn.Comment = description;
-            tableColumn.NotNull = isNullable;
+            tableColumn.NotNull = !isNullable;
             tableColumn.DataType.ColumnType = MapColumnType(dataTypePackedRepresentation);
             // Interval columns are stored as VARCHAR with INTERVAL kept as the underlying type;
             // SqlExpressionColumnStringContent later reads that underlying type to cast the value
