@@ -113,6 +113,19 @@ public sealed class CreatorTests
         Assert.Equal("|DataDirectory|orders.vdb5", parts["Data Source"]);
     }
 
+    [Fact]
+    public void A_case_sensitive_SQL_Server_column_with_no_collation_is_written_with_a_full_collation_name()
+    {
+        // SQL Server takes only a full collation name after COLLATE; the case sensitivity picks its CS or CI form.
+        var db = Creator.NewDatabase(new ConnInfo(EngineType.SQLServer) { Username = "tester" });
+        var column = new MetaAdapter.Dbs.SqlServer.SqlColumn("code", db.Engine);
+        column.DataType.ColumnType = ColumnType.VARCHAR;
+        column.DataType.Precision = 10;
+        column.CharacterSet = "LATIN";
+        column.CaseSpecific = true;
+        Assert.EndsWith(" COLLATE Latin1_General_CS_AS NULL", column.Ddl(db, false));
+    }
+
     // Hidden keywords are read as their #id placeholders; each is made a keyword of its own, "k" and the id.
     static DbConnectionStringBuilder Parse(string connectionString)
         => new() { ConnectionString = Regex.Replace(connectionString, "#(\\d+)", ";k$1=") };

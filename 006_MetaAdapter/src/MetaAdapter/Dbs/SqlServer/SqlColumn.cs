@@ -75,7 +75,8 @@ namespace MetaAdapter.Dbs.SqlServer
         protected override void BuildCollation()
         {
             // Only fills a missing collation on columns that have a character set; a null
-            // CaseSpecific leaves Collation null, true gives CS and false gives CI.
+            // CaseSpecific leaves Collation null, true gives Latin1_General_CS_AS and false gives
+            // Latin1_General_CI_AS.
             if (Collation == null && CharacterSet != null)
             {
                 bool? caseSpecific = CaseSpecific;
@@ -87,11 +88,11 @@ namespace MetaAdapter.Dbs.SqlServer
                     {
                         if (caseSpecific.GetValueOrDefault())
                         {
-                            collationString = "CS";
+                            collationString = "Latin1_General_CS_AS";
                         }
                         else
                         {
-                            collationString = "CI";
+                            collationString = "Latin1_General_CI_AS";
                         }
                     }
                     else
