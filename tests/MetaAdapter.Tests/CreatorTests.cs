@@ -1,8 +1,13 @@
 using System.Data.Common;
+using System.Net;
+using System.Net.Sockets;
 using System.Text.RegularExpressions;
 using Meta;
 using Meta.ConnInfos;
+using Meta.Interfaces;
 using MetaAdapter.Dbs.Db2.iSeries;
+using Microsoft.Data.SqlClient;
+using Teradata.Client.Provider;
 using Xunit;
 
 namespace MetaAdapter.Tests;
@@ -124,6 +129,26 @@ public sealed class CreatorTests
         column.CharacterSet = "LATIN";
         column.CaseSpecific = true;
         Assert.EndsWith(" COLLATE Latin1_General_CS_AS NULL", column.Ddl(db, false));
+    }
+
+    [Fact]
+    public async Task Listing_the_databases_of_a_Teradata_server_opens_a_connection()
+    {
+        // The listing runs its query on a connection of its own; with no server named, the provider refuses it.
+        var db = (IDatabaseList)Creator.NewDatabase(new ConnInfo(EngineType.Teradata) { Port = 1025, Username = "tester" });
+        await Assert.ThrowsAsync<TdException>(db.GetDatabaseList);
+    }
+
+    [Fact]
+    public async Task Listing_the_databases_of_a_SQL_Server_opens_a_connection()
+    {
+        // The listing runs its query on a connection of its own; a listener that hangs up ends its handshake.
+        using var listener = new TcpListener(IPAddress.Loopback, 0);
+        listener.Start();
+        _ = Task.Run(async () => { while (true) using (await listener.AcceptTcpClientAsync()) { } });
+        var port = ((IPEndPoint)listener.LocalEndpoint).Port;
+        var db = (IDatabaseList)Creator.NewDatabase(new ConnInfo(EngineType.SQLServer) { Server = "127.0.0.1", Port = port, Username = "tester", Password = "x" });
+        await Assert.ThrowsAsync<SqlException>(db.GetDatabaseList);
     }
 
     // Hidden keywords are read as their #id placeholders; each is made a keyword of its own, "k" and the id.

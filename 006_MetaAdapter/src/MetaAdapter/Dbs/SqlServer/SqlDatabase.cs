@@ -315,7 +315,7 @@ namespace MetaAdapter.Dbs.SqlServer
             defaultInfo.SynapseConnInfo.Database = null;
             defaultInfo.FabricSqlConnInfo.Database = null;
             defaultInfo.SynapseServerlessConnInfo.Database = null;
-            return GetDatabase(defaultInfo).GetDatabaseList();
+            return IDatabaseList.GetDatabaseList(GetDatabase(defaultInfo));
         }
         /// <summary>
         /// Set by Connect from a scalar query and set again by FetchDatabaseInfo from the first

@@ -101,7 +101,7 @@ namespace MetaAdapter.Dbs.Teradata
 			// database being selected; the list comes from the instance that the virtual
 			// GetDatabase returns.
 			var cinfo = Info.Clone() with { Database = null };
-			return ((IDatabaseList)GetDatabase(cinfo)).GetDatabaseList();
+			return IDatabaseList.GetDatabaseList(GetDatabase(cinfo));
 		}
 
 		/// <summary>
