@@ -88,6 +88,14 @@ public sealed class SqliteJobsTests : IDisposable
     }
 
     [Fact]
+    public void Parsing_a_script_goes_on_past_a_statement_it_neither_reads_nor_skips()
+    {
+        // A pragma starts no statement that the parser reads or skips by its keyword; Parse steps over it and returns.
+        var parse = Task.Run(() => new SqliteParser(Connect()).Parse("pragma foreign_keys = off;"));
+        Assert.True(parse.Wait(TimeSpan.FromSeconds(10)));
+    }
+
+    [Fact]
     public void Escaped_text_keeps_its_quotes()
     {
         var engine = Connect().Engine;

@@ -229,9 +229,9 @@ namespace MetaAdapter.Dbs.Sqlite
             tokens = lexer.GetAllTokens();
 
             // Statements that start with the first resolved keyword are parsed. Those that start
-            // with one of four other keywords are skipped through their semicolon. After each, a
-            // run of tokens matching a further resolved text is stepped over. Any other token is
-            // left in place.
+            // with one of four other keywords are skipped through their semicolon, and any other
+            // token is stepped over. After each, a run of tokens matching a further resolved text
+            // is stepped over.
             while (!IsAtEnd())
             {
                 if (CurrentTextIs(StringResolver.GetString(1332376195)))
@@ -246,6 +246,10 @@ namespace MetaAdapter.Dbs.Sqlite
                     if (newCtx)
                     {
                         SkipStatement();
+                    }
+                    else
+                    {
+                        Advance(1);
                     }
                 }
 
