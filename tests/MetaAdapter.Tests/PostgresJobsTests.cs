@@ -58,6 +58,17 @@ public sealed class PostgresJobsTests : IDisposable
     }
 
     [Fact]
+    public void A_generic_profile_gives_the_connection_its_ssl_key()
+    {
+        // the SSL client key of a generic profile is the key the connection presents, not its SSH key
+        var info = new ConnInfo(EngineType.Postgres) { Server = "127.0.0.1", Port = 5432, Username = "postgres", Password = "postgres", Database = "fc_test",
+                                                       SslCertificate = "client.crt", SslKey = "client.key", SshKeyFile = "tunnel.key" };
+        info.FillDbConnInfos();
+        var db = Creator.NewDatabase(info);
+        Assert.Equal("client.key", new NpgsqlConnectionStringBuilder(db.NativeConnection.ConnectionString).SslKey);
+    }
+
+    [Fact]
     public async Task Loads_schemas_tables_columns_indexes_constraints_and_sequences()
     {
         var db = Connect();
@@ -168,6 +179,45 @@ public sealed class PostgresJobsTests : IDisposable
         conn.Open();
         using var cmd = new NpgsqlCommand($"set standard_conforming_strings = off; select {engine.SqlValue(new SimpleDataType(ColumnType.VARCHAR), false, @"it's a \ b")}", conn);
         Assert.Equal(@"it's a \ b", cmd.ExecuteScalar());
+    }
+
+    /// <summary>A trigger read again from the same database, its user unset, compares equal to the one read before.</summary>
+    [Fact]
+    public async Task A_trigger_read_twice_compares_equal()
+    {
+        Exec($"""
+            create function {_schema}.touch() returns trigger language plpgsql as $$ begin return new; end $$;
+            create trigger trg_touch before insert on {_schema}.parent for each row execute function {_schema}.touch();
+            """);
+        var first = Connect();
+        var second = Connect();
+        await ((IParsingDatabase)first).FetchTriggersDdl();
+        await ((IParsingDatabase)second).FetchTriggersDdl();
+        var trigger = first.Triggers.Single(t => t.Name.Parent == _schema);
+        Assert.True(trigger.EqualTo(second.Triggers.Single(t => t.Name.Parent == _schema)));
+    }
+
+    /// <summary>The alter statement of a view taken from Views drops that view and then gives its definition.</summary>
+    [Fact]
+    public async Task The_alter_statement_of_a_view_drops_it_first()
+    {
+        Exec($"create view {_schema}.v_parent as select id from {_schema}.parent");
+        var db = (IParsingDatabase)Connect();
+        await db.FetchViewsDdl();
+        var view = db.Views.Single(v => v.Name.Parent == _schema);
+        var ddl = db.GetAlterViewDdl(view).Split(Environment.NewLine, 2);
+        Assert.Equal(view.Definition + Environment.NewLine, ddl[1]);
+        db.ExecuteSql(ddl[0]);
+        Assert.Equal(0L, db.ExecuteScalar($"select count(*) from pg_views where schemaname = '{_schema}'"));
+    }
+
+    /// <summary>A key tracker renders the key value it holds, so a keyset filter on it selects the rows past that key.</summary>
+    [Fact]
+    public void A_key_tracker_renders_the_key_value_it_holds()
+    {
+        var db = Connect();
+        var tracker = new PkValueTracker(new QualifiedName("id"), ColumnType.I4, (Database)db) { Value = 1 };
+        Assert.Equal(1L, db.ExecuteScalar($"select count(*) from {_schema}.parent where id > {tracker.ParamValue}"));
     }
 
     [Fact]
