@@ -257,10 +257,16 @@ public class PrinterTests
 
     // Old-style outer joins become joins on the way back from Omni: a table that no old-style
     // comparison joins stays in FROM, and two join comparisons with a literal filter on the joined
-    // table make one ON condition.
+    // table make one ON condition. Each ON names only tables joined before it, whatever order the
+    // WHERE lists them in; a comparison keeps its operator, and one that no ON takes stays in WHERE.
     [Theory]
     [InlineData("SELECT a.id FROM t1 a, t2 b, t3 c WHERE a.id *= b.id AND c.k = 1", "t1 t2 b t3 c k 1")]
     [InlineData("SELECT a.id FROM t1 a, t2 b WHERE a.id *= b.id AND a.k *= b.k AND b.z *= 5", "t1 t2 id id k k z 5")]
+    [InlineData("SELECT a.id FROM t1 a, t2 b, t3 c WHERE b.x = c.x AND a.k *= b.k", "t1 t2 k k t3 x x")]
+    [InlineData("SELECT t.id FROM t1 t, t2 x, t3 y WHERE x.a *= t.a AND y.b *= x.b", "t2 t1 a a t3 b b")]
+    [InlineData("SELECT a.id FROM t1 a, t2 b WHERE a.id *= b.id AND a.x <> b.y", "t1 t2 id id x <> y")]
+    [InlineData("SELECT a.id FROM t1 a, t2 b, t3 c WHERE a.id *= b.id AND b.x < c.y", "t1 t2 id id t3 x < y")]
+    [InlineData("SELECT a.id FROM t1 a, t2 b WHERE a.id *= b.id AND a.x = a.y", "t1 t2 id id x = y")]
     public void Old_style_joins_translated_to_Omni_and_back_keep_every_table_and_condition(string sql, string parts)
     {
         var statements = Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();

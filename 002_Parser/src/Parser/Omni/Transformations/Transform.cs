@@ -185,15 +185,15 @@ public static class Transform
         NormalizeOutTableAlias(
             whereClause,
             fromClause);
-        // Collects every comparison anywhere in the WHERE that is old-style or compares two
-        // qualified columns. Since && binds tighter than ||, the operator of the second kind is
-        // not checked.
+        // Collects every comparison anywhere in the WHERE that is old-style or tests two
+        // qualified columns for equality or inequality, the two that an ON condition takes.
         var newWhere = whereClause
             .GetAllChildrenRecursivelyOfType<BinaryExpression>()
             .Where(a =>
                 a.OperatorType == OperatorType.OldStyleLeftJoin
                 ||a.OperatorType == OperatorType.OldStyleRightJoin
-                || a.LeftExpression is FullName { HasParent: true }
+                || a.OperatorType is OperatorType.Equality or OperatorType.Inequality
+                && a.LeftExpression is FullName { HasParent: true }
                 && a.RightExpression is FullName { HasParent: true })
             .ToList();
         // Only old-style comparisons decide whether a rewrite happens; plain column equalities
@@ -233,9 +233,11 @@ public static class Transform
             .ToDictionary(
                 a => a.Key, 
                 a => a.Select(b => b.e).ToArray());
-        // Snapshot of all collected comparisons, taken before the loop consumes newWhere;
-        // CollapseExpression receives it at the end.
-        var newWhereSet = newWhere.ToHashSet();
+        // The comparisons that leave the WHERE: the old-style ones, and each other one that the
+        // loop puts into an ON condition. CollapseExpression receives them at the end.
+        var newWhereSet = newWhere
+            .Where(a => a.OperatorType is OperatorType.OldStyleLeftJoin or OperatorType.OldStyleRightJoin)
+            .ToHashSet();
         // Names of the tables that the collected columns belong to, used to pick which FROM tables
         // take part.
         var existOld = newWhere
@@ -303,6 +305,23 @@ public static class Transform
         // comparison brings in a new table.
         var allItems = new List<FullyQualifiedName>() { fqn1 };
         var joinedTables = new List<TableReference>() { first };
+        // The comparisons are put in an order in which each names a table that the seed or an
+        // earlier comparison brings in, so that every join joins the tree.
+        var reached = new List<FullyQualifiedName>() { fqn1 };
+        for (var i = 0; i < newWhere.Count; i++)
+        {
+            var next = newWhere.FindIndex(i, a =>
+                inTree(a.LeftExpression, reached)
+                || inTree(a.RightExpression, reached));
+            if (next < 0)
+                break;
+            var linked = newWhere[next];
+            newWhere.RemoveAt(next);
+            newWhere.Insert(i, linked);
+            reached.AddRange(new[] { linked.LeftExpression, linked.RightExpression }
+                .OfType<FullName>()
+                .Select(a => a.FullName2.ShiftedRight()));
+        }
         while (whereSources.Count > 0)
         {
             // All comparisons between the same pair of tables as the head, in either order, are
@@ -351,13 +370,15 @@ public static class Transform
                 joinType = TableJoinType.Inner;
             }
 
-            // Each comparison of the group is copied as an equality and the copies are ANDed, so
-            // every comparison appears as = in the ON condition.
+            // Each comparison of the group is copied, an old-style one as an equality, and the
+            // copies are ANDed into the ON condition.
             var specifications = BinaryExpression.AndCollect(newWhere2
                 .Select(a => new BinaryExpression(TextRange.Empty)
                 {
                     LeftExpression = a.LeftExpression,
-                    OperatorType = OperatorType.Equality,
+                    OperatorType = a.OperatorType is OperatorType.OldStyleLeftJoin or OperatorType.OldStyleRightJoin
+                        ? OperatorType.Equality
+                        : a.OperatorType,
                     RightExpression = a.RightExpression
                 })
                 .ToList());
@@ -386,8 +407,8 @@ public static class Transform
 
             // When the head's left table is not in the tree yet, the loop looks for a comparison
             // with that table's column on the operator's own side (left for OldStyleLeftJoin,
-            // right for OldStyleRightJoin). It moves that comparison to the head and restarts the
-            // pass without consuming anything.
+            // right for OldStyleRightJoin) and a table of the tree on the other. It moves that
+            // comparison to the head and restarts the pass without consuming anything.
             if (!allItems.Contains(keys.leftSrc!)
                 && !allItems.Any(a => a.NameIs(keys.leftSrc!.Name))
                 && isOldLeft)
@@ -399,12 +420,14 @@ public static class Transform
                     && lcol.Parent!.FullName2.Equals(keys.leftSrc)
                     && a.OperatorType 
                     == OperatorType.OldStyleLeftJoin
+                    && inTree(a.RightExpression, allItems)
                     || a.RightExpression 
                             is FullName { HasParent: true } 
                             rcol
                     && rcol.Parent!.FullName2.Equals(keys.leftSrc)
                     && a.OperatorType 
-                    == OperatorType.OldStyleRightJoin);
+                    == OperatorType.OldStyleRightJoin
+                    && inTree(a.LeftExpression, allItems));
                 if (leftWhere != null)
                 {
                     newWhere.Remove(leftWhere);
@@ -424,12 +447,14 @@ public static class Transform
                     && lcol.Parent!.FullName2.Equals(keys.rightSrc)
                     && a.OperatorType
                     == OperatorType.OldStyleLeftJoin
+                    && inTree(a.RightExpression, allItems)
                     || a.RightExpression
                              is FullName { HasParent: true }
                              rcol
                     && rcol.Parent!.FullName2.Equals(keys.rightSrc)
                     && a.OperatorType
-                    == OperatorType.OldStyleRightJoin);
+                    == OperatorType.OldStyleRightJoin
+                    && inTree(a.LeftExpression, allItems));
                 if (rightWhere != null)
                 {
                     newWhere.Remove(rightWhere);
@@ -453,6 +478,7 @@ public static class Transform
             {
                 allItems.Add(not);
                 joinedTables.Add(mainTable(not)!);
+                newWhereSet.UnionWith(newWhere2);
                 // The new table always goes on the Right of the join. When it came from the
                 // comparison's left side, the outer direction is swapped to keep the same table
                 // preserved: a LEFT OUTER group whose left table is new becomes RIGHT OUTER.
@@ -530,8 +556,8 @@ public static class Transform
         else if (whereClause.Expression
              is BinaryExpression btrim)
         {
-            // CollapseExpression receives the WHERE tree and the comparisons collected before the
-            // loop. Its result becomes the new WHERE, and a null result removes it. A WHERE whose
+            // CollapseExpression receives the WHERE tree and the comparisons that leave it. Its
+            // result becomes the new WHERE, and a null result removes it. A WHERE whose
             // top is not a binary expression is left unchanged.
             var eqOnly = BinaryExpression.CollapseExpression(btrim, newWhereSet);
             if (eqOnly is not null)
@@ -545,6 +571,12 @@ public static class Transform
         }
 
         return subquery;
+
+        // A column's table is among the given tables when one of them has its name.
+        bool inTree(Expression a, List<FullyQualifiedName> tables)
+        {
+            return a is FullName { HasParent: true } column && tables.Any(t => t.NameIs(column.Parent!.Name));
+        }
 
         // Reads newWhere[0] at call time, so it always compares against the current head, which
         // changes as the loop removes and reorders entries.
