@@ -5,8 +5,8 @@
  * and the identifier converters. Several T-SQL properties carry Omni values under unrelated names,
  * so each pair of methods must be changed together. Select conversion first rewrites the Omni tree
  * in place, moving nested WITH definitions up to the top subquery. Enum values are mapped with
- * explicit switches that throw on any unmapped value, except for sequence options, which fall back
- * to an empty result or Invalid.
+ * explicit switches, or by name for a SET statement going to T-SQL, that throw on any unmapped
+ * value, except for sequence options, which fall back to an empty result or Invalid.
  */
 using System;
 using System.Linq;
@@ -538,11 +538,32 @@ internal partial class AstConverter
         };
         var       target = new SetStatement(source.TextRange);
         target.SetSetKind(setType);
-        // Only the kind, the variable and its expression are copied: the variable goes into
-        // LanguageLiteral and the expression into AnsiNullsOption, and ToOmniSetOption reads both
-        // back from there.
+        // Each field goes into the member that ToOmniSetOption reads it back from: the variable
+        // into LanguageLiteral, its expression into AnsiNullsOption, the row count into
+        // FormatOnlyOption and so on. The enum values map by name, as the two trees number their
+        // members differently.
+        target.SetAssignmentKind(AstEnumConverter.ToTSqlAssignmentOperatorType(source.OperatorType));
+        target.SetDeadlockPriority(Enum.Parse<Parser.TSQL.Base.DeadlockPriorityType>(source.DeadlockPriority.ToString()));
+        target.SetIsolationLevel(Enum.Parse<Parser.TSQL.Base.TransactionIsolation>(source.IsolationLevel.ToString()));
+        target.SetDateFormat(Enum.Parse<Parser.TSQL.Base.DateFormatType>(source.DateFormat.ToString()));
         target.LanguageLiteral = this.ToTsqlIdentifier(source.Variable);
         target.AnsiNullsOption = TranslateExpression(source.LocalVarExpression);
+        target.Body = this.ToInternalFullName(source.IdentityInsertTable);
+        target.Literal = this.ToTsqlIdentifier(source.MutatorMethod);
+        target.Target = this.ToInternalOnOff(source.IdentityInsert);
+        target.NoCountOption = TranslateExpression(source.LockTimeout);
+        target.RowcountOption = TranslateExpression(source.Language);
+        target.FormatOnlyOption = TranslateExpression(source.RowCountExpression);
+        target.ArithAbortOption = TranslateExpression(source.ContextInfoExpression);
+        target.IdentityDesignator = this.ToInternalOnOff(source.Statistics);
+        target.QuotedIdentifierOption = TranslateExpression(source.DateFirstExpression);
+        target.ConcatNullOption = TranslateExpression(source.DeadlockPriorityExpression);
+        target.StatisticsOption = TranslateExpression(source.FipsFlaggerExpression);
+        target.ShowplanOption = TranslateExpression(source.QueryGovernorCostLimit);
+        target.LockTimeoutOption = TranslateExpression(source.TextSize);
+        target.VariableDesignator = this.ToInternalOnOff(source.OnOffItemsValue);
+        target.Items.AddRange((source.OnOffItems ?? []).Select(this.ToInternalSetOnOffItem));
+        target.Options.AddRange((source.MutatorMethodParameters ?? []).Select(TranslateExpression));
         SetStatement[] result = new[] { target };
         return
         result
@@ -611,6 +632,7 @@ internal partial class AstConverter
             LocalVarExpression = ToOmniExpression(target.AnsiNullsOption),
             IdentityInsertTable = this.ToOmniFullName(target.Body),
             MutatorMethod = this.ToOmniIdentifier(target.Literal),
+            MutatorMethodParameters = target.Options.Select(ToOmniExpression).ToArray(),
             IdentityInsert = this.ToOmniOnOff(target.Target),
             LockTimeout = ToOmniExpression(target.NoCountOption),
             Language = ToOmniExpression(target.RowcountOption),

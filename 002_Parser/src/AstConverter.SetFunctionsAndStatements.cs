@@ -297,6 +297,17 @@ internal partial class AstConverter
     }
 
     /// <summary>
+    /// Maps an Omni on/off option back to the dialect option of the same name; both enums list the
+    /// same names.
+    /// </summary>
+    internal SetOnOffOption ToInternalSetOnOffItem(Omni.Ast.SetOnOffItem t)
+    {
+        var ret = new SetOnOffOption(t.TextRange);
+        ret.SetItemType(Enum.Parse<Parser.TSQL.Base.SetOnOffItemType>(t.Type.ToString()));
+        return ret;
+    }
+
+    /// <summary>
     /// Pairs the Omni conditions and results into the two parallel lists of the case node. The n-th
     /// WHEN stays matched with the n-th THEN only because both are appended in their original
     /// order.

@@ -223,6 +223,10 @@ public class TranslationTests
     [InlineData("FETCH PRIOR FROM c INTO @a;")]
     [InlineData("EXEC @r = dbo.p 1;")]
     [InlineData("UPDATE a SET z = 1 FROM a, b WHERE a.x *= b.y;")]
+    [InlineData("SET ROWCOUNT 10;")]
+    [InlineData("SET NOCOUNT ON;")]
+    [InlineData("SET TRANSACTION ISOLATION LEVEL SNAPSHOT;")]
+    [InlineData("SET @x.m(1, 2);")]
     public void A_SQL_Server_statement_goes_through_Omni_and_back_as_it_was_written(string sql)
     {
         var statements = Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
@@ -232,4 +236,5 @@ public class TranslationTests
         Assert.Equal(new Parser.TSQL.SqlServer.StringOutput().Script(statements.Cast<AstNode>()),
             new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()));
     }
+
 }
