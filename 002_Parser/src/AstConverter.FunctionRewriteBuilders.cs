@@ -713,8 +713,11 @@ internal partial class AstConverter
 
         var result = new PrivilegeStatement3(grant.TextRange);
 
-        // Securable is stored as Grantor and As as GrantedBy, and each becomes null when its
-        // source is null. RestoreGrant reads them back the same way.
+        // SecurableClass is stored as Securable, Securable as Grantor and As as GrantedBy, and
+        // each becomes null when its source is null. RestoreGrant reads them back the same way.
+        result.Securable = grant.SecurableClass != null
+            ? new SecurableClassNode(grant.SecurableClass.TextRange)
+            : null;
         result.Grantor = grant.Securable != null
             ? ToInternalFullName(grant.Securable)
             : null;

@@ -237,4 +237,15 @@ public class TranslationTests
             new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()));
     }
 
+    // a grant on a securable class keeps its class through Omni and back
+    [Fact]
+    public void A_grant_on_a_securable_class_keeps_its_class_through_Omni_and_back()
+    {
+        var statements = Parser.TSQL.SqlServer.Api.ParseScript("GRANT SELECT ON SCHEMA::s TO u;").Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(Parser.TSQL.SqlServer.Api.AsOmni(statements));
+
+        Assert.NotNull(Assert.IsType<PrivilegeStatement3>(Assert.Single(back.Statements)).Securable);
+    }
+
 }
