@@ -359,7 +359,7 @@ internal sealed partial class TsqlToOmniTranslator : AstConverter
             Parser.Omni.IndexType.Unknown => Parser.TSQL.Base.IndexType.Unknown,
             Parser.Omni.IndexType.Standard => Parser.TSQL.Base.IndexType.Standard,
             Parser.Omni.IndexType.Unique => Parser.TSQL.Base.IndexType.Unique,
-            Parser.Omni.IndexType.FullText => Parser.TSQL.Base.IndexType.Spatial,
+            Parser.Omni.IndexType.FullText => Parser.TSQL.Base.IndexType.Standard,
             Parser.Omni.IndexType.Spatial => Parser.TSQL.Base.IndexType.Spatial,
             Parser.Omni.IndexType.Xml => Parser.TSQL.Base.IndexType.Xml,
             _ => throw new System.Runtime.CompilerServices.SwitchExpressionException(a.Type)

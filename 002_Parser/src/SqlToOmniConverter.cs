@@ -278,14 +278,14 @@ internal sealed class SqlToOmniConverter : AstConverter
         {
             KeyLength           = NodeExtensions.ToIdentifier(ToTsqlIdentifier(a.Name))
         };
-        // FullText and Spatial both map to Spatial, and Bitmap, MultiValue and any unlisted kind
-        // map to Standard. A full-text index therefore comes back as Spatial on the return trip.
+        // FullText, Bitmap, MultiValue and any unlisted kind, which have no kind of their own
+        // here, map to Standard.
         ret.SetIndexKind(a.Type switch
         {
             Omni.IndexType.Unknown       => TSQL.Base.IndexType.Unknown,
             Omni.IndexType.Standard      => TSQL.Base.IndexType.Standard,
             Omni.IndexType.Unique        => TSQL.Base.IndexType.Unique,
-            Omni.IndexType.FullText      => TSQL.Base.IndexType.Spatial,
+            Omni.IndexType.FullText      => TSQL.Base.IndexType.Standard,
             Omni.IndexType.Spatial       => TSQL.Base.IndexType.Spatial,
             Omni.IndexType.Xml           => TSQL.Base.IndexType.Xml,
             Omni.IndexType.Bitmap        => TSQL.Base.IndexType.Standard,

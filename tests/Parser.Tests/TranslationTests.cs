@@ -248,4 +248,23 @@ public class TranslationTests
         Assert.NotNull(Assert.IsType<PrivilegeStatement3>(Assert.Single(back.Statements)).Securable);
     }
 
+    // an Omni full-text index, a kind the T-SQL trees lack, goes to SQL Server and Sybase as a
+    // standard index on its columns
+    [Fact]
+    public void An_Omni_full_text_index_goes_to_SQL_Server_and_Sybase_as_a_standard_index()
+    {
+        Parser.Omni.Ast.Identifier Id(string name) => new(TextRange.Empty) { Name = name };
+        var index = new Parser.Omni.Ast.CreateIndex(TextRange.Empty)
+        {
+            Type = Parser.Omni.IndexType.FullText,
+            Name = Id("ix"),
+            OnTable = new Parser.Omni.Ast.FullName(TextRange.Empty) { Obj = Id("t") },
+            OnColumns = [new(TextRange.Empty) { Expressions = [new Parser.Omni.Ast.FullName(TextRange.Empty) { Obj = Id("body") }] }],
+        };
+
+        var sqlServer = Assert.IsType<CreateIndexStatement4>(Assert.Single(Parser.TSQL.SqlServer.Api.FromOmni([index]).Statements));
+        var sybase = Assert.IsType<IndexDefinition3>(Assert.Single(Parser.TSQL.Sybase.Api.FromOmni([index]).Statements));
+
+        Assert.Equal([Parser.TSQL.Base.IndexType.Standard, Parser.TSQL.Base.IndexType.Standard], [sqlServer.GetIndexKind(), sybase.GetIndexType()]);
+    }
 }
