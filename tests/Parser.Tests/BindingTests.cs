@@ -68,6 +68,17 @@ public class BindingTests
         Assert.Equal(("p.nothere", InvalidReferenceType.Column), (missing.Reference.ToString(), missing.Type));
     }
 
+    // the fallback for a bare name passes over data set columns in the enclosing scopes too
+    [Fact]
+    public void FindExcludingTypes_skips_an_excluded_declaration_of_a_parent_scope()
+    {
+        var root = new Scope(null, null, new Parser.Teradata.TeradataSemanticSqlEngine());
+        root.Declare("x", ContextType.DataSetColumn);
+        var table = root.Declare("x", ContextType.Table);
+
+        Assert.Same(table, root.Enter().FindExcludingTypes(new FullyQualifiedName("x"), [ContextType.DataSetColumn]));
+    }
+
     [Fact]
     public void MappedRename_renames_a_table_by_the_table_mapping_rule_and_leaves_unknown_tables()
     {

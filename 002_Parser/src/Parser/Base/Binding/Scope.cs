@@ -421,7 +421,7 @@ namespace Parser.Base.Binding
                     return info;
             }
 
-            return _parent?.Find(name);
+            return _parent?.FindExcludingTypes(name, excludedTypes);
         }
 
         /// <summary>
