@@ -181,7 +181,7 @@ public sealed partial class Db2Binder : BaseBinder
 						// Matching goes through Is with the engine, so the context's identifier
 						// comparison rules apply. A listed column that the table doesn't define is
 						// skipped without a report.
-						var c = columns.FirstOrDefault(x => x.Is(child.Name, Engine));
+						var c = columns.FirstOrDefault(x => x?.Is(child.Name, Engine) == true);
 
 						if (c != null)
 						{
