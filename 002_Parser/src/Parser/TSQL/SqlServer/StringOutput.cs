@@ -574,7 +574,7 @@ public class StringOutput : Base.StringOutput
             else
             {
                 PrintNode(size.ThirdOption);
-                var maxSizeUnit = size.GetStartUnit();
+                var maxSizeUnit = size.GetEndUnit();
                 if (maxSizeUnit.HasValue)
                 {
                     Space();
