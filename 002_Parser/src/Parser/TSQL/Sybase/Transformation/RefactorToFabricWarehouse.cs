@@ -1109,7 +1109,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
 
         // Variable-named tables keep their options. For other tables, a comment range starts at
         // the table's offset plus the index of the last case-insensitive match of a fixed text in
-        // the lexer's whole text. Nothing is done when there is no match.
+        // the table's text. Nothing is done when there is no match.
         void RemoveTableOptions()
         {
             var tableOptions = table.TableOptions;
@@ -1121,7 +1121,7 @@ public class RefactorToFabricWarehouse : BaseTSqlTransformations
             {
                 return;
             }
-            int index = Lex.GetText().LastIndexOf(StringResolver.GetString(-322467341), StringComparison.OrdinalIgnoreCase);
+            int index = Lex.GetText(table.TextRange).LastIndexOf(StringResolver.GetString(-322467341), StringComparison.OrdinalIgnoreCase);
             if (index == -1)
             {
                 return;
