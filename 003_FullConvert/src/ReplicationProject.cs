@@ -44,7 +44,7 @@ public sealed class ReplicationProject : ReplicationProject3
 	{
 		var server = MetaAdapter.Creator.NewDatabase(cn);
 		server.ParentServer.Connection.CommandTimeoutSeconds = GetProjectSettings().GetParallelCount();
-		ConnectSourceAsync(server);
+		ConnectSourceAsync(server).GetAwaiter().GetResult();
 	}
 
 	public Task ConnectSourceAsync(IDatabase server)
@@ -62,7 +62,7 @@ public sealed class ReplicationProject : ReplicationProject3
 
 	public void AssignConnections(IDatabase server, IDatabase client)
 	{
-		ConnectSourceAsync(server);
+		ConnectSourceAsync(server).GetAwaiter().GetResult();
 		AssignPrimaryDatabase(client);
 	}
 

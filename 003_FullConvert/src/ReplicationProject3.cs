@@ -268,7 +268,7 @@ public partial class ReplicationProject3(
 
     this.databases.Add(alias ?? string.Empty, database);
 
-    await FetchMetadataAsync(database);
+    await FetchMetadataAsync(database).ConfigureAwait(false);
   }
 
   /// <summary>
