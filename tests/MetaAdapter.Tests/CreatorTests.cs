@@ -71,6 +71,14 @@ public sealed class CreatorTests
     }
 
     [Fact]
+    public void A_select_from_a_view_quotes_the_view_name_as_its_engine_does()
+    {
+        var db = (Database)Creator.NewDatabase(new ConnInfo(EngineType.Postgres))!;
+        var view = new QualifiedName("sales", "Order Totals");
+        Assert.EndsWith("sales.\"Order Totals\"", db.SelectFromView(view, "*", null));
+    }
+
+    [Fact]
     public void A_NuoDB_target_takes_unsigned_integers_in_a_wider_signed_type()
     {
         // an unsigned column's top values lie past the signed type of its size

@@ -404,7 +404,7 @@ namespace Meta
         public virtual string SelectFromView(QualifiedName viewName, string selectList, string whereCondition)
         {
             var sql = StringResolver.GetString(1332332489) + selectList + StringResolver.GetString(1332330329)
-                      + viewName.SqlServerExpanded();
+                      + Expanded(viewName);
 
             // The condition is appended only when it has non-whitespace text.
             if (!string.IsNullOrWhiteSpace(whereCondition))
