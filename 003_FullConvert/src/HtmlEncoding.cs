@@ -162,13 +162,13 @@ internal sealed class HtmlEncoding
 
         public EntityTable()
         {
-            // Only entries whose char is below space or above 'Z' in ordinal order go into
-            // encodeMap. Chars from space through 'Z', including ASCII digits, uppercase letters
-            // and many punctuation marks, are decode-only and pass through HtmlEncode unchanged.
+            // Entries whose char is below space or above 'Z' in ordinal order go into encodeMap,
+            // and so do the markup chars '"', '&', '<' and '>'. The other chars from space through
+            // 'Z' are decode-only and pass through HtmlEncode unchanged.
             foreach (var entry in Entries)
             {
                 var ch = entry[0];
-                if (ch < ' ' || ch > 'Z')
+                if (ch < ' ' || ch > 'Z' || ch == '"' || ch == '&' || ch == '<' || ch == '>')
                 {
                     // The indexer overwrites instead of throwing, so when two entries share a
                     // char, the later entry's name is the one used for encoding.
