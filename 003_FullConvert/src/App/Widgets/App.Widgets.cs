@@ -437,9 +437,9 @@ namespace App.Widgets
         public object Convert(object value, Type targetType, object parameter, CultureInfo culture)
         {
             // A value that is not a string becomes null through the as cast before reaching the
-            // IsNullOrWhiteSpace extension. The element shows only when that check succeeds and
-            // collapses otherwise.
-            return (value as string).IsNullOrWhiteSpace() ? Visibility.Visible : Visibility.Collapsed;
+            // IsNullOrWhiteSpace extension. The element collapses when that check succeeds and
+            // shows otherwise.
+            return (value as string).IsNullOrWhiteSpace() ? Visibility.Collapsed : Visibility.Visible;
         }
 
         public object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture)
