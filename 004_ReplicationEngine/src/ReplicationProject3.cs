@@ -80,7 +80,7 @@ public sealed class ReplicationProject3 : ReplicationProject
         database.ParentServer.Connection.CommandTimeoutSeconds = GetOptions().GetRetentionDays();
         // AddDatabaseAsync clears existing sources first, so each call leaves the project with
         // this one source.
-        AddDatabaseAsync(database);
+        AddDatabaseAsync(database).RunSync();
     }
 
     public Task AddDatabaseAsync(IDatabase database)
@@ -104,7 +104,7 @@ public sealed class ReplicationProject3 : ReplicationProject
     {
         // The source goes through AddDatabaseAsync, so any earlier sources are dropped before the
         // target is set.
-        AddDatabaseAsync(source);
+        AddDatabaseAsync(source).RunSync();
         SetDatabase(target);
     }
 

@@ -83,6 +83,23 @@ public sealed class ConsoleStepsTests : IDisposable
     }
 
     [Fact]
+    public void NewProject_HasTheSourceTablesReadWhenItsDatabasesAreAdded()
+    {
+        Assert.Equal(["a", "b", "c"], NewProject().GetFirstDatabase().Tables.Select(t => t.Name.Name).Order());
+    }
+
+    [Fact]
+    public void AddedSourceConnection_HasItsTablesReadWhenTheCallReturns()
+    {
+        var project = new ReplicationProject3();
+        project.SetOptions(new ReplicationSettings(ReplicationProjectType.Conversion));
+
+        project.AddConnection(new ConnInfo(EngineType.SQLite) { Database = _source });
+
+        Assert.Equal(["a", "b", "c"], project.GetFirstDatabase().Tables.Select(t => t.Name.Name).Order());
+    }
+
+    [Fact]
     public void SavedWithAnAction_TheProjectFileOpensAgain()
     {
         var file = Path.Combine(_dir, "saved.project");
