@@ -310,7 +310,7 @@ public static class ReplicationRunner
             catch (Exception e)
             {
                 // Any exception, including one from disabling indexes or opening the diff readers,
-                // becomes a failure result, and the finally blocks still re-enable the indexes.
+                // becomes a failure result, and the inner finally still re-enables the indexes.
                 return ResultTuple.Failure(e, ResourceStrings.GetString(-1948843051));
             }
         }
@@ -319,10 +319,6 @@ public static class ReplicationRunner
             // Runs on every exit path, so the last statistics are reported after an exception as
             // well.
             Finish();
-
-            // add the index back
-            foreach (var index in request.KeyColumns)
-                await targetDatabase.EnableIndexAsync(request.TargetName, index);
         }
     }
 }
