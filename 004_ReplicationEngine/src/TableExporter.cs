@@ -55,6 +55,7 @@ public static class TableExporter {
 			// slow upload bounds the memory held by the copy.
 			var pipe = new Pipe(new PipeOptions(pauseWriterThreshold: 2_097_152, resumeWriterThreshold: 1_048_576));
 			var writeStream = pipe.Writer.AsStream(false); // the rows are written into the pipe
+			var recordsBefore = progress.RecordsProcessed;
 			await using var fileBuffer = pipe.Reader.AsStream(false); // the storage uploads what is read from the pipe
 
 			try {
@@ -110,8 +111,8 @@ public static class TableExporter {
 				return complete;
 
 			} catch (HttpRequestException e) {
-				// retry a limited number of times on a known transient failure
-				if (retryCount >= 3 || !e.Message.ContainsSimple(ResourceStrings.GetString(-1948843061))) throw;
+				// retry a limited number of times on a known transient failure, while no row of this file has been read
+				if (retryCount >= 3 || progress.RecordsProcessed != recordsBefore || !e.Message.ContainsSimple(ResourceStrings.GetString(-1948843061))) throw;
 
 				// The retry uses the same index, so the file keeps its name.
 				retryCount++;
