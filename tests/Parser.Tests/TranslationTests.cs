@@ -223,6 +223,10 @@ public class TranslationTests
     [InlineData("FETCH PRIOR FROM c INTO @a;")]
     [InlineData("EXEC @r = dbo.p 1;")]
     [InlineData("UPDATE a SET z = 1 FROM a, b WHERE a.x *= b.y;")]
+    [InlineData("SET ROWCOUNT 10;")]
+    [InlineData("SET NOCOUNT ON;")]
+    [InlineData("SET TRANSACTION ISOLATION LEVEL SNAPSHOT;")]
+    [InlineData("SET @x.m(1, 2);")]
     public void A_SQL_Server_statement_goes_through_Omni_and_back_as_it_was_written(string sql)
     {
         var statements = Parser.TSQL.SqlServer.Api.ParseScript(sql).Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
@@ -231,5 +235,36 @@ public class TranslationTests
 
         Assert.Equal(new Parser.TSQL.SqlServer.StringOutput().Script(statements.Cast<AstNode>()),
             new Parser.TSQL.SqlServer.StringOutput().Script(back.Statements.Cast<AstNode>()));
+    }
+
+    // a grant on a securable class keeps its class through Omni and back
+    [Fact]
+    public void A_grant_on_a_securable_class_keeps_its_class_through_Omni_and_back()
+    {
+        var statements = Parser.TSQL.SqlServer.Api.ParseScript("GRANT SELECT ON SCHEMA::s TO u;").Statements.Cast<Parser.TSQL.Base.Ast.Statement>().ToList();
+
+        var back = Parser.TSQL.SqlServer.Api.FromOmni(Parser.TSQL.SqlServer.Api.AsOmni(statements));
+
+        Assert.NotNull(Assert.IsType<PrivilegeStatement3>(Assert.Single(back.Statements)).Securable);
+    }
+
+    // an Omni full-text index, a kind the T-SQL trees lack, goes to SQL Server and Sybase as a
+    // standard index on its columns
+    [Fact]
+    public void An_Omni_full_text_index_goes_to_SQL_Server_and_Sybase_as_a_standard_index()
+    {
+        Parser.Omni.Ast.Identifier Id(string name) => new(TextRange.Empty) { Name = name };
+        var index = new Parser.Omni.Ast.CreateIndex(TextRange.Empty)
+        {
+            Type = Parser.Omni.IndexType.FullText,
+            Name = Id("ix"),
+            OnTable = new Parser.Omni.Ast.FullName(TextRange.Empty) { Obj = Id("t") },
+            OnColumns = [new(TextRange.Empty) { Expressions = [new Parser.Omni.Ast.FullName(TextRange.Empty) { Obj = Id("body") }] }],
+        };
+
+        var sqlServer = Assert.IsType<CreateIndexStatement4>(Assert.Single(Parser.TSQL.SqlServer.Api.FromOmni([index]).Statements));
+        var sybase = Assert.IsType<IndexDefinition3>(Assert.Single(Parser.TSQL.Sybase.Api.FromOmni([index]).Statements));
+
+        Assert.Equal([Parser.TSQL.Base.IndexType.Standard, Parser.TSQL.Base.IndexType.Standard], [sqlServer.GetIndexKind(), sybase.GetIndexType()]);
     }
 }
